@@ -1,0 +1,4 @@
+Partial Public Class ProjectOptions
+    Inherits System.Web.UI.Page
+
+End Class

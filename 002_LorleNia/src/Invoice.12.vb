@@ -1,0 +1,467 @@
+Imports AOLib.Support
+Imports System.Data.SqlClient
+Imports System.Text.RegularExpressions
+Imports System.Math
+Imports System.Web
+
+Partial Public Class Invoice
+
+#Region "Public Enumarations"
+    Public Enum Action
+        Finalized
+        Cancelled
+    End Enum
+#End Region
+
+#Region "Invoice Life Cycle"
+
+#Region "Functions and Subs"
+
+    Private Shared Function checkCredits(ByVal pProjID As String, ByVal pInvID As String) As Boolean
+
+        Dim tmpCheckCreditBoolean As Boolean
+        Dim dtCredit As New DataTable
+        Dim dtInvoices As New DataTable
+        Dim tmpTransactionItemCredit As New TransactionItem
+        Dim tmpInvobj As New Invoice
+        Dim tmptransaction As SqlTransaction
+
+        Dim tmpNewAmount As Decimal
+        Dim tmpAmount As Decimal
+        Dim tmpRemainingCredit As Decimal
+        Dim tmpCounter As Integer
+        Dim tmpInvoiceRemaining As Decimal
+        Dim tmpString As String
+        Dim tmpTotalCreditAmount As Decimal
+        Dim tmpAlreadyUsed As Decimal
+
+        tmpString = "SELECT SUM(ISNULL(amount, 0)) FROM transaction_items WHERE project_id = '" & Replace(pProjID, "'", "''") & "' AND flag_credit = 1 AND trans_type = 'Credit' AND invoice_id IS NOT NULL"
+
+        tmpString = gf_ExecuteQueryScalar(tmpString, HttpContext.Current.Session("cnGlobal"))
+
+        If IsNumeric(tmpString) Then
+            tmpAlreadyUsed = CType(tmpString, Decimal)
+        End If
+
+        tmpString = "SELECT * FROM transaction_items WHERE project_id = '" & Replace(pProjID, "'", "''") & "' AND trans_type = 'Credit'"
+
+        dtCredit = gf_GetDataTable2(HttpContext.Current.Session("cnGlobal"), tmpString)
+
+        If dtCredit Is Nothing OrElse dtCredit.Rows.Count = 0 Then
+            Return True
+        Else
+
+            ' The pool is all credit rows minus credits already tied to an invoice. For example,
+            ' credits of 500 and 300 with 300 already used leave 500 to apply.
+            tmpTotalCreditAmount = dtCredit.Compute("SUM(amount)", "")
+
+            tmpTotalCreditAmount = tmpTotalCreditAmount - tmpAlreadyUsed
+            ' No unused credit is left. If credits still exceed refunds, nothing is applied and
+            ' the call reports success. Otherwise the pool goes back to the full credit sum.
+            If tmpTotalCreditAmount <= 0 Then
+                tmpString = "SELECT SUM(ISNULL(CASE WHEN T.trans_type = 'Credit' THEN T.amount END,0)) - SUM(ISNULL(CASE WHEN T.trans_type = 'Refund' THEN T.amount END,0)) AS REM FROM [transaction_items] T WHERE T.project_id = '" & Replace(pProjID, "'", "''") & "'"
+                tmpString = gf_ExecuteQueryScalar(tmpString, HttpContext.Current.Session("cnGlobal"))
+                If CDbl(tmpString) > 0 Then
+                    Return True
+                Else
+                    tmpTotalCreditAmount = tmpAlreadyUsed + tmpTotalCreditAmount
+                End If
+            End If
+
+            Dim tmpConn As New SqlConnection(New SQLNative().ConnectionString)
+
+            If tmpConn.State <> ConnectionState.Open Then
+                tmpConn.Open()
+            End If
+
+            tmpString = "SELECT * FROM invoice where invoice_id = '" & Replace(pInvID, "'", "''") & "'"
+
+            dtInvoices = gf_GetDataTable2(HttpContext.Current.Session("cnGlobal"), tmpString)
+
+            If Not dtInvoices Is Nothing AndAlso dtInvoices.Rows.Count > 0 Then
+
+                'get remaining
+                tmpInvoiceRemaining = dtInvoices.Rows(0)("invoice_amount")
+                'loop the credit for invoice creation
+                For tmpCounter = 0 To dtCredit.Rows.Count - 1
+                    'if new amount the credit is more
+                    tmptransaction = tmpConn.BeginTransaction
+
+                    With dtCredit.Rows(tmpCounter)
+
+                        tmpAmount = CDec(.Item("amount"))
+
+                        ' Cut the row down to the credit left in the pool after what this call has
+                        ' already applied, so one pass never applies more than the pool.
+                        If tmpAmount > tmpTotalCreditAmount + tmpNewAmount Then
+                            tmpAmount = tmpTotalCreditAmount - tmpNewAmount
+                        End If
+
+                        ' The same TransactionItem object is refilled from each row, so no values
+                        ' carry over from the previous credit.
+                        TypeHelper.gf_FillObjectProperties(tmpTransactionItemCredit, dtCredit.Rows(tmpCounter))
+
+                        ' The whole credit fits. The existing credit row is linked to the invoice
+                        ' and updated in place (State Old), not copied.
+                        If tmpInvoiceRemaining >= tmpAmount Then
+                            tmpInvoiceRemaining = tmpInvoiceRemaining - tmpAmount
+                            tmpTransactionItemCredit.State = BoState.Old
+                            tmpTransactionItemCredit.trans_type = "Credit"
+                            tmpTransactionItemCredit.invoice_id = dtInvoices.Rows(0).Item("invoice_id")
+                            tmpTransactionItemCredit.invoice_id_on = dtInvoices.Rows(0).Item("invoice_id")
+                            tmpTransactionItemCredit.account_code = Nothing
+                            tmpTransactionItemCredit.account_text = Nothing
+
+                            ' A fresh Invoice is used each time so that only the columns named in
+                            ' the update list below are written.
+                            tmpInvobj = New Invoice
+
+                            If tmpInvoiceRemaining = 0 Then
+                                tmpCheckCreditBoolean = True
+                                tmpInvobj.flag_fully_paid = 1
+                            End If
+
+                            tmpInvobj.invoice_id = Guid.Parse(pInvID)
+                            tmpInvobj.invoice_paid = CType(tmpAmount, Decimal)
+                            ' The remaining amount is taken from the stored invoice amount, not
+                            ' from the running remainder. With 1000 invoiced and a 300 credit,
+                            ' invoice_paid is 300 and invoice_remaining is 700.
+                            tmpInvobj.invoice_remaining = dtInvoices.Rows(0).Item("invoice_amount") - tmpAmount
+
+                            InvoiceDAL.gf_UpdateInvoice(tmpInvobj, tmpConn, tmptransaction, "flag_fully_paid,invoice_paid,invoice_remaining,invoice_id,invoice_id_on")
+
+                            ' The invoice update is committed before the credit row is saved, so
+                            ' the save runs outside this transaction.
+                            If Not tmptransaction Is Nothing Then tmptransaction.Commit()
+
+                            tmpTransactionItemCredit.gf_Save()
+
+
+                            tmpNewAmount = tmpNewAmount + tmpAmount
+                        Else
+                            'clac new credit
+                            tmpRemainingCredit = tmpAmount - tmpInvoiceRemaining
+                            tmpTransactionItemCredit.amount = tmpRemainingCredit
+                            tmpTransactionItemCredit.account_code = Nothing
+                            tmpTransactionItemCredit.account_text = Nothing
+                            tmpTransactionItemCredit.invoice_id = Nothing
+                            tmpTransactionItemCredit.State = BoState.Old
+
+                            tmpTransactionItemCredit.gf_Save()
+
+                            'create the new one
+                            tmpTransactionItemCredit.State = BoState.New
+                            tmpTransactionItemCredit.transaction_item_id = Guid.NewGuid
+                            tmpTransactionItemCredit.invoice_id = Guid.Parse(dtInvoices.Rows(0).Item("invoice_id").ToString)
+                            tmpTransactionItemCredit.invoice_id_on = Guid.Parse(dtInvoices.Rows(0).Item("invoice_id").ToString)
+                            tmpTransactionItemCredit.amount = CType(tmpInvoiceRemaining, Decimal)
+                            tmpTransactionItemCredit.trans_type = "Credit"
+
+                            tmpTransactionItemCredit.gf_Save()
+
+                            tmpCheckCreditBoolean = True
+
+                            'mark invoice as full paid
+                            tmpInvobj = New Invoice
+                            tmpInvobj.invoice_id = Guid.Parse(pInvID)
+                            tmpInvobj.flag_fully_paid = 1
+                            tmpInvobj.invoice_paid = tmpInvoiceRemaining
+                            tmpInvobj.invoice_remaining = dtInvoices.Rows(0).Item("invoice_amount") - tmpAmount
+                            InvoiceDAL.gf_UpdateInvoice(tmpInvobj, tmpConn, tmptransaction, "flag_fully_paid,invoice_paid,invoice_remaining,invoice_id")
+
+
+                            If Not tmptransaction Is Nothing Then tmptransaction.Commit()
+
+                            tmpNewAmount = tmpNewAmount + tmpAmount
+                        End If
+
+                        ' Stop once the invoice is fully paid. Leave with True once the pool is
+                        ' used up. Otherwise the result stays False.
+                        If tmpCheckCreditBoolean Then Exit For
+                        If (tmpTotalCreditAmount - tmpNewAmount) <= 0 Then
+                            checkCredits = True
+                            Exit Function
+                        End If
+                    End With
+
+                Next
+
+            End If
+
+        End If
+
+        ' This is False when the invoice row is missing or the loop ends with neither the invoice
+        ' paid nor the pool used up.
+        Return checkCredits
+
+    End Function
+
+    Public Shared Function fp_UpdatePhaseCals(ByVal pProjID As String, ByVal pInvID As String, ByVal pInvAction As Invoice.Action) As Boolean
+
+        Dim dtPhases As New DataTable
+        Dim tmpProjectPhase As New project_phase
+        Dim tmpSqlStatement As String
+        Dim tmpCounter As Integer
+        Dim dr As DataRow
+        Dim pp As project_phase
+
+        ' The LEFT JOIN keeps every phase of the project. Phases with no time or expense on this
+        ' invoice get total = 0.
+        tmpSqlStatement = "SELECT ISNULL(t.total, 0) as total, pp.* From project_phase pp LEFT JOIN (SELECT SUM(ISNULL(total,0)) as total, phase_id from time_expense where invoice_id = '" & Replace(pInvID, "'", "''") & "' group by phase_id) t ON pp.project_phase_id = t.phase_id where pp.project_id = '" & Replace(pProjID, "'", "''") & "'"
+        dtPhases = gf_GetDataTable2(HttpContext.Current.Session("cnGlobal"), tmpSqlStatement)
+
+        If dtPhases Is Nothing Then
+            Return True
+        End If
+
+        For tmpCounter = 0 To dtPhases.Rows.Count - 1
+            dr = dtPhases.Rows(tmpCounter)
+
+            If IsNumeric(dr("clc_invoiced_fees_fixed")) Then
+                tmpProjectPhase.clc_invoiced_fees_fixed = dr("clc_invoiced_fees_fixed")
+            End If
+
+            If IsNumeric(dr("invoice_bill_fees")) Then
+                If Not IsNumeric(tmpProjectPhase.clc_invoiced_fees_fixed) Then
+                    tmpProjectPhase.clc_invoiced_fees_fixed = 0
+                End If
+
+                ' Finalizing adds the phase's pending bill fees to its invoiced fees, and
+                ' cancelling subtracts them. Both actions must pass the same invoice for the
+                ' totals to balance.
+                If pInvAction = Action.Finalized Then
+                    pp = tmpProjectPhase
+                    pp.clc_invoiced_fees_fixed = pp.clc_invoiced_fees_fixed + dr("invoice_bill_fees")
+                Else
+                    pp = tmpProjectPhase
+                    pp.clc_invoiced_fees_fixed = pp.clc_invoiced_fees_fixed - dr("invoice_bill_fees")
+                End If
+
+            End If
+
+            If IsNumeric(dr("budget_fees_fixed") & "") AndAlso dr("budget_fees_fixed") > 0 Then
+                ' The percent is a fraction, not 0 to 100. For example, 2500 invoiced against a
+                ' 10000 budget gives 0.25. A zero or missing budget leaves it unchanged.
+                tmpProjectPhase.clc_invoiced_percent = tmpProjectPhase.clc_invoiced_fees_fixed / dr("budget_fees_fixed")
+            End If
+
+            If IsNumeric(dr("total") & "") Then
+
+                If pInvAction = Action.Finalized Then
+                    tmpProjectPhase.clc_actual_percent_cap = IIf(IsNumeric(dr("clc_actual_percent_cap") & ""), dr("clc_actual_percent_cap"), 0) + dr("total")
+                Else
+                    tmpProjectPhase.clc_actual_percent_cap = IIf(IsNumeric(dr("clc_actual_percent_cap") & ""), dr("clc_actual_percent_cap"), 0) - dr("total")
+                End If
+            End If
+
+            ' Pending bill fees and percent are cleared once they have been posted to the phase.
+            tmpProjectPhase.invoice_bill_fees = 0.0
+            tmpProjectPhase.invoice_bill_percent = 0.0
+            tmpProjectPhase.Update_project_phase(dr("project_phase_id"), False)
+
+            ' tmpProjectPhase is reused for every row. These resets keep one phase's figures out
+            ' of the next one.
+            tmpProjectPhase.clc_invoiced_fees_fixed = 0.0
+            tmpProjectPhase.clc_invoiced_percent = 0.0
+            tmpProjectPhase.clc_actual_percent_cap = 0.0
+            dr = Nothing
+        Next
+
+        ' This always returns True, including when the phase query returns nothing.
+        Return True
+
+    End Function
+
+    Public Shared Function getLastInvoiceNumber(ByVal pProjectID As String) As String
+
+        Dim dr As SqlDataReader
+        Dim tmpSqlStatement As String
+        Dim tmpInvoiceNumber As String
+        Dim objNativeSql As New SQLNative
+
+        Try
+            ' Only the invoice with the latest create_date for this project and the session's
+            ' client is read. TOP 1 picks one of them if several share that date.
+            tmpSqlStatement = "SELECT I.invoice_number FROM invoice I WHERE I.ol_client_id = " & HttpContext.Current.Session("gs_ol_client") & " "
+            tmpSqlStatement += "AND I.project_id = '" & Replace(pProjectID, "'", "''") & "' AND I.invoice_id = "
+            tmpSqlStatement += "(SELECT TOP 1 invoice_id FROM invoice WHERE ol_client_id = " & HttpContext.Current.Session("gs_ol_client") & " "
+            tmpSqlStatement += "AND project_id = '" & Replace(pProjectID, "'", "''") & "' AND create_date = (SELECT MAX(create_date) FROM invoice WHERE project_id = '" & Replace(pProjectID, "'", "''") & "'))"
+            dr = objNativeSql.ExecuteSqlReader(tmpSqlStatement)
+
+            If dr.HasRows() Then
+                dr.Read()
+                tmpInvoiceNumber = dr.Item("invoice_number") & ""
+            End If
+            dr.Close()
+            ' This is Nothing when the project has no invoice, and an empty string on any error.
+            Return tmpInvoiceNumber
+        Catch ex As Exception
+            Return String.Empty
+        Finally
+
+        End Try
+    End Function
+
+    Public Shared Function getLastInvoiceDate(ByVal objinv As Invoice) As DateTime
+        Try
+            Dim tmpSqlStatement As String
+            Dim tmpInvoiceDate As Date
+            ' The invoice being built is excluded, so the date is that of the previous invoice.
+            ' SQL Server accepts GUIDs in braces as uniqueidentifier literals.
+            tmpSqlStatement = "SELECT MAX(invoice_date) FROM invoice WHERE ol_client_id = 1 AND project_id = '{" & objinv.project_id.ToString & "}' AND invoice_id <> '{" & objinv.invoice_id.ToString & "}'"
+            tmpInvoiceDate = gf_ExecuteQueryScalar(tmpSqlStatement, HttpContext.Current.Session("cnGlobal"))
+            Return tmpInvoiceDate
+        Catch ex As Exception
+            ' Any failure, including a result that will not convert to a date, falls back to
+            ' today's date.
+            Return Today
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Midnight (#12:00:00 AM#) for a cut-off means "not given". Any other value counts as a real
+    ''' date.
+    ''' </summary>
+    Public Shared Function gf_GenerateInvoice(ByVal pProjId As String, ByVal pPage As System.Web.UI.Page, ByVal sDate As DateTime, Optional ByVal pCutOffStart As DateTime = #12:00:00 AM#, Optional ByVal pCutOffEnd As DateTime = #12:00:00 AM#, Optional ByVal pPreview As Boolean = False, Optional ByVal pShowMsg As Boolean = False) As String
+
+        Dim tmpDsProjBill As New DataTable
+        Dim tmpInvoice As New Invoice
+        Dim tmpString As String = "Project Balance"
+        Dim tmpSqlConn As SqlConnection
+        Dim tmpInvoiceID As String
+        Dim tmpChargeReimburseExpense As Boolean = False
+        Dim tmpShowRetainer As Boolean
+        Dim tmpShowInvoiceAmount As Boolean
+        Dim tmpCreateInvoice As Integer
+
+        Try
+            tmpSqlConn = HttpContext.Current.Session("cnGlobal")
+            tmpDsProjBill = gf_GetDataTable2(tmpSqlConn, "SELECT * FROM project_bill WHERE project_id = '" & Replace(pProjId, "'", "''") & "'")
+
+            If Not tmpDsProjBill Is Nothing And tmpDsProjBill.Rows.Count > 0 Then
+
+                'get the text for the total amount
+                If tmpDsProjBill.Rows(0).Item("invoice_balance_due") & "" <> "0" Then
+                    tmpString = "Invoice Total"
+                End If
+
+                ' Blank caps and markups are set to 0 in the row itself, so later reads of these
+                ' columns see a number.
+                If IsNumeric(tmpDsProjBill.Rows(0).Item("hourly_cap_amount").ToString) = False Then
+                    tmpDsProjBill.Rows(0).Item("hourly_cap_amount") = 0
+                End If
+
+                If IsNumeric(tmpDsProjBill.Rows(0).Item("expense_markup_amount").ToString) = False Then
+                    tmpDsProjBill.Rows(0).Item("expense_markup_amount") = 0
+                End If
+
+                tmpInvoice.project_id = Guid.Parse(pProjId)
+                tmpInvoice.ol_client_id = HttpContext.Current.Session("gs_ol_client")
+
+                ' Only an explicit start cut-off turns on charging reimbursable expenses. Without
+                ' one, the window starts at 01/01/2000 and ends today.
+                If pCutOffStart <> CType(#12:00:00 AM#, Date) Then
+                    tmpInvoice.cutOffStart = gf_GetMeDate(pCutOffStart)
+                    tmpChargeReimburseExpense = True
+                Else
+                    tmpInvoice.cutOffStart = CDate("01/01/2000")
+                End If
+
+                If pCutOffEnd <> CType(#12:00:00 AM#, Date) Then
+                    tmpInvoice.cutOffEnd = gf_GetMeDate(pCutOffEnd)
+                Else
+                    tmpInvoice.cutOffEnd = Today.Date
+                End If
+
+
+                ' Only the date part of sDate is kept.
+                tmpInvoice.invoice_date = AOCulture.gf_ConvertToSystemDate(gf_GetMeDate(DateTime.Parse(sDate.ToString).Date))
+                tmpInvoice.invoice_method = tmpDsProjBill.Rows(0).Item("invoice_method").ToString
+                tmpInvoice.user_id = Guid.Parse(HttpContext.Current.Session("gs_user_id").ToString)
+                tmpInvoice.expense_markup_by = tmpDsProjBill.Rows(0).Item("expense_markup_by").ToString
+                tmpInvoice.invoice_message = tmpDsProjBill.Rows(0).Item("invoice_message").ToString
+                If IsNumeric(tmpDsProjBill.Rows(0).Item("expense_markup_amount").ToString) Then
+                    tmpInvoice.expenseMarkup = CType(tmpDsProjBill.Rows(0).Item("expense_markup_amount").ToString(), Double)
+                End If
+
+                If tmpDsProjBill.Rows(0).Item("flag_invoice_time").ToString = "1" Then
+                    tmpInvoice.timeShow = True
+                End If
+
+                If tmpDsProjBill.Rows(0).Item("flag_invoice_exp").ToString = "1" Then
+                    tmpInvoice.expenseShow = True
+                End If
+
+                ' adjustment_by "0" means a percent adjustment. Any other value means a dollar
+                ' amount.
+                If tmpDsProjBill.Rows(0).Item("adjustment_by").ToString = "0" Then
+                    tmpInvoice.adjustmentBy = "%"
+                Else
+                    tmpInvoice.adjustmentBy = "$"
+                End If
+
+                tmpInvoice.adjustmentApplyTo = IIf(IsNumeric(tmpDsProjBill.Rows(0).Item("adjustment_apply_to").ToString), tmpDsProjBill.Rows(0).Item("adjustment_apply_to").ToString, 0)
+                tmpInvoice.adjustmentValue = IIf(IsNumeric(tmpDsProjBill.Rows(0).Item("adjustment_amount").ToString), tmpDsProjBill.Rows(0).Item("adjustment_amount").ToString(), 0)
+                tmpInvoice.adjustmentMethod = IIf(IsNumeric(tmpDsProjBill.Rows(0).Item("adjustment_type").ToString), tmpDsProjBill.Rows(0).Item("adjustment_type").ToString, 0)
+
+                'Get CAP DPES_RATE DPES_TYPE
+                tmpInvoice.cap = 0
+                tmpInvoice.capAmount = 0.0
+
+                ' Only the "Multiple of DSE/DPE" method carries a multiplier and type. Every
+                ' method reads the cap.
+                Select Case tmpInvoice.invoice_method
+                    Case "Multiple of DSE/DPE"
+                        tmpInvoice.cap = IIf(IsNumeric(tmpDsProjBill.Rows(0).Item("flag_cap").ToString), tmpDsProjBill.Rows(0).Item("flag_cap").ToString, 0)
+                        tmpInvoice.capAmount = IIf(IsNumeric(tmpDsProjBill.Rows(0).Item("hourly_cap_amount")), tmpDsProjBill.Rows(0).Item("hourly_cap_amount"), 0)
+                        tmpInvoice.dpesMult = IIf(IsNumeric(tmpDsProjBill.Rows(0).Item("dsedpe_rate").ToString), tmpDsProjBill.Rows(0).Item("dsedpe_rate").ToString(), 0)
+                        tmpInvoice.dpesType = tmpDsProjBill.Rows(0).Item("dsedpe_type").ToString
+                    Case Else
+                        tmpInvoice.cap = IIf(IsNumeric(tmpDsProjBill.Rows(0).Item("flag_cap").ToString), tmpDsProjBill.Rows(0).Item("flag_cap").ToString, 0)
+                        tmpInvoice.capAmount = IIf(IsNumeric(tmpDsProjBill.Rows(0).Item("hourly_cap_amount")), tmpDsProjBill.Rows(0).Item("hourly_cap_amount"), 0)
+                End Select
+
+                If tmpDsProjBill.Rows(0).Item("flag_show_retainer") & "" <> "0" Then
+                    tmpShowRetainer = True
+                Else
+                    tmpShowRetainer = False
+                End If
+
+                ' Any value other than "0", including blank, shows the invoice amount.
+                If tmpDsProjBill.Rows(0).Item("invoice_balance_due") & "" <> "0" Then
+                    tmpShowInvoiceAmount = True
+                Else
+                    tmpShowInvoiceAmount = False
+                End If
+
+                tmpCreateInvoice = gf_CreateInvoice(True, tmpInvoice, tmpChargeReimburseExpense, tmpShowRetainer, tmpShowInvoiceAmount, tmpInvoiceID, False, pPreview)
+
+                ' gf_CreateInvoice returns 0 on success, with the new ID in tmpInvoiceID, and 1
+                ' when a draft invoice already exists.
+                If tmpCreateInvoice = 0 Then
+                    Return tmpInvoiceID
+                ElseIf tmpCreateInvoice = 1 Then
+                    Alert.Show("Draft Invoice already there")
+                    Return ""
+                End If
+
+            End If
+
+            ' Other result codes are returned as text only when pShowMsg is set. Any exception
+            ' returns an empty string.
+            If pShowMsg = False Then
+                gf_GenerateInvoice = ""
+            Else
+                gf_GenerateInvoice = tmpCreateInvoice
+            End If
+        Catch ex As Exception
+            gf_GenerateInvoice = ""
+        End Try
+
+    End Function
+
+#End Region
+
+#End Region
+
+End Class

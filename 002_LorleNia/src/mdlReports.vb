@@ -1,0 +1,328 @@
+Imports CrystalDecisions.CrystalReports.Engine
+Imports System.Web.UI
+Imports System.Web.UI.Page
+Imports System.Web.Configuration
+Imports System.Web.HttpContext
+
+''' <summary>
+''' Report helpers shared by the pages; module members are shared across all requests and sessions
+''' in the application.
+''' </summary>
+Public Module mdlReports
+
+    ''' <summary>
+    ''' A module field, so this one list is shared by every user of the application.
+    ''' </summary>
+    Public g_ReportObject As New ArrayList()
+
+    ''' <summary>
+    ''' Points every connection of the report's RAS client document at the session's SQL Server.
+    ''' fs_ArchiveConnectString matters only as empty or not: any non-empty value selects the
+    ''' archive catalog. The session must hold gs_ServerName, gs_InitialCatalog and UseWinAuth, plus
+    ''' gs_saUID and gs_saPWD when SQL logins are used.
+    ''' </summary>
+    Sub Use_in_proc_RAS(ByRef m_crNetDoc As ReportDocument, ByRef fs_ArchiveConnectString As String)
+        Dim m_crDBFields As CrystalDecisions.ReportAppServer.DataDefModel.Fields
+        Dim m_crSubreportClientDoc As CrystalDecisions.ReportAppServer.ClientDoc.ISCDReportClientDocument
+        Dim m_crSubConnInfos As CrystalDecisions.ReportAppServer.DataDefModel.ConnectionInfos
+        Dim m_crSubConnInfo As CrystalDecisions.ReportAppServer.DataDefModel.ConnectionInfo
+        Dim m_crOrgConnInfo As CrystalDecisions.ReportAppServer.DataDefModel.ConnectionInfo
+        Dim m_crPropBag As CrystalDecisions.ReportAppServer.DataDefModel.PropertyBag
+        Dim j As Short
+
+        m_crDBFields = New CrystalDecisions.ReportAppServer.DataDefModel.Fields()
+
+        m_crSubConnInfos = New CrystalDecisions.ReportAppServer.DataDefModel.ConnectionInfos()
+        m_crSubConnInfo = New CrystalDecisions.ReportAppServer.DataDefModel.ConnectionInfo()
+        m_crOrgConnInfo = New CrystalDecisions.ReportAppServer.DataDefModel.ConnectionInfo()
+        m_crPropBag = New CrystalDecisions.ReportAppServer.DataDefModel.PropertyBag()
+
+        m_crSubreportClientDoc = m_crNetDoc.ReportClientDocument
+        m_crSubConnInfos = m_crSubreportClientDoc.DatabaseController.GetConnectionInfos(Nothing)
+
+        ' One pass per connection the report defines; a report with no connections is left
+        ' unchanged.
+        For j = 0 To m_crSubConnInfos.Count - 1
+            m_crSubConnInfo = m_crSubConnInfos.Item(j)
+            ' The copy takes the edited logon properties below and is handed to ReplaceConnection
+            ' as the new connection.
+            CType(m_crSubConnInfos.Item(j), CrystalDecisions.ReportAppServer.DataDefModel.ISCRConnectionInfo).CopyTo(m_crOrgConnInfo, True)
+
+            m_crPropBag = CType(m_crSubConnInfo.Attributes.ObjectValue("QE_LogonProperties"), CrystalDecisions.ReportAppServer.DataDefModel.PropertyBag)
+            ' The placeholder "0" values make sure each key exists before the With block below
+            ' assigns its real value; every one of them is overwritten there.
+            m_crPropBag.Add("Connect Timeout", "0")
+            m_crPropBag.Add("General Timeout", "0")
+            m_crPropBag.Add("Initial Catalog", "0")
+            m_crPropBag.Add("Integrated Security", "0")
+            m_crPropBag.Add("Tag with column collation when possible", "0")
+            m_crPropBag.Add("Use Encryption for Data", "0")
+            m_crPropBag.Remove("Database Type")
+            With m_crPropBag
+                .Item("Data Source") = System.Web.HttpContext.Current.Session("gs_ServerName")
+                ' 1033 is the Windows locale identifier for English (United States).
+                .Item("Locale Identifier") = "1033"
+
+                .Item("OLE DB Services") = "-5"
+                .Item("Provider") = "SQLOLEDB"
+                .Item("Connect Timeout") = "15"
+                .Item("General Timeout") = "0"
+                ' For example, a catalog "Orders" becomes "OrdersARK" when an archive value is
+                ' passed.
+                If fs_ArchiveConnectString = "" Then
+                    .Item("Initial Catalog") = System.Web.HttpContext.Current.Session("gs_InitialCatalog")
+                Else : .Item("Initial Catalog") = System.Web.HttpContext.Current.Session("gs_InitialCatalog") & "ARK"
+                End If
+                ' UseWinAuth 0 means SQL logins with the session credentials set further down; any
+                ' other value switches to integrated security.
+                If System.Web.HttpContext.Current.Session("UseWinAuth") = 0 Then
+                    .Item("Integrated Security") = "0"
+                Else : .Item("Integrated Security") = "1"
+                End If
+                .Item("Tag with column collation when possible") = "0"
+                .Item("Use Encryption for Data") = "0"
+            End With
+
+            With m_crPropBag
+                m_crSubConnInfos(0).Attributes("QE_LogonProperties") = m_crPropBag
+            End With
+
+            m_crSubConnInfos(0).Attributes("QE_ServerDescription") = System.Web.HttpContext.Current.Session("gs_ServerName")
+
+            ' Receives the catalog without the "ARK" suffix in both modes; only Initial Catalog
+            ' carries it.
+            m_crSubConnInfos.Item(0).Attributes.Item("QE_DatabaseName") = System.Web.HttpContext.Current.Session("gs_InitialCatalog")
+            ' With integrated security the user name and password are not touched.
+            If System.Web.HttpContext.Current.Session("UseWinAuth") = 0 Then
+                m_crSubConnInfos.Item(0).UserName = CStr(System.Web.HttpContext.Current.Session("gs_saUID"))
+                m_crSubConnInfos.Item(0).Password = CStr(System.Web.HttpContext.Current.Session("gs_saPWD"))
+            End If
+
+            ' The copy and the connection entry share this one bag, so both carry this pass's
+            ' edits.
+            m_crOrgConnInfo.Attributes.ObjectValue("QE_LogonProperties") = m_crPropBag
+            m_crSubConnInfos.Add(m_crOrgConnInfo)
+
+            CType(m_crSubConnInfos, CrystalDecisions.ReportAppServer.DataDefModel.ISCRConnectionInfos).Item(j) = m_crOrgConnInfo
+            m_crSubConnInfo = m_crSubConnInfos.Item(j)
+
+            m_crDBFields = m_crSubreportClientDoc.DataDefController.DataDefinition.ParameterFields
+
+
+            m_crSubreportClientDoc.DatabaseController.ReplaceConnection(m_crSubConnInfo, m_crOrgConnInfo, m_crDBFields, 4)
+
+        Next j
+
+
+    End Sub
+
+    ''' <summary>
+    ''' Opens the report viewer page in a pop-up window. The report name is passed only through the
+    ''' session ("Report_Name"), not in the URL.
+    ''' </summary>
+    Public Sub gp_OpenReport(ByVal ReportName As String, ByVal Session As System.Web.SessionState.HttpSessionState, ByVal Page1 As System.Web.UI.Page, Optional ByVal ChangePath As Boolean = False, Optional ByVal FiltersEnabled As Boolean = False)
+        Dim strHTMLEnd, ReportURL As String
+        Dim reportGuid As Guid
+        Dim IsError As Boolean
+        Dim EnteredPrice As String
+        Dim strFormula() As String
+        Dim strFields() As String
+
+        ' IR and BR, in any letter case, keep CalledFrom and TempCalledFrom; every other report
+        ' clears both.
+        If ReportName.ToUpper = "IR" OrElse ReportName.ToUpper = "BR" Then
+        Else
+            Session("CalledFrom") = Nothing
+            Session("TempCalledFrom") = Nothing
+
+        End If
+
+        ' Cleared on every open, before the new name is stored.
+        System.Web.HttpContext.Current.Session("currentReport") = Nothing
+        Session("Report_Name") = ReportName
+
+        reportGuid = Guid.NewGuid()
+        ReportName += reportGuid.ToString()
+        ' ReportFromNavigator is always the inverse of FiltersEnabled.
+        If FiltersEnabled Then Session("ReportFromNavigator") = False Else Session("ReportFromNavigator") = True
+        Do While InStr(ReportName, " ") Or InStr(ReportName, "(") Or InStr(ReportName, ")") Or InStr(ReportName, "-") Or InStr(ReportName, ",")
+            ReportName = Replace(ReportName, " ", "")
+            ReportName = Replace(ReportName, "(", "")
+            ReportName = Replace(ReportName, ")", "")
+            ReportName = Replace(ReportName, "-", "")
+            ReportName = Replace(ReportName, ",", "")
+            ReportName = Replace(ReportName, "-", "")
+            ReportName = Replace(ReportName, "&", "")
+            ReportName = Replace(ReportName, "+", "")
+        Loop
+        EnteredPrice = ""
+        strHTMLEnd = ""
+        IsError = True
+        ReDim strFormula(0)
+        ReDim strFields(0)
+        ' The URL is relative to the calling page, so pages one folder deeper must pass ChangePath
+        ' = True.
+        If ChangePath Then
+            ReportURL = "../ReportCenter/ReportView.aspx"
+        Else : ReportURL = "ReportCenter/ReportView.aspx"
+        End If
+        ReportName = "Reports"
+        ' window.open with an existing window name loads into that window, so every report opens
+        ' in the same "Reports" pop-up, and focus() brings it to the front. The "MyWin" key
+        ' registers the block once per page request; later calls with the same key in that request
+        ' add nothing.
+        Page1.ClientScript.RegisterClientScriptBlock(GetType(Page), "MyWin", "<script language=Javascript> var RptWnd=window.open('" & ReportURL & "','" & ReportName & "','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');RptWnd.focus();</script>")
+
+    End Sub
+
+    ''' <summary>
+    ''' Reformats the main report and each subreport: currency fields get a floating symbol after
+    ''' the amount, inside any negative sign. Date and date-time fields show dd.mm.yyyy with leading
+    ''' zeros and no time part. An exception ends the pass without reaching the caller, and changes
+    ''' made before it stay in place.
+    ''' </summary>
+    Sub gp_AdaptFinnishInvoices(ByRef prpt As ReportDocument)
+
+        Dim prodObjs As CrystalDecisions.ReportAppServer.ReportDefModel.ReportObjects
+        prodObjs = prpt.ReportClientDocument.ReportDefController.ReportObjectController.GetAllReportObjects()
+
+        Dim objProd As CrystalDecisions.ReportAppServer.ReportDefModel.ReportObject
+        Dim Frm As CrystalDecisions.ReportAppServer.ReportDefModel.FieldObject
+
+        Try
+
+            For Each objProd In prodObjs
+
+                If objProd.Kind = CrystalDecisions.ReportAppServer.ReportDefModel.CrReportObjectKindEnum.crReportObjectKindField Then
+                    ' Kind is checked first, so only field objects reach this conversion to
+                    ' FieldObject.
+                    Frm = objProd
+
+                    If Frm.FieldValueType = CrystalDecisions.ReportAppServer.DataDefModel.CrFieldValueTypeEnum.crFieldValueTypeCurrencyField Then
+
+                        Frm.FieldFormat.NumericFormat.CurrencyPosition = CrystalDecisions.ReportAppServer.ReportDefModel.CrCurrencyPositionFormatEnum.crCurrencyPositionFormatTrailingCurrencyInsideNegative
+                        Frm.FieldFormat.NumericFormat.CurrencySymbolFormat = CrystalDecisions.ReportAppServer.ReportDefModel.CrCurrencySymbolTypeEnum.crCurrencySymbolTypeFloatingSymbol
+                        prpt.ReportClientDocument.ReportDefController.ReportObjectController.Modify(Frm, Frm)
+
+                    ElseIf Frm.FieldValueType = CrystalDecisions.ReportAppServer.DataDefModel.CrFieldValueTypeEnum.crFieldValueTypeDateField Or _
+                        Frm.FieldValueType = CrystalDecisions.ReportAppServer.DataDefModel.CrFieldValueTypeEnum.crFieldValueTypeDateTimeField Then
+                        Frm.FieldFormat.DateFormat.DateFirstSeparator = "."
+                        Frm.FieldFormat.DateFormat.DateSecondSeparator = "."
+                        Frm.FieldFormat.DateFormat.DayFormat = CrystalDecisions.ReportAppServer.ReportDefModel.CrDayFormatEnum.crDayFormatLeadingZeroNumericDay
+                        Frm.FieldFormat.DateFormat.YearFormat = CrystalDecisions.ReportAppServer.ReportDefModel.CrYearFormatEnum.crYearFormatLongYear
+                        Frm.FieldFormat.DateFormat.MonthFormat = CrystalDecisions.ReportAppServer.ReportDefModel.CrMonthFormatEnum.crMonthFormatLeadingZeroNumericMonth
+                        Frm.FieldFormat.DateFormat.DateOrder = CrystalDecisions.ReportAppServer.ReportDefModel.CrDateOrderEnum.crDateOrderDayMonthYear
+                        Frm.FieldFormat.DateFormat.SystemDefaultType = CrystalDecisions.ReportAppServer.ReportDefModel.CrDateSystemDefaultTypeEnum.crDateSystemDefaultTypeNotUsingDefaults
+                        ' Date-time fields show the date part only.
+                        Frm.FieldFormat.DateTimeFormat.DateTimeOrder = CrystalDecisions.ReportAppServer.ReportDefModel.CrDateTimeOrderEnum.crDateTimeOrderDateOnly
+                        prpt.ReportClientDocument.ReportDefController.ReportObjectController.Modify(Frm, Frm)
+
+                    End If
+
+                ElseIf objProd.Kind = CrystalDecisions.ReportAppServer.ReportDefModel.CrReportObjectKindEnum.crReportObjectKindText Then
+                    Dim txtResult As CrystalDecisions.ReportAppServer.ReportDefModel.TextObject = CType(objProd, CrystalDecisions.ReportAppServer.ReportDefModel.TextObject)
+
+                    Dim txtResultLine As CrystalDecisions.ReportAppServer.ReportDefModel.Paragraphs = txtResult.Paragraphs
+
+                    For Each fjey As CrystalDecisions.ReportAppServer.ReportDefModel.Paragraph In txtResultLine
+                        For Each objZHF As CrystalDecisions.ReportAppServer.ReportDefModel.ParagraphElement In fjey.ParagraphElements
+                            ' Every field embedded in a text object gets both the date and the
+                            ' currency settings, whatever its value type.
+                            If objZHF.Kind = CrystalDecisions.ReportAppServer.ReportDefModel.CrParagraphElementKindEnum.crParagraphElementKindField Then
+                                Dim Frm2 As CrystalDecisions.ReportAppServer.ReportDefModel.ParagraphFieldElement = CType(objZHF, CrystalDecisions.ReportAppServer.ReportDefModel.ParagraphFieldElement)
+                                Frm2.FieldFormat.DateFormat.DateFirstSeparator = "."
+                                Frm2.FieldFormat.DateFormat.DateSecondSeparator = "."
+                                Frm2.FieldFormat.DateFormat.DayFormat = CrystalDecisions.ReportAppServer.ReportDefModel.CrDayFormatEnum.crDayFormatLeadingZeroNumericDay
+                                Frm2.FieldFormat.DateFormat.YearFormat = CrystalDecisions.ReportAppServer.ReportDefModel.CrYearFormatEnum.crYearFormatLongYear
+                                Frm2.FieldFormat.DateFormat.MonthFormat = CrystalDecisions.ReportAppServer.ReportDefModel.CrMonthFormatEnum.crMonthFormatLeadingZeroNumericMonth
+                                Frm2.FieldFormat.DateFormat.SystemDefaultType = CrystalDecisions.ReportAppServer.ReportDefModel.CrDateSystemDefaultTypeEnum.crDateSystemDefaultTypeNotUsingDefaults
+                                Frm2.FieldFormat.DateTimeFormat.DateTimeOrder = CrystalDecisions.ReportAppServer.ReportDefModel.CrDateTimeOrderEnum.crDateTimeOrderDateOnly
+                                Frm2.FieldFormat.DateFormat.DateOrder = CrystalDecisions.ReportAppServer.ReportDefModel.CrDateOrderEnum.crDateOrderDayMonthYear
+
+                                Frm2.FieldFormat.NumericFormat.CurrencyPosition = CrystalDecisions.ReportAppServer.ReportDefModel.CrCurrencyPositionFormatEnum.crCurrencyPositionFormatTrailingCurrencyInsideNegative
+                                Frm2.FieldFormat.NumericFormat.CurrencySymbolFormat = CrystalDecisions.ReportAppServer.ReportDefModel.CrCurrencySymbolTypeEnum.crCurrencySymbolTypeFloatingSymbol
+                                ' Modify runs once per field element, so a text object with
+                                ' several fields is submitted several times.
+                                prpt.ReportClientDocument.ReportDefController.ReportObjectController.Modify(txtResult, txtResult)
+                            End If
+                        Next
+                    Next
+
+                ElseIf objProd.Kind = CrystalDecisions.ReportAppServer.ReportDefModel.CrReportObjectKindEnum.crReportObjectKindSubreport Then
+
+                    Dim oneSubrpt As CrystalDecisions.ReportAppServer.ReportDefModel.SubreportObject = DirectCast(objProd, CrystalDecisions.ReportAppServer.ReportDefModel.SubreportObject)
+                    ' Subreport objects are edited through their own client document, found by
+                    ' subreport name.
+                    Dim oneSubClientDoc As CrystalDecisions.ReportAppServer.Controllers.SubreportClientDocument = prpt.ReportClientDocument.SubreportController.GetSubreport(oneSubrpt.SubreportName)
+                    Dim prodObjs2 As CrystalDecisions.ReportAppServer.ReportDefModel.ReportObjects = oneSubClientDoc.ReportDefController.ReportObjectController.GetAllReportObjects()
+
+                    For Each objProd2_ As CrystalDecisions.ReportAppServer.ReportDefModel.ReportObject In prodObjs2
+
+                        If objProd2_.Kind = CrystalDecisions.ReportAppServer.ReportDefModel.CrReportObjectKindEnum.crReportObjectKindField Then
+                            Dim objProd2 As CrystalDecisions.ReportAppServer.ReportDefModel.FieldObject = objProd2_
+                            If objProd2.FieldValueType = CrystalDecisions.ReportAppServer.DataDefModel.CrFieldValueTypeEnum.crFieldValueTypeCurrencyField Then
+
+                                objProd2.FieldFormat.NumericFormat.CurrencyPosition = CrystalDecisions.ReportAppServer.ReportDefModel.CrCurrencyPositionFormatEnum.crCurrencyPositionFormatTrailingCurrencyInsideNegative
+                                objProd2.FieldFormat.NumericFormat.CurrencySymbolFormat = CrystalDecisions.ReportAppServer.ReportDefModel.CrCurrencySymbolTypeEnum.crCurrencySymbolTypeFloatingSymbol
+
+                                oneSubClientDoc.ReportDefController.ReportObjectController.Modify(objProd2, objProd2)
+
+                            ElseIf objProd2.FieldValueType = CrystalDecisions.ReportAppServer.DataDefModel.CrFieldValueTypeEnum.crFieldValueTypeDateField Or _
+                            objProd2.FieldValueType = CrystalDecisions.ReportAppServer.DataDefModel.CrFieldValueTypeEnum.crFieldValueTypeDateTimeField Then
+
+                                objProd2.FieldFormat.DateFormat.DateFirstSeparator = "."
+                                objProd2.FieldFormat.DateFormat.DateSecondSeparator = "."
+                                objProd2.FieldFormat.DateFormat.DayFormat = CrystalDecisions.ReportAppServer.ReportDefModel.CrDayFormatEnum.crDayFormatLeadingZeroNumericDay
+                                objProd2.FieldFormat.DateFormat.YearFormat = CrystalDecisions.ReportAppServer.ReportDefModel.CrYearFormatEnum.crYearFormatLongYear
+                                objProd2.FieldFormat.DateFormat.MonthFormat = CrystalDecisions.ReportAppServer.ReportDefModel.CrMonthFormatEnum.crMonthFormatLeadingZeroNumericMonth
+                                objProd2.FieldFormat.DateFormat.DateOrder = CrystalDecisions.ReportAppServer.ReportDefModel.CrDateOrderEnum.crDateOrderDayMonthYear
+                                objProd2.FieldFormat.DateFormat.SystemDefaultType = CrystalDecisions.ReportAppServer.ReportDefModel.CrDateSystemDefaultTypeEnum.crDateSystemDefaultTypeNotUsingDefaults
+                                objProd2.FieldFormat.DateTimeFormat.DateTimeOrder = CrystalDecisions.ReportAppServer.ReportDefModel.CrDateTimeOrderEnum.crDateTimeOrderDateOnly
+
+                                oneSubClientDoc.ReportDefController.ReportObjectController.Modify(objProd2, objProd2)
+
+                            End If
+
+                        ElseIf objProd2_.Kind = CrystalDecisions.ReportAppServer.ReportDefModel.CrReportObjectKindEnum.crReportObjectKindText Then
+                            Dim txtResult As CrystalDecisions.ReportAppServer.ReportDefModel.TextObject = CType(objProd2_, CrystalDecisions.ReportAppServer.ReportDefModel.TextObject)
+
+                            Dim txtResultLine As CrystalDecisions.ReportAppServer.ReportDefModel.Paragraphs = txtResult.Paragraphs
+
+                            For Each fjey As CrystalDecisions.ReportAppServer.ReportDefModel.Paragraph In txtResultLine
+                                For Each objZHF As CrystalDecisions.ReportAppServer.ReportDefModel.ParagraphElement In fjey.ParagraphElements
+                                    If objZHF.Kind = CrystalDecisions.ReportAppServer.ReportDefModel.CrParagraphElementKindEnum.crParagraphElementKindField Then
+                                        Dim Frm2 As CrystalDecisions.ReportAppServer.ReportDefModel.ParagraphFieldElement = CType(objZHF, CrystalDecisions.ReportAppServer.ReportDefModel.ParagraphFieldElement)
+                                        Frm2.FieldFormat.DateFormat.DateFirstSeparator = "."
+                                        Frm2.FieldFormat.DateFormat.DateSecondSeparator = "."
+                                        Frm2.FieldFormat.DateFormat.DayFormat = CrystalDecisions.ReportAppServer.ReportDefModel.CrDayFormatEnum.crDayFormatLeadingZeroNumericDay
+                                        Frm2.FieldFormat.DateFormat.YearFormat = CrystalDecisions.ReportAppServer.ReportDefModel.CrYearFormatEnum.crYearFormatLongYear
+                                        Frm2.FieldFormat.DateFormat.MonthFormat = CrystalDecisions.ReportAppServer.ReportDefModel.CrMonthFormatEnum.crMonthFormatLeadingZeroNumericMonth
+                                        Frm2.FieldFormat.DateFormat.SystemDefaultType = CrystalDecisions.ReportAppServer.ReportDefModel.CrDateSystemDefaultTypeEnum.crDateSystemDefaultTypeNotUsingDefaults
+                                        Frm2.FieldFormat.DateTimeFormat.DateTimeOrder = CrystalDecisions.ReportAppServer.ReportDefModel.CrDateTimeOrderEnum.crDateTimeOrderDateOnly
+                                        Frm2.FieldFormat.DateFormat.DateOrder = CrystalDecisions.ReportAppServer.ReportDefModel.CrDateOrderEnum.crDateOrderDayMonthYear
+
+                                        Frm2.FieldFormat.NumericFormat.CurrencyPosition = CrystalDecisions.ReportAppServer.ReportDefModel.CrCurrencyPositionFormatEnum.crCurrencyPositionFormatTrailingCurrencyInsideNegative
+                                        Frm2.FieldFormat.NumericFormat.CurrencySymbolFormat = CrystalDecisions.ReportAppServer.ReportDefModel.CrCurrencySymbolTypeEnum.crCurrencySymbolTypeFloatingSymbol
+                                        prpt.ReportClientDocument.ReportDefController.ReportObjectController.Modify(txtResult, txtResult)
+                                    End If
+                                Next
+                            Next
+
+                        End If
+
+                    Next
+
+                Else
+                    ' Other object kinds are left as they are.
+                    Continue For
+                End If
+            Next
+
+        Catch ex As Exception
+
+        End Try
+
+    End Sub
+
+
+End Module
