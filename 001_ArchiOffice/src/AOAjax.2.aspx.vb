@@ -89,7 +89,7 @@ Partial Public Class AOAjax
             ls_Sql = ls_Sql.Replace("%APath%", Replace(pAttachments_Path, "'", "''"))
             ls_Sql = ls_Sql.Replace("%OPath%", gs_ProductMode)
 
-            ldt_Contacts = gf_GetDataTable(ls_Sql)
+            ldt_Contacts = TypeHelper.gf_GetDataTable(ls_Sql)
 
             ls_MERContacts = fp_MakeMERFileString(ldt_Contacts)
 
@@ -180,7 +180,7 @@ Partial Public Class AOAjax
             ls_Sql = ls_Sql.Replace("%APath%", Replace(pAttachments_Path, "'", "''"))
             ls_Sql = ls_Sql.Replace("%OPath%", gs_ProductMode)
 
-            ldt_Events = gf_GetDataTable(ls_Sql)
+            ldt_Events = TypeHelper.gf_GetDataTable(ls_Sql)
 
             If ldt_Events Is Nothing OrElse ldt_Events.Rows.Count = 0 Then
 
@@ -242,7 +242,7 @@ Partial Public Class AOAjax
                     ls_Sql = ls_Sql & "E.event_id = " & ldt_Events.Rows(li_cnt).Item("ID") & ""
 
                     'Load datatable with All Participants for specific event
-                    ldt_Attendees = gf_GetDataTable(ls_Sql)
+                    ldt_Attendees = TypeHelper.gf_GetDataTable(ls_Sql)
 
                     If ldt_Attendees IsNot Nothing Then
                         'Loop through each of the participants
@@ -282,7 +282,7 @@ Partial Public Class AOAjax
                     ls_Sql = ls_Sql & "ED.event_id = " & ldt_Events.Rows(li_cnt3).Item("ID") & ""
 
                     'Load datatable with All Attachments for specific event
-                    ldt_Attachments = gf_GetDataTable(ls_Sql)
+                    ldt_Attachments = TypeHelper.gf_GetDataTable(ls_Sql)
 
                     If ldt_Attachments Is Nothing Then
 

@@ -188,12 +188,6 @@ Partial Public Class AOAjax
     End Function
 
 
-    Public ReadOnly Property IsReusable() As Boolean Implements System.Web.IHttpHandler.IsReusable
-        Get
-            Return False
-        End Get
-    End Property
-
     Private Sub SaveDashboardSettings(ByVal chk_id As String, ByVal flag_checked As Integer)
         Dim lsSQL As String
         Dim chkFieldName As String = ""
@@ -267,19 +261,4 @@ Partial Public Class AOAjax
         End If
 
     End Sub
-    Private Function lf_buildSQL(ByVal context As System.Web.HttpContext) As String
-        Dim tableName As String = context.Request.QueryString("tableName").ToString()
-        Dim textFld As String = context.Request.QueryString("textFld").ToString()
-        Dim valueFld As String = context.Request.QueryString("valueFld").ToString()
-        Dim limitstr As String
-        Dim lnMaxRows As Integer
-
-        If (context.Request.QueryString("maxRowDisplayCount") IsNot Nothing) Then
-            If Integer.TryParse(context.Request.QueryString("maxRowDisplayCount"), lnMaxRows) Then
-                limitstr = "TOP " & lnMaxRows & " "
-            End If
-        End If
-        Return "SELECT distinct " & limitstr & textFld & " as text ," & valueFld & "  as value From " & tableName
-    End Function
-
 End Class

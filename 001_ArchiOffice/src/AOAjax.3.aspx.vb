@@ -121,7 +121,7 @@ Partial Public Class AOAjax
                 Else
                     CmdEx = "SELECT DP.CONTACT_ID,DP.IS_DEFAULT_CONTACT FROM EMAIL_ATTACHMENT EA INNER JOIN EMAIL E ON E.EMAIL_ID=EA.EMAIL_ID INNER JOIN DOCUMENT_CONTACT DP ON DP.DOCUMENT_ID=E.DOCUMENT_ID " _
                               & " WHERE UPPER(EA.FILENAME_ORIGINAL)  ='" & pFileNamePath.Split("^")(1).ToUpper.Replace("'", "''") & "' AND E.EMAIL_ID  ='" & pFileNamePath.Split("^")(0).Replace("'", "''") & "' order by DP.IS_DEFAULT_CONTACT desc "
-                    ds = gf_GetDataTable(CmdEx)
+                    ds = TypeHelper.gf_GetDataTable(CmdEx)
                     If ds Is Nothing OrElse ds.Rows.Count = 0 Then
                         Return False
                     Else
@@ -132,7 +132,7 @@ Partial Public Class AOAjax
                 End If
 
                 CmdEx = "SELECT doc_link_path_win, doc_storage_path_mac, doc_link_path_win, doc_link_path_mac,project_folder_prefix FROM [preferences] ;"
-                Dim dt As Data.DataTable = gf_GetDataTable(CmdEx)
+                Dim dt As Data.DataTable = TypeHelper.gf_GetDataTable(CmdEx)
                 If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
                     ' With no preferences row the root is empty and the path starts at
                     ' "/Storage/".
@@ -151,7 +151,7 @@ Partial Public Class AOAjax
                 End If
                 CmdEx = "SELECT * FROM EMAIL_ATTACHMENT EA INNER JOIN EMAIL E ON E.EMAIL_ID=EA.EMAIL_ID " _
               & " WHERE UPPER(EA.FILENAME_ORIGINAL)  ='" & pFileNamePath.Split("^")(1).ToUpper.Replace("'", "''") & "' AND E.EMAIL_ID  ='" & pFileNamePath.Split("^")(0).Replace("'", "''") & "'"
-                Dim dtRecord As Data.DataTable = gf_GetDataTable(CmdEx)
+                Dim dtRecord As Data.DataTable = TypeHelper.gf_GetDataTable(CmdEx)
                 Dim dr As DataRow = Nothing
                 If dtRecord IsNot Nothing AndAlso dtRecord.Rows.Count > 0 Then
                     dr = dtRecord(0)

@@ -29,7 +29,7 @@ Partial Public Class AOAjax
         context.Response.ContentType = "application/json"
         Select Case as_rateType.ToUpper
             Case "MemberRole".ToUpper
-                Dim dt As DataTable = gf_GetDataTable("SELECT top(1) vl_values_id as member_role From project_member pm inner join value_lists_values vlv on pm.member_role=vlv.description   WHERE vl_id=4 and user_id='" & ll_userid.ToString & "'")
+                Dim dt As DataTable = TypeHelper.gf_GetDataTable("SELECT top(1) vl_values_id as member_role From project_member pm inner join value_lists_values vlv on pm.member_role=vlv.description   WHERE vl_id=4 and user_id='" & ll_userid.ToString & "'")
                 If dt IsNot Nothing Then
                     dt.TableName = "memberRole"
                 End If
@@ -45,7 +45,7 @@ Partial Public Class AOAjax
                 Else
                     ll_project_id = New Guid(context.Request.QueryString("ProjetID"))
                 End If
-                Dim dt As DataTable = gf_GetDataTable("select * from project_bill where project_id='" & ll_project_id.ToString & "'")
+                Dim dt As DataTable = TypeHelper.gf_GetDataTable("select * from project_bill where project_id='" & ll_project_id.ToString & "'")
                 If dt IsNot Nothing Then
                     dt.TableName = "ProjectTaxDetail"
                 End If
@@ -63,7 +63,7 @@ Partial Public Class AOAjax
                     Else
                         If context.Request.QueryString("job_code_id") IsNot Nothing AndAlso Not String.IsNullOrEmpty(context.Request.QueryString("job_code_id")) Then
                             Dim ll_project_id As Guid = New Guid(context.Request.QueryString("job_code_id"))
-                            Dim dtP As DataTable = gf_GetDataTable("select top(1) project_id from project_job_code where project_job_code_id='" & ll_project_id.ToString & "'")
+                            Dim dtP As DataTable = TypeHelper.gf_GetDataTable("select top(1) project_id from project_job_code where project_job_code_id='" & ll_project_id.ToString & "'")
                             If dtP IsNot Nothing AndAlso dtP.Rows.Count > 0 Then
                                 Guid.TryParse(dtP(0)("project_id").ToString(), lo_Ts.project_id)
                             End If
@@ -291,7 +291,7 @@ Partial Public Class AOAjax
             ElseIf pType = "Emails" Then
                 strSQL = strSQL.Replace("%syncid%", pEmailSyncID)
             End If
-            dt = gf_GetDataTable(strSQL)
+            dt = TypeHelper.gf_GetDataTable(strSQL)
             If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
                 For ll_i = 0 To dt.Rows.Count - 1 Step 1
                     If (dt(ll_i)(1) & "") = "Email" Then
@@ -333,7 +333,7 @@ Partial Public Class AOAjax
                 strSQL += "AND ([sync_id_apple] IS NOT NULL OR ([sync_id_entourage] IS NULL AND [sync_id_apple] IS NULL AND [sync_id_outlook] IS NULL)) "
             End If
             strSQL += ";"
-            dt = gf_GetDataTable(strSQL)
+            dt = TypeHelper.gf_GetDataTable(strSQL)
             gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), strSQL)
             Return True
         Catch ex As Exception

@@ -91,7 +91,7 @@ Public Class Dashboard
     Protected WithEvents Label15 As System.Web.UI.HtmlControls.HtmlGenericControl
     Protected WithEvents frmPayments As System.Web.UI.HtmlControls.HtmlGenericControl
     Protected WithEvents lblDateRange As System.Web.UI.WebControls.Label
-    Protected WithEvents ChartsDateRange As Global.ArchiOffice.DateTimeRangeSelector
+    Protected WithEvents ChartsDateRange As Global.LorleNia.DateTimeRangeSelector
     Protected WithEvents chkExcludeCM As System.Web.UI.WebControls.CheckBox
     Protected WithEvents lblPrincipal As System.Web.UI.WebControls.Label
     Protected WithEvents txtPrincipal As System.Web.UI.WebControls.TextBox
@@ -804,7 +804,7 @@ Public Class Dashboard
         If Not gs_ProdFlavorFullName.ToUpper = "ENTERPRISE" Then
             Exit Sub
         End If
-        If Not (Security.gf_GetOneSecurity(SecModules.Projects, "access_general_quickview")) Then
+        If Not (LorleNia.Security.gf_GetOneSecurity(SecModules.Projects, "access_general_quickview")) Then
             chkProjectsPerformance.Attributes.Add("onclick", "javascript: ShowSecurityMessage('Access General Tab / Quick View','Project'); return false;")
             chkProjectsPerformance.Checked = False
             Exit Sub
@@ -933,7 +933,7 @@ Public Class Dashboard
             e.Row.Cells(1).Attributes.Add("onMouseOver", "this.style.cursor='pointer'")
             e.Row.Cells(1).ToolTip = "Edit Slip Details"
             e.Row.Cells(2).ToolTip = e.Row.Cells(2).Text
-            e.Row.Cells(2).Text = TruncateString(e.Row.Cells(2).Text, 26, True)
+            e.Row.Cells(2).Text = TypeHelper.TruncateString(e.Row.Cells(2).Text, 26, True)
 
             If IsNumeric(e.Row.Cells(3).Text) Then
                 e.Row.Cells(3).Text = FormatNumber(e.Row.Cells(3).Text, 2)
@@ -958,9 +958,9 @@ Public Class Dashboard
             e.Row.Cells(2).Attributes.Add("onclick", "javascript:window.location.href='../Cal/CalendarDetailView.aspx?SelectedTab=EventDetails&pEventID=" & e.Row.Cells(0).Text & "&page=Calendar' ")
             e.Row.Cells(2).Attributes.Add("onMouseOver", "this.style.cursor='pointer'")
             e.Row.Cells(2).ToolTip = "Edit To Do's"
-            e.Row.Cells(2).Text = TruncateString(e.Row.Cells(2).Text, 25, True)
+            e.Row.Cells(2).Text = TypeHelper.TruncateString(e.Row.Cells(2).Text, 25, True)
             e.Row.Cells(3).ToolTip = e.Row.Cells(3).Text
-            e.Row.Cells(3).Text = TruncateString(e.Row.Cells(3).Text, 30, True)
+            e.Row.Cells(3).Text = TypeHelper.TruncateString(e.Row.Cells(3).Text, 30, True)
 
         Else
         End If
@@ -971,11 +971,11 @@ Public Class Dashboard
             e.Row.Cells(2).Attributes.Add("onclick", "javascript:window.location.href='../Cal/CalendarDetailView.aspx?SelectedTab=EventDetails&pEventID=" & e.Row.Cells(0).Text & "&page=Calendar '")
             e.Row.Cells(2).Attributes.Add("onMouseOver", "this.style.cursor='pointer'")
             e.Row.Cells(2).ToolTip = "Edit Appointments / Milestones "
-            e.Row.Cells(2).Text = TruncateString(e.Row.Cells(2).Text, 22, True)
+            e.Row.Cells(2).Text = TypeHelper.TruncateString(e.Row.Cells(2).Text, 22, True)
             e.Row.Cells(3).ToolTip = e.Row.Cells(3).Text
-            e.Row.Cells(3).Text = TruncateString(e.Row.Cells(3).Text, 20, True)
+            e.Row.Cells(3).Text = TypeHelper.TruncateString(e.Row.Cells(3).Text, 20, True)
             e.Row.Cells(4).ToolTip = e.Row.Cells(4).Text
-            e.Row.Cells(4).Text = TruncateString(e.Row.Cells(4).Text, 21, True)
+            e.Row.Cells(4).Text = TypeHelper.TruncateString(e.Row.Cells(4).Text, 21, True)
 
         Else
 
@@ -989,9 +989,9 @@ Public Class Dashboard
             e.Row.Cells(1).Attributes.Add("onclick", "javascript:window.location.href='../Contact/ContactEdit.aspx?Page=Contact&ContactId=" & e.Row.Cells(0).Text & "' ")
             e.Row.Cells(1).Attributes.Add("onMouseOver", "this.style.cursor='pointer'")
             e.Row.Cells(1).ToolTip = "Edit Contact"
-            e.Row.Cells(1).Text = TruncateString(e.Row.Cells(1).Text, 27, True)
+            e.Row.Cells(1).Text = TypeHelper.TruncateString(e.Row.Cells(1).Text, 27, True)
             e.Row.Cells(2).ToolTip = e.Row.Cells(2).Text
-            e.Row.Cells(2).Text = TruncateString(e.Row.Cells(2).Text, 34, True)
+            e.Row.Cells(2).Text = TypeHelper.TruncateString(e.Row.Cells(2).Text, 34, True)
 
         Else
 
@@ -1003,14 +1003,14 @@ Public Class Dashboard
             e.Row.Cells(1).Attributes.Add("onclick", "javascript:window.location.href='../Project/ProjectDetailView.aspx?pid=" & e.Row.Cells(0).Text & "&pnum= " & e.Row.Cells(1).Text & "&pname= " & e.Row.Cells(2).Text & "&page=Project'")
             e.Row.Cells(1).Attributes.Add("onMouseOver", "this.style.cursor='pointer'")
             e.Row.Cells(1).ToolTip = "Edit Project"
-            e.Row.Cells(1).Text = TruncateString(e.Row.Cells(1).Text, 15, True)
+            e.Row.Cells(1).Text = TypeHelper.TruncateString(e.Row.Cells(1).Text, 15, True)
 
             e.Row.Cells(2).Attributes.Add("onclick", "javascript:window.location.href='../Project/ProjectDetailView.aspx?pid=" & e.Row.Cells(0).Text & "&pnum= " & e.Row.Cells(1).Text & "&pname= " & e.Row.Cells(2).Text & "&page=Project'")
             e.Row.Cells(2).Attributes.Add("onMouseOver", "this.style.cursor='pointer'")
             e.Row.Cells(2).ToolTip = e.Row.Cells(2).Text
-            e.Row.Cells(2).Text = TruncateString(e.Row.Cells(2).Text, 28, True)
+            e.Row.Cells(2).Text = TypeHelper.TruncateString(e.Row.Cells(2).Text, 28, True)
             e.Row.Cells(3).ToolTip = e.Row.Cells(3).Text
-            e.Row.Cells(3).Text = TruncateString(e.Row.Cells(3).Text, 12, True)
+            e.Row.Cells(3).Text = TypeHelper.TruncateString(e.Row.Cells(3).Text, 12, True)
         Else
 
         End If
@@ -1241,16 +1241,16 @@ Public Class Dashboard
             e.Row.Cells(1).Attributes.Add("onclick", "javascript:window.location.href='../Project/ProjectDetailView.aspx?pid=" & e.Row.Cells(0).Text & "&page=Project&_setTab=ProjectGeneral&PanelToShow=pnlQuickview'")
             e.Row.Cells(1).Attributes.Add("onMouseOver", "this.style.cursor='pointer'")
             e.Row.Cells(1).ToolTip = "Show Project Performance Detail"
-            e.Row.Cells(1).Text = TruncateString(e.Row.Cells(1).Text, 16, True)
+            e.Row.Cells(1).Text = TypeHelper.TruncateString(e.Row.Cells(1).Text, 16, True)
             e.Row.Cells(2).Text = AOCulture.gf_ApplyCurrencyFormat(e.Row.Cells(2).Text, 0)
             e.Row.Cells(2).ToolTip = e.Row.Cells(2).Text
-            e.Row.Cells(2).Text = TruncateString(e.Row.Cells(2).Text, 10, False)
+            e.Row.Cells(2).Text = TypeHelper.TruncateString(e.Row.Cells(2).Text, 10, False)
             e.Row.Cells(3).Text = AOCulture.gf_ApplyCurrencyFormat(e.Row.Cells(3).Text, 0)
             e.Row.Cells(3).ToolTip = e.Row.Cells(3).Text
-            e.Row.Cells(3).Text = TruncateString(e.Row.Cells(3).Text, 10, False)
+            e.Row.Cells(3).Text = TypeHelper.TruncateString(e.Row.Cells(3).Text, 10, False)
             e.Row.Cells(4).Text = AOCulture.gf_ApplyCurrencyFormat(e.Row.Cells(4).Text, 0)
             e.Row.Cells(4).ToolTip = e.Row.Cells(4).Text
-            e.Row.Cells(4).Text = TruncateString(e.Row.Cells(4).Text, 10, True)
+            e.Row.Cells(4).Text = TypeHelper.TruncateString(e.Row.Cells(4).Text, 10, True)
             e.Row.Cells(5).ToolTip = e.Row.Cells(5).Text
         Else
 

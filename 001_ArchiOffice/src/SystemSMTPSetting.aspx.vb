@@ -64,7 +64,7 @@ Public Class SystemSMTPSetting
 
         ' A stored password is never sent back to the browser. The box gets ten Chr(254)
         ' characters instead, so it shows as filled without revealing the value.
-        If DoDecrypt(gf_GetSettings("", "smtpPassword", "", "String")) & "" <> "" Then
+        If ArchiOfficeAdmin.mdlGProc.DoDecrypt(gf_GetSettings("", "smtpPassword", "", "String")) & "" <> "" Then
 
             For LoginCount As Integer = 0 To PassLen - 1
                 LoginPass = LoginPass & Chr(254)
@@ -137,7 +137,7 @@ Public Class SystemSMTPSetting
         ' password is encrypted and written. The marker character must match the one used in
         ' fp_bindControls.
         If Not txtPassword.Text.Contains(Chr(254)) Then
-            gf_WriteSettings("", "smtpPassword", DoEncrypt(txtPassword.Text))
+            gf_WriteSettings("", "smtpPassword", ArchiOfficeAdmin.mdlGProc.DoEncrypt(txtPassword.Text))
         End If
 
         If chkUseSMTPServerAuth.Checked Then
@@ -165,7 +165,7 @@ Public Class SystemSMTPSetting
         End If
 
         If txtUserPassword.Text.Trim <> "" Then
-            gf_WriteSettings("", "smtpUserPassword", DoEncrypt(txtUserPassword.Text.Trim))
+            gf_WriteSettings("", "smtpUserPassword", ArchiOfficeAdmin.mdlGProc.DoEncrypt(txtUserPassword.Text.Trim))
         End If
 
         gf_WriteSettings("", "smtpPortNo", txtPortNo.Text)
@@ -347,7 +347,7 @@ Public Class SystemSMTPSetting
                             _strSmtpServer = gf_GetSettings("", "smtpPassword", "", "String")
 
                             If _strSmtpServer <> "" Then
-                                creds.Password = DoDecrypt(_strSmtpServer)
+                                creds.Password = ArchiOfficeAdmin.mdlGProc.DoDecrypt(_strSmtpServer)
                             End If
 
                             _SmtpClient.Credentials.GetCredential(MailServer, CInt(serverPort), "NTLM")
@@ -366,7 +366,7 @@ Public Class SystemSMTPSetting
                             _strSmtpServer = gf_GetSettings("", "smtpPassword", "", "String")
 
                             If _strSmtpServer <> "" Then
-                                creds.Password = DoDecrypt(_strSmtpServer)
+                                creds.Password = ArchiOfficeAdmin.mdlGProc.DoDecrypt(_strSmtpServer)
                             End If
 
                             _SmtpClient.Credentials = creds

@@ -957,7 +957,7 @@ Public Class pref_User_functions
                 strSQL += "'{" & strActID & "}',"
                 strSQL += "'" & pstrAccountID.Replace("'", "''") & "',"
 
-                strSQL += "'" & DoEncrypt(pstrAccountPWD) & "',"
+                strSQL += "'" & ArchiOfficeAdmin.mdlGProc.DoEncrypt(pstrAccountPWD) & "',"
                 strSQL += "'" & DateTime.UtcNow.AddHours(24.0) & "',"
                 strSQL += "'" & DateTime.UtcNow & "',"
                 strSQL += "1,"

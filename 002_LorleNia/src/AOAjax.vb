@@ -329,6 +329,49 @@ Partial Public Class AOAjax
 
         Return returnValue
     End Function
+    ''' <summary>
+    ''' Stores the user's time and expense defaults in Session("UserTEPref"): the slip options of
+    ''' user_hr ("Current Date", "Current User", project "Blank" or "PREV", slip type), is_te_prefilled
+    ''' and user_table's project list format. "PREV" takes the project of the user's last slip.
+    ''' </summary>
+    Public Shared Sub SetsettingforTimeExpesne(ByVal rpage As System.Web.UI.Page)
+        Dim setting As New UserTESetting
+        Dim userID As String = rpage.Session("gs_user_id") & ""
+        Dim dt As New DataTable
+        Using cmd As New SqlClient.SqlCommand("SELECT h.time_expense_slip_date_option, h.time_expense_slip_proj_option, h.time_expense_slip_emp_option, h.time_expense_slip_type_option, h.is_te_prefilled, u.time_project_vl_format FROM user_table u LEFT JOIN user_hr h ON h.user_id = u.user_id WHERE u.user_id = @user_id", New SqlClient.SqlConnection(New SQLNative().ConnectionString))
+            cmd.Parameters.Add("@user_id", SqlDbType.UniqueIdentifier).Value = Guid.Parse(userID)
+            Using da As New SqlClient.SqlDataAdapter(cmd)
+                da.Fill(dt)
+            End Using
+        End Using
+        setting.time_expense_slip_date = Today
+        setting.time_expense_slip_emp = Guid.Parse(userID)
+        setting.time_expense_slip_type = "Time"
+        setting.time_project_vl_format_Code = 1
+        setting.defaultProject = "Blank"
+        setting.flagIsCurrentDate = True
+        If dt.Rows.Count > 0 Then
+            Dim dr As DataRow = dt.Rows(0)
+            If dr("time_expense_slip_type_option") & "" <> "" Then setting.time_expense_slip_type = dr("time_expense_slip_type_option")
+            If dr("time_expense_slip_proj_option") & "" <> "" Then setting.defaultProject = dr("time_expense_slip_proj_option")
+            If dr("time_expense_slip_date_option") & "" <> "" Then setting.flagIsCurrentDate = (dr("time_expense_slip_date_option") = "Current Date")
+            If Not IsDBNull(dr("time_project_vl_format")) Then setting.time_project_vl_format_Code = CByte(dr("time_project_vl_format"))
+            setting.flag_prefilledTE = (dr("is_te_prefilled") & "" = "1")
+        End If
+        setting.time_project_vl_format = Time_Expense.gf_GetProjectDisplayListFormat(setting.time_project_vl_format_Code)
+        setting.time_project_vl_orderBy = If(setting.time_project_vl_format_Code = 2 OrElse setting.time_project_vl_format_Code = 3, "project_number", "project_name")
+        If setting.defaultProject = "PREV" Then
+            Dim lastProject As String = lf_CheckUserProject(rpage, userID)
+            If lastProject <> "" Then
+                setting.time_expense_slip_proj_id = Guid.Parse(lastProject)
+                Dim q As New SQLNative
+                q.AddParameter("@project_id", SqlDbType.UniqueIdentifier, setting.time_expense_slip_proj_id)
+                setting.time_expense_slip_proj_name = q.ExecuteScalar("SELECT project_name FROM project WHERE project_id = @project_id") & ""
+            End If
+        End If
+        rpage.Session("UserTEPref") = setting
+    End Sub
+
     Private Shared Function lf_CheckUserProject(ByVal senderPage As System.Web.UI.Page, ByVal userid As String, Optional ByVal projectid As String = "") As String
         Dim sql, retval As String
         If String.IsNullOrEmpty(projectid.Trim()) Then

@@ -783,7 +783,7 @@ Public Class AOCulture
                         If row("selected_tab") = "TEList" Then
                             url = "../TimeExpense/TEList.aspx?Page=Time&PVR=1"
                         End If
-                    Case Security.SecModules.Contact
+                    Case Security.SecModules.Contacts
                         ' "List" means the contact list, so no transfer happens.
                         If row("selected_tab") <> "List" Then
                             url = "../Contact/ContactEdit.aspx?Page=Contact&ContactId=" & row("selectedID") & "&cancel=" & row("selected_tab") & "&ContactStatus=True&PVR=1"
@@ -801,7 +801,7 @@ Public Class AOCulture
                         If row("selected_tab") = "MyList" Then
                             url = "../Cal/EventList.aspx?Page=Calendar&PVR=1"
                         End If
-                    Case Security.SecModules.Project
+                    Case Security.SecModules.Projects
                         url = "../Project/ProjectDetailView.aspx?Page=Project&_setTab=" & row("selected_tab") & "&pid=" & row("selectedID") & "&PVR=1"
                         If row("selected_tab") = "MyList" Then
                             Exit For
@@ -821,7 +821,7 @@ Public Class AOCulture
                             sender.ClientScript.RegisterStartupScript(sender.GetType(), "RestoreView", url, False)
                         End If
                         Return
-                    Case Security.SecModules.StandardReports
+                    Case Security.SecModules.Reports
                         ' FindNode searches by value path, so the stored tab must be the node's
                         ' ValuePath.
                         node = CType(sender.FindControl("tvStandardReports"), TreeView).FindNode(CStr(row("selected_tab")))
@@ -831,7 +831,7 @@ Public Class AOCulture
                         node.Selected = True
                         expandeNodeParent(node)
                         Return
-                    Case Security.SecModules.Billing
+                    Case Security.SecModules.BillingPayments
                         If row("selected_tab") = "projectsTab" Then
                             Return
                         End If
@@ -876,7 +876,7 @@ Public Class AOCulture
                         HttpContext.Current.Session("DetailPage") = sendermodule.ToString()
                         Return True
                     End If
-                Case Security.SecModules.Contact
+                Case Security.SecModules.Contacts
                     If Not sender.Request.QueryString("List") Is Nothing Then
                         Return True
                     End If
@@ -889,14 +889,14 @@ Public Class AOCulture
                             Return True
                         End If
                     End If
-                Case Security.SecModules.Project
+                Case Security.SecModules.Projects
                     If Not sender.Request.QueryString("_setTab") Is Nothing Then
                         Return True
                     End If
                     If Not sender.Request.QueryString("ListType") Is Nothing Then
                         Return True
                     End If
-                Case Security.SecModules.Billing
+                Case Security.SecModules.BillingPayments
                     If Not sender.Request.QueryString("SelTab") Is Nothing Then
                         Return True
                     End If

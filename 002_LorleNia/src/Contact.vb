@@ -1278,7 +1278,7 @@ Public Class Contact
             gv.Rows(0).Cells.Add(New TableCell())
             gv.Rows(0).Cells(0).ColumnSpan = ColumnsCount
             gv.Rows(0).Cells(0).HorizontalAlign = HorizontalAlign.Center
-            gv.Rows(0).Cells(0).ForeColor = Drawing.Color.DarkBlue
+            gv.Rows(0).Cells(0).ForeColor = System.Drawing.Color.DarkBlue
             gv.Rows(0).Cells(0).Font.Bold = True
 
             If gv.ShowFooter = False Then
@@ -1303,7 +1303,7 @@ Public Class Contact
         dg.Items(0).Cells.Add(New TableCell())
         dg.Items(0).Cells(0).ColumnSpan = ColumnsCount
         dg.Items(0).Cells(0).HorizontalAlign = HorizontalAlign.Center
-        dg.Items(0).Cells(0).ForeColor = Drawing.Color.DarkBlue
+        dg.Items(0).Cells(0).ForeColor = System.Drawing.Color.DarkBlue
         dg.Items(0).Cells(0).Font.Bold = True
 
         If dg.ShowFooter = False Then

@@ -127,7 +127,7 @@ Public Class ContextReportLanding
                     ' An empty return from PrintReport is treated as success. The formula goes
                     ' into one of the two slots and the other slot gets Nothing. The viewer opens
                     ' only if the report is also held in Session under lv_SessionName.
-                    If PrintReport(lv_ReportName, lv_ParamCount, "", IIf(isWhere, lv_SelectionFormula, Nothing), lv_ParamNames, lv_ParamValues, False, IIf(Not isWhere, lv_SelectionFormula, Nothing), lv_SortDetail) = String.Empty Then
+                    If report.PrintReport(lv_ReportName, lv_ParamCount, "", IIf(isWhere, lv_SelectionFormula, Nothing), lv_ParamNames, lv_ParamValues, False, IIf(Not isWhere, lv_SelectionFormula, Nothing), lv_SortDetail) = String.Empty Then
 
                         If Session(lv_SessionName) IsNot Nothing Then
                             Dim x As String

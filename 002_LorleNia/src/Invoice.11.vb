@@ -205,7 +205,7 @@ Partial Public Class Invoice
         Dim cn As String
         ' A null Contact_ID becomes "".
         cn = CStr(gf_ExecuteQueryScalar("SELECT Contact_ID FROM Project WHERE Project_ID='" + SqlText(iProjectID) + "'", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection)) & "")
-        BusinessObjects.Contact.gf_BillingColor(cn)
+        Contact.gf_BillingColor(cn)
 
         ' This always returns True once no exception has been thrown.
         Return True
@@ -215,33 +215,56 @@ Partial Public Class Invoice
     ''' Order matters: the invoice is marked final, slips are committed, and phase figures are
     ''' updated before overpayments and then credits are applied.
     ''' </summary>
-    Public Shared Function finalizeInvoice(pProjID As String)
-        Dim obj As New SQLNative()
-        Dim iSQL As String
-        Dim InvID As String
+    Public Shared Function finalizeInvoice(ByVal pProjID As String, Optional ByRef pInvNumber As String = "")
+        Dim objSnative As New SQLNative
 
-        iSQL = "SELECT invoice_id from invoice WHERE project_id = '" + SqlText(pProjID) + "' AND flag_draft=1"
-        ' This takes the first draft invoice of the project. When there is none, nothing is
-        ' finalized and True is still returned.
-        InvID = mdlData.gf_ExecuteQueryScalar(iSQL, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
-        If InvID = "" Then
+        Dim lsql As String = ""
+        Dim ldrInvID As DataTable
+        Dim lstrInvID As String = ""
+        Dim lstrAltInvNumber As String = ""
+        Dim lstrInvNumber As String
+
+        lsql = "SELECT invoice_id, alt_invoice_number from invoice WHERE project_id = " & _
+        "'" & Replace(pProjID, "'", "''") & "' " & _
+        "AND flag_draft=1"
+
+        ldrInvID = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), lsql)
+        If ldrInvID IsNot Nothing AndAlso ldrInvID.Rows.Count > 0 Then
+            lstrInvID = ldrInvID.Rows(0)("invoice_id").ToString
+            lstrAltInvNumber = ldrInvID.Rows(0)("alt_invoice_number").ToString
+        End If
+
+        If lstrAltInvNumber = "" Then
+            lstrInvNumber = invoiceNumber_increment(True)
+            If fp_checkInvoiceNumberInUse(lstrInvNumber) Then
+                Do Until Not fp_checkInvoiceNumberInUse(lstrInvNumber)
+                    lstrInvNumber = invoiceNumber_increment(True)
+                Loop
+            End If
+
+            lstrAltInvNumber = lstrInvNumber
         Else
-            ' alt_invoice_number replaces invoice_number when it is set.
-            iSQL = "UPDATE invoice set flag_draft = null, flag_finalized = 1, clc_outstanding = 1, invoice_number = ISNULL(alt_invoice_number, invoice_number) " _
-                             & " WHERE invoice_id = '" + SqlText(InvID) + "'"
-            gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), iSQL)
+            lstrInvNumber = lstrAltInvNumber
+        End If
 
-            'commit slips
-            finalizeSlips(InvID)
+        pInvNumber = lstrInvNumber
 
-            'update project phase calculations
-            fp_UpdatePhaseCals(pProjID, InvID, Invoice.Action.Finalized)
+        If lstrInvID <> "" Then
+            lsql = "UPDATE invoice set flag_draft = null" & _
+                ", flag_finalized = 1" & _
+                ", clc_outstanding = 1" & _
+                ", invoice_number = '" & Replace(lstrInvNumber, "'", "''") & "'" & _
+                ", alt_invoice_number = '" & Replace(lstrInvNumber, "'", "''") & "' " & _
+                " WHERE invoice_id = '" & Replace(lstrInvID, "'", "''") & "'"
+            gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), lsql)
 
-            'Check if that payment covers the invoice amount
-            checkOverPayments(pProjID, InvID.ToString())
+            finalizeSlips(lstrInvID)
 
-            'Updating credits if exists for this invoice
-            checkCredits(pProjID, InvID.ToString())
+            fp_UpdatePhaseCals(pProjID, lstrInvID, Invoice.Action.Finalized)
+
+            checkOverPayments(pProjID, lstrInvID.ToString)
+
+            checkCredits(pProjID, lstrInvID.ToString)
 
         End If
 

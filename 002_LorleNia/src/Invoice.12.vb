@@ -6,12 +6,6 @@ Imports System.Web
 
 Partial Public Class Invoice
 
-#Region "Public Enumarations"
-    Public Enum Action
-        Finalized
-        Cancelled
-    End Enum
-#End Region
 
 #Region "Invoice Life Cycle"
 

@@ -141,7 +141,7 @@ Partial Public Class Invoice
                         invoice_date = last_invoice_date
                     End If
                     invoice_days = invoice_date
-                    num_days_overdue = DateDiff(DateInterval.Day, invoice_days, objinv.invoice_date)
+                    num_days_overdue = DateDiff(DateInterval.Day, invoice_days, objinv.invoice_date.Value)
                     grand_interest += invoice_interest
 
                     If num_days_overdue > 0 Then

@@ -161,7 +161,7 @@ Partial Public Class Reports
         AOCulture.gf_AddDateFormatInfo(Me)
 
         ' Runs after the date format info is registered for the page.
-        AOCulture.gf_RemoveFormat(AOCulture.Format.DateOptimized, txtASOFDate)
+        AOCulture.gf_RemoveFormat(AOCulture.Format.AODate, txtASOFDate)
 
     End Sub
 

@@ -380,7 +380,7 @@ Partial Public Class Reports
     Private Sub Page_PreRender(sender As Object, e As EventArgs) Handles Me.PreRender
 
         ' Done in PreRender so the format is applied after the postback handlers on every request.
-        AOCulture.gf_ApplyFormat(AOCulture.Format.Decimal, txtASOFDate)
+        AOCulture.gf_ApplyFormat(AOCulture.Format.AODate, txtASOFDate)
 
     End Sub
 

@@ -173,7 +173,7 @@ Partial Public Class ReportsCustomInvoices
             DirectCast(e.Item.Cells(6).FindControl("chkIsAdded"), CheckBox).Attributes.Add("onclick", "fpSetRowChangedState(this)")
             ' Cell 9 is IsInFolder. A value of 0 means the template is registered but has no file.
             If e.Item.Cells(9).Text = "0" Then 'File missing from Reports/Custom folder
-                DirectCast(e.Item.FindControl("txtname"), TextBox).BackColor = Drawing.Color.LightPink
+                DirectCast(e.Item.FindControl("txtname"), TextBox).BackColor = System.Drawing.Color.LightPink
                 DirectCast(e.Item.FindControl("txtname"), TextBox).ToolTip = "File missing from Reports/Custom folder"
             End If
         End If

@@ -180,7 +180,7 @@ Public Class ReportsCustomReports
         If e.Item.ItemType = ListItemType.Item Or e.Item.ItemType = ListItemType.AlternatingItem Or e.Item.ItemType = ListItemType.SelectedItem Then
             CType(e.Item.Cells(6).FindControl("chkIsAdded"), CheckBox).Attributes.Add("onclick", "return cfirm(this);")
             If e.Item.Cells(11).Text = "0" Then
-                CType(e.Item.FindControl("txtname"), TextBox).BackColor = Drawing.Color.LightPink
+                CType(e.Item.FindControl("txtname"), TextBox).BackColor = System.Drawing.Color.LightPink
                 CType(e.Item.FindControl("txtname"), TextBox).ToolTip = "File missing from Reports/Custom folder"
             End If
         End If

@@ -115,7 +115,7 @@ Public Class Search
 
 
             If Not gb_RequestFromReportCenter Then
-                SearchedDataTable = gf_GetDataTable(finalquery)
+                SearchedDataTable = TypeHelper.gf_GetDataTable(finalquery)
                 currentTable = tablename
                 SearchedResultSet.FillSearchedResultSet(searchform, tablename, SearchedDataTable)
                 Return SearchedDataTable
@@ -125,7 +125,7 @@ Public Class Search
             CurrentSession_Search = Current.Session.SessionID
 
             'global variable to store the value only if the search made
-            SearchedDataTable = gf_GetDataTable(finalquery)
+            SearchedDataTable = TypeHelper.gf_GetDataTable(finalquery)
             currentTable = tablename
 
             Dim infoArray As New ArrayList
@@ -205,7 +205,7 @@ Public Class Search
             End If
 
             If Not gb_RequestFromReportCenter Then
-                SearchedDataTable = gf_GetDataTable(finalquery)
+                SearchedDataTable = TypeHelper.gf_GetDataTable(finalquery)
                 currentTable = tablename
                 Return SearchedDataTable
             End If
@@ -214,7 +214,7 @@ Public Class Search
             CurrentSession_Search = Current.Session.SessionID
 
             'global variable to store the value only if the search made
-            SearchedDataTable = gf_GetDataTable(finalquery)
+            SearchedDataTable = TypeHelper.gf_GetDataTable(finalquery)
             currentTable = tablename
 
             Dim infoArray As New ArrayList
@@ -656,7 +656,7 @@ Public Class Search
             End If
 
             If srs.DataTable Is Nothing OrElse loadtable Then
-                srs.DataTable = gf_GetDataTable(sqlquery)
+                srs.DataTable = TypeHelper.gf_GetDataTable(sqlquery)
             End If
             grid.DataSource = srs.DataTable
             If srs.DataTable.Rows.Count < pPageSize Then
@@ -696,7 +696,7 @@ Public Class Search
             End If
 
             If loadtable Then
-                resultDatatable = gf_GetDataTable(sqlquery)
+                resultDatatable = TypeHelper.gf_GetDataTable(sqlquery)
             ElseIf Not SearchedDataTable Is Nothing Then
                 resultDatatable = srs.DataTable
             End If

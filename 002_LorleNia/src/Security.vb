@@ -178,6 +178,7 @@ Public Class Security
         Drawings
         Charts
         Preferances
+        CustomReports
     End Enum
     Public Enum SubmittalPrivilege
         assign_contacts

@@ -24,6 +24,7 @@ Partial Public Class frmEmail
 
     Private f_EmailFormat As String
     Public f_AttachmentName As New ArrayList
+    Private f_ReportObj As CrystalDecisions.CrystalReports.Engine.ReportDocument
 
 
     Protected Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
@@ -460,7 +461,7 @@ Partial Public Class frmEmail
                             sKey = "smtpPassword"
                             l_smtpserver = gf_GetSettings(sGroup, sKey, "", "String")
                             If l_smtpserver <> "" Then
-                                cr.Password = DoDecrypt(l_smtpserver)
+                                cr.Password = ArchiOfficeAdmin.mdlGProc.DoDecrypt(l_smtpserver)
                             End If
 
                             msgClient.Credentials.GetCredential(pSMTPserver, CInt(pSMTPPortNo), "NTLM")
@@ -484,7 +485,7 @@ Partial Public Class frmEmail
                             sKey = "smtpPassword"
                             l_smtpserver = gf_GetSettings(sGroup, sKey, "", "String")
                             If l_smtpserver <> "" Then
-                                cr.Password = DoDecrypt(l_smtpserver)
+                                cr.Password = ArchiOfficeAdmin.mdlGProc.DoDecrypt(l_smtpserver)
                             End If
 
                             msgClient.Credentials = CType(cr, ICredentialsByHost)
@@ -556,7 +557,7 @@ Partial Public Class frmEmail
         tmp_Ctrl.ToolTip = pFilePath
 
         tmp_Ctrl.Checked = True
-        tmp_Ctrl.BackColor = Drawing.Color.AliceBlue
+        tmp_Ctrl.BackColor = System.Drawing.Color.AliceBlue
 
         If Not Session.Item("DynamicControls" & ViewState.Item("UniqueKeyInvoice")) Is Nothing Then
             tmp_Ctrl.ID = "chk" & CType(Session.Item("DynamicControls" & ViewState.Item("UniqueKeyInvoice")), ArrayList).Count

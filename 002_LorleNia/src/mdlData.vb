@@ -309,7 +309,7 @@ Public Module mdlData
                     lcmsvalue = "NULL"
                 Else
                     temp = ""
-                    temp = CDec(gf_ConvertUSNumToGlobalDecimal(lcmsvalue))
+                    temp = CDec(EvvaNex.GlobalProc.gf_ConvertUSNumToGlobalDecimal(lcmsvalue))
                     If IsNumeric(temp) Then
                         temp = gf_ConvertNumToUSDecimal(temp)
                         lcmsvalue = "" & temp & ""
@@ -368,7 +368,7 @@ Public Module mdlData
                     lcmsvalue = "NULL"
                 Else
                     temp = ""
-                    temp = CDec(gf_ConvertUSNumToGlobalDecimal(lcmsvalue))
+                    temp = CDec(EvvaNex.GlobalProc.gf_ConvertUSNumToGlobalDecimal(lcmsvalue))
                     If IsNumeric(temp) Then
                         temp = gf_ConvertNumToUSDecimal(temp)
                         lcmsvalue = "" & temp & ""
@@ -430,13 +430,13 @@ Public Module mdlData
             HttpContext.Current.Session("gs_DataProvider") = ff_GetSettings("APPSETTINGS", "DataProvider", HttpContext.Current.Session("gs_SettingPath"))
 
             ' This code prepares the Login - so cannot use this for fetching settings from the db... :)
-            HttpContext.Current.Session("ProdCode") = DoDecrypt(ff_GetSettings("APPSETTINGS", "ProdCode", HttpContext.Current.Session("gs_SettingPath")))
+            HttpContext.Current.Session("ProdCode") = ArchiOfficeAdmin.mdlGProc.DoDecrypt(ff_GetSettings("APPSETTINGS", "ProdCode", HttpContext.Current.Session("gs_SettingPath")))
             HttpContext.Current.Session("gs_ServerName") = ff_GetSettings("APPSETTINGS", "ServerName", HttpContext.Current.Session("gs_SettingPath"))
             HttpContext.Current.Session("gs_InitialCatalog") = ff_GetSettings("APPSETTINGS", "InitialCatalog", HttpContext.Current.Session("gs_SettingPath"))
 
 
             HttpContext.Current.Session("gs_saUID") = ff_GetSettings("APPSETTINGS", "UID", HttpContext.Current.Session("gs_SettingPath"))
-            HttpContext.Current.Session("gs_saPWD") = DoDecrypt(ff_GetSettings("APPSETTINGS", "PWD", HttpContext.Current.Session("gs_SettingPath")))
+            HttpContext.Current.Session("gs_saPWD") = ArchiOfficeAdmin.mdlGProc.DoDecrypt(ff_GetSettings("APPSETTINGS", "PWD", HttpContext.Current.Session("gs_SettingPath")))
             HttpContext.Current.Session("UseWinAuth") = ff_GetSettings("APPSETTINGS", "UseWinAuth", HttpContext.Current.Session("gs_SettingPath"))
 
             Dim ls_WinAuth As String = ff_GetSettings("APPSETTINGS", "UseWinAuth", HttpContext.Current.Session("gs_SettingPath"))
@@ -750,13 +750,13 @@ Public Module mdlData
             HttpContext.Current.Session("gs_DataProvider") = ff_GetSettings("APPSETTINGS", "DataProvider", HttpContext.Current.Session("gs_SettingPath"))
 
             ' This code prepares the Login - so cannot use this for fetching settings from the db... :)
-            HttpContext.Current.Session("ProdCode") = DoDecrypt(ff_GetSettings("APPSETTINGS", "ProdCode", HttpContext.Current.Session("gs_SettingPath")))
+            HttpContext.Current.Session("ProdCode") = ArchiOfficeAdmin.mdlGProc.DoDecrypt(ff_GetSettings("APPSETTINGS", "ProdCode", HttpContext.Current.Session("gs_SettingPath")))
             HttpContext.Current.Session("gs_ServerName") = ff_GetSettings("APPSETTINGS", "ServerName", HttpContext.Current.Session("gs_SettingPath"))
             HttpContext.Current.Session("gs_InitialCatalogArk") = ff_GetSettings("APPSETTINGS", "InitialCatalog", HttpContext.Current.Session("gs_SettingPath")) & "ARK"
 
 
             HttpContext.Current.Session("gs_saUID") = ff_GetSettings("APPSETTINGS", "UID", HttpContext.Current.Session("gs_SettingPath"))
-            HttpContext.Current.Session("gs_saPWD") = DoDecrypt(ff_GetSettings("APPSETTINGS", "PWD", HttpContext.Current.Session("gs_SettingPath")))
+            HttpContext.Current.Session("gs_saPWD") = ArchiOfficeAdmin.mdlGProc.DoDecrypt(ff_GetSettings("APPSETTINGS", "PWD", HttpContext.Current.Session("gs_SettingPath")))
             HttpContext.Current.Session("UseWinAuth") = ff_GetSettings("APPSETTINGS", "UseWinAuth", HttpContext.Current.Session("gs_SettingPath"))
 
             Dim ls_WinAuth As String = ff_GetSettings("APPSETTINGS", "UseWinAuth", HttpContext.Current.Session("gs_SettingPath"))

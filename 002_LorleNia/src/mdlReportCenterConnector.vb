@@ -47,7 +47,7 @@ Module mdlReportCenterConnector
 
 
         If HttpContext.Current.Session("ReportsPath") Is Nothing Then
-            HttpContext.Current.Session("ReportsPath") = ff_GetSettings("APPSETTINGS", "ReportsPath", CStr(HttpContext.Current.Session("gs_SettingPath")))
+            HttpContext.Current.Session("ReportsPath") = ff_GetSettings("APPSETTINGS", "ReportsPath", HttpContext.Current.Session("gs_SettingPath") & "")
         End If
 
         If HttpContext.Current.Session("ReportsPath") = "" Then

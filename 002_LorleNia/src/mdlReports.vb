@@ -325,4 +325,38 @@ Public Module mdlReports
     End Sub
 
 
+    ''' <summary>
+    ''' The physical folder that report exports and e-mail attachments are written to:
+    ''' Session("gs_ReportExportsPath"), set at start. pSessionFolder gives this session's own
+    ''' sub-folder of it, which frmEmail deletes whole once the mail is sent.
+    ''' </summary>
+    Public Function gf_GetReportExportsPhysicalFolderPath(ByVal pSessionFolder As Boolean) As String
+        Dim lPath As String = HttpContext.Current.Session("gs_ReportExportsPath") & ""
+        If lPath = "" Then lPath = HttpContext.Current.Request.PhysicalApplicationPath & "ReportExports\"
+        If Not lPath.EndsWith("\") Then lPath &= "\"
+        If pSessionFolder Then lPath &= HttpContext.Current.Session.SessionID
+        Return lPath
+    End Function
+
+    ''' <summary>
+    ''' Subject (0), attachment name (1) and message (2) for e-mailing a document. For an invoice
+    ''' (pType "INVOICE", pTypeID its number) they come from that invoice: "Invoice N from
+    ''' company", "Invoice_N" and the invoice's message. Anything else gives empty elements,
+    ''' and the caller keeps its own defaults.
+    ''' </summary>
+    Public Function gf_BuildEmailElements(ByVal pType As String, ByVal pTypeID As String, ByVal pSelectionFormula As String) As String()
+        Dim lElements() As String = {"", "", ""}
+        If pType = "INVOICE" AndAlso pTypeID <> "" Then
+            Dim lData As New SQLNative
+            lData.AddParameter("@invoice_number", SqlDbType.NVarChar, pTypeID)
+            Dim dt As DataTable = lData.ExecuteSqlDatatable("SELECT invoice_number, invoice_system_message FROM invoice WHERE invoice_number = @invoice_number")
+            If dt.Rows.Count > 0 Then
+                lElements(0) = "Invoice " & dt.Rows(0)("invoice_number") & " from " & Trim(HttpContext.Current.Session("gs_CoName") & "")
+                lElements(1) = "Invoice_" & dt.Rows(0)("invoice_number")
+                lElements(2) = dt.Rows(0)("invoice_system_message") & ""
+            End If
+        End If
+        Return lElements
+    End Function
+
 End Module

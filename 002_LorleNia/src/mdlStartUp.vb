@@ -273,11 +273,11 @@ Public Module mdlStartUp
             Current.Session("gs_DataProvider") = ff_GetSettings("APPSETTINGS", "DataProvider", Current.Session("gs_SettingPath"))
             ' ProdCode and PWD are stored encrypted in the settings file and are decrypted before
             ' use.
-            Current.Session("ProdCode") = DoDecrypt(ff_GetSettings("APPSETTINGS", "ProdCode", Current.Session("gs_SettingPath")))
+            Current.Session("ProdCode") = ArchiOfficeAdmin.mdlGProc.DoDecrypt(ff_GetSettings("APPSETTINGS", "ProdCode", Current.Session("gs_SettingPath")))
             Current.Session("gs_ServerName") = ff_GetSettings("APPSETTINGS", "ServerName", Current.Session("gs_SettingPath"))
             Current.Session("gs_InitialCatalog") = ff_GetSettings("APPSETTINGS", "InitialCatalog", Current.Session("gs_SettingPath"))
             Current.Session("gs_saUID") = ff_GetSettings("APPSETTINGS", "UID", Current.Session("gs_SettingPath"))
-            Current.Session("gs_saPWD") = DoDecrypt(ff_GetSettings("APPSETTINGS", "PWD", Current.Session("gs_SettingPath")))
+            Current.Session("gs_saPWD") = ArchiOfficeAdmin.mdlGProc.DoDecrypt(ff_GetSettings("APPSETTINGS", "PWD", Current.Session("gs_SettingPath")))
             Current.Session("UseWinAuth") = ff_GetSettings("APPSETTINGS", "UseWinAuth", Current.Session("gs_SettingPath"))
             ' The SQL provider with no catalog cannot connect, so the user is sent to the admin
             ' page instead.

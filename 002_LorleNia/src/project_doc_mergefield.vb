@@ -242,7 +242,7 @@ Public Class project_doc_mergefield
     ''' Only text at brace depth 0 is kept; e.g. "\b Name\b0 " gives "Name". Returns the input when
     ''' nothing is left, otherwise the trimmed text.
     ''' </summary>
-    Public Function CRTF2Text(ByVal sRTF As String) As String
+    Public Shared Function CRTF2Text(ByVal sRTF As String) As String
         If sRTF = "" Then Return ""
         Dim strCurChar As String = String.Empty, sText As String = String.Empty, _
         iRtfLength As Integer, iCurPos As Integer

@@ -901,6 +901,399 @@ Public Class project_phase
 
 
     ''' <summary>
+    ''' Update project_phase: loads the row whose project_phase_id is p_id and writes back the
+    ''' properties that hold a value, as Insert_project_phase writes them. pUpdateSort renumbers
+    ''' the project's phases afterwards, like Delete_project_phase's. False when no row matches.
+    ''' </summary>
+    Public Function Update_project_phase(ByVal p_id As System.Guid, Optional pUpdateSort As Boolean = True) As Boolean
+        Dim cmdSelect As New System.Data.SqlClient.SqlCommand("SELECT * FROM project_phase WHERE project_phase_id = @project_phase_id;", CType(HttpContext.Current.Session("cnGlobal"), System.Data.SqlClient.SqlConnection))
+        cmdSelect.Parameters.Add("@project_phase_id", SqlDbType.UniqueIdentifier).Value = p_id
+        _da_project_phase = New System.Data.SqlClient.SqlDataAdapter(cmdSelect)
+        _ds_project_phase = New DataSet
+        _da_project_phase.Fill(_ds_project_phase)
+        _cmdBuilder = New System.Data.SqlClient.SqlCommandBuilder(_da_project_phase)
+        If _ds_project_phase.Tables(0).Rows.Count = 0 Then
+            Return False
+        End If
+
+        Dim myRow As DataRow = _ds_project_phase.Tables(0).Rows(0)
+        myRow.BeginEdit()
+        ' Assign values to the row.         
+        If project_phase_id <> Nothing Then
+            myRow("project_phase_id") = project_phase_id
+        End If
+
+
+        If flag_active.HasValue = True Then
+            myRow("flag_active") = flag_active
+        End If
+
+
+        If hourly_fee.HasValue = True Then
+            myRow("hourly_fee") = hourly_fee
+        End If
+
+
+        If flag_hourly_cap.HasValue = True Then
+            myRow("flag_hourly_cap") = flag_hourly_cap
+        End If
+
+
+        If flag_hourly_fee.HasValue = True Then
+            myRow("flag_hourly_fee") = flag_hourly_fee
+        End If
+
+
+        If phase_name <> Nothing Then
+            myRow("phase_name") = phase_name
+        End If
+
+
+        If project_id <> Nothing Then
+            myRow("project_id") = project_id
+        End If
+
+
+        If flag_show_on_invoice.HasValue = True Then
+            myRow("flag_show_on_invoice") = flag_show_on_invoice
+        End If
+
+
+        If sort_order.HasValue = True Then
+            myRow("sort_order") = sort_order
+        End If
+
+
+        If shuffle.HasValue = True Then
+            myRow("shuffle") = shuffle
+        End If
+
+
+        If phase_type <> Nothing Then
+            myRow("phase_type") = phase_type
+        End If
+
+
+        If ol_client_id.HasValue = True Then
+            myRow("ol_client_id") = ol_client_id
+        End If
+
+
+        If parent_id <> Nothing Then
+            myRow("parent_id") = parent_id
+        End If
+
+
+        If pref_phase_id <> Nothing Then
+            myRow("pref_phase_id") = pref_phase_id
+        End If
+
+
+        If flag_tasks_loaded.HasValue = True Then
+            myRow("flag_tasks_loaded") = flag_tasks_loaded
+        End If
+
+
+        If budget_fees_hourly.HasValue = True Then
+            myRow("budget_fees_hourly") = budget_fees_hourly
+        End If
+
+
+        If budget_fees_fixed.HasValue = True Then
+            myRow("budget_fees_fixed") = budget_fees_fixed
+        End If
+
+
+        If budget_hours.HasValue = True Then
+            myRow("budget_hours") = budget_hours
+        End If
+
+
+        If clc_actual_fees_total.HasValue = True Then
+            myRow("clc_actual_fees_total") = clc_actual_fees_total
+        End If
+
+
+        If clc_actual_hours.HasValue = True Then
+            myRow("clc_actual_hours") = clc_actual_hours
+        End If
+
+
+        If clc_budget_hours.HasValue = True Then
+            myRow("clc_budget_hours") = clc_budget_hours
+        End If
+
+
+        If clc_variance_hours.HasValue = True Then
+            myRow("clc_variance_hours") = clc_variance_hours
+        End If
+
+
+        If clc_variance_fees_total.HasValue = True Then
+            myRow("clc_variance_fees_total") = clc_variance_fees_total
+        End If
+
+
+        If clc_budget_fees_fixed.HasValue = True Then
+            myRow("clc_budget_fees_fixed") = clc_budget_fees_fixed
+        End If
+
+
+        If node_expanded.HasValue = True Then
+            myRow("node_expanded") = node_expanded
+        End If
+
+
+        If node_last_child.HasValue = True Then
+            myRow("node_last_child") = node_last_child
+        End If
+
+
+        If node_has_children.HasValue = True Then
+            myRow("node_has_children") = node_has_children
+        End If
+
+
+        If node_is_parent.HasValue = True Then
+            myRow("node_is_parent") = node_is_parent
+        End If
+
+
+        If clc_actual_percent.HasValue = True Then
+            myRow("clc_actual_percent") = clc_actual_percent
+        End If
+
+
+        If clc_actual_rate.HasValue = True Then
+            myRow("clc_actual_rate") = clc_actual_rate
+        End If
+
+
+        If clc_budget_fees_hourly.HasValue = True Then
+            myRow("clc_budget_fees_hourly") = clc_budget_fees_hourly
+        End If
+
+
+        If clc_budget_percent.HasValue = True Then
+            myRow("clc_budget_percent") = clc_budget_percent
+        End If
+
+
+        If clc_invoiced_fees_fixed.HasValue = True Then
+            myRow("clc_invoiced_fees_fixed") = clc_invoiced_fees_fixed
+        End If
+
+
+        If clc_invoiced_fees_hourly.HasValue = True Then
+            myRow("clc_invoiced_fees_hourly") = clc_invoiced_fees_hourly
+        End If
+
+
+        If clc_invoiced_fees_remaining.HasValue = True Then
+            myRow("clc_invoiced_fees_remaining") = clc_invoiced_fees_remaining
+        End If
+
+
+        If clc_invoiced_percent.HasValue = True Then
+            myRow("clc_invoiced_percent") = clc_invoiced_percent
+        End If
+
+
+        If clc_budget_rate.HasValue = True Then
+            myRow("clc_budget_rate") = clc_budget_rate
+        End If
+
+
+        If clc_node_symbol <> Nothing Then
+            myRow("clc_node_symbol") = clc_node_symbol
+        End If
+
+
+        If clc_node_type.HasValue = True Then
+            myRow("clc_node_type") = clc_node_type
+        End If
+
+
+        If clc_budget_fees_total.HasValue = True Then
+            myRow("clc_budget_fees_total") = clc_budget_fees_total
+        End If
+
+
+        If budget_percent.HasValue = True Then
+            myRow("budget_percent") = budget_percent
+        End If
+
+
+        If budget_rate.HasValue = True Then
+            myRow("budget_rate") = budget_rate
+        End If
+
+
+        If invoice_bill_percent.HasValue = True Then
+            myRow("invoice_bill_percent") = invoice_bill_percent
+        End If
+
+
+        If invoice_bill_fees.HasValue = True Then
+            myRow("invoice_bill_fees") = invoice_bill_fees
+        End If
+
+
+        If clc_invoiced_fees_remaining_t.HasValue = True Then
+            myRow("clc_invoiced_fees_remaining_t") = clc_invoiced_fees_remaining_t
+        End If
+
+
+        If clc_invoice_bill_fees.HasValue = True Then
+            myRow("clc_invoice_bill_fees") = clc_invoice_bill_fees
+        End If
+
+
+        If clc_invoice_bill_percent.HasValue = True Then
+            myRow("clc_invoice_bill_percent") = clc_invoice_bill_percent
+        End If
+
+
+        If node_expanded_for_billing.HasValue = True Then
+            myRow("node_expanded_for_billing") = node_expanded_for_billing
+        End If
+
+
+        If clc_qv_cost.HasValue = True Then
+            myRow("clc_qv_cost") = clc_qv_cost
+        End If
+
+
+        If clc_qv_remaining.HasValue = True Then
+            myRow("clc_qv_remaining") = clc_qv_remaining
+        End If
+
+
+        If clc_qv_billed.HasValue = True Then
+            myRow("clc_qv_billed") = clc_qv_billed
+        End If
+
+
+        If clc_actual_hours_cap.HasValue = True Then
+            myRow("clc_actual_hours_cap") = clc_actual_hours_cap
+        End If
+
+
+        If clc_tasks_actual_hours.HasValue = True Then
+            myRow("clc_tasks_actual_hours") = clc_tasks_actual_hours
+        End If
+
+
+        If clc_tasks_budget_hours.HasValue = True Then
+            myRow("clc_tasks_budget_hours") = clc_tasks_budget_hours
+        End If
+
+
+        If clc_tasks_percent.HasValue = True Then
+            myRow("clc_tasks_percent") = clc_tasks_percent
+        End If
+
+
+        If clc_actual_fees_total_cap.HasValue = True Then
+            myRow("clc_actual_fees_total_cap") = clc_actual_fees_total_cap
+        End If
+
+
+        If clc_budget_percent_fixed.HasValue = True Then
+            myRow("clc_budget_percent_fixed") = clc_budget_percent_fixed
+        End If
+
+
+        If clc_quickview_bars <> Nothing Then
+            myRow("clc_quickview_bars") = clc_quickview_bars
+        End If
+
+
+        If clc_expenses.HasValue = True Then
+            myRow("clc_expenses") = clc_expenses
+        End If
+
+
+        If clc_t_bdgt_hrs_compl_tsks.HasValue = True Then
+            myRow("clc_t_bdgt_hrs_compl_tsks") = clc_t_bdgt_hrs_compl_tsks
+        End If
+
+
+        If invoiced_amount_matrix.HasValue = True Then
+            myRow("invoiced_amount_matrix") = invoiced_amount_matrix
+        End If
+
+
+        If invoiced_amount_time.HasValue = True Then
+            myRow("invoiced_amount_time") = invoiced_amount_time
+        End If
+
+
+        If clc_actual_percent_cap.HasValue = True Then
+            myRow("clc_actual_percent_cap") = clc_actual_percent_cap
+        End If
+
+
+        If qblinkid <> Nothing Then
+            myRow("qblinkid") = qblinkid
+        End If
+
+
+        If clc_display_phasename <> Nothing Then
+            myRow("clc_display_phasename") = clc_display_phasename
+        End If
+
+
+        If clc_actual_fees_cap_hrly.HasValue = True Then
+            myRow("clc_actual_fees_cap_hrly") = clc_actual_fees_cap_hrly
+        End If
+
+
+        If clc_actual_hours_cap_hrly.HasValue = True Then
+            myRow("clc_actual_hours_cap_hrly") = clc_actual_hours_cap_hrly
+        End If
+
+
+        If clc_actual_percent_cap_hrly.HasValue = True Then
+            myRow("clc_actual_percent_cap_hrly") = clc_actual_percent_cap_hrly
+        End If
+
+
+        If parent_id_copy.HasValue = True Then
+            myRow("parent_id_copy") = parent_id_copy
+        End If
+
+
+        If clc_expenses_reimb.HasValue = True Then
+            myRow("clc_expenses_reimb") = clc_expenses_reimb
+        End If
+
+
+        If clc_invoiced_fees_add.HasValue = True Then
+            myRow("clc_invoiced_fees_add") = clc_invoiced_fees_add
+        End If
+
+
+        If modify_date.HasValue = True Then
+            myRow("modify_date") = modify_date
+        End If
+
+        myRow.EndEdit()
+
+        _da_project_phase.Update(_ds_project_phase)
+        If parent_id <> Nothing Then
+            gf_UpdatePhaseNames("", "", p_id.ToString, True)
+        End If
+        If pUpdateSort Then
+            fp_UpdateSortOrder(myRow("project_id").ToString)
+        End If
+
+        Return True
+
+    End Function
+
+
+    ''' <summary>
     ''' Delete project_phase
     ''' </summary>
     ''' <remarks>

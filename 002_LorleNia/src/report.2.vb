@@ -429,6 +429,46 @@ Partial Public Class report
 
 #End Region
 
+#Region ".:Load Report:."
+
+    ''' <summary>
+    ''' Loads the report file at ReportPath (a path under the site, e.g. "../ReportCenter/Reports/X.rpt",
+    ''' or a physical path) into RptDoc_view_report, with the data of dsViewReport, pSelectionFormula as
+    ''' its record selection (appended to the file's own when pAppendFormula is set), the first
+    ''' pFormulaCount names of pFormulaNames set to pFormulaValues, and pSortField as the sort. Returns
+    ''' the report's name, or "False" when it cannot be loaded.
+    ''' </summary>
+    Public Function Load_report(ByVal pSelectionFormula As String, ByVal pFormulaCount As Integer, ByVal pFormulaNames As String(), ByVal pFormulaValues As String(),
+                                ByVal pAppendFormula As Boolean, ByVal pSortField As String, ByVal pIsInvoice As Boolean, ByVal pReportCenterSession As String,
+                                ByVal pReportTitle As String, ByVal pEmailString As String, ByVal pInvoiceNumbers As String) As String
+        Try
+            Dim lPath As String = ReportPath
+            If lPath.StartsWith(".") OrElse lPath.StartsWith("~") Then
+                lPath = HttpContext.Current.Server.MapPath(lPath.Replace("\", "/"))
+            End If
+            RptDoc_view_report = New ReportDocument
+            RptDoc_view_report.Load(lPath)
+            If Not String.IsNullOrEmpty(pSelectionFormula) Then
+                If pAppendFormula AndAlso RptDoc_view_report.RecordSelectionFormula <> "" Then
+                    RptDoc_view_report.RecordSelectionFormula = "(" & RptDoc_view_report.RecordSelectionFormula & ") AND (" & pSelectionFormula & ")"
+                Else
+                    RptDoc_view_report.RecordSelectionFormula = pSelectionFormula
+                End If
+            End If
+            If pFormulaNames IsNot Nothing AndAlso pFormulaValues IsNot Nothing Then
+                For i As Integer = 0 To Math.Min(pFormulaCount, Math.Min(pFormulaNames.Length, pFormulaValues.Length)) - 1
+                    If Not String.IsNullOrEmpty(pFormulaNames(i)) Then RptDoc_view_report.SetParameterValue(pFormulaNames(i), pFormulaValues(i))
+                Next
+            End If
+            If dsViewReport IsNot Nothing AndAlso Not String.IsNullOrEmpty(pSortField) Then dsViewReport.Sort = pSortField
+            Return Path.GetFileNameWithoutExtension(lPath.Replace("\", "/"))
+        Catch ex As Exception
+            Return "False"
+        End Try
+    End Function
+
+#End Region
+
 #Region ".:Instructor Method:."
 
     Public Sub New()

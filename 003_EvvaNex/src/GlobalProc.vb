@@ -10,6 +10,14 @@ Public Class GlobalProc
     Private WithEvents _context As HttpApplication
     Public Shared maxNumberOfRecords As String
 
+    ''' <summary>Security areas; the values are the module IDs getDefaultSecuritySettings takes.</summary>
+    Public Enum SecurityType
+        Main = 0
+        Expense = 8
+        ExpenseReimbusment = 9
+        TimeSlips = 10
+    End Enum
+
     Public Declare Ansi Function GetPrivateProfileString Lib "kernel32" Alias "GetPrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As String, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
 
     Public Sub Dispose() Implements IHttpModule.Dispose

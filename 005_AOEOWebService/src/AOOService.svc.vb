@@ -112,9 +112,13 @@ Partial Public Class AOOService
                                 End If
                                 resValidateUser.TokenString = resValidateUser.TokenString & System.Convert.ToInt32(isSecurityOn) & System.Web.HttpUtility.UrlEncode("|]", System.Text.Encoding.UTF8) & System.Web.HttpUtility.UrlEncode(sEmpId, System.Text.Encoding.UTF8) & System.Web.HttpUtility.UrlEncode("|]", System.Text.Encoding.UTF8) & System.Web.HttpUtility.UrlEncode(sSecurityArray, System.Text.Encoding.UTF8) & System.Web.HttpUtility.UrlEncode("|]", System.Text.Encoding.UTF8)
                                 resValidateUser.StatusMessage = "Successful"
+                            Else
+                                resValidateUser.StatusMessage = sScreenMessage
+                                resValidateUser.TokenString = String.Empty
                             End If
                         Else
                             resValidateUser.StatusMessage = sScreenMessage
+                            resValidateUser.TokenString = String.Empty
                             Return resValidateUser
                         End If
                         cnGlobal.Close()

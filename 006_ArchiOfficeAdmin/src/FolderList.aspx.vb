@@ -18,7 +18,7 @@ Partial Public Class FolderList
             End Try
         End If
         If Session("pIsAbsolutePath") = True Then
-            Dim sTempPath As String = Server.MapPath(".")
+            Dim sTempPath As String = Server.MapPath(".").Replace("/", "\")
             sTempPath = sTempPath.Substring(0, sTempPath.IndexOf("\"))
             Session("pRootFolder") = sTempPath & "\" & Session("pRootFolder")
         Else
@@ -42,8 +42,8 @@ Partial Public Class FolderList
             For Each d As String In System.IO.Directory.GetDirectories(strReportDir)
                 Dim tn2 As New TreeNode
                 tn2.SelectAction = Web.UI.WebControls.TreeNodeSelectAction.SelectExpand
-                tn2.Text = d.Substring(d.LastIndexOf("\") + 1, d.Length - (d.LastIndexOf("\") + 1))
-                tn2.Value = d.Substring(d.LastIndexOf("\") + 1, d.Length - (d.LastIndexOf("\") + 1))
+                tn2.Text = d.Substring(d.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1, d.Length - (d.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1))
+                tn2.Value = d.Substring(d.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1, d.Length - (d.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1))
                 tn2.Expanded = False
                 tn2.PopulateOnDemand = True
                 tn.ChildNodes.Add(tn2)

@@ -1,5 +1,5 @@
 Imports ArchiOfficeArchiveRestore.Archiverestore
-Imports ArchiOfficeArchiveRestore.Encryption
+Imports EvvaNex.Encryption
 Imports System.Web
 Imports System.Runtime.Serialization
 Imports System.ServiceModel.Channels
@@ -91,10 +91,10 @@ Public Class AOARService
                 pTokenID = HttpUtility.UrlDecode(pTokenID, System.Text.Encoding.UTF8)
             End If
             _arData = pTokenID.Split(New String() {"|]"}, StringSplitOptions.None)
-            _server = ArchiOfficeArchiveRestore.Encryption.DecryptData(_arData(0))
-            _database = ArchiOfficeArchiveRestore.Encryption.DecryptData(_arData(1))
-            _usr = ArchiOfficeArchiveRestore.Encryption.DecryptData(_arData(2))
-            _pwd = ArchiOfficeArchiveRestore.Encryption.DecryptData(_arData(3))
+            _server = EvvaNex.Encryption.DecryptData(_arData(0))
+            _database = EvvaNex.Encryption.DecryptData(_arData(1))
+            _usr = EvvaNex.Encryption.DecryptData(_arData(2))
+            _pwd = EvvaNex.Encryption.DecryptData(_arData(3))
         Catch ex As Exception
         End Try
         Dim _builder As New System.Data.Common.DbConnectionStringBuilder()

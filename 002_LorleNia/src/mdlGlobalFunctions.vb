@@ -1,0 +1,29 @@
+Imports System.Globalization
+
+''' <summary>
+''' Date and number text for the T-SQL that the code builds by concatenation: month/day/year dates
+''' and "." decimals, whatever the user's culture is.
+''' </summary>
+Public Module mdlGlobalFunctions
+
+    ''' <summary>
+    ''' A date (or date text in the current culture) as MM/dd/yyyy; anything that is not a date
+    ''' gives "", so IsDate on the result tells whether a date was given.
+    ''' </summary>
+    Public Function gf_GetMeDate(ByVal pDate As Object) As String
+        If pDate Is Nothing OrElse IsDBNull(pDate) OrElse Not IsDate(pDate) Then Return ""
+        Return CDate(pDate).ToString("MM/dd/yyyy", CultureInfo.InvariantCulture)
+    End Function
+
+    ''' <summary>Month/day/year, with the 24-hour time when pWithTime is set.</summary>
+    Public Function MakeUSDATE(ByVal inDate As Date, ByVal pWithTime As Boolean) As String
+        MakeUSDATE = CStr(inDate.Month) & "/" & CStr(inDate.Day) & "/" & CStr(inDate.Year)
+        If pWithTime Then MakeUSDATE &= " " & inDate.ToString("HH:mm:ss", CultureInfo.InvariantCulture)
+    End Function
+
+    ''' <summary>A number as text with "." as decimal separator and no grouping.</summary>
+    Public Function gf_ConvertNumToUSDecimal(ByVal pValue As Object) As String
+        Return CDec(pValue).ToString(CultureInfo.InvariantCulture)
+    End Function
+
+End Module

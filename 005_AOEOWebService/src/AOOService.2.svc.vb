@@ -1,0 +1,187 @@
+Imports System.IO
+Imports System.Data.SqlClient
+Imports System.ServiceModel.Web
+Imports System.Web.Hosting
+Imports EvvaNex.GlobalProc
+
+Partial Public Class AOOService
+
+    ''' <summary>Operations of SaveLinkedFiles.</summary>
+    Private Enum LinkedFileOperation
+        Delete = 1
+    End Enum
+
+    ''' <summary>
+    ''' Creates a user account (logon, password, name) in the data file named by the INI the Admin
+    ''' app writes, as ValidateUser's local mode reads it. The new user can then sign in.
+    ''' </summary>
+    Public Function CreateNewAccount(pAccount As AccountData) As ReturnStatus Implements IAOOService.CreateNewAccount
+        Dim Result As New ReturnStatus With {.ID = Guid.Empty}
+        If pAccount Is Nothing OrElse String.IsNullOrEmpty(pAccount.UserID) OrElse String.IsNullOrEmpty(pAccount.Password) Then
+            Result.Message = "User ID and Password are required"
+            Return Result
+        End If
+        Dim iniFilePath As String = Directory.GetParent(HostingEnvironment.ApplicationPhysicalPath).Parent.FullName & "\Setting\AO2015Setting.ini"
+        Dim sProductionMode As String = ff_GetSettings("APPSETTINGS", "BQAPPMODE", iniFilePath)
+        If sProductionMode = "" Or sProductionMode.ToUpper().Contains("NEW") Then
+            Result.Message = "Error: There is no information about the datafile in ini file. File Path: " & iniFilePath
+            Return Result
+        End If
+        If Not ff_GetSettings("APPSETTINGS", "DataProvider", iniFilePath).Equals("SQL") Then
+            Result.Message = "Error: This application can only work with SQL data file."
+            Return Result
+        End If
+        Dim sConnection As String = "Data Source=" & ff_GetSettings("APPSETTINGS", "ServerName", iniFilePath) & ";Initial Catalog=" & ff_GetSettings("APPSETTINGS", "InitialCatalog", iniFilePath) &
+                                    ";User ID=" & ff_GetSettings("APPSETTINGS", "UID", iniFilePath) & ";Password=" & BQDecrypt(ff_GetSettings("APPSETTINGS", "PWD", iniFilePath)) & ";"
+        Try
+            Using cnGlobal As New SqlConnection(sConnection)
+                cnGlobal.Open()
+                Dim Cmd As New SqlCommand("SELECT COUNT(*) FROM user_table WHERE user_logon = @user_logon", cnGlobal)
+                Cmd.Parameters.AddWithValue("@user_logon", pAccount.UserID)
+                If CInt(Cmd.ExecuteScalar()) > 0 Then
+                    Result.Message = "An account with this User ID already exists"
+                    Return Result
+                End If
+                Dim newID As Guid = Guid.NewGuid()
+                Cmd = New SqlCommand("INSERT INTO user_table (user_id, user_logon, user_password, clc_user_name, is_active, status, is_licensed, ol_client_id, create_date, modify_date) " &
+                                     "VALUES (@user_id, @user_logon, @user_password, @clc_user_name, 1, 'Active', 0, 1, @create_date, @create_date)", cnGlobal)
+                Cmd.Parameters.AddWithValue("@user_id", newID)
+                Cmd.Parameters.AddWithValue("@user_logon", pAccount.UserID)
+                Cmd.Parameters.AddWithValue("@user_password", pAccount.Password)
+                Cmd.Parameters.AddWithValue("@clc_user_name", (pAccount.FirstName & " " & pAccount.LastName).Trim())
+                Cmd.Parameters.AddWithValue("@create_date", Now)
+                Cmd.ExecuteNonQuery()
+                Result.ID = newID
+                Result.Message = "Account Created Successfully"
+            End Using
+        Catch ex As Exception
+            Result.Message = "Error creating account: " & ex.Message
+        End Try
+        Return Result
+    End Function
+
+    ''' <summary>
+    ''' Saves the posted file as the receipt of an entry, where DownloadFile looks for it (the
+    ''' project's Expense_Receipts folder, or UploadPath\database on the cloud host), and links it
+    ''' to the entry.
+    ''' </summary>
+    Public Function UploadFile(pTokenID As String, pEmployeeID As String, pfileName As String, plinkedRecordID As String, pEntryType As Integer, pBaseUrl As String, imageStream As Stream) As ReturnStatus Implements IAOOService.UploadFile
+        Dim Result As New ReturnStatus
+        Guid.TryParse(plinkedRecordID, Result.ID)
+        Dim cnGlobal As New SqlConnection(ValidateToken(pTokenID, False))
+        Try
+            cnGlobal.Open()
+        Catch Ex As Exception
+        End Try
+        If cnGlobal.State <> ConnectionState.Open Then
+            Result.Message = "Authentication Failed"
+            Return Result
+        End If
+        Try
+            Dim sFileName As String = Path.GetFileName(pfileName & "")
+            Dim sFolder As String = fp_GetOnlineUploadFolder(pBaseUrl, cnGlobal)
+            If sFolder = "" Then
+                Dim Cmd As New SqlCommand("SELECT project_id FROM time_expense WHERE time_expense_id = @time_expense_id", cnGlobal)
+                Cmd.Parameters.AddWithValue("@time_expense_id", Result.ID)
+                sFolder = get_DocumentPath(Cmd.ExecuteScalar() & "", cnGlobal)
+                If Not String.IsNullOrEmpty(sFolder) Then sFolder &= "Expense_Receipts"
+            End If
+            If String.IsNullOrEmpty(sFolder) OrElse sFileName = "" Then
+                Result.Message = "Error uploading file: no folder for this entry's project"
+            Else
+                Directory.CreateDirectory(sFolder)
+                Using fs As New FileStream(Path.Combine(sFolder, sFileName), FileMode.Create)
+                    imageStream.CopyTo(fs)
+                End Using
+                If UpdateTEELFromLinkedFiles(plinkedRecordID, sFileName, pEntryType.ToString(), cnGlobal) Then
+                    Result.Message = "File Uploaded Successfully"
+                Else
+                    Result.Message = "Error uploading file: entry not found"
+                End If
+            End If
+        Catch ex As Exception
+            Result.Message = "Error uploading file: " & ex.Message
+        End Try
+        cnGlobal.Close()
+        Return Result
+    End Function
+
+    ''' <summary>Changes the file linked to an entry; Delete removes the file and the link.</summary>
+    Public Function SaveLinkedFiles(pTokenID As String, pEmployeeID As String, pLinkedFileID As String, pOperation As Integer) As List(Of ReturnStatus) Implements IAOOService.SaveLinkedFiles
+        Dim ReturnList As New List(Of ReturnStatus)
+        Dim Result As New ReturnStatus
+        Guid.TryParse(pLinkedFileID, Result.ID)
+        ReturnList.Add(Result)
+        Dim cnGlobal As New SqlConnection(ValidateToken(pTokenID, False))
+        Try
+            cnGlobal.Open()
+        Catch Ex As Exception
+        End Try
+        If cnGlobal.State <> ConnectionState.Open Then
+            Result.Message = "Authentication Failed"
+            Return ReturnList
+        End If
+        Try
+            If pOperation <> LinkedFileOperation.Delete Then
+                Result.Message = "Unknown operation"
+            Else
+                Dim sFilePath As String = GetAttachementFilePath(pLinkedFileID, cnGlobal, fp_GetOnlineUploadFolder("", cnGlobal))
+                If sFilePath = "" Then
+                    Result.Message = "No Files Found"
+                Else
+                    If File.Exists(sFilePath) Then File.Delete(sFilePath)
+                    Dim Cmd As New SqlCommand("SELECT ISNULL(slip_type_id, 1) FROM time_expense WHERE time_expense_id = @time_expense_id", cnGlobal)
+                    Cmd.Parameters.AddWithValue("@time_expense_id", Result.ID)
+                    UpdateTEELFromLinkedFiles(pLinkedFileID, "", Cmd.ExecuteScalar().ToString(), cnGlobal)
+                    Result.Message = "File Deleted Successfully"
+                End If
+            End If
+        Catch ex As Exception
+            Result.Message = "Error saving linked file: " & ex.Message
+        End Try
+        cnGlobal.Close()
+        Return ReturnList
+    End Function
+
+    ''' <summary>Records each submittal step (submit, approve, reject) of a time or expense entry.</summary>
+    Public Function SaveSubmitalInfo(pTokenID As String, pEmployeeID As String, pWorkFlowList As List(Of WorkFlowData)) As List(Of ReturnStatus) Implements IAOOService.SaveSubmitalInfo
+        Dim ReturnList As New List(Of ReturnStatus)
+        Dim cnGlobal As New SqlConnection(ValidateToken(pTokenID, False))
+        Try
+            cnGlobal.Open()
+        Catch Ex As Exception
+        End Try
+        If cnGlobal.State <> ConnectionState.Open Then
+            ReturnList.Add(New ReturnStatus With {.ID = Guid.Empty, .Message = "Authentication Failed"})
+            Return ReturnList
+        End If
+        For Each Item As WorkFlowData In pWorkFlowList
+            Dim Result As New ReturnStatus
+            Guid.TryParse(Item.LinkedRecordID, Result.ID)
+            Dim objWorkFlow As New EvvaNex.WorkFlow(cnGlobal)
+            objWorkFlow.LinkedRecordID = Item.LinkedRecordID
+            objWorkFlow.EntryType = Item.EntryType
+            objWorkFlow.WorkFlowAction = Item.WorkFlowAction
+            objWorkFlow.ActionBy = pEmployeeID
+            objWorkFlow.EmployeeID = pEmployeeID
+            objWorkFlow.SentTo = Item.SentTo
+            objWorkFlow.Notes = Item.Notes & String.Empty
+            objWorkFlow.WorkFlowType = Item.WorkFlowType
+            Result.Message = objWorkFlow.SaveWorkflow()
+            ReturnList.Add(Result)
+        Next
+        cnGlobal.Close()
+        Return ReturnList
+    End Function
+
+    ''' <summary>
+    ''' As DownloadFile: on the cloud host (no base URL) files live in UploadPath\database;
+    ''' elsewhere "" (the project's own folder).
+    ''' </summary>
+    Private Function fp_GetOnlineUploadFolder(ByVal pBaseUrl As String, ByVal cnGlobal As SqlConnection) As String
+        If pBaseUrl = "" AndAlso WebOperationContext.Current.IncomingRequest.UriTemplateMatch.BaseUri.Host.Contains("cloudhost.example") Then
+            Return Path.Combine(My.MySettings.Default.UploadPath, cnGlobal.Database)
+        End If
+        Return String.Empty
+    End Function
+End Class
