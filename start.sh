@@ -17,6 +17,7 @@ port="${PORT:-8080}"
 sqlport="${SQLPORT:-1433}"
 nohup bash stubs/sqlserver/sqlserver.sh --port "$sqlport" --data run/sqldata > run/sqlserver.log 2>&1 &
 echo $! > run/sqlserver.pid
+for i in $(seq 1 120); do grep -q "listening on" run/sqlserver.log 2>/dev/null && break; sleep 1; done
 nohup python3 -u -m smtpd -n -c DebuggingServer 127.0.0.1:2525 > run/smtp.log 2>&1 &
 echo $! > run/smtp.pid
 apps=""

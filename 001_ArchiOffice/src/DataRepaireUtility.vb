@@ -231,7 +231,7 @@ Public Class DataRepaireUtility
 
                 ' Where a query joins two parent checks with AND, a row is deleted only when both
                 ' links are broken. A row that still has one valid parent stays.
-                For Each query In Tables
+                For Each query As String In Tables
                     cmd.CommandText = lf_GetQuery(query.Trim)
                     If (String.IsNullOrEmpty(cmd.CommandText)) Then
                         Continue For

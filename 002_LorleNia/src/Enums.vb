@@ -9,6 +9,14 @@ Public Enum BoState
 
 End Enum
 
+Public Enum TransactionType As Integer
+    Payment = 0
+    Credit = 1
+    Refund = 2
+    Retainer = 3
+    Overpayment = 4
+End Enum
+
 #Region "Sync-related Enum"
 Public Enum UserSync
     contact

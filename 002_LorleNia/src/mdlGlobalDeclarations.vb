@@ -2,7 +2,7 @@ Imports System.Runtime.InteropServices
 Imports System.Web
 Imports System.Security.Cryptography
 
-Module mdlGlobalDeclarations
+Public Module mdlGlobalDeclarations
 
    Public gs_SessionExpireMessage As String
    Public gs_SessionExpireMessageRoot As String

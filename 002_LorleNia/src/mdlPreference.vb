@@ -3,7 +3,7 @@ Imports System.IO
 Imports System.Data.SqlClient
 Imports System.Web
 Imports System.Web.UI.WebControls
-Module mdlPreference
+Public Module mdlPreference
 
     Function gp_AddPicture(ByRef pPicture As System.Web.UI.WebControls.FileUpload, ByVal pID As String, Optional ByVal pFolderPath As String = "~\AOPhotos\") As String
         Try

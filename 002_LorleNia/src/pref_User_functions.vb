@@ -1,6 +1,8 @@
 Imports System.Data.SqlClient
 Imports System.Text.RegularExpressions
 Imports System.Web
+Imports System.Net.Mail
+Imports System.Web.Configuration
 Imports System.Web.UI.WebControls
 
 Public Class pref_User_functions
@@ -734,4 +736,489 @@ Public Class pref_User_functions
         Return dt
     End Function
 
+    Public Shared Function gf_MakeOnlineUser(ByVal pEmailId As String, ByVal pFirstName As String, ByVal pLastName As String, ByVal pEmpType As String, ByVal pUserID As String) As Object
+
+        Dim strSQL As String
+
+        ' Check Login Name and E-Mail not blank
+        If pEmailId.Trim = "" Or pFirstName.Trim = "" Or pLastName.Trim = "" Then
+            Return "First name , last name, email address are rquired. Please enter these values."
+        End If
+        If checkRegistrationPurchased = True Then
+            If LicUsers <= ActiveUsers Then
+                Return "Cannot add more users as all the licenses  purchased are in use. Click <a href='AddLicenses.aspx'>here</a> to add more licenses."
+            End If
+        End If
+        strSQL = "SELECT isValid FROM AccountTable WHERE actEmail='" & pEmailId.Replace("'", "''") & "';"
+        Dim code As String = gf_ExecuteQueryScalar(strSQL, CType(HttpContext.Current.Session("cnGlobalHost"), SqlClient.SqlConnection))
+        Dim pstrAccountPWD = ""
+        If code Is Nothing Or code = "" Then
+            Dim objDs_home_AccountDetail As DataTable
+            Dim onlineAccID As String = ""
+            Dim LicenseKey As String = String.Empty
+            Dim ExpirationDate As String = String.Empty
+            Dim NoOfLicUser As String = String.Empty
+            Dim AppVer As String = String.Empty
+            Dim strStatusCode As String = String.Empty
+            Dim strCountryID As String = String.Empty
+            Dim strConnectionInfoID As String = ""
+
+            strSQL = "SELECT licKey, expDate, NumofLicUser "
+            strSQL += ",AppVersion, StatusCode, CountryID, connectionInfoID "
+            strSQL += " FROM AccountDetail AS AD"
+            strSQL += " INNER JOIN AccountTable AS AT on AT.actID = AD.actID "
+            strSQL += " INNER JOIN ProfileTable AS PT ON AT.profileID = PT.profileID "
+            strSQL += " WHERE adID ='" & HttpContext.Current.Session("adID") & "';"
+            objDs_home_AccountDetail = gf_GetDataTable(CType(HttpContext.Current.Session("cnGlobalHost"), SqlClient.SqlConnection), strSQL, 1, 1000, 1000, True)
+            If Not objDs_home_AccountDetail Is Nothing Then
+                LicenseKey = objDs_home_AccountDetail.Rows(0)("licKey") & ""
+                ExpirationDate = objDs_home_AccountDetail.Rows(0)("expDate") & ""
+                NoOfLicUser = objDs_home_AccountDetail.Rows(0)("NumofLicUser") & ""
+                AppVer = objDs_home_AccountDetail.Rows(0)("AppVersion") & ""
+                strStatusCode = objDs_home_AccountDetail.Rows(0)("StatusCode") & ""
+                If Not IsDBNull(objDs_home_AccountDetail.Rows(0)("CountryID")) Then
+                    strCountryID = objDs_home_AccountDetail.Rows(0)("CountryID").ToString & ""
+                End If
+
+                strConnectionInfoID = objDs_home_AccountDetail.Rows(0)("connectionInfoID").ToString & ""
+            End If
+            Dim ipAddress As String = HttpContext.Current.Server.UrlEncode(HttpContext.Current.Request.ServerVariables("REMOTE_ADDR"))
+            If gf_CreateNewAccount(pEmailId, HttpContext.Current.Session("CompanyName").ToString, pLastName.Trim(), pFirstName.Trim(), pstrAccountPWD, strCountryID, "", 0, pEmpType, HttpContext.Current.Session("DBID").ToString(), HttpContext.Current.Session("SID").ToString(), HttpContext.Current.Session("DBID").ToString(), onlineAccID, LicenseKey, ExpirationDate, NoOfLicUser, ipAddress, AppVer, strStatusCode, "", 0, strConnectionInfoID, False) = "1" Then
+                strSQL = "UPDATE user_table SET OnlineActID = '" & onlineAccID & "' WHERE user_id = '" & Guid.Parse(pUserID).ToString() & "';"
+                If gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), strSQL) = -1 Then
+                    Return "Error linking online account with this user."
+                Else
+                    Dim iSendResult As Integer = SendConfirmationEmail(pEmailId, pFirstName, pstrAccountPWD)
+                    If iSendResult = 0 Then
+                        Return "User added successfully!. A confirmation email has been sent to the email address " & pEmailId & ""
+                    Else
+                        Return "Status: Problem Sending Email."
+                    End If
+                End If
+            Else
+                Return "Error creating the new account."
+            End If
+        Else
+            Return "The email ID " & pEmailId & " is already in use. Please select a new email address."
+        End If
+    End Function
+    Public Shared ReadOnly Property checkRegistrationPurchased() As Boolean
+        'Check if the current DBID is registered for more than 1 user.
+        Get
+
+            Dim code As String
+            Dim sSQL As String = "SELECT licKey FROM AccountDetail "
+            sSQL = sSQL & "WHERE datafileID ='{" & HttpContext.Current.Session("DBID").ToString() & "}'  AND "
+            sSQL += "isOwner = -1;"
+            code = gf_ExecuteQueryScalar(sSQL, CType(HttpContext.Current.Session("cnGlobalHost"), SqlClient.SqlConnection))
+            If Not String.IsNullOrEmpty(code) Then
+                Return True
+            Else
+                Return False
+            End If
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property LicUsers() As Integer
+        Get
+            Dim sSQL As String = "SELECT NumofLicUser FROM AccountDetail "
+            sSQL = sSQL & "WHERE datafileID ='{" & HttpContext.Current.Session("DBID").ToString() & "}'  AND "
+            sSQL += "isOwner = -1;"
+            Dim code As String = gf_ExecuteQueryScalar(sSQL, CType(HttpContext.Current.Session("cnGlobalHost"), SqlClient.SqlConnection))
+            If Not String.IsNullOrEmpty(code) Then
+                Return Convert.ToInt32(code)
+            Else
+                Return 0
+            End If
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property ActiveUsers() As Integer
+        Get
+            Dim sSQL As String = "SELECT COUNT(AD.adID) FROM AccountDetail AS AD "
+            sSQL += "INNER JOIN AccountTable AT ON AT.actID = AD.actID "
+            sSQL = sSQL & "WHERE AD.datafileID  = '{" & HttpContext.Current.Session("DBID").ToString() & "}' "
+            sSQL += "AND AT.accountStatus = -1;"
+            Dim code As String = gf_ExecuteQueryScalar(sSQL, CType(HttpContext.Current.Session("cnGlobalHost"), SqlClient.SqlConnection))
+            If Not String.IsNullOrEmpty(code) Then
+                Return Convert.ToInt32(code)
+            Else
+                Return 0
+            End If
+        End Get
+    End Property
+
+    Public Shared Function gf_CreateNewAccount(ByVal pstrAccountID As String, ByVal pstrCompanyName As String, ByVal pstrLastName As String, _
+                    ByVal pstrFirstName As String, ByRef pstrAccountPWD As String, ByVal strCountryID As String, _
+                    ByVal strIndustryID As String, ByVal isOwner As Integer, ByVal userType As Integer, ByVal datafileID As String, ByVal serverName As String, _
+                    ByVal InitialCatalog As String, ByRef stradGUID As String, ByVal LicKey As String, ByVal expDate As String, ByVal NumLic As String, ByVal ipAddress As String, Optional ByVal AppVersion As String = "", Optional ByVal StatusCode As String = "", Optional ByVal strPhoneNumber As String = "", Optional ByVal iUseSampleFile As Integer = 0, Optional ByVal strConnectionInfoID As String = "", Optional ByVal pIsQBOSubscribe As Boolean = False) As String
+
+        Dim strActID As String
+        Dim strProfileID As String
+        Dim strSQL As String
+        If Not pstrAccountID = "" And Not pstrCompanyName = "" Then
+            strActID = Guid.NewGuid.ToString
+            strProfileID = Guid.NewGuid.ToString
+            stradGUID = Guid.NewGuid.ToString
+            pstrAccountPWD = System.Web.Security.Membership.GeneratePassword(8, 0)
+            pstrAccountPWD = gf_CleanPassword(pstrAccountPWD)
+            'PROCESS FOR THE NEW PROFILE
+            strSQL = "INSERT INTO ProfileTable  "
+            strSQL += "(profileID,firstName,lastName,company,profileEmail,"
+
+            If Not String.IsNullOrEmpty(strCountryID) Then
+                strSQL += "countryID,"
+            End If
+
+            If Not String.IsNullOrEmpty(strIndustryID) Then
+                strSQL += "industryID,"
+            End If
+            If Not String.IsNullOrEmpty(strPhoneNumber) Then
+                strSQL += "Phone,"
+            End If
+
+            strSQL += "LastUpdated) VALUES ("
+
+            strSQL += "'{" & strProfileID & "}',"
+            strSQL += "'" & gf_CleanString(pstrFirstName) & "',"
+            strSQL += "'" & gf_CleanString(pstrLastName) & "',"
+            strSQL += "'" & gf_CleanString(pstrCompanyName) & "',"
+            strSQL += "'" & pstrAccountID.Replace("'", "''") & "',"
+            If Not String.IsNullOrEmpty(strCountryID) Then
+                strSQL += "'" & strCountryID & "',"
+            End If
+            If Not String.IsNullOrEmpty(strIndustryID) Then
+                strSQL += "'" & strIndustryID & "',"
+            End If
+            If Not String.IsNullOrEmpty(strPhoneNumber) Then
+                strSQL += "'" & strPhoneNumber.Replace("'", "''") & "',"
+            End If
+            strSQL += "'" & DateTime.UtcNow & "'"
+
+            strSQL += ")"
+            If gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobalHost"), SqlClient.SqlConnection), strSQL) = -1 Then
+                Return "Failed to create new Profile details."
+            Else
+                'PROCESS FOR THE NEW ACCOUNT
+                strSQL = "INSERT INTO AccountTable  "
+                strSQL += "(actID, actEmail, actPassword, passwordExpiration, LastUpdated, pswdStatus, accountStatus, ipAddress,profileID) VALUES ("
+                strSQL += "'{" & strActID & "}',"
+                strSQL += "'" & pstrAccountID.Replace("'", "''") & "',"
+
+                strSQL += "'" & ArchiOfficeAdmin.mdlGProc.DoEncrypt(pstrAccountPWD) & "',"
+                strSQL += "'" & DateTime.UtcNow.AddHours(24.0) & "',"
+                strSQL += "'" & DateTime.UtcNow & "',"
+                strSQL += "1,"
+                strSQL += "-1,"
+                strSQL += "'" & ipAddress & "',"  ' Inserting IP Address
+                strSQL += "'{" & strProfileID & "}'" ' Inserting new strprofileID
+
+                strSQL += ")"
+                If gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobalHost"), SqlClient.SqlConnection), strSQL) = -1 Then
+                    Return "Failed to create new account."
+                Else
+                    'PROCESS FOR THE NEW ACCOUNT DETAIL
+                    strSQL = "INSERT INTO AccountDetail  "
+                    strSQL += "(adID,actID,adEmail,companyName,isOwner, UserType,LastUpdated,serverName,accountCreated"
+                    If Not datafileID = "" Then
+                        strSQL += ",datafileID"
+                    End If
+                    If Not InitialCatalog = "" Then
+                        strSQL += ",initialCatalog"
+                    End If
+                    If Not LicKey = "" Then
+                        strSQL += ",licKey"
+                    End If
+                    If isOwner = "0" Then
+                        strSQL += ",expDate"
+                    Else
+                        If expDate = "" Then
+                        Else
+                            strSQL += ",expDate"
+                        End If
+                    End If
+                    If Not NumLic = "" Then
+                        strSQL += ",NumofLicUser"
+                    End If
+                    If Not AppVersion = "" Then
+                        strSQL += ",AppVersion"
+                    End If
+                    If Not StatusCode = "" Then
+                        strSQL += ",StatusCode"
+                    End If
+                    If Not iUseSampleFile = 0 Then ' Assume value of 1
+                        strSQL += ",IsSampleFile"
+                    End If
+
+                    If Not strConnectionInfoID = "" Then
+                        strSQL += ",connectionInfoID"
+                    End If
+                    strSQL += ") VALUES ("
+                    strSQL += "'{" & stradGUID & "}',"
+                    strSQL += "'{" & strActID & "}',"
+                    strSQL += "'" & pstrAccountID.Replace("'", "''") & "',"
+                    strSQL += "'" & gf_CleanString(pstrCompanyName) & "',"
+                    strSQL += isOwner & ","
+                    strSQL += userType & ","
+                    strSQL += "'" & DateTime.UtcNow & "'"
+                    If Not serverName = "" Then
+                        strSQL += ",'" & serverName & "'"
+                    Else
+                        strSQL += ",''"
+                    End If
+                    strSQL += ",'" & DateTime.UtcNow & "'"
+
+                    If Not datafileID = "" Then
+                        strSQL += ",'{" & datafileID & "}'"
+                    End If
+                    If Not InitialCatalog = "" Then
+                        strSQL += ",'" & InitialCatalog & "'"
+                    End If
+                    If Not LicKey = "" Then
+                        strSQL += ",'" & LicKey & "'"
+                    End If
+
+                    If isOwner = "0" Then
+                        If expDate = "" Then
+                            strSQL += ",'" & DateTime.UtcNow.Date.AddDays(15) & "'"
+                        Else
+                            strSQL += "," & gf_AppendSQLInsertString(expDate, "date")
+                        End If
+                    Else
+                        If expDate = "" Then
+                        Else
+                            strSQL += "," & gf_AppendSQLInsertString(expDate, "date")
+                        End If
+                    End If
+                    If Not NumLic = "" Then
+                        strSQL += "," & NumLic & ""
+                    End If
+                    If Not AppVersion = "" Then
+                        strSQL += ",'" & AppVersion & "'"
+                    End If
+                    If Not StatusCode = "" Then
+                        strSQL += "," & StatusCode & ""
+                    End If
+                    If Not iUseSampleFile = 0 Then
+                        strSQL += "," & iUseSampleFile & ""
+                    End If
+                    If Not strConnectionInfoID = "" Then
+                        strSQL += ",'{" & strConnectionInfoID & "}'"
+                    End If
+                    strSQL += ")"
+
+                    If gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobalHost"), SqlClient.SqlConnection), strSQL) = -1 Then
+                        Return "Failed to create new AccountDetail."
+                    Else
+                        Return "1"
+                    End If
+                End If
+            End If
+        Else
+            Return "Account ID and Password can not be blank."
+        End If
+    End Function
+    Private Shared Function SendConfirmationEmail(ByVal emailId As String, ByVal pFirstName As String, ByVal sReturnAccountPWD As String) As Integer
+        Dim file As String
+        Dim cc() As String = {"Customer"}
+        Dim a(0) As String
+        a(0) = emailId
+        file = HttpContext.Current.Request.PhysicalApplicationPath & "EmailTemplates\FirstTimeAccountOpen.txt"
+        HttpContext.Current.Session("EmailSubject") = "ArchiOffice Online Login Confirmation"
+        HttpContext.Current.Session("EmailFrom") = "onlinesales@mailhost.example"
+        HttpContext.Current.Session("EmailBody") = ""
+        HttpContext.Current.Session("EmailTo") = ""
+        HttpContext.Current.Session("EmailCc") = ""
+        Return sendEmailMessages(pFirstName, cc, a, 1, "ArchiOffice Online login confirmation", "", file, sReturnAccountPWD)
+    End Function
+
+    Public Shared Function sendEmailMessages(ByVal UserName As String, ByVal recName() As String, ByVal recAddress() As String, ByVal recCount As Integer, ByVal Subject As String, ByVal Body As String, Optional ByVal pFileName As String = "", Optional ByVal pUserPassword As String = "") As Integer
+        Dim fromAddress As MailAddress
+        Dim myBody As String = ""
+        Dim myStream As IO.StreamReader = Nothing
+        Dim myEmailSubject As String = ""
+        Dim myEmailFrom As String = ""
+        Dim myMailMessage As New MailMessage
+        Dim bIsHTMLTemplate As Boolean = False
+        Dim UserName2 As String
+        If Not pFileName = "" Then
+            If pFileName.ToLower.EndsWith(".htm") Or pFileName.ToLower.EndsWith(".html") Then
+                bIsHTMLTemplate = True
+            End If
+
+            If bIsHTMLTemplate Then
+                myStream = New IO.StreamReader(pFileName)
+                myBody = myStream.ReadToEnd
+            Else
+                myStream = New IO.StreamReader(pFileName)
+                'getting email subject from template if blank getting from session
+                myEmailSubject = myStream.ReadLine
+                If myEmailSubject = "" Then
+                    myEmailSubject = HttpContext.Current.Session("EmailSubject")
+                    myEmailFrom = HttpContext.Current.Session("EmailFrom")
+                Else
+                    myEmailFrom = myStream.ReadLine
+                    'getting email from from template if blank getting from session
+                    If myEmailFrom = "" Then
+                        myEmailFrom = HttpContext.Current.Session("EmailFrom")
+                    End If
+                End If
+
+                myBody = myStream.ReadToEnd
+            End If
+
+            Try
+                UserName2 = UserName.Split(" "c)(0)
+            Catch ex As Exception
+                UserName2 = UserName
+            End Try
+
+            If Not UserName = "" Then
+                myBody = myBody.Replace("[[USERNAME]]", UserName2)
+            Else
+                myBody = myBody.Replace("[[USERNAME]]", "ArchiOffice Online Customer")
+            End If
+
+            myBody = myBody.Replace("[[ACCOUNTID]]", recAddress(0))
+            myBody = myBody.Replace("[[ACCOUNTPWD]]", pUserPassword)
+            myBody = myBody.Replace("[DATE]", FormatDateTime(Now, Microsoft.VisualBasic.DateFormat.LongDate))
+            Dim sValidateWithIDLink As String = WebConfigurationManager.AppSettings("ValidateLink").ToString & "?un=" & HttpContext.Current.Server.UrlEncode(recAddress(0)) & "&pw=" & HttpContext.Current.Server.UrlEncode(pUserPassword)
+            Dim sWithOutValidateLink As String = WebConfigurationManager.AppSettings("ValidateLink").ToString
+            If Subject.Equals("ArchiOffice - New password") Or Subject.Equals("ArchiOffice Online login confirmation") Then
+                sValidateWithIDLink = WebConfigurationManager.AppSettings("ValidateLink").ToString & "?un=" & HttpContext.Current.Server.UrlEncode(recAddress(0)) & "&pw=" & HttpContext.Current.Server.UrlEncode(pUserPassword) & "&op=changepwd"
+                sWithOutValidateLink = WebConfigurationManager.AppSettings("ValidateLink").ToString & "?op=changepwd"
+            End If
+            myBody = myBody.Replace("[[VALIDATELINKWITHID]]", sValidateWithIDLink)
+            myBody = myBody.Replace("[[VALIDATELINK]]", sWithOutValidateLink)
+            Dim sLicenseKeys As String = ""
+            If myBody.IndexOf("[LICENSEKEYS]") > 0 Then
+                If Not sLicenseKeys = "" Then
+                    myBody = myBody.Replace("[LICENSEKEYS]", sLicenseKeys)
+                End If
+            End If
+            If (Subject.Equals("ArchiOffice Online Receipt") Or Subject.Equals("ArchiOffice Online Sale")) Then
+                myBody = myBody.Replace("[[WebsuitePlan]]", recName(0))
+                myBody = myBody.Replace("[[users]]", recName(1))
+                myBody = myBody.Replace("[[Amount]]", recName(2))
+                myBody = myBody.Replace("[[Rate]]", recName(3))
+                myBody = myBody.Replace("[[CompanyName]]", HttpContext.Current.Session("CompanyName").ToString)
+            End If
+            If Subject.Equals("ArchiOffice Online Receipt") Then
+                Dim cc As String = (recName(4) & "")
+                If cc <> "" Then
+                    If cc.Length > 4 Then
+                        cc = "************" & cc.Substring(cc.Length - 4)
+                    End If
+                End If
+                myBody = myBody.Replace("[[CCNumber]]", cc)
+            ElseIf Subject.Equals("ArchiOffice Online Sale") Then
+                myBody = myBody.Replace("[[UserEmail]]", recName(4))
+            End If
+            If Subject.Equals("ArchiOffice Online Support Issue") Then
+                myBody = myBody.Replace("[[Issue]]", recName(0))
+                myBody = myBody.Replace("[[Phone]]", recName(1))
+                myBody = myBody.Replace("[[CompanyName]]", recName(2))
+                myBody = myBody.Replace("[[UserEmail]]", recName(3))
+
+                If recName(4) <> "" Then
+                    myMailMessage.Attachments.Add(New System.Net.Mail.Attachment(recName(4)))
+                End If
+            End If
+            If Subject.Equals("ArchiOffice Online Conversion Failure") Or Subject.Equals("ArchiOffice Online Conversion Success") Then
+                myBody = myBody.Replace("[[DataFile]]", recName(0))
+                myBody = myBody.Replace("[[CompanyName]]", recName(1))
+                If recName(2) <> "" Then
+                    Try
+                        myMailMessage.Attachments.Add(New System.Net.Mail.Attachment(recName(2))) 'ReportFile
+                    Catch ex As Exception
+                    End Try
+                End If
+                myBody = myBody.Replace("[[OpStatus]]", recName(3))
+                myBody = myBody.Replace("[[UserEmail]]", recName(4))
+                myBody = myBody.Replace("[[ConversionDate]]", recName(5))
+            End If
+            If Subject.Equals("ArchiOffice Online Issue") Then
+                myBody = myBody.Replace("[[DataFile]]", recName(0))
+                myBody = myBody.Replace("[[CompanyName]]", recName(1))
+                myBody = myBody.Replace("[[Issue]]", recName(2))
+                myBody = myBody.Replace("[[IssueHeading]]", recName(3))
+            End If
+            If Subject.Equals("New Signup on ArchiOffice Online") Or Subject.Equals("Free License Request - New Signup on ArchiOffice Online") Then
+                myBody = myBody.Replace("[[User]]", recName(0))
+                myBody = myBody.Replace("[[Phone]]", recName(1))
+                myBody = myBody.Replace("[[CompanyName]]", recName(2))
+                myBody = myBody.Replace("[[UserEmail]]", recName(3))
+                myBody = myBody.Replace("[[Country]]", recName(4))
+                myBody = myBody.Replace("[[Industry]]", recName(5))
+            End If
+            If Subject.Equals("Request to add a user to ArchiOffice Online") Then
+                myBody = myBody.Replace("[[NEWUSER]]", recName(0))
+                myBody = myBody.Replace("[[OWNERCOMPANYNAME]]", recName(4))
+                myBody = myBody.Replace("[[NEWUSEREMAIL]]", recName(1))
+            End If
+            myStream.Close()
+            myMailMessage.Subject = myEmailSubject
+        Else
+            myBody = Body
+            myMailMessage.From = HttpContext.Current.Session("EmailFrom")
+            myMailMessage.Subject = Subject
+        End If
+
+        'Send email
+        fromAddress = New MailAddress(HttpContext.Current.Session("EmailFrom"), "ArchiOffice Online")
+        myMailMessage.From = fromAddress
+        myMailMessage.Subject = Subject
+        myMailMessage.Body = myBody
+        If bIsHTMLTemplate Then
+            myMailMessage.IsBodyHtml = True
+        Else
+            myMailMessage.IsBodyHtml = False
+        End If
+
+        myMailMessage.To.Add(recAddress(0))
+        If recCount > 1 Then
+            myMailMessage.CC.Add(recAddress(1))
+        End If
+        If False Then
+
+            HttpContext.Current.Session("EmailSubject") = myMailMessage.Subject
+            HttpContext.Current.Session("EmailFrom") = myMailMessage.From
+            HttpContext.Current.Session("EmailBody") = myMailMessage.Body
+            HttpContext.Current.Session("EmailTo") = myMailMessage.To
+            HttpContext.Current.Session("EmailCc") = myMailMessage.CC
+            myMailMessage = Nothing
+            If bIsHTMLTemplate Then
+                HttpContext.Current.Response.Write("<script language = ""Javascript"">var win=window.open('frmEmail.aspx?isHTML=True','Email','width=850,height=675,scrollbars=1,resizable=1,top=150,left=150','true');</script>")
+            Else
+                HttpContext.Current.Response.Write("<script language = ""Javascript"">var win=window.open('frmEmail.aspx?isHTML=False','Email','width=850,height=675,scrollbars=1,resizable=1,top=150,left=150','true');</script>")
+            End If
+        Else
+            Try
+                Dim SmtpMail As New SmtpClient(WebConfigurationManager.AppSettings("SMTPServer").ToString, CInt(WebConfigurationManager.AppSettings("SMTPPort").ToString))
+
+                SmtpMail.UseDefaultCredentials = False
+                SmtpMail.EnableSsl = CBool(System.Web.HttpContext.Current.Session("EnableSMTPSSL"))
+                Dim MailAuthentication As System.Net.NetworkCredential = New System.Net.NetworkCredential(WebConfigurationManager.AppSettings("SMTPUserID").ToString, WebConfigurationManager.AppSettings("SMTPPassword").ToString)
+                SmtpMail.Credentials = MailAuthentication
+                Try
+
+                    If Not HttpContext.Current.Request.QueryString("SendEmail") Is Nothing AndAlso HttpContext.Current.Request.QueryString("SendEmail").ToUpper = "FALSE" Then
+                        'Do nothing
+                    Else
+                        SmtpMail.Send(myMailMessage)
+                    End If
+                Catch objEx As SmtpException
+                    Throw objEx
+                End Try
+                sendEmailMessages = 0
+            Catch objException As Exception
+                sendEmailMessages = 1
+            End Try
+        End If
+        myMailMessage = Nothing
+    End Function
+    ''' <summary>A generated password keeps only its letters and digits, so it reads back the same in mail and SQL text.</summary>
+    Private Shared Function gf_CleanPassword(ByVal pPassword As String) As String
+        Return New String(pPassword.Where(Function(c) Char.IsLetterOrDigit(c)).ToArray())
+    End Function
 End Class

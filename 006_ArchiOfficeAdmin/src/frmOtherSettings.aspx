@@ -29,7 +29,7 @@
                 <asp:Label ID="lblLegacyInvoicesLoc" runat="server" Text="Legacy Invoices Location" AssociatedControlID="txtLegacyInvoicesLoc" />
                 <asp:TextBox ID="txtLegacyInvoicesLoc" runat="server" Columns="60" />
                 <asp:Image ID="cmdBrowseLegacyInvoicesLocPath" runat="server" AlternateText="Browse" /><br />
-                <asp:Label ID="lblPathTip" runat="server" Text="Enter the paths as UNC paths (\\server\share\folder) that every ArchiOffice user can reach." /><br />
+                <asp:Label ID="lblPathTip" runat="server" Text="Enter the paths as UNC paths (\\server\share\folder) that every user can reach." /><br />
                 <asp:CheckBox ID="chkUpdateProjDocPath" runat="server" Text="Update the paths of existing project documents" />
             </asp:Panel>
             <asp:Panel ID="pnlPrefInvPath" runat="server" Visible="false">

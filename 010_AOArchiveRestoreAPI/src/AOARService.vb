@@ -77,6 +77,8 @@ Public Class AOARService
         Dim oArchiveRestore As New ArchiOfficeArchiveRestore.ArchiveRestore
         oArchiveRestore.ConnectionString = ValidateToken(sTokenID, True)
         oArchiveRestore.SetStatus("", "ArchiveRestoreStatusMessage", pMsg)
+        ' The reply has no body; Mono fails writing an empty one unless it is suppressed.
+        WebOperationContext.Current.OutgoingResponse.SuppressEntityBody = True
     End Sub
 
     Private Function ValidateToken(ByVal pTokenID As String, Optional ByVal pDecode As Boolean = True) As String

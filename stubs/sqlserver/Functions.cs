@@ -101,6 +101,11 @@ public static class Functions
 
         c.CreateFunction("tsql_db_name", () => e.Db, isDeterministic: false);
         c.CreateFunction("tsql_db_name", (object id) => e.Db, isDeterministic: false);
+        c.CreateFunction("tsql_serverproperty", (string p) => p.ToLowerInvariant() switch
+        {
+            "edition" => "Express Edition (64-bit)", "productversion" => "15.0.2000.5", "productlevel" => "RTM", "engineedition" => (object)4L,
+            "servername" or "machinename" => "127.0.0.1", "collation" => "SQL_Latin1_General_CP1_CI_AS", _ => null
+        }, isDeterministic: true);
         c.CreateFunction("tsql_user", () => "dbo", isDeterministic: true);
         c.CreateFunction("tsql_user", (object x) => "dbo", isDeterministic: true);
         c.CreateFunction("tsql_error_message", () => e.ErrorMessage, isDeterministic: false);

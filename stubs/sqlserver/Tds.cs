@@ -199,8 +199,8 @@ public class TdsWriter
     public void ReturnValue(int ordinal, string name, ColType t, object v)
     {
         B(0xAC); U16(ordinal); BVarChar(name.StartsWith("@") ? name : "@" + name); B(0x01); I32(0); U16(0x09);
-        if (t.T == TT.NText || t.T == TT.Text) t = new ColType { T = TT.NVarChar, MaxLen = 4000 };
-        if (t.T == TT.Image) t = new ColType { T = TT.VarBinary, MaxLen = 8000 };
+        if (t.T == TT.NText || t.T == TT.Text || (t.T == TT.NVarChar || t.T == TT.VarChar) && t.MaxLen <= 0) t = new ColType { T = TT.NVarChar, MaxLen = 4000 };
+        if (t.T == TT.Image || t.T == TT.VarBinary && t.MaxLen <= 0) t = new ColType { T = TT.VarBinary, MaxLen = 8000 };
         TypeInfo(t, null); Value(t, v);
     }
 

@@ -14,5 +14,7 @@ if [ ! -f "$out/xsp4.exe" ] || [ "$here/TlsShim.cs" -nt "$out/xsp4.exe" ]; then
   cp /usr/lib/mono/4.5/Mono.WebServer2.dll "$out/"
   MONO_PATH="$(dirname "$cecil")" mono "$out/Repoint.exe" /usr/lib/mono/4.5/xsp4.exe "$out/xsp4.exe"
 fi
+# Mono's OleDb throws from Dispose; without this a finalized OleDbConnection ends the server.
+[ -f "$out/xsp4.exe.config" ] || echo '<configuration><runtime><legacyUnhandledExceptionPolicy enabled="1"/></runtime></configuration>' > "$out/xsp4.exe.config"
 export MONO_PATH="$out${MONO_PATH:+:$MONO_PATH}"
 exec mono "$out/xsp4.exe" "$@"

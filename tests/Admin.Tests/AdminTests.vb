@@ -24,9 +24,11 @@ Public Class AdminTests
 
     Private Sub PostDatabasePage(b As Browser, mode As String, company As String, db As String, pwd As String)
         b.Get("frmNewdatabase.aspx?Mode=" & mode & "&DataProviderType=SQL")
-        ' Company name is only shown (and so only posted) for a new database.
-        b.Post(If(mode = "New", "txtCompanyName=" & company, "txtTemplateLocation="), "txtDatabaseName=" & db, "txtSQLServerName=" & S.ServerName(),
-               "txtSQLUserID=sa", "txtSQLPassword=" & pwd, "chkAuthenticationMode=0", "cmdOK=OK")
+        Dim fields As New List(Of String) From {"txtDatabaseName=" & db, "txtSQLServerName=" & S.ServerName(),
+            "txtSQLUserID=sa", "txtSQLPassword=" & pwd, "chkAuthenticationMode=0", "cmdOK=OK"}
+        ' The company name box is shown (and so posted) only for a new database.
+        If mode = "New" Then fields.Add("txtCompanyName=" & company)
+        b.Post(fields.ToArray())
     End Sub
 
     <Fact>

@@ -20,8 +20,13 @@ Public Class Servers
         Loop
         Work = Path.Combine(Path.GetTempPath(), "admin-tests-" & Guid.NewGuid().ToString("N").Substring(0, 8))
         Directory.CreateDirectory(Work)
-        Start("bash stubs/sqlserver/sqlserver.sh --port " & SqlPort & " --data " & Work & "/sqldata", SqlPort, "sql")
-        Start("MONO_PATH=/tmp/t6/xspout mono /tmp/t6/xspout/xsp4.exe --address 127.0.0.1 --port " & WebPort & " --nonstop --applications /Admin:" & Root & "/006_ArchiOfficeAdmin/src", WebPort, "xsp")
+        Try
+            Start("bash stubs/sqlserver/sqlserver.sh --port " & SqlPort & " --data " & Work & "/sqldata", SqlPort, "sql")
+            Start("bash stubs/xsp4/xsp4.sh --address 127.0.0.1 --port " & WebPort & " --nonstop --applications /Admin:" & Root & "/006_ArchiOfficeAdmin/src", WebPort, "xsp")
+        Catch
+            Dispose()
+            Throw
+        End Try
     End Sub
 
     Private Shared Function FreePort() As Integer
@@ -81,7 +86,7 @@ Public Class Servers
             Process.Start("kill", "-TERM -- -" & p.Id).WaitForExit()
         Next
         Try
-            If Environment.GetEnvironmentVariable("KEEP") Is Nothing Then Directory.Delete(Work, True)
+            Directory.Delete(Work, True)
         Catch
         End Try
     End Sub
@@ -140,7 +145,6 @@ Public Class Browser
         Using resp
             Location = resp.Headers("Location")
             Html = New StreamReader(resp.GetResponseStream()).ReadToEnd()
-            File.AppendAllText("/tmp/t6/trace.txt", "==== " & page & vbLf & Html & vbLf) 'DEBUG
         End Using
         Return Html
     End Function

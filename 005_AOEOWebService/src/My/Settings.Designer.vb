@@ -37,7 +37,7 @@ Namespace My
         <Global.System.Configuration.ApplicationScopedSettingAttribute(),
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),
          Global.System.Configuration.SpecialSettingAttribute(Global.System.Configuration.SpecialSetting.WebServiceUrl),
-         Global.System.Configuration.DefaultSettingValueAttribute("http://127.0.0.1:8093/AOEOHost/AOEOHost.asmx")>
+         Global.System.Configuration.DefaultSettingValueAttribute("http://127.0.0.1:8080/AOEOHost/AOEOHost.asmx")>
         Public ReadOnly Property AOEOWebService_AOEOOHostWebServices_AOEOOHostWebServices() As String
             Get
                 Return CType(Me("AOEOWebService_AOEOOHostWebServices_AOEOOHostWebServices"), String)

@@ -1034,6 +1034,7 @@ CREATE TABLE [dbo].[pref_job_codes] (
     [use_tax_rate_2] int NULL,
     [qblinkid] nvarchar(255) NULL,
     [modify_date] datetime NULL,
+    [add_flag] int NULL,
     CONSTRAINT [PK_pref_job_codes] PRIMARY KEY ([pref_job_code_id])
 )
 GO

@@ -218,3 +218,14 @@ GO
 -- value_lists_values: the map site InsertUser gives each new user (vl_id 22, name 'Google Maps').
 INSERT INTO [dbo].[value_lists_values] ([vl_values_id], [vl_id], [ol_client_id], [name], [sort_order]) VALUES ('00000001-0000-0000-0000-000000000022', 22, 1, N'Google Maps', 1)
 GO
+-- preferences and invoice_defaults: the client's one row of each, which the setup's settings page
+-- (frmOtherSettings) only updates (document paths, legacy invoices path).
+INSERT INTO [dbo].[preferences] ([pref_id], [ol_client_id]) VALUES ('00000001-0000-0000-0000-000000000000', 1)
+INSERT INTO [dbo].[invoice_defaults] ([invoice_defaults_id], [ol_client_id]) VALUES ('00000001-0000-0000-0000-000000000000', 1)
+GO
+-- pref_project_types: the fixed ids and display names ProjectAddNewProject gives billable, RFP and
+-- internal projects (Project.gfgetProjectType looks them up by description).
+INSERT INTO [dbo].[pref_project_types] ([pref_project_types_id], [description], [ol_client_id]) VALUES ('00000001-0000-0000-0000-000000000000', N'Billable', 1)
+INSERT INTO [dbo].[pref_project_types] ([pref_project_types_id], [description], [ol_client_id]) VALUES ('00000002-0000-0000-0000-000000000000', N'RFP', 1)
+INSERT INTO [dbo].[pref_project_types] ([pref_project_types_id], [description], [ol_client_id]) VALUES ('00000003-0000-0000-0000-000000000000', N'Internal', 1)
+GO
