@@ -26,7 +26,11 @@ add / 001_ArchiOffice/src
 add /Admin 006_ArchiOfficeAdmin/src
 add /ReportCenter 002_LorleNia/src
 add /AOEOWebService 005_AOEOWebService/src
-add /AOArchiveRestoreAPI 010_AOArchiveRestoreAPI/src
+# 010 finds the schema script at <site>\Admin\Database_SQLScripts, two folders above itself.
+mkdir -p run/site/Web
+ln -sfn "$root/006_ArchiOfficeAdmin/src" run/site/Admin
+ln -sfn "$root/010_AOArchiveRestoreAPI/src" run/site/Web/AOArchiveRestoreAPI
+add /AOArchiveRestoreAPI run/site/Web/AOArchiveRestoreAPI
 nohup bash stubs/xsp4/xsp4.sh --address 127.0.0.1 --port "$port" --nonstop \
   --pidfile "$root/run/xsp4.pid" --applications "$apps" > run/xsp4.log 2>&1 &
 for i in $(seq 1 60); do grep -q "Listening on port" run/xsp4.log 2>/dev/null && break; sleep 1; done

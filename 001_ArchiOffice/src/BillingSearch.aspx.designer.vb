@@ -88,7 +88,7 @@ Partial Public Class BillingSearch
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents drsinvoice_date As Global.DateTimeRangeSelector
+    Protected WithEvents drsinvoice_date As Global.LorleNia.DateTimeRangeSelector
 
     '''<summary>
     '''Label13 control.

@@ -17,7 +17,7 @@ Public Class Billing_Histoyr
         End If
         ''''''''''''''''''
 
-        JS.RegisterHiddenField("hdnFlavor", BQTimeLock2015Netx64.TimeLockRegLic.gs_ProdFlavorFullName)
+        JS.RegisterHiddenField("hdnFlavor", TimeLockRegLic.gs_ProdFlavorFullName)
         JS.RegisterHiddenField("hdnMode", gs_ProductMode)
 
 

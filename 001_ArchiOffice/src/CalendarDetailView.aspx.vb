@@ -1,6 +1,6 @@
 Imports System.Web
 Imports System.Web.UI
-Imports JS = ArchiOffice.JavaScript
+Imports JS = LorleNia.JS
 Imports DE = ArchiOffice.DateEnhancements
 
 Partial Public Class CalendarDetailView

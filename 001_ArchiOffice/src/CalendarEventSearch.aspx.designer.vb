@@ -128,7 +128,7 @@ Partial Public Class CalendarEventSearch
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents drsstart_datetime As Global.ArchiOffice.DateTimeRangeSelector
+    Protected WithEvents drsstart_datetime As Global.LorleNia.DateTimeRangeSelector
 
     '''<summary>
     '''Label2 control.

@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 Imports System.Web
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
-Imports ArchiOffice.mdlData
+Imports LorleNia.mdlData
 
 Partial Public Class ContactEdit
     Inherits System.Web.UI.Page

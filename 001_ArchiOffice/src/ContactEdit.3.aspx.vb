@@ -5,7 +5,7 @@ Imports System.Web.UI
 Imports System.Web.UI.WebControls
 Imports System.Web.DataVisualization.Charting
 Imports System.Linq
-Imports ArchiOffice.mdlData
+Imports LorleNia.mdlData
 Partial Public Class ContactEdit
     Inherits System.Web.UI.Page
 

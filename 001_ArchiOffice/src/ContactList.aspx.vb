@@ -5,21 +5,21 @@ Imports System
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
 Imports System.Web.UI.HtmlControls
-Imports ArchiFinderNamespace
+Imports LorleNia
 Imports System.Data.SqlClient
 Imports System.Data.DataView
 Imports System.Globalization
 Imports System.Collections.Generic
 Imports System.Linq
 Imports System.Web.UI.WebControls.WebControl
-Imports ArchiOffice.mdlData
+Imports LorleNia.mdlData
 Imports TimeLock
 Imports System.Security.Cryptography
 Imports ArchiOffice.mdlGlobalConstants
 Imports ArchiOffice.mdlGlobalDeclarations
 Imports ArchiOffice.mdlGlobalProcs
 Imports ArchiOffice.mdlGlobalFunctions
-Imports ArchiOffice.Search
+Imports LorleNia.Search
 Public Class ContactList
     Inherits System.Web.UI.Page
     Dim ls_SQL As String = ""
@@ -256,7 +256,7 @@ Public Class ContactList
                 Dim iLogCount As String = ""
                 iLogCount = fp_ExecuteScalar(StrSql, LogID, ContactId)
                 If iLogCount = 0 Then
-                    Dim Nwecontact As New ArchiFinderNamespace.note_contact
+                    Dim Nwecontact As New LorleNia.note_contact
                     Nwecontact.note_contact_id = Guid.NewGuid
                     Nwecontact.contact_id() = Guid.Parse(ContactId)
                     Nwecontact.ol_client_id() = 1
@@ -269,7 +269,7 @@ Public Class ContactList
                 Dim iSLogCount As String = ""
                 iSLogCount = fp_ExecuteScalar(StrSql, LogID, ContactId)
                 If iSLogCount = 0 Then
-                    Dim Client As New ArchiFinderNamespace.submittal_contact
+                    Dim Client As New LorleNia.submittal_contact
                     Client.submittal_contact_id = Guid.NewGuid
                     Client.contact_id() = Guid.Parse(ContactId)
                     Client.ol_client_id() = 1

@@ -614,7 +614,7 @@ Partial Public Class ContactSearch
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents drscreate_date_ft As Global.ArchiOffice.DateTimeRangeSelector
+    Protected WithEvents drscreate_date_ft As Global.LorleNia.DateTimeRangeSelector
 
     '''<summary>
     '''Label2 control.
@@ -632,7 +632,7 @@ Partial Public Class ContactSearch
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents drsmodify_date_ft As Global.ArchiOffice.DateTimeRangeSelector
+    Protected WithEvents drsmodify_date_ft As Global.LorleNia.DateTimeRangeSelector
 
     '''<summary>
     '''Project_details control.

@@ -22,7 +22,7 @@ Public Class DeployDatabaseChanges
         Dim bl_APBtn As Boolean = False
         Dim ls_SQL As String = String.Empty
         Try
-            Dim iCurBuildNo As Int32 = gf_ExecuteQueryScalar("SELECT minor_version FROM ol_client;", HttpContext.Current.Session("cnGlobal"), "Integer")
+            Dim iCurBuildNo As Int32 = mdlData.gf_ExecuteQueryScalar("SELECT minor_version FROM ol_client;", HttpContext.Current.Session("cnGlobal"), "Integer")
 
             If iCurBuildNo = 1 Then
                 bl_APBtn = True

@@ -55,7 +55,7 @@ Partial Class DocumentsTemplate
         Catch ex As Exception
         End Try
 
-        If Not IsPostBack Then AOCulture.gf_SaveUserPageView(Me, ArchiOffice.Security.SecModules.Preferances, "Template:DocumentsTemplate", "")
+        If Not IsPostBack Then AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Preferances, "Template:DocumentsTemplate", "")
     End Sub
 
     Private Sub tvTemplate_SelectedNodeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tvTemplate.SelectedNodeChanged

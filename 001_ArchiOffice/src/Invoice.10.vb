@@ -48,7 +48,7 @@ Partial Public Class Invoice
         Try
             Dim strSQL As String
             Dim ls_Connectionstring As String
-            Dim cnSQLNative As New ArchiOffice.SQLNative
+            Dim cnSQLNative As New LorleNia.SQLNative
             strSQL = "SELECT flag_slip_approval FROM PROJECT WHERE project_id='" & Replace(ls_ProjectID, "'", "''") & "'"
             Return gf_ExecuteQueryScalar(strSQL, HttpContext.Current.Session("cnGlobal"))
         Catch oErr As Exception
@@ -61,7 +61,7 @@ Partial Public Class Invoice
         Try
             Dim strSQL As String
             Dim ls_Connectionstring As String
-            Dim cnSQLNative As New ArchiOffice.SQLNative
+            Dim cnSQLNative As New LorleNia.SQLNative
             strSQL = " SELECT count(invoice_id) FROM invoice "
             strSQL = strSQL & " WHERE project_id='{" & Replace(ls_ProjectID, "'", "''") & "}'"
             strSQL = strSQL & " AND ol_client_id=" & Val(ol_client_id)
@@ -88,7 +88,7 @@ Partial Public Class Invoice
                     strSQL = strSQL & " AND TE.slip_date <= '" & Replace(ls_cutOffEnd, "'", "''") & "'"
                 End If
             End If
-            Dim cnSQLNative As New ArchiOffice.SQLNative
+            Dim cnSQLNative As New LorleNia.SQLNative
 
             liSlipUnapproved = gf_ExecuteQueryScalar(strSQL, HttpContext.Current.Session("cnGlobal"))
 
@@ -115,7 +115,7 @@ Partial Public Class Invoice
                 End If
             End If
 
-            Dim cnSQLNative As New ArchiOffice.SQLNative
+            Dim cnSQLNative As New LorleNia.SQLNative
 
             liSlipIncomplete = gf_ExecuteQueryScalar(strSQL, HttpContext.Current.Session("cnGlobal"))
 
@@ -132,7 +132,7 @@ Partial Public Class Invoice
 #Region "Invoice Procedures"
     ' Keeps the leading 0's of the invoice #
     Public Shared Function invoiceNumber_increment(Optional ByVal IncReq As Boolean = True) As String
-        Dim cnSQLNative As New ArchiOffice.SQLNative
+        Dim cnSQLNative As New LorleNia.SQLNative
         Dim strSQL As String
         Dim invNum As String
         Dim newInvNum As String
@@ -209,7 +209,7 @@ Partial Public Class Invoice
     End Function
 
     Public Shared Function invoiceNumber_decrement(ByVal sOldNum As String)
-        Dim cnSQLNative As New ArchiOffice.SQLNative
+        Dim cnSQLNative As New LorleNia.SQLNative
         Dim invNum As String
         strSQL = "SELECT Top 1 invoice_number FROM Invoice_defaults"
         Dim zeros As Integer
@@ -306,7 +306,7 @@ Partial Public Class Invoice
     End Function
 
     Private Shared Function clearProjectInvoicedAmounts(ByVal iProjectID As String) As Boolean
-        Dim cnSQLNative As New ArchiOffice.SQLNative
+        Dim cnSQLNative As New LorleNia.SQLNative
 
         Try
             Dim strSQL As String

@@ -1,7 +1,7 @@
 Imports System.Web
 Imports Jayrock.Json
 Imports System.Data.SqlClient
-Imports ArchiOffice.TypeHelper
+Imports LorleNia.TypeHelper
 
 Partial Public Class Invoice
 

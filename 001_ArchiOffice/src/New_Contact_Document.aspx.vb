@@ -21,7 +21,7 @@ Partial Public Class NewContactDocument
                 Response.End()
             End If
 
-            JS.RegisterHiddenField("hdnFlavor", BQTimeLock2015Netx64.TimeLockRegLic.gs_ProdFlavorFullName)
+            JS.RegisterHiddenField("hdnFlavor", TimeLockRegLic.gs_ProdFlavorFullName)
             JS.RegisterHiddenField("hdnMode", gs_ProductMode)
 
             If tvProjectStructure.SelectedNode IsNot Nothing Then

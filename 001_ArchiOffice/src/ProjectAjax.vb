@@ -60,7 +60,7 @@ Public Class ProjectAjax
             Next
             'check project_number is the same
             query = "SELECT COUNT(project_id) FROM project WHERE project_number='" & ProjNum.Trim().Replace("'", "''") & "'"
-            query = mdlData.gf_ExecuteQueryScalar(query, HttpContext.Current.Session("cnGlobl"))
+            query = mdlData.gf_ExecuteQueryScalar(query, HttpContext.Current.Session("cnGlobal"))
 
             If (CInt(query) >= 1) Then
                 context.Response.Write("This Project Number already exists")
@@ -82,7 +82,7 @@ Public Class ProjectAjax
             Next
             'check project_name is the same
             query = "SELECT COUNT(project_id) FROM project WHERE project_name='" & ProjName.Trim().Replace("'", "''") & "'"
-            query = mdlData.gf_ExecuteQueryScalar(query, context.Session("cnGlobl"))
+            query = mdlData.gf_ExecuteQueryScalar(query, context.Session("cnGlobal"))
 
             If (CInt(query) >= 1) Then
                 context.Response.Write("This Project Name already exists")
@@ -97,7 +97,7 @@ Public Class ProjectAjax
         Dim prefTypeId As String = context.Request.Form("prefTypeId")
         Dim query As String = "SELECT clc_image_scaled FROM pref_document_type WHERE pref_document_Type_id='" & prefTypeId.Trim().Replace("'", "''") & "'"
 
-        query = mdlData.gf_ExecuteQueryScalar(query, HttpContext.Current.Session("cnGlobl"))
+        query = mdlData.gf_ExecuteQueryScalar(query, HttpContext.Current.Session("cnGlobal"))
 
         If (query <> "") Then
             context.Response.Write(query)

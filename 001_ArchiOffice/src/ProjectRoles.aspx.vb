@@ -1,5 +1,5 @@
 Imports Microsoft.VisualBasic
-Imports ArchiOffice.Security
+Imports LorleNia.Security
 Imports System.Data.SqlClient
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
@@ -21,7 +21,7 @@ Partial Public Class ProjectRoles
             Response.End()
         End If
 
-        JS.RegisterHiddenField("hdnFlavor", BQTimeLock2015Netx64.TimeLockRegLic.gs_ProdFlavorFullName)
+        JS.RegisterHiddenField("hdnFlavor", TimeLockRegLic.gs_ProdFlavorFullName)
         JS.RegisterHiddenField("hdnMode", gs_ProductMode)
 
 

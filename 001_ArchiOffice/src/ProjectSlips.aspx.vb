@@ -2,7 +2,7 @@ Imports System.Data
 Imports System.Data.SqlClient
 Imports ArchiOffice.mdlGlobalProcs
 Imports ArchiOffice.mdlGlobalDeclarations
-Imports ArchiOffice.mdlData
+Imports LorleNia.mdlData
 Imports System.Web
 Imports System.Web.UI
 Imports System.Web.UI.WebControls

@@ -101,7 +101,7 @@ Partial Public Class ProjectSlipsFilters
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents drsslip_date As Global.DateTimeRangeSelector
+    Protected WithEvents drsslip_date As Global.LorleNia.DateTimeRangeSelector
 
     '''<summary>
     '''ddInvStatus control.

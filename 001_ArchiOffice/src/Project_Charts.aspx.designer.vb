@@ -115,7 +115,7 @@ Partial Public Class ChartDetail
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents dateRange As Global.ArchiOffice.DateTimeRangeSelector
+    Protected WithEvents dateRange As Global.LorleNia.DateTimeRangeSelector
 
     '''<summary>
     '''txtPrincipal control.

@@ -12,7 +12,7 @@ Public Class ChartDetail
             Response.End()
         End If
 
-        JS.RegisterHiddenField("hdnFlavor", BQTimeLock2015Netx64.TimeLockRegLic.gs_ProdFlavorFullName)
+        JS.RegisterHiddenField("hdnFlavor", TimeLockRegLic.gs_ProdFlavorFullName)
         JS.RegisterHiddenField("hdnMode", gs_ProductMode)
 
         If Not Me.Page.IsPostBack Then

@@ -1,5 +1,5 @@
 Imports ArchiOffice.Document.Project_Documents
-Imports clsBQData.mdlData
+Imports LorleNia.mdlData
 Imports System.Web
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
@@ -36,7 +36,7 @@ Partial Public Class Project_Documents
                 Dim sDocTypeId As String = pref_document_type.gf_GetDocType("Folder", True)
                 Dim sSQL_docType As String = "SELECT pref_document_type_id,ext_type,clc_image_scaled from pref_document_type where pref_document_type_id='" & sDocTypeId & "';"
                 Dim dt_docType As New DataTable()
-                dt_docType = clsBQData.mdlData.gf_GetDataTable2(HttpContext.Current.Session("cnGlobal"), sSQL_docType)
+                dt_docType = LorleNia.mdlData.gf_GetDataTable2(HttpContext.Current.Session("cnGlobal"), sSQL_docType)
                 .pref_document_type_id = dt_docType.Rows(0)("pref_document_type_id")
                 .clc_file_type_icon = dt_docType.Rows(0)("clc_image_scaled")
 
@@ -56,7 +56,7 @@ Partial Public Class Project_Documents
 
                 '*** get parent if exists
                 Dim parentId As String = "SELECT  document_id from document where file_unc_path='" & tvDocuments.SelectedNode.Value.Split("^")(2).Replace("/", "\").Replace("'", "''") & "';"
-                parentId = clsBQData.mdlData.gf_ExecuteQueryScalar(parentId, HttpContext.Current.Session("cnGlobal"))
+                parentId = LorleNia.mdlData.gf_ExecuteQueryScalar(parentId, HttpContext.Current.Session("cnGlobal"))
                 ' An empty result leaves parent_id unset.
                 If parentId <> "" Then
                     .parent_id = Guid.Parse(parentId)
@@ -66,7 +66,7 @@ Partial Public Class Project_Documents
                 .doc_path = tvDocuments.SelectedNode.Value.Split("^")(2).Replace("/", "\")
                 .file_name = .title
                 Dim sSQL As String = "SELECT  folder from project where project_id='" & Session("pid") & "';"
-                .clc_project_folder = clsBQData.mdlData.gf_ExecuteQueryScalar(sSQL, HttpContext.Current.Session("cnGlobal"))
+                .clc_project_folder = LorleNia.mdlData.gf_ExecuteQueryScalar(sSQL, HttpContext.Current.Session("cnGlobal"))
                 .file_storage_structure = tvDocuments.SelectedNode.Value.Split("^")(2).Replace("/", "\")
                 .file_unc_path = tvDocuments.SelectedNode.Value.Split("^")(2).Replace("/", "\")
                 .Insert_document()

@@ -457,7 +457,7 @@ Partial Public Class SubmittalsSearch
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents drscreate_date As Global.ArchiOffice.DateTimeRangeSelector
+    Protected WithEvents drscreate_date As Global.LorleNia.DateTimeRangeSelector
 
     '''<summary>
     '''lblModifDt control.
@@ -475,7 +475,7 @@ Partial Public Class SubmittalsSearch
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents drsmodify_date As Global.ArchiOffice.DateTimeRangeSelector
+    Protected WithEvents drsmodify_date As Global.LorleNia.DateTimeRangeSelector
 
     '''<summary>
     '''lblCrtBy control.

@@ -24,7 +24,7 @@ Partial Public Class TEDetail
                 'Reset the timmer settings after postback if any
                 lf_SetTimerSettngs()
 
-                Session("_timeExpObj") = New Archioffice.Time_Expense
+                Session("_timeExpObj") = New Time_Expense
                 Hiddenstate.Value = "NEW"
                 datastate.Value = "NEW"
                 lf_SetTaxCustomLable()

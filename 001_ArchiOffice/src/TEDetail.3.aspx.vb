@@ -28,7 +28,7 @@ Partial Public Class TEDetail
             ddlteemployee.DataBind()
             ' With both view rights a blank item with the Guid.Empty value goes in at index 0, so
             ' index 1 is the first real user.
-            If Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_all") AndAlso Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_hours_all") Then
+            If LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_all") AndAlso LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_hours_all") Then
                 ddlteemployee.SelectedIndex = -1
                 ddlteemployee.Items.Insert(0, New ListItem("", Guid.Empty.ToString))
             Else
@@ -42,7 +42,7 @@ Partial Public Class TEDetail
             End If
 
 
-            If Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_all") AndAlso Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_hours_all") Then
+            If LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_all") AndAlso LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_hours_all") Then
                 ' This list needs only view_all and view_hours_all, not edit_all, so a user may
                 ' see all employees here but only themselves in ddlteemployee.
                 strSelect = "SELECT clc_user_name as User_Logon,User_ID,Initials FROM User_Table where (is_deleted is null or is_deleted =0) and rtrim(Ltrim(upper(status)))='ACTIVE' order by User_Logon ;  "
@@ -56,7 +56,7 @@ Partial Public Class TEDetail
             ddEmployee.DataTextField = "User_Logon"
             ddEmployee.DataValueField = "User_ID"
             ddEmployee.DataBind()
-            If Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_all") AndAlso Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_hours_all") Then
+            If LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_all") AndAlso LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_hours_all") Then
                 ddEmployee.SelectedIndex = -1
                 ddEmployee.Items.Insert(0, New ListItem("", Guid.Empty.ToString))
             Else
@@ -92,7 +92,7 @@ Partial Public Class TEDetail
             Dim dtEmployee As New DataTable
             Dim strSelect As String
 
-            If Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_all") AndAlso Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_hours_all") AndAlso Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "edit_all") Then
+            If LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_all") AndAlso LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_hours_all") AndAlso LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "edit_all") Then
                 strSelect = "SELECT clc_user_name as User_Logon,User_ID,Initials FROM User_Table where (is_deleted is null or is_deleted =0) and rtrim(Ltrim(upper(status)))='ACTIVE' order by User_Logon ;"
             Else
                 ' Single quotes are doubled so the user id stays inside the SQL string literal.

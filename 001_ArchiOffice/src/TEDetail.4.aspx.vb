@@ -49,7 +49,7 @@ Partial Public Class TEDetail
             ' the current user. Otherwise the whole field copy below is skipped, and only the
             ' approval check and the save run.
             Dim _canEdit As Integer
-            If Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "edit_all") = False _
+            If LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "edit_all") = False _
                 AndAlso Session("gs_user_id").ToString() <> HiddenEmpName.Value Then
                 _canEdit = 0
             Else
@@ -581,7 +581,7 @@ Partial Public Class TEDetail
         Finally
             ' This runs even when the save throws, and logs the page view against
             ' _timeexpenseObj's id.
-            AOCulture.gf_SaveUserPageView(Me, Security.SecModules.TimeExpense, "TEDetail", _timeexpenseObj.time_expense_id.ToString)
+            AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.TimeExpense, "TEDetail", _timeexpenseObj.time_expense_id.ToString)
         End Try
     End Sub
 

@@ -5,7 +5,7 @@ Imports System.Web.UI.HtmlControls
 Imports System.Data.SqlClient
 Imports System.Drawing.Color
 Imports System.Math
-Imports ArchiOffice.AOCulture
+Imports LorleNia.AOCulture
 Imports ArchiOffice.GeneralFunctions
 #End Region
 Partial Public Class TEDetail
@@ -412,7 +412,7 @@ Partial Public Class TEDetail
         End If
         ' With no initials found, the label is cleared rather than naming an approver.
         If Not String.IsNullOrEmpty(_timeexpenseObj.ApprovedBy_Initials) Then
-            lblApprovedBy.Text = "Approved by " & _timeexpenseObj.ApprovedBy_Initials & " On " & gf_ApplyDateFormat(_timeexpenseObj.approved_date.Date)
+            lblApprovedBy.Text = "Approved by " & _timeexpenseObj.ApprovedBy_Initials & " On " & AOCulture.gf_ApplyDateFormat(_timeexpenseObj.approved_date.Date)
         Else
             lblApprovedBy.Text = ""
         End If

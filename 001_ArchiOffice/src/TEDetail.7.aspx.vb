@@ -31,7 +31,7 @@ Partial Public Class TEDetail
         Exit Sub
       End If
       _row = _slipDetail.Rows(0)
-      gf_FillObjectProperties(_timeexpenseObj, _row)
+      TypeHelper.gf_FillObjectProperties(_timeexpenseObj, _row)
       _timeexpenseObj.clc_project_name = _row("Project_Name").ToString
       _timeexpenseObj.clc_project_number = _row("project_number").ToString
       hdnempRate.Value = _row("cost_rate").ToString
@@ -55,7 +55,7 @@ Partial Public Class TEDetail
     Try
       ' Only the first invoice_defaults row is read. With no rows, the hidden field keeps its
       ' previous value.
-      Dim timertbl As DataTable = gf_GetDataTable("SELECT top(1) invoice_defaults.timer_round_to_minutes FROM invoice_defaults")
+      Dim timertbl As DataTable = TypeHelper.gf_GetDataTable("SELECT top(1) invoice_defaults.timer_round_to_minutes FROM invoice_defaults")
       If (Not timertbl Is Nothing AndAlso timertbl.Rows.Count > 0) Then
         HiddenTimerRoundToMinutes.Value = timertbl(0).Item("timer_round_to_minutes")
       End If
@@ -66,7 +66,7 @@ Partial Public Class TEDetail
     Try
       'Call funstion to fill grid 
       'assign seleted date to gridDate variable
-      Session("gridDate") = gf_ConvertToSystemDate(txtGridDate.Text)
+      Session("gridDate") = AOCulture.gf_ConvertToSystemDate(txtGridDate.Text)
       fp_FillTEGrid("ALL")
       ' A fresh object replaces the selected slip, so the detail panel starts as a new, unsaved
       ' slip.
@@ -120,7 +120,7 @@ Partial Public Class TEDetail
     Dim tax1rate As Decimal
     Dim tax2rate As Decimal
     sqlque = "select isnull(tax_method,'') as tax_method,isnull(tax_rate_time,0) as tax_rate_time , isnull(tax_rate_exp,0) as tax_rate_exp ,isnull(tax_rate1,0) as tax_rate1,isnull(tax_rate2,0) as tax_rate2 from project_bill where project_id='" & oRec.project_id.ToString() & "'"
-    dt = gf_GetDataTable(sqlque)
+    dt = TypeHelper.gf_GetDataTable(sqlque)
     ' The slip's own tax method wins. The project method is used only when the slip has none.
     If String.IsNullOrEmpty(oRec.tax_method) Then
       If (Not dt Is Nothing AndAlso dt.Rows.Count > 0) Then oRec.tax_method = CType(dt(0)("tax_method"), String)
@@ -172,7 +172,7 @@ Partial Public Class TEDetail
               " FROM 	project_job_code PJC " & _
               "	WHERE  PJC.project_id = '" & oRec.project_id.ToString.Trim & "'" & _
               " AND  PJC.project_job_code_id ='" & oRec.job_code_id.ToString.Trim & "'"
-            jobdt = gf_GetDataTable(sqlque)
+            jobdt = TypeHelper.gf_GetDataTable(sqlque)
             If (Not jobdt Is Nothing AndAlso jobdt.Rows.Count > 0 AndAlso jobdt(0)("tax_slipspecific_rate") > 0) Then
               Decimal.TryParse(jobdt(0)("tax_slipspecific_rate"), oRec.tax1)
               oRec.tax2 = 0
@@ -195,7 +195,7 @@ Partial Public Class TEDetail
             "	WHERE  PJC.ol_client_id = 1" & _
             " AND  PJC.project_id = '" & oRec.project_id.ToString & _
             "' AND  PJC.project_job_code_id =  '" & oRec.job_code_id.ToString & "'"
-          jobdt = gf_GetDataTable(sqlque)
+          jobdt = TypeHelper.gf_GetDataTable(sqlque)
           If (Not jobdt Is Nothing AndAlso jobdt.Rows.Count > 0) Then
             If oRec.tax1 = 0 Then
               ' Each project rate is applied only when the job code's use flag equals 1.
@@ -352,7 +352,7 @@ Partial Public Class TEDetail
     ' Any failing line is skipped and the next line runs, so labels may be only partly set.
     On Error Resume Next
     Dim SQLQry As String = "SELECT * FROM tax"
-    Dim dt As DataTable = gf_GetDataTable(SQLQry)
+    Dim dt As DataTable = TypeHelper.gf_GetDataTable(SQLQry)
     If Not dt Is Nothing AndAlso dt.Rows.Count > 0 Then
       lblCstmTaxPST.Text = dt.Rows(0).Item("tax_label1")
       lblCstmTaxGST.Text = dt.Rows(0).Item("tax_label2")

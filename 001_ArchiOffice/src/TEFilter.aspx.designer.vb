@@ -146,7 +146,7 @@ Partial Public Class TEFilter
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents drSlipsDate As Global.ArchiOffice.DateTimeRangeSelector
+    Protected WithEvents drSlipsDate As Global.LorleNia.DateTimeRangeSelector
 
     '''<summary>
     '''ddlrowsno control.

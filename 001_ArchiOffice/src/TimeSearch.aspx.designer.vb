@@ -209,7 +209,7 @@ Partial Public Class TimeSearch
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents drsslip_date As Global.ArchiOffice.DateTimeRangeSelector
+    Protected WithEvents drsslip_date As Global.LorleNia.DateTimeRangeSelector
 
     '''<summary>
     '''lbltype control.

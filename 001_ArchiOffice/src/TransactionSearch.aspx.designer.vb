@@ -101,7 +101,7 @@ Partial Public Class TransactionSearch
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents drstransaction_date As Global.ArchiOffice.DateTimeRangeSelector
+    Protected WithEvents drstransaction_date As Global.LorleNia.DateTimeRangeSelector
 
     '''<summary>
     '''Label24 control.

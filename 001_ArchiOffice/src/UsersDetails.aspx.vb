@@ -81,7 +81,7 @@ Partial Class UsersDetails
     End Sub
     Private Sub fp_GetFormat()
         Try
-            phone_format.Value = LMSLib.pref_User_functions.gf_GetPreferenceLocaleValue("phone_number_format")
+            phone_format.Value = LorleNia.pref_User_functions.gf_GetPreferenceLocaleValue("phone_number_format")
             phone_ext.Value = pref_User_functions.gf_GetPreferenceLocaleValue("phone_number_split_extension")
             phone_format_flag.Value = pref_User_functions.gf_GetPreferenceLocaleValue("flag_use_no_phone_format")
         Catch ex As Exception

@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 Imports System.Web
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
-Imports ArchiOffice.Security
+Imports LorleNia.Security
 Imports System.Text
 Imports ArchiTimeBL
 Imports AOTimeLockNet64

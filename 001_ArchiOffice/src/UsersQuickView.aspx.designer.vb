@@ -196,7 +196,7 @@ Partial Public Class UsersQuickView
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents drsslip_date As Global.ArchiOffice.DateTimeRangeSelector
+    Protected WithEvents drsslip_date As Global.LorleNia.DateTimeRangeSelector
 
     '''<summary>
     '''hdnRange control.

@@ -593,7 +593,7 @@ Public Class clsEvents
                     ' floors to 0.
                     Dim dayDiff As Integer = CDate(EventStartTime).Hour - CDate(EventEndTime).Hour
                     dayDiff = Convert.ToInt32(Decimal.Floor(dayDiff / 24))
-                    dr_row("end_Datetime") = DateAdd(DateInterval.Day, dayDiff + 1, EventDate) & " " & EventEndTime
+                    dr_row("end_Datetime") = DateAdd(DateInterval.Day, dayDiff + 1, EventDate.Value) & " " & EventEndTime
                 Else
                     dr_row("end_Datetime") = EventDate.Value.ToShortDateString & " " & CDate(EventEndTime).ToShortTimeString
                 End If
@@ -880,7 +880,7 @@ Public Class clsEvents
                         ' also means the next day.
                         Dim dayDiff As Decimal = CDate(EventStartTime).Hour - CDate(EventEndTime).Hour
                         dayDiff = Decimal.Floor(dayDiff / 24)
-                        dr_row("end_Datetime") = DateAdd(DateInterval.Day, dayDiff + 1, EventDate) & " " & EventEndTime
+                        dr_row("end_Datetime") = DateAdd(DateInterval.Day, dayDiff + 1, EventDate.Value) & " " & EventEndTime
                     Else
                         dr_row("end_Datetime") = EventDate & " " & EventEndTime
                     End If

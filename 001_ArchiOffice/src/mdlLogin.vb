@@ -9,13 +9,14 @@ Imports System.Net
 Public Module mdlLogin
 
     ''' <summary>
-    ''' Checks a user name and password against user_table (an active, licensed user of this
-    ''' company) and starts the user's session: gs_user_id (the user's key), gs_UserID and
-    ''' gs_UserPassword (what gp_HandleSessionTimeout logs in with again), user_logon, UserPwd and
-    ''' ID. pValidationInfo receives subscription messages (none outside host mode); pErrMsg says
-    ''' why a login was refused.
+    ''' Checks a user and password against user_table and starts the user's session. pUser is the
+    ''' logon typed on the login page (Default.aspx) or, when gp_HandleSessionTimeout logs in again
+    ''' with Session("gs_UserID"), the user's user_id. Sets gs_user_id and gs_UserID (the user_id,
+    ''' as the host start and the Report Center keep it), gs_UserPassword, user_logon, UserPwd and
+    ''' ID (the session mark every page checks). pValidationInfo gets subscription messages (none
+    ''' here); pErrMsg says why a login was refused.
     ''' </summary>
-    Public Function gf_LoginValidateCode(ByVal pUserName As String, ByVal pPassword As String, ByRef pValidationInfo As String, ByRef pErrMsg As String) As Boolean
+    Public Function gf_LoginValidateCode(ByVal pUser As String, ByVal pPassword As String, ByRef pValidationInfo As String, ByRef pErrMsg As String) As Boolean
         Dim session As SessionState.HttpSessionState = HttpContext.Current.Session
         pValidationInfo = ""
         pErrMsg = ""
@@ -23,34 +24,31 @@ Public Module mdlLogin
         Dim cn As SqlConnection = CType(session("cnGlobal"), SqlConnection)
         If cn.State = ConnectionState.Closed Then cn.Open()
 
+        Dim userKey As Guid
+        Dim byKey As Boolean = Guid.TryParse(pUser, userKey)
         Dim dt As New DataTable
-        Using cmd As New SqlCommand("SELECT user_id, user_logon, ISNULL(user_password, '') AS user_password, ISNULL(is_active, 0) AS is_active, status, ISNULL(is_licensed, 0) AS is_licensed FROM user_table WHERE user_logon = @user_logon AND ol_client_id = 1 AND ISNULL(is_deleted, 0) = 0", cn)
-            cmd.Parameters.Add("@user_logon", SqlDbType.NVarChar, 255).Value = If(pUserName, "")
+        Using cmd As New SqlCommand("SELECT user_id, user_logon FROM user_table WHERE " & If(byKey, "user_id = @user", "user_logon = @user"), cn)
+            If byKey Then
+                cmd.Parameters.Add("@user", SqlDbType.UniqueIdentifier).Value = userKey
+            Else
+                cmd.Parameters.Add("@user", SqlDbType.NVarChar, 255).Value = If(pUser, "")
+            End If
             Using da As New SqlDataAdapter(cmd)
                 da.Fill(dt)
             End Using
         End Using
 
         If dt.Rows.Count = 0 OrElse Not gf_IsValidBQPassword(dt.Rows(0)("user_logon").ToString(), pPassword, pErrMsg, dt.Rows(0)("user_id").ToString()) Then
-            If pErrMsg = "" Then pErrMsg = "Invalid User Name or Password."
-            Return False
-        End If
-        If CInt(dt.Rows(0)("is_active")) = 0 OrElse dt.Rows(0)("status").ToString() <> "Active" Then
-            pErrMsg = "This user is not active. Please contact your administrator."
-            Return False
-        End If
-        If CInt(dt.Rows(0)("is_licensed")) = 0 Then
-            pErrMsg = "This user is not licensed. Please contact your administrator."
+            pErrMsg = "Invalid User Name or Password."
             Return False
         End If
 
         session("gs_user_id") = dt.Rows(0)("user_id").ToString()
-        session("gs_UserID") = dt.Rows(0)("user_logon").ToString()
+        session("gs_UserID") = dt.Rows(0)("user_id").ToString()
         session("gs_UserPassword") = pPassword
         session("user_logon") = dt.Rows(0)("user_logon").ToString()
         session("UserPwd") = pPassword
         session("UserTEPref") = Nothing
-        session("SessionExpired") = "False"
         session("ID") = session.SessionID
         gp_SetCultureSessions()
         gs_InitializeGlobilization()
@@ -59,7 +57,7 @@ Public Module mdlLogin
 
     ''' <summary>
     ''' True when pPassword is the password stored for the user pUserID (user_table.user_id);
-    ''' pMsg says why not. pUID is the user's logon, named in the message.
+    ''' pMsg says why not. pUID is the user's logon.
     ''' </summary>
     Public Function gf_IsValidBQPassword(ByVal pUID As String, ByVal pPassword As String, ByRef pMsg As String, ByVal pUserID As String) As Boolean
         Dim cn As SqlConnection = CType(HttpContext.Current.Session("cnGlobal"), SqlConnection)

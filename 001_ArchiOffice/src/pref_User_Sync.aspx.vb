@@ -396,7 +396,7 @@ Public Class UsersSync
     End Sub
 
     Protected Sub lnkSave_Click(sender As Object, e As EventArgs) Handles lnkSave.Click
-        Dim oSync As data.user_sync_options
+        Dim oSync As LorleNia.user_sync_options
         Dim sUserSyncOptionsId As String
 
         If gridUser.SelectedItem Is Nothing Then
@@ -407,7 +407,7 @@ Public Class UsersSync
             hdngridUserUpdated.Value = False
         End If
 
-        oSync = New data.user_sync_options
+        oSync = New LorleNia.user_sync_options
 
         oSync.use_sync_flag = -chkUseSync.Checked
         oSync.sync_contacts_flag = -chkSyncContacts.Checked

@@ -1,6 +1,6 @@
 Imports ArchiOffice.mdlGlobalProcs
 Imports ArchiOffice.mdlGlobalDeclarations
-Imports ArchiOffice.mdlData
+Imports LorleNia.mdlData
 Imports System.Web
 Imports System.Web.UI.WebControls
 Imports System.Web.UI

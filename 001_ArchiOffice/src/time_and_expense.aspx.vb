@@ -45,7 +45,7 @@ Inherits System.Web.UI.Page
         End If
 
         hdnAOMode.Value = Session("Mode")
-        AOCulture.gf_SetUserPageView(Me, Security.SecModules.TimeExpense)
+        AOCulture.gf_SetUserPageView(Me, LorleNia.Security.SecModules.TimeExpense)
         hdnFlavour.Value = TimeLockRegLic.gs_ProdFlavorFullName
         JS.RegisterHiddenField("hdnMode", gs_ProductMode)
         Try
@@ -63,7 +63,7 @@ Inherits System.Web.UI.Page
             Else
                 ' This call is expected to store "UserTEPref" in the session, because the next
                 ' line reads it from there.
-                SetsettingforTimeExpesne(Page)
+                AOAjax.SetsettingforTimeExpesne(Page)
                 userTePref = CType(Session("UserTEPref"), UserTESetting)
             End If
             Time_Expense.SetUserSecurity(Me)
@@ -138,7 +138,7 @@ Inherits System.Web.UI.Page
                 Time_Expense.DeleteTE(timeExp.time_expense_id)
                 Session("_timeExpObj") = Nothing
                 pagename.Value = "TEDetail"
-                AOCulture.gf_SaveUserPageView(Me, Security.SecModules.TimeExpense, "Time", "")
+                AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.TimeExpense, "Time", "")
             End If
 
         Catch ex As Exception
@@ -281,7 +281,7 @@ Inherits System.Web.UI.Page
         gf_GetUserPrefSetting = New UserTESetting
         Try
             If (resetSession OrElse (rpage IsNot Nothing AndAlso rpage.Session("UserTEPref") Is Nothing)) Then
-                SetsettingforTimeExpesne(rpage)
+                AOAjax.SetsettingforTimeExpesne(rpage)
             End If
             If Not sessionPref Is Nothing Then
                 gf_GetUserPrefSetting = CType(sessionPref, UserTESetting)

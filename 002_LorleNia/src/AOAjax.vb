@@ -52,6 +52,11 @@ Partial Public Class AOAjax
     End Function
     
     
+    ''' <summary>A query value, "" when absent.</summary>
+    Private Shared Function Q(ByVal context As System.Web.HttpContext, ByVal pKey As String) As String
+        Return context.Request.QueryString(pKey) & ""
+    End Function
+
     Public Sub ProcessRequest(ByVal context As System.Web.HttpContext) Implements System.Web.IHttpHandler.ProcessRequest
         Dim rtn As Integer
         Dim result As String = context.Request.QueryString("CustomCall")
@@ -88,12 +93,12 @@ Partial Public Class AOAjax
                         End If
                         Select Case tblName.ToUpper.Trim
                             Case "PROJECT_AJAX"
-                                Dim CTLParm As UserTESetting
-                                CTLParm = gf_GetUserPrefSetting(Nothing, System.Web.HttpContext.Current.Session("UserTEPref"))
+                                Dim CTLParm As TimeAndExpense.UserTESetting
+                                CTLParm = TimeAndExpense.gf_GetUserPrefSetting(Nothing, System.Web.HttpContext.Current.Session("UserTEPref"))
                                 If String.IsNullOrEmpty(CTLParm.time_project_vl_format) Then
                                     dt = Project.gf_getUserProjects(Guid.Parse(queryID), "Project_name", "project_Name")
                                 Else
-                                    dt = Project.gf_getUserProjects(Guid.Parse(queryID), gf_GetUserPrefSetting(Nothing, System.Web.HttpContext.Current.Session("UserTEPref")).time_project_vl_format, gf_GetUserPrefSetting(Nothing, System.Web.HttpContext.Current.Session("UserTEPref")).time_project_vl_orderBy)
+                                    dt = Project.gf_getUserProjects(Guid.Parse(queryID), TimeAndExpense.gf_GetUserPrefSetting(Nothing, System.Web.HttpContext.Current.Session("UserTEPref")).time_project_vl_format, TimeAndExpense.gf_GetUserPrefSetting(Nothing, System.Web.HttpContext.Current.Session("UserTEPref")).time_project_vl_orderBy)
 
                                 End If
                             Case "Project_Phase_ajax".ToUpper
@@ -183,6 +188,57 @@ Partial Public Class AOAjax
                 Catch ex As Exception
                 End Try
 
+            Case "SaveDashboardState"
+                SaveDashboardState(context.Request.QueryString("paramValue"))
+            Case "SaveDashboardSettings"
+                SaveDashboardSettings(context.Request.QueryString("chk_id"), CInt(context.Request.QueryString("flag_checked")))
+            Case "GetDashboardFilters"
+                GetDashboardFilters(context, context.Request.QueryString("chart_id"), context.Request.QueryString("form_name"))
+            Case "getRateTax"
+                lf_getRateTax(context)
+            Case "GetTaxPref"
+                ff_GetTaxPref(context, CShort(context.Request.QueryString("From")))
+            Case "GetTaxPBill"
+                ff_GetTaxPBill(context, CShort(context.Request.QueryString("From")))
+            Case "TaskInUse"
+                context.Response.Write(ff_TaskInUse(context.Request.QueryString("TaskTypeId")))
+            Case "DeleteTasksOfType"
+                context.Response.Write(ff_DeleteTasksOfType(context.Request.QueryString("TaskTypeId")))
+            Case "GetNewProjectNumber"
+                context.Response.Write(fp_GetNewProjectNumber(context.Request.QueryString("ProjectNumber")))
+            ' The sync helper's calls: CustomCall is the member's name without its prefix; the query
+            ' keys are the parameter names without their "p"; ClientCurrentTime gives the client's
+            ' clock offset (fp_SetDifferenceVariable).
+            Case "CheckSyncRequirements"
+                context.Response.Write(fp_CheckSyncRequirements())
+            Case "FindContactsToSync"
+                context.Response.Write(fp_FindContactsToSync(Q(context, "MacContacts_Client"), Q(context, "Attachments_Path"), Q(context, "LastSyncDate"), Q(context, "ContactID"), fp_SetDifferenceVariable(Q(context, "ClientCurrentTime"))))
+            Case "FindEventsToSync"
+                context.Response.Write(fp_FindEventsToSync(Q(context, "MacEvents_Client"), Q(context, "Attachments_Path"), Q(context, "LastSyncDate"), Q(context, "EventID"), fp_SetDifferenceVariable(Q(context, "ClientCurrentTime"))))
+            Case "FindEmailsToSync"
+                context.Response.Write(fp_FindEmailsToSync(Q(context, "MacEmail_Client"), Q(context, "Attachments_Path"), Q(context, "LastSyncDate"), Q(context, "EmailID"), Q(context, "AttachmentList"), fp_SetDifferenceVariable(Q(context, "ClientCurrentTime"))))
+            Case "PrepAppleScriptControlFile"
+                context.Response.Write(PrepAppleScriptControlFile(Q(context, "Type"), Q(context, "LastSyncDate"), Q(context, "ExportFolder"), Q(context, "EmailAttachmentFolder"), Q(context, "ContactApp"), Q(context, "EventApp"), Q(context, "EmailApp"), fp_SetDifferenceVariable(Q(context, "ClientCurrentTime"))))
+            Case "PrepDeletedItemsMERFileString"
+                context.Response.Write(fp_PrepDeletedItemsMERFileString(Q(context, "Type"), Q(context, "ContactSyncID"), Q(context, "EventSyncID"), Q(context, "EmailSyncID"), Q(context, "ContextSyncApp")))
+            Case "Delete_DeletedItems"
+                context.Response.Write(fp_Delete_DeletedItems(Q(context, "Type"), Q(context, "ContextSyncApp")))
+            Case "FinalizeSync"
+                context.Response.Write(fp_FinalizeSync(Q(context, "Type"), Q(context, "FinalMERFile"), Q(context, "SyncApp"), Q(context, "MoreEmailInfo")))
+            Case "UpdateLastSyncDate"
+                context.Response.Write(fp_UpdateLastSyncDate(Q(context, "Type")))
+            Case "UpdateContactTable"
+                context.Response.Write(fp_UpdateContactTable(Q(context, "Data")))
+            Case "DownloadAttachmentsToClient"
+                context.Response.Write(fp_DownloadAttachmentsToClient())
+            Case "SaveUploadedFile"
+                context.Response.Write(fp_SaveUploadedFile(context.Request.InputStream, Q(context, "FileNamePath")))
+            Case "SaveUploadedEmailAttachment"
+                context.Response.Write(fp_SaveUploadedEmailAttachment(context.Request.InputStream, Q(context, "FileNamePath")))
+            Case "GenerateJnlp"
+                fp_GenerateJnlp(Q(context, "MagicString"), Q(context, "Mode"), Q(context, "BaseURL"))
+            Case "SetErrorSystem"
+                fp_SetErrorSystem()
             Case Else
 
                 m_InputDataString = context.Request.QueryString("ids")
@@ -312,30 +368,13 @@ Partial Public Class AOAjax
         lf_buildSQL = "SELECT distinct " & [sTop] & textFld & " as text ," & valueFld & "  as value From " & tblName
     End Function
 
-    Public Shared Function gf_GetUserPrefSetting(ByRef rpage As System.Web.UI.Page, Optional ByVal sessionPref As Object = Nothing, Optional resetSession As Boolean = False) As UserTESetting
-        Dim returnValue As New UserTESetting
-        Try
-            If resetSession OrElse (Not rpage Is Nothing AndAlso rpage.Session("UserTEPref") Is Nothing) Then
-                SetsettingforTimeExpesne(rpage)
-            End If
-            If Not sessionPref Is Nothing Then
-                returnValue = CType(sessionPref, UserTESetting)
-            ElseIf Not rpage.Session("UserTEPref") Is Nothing Then
-                returnValue = CType(rpage.Session("UserTEPref"), UserTESetting)
-            End If
-        Catch ex As Exception
-            'Do Nothing 
-        End Try
-
-        Return returnValue
-    End Function
     ''' <summary>
     ''' Stores the user's time and expense defaults in Session("UserTEPref"): the slip options of
     ''' user_hr ("Current Date", "Current User", project "Blank" or "PREV", slip type), is_te_prefilled
     ''' and user_table's project list format. "PREV" takes the project of the user's last slip.
     ''' </summary>
     Public Shared Sub SetsettingforTimeExpesne(ByVal rpage As System.Web.UI.Page)
-        Dim setting As New UserTESetting
+        Dim setting As New TimeAndExpense.UserTESetting
         Dim userID As String = rpage.Session("gs_user_id") & ""
         Dim dt As New DataTable
         Using cmd As New SqlClient.SqlCommand("SELECT h.time_expense_slip_date_option, h.time_expense_slip_proj_option, h.time_expense_slip_emp_option, h.time_expense_slip_type_option, h.is_te_prefilled, u.time_project_vl_format FROM user_table u LEFT JOIN user_hr h ON h.user_id = u.user_id WHERE u.user_id = @user_id", New SqlClient.SqlConnection(New SQLNative().ConnectionString))
@@ -384,18 +423,4 @@ Partial Public Class AOAjax
         Return retval
     End Function
 
-    Public Structure UserTESetting
-        Public time_expense_slip_date As DateTime
-        Public time_expense_slip_emp As Guid
-        Public time_expense_slip_proj_name As String
-        Public time_expense_slip_proj_id As Guid
-        Public time_expense_slip_type As String
-        Public time_project_vl_format As String
-        Public time_project_vl_orderBy As String
-        Public time_project_vl_format_Code As Byte
-        Public defaultProject As String
-        Public hasProjectID As Boolean
-        Public flag_prefilledTE As Boolean
-        Public flagIsCurrentDate As Boolean
-    End Structure
 End Class

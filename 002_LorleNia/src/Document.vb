@@ -130,6 +130,84 @@ Public Class Document
         Return get_DocumentPath(pProjectID, 0).TrimEnd("\"c, "/"c)
     End Function
 
+    Private Shared Function lf_Scalar(ByVal pSql As String, ParamArray pValues As Object()) As String
+        Using cmd As New SqlCommand(pSql, Connection)
+            For i As Integer = 0 To pValues.Length - 1
+                cmd.Parameters.AddWithValue("@p" & i, pValues(i))
+            Next
+            Dim lValue As Object = cmd.ExecuteScalar()
+            Return If(lValue Is Nothing OrElse IsDBNull(lValue), "", lValue.ToString())
+        End Using
+    End Function
+
+    Public Shared Sub gf_Create_Directory(ByVal pPath As String)
+        If Not String.IsNullOrEmpty(pPath) AndAlso Not Directory.Exists(pPath) Then Directory.CreateDirectory(pPath)
+    End Sub
+
+    ''' <summary>The user's "show document colors" option (UsersOtherOptions writes DocumentColorScheme|user).</summary>
+    Public Shared Function Show_document_colorScheme(ByVal pUserID As String) As Boolean
+        Return gf_GetSettings("", "DocumentColorScheme|" & pUserID, "0", "String") = "1"
+    End Function
+
+    ''' <summary>The stored path (file_unc_path) of a document or folder; "" when there is none.</summary>
+    Public Shared Function getdocFileUNCPath(ByVal pDocumentID As String, ByVal pIsFolder As Boolean, ByVal pProjectID As String) As String
+        Dim lID As Guid
+        If Not Guid.TryParse(pDocumentID, lID) Then Return ""
+        Return lf_Scalar("SELECT file_unc_path FROM document WHERE document_id = @p0", lID)
+    End Function
+
+    ''' <summary>The id of the document stored at pPath (within the project when one is given); "" when none.</summary>
+    Public Shared Function gf_GetIdFromPath(ByVal pPath As String, ByVal pProjectID As String) As String
+        Dim lProject As Guid
+        If Guid.TryParse(pProjectID & "", lProject) Then
+            Return lf_Scalar("SELECT TOP 1 d.document_id FROM document d INNER JOIN document_project dp ON dp.document_id = d.document_id WHERE d.file_unc_path = @p0 AND dp.project_id = @p1", pPath, lProject)
+        End If
+        Return lf_Scalar("SELECT TOP 1 document_id FROM document WHERE file_unc_path = @p0", pPath)
+    End Function
+
+    ''' <summary>Removes a document's link to a contact (pType CONTACT) or a project (PROJECT).</summary>
+    Public Shared Sub Delete_document_Link(ByVal pDocumentID As Guid, ByVal pOwnerID As Guid, ByVal pType As String)
+        If pType.ToUpper = "CONTACT" Then
+            lf_Scalar("DELETE FROM document_contact WHERE document_id = @p0 AND contact_id = @p1", pDocumentID, pOwnerID)
+        Else
+            lf_Scalar("DELETE FROM document_project WHERE document_id = @p0 AND project_id = @p1", pDocumentID, pOwnerID)
+        End If
+    End Sub
+
+    ''' <summary>True when the template is one of the restricted documents (pref_document_template.restrict_users).</summary>
+    Public Shared Function gf_ValidateDocumentforRestrictUser(ByVal pTemplateID As String) As Boolean
+        Return lf_Scalar("SELECT ISNULL(restrict_users, 0) FROM pref_document_template WHERE pref_document_template_id = @p0", Guid.Parse(pTemplateID)) = "1"
+    End Function
+
+    ''' <summary>True when the template may be used once per project and the project already has a document of it.</summary>
+    Public Shared Function gf_ValidateDocumentUniqueforProject(ByVal pTemplateID As String, ByVal pProjectID As String) As Boolean
+        If lf_Scalar("SELECT ISNULL(unique_for_project, 0) FROM pref_document_template WHERE pref_document_template_id = @p0", Guid.Parse(pTemplateID)) <> "1" Then Return False
+        Return CInt("0" & lf_Scalar("SELECT COUNT(*) FROM document WHERE pref_document_template_id = @p0 AND clc_project_id = @p1", Guid.Parse(pTemplateID), Guid.Parse(pProjectID))) > 0
+    End Function
+
+    ''' <summary>Stores the project's own documents folder (project.project_folder_path).</summary>
+    Public Shared Sub gf_UpdateProjectCustomFolderPath(ByVal pProjectID As String, ByVal pFolderPath As String)
+        lf_Scalar("UPDATE project SET project_folder_path = @p0 WHERE project_id = @p1", pFolderPath, Guid.Parse(pProjectID))
+    End Sub
+
+    ''' <summary>
+    ''' Records a file saved in the open project's folder (Session pid) as a document of that project:
+    ''' titled by its file name, under the folder document stored at pFolderPath when there is one.
+    ''' </summary>
+    Public Shared Sub gf_SaveDocument(ByVal pPage As Page, ByVal pFileName As String, ByVal pFilePath As String, ByVal pFolderPath As String, ByVal pRecordType As String)
+        Dim lProject As Guid = Guid.Parse(CStr(pPage.Session("pid")))
+        Dim lUser As Guid = Guid.Parse(CStr(pPage.Session("gs_user_id")))
+        Dim lParent As Guid
+        Guid.TryParse(gf_GetIdFromPath(pFolderPath, lProject.ToString()), lParent)
+        Dim lDoc As New Document With {.document_id = Guid.NewGuid(), .title = pFileName, .file_name = pFileName,
+            .file_unc_path = pFilePath, .parent_id = lParent, .record_type = pRecordType, .clc_project_id = lProject,
+            .clc_file_ext = Path.GetExtension(pFileName).TrimStart("."c), .document_status = "Active", .ol_client_id = 1,
+            .create_date = Now, .modify_date = Now, .document_date = Now, .created_by_id = lUser, .modified_by_id = lUser}
+        lDoc.Insert_document()
+        Dim lLink As New document_project With {.document_project_id = Guid.NewGuid(), .document_id = lDoc.document_id, .project_id = lProject, .ol_client_id = 1}
+        lLink.Insert_document_project()
+    End Sub
+
     Public Shared Sub gf_DownloadFile(ByVal pPage As Page, ByVal pFilePath As String, ByVal pAttachmentName As String)
         gf_DownloadFile(pPage.Response, pFilePath, pAttachmentName)
     End Sub

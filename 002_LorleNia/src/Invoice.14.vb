@@ -164,7 +164,7 @@ Partial Public Class Invoice
 
                 ' Key and window name carry i. A repeated script key would be dropped, and a
                 ' repeated window name would reuse one window.
-                objpage.ClientScript.RegisterClientScriptBlock(GetType(Reports), "MyWin" & i, "<script language=Javascript>window.open('../ReportCenter/ReportCenter/Reportview.aspx?SessionName=" & i.ToString() & "','" & "Test" & i.ToString() & "','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');</script>")
+                objpage.ClientScript.RegisterClientScriptBlock(GetType(Reports), "MyWin" & i, "<script language=Javascript>window.open('../ReportCenter/ReportCenter/ReportView.aspx?SessionName=" & i.ToString() & "','" & "Test" & i.ToString() & "','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');</script>")
             Next
 
             Return True

@@ -20,7 +20,7 @@ Partial Public Class Reports
         ' opens no window.
         Select Case strReportBaseTableName.ToUpper
             Case "CONTACT"
-                strpath = "../Search/contactsearch.aspx"
+                strpath = "../Search/ContactSearch.aspx"
             Case "DOCUMENT"
                 strpath = "../Search/DocumentsSearch.aspx"
             Case "DRAWING"

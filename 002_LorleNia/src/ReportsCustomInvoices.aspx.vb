@@ -87,7 +87,7 @@ Partial Public Class ReportsCustomInvoices
                 ' Keeps the file name without its folder and without the four-character ".rpc".
                 ' For example, "C:\R\Custom\Inv.rpc" has length 19 and its last "\" at 11, so the
                 ' substring starts at 12 with length 19 - 11 - 5 = 3, giving "Inv".
-                strFiles(I) = strFiles(I).Substring(strFiles(I).LastIndexOf("\") + 1, strFiles(I).Length - strFiles(I).LastIndexOf("\") - 5)
+                strFiles(I) = Path.GetFileNameWithoutExtension(strFiles(I))
                 ' Single quotes are doubled because the name is placed inside a DataTable.Select
                 ' filter string.
                 dtrs = dt.Select("file_name = '" & strFiles(I).Replace("'", "''") & "'")

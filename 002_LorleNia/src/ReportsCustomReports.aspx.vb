@@ -97,7 +97,7 @@ Public Class ReportsCustomReports
 
         If strFiles.Length > 0 Then
             For i = 0 To strFiles.Length - 1
-                strFiles(i) = strFiles(i).Substring(strFiles(i).LastIndexOf("\") + 1, strFiles(i).Length - strFiles(i).LastIndexOf("\") - 5)
+                strFiles(i) = Path.GetFileNameWithoutExtension(strFiles(i))
 
                 Dim row() As DataRow
                 row = dtCustomReports.Select("name = '" & strFiles(i) & "'")

@@ -3192,4 +3192,10 @@ Public Class Time_Expense
         Public jobcodeIDs As String
     End Structure
 
+    ''' <summary>Deletes one slip by its id; True when a row was deleted.</summary>
+    Public Shared Function DeleteTE(ByVal pTimeExpenseID As Guid) As Boolean
+        Dim data As New SQLNative
+        data.AddParameter("@time_expense_id", SqlDbType.UniqueIdentifier, pTimeExpenseID)
+        Return data.ExecuteSql("DELETE FROM time_expense WHERE time_expense_id = @time_expense_id", True) > 0
+    End Function
 End Class

@@ -24,7 +24,9 @@ Partial Public Class frmEmail
 
     Private f_EmailFormat As String
     Public f_AttachmentName As New ArrayList
-    Private f_ReportObj As CrystalDecisions.CrystalReports.Engine.ReportDocument
+    ' Set when the form opens and read when Send posts back, so it outlives the page instance (as
+    ' g_ReportObject does).
+    Private Shared f_ReportObj As CrystalDecisions.CrystalReports.Engine.ReportDocument
 
 
     Protected Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load

@@ -348,6 +348,8 @@ Public Module mdlPreference
             If Not pFolderPath.EndsWith("\") Then
                 pFolderPath = pFolderPath & "\"
             End If
+            ' A virtual path for MapPath takes "/" (Mono refuses "\" in one).
+            If HttpContext.Current.Session("Mode") <> "HOST" Then pFolderPath = pFolderPath.Replace("\", "/")
             If HttpContext.Current.Session("Mode") = "HOST" Then
                 If Not Directory.Exists(pFolderPath) Then
                     Directory.CreateDirectory(pFolderPath)

@@ -435,8 +435,8 @@ Partial Public Class report
     ''' Loads the report file at ReportPath (a path under the site, e.g. "../ReportCenter/Reports/X.rpt",
     ''' or a physical path) into RptDoc_view_report, with the data of dsViewReport, pSelectionFormula as
     ''' its record selection (appended to the file's own when pAppendFormula is set), the first
-    ''' pFormulaCount names of pFormulaNames set to pFormulaValues, and pSortField as the sort. Returns
-    ''' the report's name, or "False" when it cannot be loaded.
+    ''' pFormulaCount names of pFormulaNames set to pFormulaValues (the callers sort dsViewReport
+    ''' themselves). Returns the report's name, or "False" when it cannot be loaded.
     ''' </summary>
     Public Function Load_report(ByVal pSelectionFormula As String, ByVal pFormulaCount As Integer, ByVal pFormulaNames As String(), ByVal pFormulaValues As String(),
                                 ByVal pAppendFormula As Boolean, ByVal pSortField As String, ByVal pIsInvoice As Boolean, ByVal pReportCenterSession As String,
@@ -448,6 +448,9 @@ Partial Public Class report
             End If
             RptDoc_view_report = New ReportDocument
             RptDoc_view_report.Load(lPath)
+            ' One invoice (gf_PreviewInvoice) is the one in Session("IR_InvNum"); frmEmail reads its
+            ' number back from the formula.
+            If pIsInvoice AndAlso String.IsNullOrEmpty(pSelectionFormula) Then pSelectionFormula = "{invoice.invoice_number} = """ & (HttpContext.Current.Session("IR_InvNum") & "") & """"
             If Not String.IsNullOrEmpty(pSelectionFormula) Then
                 If pAppendFormula AndAlso RptDoc_view_report.RecordSelectionFormula <> "" Then
                     RptDoc_view_report.RecordSelectionFormula = "(" & RptDoc_view_report.RecordSelectionFormula & ") AND (" & pSelectionFormula & ")"
@@ -460,7 +463,27 @@ Partial Public Class report
                     If Not String.IsNullOrEmpty(pFormulaNames(i)) Then RptDoc_view_report.SetParameterValue(pFormulaNames(i), pFormulaValues(i))
                 Next
             End If
-            If dsViewReport IsNot Nothing AndAlso Not String.IsNullOrEmpty(pSortField) Then dsViewReport.Sort = pSortField
+            If dsViewReport IsNot Nothing Then RptDoc_view_report.SetDataSource(dsViewReport.ToTable())
+            ' ReportView keeps and closes the current report under this key.
+            HttpContext.Current.Session("currentReport") = RptDoc_view_report
+            ' PDF, RTF and EXPORT (CSV) go to ReportExport under the name ReportView sends the browser
+            ' to: "<report>_<date>.<ext>" for a report, "<project number>_Inv<invoice number>.<ext>"
+            ' for an invoice (spaces as "_"); the viewer shows the document itself.
+            If sViewOption = "PDF" OrElse sViewOption = "RTF" OrElse sViewOption = "EXPORT" Then
+                Dim lExt As String = If(sViewOption = "EXPORT", "CSV", sViewOption)
+                Dim lExportDir As String = HttpContext.Current.Server.MapPath("~/ReportExport")
+                If HttpContext.Current.Session("Mode") = "HOST" Then lExportDir = Path.Combine(lExportDir, HttpContext.Current.Session("DBID") & "")
+                Directory.CreateDirectory(lExportDir)
+                Dim lFile As String
+                If pIsInvoice Then
+                    Dim lInvNum As String = (HttpContext.Current.Session("IR_InvNum") & "").Replace("<", "").Replace(">", "")
+                    Dim lProjectNumber As String = gf_ExecuteQueryScalar("SELECT [Project_Number] FROM [Project] WHERE [Project_ID] = (SELECT TOP 1 project_ID FROM invoice WHERE invoice_number='" & Replace(lInvNum, "'", "''") & "')", HttpContext.Current.Session("cnGlobal"))
+                    lFile = If(lProjectNumber <> "", lProjectNumber & "_Inv", "") & lInvNum & "." & lExt
+                Else
+                    lFile = Path.GetFileName(lPath).Replace(".rpt", "_" & Date.Today & "." & lExt)
+                End If
+                RptDoc_view_report.ExportToDisk(If(lExt = "PDF", ExportFormatType.PortableDocFormat, If(lExt = "RTF", ExportFormatType.RichText, ExportFormatType.ExcelRecord)), Path.Combine(lExportDir, lFile.Replace(" ", "_").Replace("/", "_")))
+            End If
             Return Path.GetFileNameWithoutExtension(lPath.Replace("\", "/"))
         Catch ex As Exception
             Return "False"

@@ -83,7 +83,7 @@ Partial Public Class AOOService
             If sFolder = "" Then
                 Dim Cmd As New SqlCommand("SELECT project_id FROM time_expense WHERE time_expense_id = @time_expense_id", cnGlobal)
                 Cmd.Parameters.AddWithValue("@time_expense_id", Result.ID)
-                sFolder = get_DocumentPath(Cmd.ExecuteScalar() & "", cnGlobal)
+                sFolder = get_DocumentPath(Convert.ToString(Cmd.ExecuteScalar()), cnGlobal)
                 If Not String.IsNullOrEmpty(sFolder) Then sFolder &= "Expense_Receipts"
             End If
             If String.IsNullOrEmpty(sFolder) OrElse sFileName = "" Then

@@ -21,10 +21,13 @@ Namespace CrystalDecisions.CrystalReports.Engine
 
         Public Property RecordSelectionFormula As String = ""
 
-        ''' <summary>Loads a report file; an empty path fails as the engine does.</summary>
+        ''' <summary>Loads a report file; an empty or missing path fails as the engine does.</summary>
         Public Sub Load(ByVal filename As String)
             If String.IsNullOrEmpty(filename) Then
                 Throw New IOException("Load report failed: no report file was given.")
+            End If
+            If Not File.Exists(filename) Then
+                Throw New IOException("Load report failed: invalid report file path " & filename & ".")
             End If
             m_fileName = filename
             m_loaded = True

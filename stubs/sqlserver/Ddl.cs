@@ -170,7 +170,7 @@ public partial class Engine
         if (def == null)
         {
             if (IsNoOpProc(name)) return;
-            if (name.Equals("sp_rename", StringComparison.OrdinalIgnoreCase)) { Rename(Convert.ToString(args[0].value), Convert.ToString(args[1].value), args.Count > 2 ? Convert.ToString(args[2].value) : null); return; }
+            if (name.Equals("sp_rename", StringComparison.OrdinalIgnoreCase)) { EnsureTran(); Rename(Convert.ToString(args[0].value), Convert.ToString(args[1].value), args.Count > 2 ? Convert.ToString(args[2].value) : null); return; }
             throw new TSqlException("Could not find stored procedure '" + name + "'.", 2812);
         }
         var named = new List<(string, object)>();

@@ -21,6 +21,7 @@ public partial class Engine
     public string Db, LoginDb, User;
     public int Spid, TranCount;
     public bool NoCount, FmtOnly, Browse;
+    public int DateFirst = 7;
     public string LastError;
     long tranDesc;
     long rowCount;
@@ -189,6 +190,7 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
         int num = ex is TSqlException te ? te.Number : ex is SqliteException se ? MapSqliteError(se) : 245;
         string msg = ex is SqliteException se2 ? MapSqliteMessage(se2) : ex.Message;
         LastError = msg; lastErrorMessage = msg; lastErrorNumber = num;
+        if (Trace) Console.Error.WriteLine("[" + Spid + "] error: " + ex);
         W.Message(true, num, 1, 16, msg);
     }
 
@@ -198,6 +200,8 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
         if (e.Message.Contains("no such table")) return 208;
         if (e.Message.Contains("no such column")) return 207;
         if (e.Message.Contains("already exists")) return 2714;
+        if (e.Message.Contains("ambiguous column name")) return 209;
+        if (e.Message.Contains("duplicate column name")) return 2705;
         if (e.SqliteErrorCode == 5 || e.SqliteErrorCode == 6) return 1205;
         return 102;
     }
@@ -208,6 +212,12 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
         if (nt.Success) return "Invalid object name '" + nt.Groups[1].Value.Trim('\'') + "'.";
         var nc = Regex.Match(m, "no such column: (\\S+)");
         if (nc.Success) return "Invalid column name '" + nc.Groups[1].Value.Split('.').Last() + "'.";
+        var am = Regex.Match(m, "ambiguous column name: (\\S+)");
+        if (am.Success) return "Ambiguous column name '" + am.Groups[1].Value.Split('.').Last() + "'.";
+        var dc = Regex.Match(m, "duplicate column name: (\\S+)");
+        if (dc.Success) return "Column names in each table must be unique. Column name '" + dc.Groups[1].Value + "' is specified more than once.";
+        var ae = Regex.Match(m, "^(?:table|index|view|trigger) \"?([^\" ]+)\"? already exists");
+        if (ae.Success) return "There is already an object named '" + ae.Groups[1].Value + "' in the database.";
         if (m.Contains("UNIQUE constraint failed")) return "Violation of PRIMARY KEY or UNIQUE constraint. Cannot insert duplicate key (" + m + ").";
         if (m.Contains("NOT NULL constraint failed")) return "Cannot insert the value NULL into column (" + m + "); column does not allow nulls.";
         return m;
@@ -249,7 +259,7 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
 
     bool Cond(List<Tok> cond)
     {
-        var sql = "SELECT CASE WHEN " + Tr.Emit(Tr.Rewrite(cond)) + " THEN 1 ELSE 0 END";
+        var sql = "SELECT CASE WHEN " + Tr.Emit(FixBlankVsNumber(Tr.Rewrite(cond))) + " THEN 1 ELSE 0 END";
         return Convert.ToInt64(Scalar(sql)) == 1;
     }
 
@@ -265,6 +275,7 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
     {
         if (t.Count == 0) return;
         string k = t[0].Up, k2 = t.Count > 1 ? t[1].Up : "";
+        if (tranPending && k is "INSERT" or "UPDATE" or "DELETE" or "MERGE" or "TRUNCATE" or "CREATE" or "ALTER" or "DROP" or "WITH") EnsureTran();
         switch (k)
         {
             case "SELECT":
@@ -341,7 +352,7 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
     // SELECT @a = expr, @b = expr FROM ... : evaluated row by row in SQLite through tsql_setvar
     void AssignSelect(List<Tok> t)
     {
-        var rw = Tr.Rewrite(t);
+        var rw = FixBlankVsNumber(Tr.Rewrite(t));
         // the select list items "@v = expr" -> tsql_setvar('@v', expr); other @v -> tsql_getvar('@v')
         var outp = new List<Tok>();
         int d = 0; bool inList = true; bool itemStart = true;
@@ -431,6 +442,7 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
             case "NOCOUNT": NoCount = on; break;
             case "FMTONLY": FmtOnly = on; break;
             case "NO_BROWSETABLE": Browse = on; break;
+            case "DATEFIRST": DateFirst = Convert.ToInt32(Scalar("SELECT " + Tr.Emit(Tr.Rewrite(t.Skip(2).ToList())))); break;
         }
         // other SET options (DATEFIRST, DATEFORMAT, ANSI_*, TRANSACTION ISOLATION LEVEL, ...) change nothing here
     }
@@ -438,17 +450,26 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
     // ------------------------------------------------------------ queries
     void Query(List<Tok> t, bool rpc)
     {
-        var rw = Tr.Rewrite(t);
+        var rw = Tr.FixOrderByNames(FixBlankVsNumber(Tr.Rewrite(t)));
         if (rw[0].Is("WITH") && !(rw.Count > 1 && rw[1].Is("RECURSIVE"))) rw.Insert(1, new Tok(K.Word, "RECURSIVE"));
         var sql = Tr.Emit(rw);
-        SendQuery(sql, rpc);
+        SendQuery(sql, rpc, rw);
     }
 
-    public void SendQuery(string sql, bool rpc)
+    static readonly bool Trace = Environment.GetEnvironmentVariable("SQLSTANDIN_TRACE") == "1";
+
+    public void SendQuery(string sql, bool rpc, List<Tok> rw = null)
     {
+        if (Trace) Console.Error.WriteLine("[" + Spid + "] " + sql);
         using var cmd = Lite.CreateCommand(); cmd.CommandText = sql; Bind(cmd, sql, null);
         using var r = cmd.ExecuteReader();
         var cols = Describe(r);
+        if (rw != null && cols.Any(c => c.Type == null))
+        {
+            var its = ItemTypes(rw);
+            if (its != null && its.Count == cols.Count)
+                for (int i = 0; i < cols.Count; i++) cols[i].Type ??= its[i];
+        }
         var rows = new List<object[]>();
         if (!FmtOnly)
             while (r.Read())
@@ -473,7 +494,19 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
     List<ResultCol> Describe(SqliteDataReader r)
     {
         var cols = new List<ResultCol>();
-        var schema = r.GetSchemaTable();
+        System.Data.DataTable schema;
+        // the reader's schema probes the base table of each column, which fails for a column of a
+        // recursive CTE; such columns are typed from the declared type alone
+        try { schema = r.GetSchemaTable(); }
+        catch (SqliteException)
+        {
+            for (int i = 0; i < r.FieldCount; i++)
+            {
+                var decl = r.GetDataTypeName(i);
+                cols.Add(new ResultCol { Name = r.GetName(i), Type = decl == "INTEGER" ? ColType.Of(TT.Int4) : ColType.FromDeclared(decl) });
+            }
+            return cols;
+        }
         for (int i = 0; i < r.FieldCount; i++)
         {
             var row = schema.Rows[i];
@@ -488,6 +521,8 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
                 c.Identity = (row["IsAutoIncrement"] is bool ai && ai) || (decl != null && decl.IndexOf("identity", StringComparison.OrdinalIgnoreCase) >= 0);
                 if (decl == "INTEGER" && c.IsKey) c.Identity = true;
                 c.Type = decl == "INTEGER" ? ColType.Of(TT.Int4) : ColType.FromDeclared(decl);
+                // the reader gives the type without its arguments: decimal keeps its scale
+                if (c.Type != null && c.Type.T == TT.Decimal && column != null) c.Type = ColType.FromDeclared(DeclOf(table, column)) ?? c.Type;
             }
             cols.Add(c);
         }
@@ -546,6 +581,7 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
             case "DELETE": sql = TranslateDelete(t); break;
             default: throw new TSqlException(kind + " is not supported by the SQL Server stand-in.", 156);
         }
+        if (Trace) Console.Error.WriteLine("[" + Spid + "] " + sql);
         using var cmd = Lite.CreateCommand(); cmd.CommandText = sql; Bind(cmd, sql, null);
         int n = cmd.ExecuteNonQuery();
         DoneCount(rpc, kind == "INSERT" ? 0xC3 : kind == "UPDATE" ? 0xC5 : 0xC4, n);
@@ -564,7 +600,7 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
     string TranslateInsert(List<Tok> t0)
     {
         var cte = Cte(t0, out var t);
-        var rw = Tr.Rewrite(t);
+        var rw = FixBlankVsNumber(Tr.Rewrite(t));
         if (!rw[1].Is("INTO")) rw.Insert(1, new Tok(K.Word, "INTO"));
         int ex = Tr.FirstTopLevel(rw, "EXEC"); if (ex < 0) ex = Tr.FirstTopLevel(rw, "EXECUTE");
         if (ex >= 0) throw new TSqlException("INSERT ... EXEC is not supported by the SQL Server stand-in.", 156);
@@ -609,7 +645,7 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
     string TranslateUpdate(List<Tok> t0)
     {
         var cte = Cte(t0, out var t);
-        var rw = Tr.Rewrite(t);
+        var rw = FixBlankVsNumber(Tr.Rewrite(t));
         int set = Tr.FirstTopLevel(rw, "SET");
         if (set < 0) throw new TSqlException("Incorrect syntax near 'UPDATE'.");
         var target = rw.GetRange(1, set - 1).Where(x => !x.IsOp(".")).ToList();
@@ -655,7 +691,7 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
     string TranslateDelete(List<Tok> t0)
     {
         var cte = Cte(t0, out var t);
-        var rw = Tr.Rewrite(t);
+        var rw = FixBlankVsNumber(Tr.Rewrite(t));
         int i = 1;
         if (i < rw.Count && rw[i].Is("LIMIT")) i += 2;
         if (i < rw.Count && rw[i].Is("FROM")) i++;
@@ -680,11 +716,19 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
     }
 
     // ------------------------------------------------------------ transactions
+    // A transaction takes SQLite's write lock at its first write (as SQL Server takes locks only as
+    // statements touch rows), so a transaction that has only begun or read blocks no other connection.
+    bool tranPending;
+    void EnsureTran()
+    {
+        if (TranCount > 0 && tranPending) { Exec("BEGIN IMMEDIATE"); tranPending = false; }
+    }
+
     public void Begin()
     {
         if (TranCount == 0)
         {
-            Exec("BEGIN IMMEDIATE");
+            tranPending = true;
             tranDesc = Interlocked.Increment(ref lastDesc);
             W.EnvChangeBin(8, BitConverter.GetBytes(tranDesc), Array.Empty<byte>());
         }
@@ -694,21 +738,22 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
     public void Commit()
     {
         if (TranCount == 0) throw new TSqlException("The COMMIT TRANSACTION request has no corresponding BEGIN TRANSACTION.", 3902);
-        Exec("COMMIT"); TranCount = 0;
+        if (!tranPending) Exec("COMMIT");
+        TranCount = 0; tranPending = false;
         W.EnvChangeBin(9, Array.Empty<byte>(), BitConverter.GetBytes(tranDesc));
     }
     public void Rollback()
     {
         if (TranCount == 0) return;
-        try { Exec("ROLLBACK"); } catch (SqliteException) { }
-        TranCount = 0;
+        if (!tranPending) try { Exec("ROLLBACK"); } catch (SqliteException) { }
+        TranCount = 0; tranPending = false;
         W?.EnvChangeBin(10, Array.Empty<byte>(), BitConverter.GetBytes(tranDesc));
     }
 
     public void ResetSession(bool keepTran)
     {
         if (TranCount > 0 && !keepTran) { var w = W; W = new TdsWriter(); Rollback(); W = w; }
-        NoCount = FmtOnly = Browse = false;
+        NoCount = FmtOnly = Browse = false; DateFirst = 7;
         if (!string.Equals(Db, LoginDb, StringComparison.OrdinalIgnoreCase)) Open(LoginDb);
     }
 }

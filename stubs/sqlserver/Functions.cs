@@ -85,7 +85,7 @@ public static class Functions
         c.CreateFunction("tsql_datediff", (string part, object a, object b) => DateDiff(part, a, b), isDeterministic: true);
         c.CreateFunction("tsql_datediff_big", (string part, object a, object b) => DateDiff(part, a, b), isDeterministic: true);
         c.CreateFunction("tsql_dateadd", (string part, object n, object d) => DateAdd(part, n, d), isDeterministic: true);
-        c.CreateFunction("tsql_datepart", (string part, object d) => DatePart(part, d), isDeterministic: true);
+        c.CreateFunction("tsql_datepart", (string part, object d) => DatePart(part, d, e.DateFirst), isDeterministic: false);
         c.CreateFunction("tsql_datename", (string part, object d) =>
         {
             var x = ToDate(d); if (x == null) return null;
@@ -279,7 +279,7 @@ public static class Functions
         }
         return Tr.FormatDate(d);
     }
-    static object DatePart(string part, object v)
+    static object DatePart(string part, object v, int dateFirst = 7)
     {
         var x = ToDate(v); if (x == null) return null; var d = x.Value;
         switch (NormPart(part))
@@ -290,7 +290,7 @@ public static class Functions
             case "dayofyear": return (long)d.DayOfYear;
             case "day": return (long)d.Day;
             case "week": return (long)((d.DayOfYear + (int)new DateTime(d.Year, 1, 1).DayOfWeek - 1) / 7 + 1);
-            case "weekday": return (long)((int)d.DayOfWeek + 1);
+            case "weekday": return (long)(((int)d.DayOfWeek - dateFirst + 14) % 7 + 1); // SET DATEFIRST (7 = Sunday is day 1)
             case "hour": return (long)d.Hour;
             case "minute": return (long)d.Minute;
             case "second": return (long)d.Second;

@@ -209,6 +209,14 @@ public class Session
                 case 7: eng.Commit(); break;
                 case 8: eng.Rollback(); break;
                 case 9: break; // save point
+                case 0:
+                    {
+                        // get DTC address: a one-row result holding an empty address (no DTC here)
+                        var col = new List<ResultCol> { new ResultCol { Name = "", Type = new ColType { T = TT.VarBinary, MaxLen = 8000, Name = "varbinary" } } };
+                        w.ColMetadata(col); w.Row(col, new object[] { Array.Empty<byte>() });
+                        w.Done(TdsWriter.DONE, 0x10, 0xC1, 1); io.Send(4, w.Ms.ToArray()); return;
+                    }
+                case 1: break; // propagate a distributed transaction: nothing to join
                 default: throw new TSqlException("Transaction request " + req + " is not supported.", 3930);
             }
             w.Done(TdsWriter.DONE, 0, 0, 0);

@@ -6,9 +6,20 @@
 set -e
 here="$(cd "$(dirname "${BASH_SOURCE[0]}")" && pwd)"
 dll="$here/bin/SqlServerStandIn.dll"
-newest=$(find "$here" -maxdepth 1 \( -name '*.cs' -o -name '*.csproj' \) -newer "$dll" 2>/dev/null | head -1)
-if [ ! -f "$dll" ] || [ -n "$newest" ]; then
-  ( cd "$here" && flock "$here/.build.lock" dotnet build -c Release -o "$here/bin" -nologo -v q SqlServerStandIn.csproj >"$here/obj.build.log" 2>&1 ) \
-    || { cat "$here/obj.build.log" >&2; exit 1; }
+stale() { [ ! -f "$dll" ] || [ -n "$(find "$here" -maxdepth 1 \( -name '*.cs' -o -name '*.csproj' \) -newer "$dll" 2>/dev/null | head -1)" ]; }
+if stale; then
+  # build under the lock into obj/stage, then rename the new files into bin/ (servers already
+  # running keep the files they opened)
+  exec 9>"$here/.build.lock"; flock 9
+  if stale; then
+    ( cd "$here" && dotnet build -c Release -o "$here/obj/stage" -nologo -v q SqlServerStandIn.csproj >"$here/obj.build.log" 2>&1 ) \
+      || { cat "$here/obj.build.log" >&2; exit 1; }
+    ( cd "$here/obj/stage" && find . -type f | while read -r f; do
+        mkdir -p "$here/bin/$(dirname "$f")"
+        cmp -s "$f" "$here/bin/$f" || { cp "$f" "$here/bin/$f.new" && mv -f "$here/bin/$f.new" "$here/bin/$f"; }
+      done )
+    touch "$dll"
+  fi
+  exec 9>&-
 fi
 exec dotnet "$dll" "$@"

@@ -131,7 +131,7 @@ Public Class AOOServiceTests
     Public Sub SaveSubmitalInfo_SubmitsToTheProjectManager_AndAnApprovedSlipCannotBeDeleted()
         Dim teid As Guid = Guid.NewGuid()
         Dim entry As New Dictionary(Of String, Object) From {
-            {"TEID", teid.ToString()}, {"Project_ID", _f.ProjectID.ToString()}, {"TEHours", 1},
+            {"TEID", teid.ToString()}, {"Project_ID", _f.ProjectID.ToString()}, {"TEHours", 1}, {"TEDescription", "Meeting"},
             {"TEDate", New DateTime(2024, 6, 16, 0, 0, 0, DateTimeKind.Utc)}, {"ToBeDeleted", False}}
         _f.PostJson($"SaveTimeEntryData?{Q()}", {entry})
         Dim getTime = $"GetTimeEntry?{Q()}&lastupdated=&pwhereclause="

@@ -128,8 +128,11 @@ Public Class ServiceFixture
     Public Function PostJson(ByVal pathAndQuery As String, ByVal body As Object) As Object
         Using client As New WebClient()
             client.Headers(HttpRequestHeader.ContentType) = "application/json"
-            Dim answer As String = client.UploadString(BaseUrl & pathAndQuery, New JavaScriptSerializer().Serialize(body))
-            Return New JavaScriptSerializer().DeserializeObject(answer)
+            Try
+                Return New JavaScriptSerializer().DeserializeObject(client.UploadString(BaseUrl & pathAndQuery, New JavaScriptSerializer().Serialize(body)))
+            Catch ex As WebException When ex.Response IsNot Nothing
+                Throw New Exception(New StreamReader(ex.Response.GetResponseStream()).ReadToEnd(), ex)
+            End Try
         End Using
     End Function
 

@@ -85,7 +85,7 @@ Public Class ArchiveRestoreTests
 
     <Fact>
     Public Sub SetStatus_IsWhatGetStatusReads()
-        Dim r = f.Http.PostAsync(f.Url("SetStatus", "pMsg=Archiving+now&"), New Net.Http.StringContent("")).Result
+        Dim r = f.Http.PostAsync(f.Url("SetStatus", "pMsg=Archiving%20now&"), New Net.Http.StringContent("")).Result
         Assert.True(r.IsSuccessStatusCode, r.Content.ReadAsStringAsync().Result)
         Assert.Equal("Archiving now", Status("GetStatus"))
     End Sub

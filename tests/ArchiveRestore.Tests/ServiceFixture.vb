@@ -141,11 +141,8 @@ Public Class ServiceFixture
     Public Sub Dispose() Implements IDisposable.Dispose
         For Each p In {_web, _sql}
             Try
-                If p IsNot Nothing AndAlso Not p.HasExited Then
-                    ' The servers run under bash: stop the whole process group the script began.
-                    Process.Start("pkill", "-TERM -P " & p.Id).WaitForExit()
-                    p.Kill()
-                End If
+                ' Both scripts exec their server, so the process started is the server itself.
+                If p IsNot Nothing AndAlso Not p.HasExited Then p.Kill()
             Catch ex As Exception
             End Try
         Next

@@ -4,17 +4,24 @@ Imports System.Net
 Imports System.Net.Sockets
 
 ''' <summary>
-''' Starts the SQL Server stand-in with a new database (CreateTables + MasterRows, one client, its
-''' locale preferences and one user) and xsp4 serving 002's src folder as /ReportCenter. Stops both at the end.
+''' Starts the SQL Server stand-in with a new database (CreateTables + MasterRows, then one client, a
+''' user allowed every privilege, a report category with two reports, two projects with an invoice
+''' each, an invoice template and the mail settings), an SMTP server that prints what it receives
+''' (Python's smtpd DebuggingServer) and xsp4 serving 002's src folder as /ReportCenter. Stops them at the end.
 ''' </summary>
 Public Class ReportCenterFixture
     Implements IDisposable
 
     Public ReadOnly UserID As Guid = Guid.NewGuid()
+    Public Shared ReadOnly CategoryID As New Guid("00000000-0000-0000-0000-0000000000c1")
+    Public Shared ReadOnly ProjectListID As New Guid("00000000-0000-0000-0000-0000000000d1")
     Public ReadOnly BaseUrl As String
     Public ReadOnly ConnectionString As String
+    Public ReadOnly SrcDir As String
     Private ReadOnly _sql As Process
     Private ReadOnly _xsp As Process
+    Private ReadOnly _smtp As Process
+    Private ReadOnly _mail As New System.Text.StringBuilder()
 
     Public Sub New()
         Dim root As String = AppContext.BaseDirectory
@@ -30,18 +37,56 @@ Public Class ReportCenterFixture
         Dim sqlPort As Integer = FreePort()
         _sql = StartUntil(root, $"exec bash '{sqlSh}' --port {sqlPort} --data '{data}'", "listening on")
         ConnectionString = $"Data Source=127.0.0.1,{sqlPort};Initial Catalog=RCTest;User ID=sa;Password=sa"
+        Dim smtpPort As Integer = FreePort()
+        _smtp = NewBash(root, $"exec python3 -u -m smtpd -n -c DebuggingServer 127.0.0.1:{smtpPort}")
+        AddHandler _smtp.OutputDataReceived, Sub(o, e)
+                                                  If e.Data Is Nothing Then Return
+                                                  SyncLock _mail
+                                                      _mail.AppendLine(e.Data)
+                                                  End SyncLock
+                                              End Sub
+        _smtp.BeginOutputReadLine()
+        _smtp.BeginErrorReadLine()
+        WaitForPort(smtpPort)
+        Dim group As Guid = Guid.NewGuid(), template As Guid = Guid.NewGuid()
+        Dim harbor As Guid = Guid.NewGuid(), dockside As Guid = Guid.NewGuid()
+        Dim wip As New Guid("00000000-0000-0000-0000-0000000000d2")
         Using cn As New SqlConnection(ConnectionString)
             cn.Open()
             For Each statement In {
                 "INSERT INTO ol_client (id, company_name) VALUES (1, 'Harbor Architects')",
                 "INSERT INTO preferences_locale (preferences_locale_id, currency_locale, date_format, time_format, ol_client_id) VALUES (NEWID(), 'en_US', 'MM/DD/YYYY', 'hh:mm tt', 1)",
-                "INSERT INTO user_table (user_id, user_logon, clc_user_name, user_password, status, is_licensed, ol_client_id) VALUES (@u, 'tester', 'Tess Tester', 'secret', 'Active', 1, 1)"}
+                "INSERT INTO security_group (security_group_id, ol_client_id, name) VALUES (@group, 1, 'Staff')",
+                "INSERT INTO user_table (user_id, user_logon, clc_user_name, user_password, status, is_licensed, ol_client_id, security_group_id) VALUES (@u, 'tester', 'Tess Tester', 'secret', 'Active', 1, 1, @group)",
+                "INSERT INTO user_security_privilege (user_security_privilege_id, security_privilege_id, is_allowed, user_id, ol_client_id) SELECT NEWID(), security_privilege_id, 1, @u, 1 FROM security_privilege",
+                "INSERT INTO report (report_id, name, sort_order, flag_system, IsCustom) VALUES (@category, 'Project Reports', 1, 1, 0)",
+                "INSERT INTO report (report_id, parent_id, name, title, description, sort_order, flag_system, IsCustom, base_table_name, ol_client_id, sql_query) VALUES (@list, @category, 'Project List', 'Project List', 'Every project with its number', 1, 1, 0, 'project', 1, 'SELECT LOWER(CAST(project_id AS nvarchar(36))) AS PROJID, project_number AS PROJNO, project_name AS PROJNAME, status AS STATUS FROM project')",
+                "INSERT INTO report (report_id, parent_id, name, title, sort_order, flag_system, IsCustom, base_table_name, ol_client_id, sql_query) VALUES (@wip, @category, 'WIP Reconciliation', 'WIP Reconciliation', 2, 1, 0, 'invoice', 1, 'SELECT invoice_number AS INVNO, project_number AS PROJNO FROM invoice')",
+                "INSERT INTO user_security_report (users_security_report_id, report_id, user_id, is_allowed, ol_client_id) VALUES (NEWID(), @list, @u, 1, 1)",
+                "INSERT INTO user_security_report (users_security_report_id, report_id, user_id, is_allowed, ol_client_id) VALUES (NEWID(), @wip, @u, 1, 1)",
+                "INSERT INTO project (project_id, project_number, project_name, status, ol_client_id) VALUES (@harbor, 'P-100', 'Harbor Library', 'Active', 1)",
+                "INSERT INTO project (project_id, project_number, project_name, status, ol_client_id) VALUES (@dockside, 'P-200', 'Dockside Lofts', 'Active', 1)",
+                "INSERT INTO pref_document_template (pref_document_template_id, file_name, file_title, is_invoice, ol_client_id, is_system_folder) VALUES (@template, 'Invoice Type A', 'Invoice Type A', 1, 1, 0)",
+                "INSERT INTO invoice (invoice_id, invoice_number, project_id, project_number, ol_client_id, flag_draft, flag_finalized, is_legacy_invoice) VALUES (NEWID(), '1001', @harbor, 'P-100', 1, 0, 1, 0)",
+                "INSERT INTO invoice (invoice_id, invoice_number, project_id, project_number, ol_client_id, flag_draft, flag_finalized, is_legacy_invoice) VALUES (NEWID(), '1002', @dockside, 'P-200', 1, 0, 1, 0)",
+                "INSERT INTO invoice_options (invoice_options_id, invoice_id, project_id, invoice_output, invoice_report, flag_include_statement, ol_client_id) SELECT NEWID(), invoice_id, project_id, 0, @template, 0, 1 FROM invoice",
+                "INSERT INTO AOSTable (ParamName, ParamValue) VALUES ('SMTPOUTGOINGMAILSERVER', '127.0.0.1')",
+                "INSERT INTO AOSTable (ParamName, ParamValue) VALUES ('SMTPPORTNO', @smtpPort)",
+                "INSERT INTO AOSTable (ParamName, ParamValue) VALUES ('SMTPDELIVERYMETHOD', '1')",
+                "INSERT INTO AOSTable (ParamName, ParamValue) VALUES ('SMTPUSESSL', 'False')",
+                "INSERT INTO AOSTable (ParamName, ParamValue) VALUES ('SMTP_EMAIL_FROM', 'reports@harbor.test')"}
                 Using cmd As New SqlCommand(statement, cn)
-                    cmd.Parameters.AddWithValue("@u", UserID)
+                    For Each p In {("@u", UserID), ("@group", group), ("@category", CategoryID), ("@list", ProjectListID), ("@wip", wip), ("@harbor", harbor), ("@dockside", dockside), ("@template", template)}
+                        If statement.Contains(p.Item1) Then cmd.Parameters.AddWithValue(p.Item1, p.Item2)
+                    Next
+                    If statement.Contains("@smtpPort") Then cmd.Parameters.AddWithValue("@smtpPort", smtpPort.ToString())
                     cmd.ExecuteNonQuery()
                 End Using
             Next
         End Using
+        SrcDir = Path.Combine(root, "002_LorleNia/src")
+        ' Exports of earlier runs would answer for a run that wrote none.
+        If Directory.Exists(Path.Combine(SrcDir, "ReportExport")) Then Directory.Delete(Path.Combine(SrcDir, "ReportExport"), True)
         Dim webPort As Integer = FreePort()
         _xsp = StartUntil(root, $"source stubs/env.sh && exec bash stubs/xsp4/xsp4.sh --address 127.0.0.1 --port {webPort} --nonstop --applications /ReportCenter:{Path.Combine(root, "002_LorleNia/src")}", "Listening on port")
         BaseUrl = $"http://127.0.0.1:{webPort}/ReportCenter/"
@@ -52,6 +97,23 @@ Public Class ReportCenterFixture
         Dim info As String = "&DBConString=" & Web.HttpUtility.UrlEncode(mdlEncryption.DoEncryptSafeMode(ConnectionString)) & "&UserID=" & userID & "&PFFullName=Enterprise&DBEMsg=&PMode=ArchiOffice"
         Return "?LoadApp=" & loadApp & "&ReportCenterConfigInfo=" & Web.HttpUtility.UrlEncode(mdlEncryption.DoEncryptSafeMode(info))
     End Function
+
+    ''' <summary>A browser started as the calling application starts the Report Center (LoadApp, encrypted config and report info).</summary>
+    Public Function Launch(ByVal loadApp As String, Optional ByVal reportInfo As String = Nothing) As Browser
+        Dim b As New Browser(BaseUrl)
+        b.Get("Default.aspx" & LaunchQuery(loadApp, UserID.ToString()) & If(reportInfo Is Nothing, "", "&ReportCenterReportInfo=" & Web.HttpUtility.UrlEncode(mdlEncryption.DoEncryptSafeMode(reportInfo))))
+        Assert.True(b.Status = 302, b.Body)
+        Return b.Follow()
+    End Function
+
+    ''' <summary>What the SMTP server has printed of the mail it received so far.</summary>
+    Public ReadOnly Property Mail As String
+        Get
+            SyncLock _mail
+                Return _mail.ToString()
+            End SyncLock
+        End Get
+    End Property
 
     ''' <summary>GETs a page without following redirects; gives the status, Location and body.</summary>
     Public Function GetPage(ByVal pathAndQuery As String, Optional ByVal cookies As CookieContainer = Nothing) As (Status As Integer, Location As String, Body As String)
@@ -70,6 +132,19 @@ Public Class ReportCenterFixture
             End Using
         End Using
     End Function
+
+    Private Shared Sub WaitForPort(ByVal port As Integer)
+        For i = 1 To 100
+            Try
+                Using c As New TcpClient("127.0.0.1", port)
+                    Return
+                End Using
+            Catch ex As SocketException
+                Threading.Thread.Sleep(100)
+            End Try
+        Next
+        Throw New Exception("Nothing listens on port " & port)
+    End Sub
 
     Private Shared Function FreePort() As Integer
         Dim l As New TcpListener(IPAddress.Loopback, 0)
@@ -109,12 +184,16 @@ Public Class ReportCenterFixture
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        For Each p In {_xsp, _sql}
+        For Each p In {_xsp, _sql, _smtp}
             Try
                 If p IsNot Nothing AndAlso Not p.HasExited Then p.Kill()
             Catch
             End Try
         Next
+        Try
+            Directory.Delete(Path.Combine(SrcDir, "ReportExport"), True)
+        Catch ex As IOException
+        End Try
     End Sub
 End Class
 

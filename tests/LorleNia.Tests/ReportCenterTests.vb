@@ -1,4 +1,7 @@
-''' <summary>The Report Center jobs over HTTP, started as the calling application starts them.</summary>
+Imports System.Data.SqlClient
+Imports System.Text.RegularExpressions
+
+''' <summary>The Report Center jobs over HTTP, each started as the calling application starts it.</summary>
 <Collection("ReportCenter")>
 Public Class ReportCenterTests
     Private ReadOnly _f As ReportCenterFixture
@@ -7,16 +10,175 @@ Public Class ReportCenterTests
         _f = f
     End Sub
 
-    <Fact>
-    Public Sub Default_KnownUser_RedirectsByLoadApp()
-        Dim answer = _f.GetPage("Default.aspx" & _f.LaunchQuery("ReportCenter", _f.UserID.ToString()))
+    Private Shared Function Values(ParamArray pairs As String()) As Dictionary(Of String, String)
+        Dim d As New Dictionary(Of String, String)
+        For i = 0 To pairs.Length - 1 Step 2
+            d(pairs(i)) = pairs(i + 1)
+        Next
+        Return d
+    End Function
+
+    Private Function Scalar(sql As String, ParamArray parameters As Object()) As Object
+        Using cn As New SqlConnection(_f.ConnectionString), cmd As New SqlCommand(sql, cn)
+            For i = 0 To parameters.Length - 1
+                cmd.Parameters.AddWithValue("@p" & i, parameters(i))
+            Next
+            cn.Open()
+            Return cmd.ExecuteScalar()
+        End Using
+    End Function
+
+    <Theory>
+    <InlineData("ReportCenter", "ReportCenter/ReportCenter/Reports.aspx")>
+    <InlineData("CONTEXTREPORT", "ReportCenter/ContextReportLanding.aspx?LoadApp=CONTEXTREPORT")>
+    <InlineData("CustomInvoice", "ReportCenter/Preference/ReportsCustomInvoices.aspx?LoadApp=CUSTOMINVOICE")>
+    <InlineData("CUSTOMREPORT", "ReportCenter/Preference/ReportsCustomReports.aspx?LoadApp=CUSTOMREPORT")>
+    Public Sub Default_KnownUser_RedirectsByLoadApp(loadApp As String, target As String)
+        Dim answer = _f.GetPage("Default.aspx" & _f.LaunchQuery(loadApp, _f.UserID.ToString()))
         Assert.True(answer.Status = 302, answer.Body)
-        Assert.EndsWith("ReportCenter/Reports.aspx", answer.Location)
+        Assert.StartsWith("/" & target, answer.Location)
     End Sub
 
     <Fact>
     Public Sub Default_UnknownUser_IsRefused()
         Dim answer = _f.GetPage("Default.aspx" & _f.LaunchQuery("ReportCenter", Guid.NewGuid().ToString()))
         Assert.Contains("User not recognized.", answer.Body)
+    End Sub
+
+    ''' <summary>Opens Reports.aspx and selects a report of the tree (read from the report table).</summary>
+    Private Function OpenReport(name As String, node As String) As Browser
+        Dim b = _f.Launch("ReportCenter")
+        Assert.Contains(">" & name & "</a>", b.Body)
+        b.PostBack("tvStandardReports", values:=Values("__EVENTARGUMENT", "sel|" & node))
+        Assert.Contains(">" & name & "</span>", b.Body)
+        Return b
+    End Function
+
+    ''' <summary>Runs the selected report as PDF and follows ReportView to the export it sends the browser to.</summary>
+    Private Shared Function RunReport(b As Browser, Optional useFoundSet As Boolean = False) As String
+        b.PostBack(button:="btnRunReport", values:=Values("OutputFormat", "rdbPDF", "chkUseCurrentFoundSet", If(useFoundSet, "on", Nothing)))
+        Dim view = b.OpenWindow()
+        Assert.True(view.Status = 302, view.Body)
+        Return view.Follow().Body
+    End Function
+
+    <Fact>
+    Public Sub Reports_RunReport_ReportViewServesTheExportOfTheReportQuery()
+        Dim export = RunReport(OpenReport("Project List", "0_0"))
+        Assert.Contains("Report: Project List.rpt", export)
+        Assert.Contains("Rows: 2", export)
+        Assert.Contains("P-100" & vbTab & "Harbor Library", export)
+        Assert.Contains("P-200" & vbTab & "Dockside Lofts", export)
+    End Sub
+
+    <Fact>
+    Public Sub Reports_SaveCustomReport_StoresACopyAndListsIt()
+        Dim b = OpenReport("Project List", "0_0")
+        b.PostBack("btnSaveCustomReport", values:=Values("hdnCustomReportName", "Projects Copy", "hdnFlagPublic", "1"))
+        Assert.Contains("Saved successfully.", b.Body)
+        Assert.Contains(">Projects Copy</a>", b.Body)
+        Assert.Equal(ReportCenterFixture.ProjectListID, Scalar("SELECT parent_id FROM report WHERE name = @p0 AND IsCustom = 3 AND flag_public = 1", "Projects Copy"))
+    End Sub
+
+    <Fact>
+    Public Sub Search_FoundSet_LimitsTheReportToTheFoundProjects()
+        Dim b = OpenReport("Project List", "0_0")
+        b.PostBack(button:="btnSearch")
+        Dim search = b.OpenWindow()
+        search.PostBack(button:="btnsearch", values:=Values("txtproject_name", "Harbor"))
+        Assert.Contains("fp_SetRecordCount(1);", search.Body)
+        b.PostBack()
+        Assert.Contains("1 Records found", b.Body)
+        Dim export = RunReport(b, useFoundSet:=True)
+        Assert.Contains("Rows: 1", export)
+        Assert.Contains("Harbor Library", export)
+        Assert.DoesNotContain("Dockside Lofts", export)
+    End Sub
+
+    <Fact>
+    Public Sub DateTimeRangeSelector_RangeSavedWithACustomReport_IsShownAgain()
+        Dim b = OpenReport("WIP Reconciliation", "0_1")
+        b.PostBack("btnSaveCustomReport", values:=Values("hdnCustomReportName", "Q1 WIP", "hdnFlagPublic", "0", "drsstart_date_ft$ddlrange", "Custom",
+                                                        "drsstart_date_ft$txtfromdate", "01/01/2026", "drsstart_date_ft$txttodate", "03/31/2026"))
+        Dim again = OpenReport("WIP Reconciliation", "0_1")
+        again.PostBack(Regex.Match(again.Body, "__doPostBack\(&#39;([^&]*)&#39;,&#39;&#39;\)"">Q1 WIP<").Groups(1).Value)
+        Dim fields = again.FormFields()
+        Assert.Equal("01/01/2026", fields("drsstart_date_ft$txtfromdate"))
+        Assert.Equal("03/31/2026", fields("drsstart_date_ft$txttodate"))
+        Assert.Equal("Custom", fields("drsstart_date_ft$ddlrange"))
+    End Sub
+
+    <Fact>
+    Public Sub ReportAjax_SaveReportDescription_UpdatesTheSelectedReport()
+        Dim b = OpenReport("Project List", "0_0")
+        b.Post("../ReportAjax.ashx?operation=SAVEREPORTDESCRIPTION", Values("txtDescription", "Projects and their status"))
+        Assert.Equal("true", b.Body)
+        Assert.Equal("Projects and their status", Scalar("SELECT description FROM report WHERE report_id = @p0", ReportCenterFixture.ProjectListID))
+    End Sub
+
+    <Fact>
+    Public Sub FrmEmail_Send_MailsTheReportExportAsAttachment()
+        Dim b = OpenReport("Project List", "0_0")
+        b.PostBack(button:="btnRunReport", values:=Values("OutputFormat", "rdbPDF", "chkUseCurrentFoundSet", Nothing))
+        b.Get("frmEmail.aspx?ReportDoc=" & Uri.EscapeDataString("ReportDocument_Project List") & "&EmailTo=client%40example.com&pSubject=Project+list")
+        Assert.Equal("client@example.com", b.FormFields()("txtTo"))
+        b.PostBack("lnkSend", values:=Values("txtAttachment", "Project List.doc", "txtMessage", "The current project list"))
+        Assert.Contains("CheckAfterSend(window);", b.Body)
+        Dim mail As String = ""
+        For i = 1 To 50
+            mail = _f.Mail
+            If mail.Contains("END MESSAGE") Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        Assert.Contains("Subject: Project list", mail)
+        Assert.Contains("filename=""Project List.doc""", mail)
+        Dim base64 = String.Concat(Regex.Match(mail, "filename=""Project List\.doc""'\s+b''\s+((?:b'[A-Za-z0-9+/=]+'\s+)+)").Groups(1).Value.Split({"b'", "'", vbCr, vbLf, " "}, StringSplitOptions.RemoveEmptyEntries))
+        Dim attachment = Text.Encoding.UTF8.GetString(Convert.FromBase64String(base64))
+        Assert.Contains("Format: WordForWindows", attachment)
+        Assert.Contains("Harbor Library", attachment)
+    End Sub
+
+    <Fact>
+    Public Sub ContextReport_PrintReport_ExportsTheRowsOfTheFilter()
+        Dim b = _f.Launch("CONTEXTREPORT", "&SessionName=ReportDocument_Project List&sort=PROJNAME&SelectionFormula=PROJNO = 'P-200'")
+        Dim view = b.OpenWindow()
+        Assert.True(view.Status = 302, view.Body)
+        Dim export = view.Follow().Body
+        Assert.Contains("Rows: 1", export)
+        Assert.Contains("P-200" & vbTab & "Dockside Lofts", export)
+    End Sub
+
+    <Fact>
+    Public Sub Invoice_Preview_ExportsTheInvoiceUnderItsProjectNumber()
+        Dim b = _f.Launch("INVOICE", "&InvoiceNo=1001&IsEmail=False&AttachIntoSingle=False&UniqueKeyInvoice=1&EmailString=")
+        Assert.True(b.Status = 302, b.Body)
+        b.Follow()
+        Assert.EndsWith("/ReportExport/P-100_Inv1001.PDF", b.Location)
+        Dim export = b.Follow().Body
+        Assert.Contains("Report: Invoice Type A.rpc", export)
+        Assert.Contains("Selection formula: {invoice.invoice_number} = ""1001""", export)
+    End Sub
+
+    <Fact>
+    Public Sub BulkInvoice_Preview_ShowsTheInvoicesOfOneTemplateInTheViewer()
+        Dim b = _f.Launch("BULKINVOICE", "&InvoiceNos=1001,1002")
+        Dim view = b.OpenWindow()
+        Assert.True(view.Body.Contains("Report: Invoice Type A.rpc"), view.Body)
+        Assert.Contains("{invoice.invoice_number}=&quot;1001&quot; OR {invoice.invoice_number}=&quot;1002&quot;", view.Body)
+    End Sub
+
+    <Theory>
+    <InlineData("CUSTOMREPORT", "Open Invoices.rpt", "gridReports")>
+    <InlineData("CUSTOMINVOICE", "Studio Invoice.rpc", "gridInvoices")>
+    Public Sub CustomFiles_UploadListDelete(loadApp As String, fileName As String, grid As String)
+        Dim file = Path.Combine(_f.SrcDir, "Reports", "Custom", fileName)
+        Dim b = _f.Launch(loadApp)
+        b.Upload("fuFile", fileName, "custom layout", "cmdAddFile")
+        Assert.Contains("File saved in Custom folder.", b.Body)
+        Assert.True(IO.File.Exists(file))
+        Assert.Contains("value=""" & Path.GetFileNameWithoutExtension(fileName) & """", b.Body)
+        b.PostBack(Regex.Match(b.Body, "__doPostBack\(&#39;(" & grid & "\$ctl\d+\$ctl\d+)&#39;,&#39;&#39;\)"">Delete<").Groups(1).Value)
+        Assert.False(IO.File.Exists(file))
+        Assert.DoesNotContain("value=""" & Path.GetFileNameWithoutExtension(fileName) & """", b.Body)
     End Sub
 End Class

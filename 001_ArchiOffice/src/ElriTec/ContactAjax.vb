@@ -63,9 +63,9 @@ Public Class ContactAjax
             Dim ls_AddressId As String = context.Request.Form("adressid")
             Dim ls_tabname As String = context.Request.Form("tab_name")
             ls_sql = "UPDATE address SET tab_name='" & SqlEncode(ls_tabname) & "' WHERE address_id='" & SqlEncode(ls_AddressId) & "'"
-            gf_ExecuteQuery(DirectCast(HttpContext.Current.Session("cnGlobl"), SqlConnection), ls_sql)
+            gf_ExecuteQuery(DirectCast(HttpContext.Current.Session("cnGlobal"), SqlConnection), ls_sql)
             ls_sql = "Select tab_name FROM address WHERE address_id='" & SqlEncode(ls_AddressId) & "'"
-            context.Response.Write(gf_ExecuteQueryScalar(ls_sql, DirectCast(HttpContext.Current.Session("cnGlobl"), SqlConnection)))
+            context.Response.Write(gf_ExecuteQueryScalar(ls_sql, DirectCast(HttpContext.Current.Session("cnGlobal"), SqlConnection)))
 
         Catch ex As Exception
             context.Response.Write("")
@@ -204,17 +204,17 @@ Public Class ContactAjax
             ls_Clc_Name = context.Request.Form("Clc_Name")
             If bolIsSave = True Then
                 ls_Sql = "UPDATE Contact SET first_name = N'" & SqlEncode(ls_FirstName) & "',middle_initial = N'" & SqlEncode(ls_MiddleName) & "',last_name = N'" & SqlEncode(ls_LastName) & "', clc_contact_name_display = N'" & SqlEncode(ls_Clc_Name) & "',contact_name = N'" & SqlEncode(ls_FirstName) & " " & SqlEncode(ls_MiddleName) & " " & SqlEncode(ls_LastName) & "' WHERE contact_id='" & SqlEncode(ls_ContactId) & "'"
-                gf_ExecuteQuery(DirectCast(HttpContext.Current.Session("cnGlobl"), SqlConnection), ls_Sql)
+                gf_ExecuteQuery(DirectCast(HttpContext.Current.Session("cnGlobal"), SqlConnection), ls_Sql)
 
                 ls_Sql = "UPDATE user_table SET clc_user_name = N'" & SqlEncode(ls_FirstName) & "' + ' ' + N'" & SqlEncode(ls_LastName) & "' WHERE contact_id='" & SqlEncode(ls_ContactId) & "'"
-                gf_ExecuteQuery(DirectCast(HttpContext.Current.Session("cnGlobl"), SqlConnection), ls_Sql)
+                gf_ExecuteQuery(DirectCast(HttpContext.Current.Session("cnGlobal"), SqlConnection), ls_Sql)
             End If
 
             ls_Sql = "select ISNULL(first_name,'') + '|' + ISNULL(middle_initial,'') + '|' + ISNULL(last_name,'') as Name from Contact WHERE contact_id='" & SqlEncode(ls_ContactId) & "'"
             If bolIsSave = False Then
-                context.Response.Write("FillDialog|" & gf_ExecuteQueryScalar(ls_Sql, DirectCast(HttpContext.Current.Session("cnGlobl"), SqlConnection)))
+                context.Response.Write("FillDialog|" & gf_ExecuteQueryScalar(ls_Sql, DirectCast(HttpContext.Current.Session("cnGlobal"), SqlConnection)))
             Else
-                context.Response.Write(gf_ExecuteQueryScalar(ls_Sql, DirectCast(HttpContext.Current.Session("cnGlobl"), SqlConnection)))
+                context.Response.Write(gf_ExecuteQueryScalar(ls_Sql, DirectCast(HttpContext.Current.Session("cnGlobal"), SqlConnection)))
             End If
 
         Catch ex As Exception

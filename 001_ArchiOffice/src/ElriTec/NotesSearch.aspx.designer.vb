@@ -184,7 +184,7 @@ Partial Public Class NotesSearch
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents drscreate_date As Global.ElriTec.DateTimeRangeSelector
+    Protected WithEvents drscreate_date As Global.LorleNia.DateTimeRangeSelector
 
     '''<summary>
     '''lblModifdate control.
@@ -202,7 +202,7 @@ Partial Public Class NotesSearch
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents drsmodify_date As Global.ElriTec.DateTimeRangeSelector
+    Protected WithEvents drsmodify_date As Global.LorleNia.DateTimeRangeSelector
 
     '''<summary>
     '''lblCreatedBy control.

@@ -535,7 +535,7 @@ Partial Public Class ProjectSearch
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents drsstart_date_ft As Global.ElriTec.DateTimeRangeSelector
+    Protected WithEvents drsstart_date_ft As Global.LorleNia.DateTimeRangeSelector
 
     '''<summary>
     '''Label22 control.
@@ -553,7 +553,7 @@ Partial Public Class ProjectSearch
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents drscompletion_date_ft As Global.ElriTec.DateTimeRangeSelector
+    Protected WithEvents drscompletion_date_ft As Global.LorleNia.DateTimeRangeSelector
 
     '''<summary>
     '''Label19 control.

@@ -9,7 +9,7 @@ Imports System.Security.Cryptography
 Imports System.Web.Mail
 Imports System.Web.Services
 Imports System.Web.Services.Protocols
-Imports ElriTec.TimeLockRegLic
+Imports TimeLockRegLic
 Imports System.Web.UI.ScriptManager
 Imports System.Security.Permissions
 

@@ -1,34 +1,66 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="LorleNia.ReportsCustomReports" %>
 <!DOCTYPE html>
 <html>
-<head runat="server"><title>ReportsCustomReports</title></head>
+<head runat="server"><title>ReportsCustomReports</title>
+<script type="text/javascript">
+  // A changed "Added" box marks its row, so Save adds or removes only the rows the user changed.
+  function cfirm(chk) { var row = chk.parentNode.parentNode; var h = row.querySelector('input[type=hidden]'); if (h) { h.value = 'RowChanged'; } return true; }
+</script>
+</head>
 <body>
-<form id="form1" runat="server">
+<form id="form1" runat="server" enctype="multipart/form-data">
   <asp:Panel ID="pnlTB" runat="server" />
   <asp:ImageButton ID="cmdSave" runat="server" />
-  <asp:LinkButton ID="lnkSave" runat="server" />
+  <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
   <asp:Label ID="lblCustomReports" runat="server" />
   <asp:Panel ID="pnlMain" runat="server" />
   <asp:ImageButton ID="btnNew" runat="server" />
   <div id="pnlReportPanel" runat="server"></div>
-  <asp:DataGrid ID="gridReports" runat="server" />
+  <asp:DataGrid ID="gridReports" runat="server" AutoGenerateColumns="false">
+    <Columns>
+      <asp:BoundColumn DataField="report_id" Visible="false" />
+      <asp:BoundColumn DataField="title" Visible="false" />
+      <asp:BoundColumn DataField="description" Visible="false" />
+      <asp:BoundColumn DataField="sql_query" Visible="false" />
+      <asp:BoundColumn DataField="base_table_name" Visible="false" />
+      <asp:BoundColumn DataField="parent_id" Visible="false" />
+      <asp:TemplateColumn HeaderText="Added">
+        <ItemTemplate><asp:CheckBox ID="chkIsAdded" runat="server" Checked='<%# Convert.ToString(Eval("IsAdded")) == "1" %>' /></ItemTemplate>
+      </asp:TemplateColumn>
+      <asp:TemplateColumn HeaderText="Report">
+        <ItemTemplate>
+          <asp:TextBox ID="txtname" runat="server" ReadOnly="true" Text='<%# Eval("name") %>' />
+          <asp:HiddenField ID="hdnRowChanged" runat="server" />
+        </ItemTemplate>
+      </asp:TemplateColumn>
+      <asp:ButtonColumn CommandName="Select" Text="Select" />
+      <asp:ButtonColumn CommandName="Delete" Text="Delete" />
+      <asp:BoundColumn DataField="IsAdded" Visible="false" />
+      <asp:BoundColumn DataField="IsInFolder" Visible="false" />
+    </Columns>
+  </asp:DataGrid>
   <asp:Panel ID="pnlControls" runat="server" />
   <asp:Label ID="lblTitle" runat="server" />
   <asp:TextBox ID="txtTitle" runat="server" />
   <asp:Label ID="lblCustomReports3" runat="server" />
-  <asp:TextBox ID="txtMainSQL" runat="server" />
-  <asp:TextBox ID="txtDescription" runat="server" />
+  <asp:TextBox ID="txtMainSQL" runat="server" TextMode="MultiLine" />
+  <asp:TextBox ID="txtDescription" runat="server" TextMode="MultiLine" />
   <asp:Label ID="lblMainReportSQL" runat="server" />
   <asp:Label ID="lblCategory" runat="server" />
   <asp:DropDownList ID="ddCategory" runat="server" />
   <asp:Label ID="lblBaseTable" runat="server" />
-  <asp:DropDownList ID="ddbase_table_name" runat="server" />
+  <asp:DropDownList ID="ddbase_table_name" runat="server">
+    <asp:ListItem Value="contact" /><asp:ListItem Value="document" /><asp:ListItem Value="drawing" />
+    <asp:ListItem Value="event" /><asp:ListItem Value="invoice" /><asp:ListItem Value="note" />
+    <asp:ListItem Value="project" /><asp:ListItem Value="rfi" /><asp:ListItem Value="submittal" />
+    <asp:ListItem Value="task" /><asp:ListItem Value="time_expense" /><asp:ListItem Value="transaction" />
+  </asp:DropDownList>
   <asp:HiddenField ID="hiddenSearchTable" runat="server" />
   <asp:Label ID="lblCustomReports2" runat="server" />
   <asp:Panel ID="pnlAddFile" runat="server" />
   <asp:FileUpload ID="fuFile" runat="server" />
-  <asp:Button ID="cmdAddFile" runat="server" />
-  <asp:Button ID="cmdCancelFile" runat="server" />
+  <asp:Button ID="cmdAddFile" runat="server" Text="Add File" />
+  <asp:Button ID="cmdCancelFile" runat="server" Text="Cancel" OnClientClick="return false;" />
   <asp:HiddenField ID="hdnBufferState" runat="server" />
 </form>
 </body>

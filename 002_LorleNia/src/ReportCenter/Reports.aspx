@@ -26,7 +26,7 @@
   </asp:DropDownList>
   <asp:Label ID="Label2" runat="server" />
   <asp:Label ID="lblReportName" runat="server" />
-  <asp:TextBox ID="txtDescription" runat="server" TextMode="MultiLine" />
+  <asp:TextBox ID="txtDescription" runat="server" TextMode="MultiLine" onchange="var x = new XMLHttpRequest(); x.open('POST', '../ReportAjax.ashx?operation=SAVEREPORTDESCRIPTION'); x.setRequestHeader('Content-Type', 'application/x-www-form-urlencoded'); x.send('txtDescription=' + encodeURIComponent(this.value)); document.getElementById('hiddenDescriptionOldValue').value = this.value;" />
   <asp:Image ID="imgPreview" runat="server" />
   <div id="divDisplayDetails" runat="server"></div>
   <asp:Label ID="lblDisplayDetails" runat="server" />
@@ -73,7 +73,11 @@
   <asp:CheckBox ID="chkShowHide" runat="server" />
   <asp:Label ID="lblShowHide" runat="server" />
   <asp:Label ID="lblProjectStatus" runat="server" Text="Project Status" />
-  <asp:DropDownList ID="ddProjectStatus" runat="server" />
+  <asp:DropDownList ID="ddProjectStatus" runat="server">
+    <asp:ListItem Text="All" />
+    <asp:ListItem Text="Active" />
+    <asp:ListItem Text="InActive" />
+  </asp:DropDownList>
   <asp:Label ID="lblDateRange" runat="server" Text="Date Range" />
   <uc:DateTimeRangeSelector ID="drsstart_date_ft" runat="server" />
   <asp:CheckBox ID="chkUseCurrentFoundSet" runat="server" />
@@ -88,12 +92,13 @@
   <asp:Button ID="btnSaveReport" runat="server" Text="Save Report" OnClientClick="document.getElementById('pnlSaveCustomReport').style.display='block'; return false;" />
   <asp:Button ID="btnRunReport" runat="server" Text="Run Report" />
   <asp:HiddenField ID="hiddenDescriptionOldValue" runat="server" />
-  <asp:Panel ID="pnlSaveCustomReport" runat="server" />
-  <asp:Label ID="lblCustomName" runat="server" Text="Name" />
-  <asp:TextBox ID="txtCustomName" runat="server" />
-  <asp:CheckBox ID="chkSharedReport" runat="server" />
-  <asp:Button ID="btnSaveCustomReport" runat="server" Text="Save" UseSubmitBehavior="false" OnClientClick="document.getElementById('hdnCustomReportName').value = document.getElementById('txtCustomName').value; document.getElementById('hdnFlagPublic').value = document.getElementById('chkSharedReport').checked ? '1' : '0';" />
-  <asp:Button ID="btnCancelCustomReport" runat="server" Text="Cancel" OnClientClick="document.getElementById('pnlSaveCustomReport').style.display='none'; return false;" />
+  <asp:Panel ID="pnlSaveCustomReport" runat="server" style="display:none">
+    <asp:Label ID="lblCustomName" runat="server" Text="Name" />
+    <asp:TextBox ID="txtCustomName" runat="server" />
+    <asp:CheckBox ID="chkSharedReport" runat="server" />
+    <asp:Button ID="btnSaveCustomReport" runat="server" Text="Save" UseSubmitBehavior="false" OnClientClick="document.getElementById('hdnCustomReportName').value = document.getElementById('txtCustomName').value; document.getElementById('hdnFlagPublic').value = document.getElementById('chkSharedReport').checked ? '1' : '0';" />
+    <asp:Button ID="btnCancelCustomReport" runat="server" Text="Cancel" OnClientClick="document.getElementById('pnlSaveCustomReport').style.display='none'; return false;" />
+  </asp:Panel>
   <asp:HiddenField ID="hdnCustomReportName" runat="server" />
   <asp:HiddenField ID="hdnFlagPublic" runat="server" />
   <asp:HiddenField ID="VScrollPos" runat="server" />

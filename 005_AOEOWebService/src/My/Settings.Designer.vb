@@ -19,7 +19,7 @@ Namespace My
 
         <Global.System.Configuration.ApplicationScopedSettingAttribute(),
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),
-         Global.System.Configuration.DefaultSettingValueAttribute("")>
+         Global.System.Configuration.DefaultSettingValueAttribute("Uploads")>
         Public ReadOnly Property UploadPath() As String
             Get
                 Return CType(Me("UploadPath"), String)

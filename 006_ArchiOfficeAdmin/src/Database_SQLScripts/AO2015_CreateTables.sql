@@ -636,7 +636,6 @@ CREATE TABLE [dbo].[invoice] (
     [clc_balance_due] float NULL,
     [tax_amount1] float NULL,
     [tax_amount2] float NULL,
-    [project_phase_id] uniqueidentifier NULL,
     [alt_invoice_number] nvarchar(255) NULL,
     [invoice_date] datetime NULL,
     [remit_date] datetime NULL,
@@ -907,6 +906,7 @@ CREATE TABLE [dbo].[ol_client] (
     [report_footer_Path] varchar(500) NULL,
     [invoice_header_Path] varchar(500) NULL,
     [invoice_footer_Path] varchar(500) NULL,
+    [license] nvarchar(255) NULL,
     CONSTRAINT [PK_ol_client] PRIMARY KEY ([id])
 )
 GO
@@ -2004,8 +2004,6 @@ CREATE TABLE [dbo].[submittal] (
     [responsible_user_id] uniqueidentifier NULL,
     [submitted_by] nvarchar(255) NULL,
     [received_date] datetime NULL,
-    [note_id] uniqueidentifier NULL,
-    [project_id] uniqueidentifier NULL,
     CONSTRAINT [PK_submittal] PRIMARY KEY ([submittal_id])
 )
 GO

@@ -1,9 +1,11 @@
 -- Master rows the program reads to run, for a database made from AO2015_CreateTables.sql (the rows
--- the Access master file would add; that file is read through OleDb, which Mono lacks).
--- security_privilege_category names are the SecModules members as Security.gf_GetOneSecurity and
+-- the Access master file would add; that file is read through OleDb, which Mono lacks). Load with
+-- bash stubs/sqlserver/sqlserver.sh --data DIR --load DBNAME AO2015_MasterRows.sql. Each block says
+-- where the code reads its rows; ids the code names are used as they are, the others are fixed
+-- literals. security_privilege_category names are the SecModules members as Security.gf_GetOneSecurity and
 -- gf_getSecurity map them; security_privilege codes are the members of the *Privilege enums and the
 -- codes the pages pass to gf_GetOneSecurity (the 2015 slip codes as the conversion tool renames and
--- adds them). Names not known from the code are the code written out. Ids are fixed literals.
+-- adds them). Names not known from the code are the code written out.
 
 INSERT INTO [dbo].[security_privilege_category] ([security_privilege_category_id], [name]) VALUES ('00000001-0000-0000-0000-000000000000', N'System')
 INSERT INTO [dbo].[security_privilege_category] ([security_privilege_category_id], [name]) VALUES ('00000002-0000-0000-0000-000000000000', N'Contacts')
@@ -218,9 +220,13 @@ GO
 -- value_lists_values: the map site InsertUser gives each new user (vl_id 22, name 'Google Maps').
 INSERT INTO [dbo].[value_lists_values] ([vl_values_id], [vl_id], [ol_client_id], [name], [sort_order]) VALUES ('00000001-0000-0000-0000-000000000022', 22, 1, N'Google Maps', 1)
 GO
+-- preferences_locale: the client's locale, which AOCulture reads at every login (a missing row leaves
+-- the culture name empty); en_US and MM/DD/YYYY are the stored forms the code reads.
+INSERT INTO [dbo].[preferences_locale] ([preferences_locale_id], [currency_locale], [date_format], [ol_client_id]) VALUES ('00000001-0000-0000-0000-000000000000', N'en_US', N'MM/DD/YYYY', 1)
+GO
 -- preferences and invoice_defaults: the client's one row of each, which the setup's settings page
 -- (frmOtherSettings) only updates (document paths, legacy invoices path).
-INSERT INTO [dbo].[preferences] ([pref_id], [ol_client_id]) VALUES ('00000001-0000-0000-0000-000000000000', 1)
+INSERT INTO [dbo].[preferences] ([pref_id], [ol_client_id], [preferences_locale_id]) VALUES ('00000001-0000-0000-0000-000000000000', 1, '00000001-0000-0000-0000-000000000000')
 INSERT INTO [dbo].[invoice_defaults] ([invoice_defaults_id], [ol_client_id]) VALUES ('00000001-0000-0000-0000-000000000000', 1)
 GO
 -- pref_project_types: the fixed ids and display names ProjectAddNewProject gives billable, RFP and
@@ -228,4 +234,14 @@ GO
 INSERT INTO [dbo].[pref_project_types] ([pref_project_types_id], [description], [ol_client_id]) VALUES ('00000001-0000-0000-0000-000000000000', N'Billable', 1)
 INSERT INTO [dbo].[pref_project_types] ([pref_project_types_id], [description], [ol_client_id]) VALUES ('00000002-0000-0000-0000-000000000000', N'RFP', 1)
 INSERT INTO [dbo].[pref_project_types] ([pref_project_types_id], [description], [ol_client_id]) VALUES ('00000003-0000-0000-0000-000000000000', N'Internal', 1)
+GO
+-- pref_communication_types: the e-mail type, the fixed id the billing and user pages look e-mail
+-- addresses up by (system_type_id 4 is e-mail in the contact export).
+INSERT INTO [dbo].[pref_communication_types] ([communication_type_id], [description], [system_type_id], [addflag], [sort_order], [ol_client_ID]) VALUES ('00000002-0000-0000-0000-000000000000', N'Email', 4, 1, 1, 1)
+GO
+-- security_group: the Administrator group, the fixed id pref_User_functions counts administrators
+-- by, allowed every privilege.
+INSERT INTO [dbo].[security_group] ([security_group_id], [ol_client_id], [name], [sort_order], [shuffle], [is_default]) VALUES ('00000001-0000-0000-0000-000000000000', 1, N'Administrator', 0, 0, 0)
+INSERT INTO [dbo].[security_group_privilege] ([security_group_privilege_id], [security_group_id], [security_privilege_id], [is_allowed], [ol_client_id])
+    SELECT NEWID(), '00000001-0000-0000-0000-000000000000', [security_privilege_id], 1, 1 FROM [dbo].[security_privilege]
 GO

@@ -1,0 +1,1 @@
+<%@ Application Language="C#" Inherits="ArchiOffice.Global_asax" %>

@@ -1,0 +1,181 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="ArchiOffice.Dashboard" %>
+<%@ Register TagPrefix="uc" TagName="DateTimeRangeSelector" Src="~/DateTimeRangeSelector.ascx" %>
+<!DOCTYPE html>
+<html>
+<head runat="server"><title>Dashboard</title>
+<style>.hide { display: none; }</style>
+</head>
+<body>
+<form id="form1" runat="server">
+  <div id="info" runat="server"></div>
+  <asp:Label ID="lblMainMessage" runat="server" />
+  <asp:Panel ID="pnlBottom" runat="server" />
+  <span id="Label5" runat="server"></span>
+  <asp:CheckBox ID="chkTE" runat="server" />
+  <asp:CheckBox ID="chkAandM" runat="server" />
+  <asp:CheckBox ID="chkToDo" runat="server" />
+  <asp:CheckBox ID="chkNews" runat="server" />
+  <asp:CheckBox ID="chkContacts" runat="server" />
+  <asp:CheckBox ID="chkProjects" runat="server" />
+  <asp:CheckBox ID="chkProjectsPerformance" runat="server" />
+  <asp:CheckBox ID="chkConnectedUsers" runat="server" />
+  <asp:CheckBox ID="chkInvoicing" runat="server" />
+  <asp:CheckBox ID="chkProfitability" runat="server" />
+  <asp:CheckBox ID="chkAR" runat="server" />
+  <asp:CheckBox ID="chkRealization" runat="server" />
+  <asp:CheckBox ID="chkTEChart" runat="server" />
+  <asp:CheckBox ID="chkHours" runat="server" />
+  <asp:CheckBox ID="chkPayments" runat="server" />
+  <asp:DataList ID="DL_NewsAndUpdates" runat="server"><ItemTemplate><%# Eval("NewsText") %></ItemTemplate></asp:DataList>
+  <span id="Label7" runat="server"></span>
+  <asp:LinkButton ID="LinkButton1" runat="server" Text="LinkButton1" />
+  <asp:LinkButton ID="LinkButton3" runat="server" Text="LinkButton3" />
+  <asp:LinkButton ID="LinkButton2" runat="server" Text="LinkButton2" />
+  <asp:GridView ID="grid_Contacts" runat="server" AutoGenerateColumns="false" AllowSorting="true" CssClass="grid">
+    <Columns>
+      <asp:BoundField DataField="contact_id" HeaderText="ID" SortExpression="contact_id"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundField>
+      <asp:BoundField DataField="contact_name" HeaderText="Contact" SortExpression="contact_name" />
+      <asp:BoundField DataField="company_name" HeaderText="Company" SortExpression="company_name" />
+    </Columns>
+  </asp:GridView>
+  <div id="divInfoContacts" runat="server"></div>
+  <asp:TextBox ID="txt_AandM" runat="server" AutoPostBack="true" />
+  <span id="Label2" runat="server"></span>
+  <asp:LinkButton ID="lnk_NewAppointment" runat="server" Text="lnk_NewAppointment" />
+  <asp:LinkButton ID="lnk_ListAppointment" runat="server" Text="lnk_ListAppointment" />
+  <asp:LinkButton ID="lnk_FindAppointment" runat="server" Text="lnk_FindAppointment" />
+  <asp:GridView ID="grid_Appointments_Dashboard" runat="server" AutoGenerateColumns="false" AllowSorting="true" CssClass="grid">
+    <Columns>
+      <asp:BoundField DataField="event_id" HeaderText="ID" SortExpression="event_id"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundField>
+      <asp:BoundField DataField="start_datetime" HeaderText="Start" SortExpression="start_datetime" />
+      <asp:BoundField DataField="project_number" HeaderText="Project #" SortExpression="project_number" />
+      <asp:BoundField DataField="project_name" HeaderText="Project Name" SortExpression="project_name" />
+      <asp:BoundField DataField="name" HeaderText="Event" SortExpression="name" />
+    </Columns>
+  </asp:GridView>
+  <div id="divInfoAppointments" runat="server"></div>
+  <asp:Label ID="lblTotalEvents" runat="server" />
+  <asp:Label ID="lblTotalEventsDisplay" runat="server" />
+  <span id="Label3" runat="server"></span>
+  <iframe id="frameInv" runat="server"></iframe>
+  <span id="Label6" runat="server"></span>
+  <iframe id="frameAR" runat="server"></iframe>
+  <span id="Label11" runat="server"></span>
+  <iframe id="frameHR" runat="server"></iframe>
+  <span id="Label12" runat="server"></span>
+  <iframe id="frameTE" runat="server"></iframe>
+  <asp:TextBox ID="txt_TEDate" runat="server" AutoPostBack="true" />
+  <span id="lblcurrentform" runat="server"></span>
+  <asp:LinkButton ID="lnk_NewTE" runat="server" Text="lnk_NewTE" />
+  <asp:LinkButton ID="lnk_ListTE" runat="server" Text="lnk_ListTE" />
+  <asp:LinkButton ID="lnk_FindTE" runat="server" Text="lnk_FindTE" />
+  <asp:GridView ID="grid_TimeAndExpense_Dashboard" runat="server" AutoGenerateColumns="false" AllowSorting="true" CssClass="grid">
+    <Columns>
+      <asp:BoundField DataField="time_expense_id" HeaderText="ID" SortExpression="time_expense_id"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundField>
+      <asp:BoundField DataField="project_number" HeaderText="Project #" SortExpression="project_number" />
+      <asp:BoundField DataField="project_name" HeaderText="Project Name" SortExpression="project_name" />
+      <asp:BoundField DataField="hours" HeaderText="Hours" SortExpression="hours" />
+      <asp:BoundField DataField="total_with_tax" HeaderText="Expense" SortExpression="total_with_tax" />
+    </Columns>
+  </asp:GridView>
+  <div id="divInfoTE" runat="server"></div>
+  <asp:Label ID="lblTotalsTE" runat="server" />
+  <asp:Label ID="lblTotalHrs" runat="server" />
+  <asp:Label ID="lblTotalExp" runat="server" />
+  <span id="Label8" runat="server"></span>
+  <asp:LinkButton ID="LinkButton4" runat="server" Text="LinkButton4" />
+  <asp:LinkButton ID="LinkButton6" runat="server" Text="LinkButton6" />
+  <asp:LinkButton ID="LinkButton5" runat="server" Text="LinkButton5" />
+  <asp:GridView ID="grid_Projects" runat="server" AutoGenerateColumns="false" AllowSorting="true" CssClass="grid">
+    <Columns>
+      <asp:BoundField DataField="project_id" HeaderText="ID" SortExpression="project_id"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundField>
+      <asp:BoundField DataField="project_number" HeaderText="Project #" SortExpression="project_number" />
+      <asp:BoundField DataField="project_name" HeaderText="Project Name" SortExpression="project_name" />
+      <asp:BoundField DataField="description" HeaderText="Type" SortExpression="description" />
+    </Columns>
+  </asp:GridView>
+  <div id="divInfoProjects" runat="server"></div>
+  <asp:TextBox ID="txt_TodoDate" runat="server" AutoPostBack="true" />
+  <span id="Label1" runat="server"></span>
+  <asp:LinkButton ID="lnk_NewToDo" runat="server" Text="lnk_NewToDo" />
+  <asp:LinkButton ID="lnk_ListToDo" runat="server" Text="lnk_ListToDo" />
+  <asp:LinkButton ID="lnk_FindToDo" runat="server" Text="lnk_FindToDo" />
+  <asp:GridView ID="grid_ToDo_Dashboard" runat="server" AutoGenerateColumns="false" AllowSorting="true" CssClass="grid">
+    <Columns>
+      <asp:BoundField DataField="event_id" HeaderText="ID" SortExpression="event_id"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundField>
+      <asp:BoundField DataField="project_number" HeaderText="Project #" SortExpression="project_number" />
+      <asp:BoundField DataField="project_name" HeaderText="Project Name" SortExpression="project_name" />
+      <asp:BoundField DataField="name" HeaderText="To Do" SortExpression="name" />
+      <asp:BoundField DataField="project_id" HeaderText="Project ID" SortExpression="project_id"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundField>
+      <asp:TemplateField HeaderText="Done"><ItemTemplate><asp:CheckBox ID="chk_Status" runat="server" /></ItemTemplate></asp:TemplateField>
+    </Columns>
+  </asp:GridView>
+  <div id="divInfoToDo" runat="server"></div>
+  <asp:Label ID="lblTotalsToDo" runat="server" />
+  <asp:Label ID="lblTotalsToDoDisplay" runat="server" />
+  <span id="Label4" runat="server"></span>
+  <iframe id="frameProfitability" runat="server"></iframe>
+  <span id="Label9" runat="server"></span>
+  <iframe id="frameRealization" runat="server"></iframe>
+  <span id="Label10" runat="server"></span>
+  <asp:GridView ID="grid_project_performance" runat="server" AutoGenerateColumns="false" AllowSorting="true" CssClass="grid">
+    <Columns>
+      <asp:BoundField DataField="project_id" HeaderText="ID" SortExpression="project_id"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundField>
+      <asp:BoundField DataField="project_name" HeaderText="Project" SortExpression="project_name" />
+      <asp:BoundField DataField="iNetAmountCash" HeaderText="Received" SortExpression="iNetAmountCash" />
+      <asp:BoundField DataField="iTotalCost" HeaderText="Cost" SortExpression="iTotalCost" />
+      <asp:BoundField DataField="iProfitCash" HeaderText="Profit" SortExpression="iProfitCash" />
+      <asp:BoundField DataField="iPctProfitCash" HeaderText="Profit %" SortExpression="iPctProfitCash" />
+    </Columns>
+  </asp:GridView>
+  <div id="div5" runat="server"></div>
+  <asp:GridView ID="grdConnectedUsers" runat="server" AutoGenerateColumns="false" AllowSorting="true" CssClass="grid">
+    <Columns>
+      <asp:BoundField DataField="clc_user_name" HeaderText="User" SortExpression="clc_user_name" />
+      <asp:BoundField DataField="misc1" HeaderText="Computer" SortExpression="misc1" />
+      <asp:BoundField DataField="misc2" HeaderText="Address" SortExpression="misc2" />
+      <asp:BoundField DataField="logintime" HeaderText="Login Time" SortExpression="logintime" />
+    </Columns>
+  </asp:GridView>
+  <span id="Label15" runat="server"></span>
+  <iframe id="frmPayments" runat="server"></iframe>
+  <asp:Label ID="lblDateRange" runat="server" />
+  <uc:DateTimeRangeSelector ID="ChartsDateRange" runat="server" />
+  <asp:CheckBox ID="chkExcludeCM" runat="server" />
+  <asp:Label ID="lblPrincipal" runat="server" />
+  <asp:TextBox ID="txtPrincipal" runat="server" />
+  <asp:CheckBoxList ID="chkPrincipal" runat="server" />
+  <asp:CheckBoxList ID="chkPrincipalPP" runat="server" />
+  <asp:CheckBoxList ID="chkDepartment" runat="server" />
+  <asp:Label ID="lblDepartment" runat="server" />
+  <asp:TextBox ID="txtDepartment" runat="server" />
+  <asp:CheckBox ID="chkActiveProjects" runat="server" />
+  <asp:CheckBoxList ID="chkLeader" runat="server" />
+  <asp:Label ID="lblLeader" runat="server" />
+  <asp:TextBox ID="txtLeader" runat="server" />
+  <asp:Label ID="Label13" runat="server" />
+  <asp:RadioButtonList ID="rdlCharge" runat="server" />
+  <asp:Label ID="Label14" runat="server" />
+  <asp:RadioButtonList ID="rdlReimbursable" runat="server" />
+  <asp:Button ID="btnSaveFilters" runat="server" Text="Save" />
+  <asp:HiddenField ID="hdnDashboardState" runat="server" />
+  <asp:HiddenField ID="hdnFilters_Invoicing" runat="server" />
+  <asp:HiddenField ID="hdnFilters_Profitability" runat="server" />
+  <asp:HiddenField ID="hdnFilters_AR" runat="server" />
+  <asp:HiddenField ID="hdnFilters_TE" runat="server" />
+  <asp:HiddenField ID="hdnFilters_Hrs" runat="server" />
+  <asp:HiddenField ID="hdnFilters_Realization" runat="server" />
+  <asp:HiddenField ID="hdnFilters_Payments" runat="server" />
+  <asp:HiddenField ID="hdn_charId" runat="server" />
+  <asp:HiddenField ID="hndGrdSortExp" runat="server" />
+  <asp:HiddenField ID="hdnFilters_ProjPerformance" runat="server" />
+  <asp:HiddenField ID="hdnWaitTime" runat="server" />
+  <asp:Panel ID="crInfocontainer" runat="server" />
+  <asp:HiddenField ID="CrDecimalSeperator" runat="server" />
+  <asp:HiddenField ID="CrGroupSeperator" runat="server" />
+  <asp:HiddenField ID="crTestValue" runat="server" />
+  <asp:HiddenField ID="CrSymbol" runat="server" />
+  <asp:HiddenField ID="AODateFormat" runat="server" />
+</form>
+</body>
+</html>

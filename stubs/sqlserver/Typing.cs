@@ -1,0 +1,239 @@
+// Stand-in for Microsoft SQL Server for this project's tests and start.
+// Typing.cs: what SQL Server knows from the schema and SQLite does not: the declared types of the
+// columns a statement names. Used to type computed result columns (SUM(money) -> money, COUNT -> int,
+// CONVERT/CAST -> the target type) and to compare '' with a numeric column as 0.
+using Microsoft.Data.Sqlite;
+
+namespace SqlServerStandIn;
+
+public partial class Engine
+{
+    long schemaSeen = -1;
+    readonly Dictionary<string, Dictionary<string, string>> declCache = new(StringComparer.OrdinalIgnoreCase);
+
+    /// <summary>The declared type of table.col (full text, e.g. "decimal(18, 2)"), or null.</summary>
+    string DeclOf(string table, string col)
+    {
+        if (table == null || col == null) return null;
+        var ver = Convert.ToInt64(Scalar("PRAGMA schema_version"));
+        if (ver != schemaSeen) { declCache.Clear(); schemaSeen = ver; }
+        if (!declCache.TryGetValue(table, out var cols))
+        {
+            cols = new(StringComparer.OrdinalIgnoreCase);
+            using var cmd = Lite.CreateCommand();
+            cmd.CommandText = "SELECT name, type FROM pragma_table_info(@t)"; cmd.Parameters.AddWithValue("@t", table);
+            using (var r = cmd.ExecuteReader()) while (r.Read()) cols[r.GetString(0)] = r.IsDBNull(1) ? "" : r.GetString(1);
+            declCache[table] = cols;
+        }
+        return cols.TryGetValue(col, out var d) && d.Length > 0 ? d : null;
+    }
+
+    /// <summary>The tables a statement names (after FROM, JOIN, UPDATE, INTO and commas in a FROM list) and their aliases.</summary>
+    class Scope { public Dictionary<string, string> Alias = new(StringComparer.OrdinalIgnoreCase); public List<string> Tables = new(); }
+
+    static readonly HashSet<string> JoinWords = new(StringComparer.OrdinalIgnoreCase) { "INNER", "LEFT", "RIGHT", "OUTER", "CROSS", "FULL" };
+
+    static Scope ScopeOf(List<Tok> t)
+    {
+        var sc = new Scope();
+        var inFrom = new Stack<bool>(); bool from = false, expect = false;
+        for (int i = 0; i < t.Count; i++)
+        {
+            var x = t[i];
+            if (x.IsOp("(")) { inFrom.Push(from); from = false; expect = false; continue; }
+            if (x.IsOp(")")) { from = inFrom.Count > 0 && inFrom.Pop(); expect = false; continue; }
+            if (x.Is("FROM") || x.Is("JOIN") || x.Is("UPDATE") || x.Is("INTO")) { from = true; expect = true; continue; }
+            if (x.IsOp(",") && from) { expect = true; continue; }
+            if (x.Kind == K.Word && Tr.IsKeyword(x) && !JoinWords.Contains(x.Text)) { if (!x.Is("AS")) from = expect = false; continue; }
+            if (!expect || !x.IsName || JoinWords.Contains(x.Text)) continue;
+            string name = x.Text;
+            while (i + 2 < t.Count && t[i + 1].IsOp(".") && t[i + 2].IsName) { i += 2; name = t[i].Text; }
+            expect = false;
+            sc.Tables.Add(name);
+            int j = i + 1;
+            if (j < t.Count && t[j].Is("AS")) j++;
+            if (j < t.Count && t[j].IsName && !Tr.IsKeyword(t[j]) && !JoinWords.Contains(t[j].Text)) { sc.Alias[t[j].Text] = name; i = j; }
+        }
+        return sc;
+    }
+
+    ColType Resolve(Scope sc, string qual, string col)
+    {
+        if (qual != null) return ColType.FromDeclared(DeclOf(sc.Alias.TryGetValue(qual, out var tn) ? tn : qual, col));
+        foreach (var tb in sc.Tables) { var d = DeclOf(tb, col); if (d != null) return ColType.FromDeclared(d); }
+        return null;
+    }
+
+    static bool IsNumeric(ColType c) => c != null && c.T is TT.Int1 or TT.Int2 or TT.Int4 or TT.Int8 or TT.Bit or TT.Float4 or TT.Float8 or TT.Money or TT.SmallMoney or TT.Decimal;
+
+    /// <summary>The T-SQL type of a select-list expression where SQL Server takes it from the schema, or null.</summary>
+    ColType ExprType(List<Tok> e, Scope sc)
+    {
+        while (e.Count > 2 && e[0].IsOp("(") && Tr.Close(e, 0) == e.Count - 1) e = e.GetRange(1, e.Count - 2);
+        if (e.Count == 1 && e[0].IsName && !Tr.IsKeyword(e[0])) return Resolve(sc, null, e[0].Text);
+        if (e.Count == 3 && e[0].IsName && e[1].IsOp(".") && e[2].IsName) return Resolve(sc, e[0].Text, e[2].Text);
+        // numeric literals: int, or decimal with the literal's digits
+        if (e.Count == 2 && e[0].IsOp("-") && e[1].Kind == K.Num) e = e.GetRange(1, 1);
+        if (e.Count == 1 && e[0].Kind == K.Num)
+        {
+            var n = e[0].Text;
+            if (n.IndexOfAny(new[] { 'e', 'E' }) >= 0) return ColType.Of(TT.Float8);
+            int dot = n.IndexOf('.');
+            if (dot < 0) return long.TryParse(n, out var l) && l <= int.MaxValue ? ColType.Of(TT.Int4) : new ColType { T = TT.Decimal, Name = "decimal", Prec = (byte)Math.Min(38, n.Length), Scale = 0 };
+            return new ColType { T = TT.Decimal, Name = "decimal", Prec = (byte)Math.Min(38, Math.Max(1, n.Length - 1)), Scale = (byte)(n.Length - dot - 1) };
+        }
+        if (e.Count >= 3 && e[0].Is("CASE") && e[^1].Is("END")) return CaseType(e, sc);
+        if (e.Count < 3 || e[0].Kind != K.Word || !e[1].IsOp("(")) return null;
+        int close = Tr.Close(e, 1);
+        if (close != e.Count - 1 && !(e[close + 1].Is("OVER") && e.Count > close + 2 && Tr.Close(e, close + 2) == e.Count - 1)) return null;
+        var args = Tr.SplitTop(e.GetRange(2, close - 2), ",");
+        var a0 = args[0].Where(x => !x.Is("DISTINCT") && !x.Is("ALL")).ToList();
+        switch (e[0].Text.ToLowerInvariant())
+        {
+            case "count": return ColType.Of(TT.Int4);
+            case "count_big": return ColType.Of(TT.Int8);
+            case "sum": case "avg":
+                {
+                    var a = a0.Count > 0 ? ExprType(a0, sc) : null;
+                    if (a == null) return null;
+                    switch (a.T)
+                    {
+                        case TT.Int1: case TT.Int2: case TT.Int4: return ColType.Of(TT.Int4);
+                        case TT.Int8: return ColType.Of(TT.Int8);
+                        case TT.Money: case TT.SmallMoney: return ColType.Of(TT.Money);
+                        case TT.Float4: case TT.Float8: return ColType.Of(TT.Float8);
+                        case TT.Decimal: return new ColType { T = TT.Decimal, Name = "decimal", Prec = 38, Scale = e[0].Is("avg") ? Math.Max(a.Scale, (byte)6) : a.Scale };
+                    }
+                    return null;
+                }
+            case "min": case "max": case "tsql_round": case "abs": case "tsql_floor": case "tsql_ceiling":
+                return a0.Count > 0 ? ExprType(a0, sc) : null;
+            case "ifnull": case "coalesce":
+                foreach (var a in args) { var ct = ExprType(a, sc); if (ct != null) return ct; }
+                return null;
+            case "tsql_convert": case "tsql_try_convert":
+                return args[0].Count == 1 && args[0][0].Kind == K.Str ? ColType.FromDeclared(args[0][0].Text) : null;
+            case "tsql_getdate": case "tsql_getutcdate": case "tsql_dateadd": return ColType.Of(TT.DateTime);
+            case "tsql_datediff": case "tsql_datepart": case "tsql_year": case "tsql_month": case "tsql_day": case "tsql_len": case "tsql_charindex": return ColType.Of(TT.Int4);
+            case "tsql_newid": return ColType.Of(TT.Guid);
+            case "tsql_add":
+                // '+' with a text operand joins text
+                if (args.Any(a => a.Count == 1 && a[0].Kind == K.Str || ExprType(a, sc) is ColType at && at.IsText)) return new ColType { T = TT.NVarChar, MaxLen = 4000, Name = "nvarchar" };
+                return null;
+            case "tsql_concat": case "tsql_left": case "tsql_right": case "tsql_substring": case "tsql_replace": case "tsql_stuff": case "tsql_reverse":
+            case "lower": case "upper": case "ltrim": case "rtrim": case "tsql_str": case "tsql_space": case "tsql_replicate": case "tsql_datename":
+                return new ColType { T = TT.NVarChar, MaxLen = 4000, Name = "nvarchar" };
+        }
+        return null;
+    }
+
+    // SQL Server's data type precedence, highest first (the types a CASE can mix)
+    static readonly TT[] Precedence = { TT.DateTime2, TT.DateTime, TT.SmallDateTime, TT.Date, TT.Float8, TT.Float4, TT.Decimal, TT.Money, TT.SmallMoney,
+        TT.Int8, TT.Int4, TT.Int2, TT.Int1, TT.Bit, TT.NText, TT.Text, TT.Image, TT.Guid, TT.NVarChar, TT.VarChar, TT.VarBinary };
+
+    /// <summary>A CASE has the highest-precedence type of its results (a NULL result counts for none).</summary>
+    ColType CaseType(List<Tok> e, Scope sc)
+    {
+        var results = new List<List<Tok>>(); List<Tok> cur = null; int d = 0, cd = 0;
+        for (int i = 1; i < e.Count - 1; i++)
+        {
+            var x = e[i];
+            if (x.IsOp("(")) d++; else if (x.IsOp(")")) d--;
+            else if (d == 0 && x.Is("CASE")) cd++;
+            else if (d == 0 && x.Is("END") && cd > 0) cd--;
+            else if (d == 0 && cd == 0 && (x.Is("WHEN") || x.Is("ELSE") || x.Is("THEN")))
+            {
+                cur = null;
+                if (!x.Is("WHEN")) results.Add(cur = new List<Tok>());
+                continue;
+            }
+            cur?.Add(x);
+        }
+        ColType best = null; int bestRank = int.MaxValue;
+        foreach (var r in results)
+        {
+            if (r.Count == 1 && r[0].Is("NULL")) continue;
+            var ct = ExprType(r, sc);
+            if (ct == null) return null;
+            int rank = Array.IndexOf(Precedence, ct.T); if (rank < 0) return null;
+            if (rank < bestRank) { best = ct; bestRank = rank; }
+            else if (rank == bestRank && ct.T == TT.Decimal && best.T == TT.Decimal) best = new ColType { T = TT.Decimal, Name = "decimal", Prec = 38, Scale = Math.Max(ct.Scale, best.Scale) };
+            else if (rank == bestRank && ct.T == TT.NVarChar && ct.MaxLen > best.MaxLen) best = ct;
+        }
+        return best;
+    }
+
+    /// <summary>Types of the items of the outermost select list (null where unknown), or null when it holds a *.</summary>
+    List<ColType> ItemTypes(List<Tok> t)
+    {
+        int d = 0, sel = -1;
+        for (int i = 0; i < t.Count; i++)
+        {
+            if (t[i].IsOp("(")) d++; else if (t[i].IsOp(")")) d--;
+            else if (d == 0 && t[i].Is("SELECT")) { sel = i; break; }
+        }
+        if (sel < 0) return null;
+        int s = sel + 1;
+        if (s < t.Count && (t[s].Is("DISTINCT") || t[s].Is("ALL"))) s++;
+        int k = s; d = 0;
+        for (; k < t.Count; k++)
+        {
+            var x = t[k];
+            if (x.IsOp("(")) d++; else if (x.IsOp(")")) { if (d == 0) break; d--; }
+            else if (d == 0 && (x.Is("FROM") || x.Is("INTO") || x.Is("WHERE") || x.Is("UNION") || x.Is("ORDER") || x.Is("GROUP") || x.Is("HAVING") || x.Is("LIMIT") || x.Is("EXCEPT") || x.Is("INTERSECT"))) break;
+        }
+        var items = Tr.SplitTop(t.GetRange(s, k - s), ",");
+        if (items.Any(it => it.Count > 0 && it[^1].IsOp("*"))) return null;
+        var sc = ScopeOf(t);
+        var res = new List<ColType>();
+        foreach (var it0 in items)
+        {
+            var it = it0;
+            if (it.Count >= 3 && it[^2].Is("AS")) it = it.GetRange(0, it.Count - 2);
+            else if (it.Count >= 2 && it[^1].IsName && !Tr.IsKeyword(it[^1]) && !it[^2].IsOp(".")) it = it.GetRange(0, it.Count - 1);
+            ColType ct = null;
+            try { ct = it.Count > 0 ? ExprType(it, sc) : null; } catch (TSqlException) { }
+            res.Add(ct);
+        }
+        return res;
+    }
+
+    static readonly HashSet<string> CmpOps = new() { "=", "<>", "!=", "<", ">", "<=", ">=" };
+
+    /// <summary>SQL Server converts the text it compares with a column to the column's type: '' (or blanks)
+    /// with a numeric column is 0 ("col = ''" matches 0), and a text variable with a date column is a date.</summary>
+    List<Tok> FixBlankVsNumber(List<Tok> t)
+    {
+        Scope sc = null;
+        for (int i = 0; i < t.Count; i++)
+        {
+            // a literal '' or blank, or a variable holding text: blank (-> 0 for numbers) or a date (-> the stored date form)
+            string text = t[i].Kind == K.Str ? t[i].Text : t[i].Kind == K.Var && vars.TryGetValue(t[i].Text, out var v) && v.V is string vs ? vs : null;
+            if (text == null || t[i].Kind == K.Str && text.Trim().Length > 0) continue;
+            string qual = null, col = null;
+            // col op ''
+            if (i >= 2 && t[i - 1].Kind == K.Op && CmpOps.Contains(t[i - 1].Text) && t[i - 2].IsName && !Tr.IsKeyword(t[i - 2]))
+            {
+                col = t[i - 2].Text;
+                if (i >= 4 && t[i - 3].IsOp(".") && t[i - 4].IsName) qual = t[i - 4].Text;
+            }
+            else
+            {
+                // '' op col
+                int j = i + 1;
+                if (j < t.Count && t[j].Is("COLLATE")) j += 2;
+                if (j + 1 < t.Count && t[j].Kind == K.Op && CmpOps.Contains(t[j].Text) && t[j + 1].IsName && !Tr.IsKeyword(t[j + 1]))
+                {
+                    if (j + 3 < t.Count && t[j + 2].IsOp(".") && t[j + 3].IsName) { qual = t[j + 1].Text; col = t[j + 3].Text; if (j + 4 < t.Count && t[j + 4].IsOp("(")) col = null; }
+                    else if (!(j + 2 < t.Count && (t[j + 2].IsOp("(") || t[j + 2].IsOp(".")))) col = t[j + 1].Text;
+                }
+            }
+            if (col == null) continue;
+            sc ??= ScopeOf(t);
+            var ct = Resolve(sc, qual, col);
+            if (text.Trim().Length == 0) { if (IsNumeric(ct)) t[i] = new Tok(K.Num, "0"); }
+            else if (ct != null && ct.IsDate && Tr.ParseDate(text, true) is DateTime dt) t[i] = new Tok(K.Str, Tr.FormatDate(ct.T == TT.Date ? dt.Date : dt));
+        }
+        return t;
+    }
+}
