@@ -1,8 +1,8 @@
 ' A report renderer, not rebuilt: a plain managed stand-in with the called types and members only,
 ' so the report jobs run. This file: CrystalDecisions.CrystalReports.Engine.ReportDocument.
-' Load records the report file; Export/ExportToDisk write a plain text file that names the report,
+' Load takes an existing report file; Export/ExportToDisk write a plain text file that names the report,
 ' the export format, its selection formula, parameters, data rows (SetDataSource) and database
-' connection (no layout is rendered); the viewer (CrystalDecisions.Web) shows the same as HTML.
+' connection when one is set (no layout is rendered); the viewer (CrystalDecisions.Web) shows the same as HTML.
 Imports System.Data
 Imports System.IO
 Imports System.Text
@@ -121,7 +121,7 @@ Namespace CrystalDecisions.CrystalReports.Engine
             If m_clientDoc IsNot Nothing Then
                 For Each info As CrystalDecisions.ReportAppServer.DataDefModel.ConnectionInfo In m_clientDoc.DatabaseController.Connections
                     Dim bag = TryCast(info.Attributes("QE_LogonProperties"), CrystalDecisions.ReportAppServer.DataDefModel.PropertyBag)
-                    If bag IsNot Nothing Then
+                    If bag IsNot Nothing AndAlso Convert.ToString(bag("Data Source")) <> "" Then
                         sb.AppendLine("Connection: Data Source=" & Convert.ToString(bag("Data Source")) & "; Initial Catalog=" & Convert.ToString(bag("Initial Catalog")) & "; User=" & info.UserName)
                     End If
                 Next

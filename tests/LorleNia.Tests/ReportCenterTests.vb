@@ -55,20 +55,19 @@ Public Class ReportCenterTests
     End Function
 
     ''' <summary>Runs the selected report as PDF and follows ReportView to the export it sends the browser to.</summary>
-    Private Shared Function RunReport(b As Browser, Optional useFoundSet As Boolean = False) As String
-        b.PostBack(button:="btnRunReport", values:=Values("OutputFormat", "rdbPDF", "chkUseCurrentFoundSet", If(useFoundSet, "on", Nothing)))
+    Private Shared Function RunReport(b As Browser, Optional useFoundSet As Boolean = False, Optional sortBy As String = "Project No") As String
+        b.PostBack(button:="btnRunReport", values:=Values("OutputFormat", "rdbPDF", "chkUseCurrentFoundSet", If(useFoundSet, "on", Nothing), "firstSortDD", sortBy))
         Dim view = b.OpenWindow()
         Assert.True(view.Status = 302, view.Body)
         Return view.Follow().Body
     End Function
 
     <Fact>
-    Public Sub Reports_RunReport_ReportViewServesTheExportOfTheReportQuery()
-        Dim export = RunReport(OpenReport("Project List", "0_0"))
+    Public Sub Reports_RunReport_ReportViewServesTheSortedExportOfTheReportQuery()
+        Dim export = RunReport(OpenReport("Project List", "0_0"), sortBy:="Project Name")
         Assert.Contains("Report: Project List.rpt", export)
         Assert.Contains("Rows: 2", export)
-        Assert.Contains("P-100" & vbTab & "Harbor Library", export)
-        Assert.Contains("P-200" & vbTab & "Dockside Lofts", export)
+        Assert.InRange(export.IndexOf("P-200" & vbTab & "Dockside Lofts"), 0, export.IndexOf("P-100" & vbTab & "Harbor Library"))
     End Sub
 
     <Fact>
