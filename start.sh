@@ -26,6 +26,7 @@ add / 001_ArchiOffice/src
 add /Admin 006_ArchiOfficeAdmin/src
 add /ReportCenter 002_LorleNia/src
 add /AOEOWebService 005_AOEOWebService/src
+add /AOEOHost stubs/aoeohost
 # 010 finds the schema script at <site>\Admin\Database_SQLScripts, two folders above itself.
 mkdir -p run/site/Web
 ln -sfn "$root/006_ArchiOfficeAdmin/src" run/site/Admin

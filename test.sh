@@ -4,6 +4,9 @@ set -uo pipefail
 cd "$(dirname "$0")"
 source ./stubs/env.sh
 dotnet build ArchiOffice.sln -v q -nologo || exit 1
+# Build the servers' stand-ins once, before the test projects start them side by side.
+bash stubs/xsp4/xsp4.sh --build || exit 1
+bash stubs/sqlserver/sqlserver.sh --data "$(mktemp -d)" --load warmup /dev/null >/dev/null || exit 1
 log=$(mktemp)
 dotnet test ArchiOffice.sln --no-build -v q -nologo 2>&1 | tee "$log"
 rc=${PIPESTATUS[0]}

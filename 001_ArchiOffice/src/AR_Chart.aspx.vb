@@ -217,7 +217,7 @@ Public Class AccountsReceivable
                 End If
                 Dim totalAR As String
 
-                totalAR = gf_ExecuteQueryScalar("SELECT CASE WHEN ROUND(SUM(invoice_remaining),2) IS NULL THEN 0 ELSE ROUND(SUM(invoice_remaining),2) END AS TOTAL FROM invoice I  " & sqlWhereOption, CType(Session("cnGlobal"), Data.SqlClient.SqlConnection))
+                totalAR = mdlData.gf_ExecuteQueryScalar("SELECT CASE WHEN ROUND(SUM(invoice_remaining),2) IS NULL THEN 0 ELSE ROUND(SUM(invoice_remaining),2) END AS TOTAL FROM invoice I  " & sqlWhereOption, CType(Session("cnGlobal"), Data.SqlClient.SqlConnection))
                 If Not IsNumeric(totalAR) Then
                     totalAR = "0"
                 End If

@@ -62,13 +62,13 @@ Partial Public Class ArchiveRestore
             End If
 
             Dim strToken As String = String.Empty
-            strToken = HttpUtility.UrlEncode(EncryptData(CStr(Session("gs_ServerName"))), System.Text.Encoding.UTF8)
+            strToken = HttpUtility.UrlEncode(EvvaNex.Encryption.EncryptData(CStr(Session("gs_ServerName"))), System.Text.Encoding.UTF8)
             strToken &= HttpUtility.UrlEncode("|]", System.Text.Encoding.UTF8)
-            strToken &= HttpUtility.UrlEncode(EncryptData(CStr(Session("gs_InitialCatalog"))), System.Text.Encoding.UTF8)
+            strToken &= HttpUtility.UrlEncode(EvvaNex.Encryption.EncryptData(CStr(Session("gs_InitialCatalog"))), System.Text.Encoding.UTF8)
             strToken &= HttpUtility.UrlEncode("|]", System.Text.Encoding.UTF8)
-            strToken &= HttpUtility.UrlEncode(EncryptData(CStr(Session("gs_saUID"))), System.Text.Encoding.UTF8)
+            strToken &= HttpUtility.UrlEncode(EvvaNex.Encryption.EncryptData(CStr(Session("gs_saUID"))), System.Text.Encoding.UTF8)
             strToken &= HttpUtility.UrlEncode("|]", System.Text.Encoding.UTF8)
-            strToken &= HttpUtility.UrlEncode(EncryptData(CStr(Session("gs_saPWD"))), System.Text.Encoding.UTF8)
+            strToken &= HttpUtility.UrlEncode(EvvaNex.Encryption.EncryptData(CStr(Session("gs_saPWD"))), System.Text.Encoding.UTF8)
             strToken &= HttpUtility.UrlEncode("|]", System.Text.Encoding.UTF8)
             strToken = HttpUtility.UrlEncode(strToken)
             hdnTokenID.Value = strToken.Trim()
@@ -96,7 +96,7 @@ Partial Public Class ArchiveRestore
 
         If (Not IsPostBack) Then
             'Save user Page Access
-            gf_SaveUserPageView(Me, SecModules.Preferances, "Archive and Restore:ArchiveRestore", "")
+            AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Preferances, "Archive and Restore:ArchiveRestore", "")
 
         End If
     End Sub
@@ -225,7 +225,6 @@ Partial Public Class ArchiveRestore
         If RdlArcRest.SelectedValue = "Archive" Then
             If rdProject.Checked = True Then
                 lf_GetSelectedIDs(grdProjects, arrIDs, "chkSelectProject")
-                System.Web.UI.ScriptManager.RegisterStartupScript(Me, Me.GetType(), "cls", "javascript:fpBeginArchiverestore('1', 'Project', '" & arrIDs & "');", True)
                 System.Web.UI.ScriptManager.RegisterStartupScript(Me, Me.GetType(), "cls", "javascript:fpBeginArchiverestore('1', 'Project', '" & arrIDs & "', '" & hdnTokenID.Value & "');", True)
             Else
                 lf_GetSelectedIDs(gridContacts, arrIDs, "chkSelectContact")

@@ -32,7 +32,7 @@ Partial Public Class BillingAccounting
 
         If Not IsPostBack Then
             AOCulture.gf_SaveUserPageView(Me, _
-                                Security.SecModules.Preferances, _
+                                LorleNia.Security.SecModules.Preferances, _
                                 "Billing:BillingAccounting", "")
         End If
     End Sub

@@ -21,7 +21,7 @@ Partial Public Class BillingDefaults
         End If
         'Check if the form is being loaded first time.
         If Not IsPostBack Then
-            AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Preferances, "Defaults:BillingDefaults", "")
+            AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Preferances, "Defaults:BillingDefaults", "")
         End If
 
     End Sub
@@ -47,7 +47,7 @@ Partial Public Class BillingDefaults
         Dim sSql As String
         sSql = "SELECT invoice_defaults_id FROM invoice_defaults " & "WHERE ol_client_id = '" & Session("gs_ol_client") & "';"
         Dim rid As String
-        rid = gf_ExecuteQueryScalar(sSql, CType(Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
+        rid = mdlData.gf_ExecuteQueryScalar(sSql, CType(Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
         If rid = "" Then
             m_clsInvoiceDefaults.ol_client_id = Session("gs_ol_client")
             m_clsInvoiceDefaults.invoice_defaults_id = Guid.NewGuid
@@ -127,6 +127,8 @@ Partial Public Class BillingDefaults
         Else
             strPathPC = Web.HttpContext.Current.Session("strAdminPage").ToString.Replace("frmStartupOptions.aspx", "frmOtherSettings.aspx?Mode=SavePrefInvoicePaths&DataProviderType=SQL")
         End If
-        ImgPC.Attributes.Add("onclick", "javascript:OpenCustomizedPage('" & strPathPC & "&sfromPage=Preferences','frmOtherSettings','status=1,top=20,left=70,toolbar=0,width=850,height=650,scrollbars=1,resizable=1');")
+        ' The Admin page needs the settings folder, as DocumentsPaths passes it.
+        Dim strSettingPath As String = (Web.HttpContext.Current.Server.MapPath(Web.HttpContext.Current.Request.ApplicationPath) & "/Setting/").Replace("\", "/")
+        ImgPC.Attributes.Add("onclick", "javascript:OpenCustomizedPage('" & strPathPC & "&sfromPage=Preferences&SettingPath=" & strSettingPath & "','frmOtherSettings','status=1,top=20,left=70,toolbar=0,width=850,height=650,scrollbars=1,resizable=1');")
     End Sub
 End Class

@@ -29,7 +29,7 @@ Public Class BillingIntegration
         ' pnlAE is hidden on every request, postbacks included.
         pnlAE.Style.Add("display", "none")
 
-        If IsPostBack = False Then gf_SaveUserPageView(Me, Security.SecModules.Preferances, "Integration:BillingIntegration", "")
+        If IsPostBack = False Then AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Preferances, "Integration:BillingIntegration", "")
 
     End Sub
 
@@ -42,7 +42,7 @@ Public Class BillingIntegration
 
         ls_sql = "SELECT accounting_id FROM accounting WHERE ol_client_id = '" & Session("gs_ol_client") & "';"
 
-        Dim ls_exists_accounting As String = gf_ExecuteQueryScalar(ls_sql, HttpContext.Current.Session("cnGlobal"))
+        Dim ls_exists_accounting As String = mdlData.gf_ExecuteQueryScalar(ls_sql, HttpContext.Current.Session("cnGlobal"))
         ' With no row for the firm nothing is written, but the text boxes below are still cleared.
         If ls_exists_accounting <> "" Then lo_accounting.Update_accounting(Guid.Parse(ls_exists_accounting))
 
@@ -67,7 +67,7 @@ Public Class BillingIntegration
 
         ls_sql = "SELECT accounting_id FROM accounting WHERE ol_client_id = " & Session("gs_ol_client") & ";"
 
-        Dim ls_exists_accounting As String = gf_ExecuteQueryScalar(ls_sql, HttpContext.Current.Session("cnGlobal"))
+        Dim ls_exists_accounting As String = mdlData.gf_ExecuteQueryScalar(ls_sql, HttpContext.Current.Session("cnGlobal"))
         ' An empty result means the firm has no row yet, so one is inserted with a new id;
         ' otherwise the existing row is updated.
         If ls_exists_accounting = "" Then
@@ -114,28 +114,28 @@ Public Class BillingIntegration
 
         If IsPostBack = False Then
             Dim dt As New DataTable
-            dt.Columns.Add("Col1", Type.GetType("System.String"))
+            dt.Columns.Add("Col1", System.Type.GetType("System.String"))
 
             Dim ls_Sql As String
             ls_Sql = "SELECT company_name FROM ol_client "
             ls_Sql += " WHERE ol_client_id = '" & Session("gs_ol_client") & "';"
             ' Row order matters: the rows are company name, contact first name, project number and
             ' project name, read by position as st[1] to st[4].
-            dt.Rows.Add(gf_ExecuteQueryScalar(ls_Sql, HttpContext.Current.Session("cnGlobal")))
+            dt.Rows.Add(mdlData.gf_ExecuteQueryScalar(ls_Sql, HttpContext.Current.Session("cnGlobal")))
 
             ls_Sql = "SELECT first_name FROM contact INNER JOIN [user_table]"
             ls_Sql += " ON [user_table].contact_id = contact.contact_id "
             ls_Sql += " WHERE [user_table].[user_id] = '" & Session("gs_user_id") & "' AND contact.ol_client_id = '" & Session("gs_ol_client") & "';"
 
-            dt.Rows.Add(gf_ExecuteQueryScalar(ls_Sql, HttpContext.Current.Session("cnGlobal")))
+            dt.Rows.Add(mdlData.gf_ExecuteQueryScalar(ls_Sql, HttpContext.Current.Session("cnGlobal")))
 
             ls_Sql = "SELECT Top 1 project_number FROM project "
             ls_Sql += " WHERE project_number <> '' AND ol_client_id = " & Session("gs_ol_client") & ";"
-            dt.Rows.Add(gf_ExecuteQueryScalar(ls_Sql, HttpContext.Current.Session("cnGlobal")))
+            dt.Rows.Add(mdlData.gf_ExecuteQueryScalar(ls_Sql, HttpContext.Current.Session("cnGlobal")))
 
             ls_Sql = "SELECT Top 1 project_name FROM project "
             ls_Sql += " WHERE ol_client_id = '" & Session("gs_ol_client") & "';"
-            dt.Rows.Add(gf_ExecuteQueryScalar(ls_Sql, HttpContext.Current.Session("cnGlobal")))
+            dt.Rows.Add(mdlData.gf_ExecuteQueryScalar(ls_Sql, HttpContext.Current.Session("cnGlobal")))
 
             ' Cached on first load; postbacks reuse this table instead of querying again.
             Session("ldt_User") = dt

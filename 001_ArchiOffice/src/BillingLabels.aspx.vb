@@ -19,7 +19,7 @@ Public Class BillingLabels
             ViewState("orderby") = "display_label ASC"
             bindGrid()
         End If
-        If Not (IsPostBack) Then Call gf_SaveUserPageView(Me, Security.SecModules.Preferances, "Labels:BillingLabels", "")
+        If Not (IsPostBack) Then Call AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Preferances, "Labels:BillingLabels", "")
     End Sub
 
     Protected Sub ddCategory_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ddCategory.SelectedIndexChanged

@@ -23,7 +23,7 @@ Public Class BillingTax
             ' load. Its sender and e are not used.
             ddTaxMethod_SelectedIndexChanged(Nothing, Nothing)
         End If
-        If Not IsPostBack Then AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Preferances, "Tax:BillingTax", "")
+        If Not IsPostBack Then AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Preferances, "Tax:BillingTax", "")
     End Sub
 
     Protected Sub cmdSave_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdSave.Click
@@ -58,7 +58,7 @@ Public Class BillingTax
         ' A blank result means the client has no tax row yet, so one is inserted with a new Guid.
         ' Otherwise the existing row is updated.
         Dim taxID As String = "SELECT tax_id FROM tax WHERE ol_client_id = '" & CInt(Session("gs_ol_client")) & "';"
-        taxID = gf_ExecuteQueryScalar(taxID, HttpContext.Current.Session("cnGlobal"))
+        taxID = mdlData.gf_ExecuteQueryScalar(taxID, HttpContext.Current.Session("cnGlobal"))
         If taxID = "" Then
             objTax.ol_client_id = Session("gs_ol_client")
             objTax.tax_id = Guid.NewGuid()

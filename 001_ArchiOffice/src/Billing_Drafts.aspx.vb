@@ -15,7 +15,7 @@ Public Class Billing_Drafts
 
         If Not IsPostBack Then
             'get security from session
-            If Session("ProjectSec") Is Nothing Then Session("ProjectSec") = Security.gf_getSecurity(Security.SecModules.Projects)
+            If Session("ProjectSec") Is Nothing Then Session("ProjectSec") = LorleNia.Security.gf_getSecurity(LorleNia.Security.SecModules.Projects)
 
             'Check if user has a role of read only and if so set the print and view invoice functionalitites to invisible
             If Session("ProjectSec")(77) = "0" Then Me.hdnPrintFinalizeInvoice.Value = "0"
@@ -46,7 +46,7 @@ Public Class Billing_Drafts
         Call AOCulture.gf_AddDateFormatAndCurrencyInfo(Me)
         AOCulture.gf_RemoveFormat(AOCulture.Format.None, startTxt, toTxt)
 
-        If Not IsPostBack Then Call AOCulture.gf_SaveUserPageView(Me, Security.SecModules.BillingPayments, "Drafts", "")
+        If Not IsPostBack Then Call AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.BillingPayments, "Drafts", "")
 
     End Sub
 

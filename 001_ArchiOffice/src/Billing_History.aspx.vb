@@ -24,7 +24,7 @@ Public Class Billing_Histoyr
         'Security - No View ~ hide buttons
         If Not IsPostBack Then
             If Session("ProjectSec") Is Nothing Then
-                Session("ProjectSec") = Security.gf_getSecurity(Security.SecModules.Projects)
+                Session("ProjectSec") = LorleNia.Security.gf_getSecurity(LorleNia.Security.SecModules.Projects)
             End If
 
             If Session("ProjectSec")(77) = "0" Then 'do not allow Edit if denied 'Finalize
@@ -63,7 +63,7 @@ Public Class Billing_Histoyr
         AOCulture.gf_RemoveFormat(AOCulture.Format.DateFormat, startTxt, toTxt)
 
         If Not IsPostBack Then
-            AOCulture.gf_SaveUserPageView(Me, Security.SecModules.BillingPayments, "History", "")
+            AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.BillingPayments, "History", "")
         End If
 
     End Sub
@@ -607,7 +607,7 @@ Public Class Billing_Histoyr
                 strClientEmailAddress = strClientEmailAddress & "|."
                 Dim executa As String = "SELECT Project_Name FROM Project WHERE Project_ID='" & strProjectNumber.Replace("'", "''") & "';"
                 'strclientemailaddress = str(client email address)&"|." Invoice No. 1234 from <company name> for <project-name>.|
-                sMailClientTo = strClientEmailAddress & " Invoice No. " & strInvNo & " from " & strCompanyName & " for " & gf_ExecuteQueryScalar(executa, CType(Session("cnGlobal"), SqlConnection))
+                sMailClientTo = strClientEmailAddress & " Invoice No. " & strInvNo & " from " & strCompanyName & " for " & mdlData.gf_ExecuteQueryScalar(executa, CType(Session("cnGlobal"), SqlConnection))
                 ccEmailAddress = ccEmailAddress & sMailClientTo & ".|"
             End If
 

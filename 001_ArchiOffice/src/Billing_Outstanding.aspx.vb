@@ -20,7 +20,7 @@ Public Class Billing_Outstanding
         JS.RegisterHiddenField("hdnMode", gs_ProductMode)
         If Not IsPostBack Then
             If (Session("ProjectSec") Is Nothing) Then
-                Session("ProjectSec") = Security.gf_getSecurity(Security.SecModules.Projects)
+                Session("ProjectSec") = LorleNia.Security.gf_getSecurity(LorleNia.Security.SecModules.Projects)
             End If
             If Session("ProjectSec")(79) = "0" Then
                 hdnViewInv.Value = "0"
@@ -55,7 +55,7 @@ Public Class Billing_Outstanding
         AOCulture.gf_AddDateFormatAndCurrencyInfo(Me)
         AOCulture.gf_RemoveFormat(AOCulture.Format.Date_Long, startTxt, toTxt)
         If Not IsPostBack Then
-            AOCulture.gf_SaveUserPageView(Me, Security.SecModules.BillingPayments, "Outstanding", "")
+            AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.BillingPayments, "Outstanding", "")
         End If
     End Sub
 
@@ -541,7 +541,7 @@ Public Class Billing_Outstanding
                 strEmailList = strToEmail & "|."
                 sql = "SELECT Project_Name FROM Project WHERE Project_ID='" & intProjectId.Replace("'", "''") & "';"
 
-                strPrincipal = strEmailList + " Invoice No. " + strInvoiceNum + " from " + defaultCompanyName + " for " + gf_ExecuteQueryScalar(sql, CType(Session("cnGlobal"), Data.SqlClient.SqlConnection))
+                strPrincipal = strEmailList + " Invoice No. " + strInvoiceNum + " from " + defaultCompanyName + " for " + mdlData.gf_ExecuteQueryScalar(sql, CType(Session("cnGlobal"), Data.SqlClient.SqlConnection))
                 gsAttachments = gsAttachments + strPrincipal + ".|"
             End If
 

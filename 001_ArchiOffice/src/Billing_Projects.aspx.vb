@@ -21,7 +21,7 @@ Public Class Billing_Projects
 
 
         If txtInvoiceDate.Text = "" Then
-            txtInvoiceDate.Text = gf_ApplyDateFormat(Session.Item("ClientDate").ToString)
+            txtInvoiceDate.Text = AOCulture.gf_ApplyDateFormat(Session.Item("ClientDate").ToString)
         End If
 
         If Not IsPostBack Then
@@ -31,14 +31,14 @@ Public Class Billing_Projects
 
             fillGrid()
             fpFillFilters()
-            hdnCanCreateInv.Value = Security.gf_GetOneSecurity(Security.SecModules.BillingPayments, "create_invoice")
+            hdnCanCreateInv.Value = LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.BillingPayments, "create_invoice")
         End If
 
-        gf_AddDateFormatAndCurrencyInfo(Me)
-        gf_RemoveFormat(AOCulture.Format.DateFormat, startTxt, toTxt, txtInvoiceDate)
+        AOCulture.gf_AddDateFormatAndCurrencyInfo(Me)
+        AOCulture.gf_RemoveFormat(AOCulture.Format.DateFormat, startTxt, toTxt, txtInvoiceDate)
 
         If Not IsPostBack Then
-            gf_SaveUserPageView(Me, Security.SecModules.BillingPayments, "projectsTab", "")
+            AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.BillingPayments, "projectsTab", "")
         End If
     End Sub
     Protected Sub projectsGrd_RowDataBound(sender As Object, e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles projectsGrd.RowDataBound
@@ -76,10 +76,10 @@ Public Class Billing_Projects
                 CType(e.Row.Cells(7).FindControl("chkSelect"), CheckBox).Enabled = False
             End If
 
-            iPbal = iPbal + gf_ConvertAOCurrencyFormatedValueToSystemDecimalValue(CType(e.Row.FindControl("lblTotalPaidAmt"), Label).Text)
-            iINvTot = iINvTot + gf_ConvertAOCurrencyFormatedValueToSystemDecimalValue(CType(e.Row.FindControl("lblLastInvAmt"), Label).Text)
-            iInvd = iInvd + gf_ConvertAOCurrencyFormatedValueToSystemDecimalValue(CType(e.Row.FindControl("lblTotalInvAmt"), Label).Text)
-            iPaid = iPaid + gf_ConvertAOCurrencyFormatedValueToSystemDecimalValue(CType(e.Row.FindControl("lblPaidAmt"), Label).Text)
+            iPbal = iPbal + AOCulture.gf_ConvertAOCurrencyFormatedValueToSystemDecimalValue(CType(e.Row.FindControl("lblTotalPaidAmt"), Label).Text)
+            iINvTot = iINvTot + AOCulture.gf_ConvertAOCurrencyFormatedValueToSystemDecimalValue(CType(e.Row.FindControl("lblLastInvAmt"), Label).Text)
+            iInvd = iInvd + AOCulture.gf_ConvertAOCurrencyFormatedValueToSystemDecimalValue(CType(e.Row.FindControl("lblTotalInvAmt"), Label).Text)
+            iPaid = iPaid + AOCulture.gf_ConvertAOCurrencyFormatedValueToSystemDecimalValue(CType(e.Row.FindControl("lblPaidAmt"), Label).Text)
 
         End If
     End Sub
@@ -360,8 +360,8 @@ Public Class Billing_Projects
 
 
     Private Sub Page_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
-        gf_ApplyFormat(AOCulture.Format.DateFormat, startTxt, toTxt, txtInvoiceDate)
-        gf_ApplyFormat(AOCulture.Format.CurrencyFormat, lblBalanceDue, lblinvoicedTodate, lblInvTotals, lblTotalPaid, lblPBalanceDue, lblPinvoicedTodate, lblPInvTotals, lblPTotalPaid)
+        AOCulture.gf_ApplyFormat(AOCulture.Format.DateFormat, startTxt, toTxt, txtInvoiceDate)
+        AOCulture.gf_ApplyFormat(AOCulture.Format.CurrencyFormat, lblBalanceDue, lblinvoicedTodate, lblInvTotals, lblTotalPaid, lblPBalanceDue, lblPinvoicedTodate, lblPInvTotals, lblPTotalPaid)
     End Sub
 
     Protected Sub cmdcleardate_Click(sender As Object, e As System.Web.UI.ImageClickEventArgs) Handles cmdclearfromdate.Click, cmdcleartodate.Click
@@ -405,4 +405,73 @@ Public Class Billing_Projects
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Binds the billable projects (kept in Session("Billing_Projects") until an invoice is made)
+    ''' through the filters, sorted as chosen, and shows the totals; the projects shown are what
+    ''' the filter lists and lnkList use.
+    ''' </summary>
+    Private Sub fillGrid()
+        Try
+            Dim dt As DataTable = TryCast(Session.Item("Billing_Projects"), DataTable)
+            If dt Is Nothing Then
+                Dim fromDate, toDate As Date?
+                Dim d As Date
+                If Date.TryParse(AOCulture.gf_ConvertToSystemDate(startTxt.Text), d) AndAlso startTxt.Text <> "" Then fromDate = d
+                If Date.TryParse(AOCulture.gf_ConvertToSystemDate(toTxt.Text), d) AndAlso toTxt.Text <> "" Then toDate = d
+                dt = Invoice.gf_GetBillingProjects(ddlProjectStatus.SelectedValue, Val(ddlslipStatus.SelectedValue), fromDate, toDate,
+                                                   lf_SelectedGuid(ddlclients), lf_SelectedGuid(ddlprincipal), ddlinvmethod.SelectedValue)
+                Session.Item("Billing_Projects") = dt
+            End If
+
+            Dim filters As New List(Of String)
+            If ddlProjectStatus.SelectedValue <> "" Then filters.Add("status = '" & ddlProjectStatus.SelectedValue.Replace("'", "''") & "'")
+            If ddlinvmethod.SelectedValue <> "" Then filters.Add("invoice_method = '" & ddlinvmethod.SelectedValue.Replace("'", "''") & "'")
+            If lf_SelectedGuid(ddlclients).HasValue Then filters.Add("contact_id = '" & ddlclients.SelectedValue & "'")
+            If lf_SelectedGuid(ddlprincipal).HasValue Then filters.Add("principle_id = '" & ddlprincipal.SelectedValue & "'")
+            If lf_SelectedGuid(ddlleader).HasValue Then filters.Add("project_leader_id = '" & ddlleader.SelectedValue & "'")
+            Select Case ddlslipStatus.SelectedValue
+                Case "1" : filters.Add("Unbilled > 0")
+                Case "2" : filters.Add("UnApproved > 0")
+                Case "3" : filters.Add("hold > 0")
+            End Select
+            Dim d2 As Date
+            If startTxt.Text <> "" AndAlso Date.TryParse(AOCulture.gf_ConvertToSystemDate(startTxt.Text), d2) Then filters.Add("max_slip_date >= #" & d2.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "#")
+            If toTxt.Text <> "" AndAlso Date.TryParse(AOCulture.gf_ConvertToSystemDate(toTxt.Text), d2) Then filters.Add("min_slip_date <= #" & d2.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "#")
+
+            Dim dv As New DataView(dt)
+            dv.RowFilter = String.Join(" AND ", filters)
+            If ViewState("sortBy") IsNot Nothing Then dv.Sort = ViewState("sortBy").ToString
+            Dim shown As DataTable = dv.ToTable
+
+            lst_PID = New List(Of Guid)
+            For Each row As DataRow In shown.Rows
+                lst_PID.Add(New Guid(row("PROJID").ToString))
+            Next
+            ViewState("lst_PID") = lst_PID
+            Session.Item("lst_PID") = lst_PID
+
+            If Val(ddlrowsno.SelectedValue) > 0 Then projectsGrd.PageSize = Val(ddlrowsno.SelectedValue)
+            iINvTot = 0 : iPbal = 0 : iInvd = 0 : iPaid = 0
+            projectsGrd.DataSource = shown
+            projectsGrd.DataBind()
+
+            lblNoPro.Text = shown.Rows.Count
+            lblPInvTotals.Text = iINvTot
+            lblPBalanceDue.Text = iPbal
+            lblPinvoicedTodate.Text = iInvd
+            lblPTotalPaid.Text = iPaid
+            lblInvTotals.Text = shown.AsEnumerable.Sum(Function(r) Val(r("LASTINVAMNT").ToString))
+            lblinvoicedTodate.Text = shown.AsEnumerable.Sum(Function(r) Val(r("TINV").ToString))
+            lblTotalPaid.Text = shown.AsEnumerable.Sum(Function(r) Val(r("TPAID").ToString))
+            lblBalanceDue.Text = shown.AsEnumerable.Sum(Function(r) Val(r("BAL").ToString))
+        Catch ex As Exception
+        End Try
+    End Sub
+
+    ''' <summary>The picked GUID of a filter list; the blank first entry means no filter.</summary>
+    Private Shared Function lf_SelectedGuid(ByVal ddl As DropDownList) As Guid?
+        Dim g As Guid
+        If Guid.TryParse(ddl.SelectedValue, g) AndAlso g <> Guid.Empty Then Return g
+        Return Nothing
+    End Function
 End Class

@@ -44,7 +44,7 @@ Public Class EventDetails
         If Not Request.Params("pEventID") Is Nothing AndAlso _
          Request.Params("pEventID").ToString.Trim <> "" Then
 
-            fsEventCreatedUserID = gf_ExecuteQueryScalar("SELECT created_by_id FROM event" & _
+            fsEventCreatedUserID = mdlData.gf_ExecuteQueryScalar("SELECT created_by_id FROM event" & _
             " WHERE event_id = " & Val(Request.Params("pEventID")) & ";", Session("cnGlobal"))
 
             'Security Check: If the Event Id is NOT created by the logged in user and the Logged in user has no
@@ -75,7 +75,7 @@ Public Class EventDetails
         AOCulture.gf_AddDateFormatInfo(Me)
         AOCulture.gf_RemoveFormat(AOCulture.Format.Date, txtDate)
 
-        hdnRepeating.Value = gf_ExecuteQueryScalar("SELECT event_recurrence_id FROM event WHERE event_id = " & Val(Request.Params("pEventID")) & ";", Session("cnGlobal"))
+        hdnRepeating.Value = mdlData.gf_ExecuteQueryScalar("SELECT event_recurrence_id FROM event WHERE event_id = " & Val(Request.Params("pEventID")) & ";", Session("cnGlobal"))
         If Not IsPostBack Then
 
             '------------------------------------------------------------
@@ -83,7 +83,7 @@ Public Class EventDetails
             '----------------------------------------------------------
             If InStr(System.Web.HttpContext.Current.Request.ServerVariables("HTTP_USER_AGENT"), "Mac OS X") Then
                 ls_flag_sync_txt = "SELECT mac_events_client FROM [user_sync_options] WHERE user_id = '" & Session("gs_User_ID") & "';"
-                ls_flag_sync_txt = gf_ExecuteQueryScalar(ls_flag_sync_txt, Session("cnGlobal"))
+                ls_flag_sync_txt = mdlData.gf_ExecuteQueryScalar(ls_flag_sync_txt, Session("cnGlobal"))
 
                 chkOutlook.Text = ls_flag_sync_txt
             End If
@@ -224,7 +224,7 @@ Public Class EventDetails
 
 
         If Not IsPostBack Then
-            AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Calendar, "EventDetails", ViewState("sEventID"))
+            AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Calendar, "EventDetails", ViewState("sEventID"))
         End If
     End Sub
 
@@ -406,7 +406,7 @@ Public Class EventDetails
                     End If
                     If Guid.TryParse(eachrow("linkcontact").ToString, contactGuid) Then
                         sqlCmd = "select count(*) from event e inner join event_attendee ea on ea.event_id=e.event_id where " & linkcondition & "='" & contactGuid.ToString & "' and (e.start_datetime>='" & evenstartdate & "' or e.end_datetime<='" & eventenddate & "')"
-                        linktxt = gf_ExecuteQueryScalar(sqlCmd, Session("cnGlobal"))
+                        linktxt = mdlData.gf_ExecuteQueryScalar(sqlCmd, Session("cnGlobal"))
                         If IsNumeric(linktxt) AndAlso Integer.Parse(linktxt) > 1 Then
                             eachrow("clc_event_conflict") = "1"
                         End If
@@ -439,7 +439,7 @@ endof:
             " AND event_attendee.user_id = project_member.user_id;"
 
             If ViewState("sEventID") & "" <> "" Then
-                ls_NoofRec = gf_ExecuteQueryScalar(ls_SQL, Session("cnGlobal"))
+                ls_NoofRec = mdlData.gf_ExecuteQueryScalar(ls_SQL, Session("cnGlobal"))
             Else
                 ls_NoofRec = ""
             End If
@@ -719,7 +719,7 @@ endof:
 
                         ls_projId = "SELECT project_id FROM [event] WHERE event_id = '" & hdnEventId.Value.Replace("'", "''") & "'"
 
-                        ls_projId = gf_ExecuteQueryScalar(ls_projId, clsEvents.Connection)
+                        ls_projId = mdlData.gf_ExecuteQueryScalar(ls_projId, clsEvents.Connection)
 
                         If ls_projId <> Guid.Empty.ToString And ls_projId <> String.Empty Then
                             ls_SQL &= " OR project_id = '" & ls_projId & "'"
@@ -836,7 +836,7 @@ endof:
             '-------------------------------------------------
             With lClsEvents
 
-                login_id = gf_ExecuteQueryScalar("Select MAX(event_id) FROM event", clsEvents.Connection)
+                login_id = mdlData.gf_ExecuteQueryScalar("Select MAX(event_id) FROM event", clsEvents.Connection)
                 If login_id.Trim = "" Then
                     login_id = 1
                 End If
@@ -952,7 +952,7 @@ endof:
 
                 hdnSavedEvent_id.Value = .Event_id
 
-                ViewState("sEventID") = gf_ExecuteQueryScalar("select event_id from event where GUIDevent_id = '" & lClsEvents.GUIDevent_id.ToString & "';", clsEvents.Connection)
+                ViewState("sEventID") = mdlData.gf_ExecuteQueryScalar("select event_id from event where GUIDevent_id = '" & lClsEvents.GUIDevent_id.ToString & "';", clsEvents.Connection)
                 '-------------------------------------------------
                 ' So that the repeat link gets enabled without change to the existing code 
                 ViewState("Mode") = "Update"
@@ -986,7 +986,7 @@ endof:
                 With lclsAttendee1
                     .Event_id_Attendee = ViewState("sEventID").ToString
                     .contact_id_Attendee = Request.QueryString("ContactAttendee")
-                    .clc_user_name_Attendee = gf_ExecuteQueryScalar("SELECT Contact_Name FROM Contact WHERE Contact_ID='" & Request.QueryString("ContactAttendee").Replace("'", "''") & "'", Session("cnGlobal")) & ""
+                    .clc_user_name_Attendee = mdlData.gf_ExecuteQueryScalar("SELECT Contact_Name FROM Contact WHERE Contact_ID='" & Request.QueryString("ContactAttendee").Replace("'", "''") & "'", Session("cnGlobal")) & ""
                 End With
 
                 lclsAttendee1.Insert_AssignProjectContactstoAsAttendee("")
@@ -2045,7 +2045,7 @@ endof:
             If Not l_table Is Nothing AndAlso l_table.Rows.Count > 0 Then
                 sqlStatement = "select isnull(range_type,0) from event_recurrence  where event_recurrence_id='" & l_table.Rows(0)("event_recurrence_id").ToString & "'"
 
-                sqlStatement = gf_ExecuteQueryScalar(sqlStatement, clsEvents.Connection)
+                sqlStatement = mdlData.gf_ExecuteQueryScalar(sqlStatement, clsEvents.Connection)
 
                 If sqlStatement = "1" Then
                     sqlStatement = "update event_recurrence set range_type=2 ,number_of_occurrences=" & _
@@ -2053,7 +2053,7 @@ endof:
                              l_table.Rows(0)("event_recurrence_id").ToString & "') where event_recurrence_id='" & _
                              l_table.Rows(0)("event_recurrence_id").ToString & "'"
 
-                    sqlStatement = gf_ExecuteQueryScalar(sqlStatement, clsEvents.Connection)
+                    sqlStatement = mdlData.gf_ExecuteQueryScalar(sqlStatement, clsEvents.Connection)
                 End If
             End If
         Catch ex As Exception

@@ -14,7 +14,7 @@ Partial Public Class CalendarDetailView
                 Response.End()
             End If
 
-            AOCulture.gf_SetUserPageView(Me, Security.SecModules.Calendar)
+            AOCulture.gf_SetUserPageView(Me, LorleNia.Security.SecModules.Calendar)
 
             JS.RegisterHiddenField("hdnFlavor", gs_ProdFlavorFullName)
             JS.RegisterHiddenField("hdnMode", gs_ProductMode)
@@ -35,7 +35,7 @@ Partial Public Class CalendarDetailView
                     hdnEventType.Value = ""
                 End If
 
-                hdnRepeating.Value = gf_ExecuteQueryScalar("SELECT event_recurrence_id FROM event WHERE event_id = " & fp_SqlId(Me.hdnEventId.Value) & ";", HttpContext.Current.Session("cnGlobal"))
+                hdnRepeating.Value = mdlData.gf_ExecuteQueryScalar("SELECT event_recurrence_id FROM event WHERE event_id = " & fp_SqlId(Me.hdnEventId.Value) & ";", HttpContext.Current.Session("cnGlobal"))
                 ScriptManager.RegisterStartupScript(Me, Me.GetType(), "key", "selectTab()", True)
             Else
                 hdnSelectedTab.Value = "Calendar"
@@ -49,8 +49,8 @@ Partial Public Class CalendarDetailView
                 Session("EventListIDs") = hdnEventId.Value
             End If
             If Not Page.IsPostBack Then
-                hdnuserid.Value = gf_ExecuteQueryScalar("select created_by_id from event WHERE event_id = " & fp_SqlId(Me.hdnEventId.Value) & ";", clsEvents.Connection)
-                If Session("CalenderSec") Is Nothing Then Session("CalenderSec") = gf_getSecurity(Security.SecModules.Calendar)
+                hdnuserid.Value = mdlData.gf_ExecuteQueryScalar("select created_by_id from event WHERE event_id = " & fp_SqlId(Me.hdnEventId.Value) & ";", clsEvents.Connection)
+                If Session("CalenderSec") Is Nothing Then Session("CalenderSec") = gf_getSecurity(LorleNia.Security.SecModules.Calendar)
 
                 If Session("CalenderSec")(1) = "0" And hdnuserid.Value = Session("gs_user_id").ToString Then
                     hdndeleteEvent.Value = "false"
@@ -170,7 +170,7 @@ Partial Public Class CalendarDetailView
 
             Dim member As String = "DECLARE @AOVar2 VARCHAR(8000) SELECT @AOVar2 = COALESCE(COALESCE(@AOVar2 + '|.', '') + convert(varchar, event_id), @AOVar2) FROM event WHERE event_recurrence_id='" & fp_SqlText(hdnRepeating.Value) & "' SELECT @AOVar2;"
 
-            member = gf_ExecuteQueryScalar(member, clsEvents.Connection)
+            member = mdlData.gf_ExecuteQueryScalar(member, clsEvents.Connection)
 
             If member <> "" Then
                 If Session("EventListIDs").ToString.Contains(member & "|.") Then

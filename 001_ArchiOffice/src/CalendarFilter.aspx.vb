@@ -59,7 +59,7 @@ Partial Public Class CalendarFilter
         End If
         AOCulture.gf_AddDateFormatInfo(Me)
         If Not IsPostBack Then
-            AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Calendar, "CalendarFilter", "")
+            AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Calendar, "CalendarFilter", "")
         End If
     End Sub
 

@@ -28,7 +28,7 @@ Public Class Company
         End If
 
         If Not IsPostBack Then
-            Call AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Preferances, "Company:ProjectDefaults", "")
+            Call AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Preferances, "Company:ProjectDefaults", "")
         End If
 
     End Sub
@@ -190,10 +190,10 @@ Public Class Company
         ' EngineerOffice codes.
         If gs_ProductMode.ToUpper = "ARCHIOFFICE" OrElse gs_ProductMode = "" Then
 
-            iReturnVal = gf_CheckLicensing(CType(Session("CnGlobal"), SqlConnection), pCompanyName, "AO2015", "ArchiOffice2015", "2015V160", pLicKey)
+            iReturnVal = LorleNia.TimeLockRegLic.gf_CheckLicensing(CType(Session("CnGlobal"), SqlConnection), pCompanyName, "AO2015", "ArchiOffice2015", "2015V160", pLicKey)
 
         Else
-            iReturnVal = gf_CheckLicensing(CType(Session("CnGlobal"), SqlConnection), pCompanyName, "EO2015", "EngineerOffice2015", "2015V160", pLicKey)
+            iReturnVal = LorleNia.TimeLockRegLic.gf_CheckLicensing(CType(Session("CnGlobal"), SqlConnection), pCompanyName, "EO2015", "EngineerOffice2015", "2015V160", pLicKey)
         End If
         ' Any non-zero result counts as an invalid key.
         If iReturnVal <> 0 Then

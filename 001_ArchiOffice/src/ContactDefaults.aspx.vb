@@ -24,7 +24,7 @@ Public Class ContactDefaults
         End If
 
         If Not IsPostBack Then
-            AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Preferances, "Defaults:ContactDefaults", "")
+            AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Preferances, "Defaults:ContactDefaults", "")
         End If
 
 
@@ -387,7 +387,7 @@ Public Class ContactDefaults
             Dim vlv As New value_lists_values
             vlv.vl_values_id = Guid.NewGuid
             Dim lsSQL As String = "SELECT max(sort_order) FROM value_lists_values WHERE ol_client_id = 1 AND vl_id='" & DDList.SelectedItem.Value & "';"
-            Dim lsMaxSortOrder As String = gf_ExecuteQueryScalar(lsSQL, HttpContext.Current.Session("cnGlobal"))
+            Dim lsMaxSortOrder As String = mdlData.gf_ExecuteQueryScalar(lsSQL, HttpContext.Current.Session("cnGlobal"))
             If lsMaxSortOrder = "" Then
                 vlv.sort_order = 1
             Else
@@ -429,7 +429,7 @@ Public Class ContactDefaults
             vlv.vl_values_id = Guid.NewGuid
 
             Dim ls As String = "select max(isnull(sort_order,0)) from value_lists_values where vl_id=" & DDList.SelectedItem.Value
-            ls = Val(gf_ExecuteQueryScalar(ls, HttpContext.Current.Session("cnGlobal")) & "")
+            ls = Val(mdlData.gf_ExecuteQueryScalar(ls, HttpContext.Current.Session("cnGlobal")) & "")
             vlv.sort_order = CInt(ls)
             vlv.description = ""
             vlv.ol_client_id = Session("gs_ol_client")

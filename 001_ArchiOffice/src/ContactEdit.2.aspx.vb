@@ -546,7 +546,7 @@ Partial Public Class ContactEdit
         ls_Phone_cnt = ""
 
         ls_Phone_cnt = "SELECT COUNT(contact_id) FROM address WHERE billing_flag=1 AND contact_id= '" & Me.ViewState("ContactId") & "'"
-        ls_Phone_cnt = gf_ExecuteQueryScalar(ls_Phone_cnt, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+        ls_Phone_cnt = mdlData.gf_ExecuteQueryScalar(ls_Phone_cnt, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
 
         If CInt(ls_Phone_cnt) = 0 Then
             ls_billing_flag = "No"
@@ -556,7 +556,7 @@ Partial Public Class ContactEdit
 
         ls_Phone_cnt = ""
         ls_Phone_cnt = "SELECT COUNT(I.contact_id) FROM invoice I LEFT JOIN transaction_table T ON I.contact_id=T.contact_id WHERE I.contact_id='" & Me.ViewState("ContactId") & "'"
-        ls_Phone_cnt = gf_ExecuteQueryScalar(ls_Phone_cnt, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+        ls_Phone_cnt = mdlData.gf_ExecuteQueryScalar(ls_Phone_cnt, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
         If CInt(ls_Phone_cnt) = 0 Then
             If ls_billing_flag = "yes" Then
                 lobjContact.clc_flag_billing = "yellow"

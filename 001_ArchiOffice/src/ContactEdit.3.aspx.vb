@@ -17,7 +17,7 @@ Partial Public Class ContactEdit
             communication.contact_id = Guid.Parse(ViewState("ContactId"))
             communication.ol_client_id = Session("gs_ol_client")
             communication.address_id = Guid.Parse(ViewState("address_id"))
-            communication.sort_order = Val(gf_ExecuteQueryScalar("SELECT MAX(Sort_Order)  FROM Communications WHERE address_id='" & Guid.Parse(ViewState("address_id")).ToString() & "'", Session("cnGlobal")) & "") + 1
+            communication.sort_order = Val(mdlData.gf_ExecuteQueryScalar("SELECT MAX(Sort_Order)  FROM Communications WHERE address_id='" & Guid.Parse(ViewState("address_id")).ToString() & "'", Session("cnGlobal")) & "") + 1
             communication.communication_type_id = Guid.Parse(DirectCast(gridContactCommunication.FooterRow.FindControl("ddCommunicationFooter"), DropDownList).SelectedValue)
             communication.system_type_id = Val(DirectCast(ViewState("CommunicationDD"), DataTable).Select("communication_type_id ='" & DirectCast(gridContactCommunication.FooterRow.FindControl("ddCommunicationFooter"), DropDownList).SelectedValue & "'")(0).Item("system_type_id") & "")
             communication.shuffle = 0
@@ -40,7 +40,7 @@ Partial Public Class ContactEdit
 
             'update contact table
             Dim sCmdText As String = "SELECT * FROM Contact WHERE contact_id = @contact_id;"
-            Dim da As New SqlDataAdapter(sCmdText, CStr(HttpContext.Current.Session("cnGlobal")))
+            Dim da As New SqlDataAdapter(sCmdText, CStr(HttpContext.Current.Session("gs_ConnectString")))
             da.SelectCommand.Parameters.AddWithValue("@contact_id", CStr(ViewState("ContactId")) & "")
             Dim dt As New DataTable
             da.Fill(dt)
@@ -69,7 +69,7 @@ Partial Public Class ContactEdit
             drContact = Nothing
 
             sCmdText = "SELECT * FROM address WHERE contact_id = @contact_id;"
-            da = New SqlDataAdapter(sCmdText, CStr(HttpContext.Current.Session("cnGlobal")))
+            da = New SqlDataAdapter(sCmdText, CStr(HttpContext.Current.Session("gs_ConnectString")))
             da.SelectCommand.Parameters.AddWithValue("@contact_id", CStr(ViewState("ContactId")) & "")
             dt = New DataTable
             da.Fill(dt)
@@ -95,7 +95,7 @@ Partial Public Class ContactEdit
                 Dim tempDtLocal As DataTable = Nothing
 
                 Dim queryCommunications As String = "SELECT * FROM communications WHERE contact_id = @contact_id AND address_id = @address_id;"
-                daLocal = New SqlDataAdapter(queryCommunications, CStr(HttpContext.Current.Session("cnGlobal")))
+                daLocal = New SqlDataAdapter(queryCommunications, CStr(HttpContext.Current.Session("gs_ConnectString")))
                 daLocal.SelectCommand.Parameters.AddWithValue("@contact_id", ViewState("ContactId").ToString())
                 daLocal.SelectCommand.Parameters.AddWithValue("@address_id", dr("address_id").ToString())
                 dtLocal = New DataTable
@@ -124,7 +124,7 @@ Partial Public Class ContactEdit
             drContact = Nothing
 
             sCmdText = "SELECT * FROM contact_checkbox WHERE contact_id = @contact_id;"
-            da = New SqlDataAdapter(sCmdText, CStr(HttpContext.Current.Session("cnGlobal")))
+            da = New SqlDataAdapter(sCmdText, CStr(HttpContext.Current.Session("gs_ConnectString")))
             da.SelectCommand.Parameters.AddWithValue("@contact_id", CStr(ViewState("ContactId")) & "")
             dt = New DataTable
             da.Fill(dt)
@@ -146,7 +146,7 @@ Partial Public Class ContactEdit
             drContact = Nothing
 
             sCmdText = "SELECT * FROM contact_misc WHERE contact_id = @contact_id;"
-            da = New SqlDataAdapter(sCmdText, CStr(HttpContext.Current.Session("cnGlobal")))
+            da = New SqlDataAdapter(sCmdText, CStr(HttpContext.Current.Session("gs_ConnectString")))
             da.SelectCommand.Parameters.AddWithValue("@contact_id", CStr(ViewState("ContactId")) & "")
             dt = New DataTable
             da.Fill(dt)
@@ -193,7 +193,7 @@ Partial Public Class ContactEdit
         fp_NewContact()
         fp_GetTabs()
         fp_FillContactCommunication()
-        AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Contacts, "EditContact", ViewState("ContactId"))
+        AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Contacts, "EditContact", ViewState("ContactId"))
         txtContactNameFull.Text = String.Empty
     End Sub
 
@@ -240,7 +240,7 @@ Partial Public Class ContactEdit
 
             Dim cmdString As String = "SELECT user_id FROM contact WHERE contact_id = @contact_id"
             Dim UserNameCnt As String
-            Using cnUser As New SqlConnection(CStr(HttpContext.Current.Session("cnGlobal")))
+            Using cnUser As New SqlConnection(CStr(HttpContext.Current.Session("gs_ConnectString")))
                 Using cmdUser As New SqlCommand(cmdString, cnUser)
                     cmdUser.Parameters.AddWithValue("@contact_id", CStr(ViewState("ContactId")) & "")
                     cnUser.Open()
@@ -260,7 +260,7 @@ Partial Public Class ContactEdit
             End If
             fp_FillContactCommunication()
 
-            AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Contacts, "EditContact", ViewState("ContactId"))
+            AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Contacts, "EditContact", ViewState("ContactId"))
         End If
 
 
@@ -300,7 +300,7 @@ Partial Public Class ContactEdit
                 sCmd = "DELETE FROM communications WHERE contact_id = '" & contactId & "'"
                 gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), sCmd)
                 ViewState("ContactId") = Nothing
-                AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Contacts, "List", "")
+                AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Contacts, "List", "")
                 If hdnIDcollection.Value <> "" AndAlso hdnIDcollection.Value.Split("|"c).Length = 1 Then
                     lnknew_Click(Nothing, Nothing)
                     fp_NewContact()
@@ -344,7 +344,7 @@ Partial Public Class ContactEdit
             Dim cmdString As String
             Dim currentId As String = Guid.Parse(hdncurrentID.Value).ToString()
 
-            If (gf_ExecuteQueryScalar("SELECT MAX(sync_flag) FROM address WHERE Contact_Id='" & currentId & "';", HttpContext.Current.Session("cnGlobal")) = "0") Then
+            If (mdlData.gf_ExecuteQueryScalar("SELECT MAX(sync_flag) FROM address WHERE Contact_Id='" & currentId & "';", HttpContext.Current.Session("cnGlobal")) = "0") Then
                 cmdString = "update address set sync_flag=1 where contact_id='" & currentId & "' and tab_number=1"
                 bSetFirstTab = True
             End If
@@ -353,7 +353,7 @@ Partial Public Class ContactEdit
                 gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), cmdString)
             Else
                 cmdString = "select count(*) from address  where contact_id='" & currentId & "' and sync_flag=1"
-                Dim nums = gf_ExecuteQueryScalar(cmdString, HttpContext.Current.Session("cnGlobal"))
+                Dim nums = mdlData.gf_ExecuteQueryScalar(cmdString, HttpContext.Current.Session("cnGlobal"))
                 If (Not IsNothing(nums) AndAlso IsNumeric(nums)) Then
                     If (Int32.Parse(nums) > 1) Then
                         cmdString = "update address set sync_flag=0 where contact_id='" & currentId & "'"
@@ -369,7 +369,7 @@ Partial Public Class ContactEdit
                 End If
             End If
             cmdString = "select sync_flag from address  where contact_id='" & currentId & "' AND tab_number=" & CInt(hdnSelectedTab.Value.Substring(2, 1)) & ";"
-            chkSync.Checked = gf_ExecuteQueryScalar(cmdString, HttpContext.Current.Session("cnGlobal"))
+            chkSync.Checked = mdlData.gf_ExecuteQueryScalar(cmdString, HttpContext.Current.Session("cnGlobal"))
         Catch ex As Exception
 
         End Try

@@ -21,7 +21,7 @@ Public Class ContactFormats
 
         End If
         If Not IsPostBack Then
-            gf_SaveUserPageView(Me, SecModules.Preferances, "Formats:ContactFormats", "")
+            AOCulture.gf_SaveUserPageView(Me, SecModules.Preferances, "Formats:ContactFormats", "")
         End If
     End Sub
 

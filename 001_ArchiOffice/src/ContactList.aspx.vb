@@ -39,7 +39,7 @@ Public Class ContactList
             Response.Write(gs_SessionExpireMessageRoot)
             Response.End()
         End If
-        AOCulture.gf_SetUserPageView(Me, Security.SecModules.Contacts)
+        AOCulture.gf_SetUserPageView(Me, LorleNia.Security.SecModules.Contacts)
 
         JS.RegisterHiddenField("hdnFlavor", TimeLockRegLic.gs_ProdFlavorFullName)
         JS.RegisterHiddenField("hdnMode", gs_ProductMode)
@@ -67,7 +67,7 @@ Public Class ContactList
             End If
             If Not Page.IsPostBack Then
                 'security
-                Session("SecContact") = Security.gf_getSecurity(Security.SecModules.Contacts)
+                Session("SecContact") = LorleNia.Security.gf_getSecurity(LorleNia.Security.SecModules.Contacts)
 
                 fp_getGridSortOrder()
 
@@ -87,7 +87,7 @@ Public Class ContactList
                         ViewState("ListType") = "All"
                     End If
                 End If
-                AOCulture.gf_SaveUserPageView((Me), Security.SecModules.Contacts, "List", "")
+                AOCulture.gf_SaveUserPageView((Me), LorleNia.Security.SecModules.Contacts, "List", "")
             End If
         Catch ex As Exception
         End Try

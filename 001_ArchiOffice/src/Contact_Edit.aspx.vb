@@ -117,7 +117,7 @@ Partial Public Class ContactEdit
 
                 End If
 
-                AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Contacts, "EditContact", ViewState("ContactId"))
+                AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Contacts, "EditContact", ViewState("ContactId"))
             End If
 
             ' This portion is used for the form post event because of the ajax update panel
@@ -334,7 +334,7 @@ Partial Public Class ContactEdit
 
         ' Quotes in the id are doubled so it stays inside the SQL string literal.
         Dim strSQL As String = "SELECT COUNT(contact_id) FROM project WHERE contact_id='" & Me.ViewState("ContactId").ToString.Replace("'", "''") & "'"
-        strHasProject = gf_ExecuteQueryScalar(strSQL, HttpContext.Current.Session("cnGlobal")) & ""
+        strHasProject = mdlData.gf_ExecuteQueryScalar(strSQL, HttpContext.Current.Session("cnGlobal")) & ""
         If strHasProject = "1" Then
             Hidden_chkbilling.Value = "hasProject"
             Exit Sub
@@ -342,14 +342,14 @@ Partial Public Class ContactEdit
 
 
         strSQL = "SELECT COUNT(contact_id) FROM invoice WHERE contact_id='" & Me.ViewState("ContactId").ToString.Replace("'", "''") & "'"
-        strHasProject = gf_ExecuteQueryScalar(strSQL, HttpContext.Current.Session("cnGlobal"))
+        strHasProject = mdlData.gf_ExecuteQueryScalar(strSQL, HttpContext.Current.Session("cnGlobal"))
         ' An empty invoice result leaves Hidden_chkbilling as it was.
         If strHasProject <> "" Then
             ' Any non-numeric or nonzero invoice count counts as billing history without checking
             ' transactions.
             If IsNumeric(strHasProject) AndAlso CInt(strHasProject) = 0 Then
                 strSQL = "SELECT COUNT(contact_id) FROM transaction_table WHERE contact_id='" & Me.ViewState("ContactId").ToString.Replace("'", "''") & "'"
-                strHasProject = gf_ExecuteQueryScalar(strSQL, HttpContext.Current.Session("cnGlobal"))
+                strHasProject = mdlData.gf_ExecuteQueryScalar(strSQL, HttpContext.Current.Session("cnGlobal"))
                 If CInt(strHasProject) = 0 Then
                     Hidden_chkbilling.Value = "no"
                 Else
@@ -395,7 +395,7 @@ Partial Public Class ContactEdit
                         ' Saves the pending edits of the tab being left before loading the new
                         ' one. The tab number is the third character of hdnPreviousTab, so "#t3"
                         ' gives 3; only single-digit tabs work.
-                        ls_Tabaddressid = gf_ExecuteQueryScalar("Select address_id FROM address WHERE contact_id = '" & Me.ViewState("ContactId").ToString.Replace("'", "''") &
+                        ls_Tabaddressid = mdlData.gf_ExecuteQueryScalar("Select address_id FROM address WHERE contact_id = '" & Me.ViewState("ContactId").ToString.Replace("'", "''") &
                                "' AND tab_number=" & CInt(hdnPreviousTab.Value.Substring(2, 1)) & "", Session("cnGlobal"))
 
                         If Not ls_Tabaddressid = "" Then
@@ -448,7 +448,7 @@ Partial Public Class ContactEdit
 
                 ' The address id must be read before DeleteAddressDetails runs, because the
                 ' communication delete below needs it to find that tab's rows.
-                ls_Communication = gf_ExecuteQueryScalar("SELECT address_id FROM address WHERE contact_id = '" & Me.ViewState("ContactId").ToString.Replace("'", "''") &
+                ls_Communication = mdlData.gf_ExecuteQueryScalar("SELECT address_id FROM address WHERE contact_id = '" & Me.ViewState("ContactId").ToString.Replace("'", "''") &
                                "' AND tab_number=" & CInt(sEventArguments.Substring(2, 1)), Session("cnGlobal"))
 
                 ' The tab number is the last character of the argument, e.g. "#c2" deletes tab 2.

@@ -45,7 +45,7 @@ Public Class Contact_Event
             End If
 
             ' Log the view access
-            AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Contacts, "Contact_Event", Session("Contactid"))
+            AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Contacts, "Contact_Event", Session("Contactid"))
 
         End If
 
@@ -148,7 +148,7 @@ Public Class Contact_Event
             Dim sprojectid As String = Hidden_project.Value.Split(" ")(0)
             Dim seventid As String = Hidden_Type.Value
             ls_sql = "Select Max(event_id) as maxeventid from event"
-            Dim s_maxevent As String = gf_ExecuteQueryScalar(ls_sql, HttpContext.Current.Session("cnGlobal"))
+            Dim s_maxevent As String = mdlData.gf_ExecuteQueryScalar(ls_sql, HttpContext.Current.Session("cnGlobal"))
             Dim eventid As Integer = 1
             Dim b_return As Boolean = False
 
@@ -215,7 +215,7 @@ Public Class Contact_Event
             Dim rec As New clsEvent_Attendees
             If b_return = True Then
                 ls_sql = "select event_id from event where GUIDevent_id = '" & myEventsRecord.GUIDevent_id.ToString & "';"
-                eventid = CInt(gf_ExecuteQueryScalar(ls_sql, HttpContext.Current.Session("cnGlobal")))
+                eventid = CInt(mdlData.gf_ExecuteQueryScalar(ls_sql, HttpContext.Current.Session("cnGlobal")))
                 eventid = eventid
             End If
 
@@ -228,7 +228,7 @@ Public Class Contact_Event
             End With
             rec.Insert_AssignProjectContactstoAsAttendee("Team")
 
-            Dim creatdeby As String = gf_ExecuteQueryScalar("SELECT User_ID From Contact WHERE Contact_ID='" & Session("ContactId").ToString & "';" _
+            Dim creatdeby As String = mdlData.gf_ExecuteQueryScalar("SELECT User_ID From Contact WHERE Contact_ID='" & Session("ContactId").ToString & "';" _
                                                             , HttpContext.Current.Session("cnGlobal")) & ""
 
             If HttpContext.Current.Session("gs_user_id").ToString() <> creatdeby Then
@@ -236,7 +236,7 @@ Public Class Contact_Event
                 With rec3
                     .Event_id_Attendee = eventid
                     .contact_id_Attendee = Session("ContactId").ToString()
-                    .clc_user_name_Attendee = gf_ExecuteQueryScalar("SELECT Contact_Name FROM Contact WHERE Contact_ID='" & Session("ContactId").ToString() & "'", Session("cnGlobal")) & ""
+                    .clc_user_name_Attendee = mdlData.gf_ExecuteQueryScalar("SELECT Contact_Name FROM Contact WHERE Contact_ID='" & Session("ContactId").ToString() & "'", Session("cnGlobal")) & ""
 
                 End With
 
@@ -256,7 +256,7 @@ Public Class Contact_Event
         If Session("ContactId") IsNot Nothing Then
 
             Dim lcontact_id As String = ""
-            lcontact_id = gf_ExecuteQueryScalar("SELECT User_id FROM Contact WHERE Contact_ID='" & Session("ContactId").ToString & "'", _
+            lcontact_id = mdlData.gf_ExecuteQueryScalar("SELECT User_id FROM Contact WHERE Contact_ID='" & Session("ContactId").ToString & "'", _
                                                             Session("cnGlobal")) & ""
 
             ls_sql = "SELECT  E.Event_id, E.event_date  as [Date], CONVERT(VARCHAR(8),E.start_time,108) AS  Start_time, E.duration, E.name as Title, "

@@ -41,8 +41,8 @@ Public Class Contact_Log
                         dateto_filter_sub, dateTo_Notesfilter)
 
         If Not Page.IsPostBack Then
-            Session("NotesSec") = Security.gf_getSecurity(Security.SecModules.Notes)
-            HttpContext.Current.Session("SecContact") = Security.gf_getSecurity(Security.SecModules.Contacts) 'security
+            Session("NotesSec") = LorleNia.Security.gf_getSecurity(LorleNia.Security.SecModules.Notes)
+            HttpContext.Current.Session("SecContact") = LorleNia.Security.gf_getSecurity(LorleNia.Security.SecModules.Contacts) 'security
             If Not Session("ClientDate") Is Nothing Then
                 date_notes.Text = CStr(Session("ClientDate").Date)
             Else
@@ -66,7 +66,7 @@ Public Class Contact_Log
             fp_FillRFIFilters()
             fp_FillSubmittalFilters()
             fp_fillActiveProjects()
-            AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Contacts, "Contact_Log", CStr(Session("Contactid")))
+            AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Contacts, "Contact_Log", CStr(Session("Contactid")))
         Else
             Select Case Me.Page.Request.Params.Get(postEventSourceID)
 
@@ -783,13 +783,13 @@ Public Class Contact_Log
             ls_temp = ""
             If Not e.Row.Cells(5).Text.Trim = "" Then
                 ls_temp = "SELECT description FROM value_lists_values WHERE vl_values_id = '" & e.Row.Cells(5).Text.Trim & "'"
-                e.Row.Cells(5).Text = gf_ExecuteQueryScalar(ls_temp, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
+                e.Row.Cells(5).Text = mdlData.gf_ExecuteQueryScalar(ls_temp, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
                 e.Row.Cells(5).ToolTip = e.Row.Cells(5).Text
                 e.Row.Cells(5).Text = TypeHelper.TruncateString(e.Row.Cells(5).Text, 13, True)
             End If
             If Not e.Row.Cells(8).Text.Trim = "" Then
                 ls_temp = "SELECT description FROM value_lists_values WHERE vl_values_id = '" & e.Row.Cells(8).Text.Trim & "'"
-                e.Row.Cells(8).Text = gf_ExecuteQueryScalar(ls_temp, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
+                e.Row.Cells(8).Text = mdlData.gf_ExecuteQueryScalar(ls_temp, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
                 e.Row.Cells(8).ToolTip = e.Row.Cells(8).Text
                 e.Row.Cells(8).Text = TypeHelper.TruncateString(e.Row.Cells(8).Text, 12, True)
             End If

@@ -29,14 +29,14 @@ Public Partial Class Contact_Miscellaneous
         JS.RegisterHiddenField("hdnMode", gs_ProductMode)
 
         If Not Page.IsPostBack Then
-            Session("SecContact") = Security.gf_getSecurity(Security.SecModules.Contacts)
+            Session("SecContact") = LorleNia.Security.gf_getSecurity(LorleNia.Security.SecModules.Contacts)
 
             ' Select Miscllaneous Data 
             fp_GetContactMiscellaneousInfo()
             ' Get List of Terms to fill AC List
             fp_GetDatForAjaxSearch()
 
-            Call AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Contacts, "Contact_Miscellaneous", Session("Contactid"))
+            Call AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Contacts, "Contact_Miscellaneous", Session("Contactid"))
         End If
 
         'Change Logo Code here
@@ -85,21 +85,21 @@ Public Partial Class Contact_Miscellaneous
                 If Not validExtensions.Contains(extension) Then
                     Return
                 End If
-                If Not Directory.Exists(Server.MapPath("~\AOPhotos\ContactMisc")) Then
-                    Directory.CreateDirectory(Server.MapPath("~\AOPhotos\ContactMisc"))
+                If Not Directory.Exists(Server.MapPath("~/AOPhotos/ContactMisc")) Then
+                    Directory.CreateDirectory(Server.MapPath("~/AOPhotos/ContactMisc"))
                 End If
             End If
             If isLineItem = "UploadDoc" Then
-                Dim location As String = Server.MapPath("~\AOPhotos\ContactMisc\" & Session("ContactId") & extension)
-                fileUploaddocument.SaveAs(Server.MapPath("~\AOPhotos\ContactMisc\" & Session("ContactId") & extension))
+                Dim location As String = Server.MapPath("~/AOPhotos/ContactMisc/" & Session("ContactId") & extension)
+                fileUploaddocument.SaveAs(Server.MapPath("~/AOPhotos/ContactMisc/" & Session("ContactId") & extension))
                 LogoPic.ImageUrl = "..\AOPhotos\ContactMisc\" & Session("ContactId") & extension
                 hdn_imgpath.Value = Session("ContactId") & extension
 
                 'call function to save the data which will update contactmisc img    
                 fp_SaveMiscellaneousDetails()
             ElseIf isLineItem = "UploadLineItemPic" Then
-                Dim location As String = Server.MapPath("~\AOPhotos\ContactMisc\" & ViewState("contacts_misc_id").ToString & extension)
-                fileUploaddocument.SaveAs(Server.MapPath("~\AOPhotos\ContactMisc\" & ViewState("contacts_misc_id").ToString & extension))
+                Dim location As String = Server.MapPath("~/AOPhotos/ContactMisc/" & ViewState("contacts_misc_id").ToString & extension)
+                fileUploaddocument.SaveAs(Server.MapPath("~/AOPhotos/ContactMisc/" & ViewState("contacts_misc_id").ToString & extension))
                 hdn_imgpath.Value = ViewState("contacts_misc_id").ToString & extension
                 Dim cmd As New ContactMiscellaneousDetails(ViewState("contacts_misc_id"))
                 cmd.image = hdn_imgpath.Value
@@ -110,8 +110,8 @@ Public Partial Class Contact_Miscellaneous
                 Dim row As GridViewRow = gridContactMiscellaneous.Rows(index)
 
                 Dim contact_misc_id As String = gridContactMiscellaneous.Rows(index).Cells(0).Text.ToString
-                Dim location As String = Server.MapPath("~\AOPhotos\ContactMisc\" + contact_misc_id + extension)
-                fileUploaddocument.SaveAs(Server.MapPath("~\AOPhotos\ContactMisc\" & contact_misc_id & extension))
+                Dim location As String = Server.MapPath("~/AOPhotos/ContactMisc/" + contact_misc_id + extension)
+                fileUploaddocument.SaveAs(Server.MapPath("~/AOPhotos/ContactMisc/" & contact_misc_id & extension))
                 hdn_imgpath.Value = contact_misc_id.ToString & extension
 
                 Dim cmd As New ContactMiscellaneousDetails(Guid.Parse(contact_misc_id))
@@ -174,7 +174,7 @@ Public Partial Class Contact_Miscellaneous
                     "FROM Contact " & _
                     "WHERE user_id ='" & Convert.ToString(ds.Tables(0).Rows(0)("misc_assignedto")).Replace("'", "''") & "';"
 
-                ls_SQL = gf_ExecuteQueryScalar(ls_SQL, Session("cnGlobal"))
+                ls_SQL = mdlData.gf_ExecuteQueryScalar(ls_SQL, Session("cnGlobal"))
                 txt_AssignedTo.Text = ls_SQL
 
                 txt_Acct.Text = Convert.ToString(ds.Tables(0).Rows(0)("account_number"))
@@ -326,7 +326,7 @@ Public Partial Class Contact_Miscellaneous
         txt_Terms.Attributes.Add("onfocus", "javascript:if(this.value.indexOf('[')>=0)this.value='';GetItems(this,event,'Contact_Terms',false);")
 
         If Session("SecContact") Is Nothing Then
-            Session("SecContact") = Security.gf_getSecurity(Security.SecModules.Contacts)
+            Session("SecContact") = LorleNia.Security.gf_getSecurity(LorleNia.Security.SecModules.Contacts)
         End If
         If Session("SecContact")(4) = "0" Then
             If gridContactMiscellaneous.Rows.Count >= 0 Then

@@ -29,14 +29,14 @@ Public Class Contact_Transaction
         ' get total paid for contact
         If Session("ContactId") IsNot Nothing Then
             Dim lUID_Contact As New Guid(Session("ContactId").ToString)
-            Dim ld_TotalPaid As Decimal = gf_ContactTotalPaid(lUID_Contact, 1)
+            Dim ld_TotalPaid As Decimal = Contact.gf_ContactTotalPaid(lUID_Contact, 1)
             Dim ls_sql As String = "SELECT  SUM(ROUND(isnull( I.invoice_amount,0),2)) " & _
                                     "  " & _
                                     "FROM 	invoice I " & _
                                     " WHERE  I.contact_id ='" & Session("ContactId").ToString & "' AND I.flag_finalized =1"
             ' Appending "" before Val turns a null SUM (no finalized invoices) into 0 instead of
             ' failing.
-            Dim ld_invoiceTotal As Double = Val(gf_ExecuteQueryScalar(ls_sql, Session("cnGlobal")) & "")
+            Dim ld_invoiceTotal As Double = Val(mdlData.gf_ExecuteQueryScalar(ls_sql, Session("cnGlobal")) & "")
             ' Balance is finalized invoice total minus total paid. For example, 1,000.00 invoiced
             ' and 750.00 paid gives 250.00. It is recomputed on every request because the footer
             ' and hdnrefundamount read it.
@@ -57,7 +57,7 @@ Public Class Contact_Transaction
             fp_fillActiveProjects()
             If Session("ContactId") IsNot Nothing Then
                 hdncontactid.Value = Session("ContactId").ToString()
-                AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Contacts, "Contact_Transaction", Session("Contactid"))
+                AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Contacts, "Contact_Transaction", Session("Contactid"))
             End If
         Else
             ' Other postbacks rebind from their own handlers, so the grid is rebuilt here only for
@@ -207,14 +207,14 @@ Public Class Contact_Transaction
                             CType(e.Item.FindControl("cmdEdit"), ImageButton).Attributes.Add("onclick", _
                             "javascript: var Nwnd= window.open('" & js & urlAdd & "', 'TransactionDetail', '" & win1 & "');Nwnd.focus();return false;")
                         Else
-                            CType(e.Item.FindControl("cmdEdit"), ImageButton).Attributes.Add("onclick", "javascript: ShowSecurityMessage('" & "View Transaction" & "','" & Security.SecModules.Billing & "');return false;")
+                            CType(e.Item.FindControl("cmdEdit"), ImageButton).Attributes.Add("onclick", "javascript: ShowSecurityMessage('" & "View Transaction" & "','" & LorleNia.Security.SecModules.BillingPayments & "');return false;")
                         End If
                     Else
-                        CType(e.Item.FindControl("cmdEdit"), ImageButton).Attributes.Add("onclick", "javascript: ShowSecurityMessage('" & "Preview and Print Transaction" & "','" & Security.SecModules.Billing & "');return false;")
+                        CType(e.Item.FindControl("cmdEdit"), ImageButton).Attributes.Add("onclick", "javascript: ShowSecurityMessage('" & "Preview and Print Transaction" & "','" & LorleNia.Security.SecModules.BillingPayments & "');return false;")
                     End If
 
                 Else
-                    CType(e.Item.FindControl("cmdEdit"), ImageButton).Attributes.Add("onclick", "javascript: ShowSecurityMessage('" & "Edit Transaction" & "','" & Security.SecModules.Billing & "');return false;")
+                    CType(e.Item.FindControl("cmdEdit"), ImageButton).Attributes.Add("onclick", "javascript: ShowSecurityMessage('" & "Edit Transaction" & "','" & LorleNia.Security.SecModules.BillingPayments & "');return false;")
                 End If
             ' The footer binds after all rows, and the totals were set in fp_fillgrid before
             ' DataBind, so they are ready here.

@@ -140,7 +140,7 @@ Public Class DocumentList
 
     Private Sub grdDocus_DataBinding(ByVal sender As Object, ByVal e As System.EventArgs) Handles grdDocus.DataBinding
 
-        gf_SetSessionListID(grdDocus.DataSource, "document_id", "DocumentIDs", ",")
+        TypeHelper.gf_SetSessionListID(grdDocus.DataSource, "document_id", "DocumentIDs", ",")
     End Sub
 
     Private Sub grdDocus_PageIndexChanging(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles grdDocus.PageIndexChanging
@@ -449,7 +449,7 @@ Public Class DocumentList
             sSQLCriteria = "DOCID IN (" & Session("DocumentIDs") & ")"
             sReportSessionName = "ReportDocument_" & sReportLongName
 
-            If report.PrintReport(sReportLongName, nReportDestination, sOptionTableName, aReportOption, , , , sSQLCriteria) = vbNullString Then
+            If report.PrintReport(sReportLongName, nReportDestination, sOptionTableName, Nothing, Nothing, Nothing, False, sSQLCriteria) = vbNullString Then
 
                 'Check to see if the window is open 
                 If Not Session(sReportSessionName) Is Nothing Then

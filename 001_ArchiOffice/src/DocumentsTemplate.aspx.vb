@@ -226,7 +226,7 @@ Partial Class DocumentsTemplate
 
                             ddCreate.SelectedValue = lsDoc_Type_ID
                             Dim lssql As String = "SELECT  clc_image_scaled from pref_document_type where pref_document_type_id='" & ddCreate.SelectedValue.ToString & "';"
-                            ImgType.ImageUrl = gf_ExecuteQueryScalar(lssql, DirectCast(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+                            ImgType.ImageUrl = mdlData.gf_ExecuteQueryScalar(lssql, DirectCast(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
                         Else
                             ImgType.ImageUrl = vbNullString
                         End If
@@ -405,7 +405,7 @@ Partial Class DocumentsTemplate
                 Dim invoice_report_file_join_id As String = ""
                 If pnlInvoices.Style("display") = "block" Then
                     invoice_report_file_join_id = "SELECT invoice_report_file_join_id FROM pref_document_template WHERE pref_document_template_id = '" & tvTemplate.SelectedNode.Value.Replace("'", "''") & "';"
-                    invoice_report_file_join_id = gf_ExecuteQueryScalar(invoice_report_file_join_id, DirectCast(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+                    invoice_report_file_join_id = mdlData.gf_ExecuteQueryScalar(invoice_report_file_join_id, DirectCast(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
                 End If
 
                 Dim docNode As New pref_document_template
@@ -599,7 +599,7 @@ Partial Class DocumentsTemplate
             Dim fileName As String = strSelectedFile.Substring(strSelectedFile.LastIndexOf("/") + 1, strSelectedFile.Length - strSelectedFile.LastIndexOf("/") - 1)
 
             Dim sql As String = "SELECT invoice_report_file_join_id FROM pref_document_template WHERE pref_document_template_id = '" & tvTemplate.SelectedNode.Value.Replace("'", "''") & "';"
-            Dim result As String = gf_ExecuteQueryScalar(sql, DirectCast(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+            Dim result As String = mdlData.gf_ExecuteQueryScalar(sql, DirectCast(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
 
             Dim locobjreport_file As New report_file
             locobjreport_file.report_file_id = Guid.NewGuid
@@ -741,7 +741,7 @@ Partial Class DocumentsTemplate
 
             lsSQL = "SELECT max(sort_order) FROM pref_document_template WHERE ol_client_id = 1;"
 
-            lsNext = gf_ExecuteQueryScalar(lsSQL, DirectCast(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+            lsNext = mdlData.gf_ExecuteQueryScalar(lsSQL, DirectCast(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
             If lsNext = "" Then
                 locobjPref_Doc_Template.sort_order = 1
             Else
@@ -1169,7 +1169,7 @@ NxtFile:
                 .file_path_pc = (.file_unc_path)
 
                 Dim sql As String = "SELECT pref_document_template_id FROM pref_document_template WHERE file_unc_path='" & (parentPath.Replace("/", "\")).Replace("'", "''") & "';"
-                result = gf_ExecuteQueryScalar(sql, DirectCast(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+                result = mdlData.gf_ExecuteQueryScalar(sql, DirectCast(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
                 If result <> "" Then
                     .parent_id = Guid.Parse(result)
                 End If

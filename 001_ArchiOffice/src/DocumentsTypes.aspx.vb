@@ -54,7 +54,7 @@ Partial Class DocumentsTypes
         End If
 
         If Not IsPostBack Then
-            gf_SaveUserPageView(Me, Security.SecModules.Preferances, "Types:DocumentsTypes", "")
+            AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Preferances, "Types:DocumentsTypes", "")
         End If
 
     End Sub
@@ -142,7 +142,7 @@ Partial Class DocumentsTypes
                 If File.Exists(l_file) Then
                     Dim l_image_path As String = "..\AOPhotos\DocumentTypes\" + fi.Name
                     Dim Sql_ As String = "SELECT count(pref_document_type_id) FROM pref_document_type WHERE clc_image_scaled='" + l_image_path.Replace("'", "''") + "';"
-                    Dim result = gf_ExecuteQueryScalar(Sql_, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+                    Dim result = mdlData.gf_ExecuteQueryScalar(Sql_, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
                     If CType(result, Integer) = 0 Then
                         File.Delete(fi.FullName)
                     End If
@@ -226,7 +226,7 @@ Partial Class DocumentsTypes
 
         Dim l_Sql_ As String = "SELECT pref_id FROM preferences WHERE ol_client_id = '" & Session("gs_ol_client") & "';"
         Dim l_strpref_id As String
-        l_strpref_id = gf_ExecuteQueryScalar(l_Sql_, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+        l_strpref_id = mdlData.gf_ExecuteQueryScalar(l_Sql_, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
 
         If l_strpref_id = "" Then
 
@@ -330,7 +330,7 @@ Partial Class DocumentsTypes
         ' Check if the preferences table has data for the designer id.
 
         Dim l_Sql_ As String = "SELECT pref_id FROM preferences WHERE ol_client_id = '" & Session("gs_ol_client") & "';"
-        l_Sql_ = gf_ExecuteQueryScalar(l_Sql_, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+        l_Sql_ = mdlData.gf_ExecuteQueryScalar(l_Sql_, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
 
         If l_Sql_ = "" Then
 

@@ -36,7 +36,7 @@ Public Class DrawingList
         Call JS.RegisterHiddenField("hdnFlavor", TimeLockRegLic.gs_ProdFlavorFullName)
         Call JS.RegisterHiddenField("hdnMode", gs_ProductMode)
         If Not IsPostBack Then
-            Session("DrawingSec") = Security.gf_getSecurity(Security.SecModules.Drawings)
+            Session("DrawingSec") = LorleNia.Security.gf_getSecurity(LorleNia.Security.SecModules.Drawings)
             lf_BindGrid()
         End If
     End Sub
@@ -169,7 +169,7 @@ Public Class DrawingList
 
         Dim gs_Key As String = "ListDrawingListSortOrder|" & Session("gs_user_Id").ToString()
         Dim gs_Value As String = sortExpression & "|" & ViewState("sortBy")
-        Call mdlGlobalFunctions.gf_WriteSettings("", gs_Key, gs_Value)
+        Call gf_WriteSettings("", gs_Key, gs_Value)
 
         Dim dt As DataTable = TryCast(grddring.DataSource, DataTable)
         Dim dataView As DataView = New DataView(dt)
@@ -227,7 +227,7 @@ Public Class DrawingList
         Try
             Dim gs_Key As String = ""
             Dim gs_Value As String = "ListDrawingListSortOrder|" + Session("gs_user_Id")
-            lstr_GridSortSetting = mdlGlobalFunctions.gf_GetSettings(gs_Key, gs_Value, "", "String")
+            lstr_GridSortSetting = gf_GetSettings(gs_Key, gs_Value, "", "String")
             If lstr_GridSortSetting = "" Then
                 ViewState("sortBy") = "title"
             Else

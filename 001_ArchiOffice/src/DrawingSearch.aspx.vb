@@ -69,7 +69,7 @@ Public Class DrawingSearch : Inherits System.Web.UI.Page
                 If Session("ProjectSec") Is Nothing Then
                     ' The security matrix is loaded only once per session and reused until the
                     ' session ends.
-                    Session("ProjectSec") = Security.gf_getSecurity(Security.SecModules.Projects)
+                    Session("ProjectSec") = LorleNia.Security.gf_getSecurity(LorleNia.Security.SecModules.Projects)
                 End If
 
                 Search.gf_InitilizeControlsValues(Me, "DrawingSearchFindControl")

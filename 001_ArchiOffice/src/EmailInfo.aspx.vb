@@ -294,9 +294,10 @@ Public Class EmailInfo
                     End If
                 Else
                     If File.Exists(originalPath) Then
-                        Dim lstFilesname = (From fls In files
-                                            Where fls.Contains(attachementName)
-                                           Select (fls)).First()
+                        Dim lstFilesname As String = Nothing
+                        For Each fls As String In files
+                            If fls.Contains(attachementName) Then lstFilesname = fls : Exit For
+                        Next
 
                         If Not lstFilesname Is Nothing Then
                             lstFilesname = lstFilesname.Replace("\", "/")

@@ -140,7 +140,7 @@ Partial Public Class EventList
 
                 Dim lDelEventId As Long
                 Long.TryParse(hiddenEventID.Value, lDelEventId)
-                Dim sDelFilter As String = "event_id = " & lDelEventId.ToString(Globalization.CultureInfo.InvariantCulture)
+                Dim sDelFilter As String = "event_id = " & lDelEventId.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 Dim drToDel() As Data.DataRow = IIf(rsTemp.Select(sDelFilter) IsNot Nothing, rsTemp.Select(sDelFilter), Nothing)
                 If drToDel IsNot Nothing AndAlso drToDel.Count > 0 Then
                     rsTemp.Rows.Remove(drToDel(0))
@@ -292,7 +292,7 @@ Partial Public Class EventList
         'get the event
         Dim sSql As String
         sSql = "SELECT * FROM event WHERE event_id = @pEID"
-        Dim adp As New SqlClient.SqlDataAdapter(sSql, CStr(HttpContext.Current.Session("cnGlobal")))
+        Dim adp As New SqlClient.SqlDataAdapter(sSql, CStr(HttpContext.Current.Session("gs_ConnectString")))
         adp.SelectCommand.Parameters.AddWithValue("@pEID", pEID)
         Dim dt As New DataTable
 
@@ -311,7 +311,7 @@ Partial Public Class EventList
 
         adp.Update(dt)
         Dim sEVID As String
-        sEVID = gf_ExecuteQueryScalar("select event_id from event where GUIDevent_id = '" & dr("GUIDevent_id").ToString & "';",
+        sEVID = mdlData.gf_ExecuteQueryScalar("select event_id from event where GUIDevent_id = '" & dr("GUIDevent_id").ToString & "';",
         HttpContext.Current.Session("cnGlobal"))
 
 
@@ -328,7 +328,7 @@ Partial Public Class EventList
 
 
         sSql = "SELECT * FROM event_attendee WHERE event_id = @pEID"
-        adp = New SqlClient.SqlDataAdapter(sSql, CStr(HttpContext.Current.Session("cnGlobal")))
+        adp = New SqlClient.SqlDataAdapter(sSql, CStr(HttpContext.Current.Session("gs_ConnectString")))
         adp.SelectCommand.Parameters.AddWithValue("@pEID", pEID)
         dt = New DataTable
 
@@ -358,7 +358,7 @@ Partial Public Class EventList
 
 
         sSql = "SELECT * FROM event_document WHERE event_id = @pEID"
-        adp = New SqlClient.SqlDataAdapter(sSql, CStr(HttpContext.Current.Session("cnGlobal")))
+        adp = New SqlClient.SqlDataAdapter(sSql, CStr(HttpContext.Current.Session("gs_ConnectString")))
         adp.SelectCommand.Parameters.AddWithValue("@pEID", pEID)
         dt = New DataTable
 

@@ -32,12 +32,16 @@ Public Class Expense
         AOCulture.gf_AddDateFormatAndCurrencyInfo(Me)
         hdnFlavour.Value = TimeLockRegLic.gs_ProdFlavorFullName
         JS.RegisterHiddenField("hdnMode", gs_ProductMode)
-        If Not IsPostBack Then AOCulture.gf_SaveUserPageView(Me, Security.SecModules.TimeExpense, "Expense", "")
+        If Not IsPostBack Then AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.TimeExpense, "Expense", "")
         filenamechanged.Value = String.Empty
     End Sub
 
-
-    Public Sub fp_SaveExpenseLog()
+    ''' <summary>rate_type_id of a slip: quantity times rate, or the rate as the amount.</summary>
+    Private Enum EnumRateType
+        Manual = 1
+        NotApplicable = 2
+    End Enum
+    Public Sub fp_SaveExpenseLog() Handles btnNew.Click
         Dim Time_Expense = New Time_Expense
         Dim ParamList = New ArrayList
         Dim bReturn As Boolean
@@ -315,7 +319,7 @@ Public Class Expense
             ddEmployee.DataBind()
 
 
-            If Not Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_all") OrElse Not Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_hours_all") OrElse Not Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "edit_all") Then
+            If Not LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_all") OrElse Not LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_hours_all") OrElse Not LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "edit_all") Then
                 ddEmployee.SelectedIndex = -1
                 ddEmployee.SelectedIndex = 1
             Else
@@ -392,7 +396,7 @@ Public Class Expense
                 ls_SQL += " AND Convert(DateTime, Convert(varchar(50), slip_date, 107))= '" & mdlGlobalFunctions.gf_GetMeDate(pDayContext) & "' "
             End If
             ls_SQL += " and  Slip_type_id=2 "
-            If Not Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_all") Then
+            If Not LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_all") Then
                 ls_SQL += " AND Time_Expense.user_id ='" & Session("gs_user_id").ToString() & "' "
             End If
             ls_SQL += "ORDER BY Slip_Date,Time_Expense.create_date DESC;"
@@ -444,7 +448,7 @@ Public Class Expense
             dt.Dispose()
         End Try
     End Sub
-    Private Function fp_GetWeekStartDate(ByVal pDate As Date, Optional ByVal pStartOfWeek As FirstDayOfWeek = FirstDayOfWeek.Sunday) As Date
+    Private Function fp_GetWeekStartDate(ByVal pDate As Date, Optional ByVal pStartOfWeek As Microsoft.VisualBasic.FirstDayOfWeek = Microsoft.VisualBasic.FirstDayOfWeek.Sunday) As Date
         Try
             fp_GetWeekStartDate = DateSerial(Year(pDate), Month(pDate), Day(pDate) - DatePart("w", pDate, pStartOfWeek) + 1)
             ViewState("ELWeek") = fp_GetWeekStartDate
@@ -476,7 +480,7 @@ Public Class Expense
             Dim l_Date2 As Date
             If CType(ViewState("ELWeek"), Date) <> CType(ViewState("StartOfWeekToday"), Date) Then
                 diffDays = CType(ViewState("StartOfWeekToday"), Date) - CType(Session("ClientDate"), Date).Date
-                l_Date2 = DateAdd(CInt(DateInterval.Day), Abs(diffDays.Days), CType(ViewState("ELWeek"), Date))
+                l_Date2 = DateAdd(DateInterval.Day, Abs(diffDays.Days), CType(ViewState("ELWeek"), Date))
             Else
                 l_Date2 = Session("ClientDate").Date
             End If

@@ -27,7 +27,7 @@ Partial Public Class ImportTemplates
             Me.fp_bindSourceGrid()
         End If
         If IsPostBack = False Then
-            gf_SaveUserPageView(CType(Me, Page), Security.SecModules.Preferances, "Templates:ImportTemplates", "")
+            AOCulture.gf_SaveUserPageView(CType(Me, Page), LorleNia.Security.SecModules.Preferances, "Templates:ImportTemplates", "")
         End If
 
     End Sub
@@ -58,7 +58,7 @@ Partial Public Class ImportTemplates
         title = "SELECT COUNT(*) FROM [import_template];"
         ' The count covers templates of every type. With 4 existing templates the new title is
         ' "New Import Template_5". An empty result falls back to 2, giving "_3".
-        title = gf_ExecuteQueryScalar(title, HttpContext.Current.Session("cnGlobal"))
+        title = mdlData.gf_ExecuteQueryScalar(title, HttpContext.Current.Session("cnGlobal"))
         If title = "" Then
             title = 2
         End If

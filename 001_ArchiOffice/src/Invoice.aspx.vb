@@ -15,7 +15,7 @@ Public Class Billing
             Response.End()
         End If
 
-        AOCulture.gf_SetUserPageView(Me,Security.SecModules.BillingPayments)
+        AOCulture.gf_SetUserPageView(Me,LorleNia.Security.SecModules.BillingPayments)
 
         JS.RegisterHiddenField("hdnFlavor", gs_ProdFlavorFullName)
         JS.RegisterHiddenField("hdnMode", gs_ProductMode)

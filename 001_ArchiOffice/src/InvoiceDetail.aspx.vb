@@ -33,7 +33,7 @@ Public Class InvoiceDetail
 
         If Not Page.IsPostBack Then
             If Session("ProjectSec") Is Nothing Then
-                Session("ProjectSec") = Security.gf_getSecurity(Security.SecModules.Projects)
+                Session("ProjectSec") = LorleNia.Security.gf_getSecurity(LorleNia.Security.SecModules.Projects)
             End If
             If Not Me.Page.Request.QueryString("RQF") Is Nothing Then
                 hdnRequestFrom.Value = Me.Page.Request.QueryString("RQF")
@@ -175,7 +175,7 @@ Public Class InvoiceDetail
                 Session("pnum") = Session("pnumber")
                 mystring = "SELECT project_name FROM project WHERE project_id='" & Session("pid") & "'"
                 Dim myConn As SqlConnection = Session("cnGlobal")
-                Session("pname") = gf_ExecuteQueryScalar(mystring, myConn).ToString
+                Session("pname") = mdlData.gf_ExecuteQueryScalar(mystring, myConn).ToString
             End If
 
             If Not Session("pid") Is Nothing Then
@@ -183,14 +183,14 @@ Public Class InvoiceDetail
                 Session("pnum").ToString & "&pname=" & Session("pname").ToString & "&Page=Project&_setTab=ProjectBilling&FromInvoice=true"
                 projectnoLnk.Attributes.Add("onclick", "javascript:window.opener.parent.parent.location='" & Url & "'; window.close();")
             End If
-            Url = "../Contact/ContactEdit.aspx?Page=Contact&ContactId=" & gf_ExecuteQueryScalar("select distinct contact_id from contact where contact_name='" & Replace(Session("clientname") & "", "'", "''") & "';", Session("cnGlobal")) & ""
+            Url = "../Contact/ContactEdit.aspx?Page=Contact&ContactId=" & mdlData.gf_ExecuteQueryScalar("select distinct contact_id from contact where contact_name='" & Replace(Session("clientname") & "", "'", "''") & "';", Session("cnGlobal")) & ""
             clinetLnl.Attributes.Add("onclick", "javascript:window.opener.parent.parent.location='" & Url & "';window.close();")
 
             If (objInvoice.cap_amount > 0) Then
-                If Not Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_all") Then
+                If Not LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_all") Then
                     Me.capfeeChk.Attributes.Add("onclick", "return fp_IntializePrompt('TESec','View Slips (others)','true');")
                 Else
-                    If Not Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_hours_all") Then
+                    If Not LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_hours_all") Then
                         Me.capfeeChk.Attributes.Add("onclick", "return fp_IntializePrompt('TESec','View Hours (others)','true');")
                     Else
                         UrlCap = "../TimeExpense/TEList.aspx?Page=Time" & "&requestFromInvoice=true&flag=C&invid=" & Request.QueryString("InvoiceID") & ""
@@ -202,10 +202,10 @@ Public Class InvoiceDetail
             End If
 
             If (objInvoice.no_cap_amount > 0) Then
-                If Not Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_all") Then
+                If Not LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_all") Then
                     nocapfeeLnk.Attributes.Add("onclick", "return fp_IntializePrompt('TESec','View Slips (others)','true');")
                 Else
-                    If Not Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_hours_all") Then
+                    If Not LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_hours_all") Then
                         nocapfeeLnk.Attributes.Add("onclick", "return fp_IntializePrompt('TESec','View Hours (others)','true');")
                     Else
                         UrlCap = "../TimeExpense/TEList.aspx?Page=Time" & "&requestFromInvoice=true&flag=N&invid=" & Request.QueryString("InvoiceID") & ""
@@ -217,10 +217,10 @@ Public Class InvoiceDetail
             End If
 
             If (objInvoice.expense_amount > 0) Then
-                If Not Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_all") Then
+                If Not LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_all") Then
                     Me.reimbursableLnk.Attributes.Add("onclick", " return fp_IntializePrompt('TESec','View Slips (others)','true');")
                 Else
-                    If Not Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_hours_all") Then
+                    If Not LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_hours_all") Then
                         Me.reimbursableLnk.Attributes.Add("onclick", " return fp_IntializePrompt('TESec','View Hours (others)','true');")
                     Else
                         UrlCap = "../TimeExpense/TEList.aspx?Page=Time" & "&requestFromInvoice=true&flag=R&invid=" & Request.QueryString("InvoiceID") & ""
@@ -241,7 +241,7 @@ Public Class InvoiceDetail
             Dim mystring = "SELECT  DATEDIFF(day, invoice_date, SYSDATETIME()) AS NumberOfDays " & _
                            "FROM invoice " & _
                            "WHERE invoice_id = '" & Replace(pInvId, "'", "''") & "'"
-            Return gf_ExecuteQueryScalar(mystring, myConn)
+            Return mdlData.gf_ExecuteQueryScalar(mystring, myConn)
         Catch
         End Try
     End Function
@@ -266,7 +266,7 @@ Public Class InvoiceDetail
         Dim pid As String = ""
 
         mystring = "SELECT project_id FROM invoice I WHERE invoice_id = '" & Replace(Me.Page.Request.QueryString("InvoiceID").ToString, "'", "''") & "'"
-        pid = gf_ExecuteQueryScalar(mystring, Session("cnGlobal"))
+        pid = mdlData.gf_ExecuteQueryScalar(mystring, Session("cnGlobal"))
 
         If pid = String.Empty Then
         Else
@@ -328,10 +328,10 @@ Public Class InvoiceDetail
         Dim SQLString As String, UrlSearch As String
         Dim cnString As SqlConnection
 
-        If Not Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_all") Then
+        If Not LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_all") Then
             msgText = "View Slips (others)"
         Else
-            If Not Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_hours_all") Then
+            If Not LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_hours_all") Then
                 msgText = "View Hours (others)"
             End If
         End If
@@ -388,7 +388,7 @@ Public Class InvoiceDetail
             End If
         End If
         Dim pid As String = ""
-        pid = gf_ExecuteQueryScalar("SELECT Project_Id  FROM Invoice where Invoice_id='" + Replace(Request.QueryString("InvoiceID"), "'", "''") + "'", Context.Session("cnGlobal")) & ""
+        pid = mdlData.gf_ExecuteQueryScalar("SELECT Project_Id  FROM Invoice where Invoice_id='" + Replace(Request.QueryString("InvoiceID"), "'", "''") + "'", Context.Session("cnGlobal")) & ""
         If pid <> "" Then
             SQLString = InvoiceList.gs_SQL + " invoice " + InvoiceList.gs_JoinClaus + " WHERE invoice.project_id = '" & pid & "'"
         Else
@@ -445,9 +445,9 @@ Public Class InvoiceDetail
 
         Try
             SqlString = "UPDATE invoice SET invoice_system_message = N'" &
-                            mdlGlobalFunctions.gf_CleanString(txtMsg.Text) &
+                            gf_CleanString(txtMsg.Text) &
                               "', invoice_title = N'" &
-                              mdlGlobalFunctions.gf_CleanString(txtTitle.Text) &
+                              gf_CleanString(txtTitle.Text) &
                               "' WHERE invoice_id = '" & Me.ViewState("Invoice_id") & "'"
             sCommand.Connection = CType(Session("cnGlobal"), SqlConnection)
             sCommand.CommandText = SqlString

@@ -47,8 +47,8 @@ Public Class InvoiceList
         If Page.IsPostBack = False Then
             ' The security strings are fetched once per session. RowDataBound reads positions 6,
             ' 75, 77 and 79 from them.
-            If Session("InvoiceSec") Is Nothing Then : Session("InvoiceSec") = Security.gf_getSecurity(Security.SecModules.BillingPayments) : End If
-            If Session("ProjectSec") Is Nothing Then : Session("ProjectSec") = Security.gf_getSecurity(Security.SecModules.Projects) : End If
+            If Session("InvoiceSec") Is Nothing Then : Session("InvoiceSec") = LorleNia.Security.gf_getSecurity(LorleNia.Security.SecModules.BillingPayments) : End If
+            If Session("ProjectSec") Is Nothing Then : Session("ProjectSec") = LorleNia.Security.gf_getSecurity(LorleNia.Security.SecModules.Projects) : End If
             lf_BindGrid()
         Else
             ' A postback with the argument "InvDel" rebinds and drops the row whose id is in

@@ -44,7 +44,7 @@ Public Class Invoicing
 
                 If Not filters.listPrincipal Is Nothing Then
                     Dim strPrinciple As String = ""
-                    For Each principal In filters.listPrincipal
+                    For Each principal As String In filters.listPrincipal
                         If strPrinciple = "" Then
                             strPrinciple = strPrinciple & "'" & Replace(principal, "'", "''") & "'"
                         Else

@@ -260,7 +260,7 @@ Partial Public Class NewContactDocument
     Private Sub fp_SaveLinkFileFolder(ByVal pParentPath As String, ByVal pLinkedPath As String, ByVal pType As String)
         Try
 
-            If Not Security.gf_GetOneSecurity(Security.SecModules.Documents, "link_files") Then
+            If Not LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.Documents, "link_files") Then
                 Alert.Show("You do not have the Permission for the following \n Documents - Link Files\\Folders")
                 Exit Sub
             End If
@@ -289,7 +289,7 @@ Partial Public Class NewContactDocument
             If Hidden_Project_Name.Value <> "|." Then
                 projId = Hidden_Project_Name.Value.Split("|")(0)
             End If
-            If Not Security.gf_GetOneSecurity(Security.SecModules.Documents, "link_files") Then
+            If Not LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.Documents, "link_files") Then
                 Alert.Show("You do not have the Permission for the following \n Documents - Link Files\\Folders")
                 Exit Sub
             End If
@@ -325,7 +325,7 @@ Partial Public Class NewContactDocument
                 Dim strfileUncPath As String = fileUncPath
                 If projId <> "" Then
                     Dim strQuery As String = "SELECT d.document_id  FROM document d INNER JOIN document_project dp on d.document_id=dp.document_id WHERE dp.project_id='" & Guid.Parse(projId).ToString() & "' AND d.file_unc_path='" & parentPath.Replace("/", "\").Replace("'", "''") & "';"
-                    Dim parentId As String = gf_ExecuteQueryScalar(strQuery, DirectCast(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+                    Dim parentId As String = mdlData.gf_ExecuteQueryScalar(strQuery, DirectCast(HttpContext.Current.Session("cnGlobal"), SqlConnection))
                     If parentId <> "" Then
                         .parent_id = Guid.Parse(parentId)
                     End If
@@ -446,7 +446,7 @@ Partial Public Class NewContactDocument
                 If projId <> "" Then
 
                     Dim strQuery As String = "SELECT d.document_id  FROM document d INNER JOIN document_project dp on d.document_id=dp.document_id WHERE dp.project_id='" & Guid.Parse(projId).ToString() & "' AND d.file_unc_path='" & fileUncPath.Replace("/", "\").Replace("'", "''") & "';"
-                    Dim parentId As String = gf_ExecuteQueryScalar(strQuery, DirectCast(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+                    Dim parentId As String = mdlData.gf_ExecuteQueryScalar(strQuery, DirectCast(HttpContext.Current.Session("cnGlobal"), SqlConnection))
                     If parentId <> "" Then
                         .parent_id = Guid.Parse(parentId)
                     End If

@@ -86,7 +86,7 @@ Partial Class NewContactDocument
                 Dim objNewqDoc As Document = objNewDoc
 
                 'Checking whether the restricted document is assigned for the Contact
-                If Security.gf_GetOneSecurity(Security.SecModules.Documents, "restricted") = False Then
+                If LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.Documents, "restricted") = False Then
                     If Document.gf_ValidateDocumentforRestrictUser(dtDocumentTemplate.Rows(0)("pref_document_template_id").ToString()) Then
                         Alert.Show("You do not have the Permission for the following " & vbCr & " Documents - Create Restricted Documents")
                         Exit Sub
@@ -125,7 +125,7 @@ Partial Class NewContactDocument
                 If Me.ViewState("contactDocPath") = String.Empty Then
                     Dim strParentPath As String = Me.ViewState("TVProjectNodePath")
                     strTVQuickFileUNCPath = "SELECT d.document_id  FROM document d INNER JOIN document_project dp on d.document_id=dp.document_id WHERE dp.project_id='" & strProjNo.Replace("'", "''") & "' AND d.file_unc_path='" & strParentPath.Replace("/", "\").Replace("'", "''") & "';"
-                    strTVQuickFileUNCPath = gf_ExecuteQueryScalar(strTVQuickFileUNCPath, HttpContext.Current.Session("cnGlobal"))
+                    strTVQuickFileUNCPath = mdlData.gf_ExecuteQueryScalar(strTVQuickFileUNCPath, HttpContext.Current.Session("cnGlobal"))
                     objNewqDoc.parent_id = System.Guid.Parse(strTVQuickFileUNCPath)
                 End If
                 objNewqDoc.sort_order = dtDocumentTemplate.Rows(0)("sort_order")
@@ -295,7 +295,7 @@ Partial Class NewContactDocument
                 Dim objNewqDoc As Document = objNewDoc
 
                 'Checking whether the restricted document is assigned for the Contact
-                If Security.gf_GetOneSecurity(Security.SecModules.Documents, "restricted") = False Then
+                If LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.Documents, "restricted") = False Then
                     If Document.gf_ValidateDocumentforRestrictUser(dtDocumentTemplate.Rows(0)("pref_document_template_id").ToString()) Then
                         Alert.Show("You do not have the Permission for the following " & vbCr & " Documents - Create Restricted Documents")
                         Exit Sub
@@ -332,7 +332,7 @@ Partial Class NewContactDocument
                 If Me.ViewState("contactDocPath") = String.Empty Then
                     Dim strParentPath As String = Me.ViewState("TVProjectNodePath")
                     strDocumentTemplateQuery = "SELECT d.document_id  FROM document d INNER JOIN document_project dp on d.document_id=dp.document_id WHERE dp.project_id='" & strProjNo.Replace("'", "''") & "' AND d.file_unc_path='" & strParentPath.Replace("/", "\").Replace("'", "''") & "';"
-                    strDocumentTemplateQuery = gf_ExecuteQueryScalar(strDocumentTemplateQuery, HttpContext.Current.Session("cnGlobal"))
+                    strDocumentTemplateQuery = mdlData.gf_ExecuteQueryScalar(strDocumentTemplateQuery, HttpContext.Current.Session("cnGlobal"))
                     objNewqDoc.parent_id = System.Guid.Parse(strDocumentTemplateQuery)
                 End If
                 objNewqDoc.sort_order = dtDocumentTemplate.Rows(0)("sort_order")

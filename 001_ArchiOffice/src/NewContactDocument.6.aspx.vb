@@ -120,11 +120,11 @@ Partial Public Class NewContactDocument
 
             Dim sSql As String
             If TvName = "" Then
-                sSql = "SELECT  file_unc_path FROM pref_document_template WHERE pref_document_template_id= '" + mdlGlobalFunctions.gf_CleanString(pTemplateId) + "';"
+                sSql = "SELECT  file_unc_path FROM pref_document_template WHERE pref_document_template_id= '" + gf_CleanString(pTemplateId) + "';"
             End If
 
             If TvName = "AllDocs" Then
-                sSql = "SELECT file_unc_path FROM pref_document_template WHERE file_unc_path= '" + mdlGlobalFunctions.gf_CleanString(pTemplateId) + "';"
+                sSql = "SELECT file_unc_path FROM pref_document_template WHERE file_unc_path= '" + gf_CleanString(pTemplateId) + "';"
             End If
 
             Dim PFileUNCPaths As String = mdlData.gf_ExecuteQueryScalar(sSql, CType(HttpContext.Current.Session.Item("cnGlobal"), SqlConnection))

@@ -35,7 +35,7 @@ Public Class NotesList
         If Page.IsPostBack = False Then
 
             If Session("NotesSec") Is Nothing Then
-                Session("NotesSec") = Security.gf_getSecurity(Security.SecModules.Notes)
+                Session("NotesSec") = LorleNia.Security.gf_getSecurity(LorleNia.Security.SecModules.Notes)
             End If
             lf_BindGrid()
 
@@ -93,7 +93,7 @@ Public Class NotesList
 
 #Region "Gridview events"
     Private Sub GrdNotesList_DataBinding(sender As Object, e As System.EventArgs) Handles GrdNotesList.DataBinding
-        gf_SetSessionListID(GrdNotesList.DataSource, "note_id", "NotelistIDs", ",")
+        TypeHelper.gf_SetSessionListID(GrdNotesList.DataSource, "note_id", "NotelistIDs", ",")
     End Sub
     Private Sub GrdNotesList_PageIndexChanging(sender As Object, e As GridViewPageEventArgs) Handles GrdNotesList.PageIndexChanging
         GrdNotesList.PageIndex = e.NewPageIndex

@@ -55,11 +55,11 @@ Partial Public Class ProjectOptions
 
             ' The id is kept in ViewState because this block does not run again on postback.
             ' Single quotes in pid are doubled so that they stay inside the SQL string literal.
-            ViewState("pbID") = gf_ExecuteQueryScalar("SELECT project_bill_id from project_bill WHERE project_id = '" & Replace(CStr(Context.Session("pid")), "'", "''") & "'", Context.Session("cnGlobal"))
+            ViewState("pbID") = mdlData.gf_ExecuteQueryScalar("SELECT project_bill_id from project_bill WHERE project_id = '" & Replace(CStr(Context.Session("pid")), "'", "''") & "'", Context.Session("cnGlobal"))
             ' Guid.Parse throws if pid is not a valid GUID. The result is stored as text in a
             ' hidden field.
             hdnDraftExists.Value = CStr(Invoice.HasDraftInvoice(Guid.Parse(Session("pid")).ToString(), "1"))
-            hdnHelper.Value = gf_ExecuteQueryScalar("SELECT project_type_display from project WHERE project_id = '" & Replace(CStr(Context.Session("pid")), "'", "''") & "'", Context.Session("cnGlobal"))
+            hdnHelper.Value = mdlData.gf_ExecuteQueryScalar("SELECT project_type_display from project WHERE project_id = '" & Replace(CStr(Context.Session("pid")), "'", "''") & "'", Context.Session("cnGlobal"))
             ' A draft count of 0 or less hides every draft action. Mode is set to NEW only when
             ' there is no draft.
             If (Session("pid") & "" <> "") AndAlso hdnDraftExists.Value <= 0 Then
@@ -93,7 +93,7 @@ Partial Public Class ProjectOptions
             dollarPast.Text = "Past " + AOCulture.gf_getCurrencySymbol()
             dollarCurrent.Text = "Current " + AOCulture.gf_getCurrencySymbol()
 
-            AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Projects, "ProjectBilling&BillingTab=OptionsBtn", Session("pid"))
+            AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Projects, "ProjectBilling&BillingTab=OptionsBtn", Session("pid"))
         End If
 
         ' This runs on every request, including postbacks, because it sits outside the first-load

@@ -5,10 +5,6 @@ Imports System.Web.UI.WebControls
 Public Class OptionsFrm
     Inherits System.Web.UI.Page
 
-    Public Sub New()
-        AddHandler lnkSaveInvOpts.ServerClick, AddressOf lnkSaveInvOpts_ServerClick
-    End Sub
-
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
         ' The session must still carry its own SessionID under "ID". Otherwise the expiry message
@@ -189,7 +185,7 @@ Public Class OptionsFrm
 
             ' A null column comes back as DBNull, and IsNothing(DBNull) is False. A null
             ' invoice_report therefore still reaches SelectedValue, as "".
-            If Not IsNothing(oReader("invoice_report")) Then invoicetemplateLst.SelectedValue = oReader("invoice_report") & ""
+            If Not IsNothing(oReader("invoice_report")) Then invoicetemplateLst.SelectedValue = oReader("invoice_report").ToString
 
             invoicemessageTxt.Text = oReader("invoice_message") & ""
             If (oReader("flag_invoice_msg_top") & "") <> "0" Then
@@ -545,4 +541,52 @@ Public Class OptionsFrm
         gp_OpenReport("IR", Session, Me.Page, True, False)
     End Sub
 
+    ''' <summary>
+    ''' Save: the invoice options on the form go back into the project's project_bill row (the
+    ''' reverse of fp_SetCtrlVals), and the form is loaded again from it.
+    ''' </summary>
+    Protected Sub lnkSaveInvOpts_ServerClick(ByVal sender As Object, ByVal e As EventArgs) Handles lnkSaveInvOpts.ServerClick
+        Dim billID As String = Convert.ToString(Me.ViewState("projBillId"))
+        If billID = "" Then Exit Sub
+        Dim obj As New project_bill
+        Select Case InvoiceMethodLst.SelectedValue
+            Case "ss"
+                obj.invoice_method = "Stipulated Sum"
+                ProjectOptions.lf_SetAdjustment(obj, hourlySlpAdjLst, ssAdjbyLst, ssApplytoLst, ssAdjTxb, ssAdjDescTxb)
+            Case "mod/DPE"
+                obj.invoice_method = "Multiple of DSE/DPE"
+                ProjectOptions.lf_SetAdjustment(obj, modAdjLst, modAdjbyLst, modApplytoLst, modAmountTxb, modAdjDescTxb)
+                obj.flag_cap = If(modcapChk.Checked, 1, 0)
+                obj.dsedpe_type = modLst.SelectedValue
+                obj.dsedpe_rate = Val(modrateTxb.Text)
+            Case "poc"
+                obj.invoice_method = "Percent of Construction"
+                ProjectOptions.lf_SetAdjustment(obj, hourlySlpAdjLst, pocAdjbyLst, pocApplyLst, pocAdjTxb, pocDescTxb)
+                obj.poc_value = Val(pocValueTxb.Text)
+            Case "UnitCost"
+                obj.invoice_method = "Unit Cost"
+                ProjectOptions.lf_SetAdjustment(obj, hourlySlpAdjLst, unitcostAdjbyLst, unitcostApplyLst, unitcostAdjTxt, unitcostDescTxt)
+                obj.unit_cost_units = unitcostRateLst.SelectedValue
+                obj.unit_cost_rate = Val(unitcostrateTxb.Text)
+                obj.unit_cost_size = Val(unitcostsizeTxb.Text)
+            Case Else
+                obj.invoice_method = "Hourly Rate"
+                ProjectOptions.lf_SetAdjustment(obj, hourlySlpAdjLst, hourlyAdjbyLst, hourlyApplytoLst, hourlyAdjTxb, hourlyAdjDescTxb)
+                obj.flag_cap = If(hourlyCapChk.Checked, 1, 0)
+                obj.hourly_cap_amount = Val(hourlyAmountTxb.Text)
+        End Select
+        If IsNumeric(pmarkupLst.SelectedValue) Then obj.expense_markup_by = CShort(pmarkupLst.SelectedValue)
+        obj.expense_markup_amount = Val(expmarkupTxb.Text)
+        If IsNumeric(cmbShow.SelectedValue) Then obj.show_optional_report = CShort(cmbShow.SelectedValue)
+        obj.flag_include_statement = If(includeStatementChk.Checked, 1, 0)
+        obj.flag_show_retainer = If(showretainerChk.Checked, 1, 0)
+        obj.flag_show_fee_calc = If(showfeeCalculationChk.Checked, 1, 0)
+        obj.invoice_balance_due = If(showinvoicetotalRdo.Checked, 1, 0)
+        obj.invoice_output = If(rtfRdo.Checked, 1, 0)
+        obj.invoice_message = invoicemessageTxt.Text
+        obj.flag_invoice_msg_top = If(displayattopChk.Checked, 1, 0)
+        obj.invoice_title = invoicetitleTxt.Text
+        obj.Update_project_bill(Guid.Parse(billID))
+        fp_SetCtrlVals()
+    End Sub
 End Class

@@ -13,13 +13,13 @@ Public Class Preference
         JS.RegisterHiddenField("hdnMode", gs_ProductMode)
 
         'Apply the apppropriate resource file for the current user
-        AOCulture.gf_SetUserPageView(Me, Security.SecModules.Preferances)
+        AOCulture.gf_SetUserPageView(Me, LorleNia.Security.SecModules.Preferances)
 
         If Not Page.IsPostBack Then
             'default the selected index
             Session("gridUser_SelectedIndex") = -1
             Session("gridUser_SelectedUserID") = ""
-            Session("AccessPreferences") = Security.gf_GetOneSecurity(Security.SecModules.System, Security.SystemPrivilege.preferences.ToString())
+            Session("AccessPreferences") = LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.System, Security.SystemPrivilege.preferences.ToString())
             'If Security is NONE set all div to invisible
             If Session("AccessPreferences") = False Then
                 prefSystem.Visible = False

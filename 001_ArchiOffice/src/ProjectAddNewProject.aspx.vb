@@ -246,7 +246,7 @@ Public Class ProjectAddNewProject
                 Project.gf_DuplicateProject(ViewState("Template_Project_Id"), txtprjNo.Text.Trim, True)
                 ' The new project is found by number. This relies on the duplicate number check
                 ' just above.
-                prjid = gf_ExecuteQueryScalar("SELECT project_id from Project WHERE Project_number='" & txtprjNo.Text.Trim().Replace("'", "''") & "';", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+                prjid = mdlData.gf_ExecuteQueryScalar("SELECT project_id from Project WHERE Project_number='" & txtprjNo.Text.Trim().Replace("'", "''") & "';", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
                 Session("pid") = prjid
                 Session("pnum") = txtprjNo.Text
                 Session("pname") = "Edit Project name"
@@ -466,12 +466,12 @@ Public Class ProjectAddNewProject
 
         qry = ""
         qry = "SELECT  contact_name FROM contact where contact_id='" & obj.contact_id.ToString & "'"
-        obj.clc_contact_name = gf_ExecuteQueryScalar(qry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+        obj.clc_contact_name = mdlData.gf_ExecuteQueryScalar(qry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
 
         qry = ""
         qry = "SELECT project_folder_prefix FROM preferences  WHERE ol_client_id =1;"
         ' The folder is the preference prefix followed directly by the project number.
-        obj.folder = gf_ExecuteQueryScalar(qry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection)) & obj.project_number
+        obj.folder = mdlData.gf_ExecuteQueryScalar(qry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection)) & obj.project_number
 
 
         'Fix Issue 1746 - project_name doesnt concatenate with number
@@ -480,7 +480,7 @@ Public Class ProjectAddNewProject
         obj.clc_project_name_full = txtprjNo.Text.Trim & ":" & txtprjName.Text.Trim
 
         qry = "SELECT slips_require_approval FROM invoice_defaults;"
-        qry = gf_ExecuteQueryScalar(qry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+        qry = mdlData.gf_ExecuteQueryScalar(qry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
         ' A missing or zero setting means slips need no approval.
         If qry = "" Or qry = "0" Then
             obj.flag_slip_approval = 0
@@ -489,7 +489,7 @@ Public Class ProjectAddNewProject
         End If
 
         qry = "SELECT flag_use_tasks_for_time from preferences"
-        qry = gf_ExecuteQueryScalar(qry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+        qry = mdlData.gf_ExecuteQueryScalar(qry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
         ' With no preference value the object's default is kept.
         If qry <> "" Then
             obj.flag_use_tasks_for_time = CInt(qry)
@@ -619,12 +619,12 @@ Public Class ProjectAddNewProject
                     Dim parentDocId As String
                     Dim parentDocument As String = ""
                     qry = "SELECT pref_document_template_id from pref_document_template  WHERE parent_id= '" & dr(0)("parent_id").ToString & "'"
-                    parentDocument = gf_ExecuteQueryScalar(qry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+                    parentDocument = mdlData.gf_ExecuteQueryScalar(qry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
                     ' The parent document is linked only if a document from the related template
                     ' row already exists. CopyDirectory handles a folder before its subfolders.
                     If parentDocument <> "" Then
                         qry = "SELECT document_id from document  WHERE pref_document_template_id= '" & parentDocument & "'"
-                        parentDocId = gf_ExecuteQueryScalar(qry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+                        parentDocId = mdlData.gf_ExecuteQueryScalar(qry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
                         If parentDocId <> "" Then
                             .parent_id = System.Guid.Parse(parentDocId)
                         End If
@@ -697,7 +697,7 @@ Public Class ProjectAddNewProject
                     Dim userId As Guid = mem.user_id
                     Dim str_qry As String = "SELECT count(PM.project_member_id) FROM project_member PM " _
                                           & " WHERE PM.ol_client_id = 1 AND PM.project_id = '" & prjid.ToString & "' AND PM.user_id = '" & userId.ToString & "'"
-                    Dim count As String = gf_ExecuteQueryScalar(str_qry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+                    Dim count As String = mdlData.gf_ExecuteQueryScalar(str_qry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
 
                     ' to ignore same user while inserting project_member row
                     If CInt(count) = 0 Then
@@ -719,7 +719,7 @@ Public Class ProjectAddNewProject
                         Dim temp_str As String = ""
                         temp_str = "SELECT description FROM value_lists_values WHERE vl_values_id='" & member_team_dt.Rows(a)("role_id").ToString & "' ;"
 
-                        Dim tmp_srt As String = gf_ExecuteQueryScalar(temp_str, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+                        Dim tmp_srt As String = mdlData.gf_ExecuteQueryScalar(temp_str, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
                         mem.member_role = tmp_srt
                         If String.IsNullOrEmpty(member_team_dt.Rows(a)("flag_approve_slips").ToString()) Then
                             mem.flag_approve_slips = 0
@@ -756,13 +756,13 @@ Public Class ProjectAddNewProject
             Dim billrate As String = ""
             Dim chargeRatestr As String = ""
             Dim qry As String = "SELECT bill_rate FROM user_hr WHERE user_id='" & UserId & "';"
-            billrate = gf_ExecuteQueryScalar(qry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+            billrate = mdlData.gf_ExecuteQueryScalar(qry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
 
             If billrate <> "" And billrate <> "0" Then
                 chargeRate = CDbl(billrate)
             Else
                 qry = "SELECT charge_rate FROM preferences_user_defaults;"
-                chargeRatestr = gf_ExecuteQueryScalar(qry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+                chargeRatestr = mdlData.gf_ExecuteQueryScalar(qry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
 
                 chargeRate = CDbl(chargeRatestr)
             End If
@@ -1109,7 +1109,7 @@ Public Class ProjectAddNewProject
                 qry = "SELECT use_contact_address FROM preferences WHERE ol_client_id=1;"
             End If
 
-            qry = gf_ExecuteQueryScalar(qry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+            qry = mdlData.gf_ExecuteQueryScalar(qry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
             If CInt(qry) = 1 Then
                 qry = "SELECT * FROM address WHERE ol_client_id=1 AND contact_id='" & contactid.ToString & "' AND tab_number=1;"
                 Dim dt As DataTable
@@ -1307,7 +1307,7 @@ Public Class ProjectAddNewProject
         Try
             Dim qry As String
             qry = "SELECT MAX(project_name) as project_name FROM project WHERE project_name='" & pname.Replace("'", "''") & "';"
-            Dim projName As String = gf_ExecuteQueryScalar(qry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+            Dim projName As String = mdlData.gf_ExecuteQueryScalar(qry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
             ' MAX with no match gives NULL, which comes back empty. In VB an empty string equals
             ' Nothing, so no match passes.
             If projName <> Nothing Then
@@ -1319,7 +1319,7 @@ Public Class ProjectAddNewProject
 
             qry = ""
             qry = "SELECT MAX(Project_number) as project_number FROM project WHERE project_number='" & pnum.Replace("'", "''") & "';"
-            Dim prjNumber As String = gf_ExecuteQueryScalar(qry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+            Dim prjNumber As String = mdlData.gf_ExecuteQueryScalar(qry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
             If prjNumber = pnum Then
                 txtprjNo.Text = ""
                 If pnum = "" Then
@@ -1346,7 +1346,7 @@ Public Class ProjectAddNewProject
             Dim espm As New project_misc(CStr(gId.ToString))
             Dim qry As String
             qry = "SELECT default_area_unit_of_measure FROM preferences;"
-            qry = gf_ExecuteQueryScalar(qry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+            qry = mdlData.gf_ExecuteQueryScalar(qry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
             If Not qry = "" Then
 
                 With espm

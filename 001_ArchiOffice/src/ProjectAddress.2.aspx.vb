@@ -129,7 +129,7 @@ Partial Public Class ProjectAddress
                        " WHERE ol_client_id =1;"
             ' The scalar query yields one value, and it is used as the folder prefix. For example,
             ' prefix "Docs\" and project number "P200" give folder "Docs\P200".
-            l_prefdocpath = gf_ExecuteQueryScalar(l_StrSql, Current.Session("cnGlobal"))
+            l_prefdocpath = mdlData.gf_ExecuteQueryScalar(l_StrSql, Current.Session("cnGlobal"))
 
             l_oProject.folder = l_prefdocpath + txtPrjNo.Text.Trim
             l_strNewpath = Document.DocumentPath(Session("pid"), 0)
@@ -297,7 +297,7 @@ Partial Public Class ProjectAddress
             ' any time or expense entries on this project is kept, and an alert is shown instead.
             str = "SELECT COUNT(user_id)FROM time_expense WHERE user_id='" & Guid.Parse(e.Item.Cells(2).Text).ToString() & "' AND project_id='" & l_pid & "'"
 
-            str = gf_ExecuteQueryScalar(str, Current.Session("cnGlobal"))
+            str = mdlData.gf_ExecuteQueryScalar(str, Current.Session("cnGlobal"))
             If CInt(str) > 0 Then
                 ScriptManager.RegisterStartupScript(Me, Me.GetType, "msg", "AlertProjectTeamMemberDelete();", True)
             Else
@@ -317,7 +317,7 @@ Partial Public Class ProjectAddress
                 Dim ObjProjMember As New Project_member
                 ObjProjMember.member_role = CType(e.Item.FindControl("txtRole"), TextBox).Text
 
-                ObjProjMember.bill_rate = Convert.ToDouble(gf_ConvertAOCurrencyFormatedValueToSystemDecimalValue(CType(e.Item.FindControl("txtBillRate"), TextBox).Text))
+                ObjProjMember.bill_rate = Convert.ToDouble(AOCulture.gf_ConvertAOCurrencyFormatedValueToSystemDecimalValue(CType(e.Item.FindControl("txtBillRate"), TextBox).Text))
                 If CType(e.Item.FindControl("chkFlagActive"), CheckBox).Checked = True Then
                     ObjProjMember.flag_active = 1
                 Else
@@ -437,8 +437,8 @@ Partial Public Class ProjectAddress
     End Sub
 
     Private Sub Page_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
-        gf_ApplyFormat(Format.Amount, txtBillRate)
-        gf_ApplyFormat(Format.Text, txtStartDate, txtEndDate)
+        AOCulture.gf_ApplyFormat(AOCulture.Format.Amount, txtBillRate)
+        AOCulture.gf_ApplyFormat(AOCulture.Format.Text, txtStartDate, txtEndDate)
         Try
             fp_AddAttributes()
             Dim m As String = "Are you sure you want to delete this job code?"

@@ -120,7 +120,7 @@ Partial Public Class ProjectAddress
                 ' The new child goes after its siblings, so a highest sort_order of 5 gives 6.
                 ' With no siblings the result is empty and the phase starts at 1.
                 lsSqlStatement = "SELECT max(sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id='" & lProjectPhase.project_id.ToString & "' AND parent_id='" & lProjectPhase.parent_id.ToString & "';"
-                lsSortOrder = gf_ExecuteQueryScalar(lsSqlStatement, HttpContext.Current.Session("cnGlobal"))
+                lsSortOrder = mdlData.gf_ExecuteQueryScalar(lsSqlStatement, HttpContext.Current.Session("cnGlobal"))
 
                 If lsSortOrder = "" Then
                     lProjectPhase.sort_order = 1
@@ -191,7 +191,7 @@ Partial Public Class ProjectAddress
             ' The new phase's parent_id is left unset, so the sort order continues from phases
             ' whose parent_id matches that unset value.
             lsSqlStatement = "SELECT max(sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id='" & lProjectPhase.project_id.ToString & "' AND parent_id='" & lProjectPhase.parent_id.ToString & "';"
-            lsSortOrder = gf_ExecuteQueryScalar(lsSqlStatement, HttpContext.Current.Session("cnGlobal"))
+            lsSortOrder = mdlData.gf_ExecuteQueryScalar(lsSqlStatement, HttpContext.Current.Session("cnGlobal"))
 
             If lsSortOrder = "" Then
                 lProjectPhase.sort_order = 1
@@ -336,7 +336,7 @@ Partial Public Class ProjectAddress
             ' children of 10 and 15.5 give 25.5. Both budget_hours and clc_budget_hours get that
             ' value, and then the call repeats one level up until it reaches the root.
             lsSql = "SELECT SUM(budget_hours) as budget_hours FROM  project_phase  WHERE parent_id = '" & lsParentId & "';"
-            lsNewBudget = gf_ExecuteQueryScalar(lsSql, HttpContext.Current.Session("cnGlobal"))
+            lsNewBudget = mdlData.gf_ExecuteQueryScalar(lsSql, HttpContext.Current.Session("cnGlobal"))
 
             lsSql = "UPDATE project_phase SET budget_hours=" & lsNewBudget & ",clc_budget_hours=" & lsNewBudget & " WHERE project_phase_id = '" & lsParentId & "';"
             gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), lsSql)
@@ -485,7 +485,7 @@ Partial Public Class ProjectAddress
                 ' Counts the parent's remaining children after the delete. At 0 the parent is
                 ' marked as having no children.
                 lsSqlStatement = "SELECT COUNT(project_phase_id) FROM project_phase WHERE parent_id='" & Guid.Parse(treeviewPhases.SelectedNode.Parent.Value).ToString & "'"
-                lsChildCount = gf_ExecuteQueryScalar(lsSqlStatement, HttpContext.Current.Session("cnGlobal"))
+                lsChildCount = mdlData.gf_ExecuteQueryScalar(lsSqlStatement, HttpContext.Current.Session("cnGlobal"))
                 If CInt(lsChildCount) = 0 Then
                     'Update Parent
                     lProjectParent = New project_phase

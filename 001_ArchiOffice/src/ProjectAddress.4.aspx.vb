@@ -27,7 +27,7 @@ Partial Public Class ProjectAddress
                 lsSQL = "SELECT COUNT(time_expense_id) FROM time_expense WHERE job_code_id='" & Replace(id, "'", "''") & "' " & _
             "AND project_id='" & Replace(Session("pid"), "'", "''") & "'"
             End If
-            lsResult = gf_ExecuteQueryScalar(lsSQL, Session("cnGlobal"))
+            lsResult = mdlData.gf_ExecuteQueryScalar(lsSQL, Session("cnGlobal"))
 
             If lsResult = "" Then
                 lsResult = "0"
@@ -48,7 +48,7 @@ Partial Public Class ProjectAddress
             ' invoice, and so does a negative total.
             lsResult = "SELECT SUM(amount)as amount FROM invoice_lineitems WHERE project_phase_id='" & Replace(id, "'", "''") & "'  " & _
         "AND project_id='" & Replace(Session("pid"), "'", "''") & "' GROUP BY project_phase_id"
-            lsResult = gf_ExecuteQueryScalar(lsResult, Session("cnGlobal"))
+            lsResult = mdlData.gf_ExecuteQueryScalar(lsResult, Session("cnGlobal"))
             If lsResult = "" Then
                 lsResult = "0"
             End If
@@ -357,7 +357,7 @@ Partial Public Class ProjectAddress
                 ' A new child is numbered after the highest sibling sort_order, so a max of 3
                 ' gives 4. With no siblings the query returns NULL, read as empty, which gives 1.
                 Dim lsMaxSortOrder As String = "SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" & newJobCode.project_id.ToString & "' AND parent_id='" & newJobCode.parent_id.ToString & "';"
-                Dim lsMaxSortResults As String = gf_ExecuteQueryScalar(lsMaxSortOrder, Session("cnGlobal"))
+                Dim lsMaxSortResults As String = mdlData.gf_ExecuteQueryScalar(lsMaxSortOrder, Session("cnGlobal"))
                 If lsMaxSortResults = "" Then
                     newJobCode.sort_order = 1
                 Else
@@ -504,7 +504,7 @@ Partial Public Class ProjectAddress
             project_job_code.job_code_name = txtJobCodeDetails.Text
             ' The rate is converted before any write. If the conversion throws, the catch swallows
             ' it and nothing is saved.
-            project_job_code.bill_rate = Convert.ToDouble(gf_ConvertAOCurrencyFormatedValueToSystemDecimalValue(txtBillRate.Text.Trim()))
+            project_job_code.bill_rate = Convert.ToDouble(AOCulture.gf_ConvertAOCurrencyFormatedValueToSystemDecimalValue(txtBillRate.Text.Trim()))
             If radBasic.Checked Then project_job_code.flag_cap = 1
             If radAdditional.Checked Then project_job_code.flag_cap = 0
             ' A code with loaded children pushes its Basic/Additional flag down to them and is

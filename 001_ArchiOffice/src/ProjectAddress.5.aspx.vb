@@ -50,7 +50,7 @@ Partial Public Class ProjectAddress : Inherits System.Web.UI.Page
         txtPhaseDetails.Text = r.Item("phase_name") & ""
         ' A phase with no child rows is a leaf, so its own budget_hours is shown and editable.
         ' hdnpreVal keeps the value as it was loaded.
-        If 0 = gf_ExecuteQueryScalar("SELECT COUNT(*) FROM project_phase WHERE parent_id = '" & Replace(selectedPhaseNodeSortOrder, "'", "''") & "';", CType(HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection)) & "" Then
+        If 0 = mdlData.gf_ExecuteQueryScalar("SELECT COUNT(*) FROM project_phase WHERE parent_id = '" & Replace(selectedPhaseNodeSortOrder, "'", "''") & "';", CType(HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection)) & "" Then
           txtBudgetHrs.Text = r.Item("budget_hours") & ""
           hdnpreVal.Value = r.Item("budget_hours") & ""
           txtBudgetHrs.Enabled = True
@@ -82,7 +82,7 @@ Partial Public Class ProjectAddress : Inherits System.Web.UI.Page
           strQuery &= " SELECT SUM(total_budget_hours)"
           strQuery &= " FROM DirectReports"
           strQuery &= " WHERE [project_phase_id] = '" & Replace(selectedPhaseNodeSortOrder, "'", "''") & "'"
-          txtBudgetHrs.Text = gf_ExecuteQueryScalar(strQuery, CType(HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection))
+          txtBudgetHrs.Text = mdlData.gf_ExecuteQueryScalar(strQuery, CType(HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection))
           hdnpreVal.Value = txtBudgetHrs.Text
           txtBudgetHrs.Enabled = False
         End If
@@ -183,14 +183,14 @@ Partial Public Class ProjectAddress : Inherits System.Web.UI.Page
       CheckPuser = "SELECT count(PM.project_member_id) FROM project_member PM " & _
                    " WHERE PM.ol_client_id = 1 AND PM.project_id = '" & Replace(projectID, "'", "''") & "' AND PM.user_id = '" & Replace(hdn_EmpId.Value, "'", "''") & "'"
       CountPuser = ""
-      TempId = gf_ExecuteQueryScalar(CheckPuser, CType(HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection))
+      TempId = mdlData.gf_ExecuteQueryScalar(CheckPuser, CType(HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection))
       ' A user who is already a member of this project is not added again.
       If CInt(TempId) > 0 Then
         Exit Sub
       End If
       CheckPuser = "SELECT max(PM.sort_order) FROM project_member PM " & _
                    " WHERE PM.ol_client_id = 1 AND PM.project_id = '" & Replace(projectID, "'", "''") & "';"
-      sortorder = gf_ExecuteQueryScalar(CheckPuser, CType(HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection))
+      sortorder = mdlData.gf_ExecuteQueryScalar(CheckPuser, CType(HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection))
       ' With no members yet, MAX returns nothing, so the first member gets sort_order 1.
       If sortorder = "" Then
         sortorder = 0
@@ -273,7 +273,7 @@ Partial Public Class ProjectAddress : Inherits System.Web.UI.Page
         CheckPuser = "SELECT count(PM.project_member_id) FROM project_member PM " & _
                      " WHERE PM.ol_client_id = 1 AND PM.project_id = '" & Replace(projectID, "'", "''") & "' AND PM.user_id = '" & dtTeammembers.Rows(i).Item("user_id").ToString() & "'"
         CountPuser = ""
-        CountPuser = gf_ExecuteQueryScalar(CheckPuser, CType(HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection))
+        CountPuser = mdlData.gf_ExecuteQueryScalar(CheckPuser, CType(HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection))
 
         If CInt(CountPuser) = 0 Then
           ' One object is reused, and every field is reassigned for each inserted member.
@@ -295,7 +295,7 @@ Partial Public Class ProjectAddress : Inherits System.Web.UI.Page
           CheckPuser = ""
           ' The role is stored as its description text, not as its id.
           CheckPuser = "SELECT description FROM value_lists_values WHERE vl_values_id='" & dtTeammembers.Rows(i).Item("role_id").ToString() & "' ;"
-          Dim roleDesc As String = gf_ExecuteQueryScalar(CheckPuser, CType(HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection))
+          Dim roleDesc As String = mdlData.gf_ExecuteQueryScalar(CheckPuser, CType(HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection))
           objProjectMember.member_role = roleDesc
           objProjectMember.ol_client_id = 1
           objProjectMember.Insert_project_member()
@@ -325,7 +325,7 @@ Partial Public Class ProjectAddress : Inherits System.Web.UI.Page
                                     " WHERE PTM.ol_client_id = 1" & _
                                     " AND PTM.pref_project_team_id = '" & dt.Rows(i).Item("pref_project_team_id").ToString & "'" &
                                     " AND PTM.user_id = '" & dt.Rows(i).Item("user_id").ToString & "'"
-            Dim billingRate As String = gf_ExecuteQueryScalar(strRate, CType(HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection))
+            Dim billingRate As String = mdlData.gf_ExecuteQueryScalar(strRate, CType(HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection))
             objProjectMember.project_member_id = Guid.Parse(dt.Rows(i).Item("project_member_id").ToString())
             objProjectMember.bill_rate = CDbl(billingRate)
             objProjectMember.Update_project_member(dt.Rows(i).Item("project_member_id"))
@@ -335,7 +335,7 @@ Partial Public Class ProjectAddress : Inherits System.Web.UI.Page
             strRate &= " INNER JOIN [user_table] U"
             strRate &= " ON UH.user_hr_id = U.user_hr_id"
             strRate &= " WHERE UH.ol_client_id = 1 AND U.user_id = '" & dt.Rows(i).Item("user_id").ToString & "'"
-            Dim billingRate As String = gf_ExecuteQueryScalar(strRate, CType(HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection))
+            Dim billingRate As String = mdlData.gf_ExecuteQueryScalar(strRate, CType(HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection))
             objProjectMember.project_member_id = Guid.Parse(dt.Rows(i).Item("project_member_id").ToString())
             objProjectMember.bill_rate = CDbl(billingRate)
             objProjectMember.Update_project_member(dt.Rows(i).Item("project_member_id"))
@@ -380,7 +380,7 @@ Partial Public Class ProjectAddress : Inherits System.Web.UI.Page
         If users(LA) <> "" Then
           Dim memberId As Guid = Guid.Parse(users(LA))
           ' Only ids that belong to the current project are updated.
-          Dim memberCount As String = gf_ExecuteQueryScalar("SELECT COUNT(*) FROM project_member WHERE project_id = '" & projectID.ToString() & "' AND project_member_id = '" & memberId.ToString() & "';", CType(HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection))
+          Dim memberCount As String = mdlData.gf_ExecuteQueryScalar("SELECT COUNT(*) FROM project_member WHERE project_id = '" & projectID.ToString() & "' AND project_member_id = '" & memberId.ToString() & "';", CType(HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection))
           If CInt(memberCount) > 0 Then
             objProjectMember.flag_active = flag_active
             objProjectMember.project_member_id = memberId

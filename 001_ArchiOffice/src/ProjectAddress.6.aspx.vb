@@ -22,7 +22,7 @@ Partial Public Class ProjectAddress
             Dim strQuery As String
             Dim strExistingMaxOrder As String
             strQuery = "SELECT max(sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id='" & new_phase.project_id.ToString() & "';"
-            strExistingMaxOrder = gf_ExecuteQueryScalar(strQuery, HttpContext.Current.Session("cnGlobal"))
+            strExistingMaxOrder = mdlData.gf_ExecuteQueryScalar(strQuery, HttpContext.Current.Session("cnGlobal"))
 
             'sort order
             If strExistingMaxOrder = "" Then
@@ -91,6 +91,55 @@ Partial Public Class ProjectAddress
     End Function
 
 
+    ''' <summary>
+    ''' Adds the template phase picked (hdn_phase; Guid.Empty for all root phases) with its template
+    ''' children to the project, as btnjobcodeOk_Click does for job codes. fp_InsertPhase returns
+    ''' "newPhaseId;prefParentId'" for each child; the parents are joined once all rows exist.
+    ''' </summary>
+    Protected Sub btnPhaseOk_Click(sender As Object, e As EventArgs) Handles btnPhaseOk.Click
+        Try
+            If (hdn_phase.Value.ToString() = String.Empty Or hdn_phase.Value.ToString() = "undefined") Then
+                Exit Sub
+            End If
+            Dim cn As SqlConnection = CType(HttpContext.Current.Session("cnGlobal"), SqlConnection)
+            Dim dtPref As New DataTable
+            Using cmd As New SqlCommand("SELECT * FROM pref_phases WHERE pref_project_types_id=@type AND pref_phase_id NOT IN (SELECT pref_phase_id FROM project_phase WHERE project_id=@pid AND pref_phase_id IS NOT NULL) ORDER BY sort_order ASC", cn)
+                cmd.Parameters.Add("@type", SqlDbType.NVarChar).Value = hdnProjectTypeId.Value
+                cmd.Parameters.Add("@pid", SqlDbType.UniqueIdentifier).Value = Guid.Parse(Session("pid"))
+                Using da As New SqlDataAdapter(cmd)
+                    da.Fill(dtPref)
+                End Using
+            End Using
+            Dim lsChildren As String = ""
+            Dim drPicked As DataRow()
+            If hdn_phase.Value = Guid.Empty.ToString() Then
+                drPicked = dtPref.Select("parent_id IS NULL OR parent_id='" & Guid.Empty.ToString() & "'")
+            Else
+                drPicked = dtPref.Select("pref_phase_id='" & Guid.Parse(hdn_phase.Value).ToString() & "'")
+            End If
+            For Each dr As DataRow In drPicked
+                lsChildren &= fp_InsertPhase(dr)
+                lsChildren &= fp_FindPrefPhaseChildren(dtPref, dr.Item("pref_phase_id").ToString(), "")
+            Next
+            For Each phase_line As String In lsChildren.Split("'"c)
+                If phase_line = String.Empty Then Continue For
+                Using cmd As New SqlCommand("UPDATE project_phase SET parent_id = (SELECT project_phase_id FROM project_phase WHERE pref_phase_id=@prefParent AND project_id=@pid) WHERE project_phase_id=@phase; UPDATE project_phase SET node_has_children = 1 WHERE pref_phase_id=@prefParent AND project_id=@pid;", cn)
+                    cmd.Parameters.Add("@prefParent", SqlDbType.UniqueIdentifier).Value = Guid.Parse(phase_line.Split(";"c)(1))
+                    cmd.Parameters.Add("@pid", SqlDbType.UniqueIdentifier).Value = Guid.Parse(Session("pid"))
+                    cmd.Parameters.Add("@phase", SqlDbType.UniqueIdentifier).Value = Guid.Parse(phase_line.Split(";"c)(0))
+                    cmd.ExecuteNonQuery()
+                End Using
+            Next
+            project_phase.fp_UpdateSortOrder(Session("pid").ToString())
+
+            treeviewPhases.Nodes.Clear()
+            fp_PopulateRootLevel()
+            LoadTemplatePhases()
+        Catch ex As Exception
+
+        End Try
+    End Sub
+
     Protected Sub btnjobcodeOk_Click(sender As Object, e As EventArgs) Handles btnjobcodeOk.Click
         Try
             Dim p As New project_job_code
@@ -125,7 +174,7 @@ Partial Public Class ProjectAddress
                         Dim strQuery As String
                         Dim strExistingMaxOrder As String
                         strQuery = "SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" & p.project_id.ToString() & "';"
-                        strExistingMaxOrder = gf_ExecuteQueryScalar(strQuery, HttpContext.Current.Session("cnGlobal"))
+                        strExistingMaxOrder = mdlData.gf_ExecuteQueryScalar(strQuery, HttpContext.Current.Session("cnGlobal"))
                         If strExistingMaxOrder = "" Then
                             p.sort_order = 1
                         Else
@@ -161,7 +210,7 @@ Partial Public Class ProjectAddress
                     Dim strQuery As String
                     Dim strExistingMaxOrder As String
                     strQuery = "SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" & p.project_id.ToString() & "';"
-                    strExistingMaxOrder = gf_ExecuteQueryScalar(strQuery, HttpContext.Current.Session("cnGlobal"))
+                    strExistingMaxOrder = mdlData.gf_ExecuteQueryScalar(strQuery, HttpContext.Current.Session("cnGlobal"))
                     If strExistingMaxOrder = "" Then
                         p.sort_order = 1
                     Else
@@ -212,7 +261,7 @@ Partial Public Class ProjectAddress
                     Dim strQuery As String
                     Dim strExistingMaxOrder As String
                     strQuery = "SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" & pnew.project_id.ToString() & "';"
-                    strExistingMaxOrder = gf_ExecuteQueryScalar(strQuery, HttpContext.Current.Session("cnGlobal"))
+                    strExistingMaxOrder = mdlData.gf_ExecuteQueryScalar(strQuery, HttpContext.Current.Session("cnGlobal"))
                     If strExistingMaxOrder = "" Then
                         pnew.sort_order = 1
                     Else
@@ -263,7 +312,7 @@ Partial Public Class ProjectAddress
                     Dim strQuery As String
                     Dim strExistingMaxOrder As String
                     strQuery = "SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" & pnew.project_id.ToString() & "';"
-                    strExistingMaxOrder = gf_ExecuteQueryScalar(strQuery, HttpContext.Current.Session("cnGlobal"))
+                    strExistingMaxOrder = mdlData.gf_ExecuteQueryScalar(strQuery, HttpContext.Current.Session("cnGlobal"))
                     If strExistingMaxOrder = "" Then
                         pnew.sort_order = 1
                     Else
@@ -294,7 +343,7 @@ Partial Public Class ProjectAddress
             Dim strQuery As String
             Dim strExistingMaxOrder As String
             strQuery = "SELECT max(sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id='" & new_phase.project_id.ToString() & "';"
-            strExistingMaxOrder = gf_ExecuteQueryScalar(strQuery, HttpContext.Current.Session("cnGlobal"))
+            strExistingMaxOrder = mdlData.gf_ExecuteQueryScalar(strQuery, HttpContext.Current.Session("cnGlobal"))
 
             'sort order
             If strExistingMaxOrder = "" Then

@@ -23,7 +23,7 @@ Partial Public Class ProjectAddress
             'THIS IF BLOCK IS TO CHECK WHETHER flag_use_tasks_for_time IS ON.
             'IF IT IS ON CHECK WITH TIME SLIPS AND SET hdnTaskReq.Value = TRUE
             tsStr = "SELECT ISNULL(flag_use_tasks_for_time, 0) AS FTT FROM project WHERE project_id = '" & Session("pid").ToString & "'"
-            If (gf_ExecuteQueryScalar(tsStr, Session("cnGlobal")) = 1) Then  ' '1' MEANS TRUE  
+            If (mdlData.gf_ExecuteQueryScalar(tsStr, Session("cnGlobal")) = 1) Then  ' '1' MEANS TRUE  
                 hdnTaskReq.Value = CStr(True)
             End If
 
@@ -33,7 +33,7 @@ Partial Public Class ProjectAddress
 
             If Not CBool(hdnTaskReq.Value) Then
                 tsStr = "SELECT COUNT(*) FROM time_expense WHERE phase_id = '" & selectedPhaseId & "' AND task_id IS NOT NULL AND project_id = '" & Session("pid").ToString & "'"
-                taskReq = gf_ExecuteQueryScalar(tsStr, Session("cnGlobal"))
+                taskReq = mdlData.gf_ExecuteQueryScalar(tsStr, Session("cnGlobal"))
                 ' The empty check runs first because AndAlso short-circuits, and an empty string
                 ' cannot be converted for the numeric comparison.
                 If taskReq <> "" AndAlso taskReq > 0 Then
@@ -44,7 +44,7 @@ Partial Public Class ProjectAddress
             'check the node already has an invoice ....if thats the case the show msg cause then there would be a tree  
             If Me.phase_HasInvoice(treeviewPhases.SelectedNode.Value) Then
                 tsStr = "SELECT isnull(node_has_children,'0') FROM project_phase WHERE project_phase_id = '" & selectedPhaseId & "' AND project_id = '" & Session("pid").ToString & "'"
-                taskReq = gf_ExecuteQueryScalar(tsStr, Session("cnGlobal"))
+                taskReq = mdlData.gf_ExecuteQueryScalar(tsStr, Session("cnGlobal"))
                 ' An invoiced phase is blocked only while it has no children. Once it has
                 ' sub-phases, another one may be added.
                 If taskReq = "0" Then
@@ -63,7 +63,7 @@ Partial Public Class ProjectAddress
                 ' root phase already flagged with children skips the confirmation and is added
                 ' directly.
                 tsStr = "SELECT ISNULL(node_has_children, 0) AS NHC FROM project_phase WHERE project_phase_id = '" & selectedPhaseId & "' AND project_id = '" & Session("pid").ToString & "' AND parent_id IS NULL"
-                taskReq = gf_ExecuteQueryScalar(tsStr, Session("cnGlobal"))
+                taskReq = mdlData.gf_ExecuteQueryScalar(tsStr, Session("cnGlobal"))
 
                 'checks node_has_children field of the selected node; unless it is 1 the user is asked to confirm moving tasks and budget.
                 If taskReq <> "1" Then
@@ -126,7 +126,7 @@ Partial Public Class ProjectAddress
                 ' Gives the next sort order among siblings: with a maximum of 3 the new phase gets
                 ' 4, and with no siblings the empty result gives 1.
                 sqlstr = "SELECT max(sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id='" & newphase.project_id.ToString & "' AND parent_id='" & newphase.parent_id.ToString & "';"
-                maxSortOrder = gf_ExecuteQueryScalar(sqlstr, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+                maxSortOrder = mdlData.gf_ExecuteQueryScalar(sqlstr, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
                 If maxSortOrder = "" Then
                     newphase.sort_order = 1
                 Else
@@ -157,7 +157,7 @@ Partial Public Class ProjectAddress
 
                     If Not DB_getParentTaskinfo Is Nothing AndAlso DB_getParentTaskinfo.Rows.Count > 0 Then
                         Dim nParentTask As New project_phase
-                        gf_FillObjectProperties(nParentTask, DB_getParentTaskinfo.Rows.Item(0))
+                        TypeHelper.gf_FillObjectProperties(nParentTask, DB_getParentTaskinfo.Rows.Item(0))
                         nParentTask.project_phase_id = newphase.project_phase_id
                         nParentTask.project_id = newphase.project_id
                         nParentTask.phase_name = newphase.phase_name
@@ -260,7 +260,7 @@ Partial Public Class ProjectAddress
             ' The maximum is taken over all job codes of the project, not only root ones: with a
             ' maximum of 7 the new root gets 8.
             sSQL = "SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" & rootJobcode.project_id.ToString & "';"
-            maxsortorder = gf_ExecuteQueryScalar(sSQL, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+            maxsortorder = mdlData.gf_ExecuteQueryScalar(sSQL, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
             If maxsortorder = "" Then
                 rootJobcode.sort_order = 1
             Else

@@ -20,7 +20,7 @@ Partial Public Class ProjectAddress
             prjId = Replace(prjId, "'", "''")
             'added because '_node' TreeNode sometimes does not gives the previous node properly.
             Dim _sqlQry As String = "SELECT sort_order FROM project_job_code WHERE project_job_code_id = '" & selNodeVal & "';"
-            Dim NodeSortOrder As String = gf_ExecuteQueryScalar(_sqlQry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+            Dim NodeSortOrder As String = mdlData.gf_ExecuteQueryScalar(_sqlQry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
 
             Dim viewpath As String = treeviewJobCodes.SelectedNode.ValuePath
 
@@ -28,7 +28,7 @@ Partial Public Class ProjectAddress
             If _node.Parent Is Nothing Then 'root level
 
                 Dim maxSortOrd As String = "SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" & prjId & "' AND parent_id IS NULL;"
-                maxSortOrd = gf_ExecuteQueryScalar(maxSortOrd, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+                maxSortOrd = mdlData.gf_ExecuteQueryScalar(maxSortOrd, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
 
                 fp_ManageSortOrder(prjId, activeNodeSortOrdr, "") 'manage missing sort order
 
@@ -38,11 +38,11 @@ Partial Public Class ProjectAddress
                         Exit Sub
                     Else
                         Dim sqlQry As String = " SELECT MAX(sort_order) FROM project_job_code WHERE project_id='" & prjId & "' AND sort_order <" & CInt(NodeSortOrder) & " AND parent_id IS NULL;"
-                        NodeSortOrder = gf_ExecuteQueryScalar(sqlQry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+                        NodeSortOrder = mdlData.gf_ExecuteQueryScalar(sqlQry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
                         If NodeSortOrder = "" Then fp_ManageSortOrder(prjId, activeNodeSortOrdr, "") 'manage missing sort order
 
                         sqlQry = "SELECT project_job_code_id FROM project_job_code WHERE project_id='" & prjId & "' AND sort_order=" & CInt(NodeSortOrder) & " AND parent_id IS NULL;"
-                        Dim upperNodeId As String = gf_ExecuteQueryScalar(sqlQry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+                        Dim upperNodeId As String = mdlData.gf_ExecuteQueryScalar(sqlQry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
                         If upperNodeId = "" Then
                             Exit Sub 'Node already reached top, can not sort up furthur!
                         End If
@@ -59,11 +59,11 @@ Partial Public Class ProjectAddress
                     Else
                         Dim sqlQry As String = " SELECT MIN(sort_order) FROM project_job_code WHERE project_id='" & prjId & "' AND sort_order >" & CInt(NodeSortOrder) & " AND parent_id IS NULL;"
 
-                        NodeSortOrder = gf_ExecuteQueryScalar(sqlQry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+                        NodeSortOrder = mdlData.gf_ExecuteQueryScalar(sqlQry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
                         If NodeSortOrder = "" Then fp_ManageSortOrder(prjId, activeNodeSortOrdr, "") 'manage missing sort order
 
                         sqlQry = "SELECT project_job_code_id FROM project_job_code WHERE project_id='" & prjId & "' AND sort_order=" & CInt(NodeSortOrder) & " AND parent_id IS NULL;"
-                        Dim lowerNodeId As String = gf_ExecuteQueryScalar(sqlQry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+                        Dim lowerNodeId As String = mdlData.gf_ExecuteQueryScalar(sqlQry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
                         If lowerNodeId = "" Then
                             Exit Sub 'Node already reached bottom, can not sort down furthur!
                         End If
@@ -86,7 +86,7 @@ Partial Public Class ProjectAddress
 
                 Else
                     maxSortOrd = "SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" & prjId & "' AND parent_id='" & parentVal & "';"
-                    maxSortOrd = gf_ExecuteQueryScalar(maxSortOrd, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+                    maxSortOrd = mdlData.gf_ExecuteQueryScalar(maxSortOrd, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
                 End If
 
                 If sortType = "MoveUp" Then 'sort up
@@ -94,12 +94,12 @@ Partial Public Class ProjectAddress
                         Exit Sub
                     Else
                         Dim sqlQry As String = " SELECT MAX(sort_order) FROM project_job_code WHERE project_id='" & prjId & "' AND sort_order <" & CInt(NodeSortOrder) & " AND parent_id='" & parentVal & "';"
-                        NodeSortOrder = gf_ExecuteQueryScalar(sqlQry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+                        NodeSortOrder = mdlData.gf_ExecuteQueryScalar(sqlQry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
                         sqlQry = "SELECT project_job_code_id FROM project_job_code WHERE project_id='" & prjId & "' AND sort_order=" & CInt(NodeSortOrder) & " AND parent_id='" & parentVal & "';"
 
                         If NodeSortOrder = "" Then fp_ManageSortOrder(prjId, activeNodeSortOrdr, _node.Parent.Value) 'manage missing sort order
 
-                        Dim upperNodeId As String = gf_ExecuteQueryScalar(sqlQry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+                        Dim upperNodeId As String = mdlData.gf_ExecuteQueryScalar(sqlQry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
 
                         Dim _updateSqlQry As String = "UPDATE project_job_code SET sort_order=" & CInt(activeNodeSortOrdr) & " WHERE project_id='" & prjId & "' AND project_job_code_id='" & upperNodeId & "';"
                         gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), _updateSqlQry)
@@ -113,11 +113,11 @@ Partial Public Class ProjectAddress
                     Else
                         Dim sqlQry As String = " SELECT MIN(sort_order) FROM project_job_code WHERE project_id='" & prjId & "' AND sort_order >" & CInt(NodeSortOrder) & " AND parent_id='" & parentVal & "';"
 
-                        NodeSortOrder = gf_ExecuteQueryScalar(sqlQry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+                        NodeSortOrder = mdlData.gf_ExecuteQueryScalar(sqlQry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
                         sqlQry = "SELECT project_job_code_id FROM project_job_code WHERE project_id='" & prjId & "' AND sort_order=" & CInt(NodeSortOrder) & " AND parent_id='" & parentVal & "';"
 
                         If NodeSortOrder = "" Then fp_ManageSortOrder(prjId, activeNodeSortOrdr, _node.Parent.Value) 'manage missing sort order
-                        Dim lowerNodeId As String = gf_ExecuteQueryScalar(sqlQry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+                        Dim lowerNodeId As String = mdlData.gf_ExecuteQueryScalar(sqlQry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
 
                         Dim _updateSqlQry As String = "UPDATE project_job_code SET sort_order=" & CInt(activeNodeSortOrdr) & " WHERE project_id='" & prjId & "' AND project_job_code_id='" & lowerNodeId & "';"
                         gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), _updateSqlQry)
@@ -219,7 +219,7 @@ Partial Public Class ProjectAddress
                 Else
                     _getSortOrderSqlQry = "SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" & prjId & "' AND parent_id IS NULL;"
                 End If
-                Dim iSortOrder As Integer = gf_ExecuteQueryScalar(_getSortOrderSqlQry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+                Dim iSortOrder As Integer = mdlData.gf_ExecuteQueryScalar(_getSortOrderSqlQry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
 
                 For i As Integer = 0 To dt.Rows.Count - 1
                     Dim _updateSqlQry As String = "UPDATE project_job_code SET sort_order=" & iSortOrder + 1 & " WHERE project_id='" & prjId & "' AND project_job_code_id='" & dt.Rows(i)("project_job_code_id").ToString & "';"

@@ -111,7 +111,7 @@ Partial Public Class ProjectAddress
 
 
                 If Not IsPostBack Then
-                    Call gf_SaveUserPageView(Me, Security.SecModules.Projects, "ProjectDetails", CType(Session("pid"), String))
+                    Call AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Projects, "ProjectDetails", CType(Session("pid"), String))
                 End If
             End If
 
@@ -161,8 +161,8 @@ Partial Public Class ProjectAddress
 
         '-------------------------
 
-        Call gf_AddDateFormatAndCurrencyInfo(Me)
-        Call gf_RemoveFormat(AOCulture.Format.Date, txtStartDate, txtEndDate)
+        Call AOCulture.gf_AddDateFormatAndCurrencyInfo(Me)
+        Call AOCulture.gf_RemoveFormat(AOCulture.Format.Date, txtStartDate, txtEndDate)
     End Sub
 
     Private Sub BindData()
@@ -239,7 +239,7 @@ Partial Public Class ProjectAddress
             End If
 
             strQuery = "SELECT department FROM preferences;"
-            lblDepartment.Text = gf_ExecuteQueryScalar(strQuery, HttpContext.Current.Session("cnGlobal"))
+            lblDepartment.Text = mdlData.gf_ExecuteQueryScalar(strQuery, HttpContext.Current.Session("cnGlobal"))
             If lblDepartment.Text = "" Then
                 lblDepartment.Text = "Department"
             End If
@@ -253,16 +253,16 @@ Partial Public Class ProjectAddress
             ' Each person's display name is looked up separately, and the raw id is kept in the
             ' matching hidden field.
             strQuery = "SELECT clc_user_name FROM user_table WHERE user_id='" + Replace(dt.Rows(0).Item("originator_id").ToString, "'", "''") + "' "
-            txtOriginator.Text = gf_ExecuteQueryScalar(strQuery, HttpContext.Current.Session("cnGlobal"))
+            txtOriginator.Text = mdlData.gf_ExecuteQueryScalar(strQuery, HttpContext.Current.Session("cnGlobal"))
             HiddenOriginator.Value = dt.Rows(0).Item("originator_id").ToString
 
             strQuery = "SELECT clc_user_name FROM user_table WHERE user_id='" + Replace(dt.Rows(0).Item("principle_id").ToString, "'", "''") + "' "
-            txtPrincipal.Text = gf_ExecuteQueryScalar(strQuery, HttpContext.Current.Session("cnGlobal"))
+            txtPrincipal.Text = mdlData.gf_ExecuteQueryScalar(strQuery, HttpContext.Current.Session("cnGlobal"))
             HiddenPrincipal.Value = dt.Rows(0).Item("principle_id").ToString
 
 
             strQuery = "SELECT clc_user_name FROM user_table WHERE user_id='" + Replace(dt.Rows(0).Item("project_leader_id").ToString, "'", "''") + "' "
-            txtProjectLeader.Text = gf_ExecuteQueryScalar(strQuery, HttpContext.Current.Session("cnGlobal"))
+            txtProjectLeader.Text = mdlData.gf_ExecuteQueryScalar(strQuery, HttpContext.Current.Session("cnGlobal"))
             HiddenProjectLeader.Value = dt.Rows(0).Item("project_leader_id").ToString
 
         Catch ex As Exception

@@ -71,7 +71,7 @@ Public Class ProjectBugdets
 
                 End If
                 fp_fillDates()
-                Me.hdnHelper.Value = gf_ExecuteQueryScalar("SELECT project_type_display from project WHERE project_id = '" & Context.Session("pid") & "'", Context.Session("cnGlobal"))
+                Me.hdnHelper.Value = mdlData.gf_ExecuteQueryScalar("SELECT project_type_display from project WHERE project_id = '" & Context.Session("pid") & "'", Context.Session("cnGlobal"))
             Else
                 If (Request.Form(postEventSourceID).Trim() = "deleteJobCode") Then
                     ff_DeleteJobCode(Request.Form(postEventArgumentID).Trim())
@@ -189,7 +189,7 @@ Public Class ProjectBugdets
                 ' lets find out if we can delete the job code (we cannot delete job code that is in use by double or timeclock
                 Dim oJobCodeGuid As Guid = Guid.Parse(pJobCodeId)
                 oRetValue = "SELECT COUNT(time_expense_id) FROM time_expense WHERE job_code_id='" & oJobCodeGuid.ToString() & "' AND project_id='" & Session("pid") & "'"
-                oRetValue = gf_ExecuteQueryScalar(oRetValue, HttpContext.Current.Session("cnGlobal"))
+                oRetValue = mdlData.gf_ExecuteQueryScalar(oRetValue, HttpContext.Current.Session("cnGlobal"))
                 If (oRetValue = "") Then
                     oRetValue = "0"
                 End If
@@ -284,9 +284,9 @@ Public Class ProjectBugdets
             For Each oDataItem As GridViewRow In pGrid.Rows
                 oProjectPhase = New project_phase()
                 oProjectPhase.project_phase_id = New Guid(CType(oDataItem.FindControl("pid"), HiddenField).Value.ToString())
-                oProjectPhase.flag_hourly_fee = IIf(CType(oDataItem.FindControl("chkhourlyfeeflag"), CheckBox).Checked = False, 0, 1)
-                oProjectPhase.flag_hourly_cap = IIf(CType(oDataItem.FindControl("chkflaghourlycap"), CheckBox).Checked = False, 0, 1)
-                oProjectPhase.flag_active = IIf(CType(oDataItem.FindControl("chkflag_active"), CheckBox).Checked = False, 0, 1)
+                oProjectPhase.flag_hourly_fee = CShort(IIf(CType(oDataItem.FindControl("chkhourlyfeeflag"), CheckBox).Checked = False, 0, 1))
+                oProjectPhase.flag_hourly_cap = CShort(IIf(CType(oDataItem.FindControl("chkflaghourlycap"), CheckBox).Checked = False, 0, 1))
+                oProjectPhase.flag_active = CShort(IIf(CType(oDataItem.FindControl("chkflag_active"), CheckBox).Checked = False, 0, 1))
                 If (CType(oDataItem.FindControl("hiddenbugdetpercent"), HiddenField).Value <> Nothing AndAlso CType(oDataItem.FindControl("hiddenbugdetpercent"), HiddenField).Value <> String.Empty) = False Then
                     oProjectPhase.budget_percent = 0.0
                 Else

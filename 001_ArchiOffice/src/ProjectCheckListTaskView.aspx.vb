@@ -22,7 +22,7 @@ Public Class ProjectCheckListTaskView
         JS.RegisterHiddenField("hdnMode", gs_ProductMode)
 
         If Not IsPostBack Then
-            If Session("ProjectSec") Is Nothing Then Session("ProjectSec") = Security.gf_getSecurity(Security.SecModules.Projects)
+            If Session("ProjectSec") Is Nothing Then Session("ProjectSec") = LorleNia.Security.gf_getSecurity(LorleNia.Security.SecModules.Projects)
             If Session("ProjectSec")(15) = "0" Then
 
                 hdnDelTask.Value = "0"
@@ -290,14 +290,14 @@ Public Class ProjectCheckListTaskView
         Try
             Dim ControlEvents As New clsEvents
 
-            Dim sMaxEventId As String = gf_ExecuteQueryScalar("Select MAX(event_id) from event", clsEvents.Connection)
+            Dim sMaxEventId As String = mdlData.gf_ExecuteQueryScalar("Select MAX(event_id) from event", clsEvents.Connection)
             ControlEvents.Event_id = If(sMaxEventId <> String.Empty, CInt(sMaxEventId) + 1, 1)
 
             ControlEvents.ProjectID = Guid.Parse(Session("pid"))
             ControlEvents.ProjectName = Session("pname").ToString
             ControlEvents.Event_Title = txtTask.Text
             ControlEvents.EventType = "To Do"
-            ControlEvents.Event_Type_ID = Guid.Parse(gf_ExecuteQueryScalar("select event_type_id from event_type where name='To Do'", clsEvents.Connection))
+            ControlEvents.Event_Type_ID = Guid.Parse(mdlData.gf_ExecuteQueryScalar("select event_type_id from event_type where name='To Do'", clsEvents.Connection))
             ControlEvents.task_id = Guid.Parse(Me.ViewState("Task_Id").ToString)
             ControlEvents.clc_eventstatus = lblStatus.Text
             If Not IsDate(txtstart.Text) Then txtstart.Text = Today
@@ -352,7 +352,7 @@ Public Class ProjectCheckListTaskView
     End Function
 
     Function fp_GetUserName(ByVal sSql As String) As String
-        Return gf_ExecuteQueryScalar(sSql, clsEvents.Connection)
+        Return mdlData.gf_ExecuteQueryScalar(sSql, clsEvents.Connection)
     End Function
 
     Protected Sub cmd_delete_Click(sender As Object, e As ImageClickEventArgs) Handles cmd_delete.Click
@@ -362,7 +362,7 @@ Public Class ProjectCheckListTaskView
     Sub fp_deleteTask()
         Dim projecttask = New project_task
         Dim sSql As String = "SELECT COUNT(*) FROM time_expense WHERE task_id = '" & Me.ViewState("Task_Id").ToString.Replace("'", "''") & "'"
-        sSql = gf_ExecuteQueryScalar(sSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+        sSql = mdlData.gf_ExecuteQueryScalar(sSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         If Not sSql = "0" Then
             Response.Write("<script language='javascript'> { alert('This Task cannot be deleted as it is already in use by slips for this project.') } </script>")
         Else

@@ -39,7 +39,7 @@ Partial Public Class ProjectCheckLists
             Call AOCulture.gf_AddDateFormatAndCurrencyInfo(Me)
             Call AOCulture.gf_AddSystemCurrencyInfo(Me)
             ' The page view is recorded only on the first load.
-            If Not IsPostBack Then AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Projects, "ProjectCheckLists", Session("pid"))
+            If Not IsPostBack Then AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Projects, "ProjectCheckLists", Session("pid"))
         Catch ex As Exception
             Throw ex
         End Try

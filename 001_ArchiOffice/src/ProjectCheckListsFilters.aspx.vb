@@ -120,7 +120,7 @@ Partial Public Class ProjectCheckListsFilters
 
         numTask = "SELECT count(project_phase_id) FROM project_phase WHERE parent_id = '" & _
                         ff_SqlText(Request.QueryString("pid")) & "'"
-        numTask = gf_ExecuteQueryScalar(numTask, HttpContext.Current.Session("cnGlobal")).ToString
+        numTask = mdlData.gf_ExecuteQueryScalar(numTask, HttpContext.Current.Session("cnGlobal")).ToString
         If numTask = "" Or numTask = "0" Then
             hdnPhaseHasChild.Value = "False"
         Else
@@ -244,7 +244,7 @@ Partial Public Class ProjectCheckListsFilters
                     " OR parent_id IN (select project_task_id from project_task" &
                     " WHERE project_task_id = '" & id.ToString & "'  OR parent_id = '" & id.ToString & "'))))"
 
-            oResult = DirectCast(gf_ExecuteQueryScalar(oSql, HttpContext.Current.Session("cnGlobal")), String)
+            oResult = DirectCast(mdlData.gf_ExecuteQueryScalar(oSql, HttpContext.Current.Session("cnGlobal")), String)
 
             If oResult <> "0" Then
                 hdnUsedinTE.Value = "1"
@@ -545,7 +545,7 @@ Partial Public Class ProjectCheckListsFilters
             " WHERE project_task_id = (SELECT parent_id" & _
             " FROM project_task WHERE project_task_id = '" & ff_SqlText(hdnSelectedTaskId.Value) & "'))"
 
-        sSQL = gf_ExecuteQueryScalar(sSQL, HttpContext.Current.Session("cnGlobal"))
+        sSQL = mdlData.gf_ExecuteQueryScalar(sSQL, HttpContext.Current.Session("cnGlobal"))
 
         If sSQL <> "" Then
             hdnSubLimit.Value = "1"
@@ -555,7 +555,7 @@ Partial Public Class ProjectCheckListsFilters
 
         sSQL = "SELECT COUNT(*) FROM time_expense" & _
                " WHERE task_id = '" & ff_SqlText(hdnSelectedTaskId.Value) & "'"
-        sSQL = gf_ExecuteQueryScalar(sSQL, HttpContext.Current.Session("cnGlobal"))
+        sSQL = mdlData.gf_ExecuteQueryScalar(sSQL, HttpContext.Current.Session("cnGlobal"))
 
         If sSQL <> "0" Then
             hdnUsedinTE.Value = "1"
@@ -650,7 +650,7 @@ Partial Public Class ProjectCheckListsFilters
                "(SELECT project_task_type_id FROM project_task WHERE project_task_id = '" & ff_SqlText(hdnSelectedTaskId.Value) & "')"
         sSQL &= " AND phase_id = '" & ff_SqlText(hdnPhaseId.Value) & "'" & _
             " ORDER BY sort_order DESC"
-        sLookUp = gf_ExecuteQueryScalar(sSQL, HttpContext.Current.Session("cnGlobal"))
+        sLookUp = mdlData.gf_ExecuteQueryScalar(sSQL, HttpContext.Current.Session("cnGlobal"))
 
         ' *** take the sort order of the previous record.
         sSQL = "UPDATE project_task SET sort_order = " & _
@@ -697,7 +697,7 @@ Partial Public Class ProjectCheckListsFilters
                       " ORDER BY sort_order"
 
 
-        sLookUp = gf_ExecuteQueryScalar(sSQL, HttpContext.Current.Session("cnGlobal"))
+        sLookUp = mdlData.gf_ExecuteQueryScalar(sSQL, HttpContext.Current.Session("cnGlobal"))
 
         ' *** take the sort order of the next record.
         sSQL = "UPDATE project_task SET modify_date = '" & Now & "', sort_order = " & _

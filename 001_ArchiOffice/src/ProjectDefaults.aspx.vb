@@ -35,7 +35,7 @@ Public Class ProjectDefaults
 
         ' The page view is logged only on the first load, not on postbacks.
         If Not IsPostBack Then
-            gf_SaveUserPageView(Me, SecModules.Preferances, "Defaults:ProjectDefaults", "")
+            AOCulture.gf_SaveUserPageView(Me, SecModules.Preferances, "Defaults:ProjectDefaults", "")
         End If
     End Sub
     Private Sub ddList_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ddList.SelectedIndexChanged
@@ -73,12 +73,12 @@ Public Class ProjectDefaults
         Dim itemId As Guid = Guid.Parse(e.Item.Cells(0).Text)
         If ddList.SelectedItem.Text = "Drawing Status" Then
             sCount = "SELECT COUNT(status_id) FROM drawing WHERE status_id='" & itemId.ToString() & "';"
-            sCount = gf_ExecuteQueryScalar(sCount, HttpContext.Current.Session("cnGlobal"))
+            sCount = mdlData.gf_ExecuteQueryScalar(sCount, HttpContext.Current.Session("cnGlobal"))
         End If
 
         If ddList.SelectedItem.Text = "Note Types" Then
             sCount = "SELECT COUNT(pref_note_type_id) FROM note WHERE pref_note_type_id='" & itemId.ToString() & "';"
-            sCount = gf_ExecuteQueryScalar(sCount, HttpContext.Current.Session("cnGlobal"))
+            sCount = mdlData.gf_ExecuteQueryScalar(sCount, HttpContext.Current.Session("cnGlobal"))
         End If
 
         ' Only Drawing Status and Note Types are counted for usage. For Project Types and
@@ -164,7 +164,7 @@ Public Class ProjectDefaults
 
         'Check If record Exists ol_client_id
         Dim sSQL As String = "SELECT pref_id FROM preferences WHERE ol_client_id = '" & Session("gs_ol_client") & "';"
-        sSQL = gf_ExecuteQueryScalar(sSQL, HttpContext.Current.Session("cnGlobal"))
+        sSQL = mdlData.gf_ExecuteQueryScalar(sSQL, HttpContext.Current.Session("cnGlobal"))
         ' If the client has no preferences row, one is inserted with a new pref_id. Otherwise the
         ' existing pref_id is updated.
         If sSQL = "" Then
@@ -275,7 +275,7 @@ Public Class ProjectDefaults
         'Get total number of records from database
         Dim ls_item_countSQL As String = "SELECT COUNT(*) FROM [value_lists_values] WHERE vl_id= " & vlId.ToString() & ";"
         Dim lsTotalRecs As String = ""
-        lsTotalRecs = gf_ExecuteQueryScalar(ls_item_countSQL, HttpContext.Current.Session("cnGlobal")) & ""
+        lsTotalRecs = mdlData.gf_ExecuteQueryScalar(ls_item_countSQL, HttpContext.Current.Session("cnGlobal")) & ""
         ' An empty or zero count sets VirtualItemCount to 0.
         If lsTotalRecs <> "" And lsTotalRecs <> "0" Then
             gridDefault.VirtualItemCount = CInt(lsTotalRecs)

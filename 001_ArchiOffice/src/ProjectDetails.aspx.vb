@@ -21,7 +21,7 @@ Public Class ProjectDetails
 
         If Not IsPostBack Then
 
-            Session("ProjectSec") = Security.gf_getSecurity(Security.SecModules.Projects)
+            Session("ProjectSec") = LorleNia.Security.gf_getSecurity(LorleNia.Security.SecModules.Projects)
 
             fp_SetCureentTab()
             If (Not Request.QueryString("cancel") Is Nothing) AndAlso Request.QueryString("cancel") <> "" Then
@@ -99,9 +99,9 @@ Public Class ProjectDetails
             Else
                 hdnIDcollection.Value = Session("pid")
             End If
-            If Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_all") = "0" Then hdnSlipsView.Value = "false"
+            If LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_all") = "0" Then hdnSlipsView.Value = "false"
 
-            If Not Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_hours_all") Then hdnSlipsViewHrs.Value = "false"
+            If Not LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_hours_all") Then hdnSlipsViewHrs.Value = "false"
 
             If Request.QueryString("FromInvoice") IsNot Nothing Then hdnFromInvoice.Value = Request.QueryString("FromInvoice")
 
@@ -203,7 +203,7 @@ Public Class ProjectDetails
             ScriptManager.RegisterStartupScript(Me, Me.GetType(), "msg", "AlertProjectNotDelete();", True)
         Else
 
-            AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Projects, "MyList", "")
+            AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Projects, "MyList", "")
             ff_DeleteAllProject()
             Dim strSql As String = "SELECT COUNT(project_id) FROM project;"
             strSql = mdlData.gf_ExecuteQueryScalar(strSql, HttpContext.Current.Session("cnGlobal"))

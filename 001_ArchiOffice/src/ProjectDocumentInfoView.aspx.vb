@@ -19,7 +19,7 @@ Partial Public Class ProjectDocumentInfoView
         JS.RegisterHiddenField("hdnMode", gs_ProductMode)
 
         If Not Me.Page.IsPostBack Then
-            Session("DOCSec") = Security.gf_getSecurity(Security.SecModules.Documents)
+            Session("DOCSec") = LorleNia.Security.gf_getSecurity(LorleNia.Security.SecModules.Documents)
 
             If Session("DOCSec")(0) = 0 Then
                 hdnDocDel.Value = "false"

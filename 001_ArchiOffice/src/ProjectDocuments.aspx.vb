@@ -77,14 +77,14 @@ Partial Public Class Project_Documents
                     lsParentPath = lsParentPath.Replace("'", "''")
                     lsSql = "SELECT document_id FROM document WHERE Replace(file_unc_path,'/','\')='" & lsParentPath & "' AND clc_project_id='" & lsProjectid & "';"
                     '09-18-13:This code is added to fix special char issue-end
-                    lsParentPath = gf_ExecuteQueryScalar(lsSql, CType(HttpContext.Current.Session.Item("cnGlobal"), SqlConnection))
+                    lsParentPath = mdlData.gf_ExecuteQueryScalar(lsSql, CType(HttpContext.Current.Session.Item("cnGlobal"), SqlConnection))
 
                     hdnParentID.Value = lsParentPath
 
                     lsSql = "SELECT document_id FROM document WHERE file_unc_path='" & lsPath.Replace("'", "''") & "'  AND clc_project_id='" & lsProjectid & "';"
 
 
-                    lsDocId = gf_ExecuteQueryScalar(lsSql, CType(HttpContext.Current.Session.Item("cnGlobal"), SqlConnection))
+                    lsDocId = mdlData.gf_ExecuteQueryScalar(lsSql, CType(HttpContext.Current.Session.Item("cnGlobal"), SqlConnection))
 
                     lsParentId = lsDocId
                 Else
@@ -401,7 +401,7 @@ Partial Public Class Project_Documents
                         Dim lsSql As String
                         lsSql = "SELECT d.document_id  FROM document d INNER JOIN document_project dp on d.document_id=dp.document_id WHERE dp.project_id='" & lsProjectId & "' AND d.file_unc_path='" & parentPath.Replace("/", "\").Replace("'", "''") & "';"
                         Dim lsDocId As String
-                        lsDocId = gf_ExecuteQueryScalar(lsSql, CType(HttpContext.Current.Session.Item("cnGlobal"), SqlConnection))
+                        lsDocId = mdlData.gf_ExecuteQueryScalar(lsSql, CType(HttpContext.Current.Session.Item("cnGlobal"), SqlConnection))
                         If lsDocId <> "" Then
                             .parent_id = System.Guid.Parse(lsDocId)
                         End If

@@ -24,7 +24,7 @@ Partial Public Class ProjectDrawingDetailView
                     Session("pname") = Nothing
                 End If
                 'set security for Drawing module to session
-                Session("DrawingSec") = Security.gf_getSecurity(Security.SecModules.Drawings)
+                Session("DrawingSec") = LorleNia.Security.gf_getSecurity(LorleNia.Security.SecModules.Drawings)
 
                 'Security when deleting drawing
                 If Session("DrawingSec")(3) = 0 And Session("gs_user_id") = (Request.QueryString("createUserID") & "") Then
@@ -67,12 +67,12 @@ Partial Public Class ProjectDrawingDetailView
                 ScriptManager.RegisterStartupScript(Me, Me.GetType(), "_func", fp_RefreshGridScript(), True)
             End If
 
-            gf_AddDateFormatInfo(Me)
+            AOCulture.gf_AddDateFormatInfo(Me)
         Catch ex As Exception
         End Try
 
-        gf_AddDateFormatInfo(Me)
-        gf_RemoveFormat(AOCulture.Format.RegularExpressions, txtFilterFrom, txtFilterTo)
+        AOCulture.gf_AddDateFormatInfo(Me)
+        AOCulture.gf_RemoveFormat(AOCulture.Format.RegularExpressions, txtFilterFrom, txtFilterTo)
 
     End Sub
 
@@ -275,6 +275,6 @@ Partial Public Class ProjectDrawingDetailView
             hdnModule.Value = "?page=" & Request.QueryString("LogPage")
         End If
 
-        gf_ApplyFormat(AOCulture.Format.RegularExpressions, txtFilterFrom, txtFilterTo)
+        AOCulture.gf_ApplyFormat(AOCulture.Format.RegularExpressions, txtFilterFrom, txtFilterTo)
     End Sub
 End Class

@@ -115,7 +115,7 @@ Partial Public Class ProjectDrawingDetail
             End If
 
             If Me.Page.IsPostBack Then
-                gf_RemoveFormat(AOCulture.Format.Dates, txtCreatedDate, txtDateIssued)
+                AOCulture.gf_RemoveFormat(AOCulture.Format.Dates, txtCreatedDate, txtDateIssued)
 
             End If
 
@@ -127,10 +127,10 @@ Partial Public Class ProjectDrawingDetail
                     param = ""
                 End If
             End If
-            gf_AddDateFormatInfo(Me)
+            AOCulture.gf_AddDateFormatInfo(Me)
         Catch ex As Exception
         End Try
-        gf_AddDateFormatInfo(Me)
+        AOCulture.gf_AddDateFormatInfo(Me)
     End Sub
 
     Public Sub fp_ValidateEditSecurity()
@@ -285,7 +285,7 @@ Partial Public Class ProjectDrawingDetail
 
                     SQLstring = "SELECT contact_id FROM project" & _
                       " WHERE project_id='" & Replace(projectid, "'", "''") & "'"
-                    contactid = gf_ExecuteQueryScalar(SQLstring, System.Web.HttpContext.Current.Session("cnGlobal"))
+                    contactid = mdlData.gf_ExecuteQueryScalar(SQLstring, System.Web.HttpContext.Current.Session("cnGlobal"))
                     If Not contactid = "" Then
                         .contact_id = System.Guid.Parse(contactid)
                     End If
@@ -439,12 +439,12 @@ Partial Public Class ProjectDrawingDetail
                 .ol_client_id = 1
                 '***************************************************************
 
-                gf_ApplyFormat(AOCulture.Format.Dates, txtCreatedDate, txtDateIssued)
+                AOCulture.gf_ApplyFormat(AOCulture.Format.Dates, txtCreatedDate, txtDateIssued)
                 .create_date = Project.gf_getCompleteDate("create_date", "drawing", "drawing_id", Me.ViewState("DrawingID").ToString(), txtCreatedDate.Text.Trim)
                 .date_issued = Project.gf_getCompleteDate("date_issued", "drawing", "drawing_id", Me.ViewState("DrawingID").ToString(), txtDateIssued.Text.Trim)
 
 
-                gf_RemoveFormat(AOCulture.Format.Dates, txtCreatedDate, txtDateIssued)
+                AOCulture.gf_RemoveFormat(AOCulture.Format.Dates, txtCreatedDate, txtDateIssued)
                 .drawing_nr = txtDrawingNo.Text
                 If txtLatestRevision.Text <> "" Then .latest_revision = txtLatestRevision.Text
                 If txtDrawingTitle.Text <> "" Then .title = txtDrawingTitle.Text
@@ -478,7 +478,7 @@ Partial Public Class ProjectDrawingDetail
             SQLstring = "SELECT COUNT(d.drawing_id)" & " FROM  drawing_contact d" & " WHERE d.ol_client_id = 1" & _
                         " AND d.drawing_id = '" & Replace(Me.ViewState("DrawingID").ToString, "'", "''") & _
                         "' AND d.contact_id = '" & Replace(hdn_contact.Value, "'", "''") & "'"
-            countDrawingContact = gf_ExecuteQueryScalar(SQLstring, System.Web.HttpContext.Current.Session("cnGlobal"))
+            countDrawingContact = mdlData.gf_ExecuteQueryScalar(SQLstring, System.Web.HttpContext.Current.Session("cnGlobal"))
 
             If CType(countDrawingContact, Integer) = 0 Then
                 With Drawing_contact
@@ -513,7 +513,7 @@ Partial Public Class ProjectDrawingDetail
                     SQLstring = ""
                     SQLstring = "SELECT COUNT(drawing_id) FROM drawing_contact WHERE drawing_id='" & Replace(Me.ViewState("DrawingID").ToString, "'", "''") & "' AND contact_id='" & _
                     Replace(Data_table.Rows(i)("contactid").ToString, "'", "''") & "';"
-                    countDrawingContact = gf_ExecuteQueryScalar(SQLstring, System.Web.HttpContext.Current.Session("cnGlobal"))
+                    countDrawingContact = mdlData.gf_ExecuteQueryScalar(SQLstring, System.Web.HttpContext.Current.Session("cnGlobal"))
                     If Not Data_table.Rows(i)("contactid").ToString = "" Then
                         With Drawing_contact
                             .drawing_contact_id = System.Guid.NewGuid()
@@ -671,7 +671,7 @@ Partial Public Class ProjectDrawingDetail
 
 #Region "prerender"
     Private Sub Page_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
-        Call gf_ApplyFormat(AOCulture.Format.Dates, txtCreatedDate, txtDateIssued)
+        Call AOCulture.gf_ApplyFormat(AOCulture.Format.Dates, txtCreatedDate, txtDateIssued)
     End Sub
 #End Region
 

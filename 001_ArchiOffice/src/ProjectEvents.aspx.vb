@@ -34,7 +34,7 @@ Partial Class ProjectEvents
                 Dim ls_pid As String
                 Dim adochecknull As Data.DataTable
 
-                Session("CalenderSec") = Security.gf_getSecurity(Security.SecModules.Calendar)
+                Session("CalenderSec") = LorleNia.Security.gf_getSecurity(LorleNia.Security.SecModules.Calendar)
 
 
                 ls_pid = Session("pid").ToString
@@ -77,13 +77,13 @@ Partial Class ProjectEvents
                 End If
 
                 ls_sql = "SELECT clc_user_name FROM user_table where user_id='" & Session("gs_user_id").ToString() & "';"
-                txt_assignedto.Text = gf_ExecuteQueryScalar(ls_sql, System.Web.HttpContext.Current.Session("cnGlobal"))
+                txt_assignedto.Text = mdlData.gf_ExecuteQueryScalar(ls_sql, System.Web.HttpContext.Current.Session("cnGlobal"))
                 txt_assignedto.ReadOnly = True
 
             End If
 
             If Not IsPostBack Then
-                AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Projects, "ProjectEvents", Session("pid"))
+                AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Projects, "ProjectEvents", Session("pid"))
             End If
 
         Catch ex As Exception
@@ -391,7 +391,7 @@ Partial Class ProjectEvents
                 lobjEventAttendee = New clsEvent_Attendees
                 Dim ls_select As String = ""
                 ls_select = "select event_id from event where GUIDevent_id = '" + .GUIDevent_id.ToString + "';"
-                lobjEventAttendee.Event_id_Attendee = gf_ExecuteQueryScalar(ls_select, System.Web.HttpContext.Current.Session("cnGlobal"))
+                lobjEventAttendee.Event_id_Attendee = mdlData.gf_ExecuteQueryScalar(ls_select, System.Web.HttpContext.Current.Session("cnGlobal"))
                 lobjEventAttendee.contact_id_Attendee = Hiddencontactname.Value
 
                 lobjEventAttendee.ol_client_id_Attendee = 1
@@ -605,7 +605,7 @@ Partial Class ProjectEvents
                 lobjEventAttendee = New clsEvent_Attendees
                 Dim ls_sqlselect As String = ""
                 ls_sqlselect = "SELECT event_id  FROM event where GUIDevent_id='" + lobjEvents.GUIDevent_id.ToString + "'"
-                lobjEventAttendee.Event_id_Attendee = gf_ExecuteQueryScalar(ls_sqlselect, System.Web.HttpContext.Current.Session("cnGlobal"))
+                lobjEventAttendee.Event_id_Attendee = mdlData.gf_ExecuteQueryScalar(ls_sqlselect, System.Web.HttpContext.Current.Session("cnGlobal"))
                 .ol_client_id = Session("gs_ol_client")
                 lobjEventAttendee.user_id_Attendee = Session("gs_user_id")
                 lobjEventAttendee.clc_user_name_Attendee = txt_assignedto.Text

@@ -87,7 +87,7 @@ Partial Public Class ProjectGeneral
                     Panel1.Visible = False
                 End If
 
-                AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Projects, "ProjectGeneral", Session("pid"))
+                AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Projects, "ProjectGeneral", Session("pid"))
             End If
 
             If Page.IsPostBack AndAlso Not IsNothing(Request.Form(postEventSourceID)) Then

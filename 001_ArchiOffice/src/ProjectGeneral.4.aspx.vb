@@ -504,13 +504,13 @@ Partial Public Class ProjectGeneral
                 ' attendee record needs it.
                 sqlstring = "select event_id from event where GUIDevent_id = '" + clsevent.GUIDevent_id.ToString + "';"
 
-                attendees.Event_id_Attendee = gf_ExecuteQueryScalar(sqlstring, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+                attendees.Event_id_Attendee = mdlData.gf_ExecuteQueryScalar(sqlstring, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
                 ' The current user is recorded as both the contact and the user of the attendee.
                 attendees.contact_id_Attendee = Session("gs_user_id")
                 attendees.user_id_Attendee = Session("gs_user_id")
                 sqlstring = ""
                 sqlstring = "SELECT clc_user_name FROM user_table where user_id='" & Session("gs_user_id") & "';"
-                attendees.clc_user_name_Attendee = gf_ExecuteQueryScalar(sqlstring, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+                attendees.clc_user_name_Attendee = mdlData.gf_ExecuteQueryScalar(sqlstring, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
                 attendees.ol_client_id_Attendee = 1
                 attendees.Insert_AssignProjectContactstoAsAttendee("")
 

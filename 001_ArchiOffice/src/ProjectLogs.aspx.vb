@@ -18,7 +18,7 @@ Partial Class ProjectLogs
         JS.RegisterHiddenField("hdnFlavor", gs_ProdFlavorFullName)
         JS.RegisterHiddenField("hdnMode", gs_ProductMode)
 
-        gf_AddDateFormatInfo(Me)
+        AOCulture.gf_AddDateFormatInfo(Me)
 
         Try
             Session("ContactId") = Nothing   ' clear the usercontrol contact id when shownew is clicked
@@ -63,7 +63,7 @@ Partial Class ProjectLogs
                 ' get UserName for Add Entry form
                 Dim str_Query As String
                 str_Query = "SELECT clc_user_name FROM user_table where user_id='" + Session("gs_user_id").ToString() + "';"
-                txtUserName.Text = gf_ExecuteQueryScalar(str_Query, HttpContext.Current.Session("cnGlobal"))
+                txtUserName.Text = mdlData.gf_ExecuteQueryScalar(str_Query, HttpContext.Current.Session("cnGlobal"))
                 txtUserName.ReadOnly = True
 
                 str_Query = "SELECT TOP(1) contact_name, C.contact_id FROM contact C INNER JOIN project_contact PC ON C.contact_id = PC.contact_id WHERE PC.project_id = '" & Session("pid") & "' AND PC.is_default = 1;"
@@ -74,7 +74,7 @@ Partial Class ProjectLogs
                 End If
                 fillAjaxSessions()
                 If Not IsPostBack Then
-                    Call gf_SaveUserPageView(Me, SecModules.Projects, "ProjectLogs", Session("pid"))
+                    Call AOCulture.gf_SaveUserPageView(Me, SecModules.Projects, "ProjectLogs", Session("pid"))
                 End If
             End If
 
@@ -285,10 +285,10 @@ Partial Class ProjectLogs
 
             If txtLogFrom.Text <> String.Empty Then
                 If txtLogTo.Text <> String.Empty Then
-                    Dim dtDateFrom As Date = gf_ConvertToSystemDate(txtLogFrom.Text)
+                    Dim dtDateFrom As Date = AOCulture.gf_ConvertToSystemDate(txtLogFrom.Text)
                     strDateFrom = Year(dtDateFrom) & "/" & Month(dtDateFrom).ToString("00") & "/" & Day(dtDateFrom).ToString("00")
 
-                    Dim dtDateTo As Date = gf_ConvertToSystemDate(txtLogTo.Text)
+                    Dim dtDateTo As Date = AOCulture.gf_ConvertToSystemDate(txtLogTo.Text)
                     strDateTo = Year(dtDateTo) & "/" & Month(dtDateTo).ToString("00") & "/" & Day(dtDateTo).ToString("00")
                     sqlstr = sqlstr & " AND convert(varchar(50),N.create_date,111) BETWEEN '" & strDateFrom & "' AND '" & strDateTo & "'"
                 End If
@@ -361,8 +361,8 @@ Partial Class ProjectLogs
             'Date filter
             If txtFilterSubmittalFrom.Text <> String.Empty Then
                 If txtFilterSubmittalTo.Text <> String.Empty Then
-                    strDateFrom = Year(gf_ConvertToSystemDate(txtFilterSubmittalFrom.Text)) & "/" & Month(gf_ConvertToSystemDate(txtFilterSubmittalFrom.Text)) & "/" & Day(gf_ConvertToSystemDate(txtFilterSubmittalFrom.Text))
-                    strDateTo = Year(gf_ConvertToSystemDate(txtFilterSubmittalTo.Text)) & "/" & Month(gf_ConvertToSystemDate(txtFilterSubmittalTo.Text)) & "/" & Day(gf_ConvertToSystemDate(txtFilterSubmittalTo.Text))
+                    strDateFrom = Year(AOCulture.gf_ConvertToSystemDate(txtFilterSubmittalFrom.Text)) & "/" & Month(AOCulture.gf_ConvertToSystemDate(txtFilterSubmittalFrom.Text)) & "/" & Day(AOCulture.gf_ConvertToSystemDate(txtFilterSubmittalFrom.Text))
+                    strDateTo = Year(AOCulture.gf_ConvertToSystemDate(txtFilterSubmittalTo.Text)) & "/" & Month(AOCulture.gf_ConvertToSystemDate(txtFilterSubmittalTo.Text)) & "/" & Day(AOCulture.gf_ConvertToSystemDate(txtFilterSubmittalTo.Text))
                     sqlstr = sqlstr & "AND S.status_date BETWEEN '" & strDateFrom & "' AND '" & strDateTo & "'"
                 End If
             End If
@@ -413,8 +413,8 @@ Partial Class ProjectLogs
             'Date filter
             If txtFilterDrawingFrom.Text <> String.Empty Then
                 If txtFilterDrawingTo.Text <> String.Empty Then
-                    Dim strDateFrom As String = Year(gf_ConvertToSystemDate(txtFilterDrawingFrom.Text)) & "/" & Month(gf_ConvertToSystemDate(txtFilterDrawingFrom.Text)) & "/" & Day(gf_ConvertToSystemDate(txtFilterDrawingFrom.Text))
-                    Dim strDateTo As String = Year(gf_ConvertToSystemDate(txtFilterDrawingTo.Text)) & "/" & Month(gf_ConvertToSystemDate(txtFilterDrawingTo.Text)) & "/" & Day(gf_ConvertToSystemDate(txtFilterDrawingTo.Text))
+                    Dim strDateFrom As String = Year(AOCulture.gf_ConvertToSystemDate(txtFilterDrawingFrom.Text)) & "/" & Month(AOCulture.gf_ConvertToSystemDate(txtFilterDrawingFrom.Text)) & "/" & Day(AOCulture.gf_ConvertToSystemDate(txtFilterDrawingFrom.Text))
+                    Dim strDateTo As String = Year(AOCulture.gf_ConvertToSystemDate(txtFilterDrawingTo.Text)) & "/" & Month(AOCulture.gf_ConvertToSystemDate(txtFilterDrawingTo.Text)) & "/" & Day(AOCulture.gf_ConvertToSystemDate(txtFilterDrawingTo.Text))
                     sqlstr = sqlstr & " AND D.date_issued BETWEEN '" & strDateFrom & "' AND '" & strDateTo & "'"
                 End If
             End If
@@ -465,10 +465,10 @@ Partial Class ProjectLogs
 
             If txtFilterRFIFrom.Text <> String.Empty Then
                 If txtFilterRFITo.Text <> String.Empty Then
-                    Dim dtDateFrom As Date = gf_ConvertToSystemDate(txtFilterRFIFrom.Text)
+                    Dim dtDateFrom As Date = AOCulture.gf_ConvertToSystemDate(txtFilterRFIFrom.Text)
                     strDateFrom = Year(dtDateFrom) & "/" & Month(dtDateFrom).ToString("00") & "/" & Day(dtDateFrom).ToString("00")
 
-                    Dim dtDateTo As Date = gf_ConvertToSystemDate(txtFilterRFITo.Text)
+                    Dim dtDateTo As Date = AOCulture.gf_ConvertToSystemDate(txtFilterRFITo.Text)
                     strDateTo = Year(dtDateTo) & "/" & Month(dtDateTo).ToString("00") & "/" & Day(dtDateTo).ToString("00")
                     sqlstr = sqlstr & " AND CONVERT(varchar(50),r.clc_due_date,111) BETWEEN '" & strDateFrom & "' AND '" & strDateTo & "'"
                 End If
@@ -533,18 +533,18 @@ Partial Class ProjectLogs
             _note.note_id = Guid.NewGuid
             If txt_Start.Text = "" Then
                 Dim dt_date As DateTime
-                dt_date = gf_ConvertToSystemDate(txt_date_Entry.Text)
+                dt_date = AOCulture.gf_ConvertToSystemDate(txt_date_Entry.Text)
                 _note.create_date = CStr(dt_date) & " " & TimeOfDay
             Else
                 Dim dt_coredate As DateTime
-                dt_coredate = gf_ConvertToSystemDate(txt_date_Entry.Text) & " " & txt_Start.Text
+                dt_coredate = AOCulture.gf_ConvertToSystemDate(txt_date_Entry.Text) & " " & txt_Start.Text
                 _note.create_date = dt_coredate
             End If
             _note.created_by_id = Guid.Parse(Session("gs_user_id"))
             _note.pref_note_type_id = Guid.Parse(HiddenType.Value)
             _note.note_comment = txtDescription.Text.Trim
             _note.ol_client_id = 1
-            _note.modify_date = gf_ConvertToSystemDate(CStr(Date.Now))
+            _note.modify_date = AOCulture.gf_ConvertToSystemDate(CStr(Date.Now))
             _note.modified_by_id = Guid.Parse(Session("gs_user_id"))
             _note.clc_project_name = Session("pname").ToString
             _note.clc_project_number = Session("pnum").ToString
@@ -594,7 +594,7 @@ Partial Class ProjectLogs
             txtstatus.Attributes.Add("autocomplete", "off")
             txtstatus.Attributes.Add("onfocus", "javascript:if(this.value.indexOf('[')>=0)this.value='';GetItems(this,event,'DrawingStatus_ajax',false);")
 
-            gf_ApplyFormat(AOCulture.Format.shortDate, txt_date_Entry)
+            AOCulture.gf_ApplyFormat(AOCulture.Format.shortDate, txt_date_Entry)
         Catch ex As Exception
         End Try
 
@@ -741,7 +741,7 @@ Partial Class ProjectLogs
 
             Dim p_Key As String
             p_Key = "SELECT submittal_project_id FROM submittal_project WHERE submittal_id='" & ID.ToString & "' "
-            p_Key = gf_ExecuteQueryScalar(p_Key, HttpContext.Current.Session("cnGlobal"))
+            p_Key = mdlData.gf_ExecuteQueryScalar(p_Key, HttpContext.Current.Session("cnGlobal"))
             If p_Key <> "" Then
                 _submittal_project.Delete_submittal_project(Guid.Parse(p_Key))
             End If
@@ -813,7 +813,7 @@ Partial Class ProjectLogs
             'delete in cascade the X relation
             Dim p_Key As String
             p_Key = "SELECT drawing_project_id FROM drawing_project WHERE drawing_id='" & ID.ToString & "' "
-            p_Key = gf_ExecuteQueryScalar(p_Key, HttpContext.Current.Session("cnGlobal"))
+            p_Key = mdlData.gf_ExecuteQueryScalar(p_Key, HttpContext.Current.Session("cnGlobal"))
             If p_Key <> "" Then
                 _drawing_project.Delete_drawing_project(Guid.Parse(p_Key), "")
             End If
@@ -895,8 +895,8 @@ Partial Class ProjectLogs
                 .drawing_id = Guid.NewGuid
                 .drawing_nr = txtdrawing_no.Text
                 .ol_client_id = 1
-                .create_date = gf_ConvertToSystemDate(Date.Now.ToString)
-                .date_issued = gf_ConvertToSystemDate(txtdate_issued.Text)
+                .create_date = AOCulture.gf_ConvertToSystemDate(Date.Now.ToString)
+                .date_issued = AOCulture.gf_ConvertToSystemDate(txtdate_issued.Text)
                 .created_by_id = Guid.Parse(Session("gs_user_id"))
                 .modified_by_id = Guid.Parse(Session("gs_user_id"))
                 .clc_project_name = Session("pname")

@@ -175,7 +175,7 @@ Public Class ProjectMiscellaneous
             For rwPrefs = 0 To dtPrefs.Rows.Count - 1
                 For rwProjectID = 0 To dtProjectID.Rows.Count - 1
                     sSql = "SELECT Count(*) FROM project_custom_field WHERE project_id = '" & dtProjectID.Rows(rwProjectID).Item("project_id").ToString & "' AND pref_project_custom_field_id = '" & dtPrefs.Rows(rwPrefs).Item("pref_project_custom_field_id").ToString & "';"
-                    sSql = gf_ExecuteQueryScalar(sSql, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+                    sSql = mdlData.gf_ExecuteQueryScalar(sSql, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
                     ' An enabled field missing from a project is added. A disabled field still
                     ' present is removed. All other pairs are left alone.
                     If sSql = 0 AndAlso dtPrefs.Rows(rwPrefs).Item("flag_use").ToString = "1" Then

@@ -323,4 +323,75 @@ Partial Public Class ProjectOptions
 
 #End Region
 
+#Region "Save All"
+    ''' <summary>
+    ''' Writes the billing controls back into the project's project_bill row (the reverse of
+    ''' fp_SetCtrlVals, the adjustment and cap fields from the panel of the chosen invoice method),
+    ''' then the tax details, and reloads the controls.
+    ''' </summary>
+    Private Sub fp_SaveAll()
+        Dim billID As String = Convert.ToString(Me.ViewState("projBillId"))
+        If billID = "" Then Exit Sub
+        Dim obj As New project_bill
+        Select Case InvoiceMethodLst.SelectedValue
+            Case "ss"
+                obj.invoice_method = "Stipulated Sum"
+                lf_SetAdjustment(obj, ssAdjLst, ssAdjbyLst, ssApplytoLst, ssAdjTxb, ssAdjDescTxb)
+            Case "mod/DPE"
+                obj.invoice_method = "Multiple of DSE/DPE"
+                lf_SetAdjustment(obj, modAdjLst, modAdjbyLst, modApplytoLst, modAdjVal, modAdjDescTxb)
+                obj.flag_cap = If(modcapChk.Checked, 1, 0)
+                obj.hourly_cap_amount = Val(modAmountTxb.Text)
+                obj.dsedpe_type = modLst.SelectedValue
+                obj.dsedpe_rate = Val(modrateTxb.Text)
+            Case "poc"
+                obj.invoice_method = "Percent of Construction"
+                lf_SetAdjustment(obj, pocAdjLst, pocAdjbyLst, pocApplyLst, pocAdjTxb, pocDescTxb)
+                obj.poc_value = Val(pocValueTxb.Text)
+                obj.poc_percent = Val(pocPercentTxb.Text) / 100
+            Case "UnitCost"
+                obj.invoice_method = "Unit Cost"
+                lf_SetAdjustment(obj, ucAdjLst, unitcostAdjbyLst, unitcostApplyLst, unitcostAdjTxt, unitcostDescTxt)
+                obj.unit_cost_units = unitcostRateLst.SelectedValue
+                obj.unit_cost_rate = Val(unitcostrateTxb.Text)
+                obj.unit_cost_size = Val(unitcostsizeTxb.Text)
+            Case Else
+                obj.invoice_method = "Hourly Rate"
+                lf_SetAdjustment(obj, hourlySlpAdjLst, hourlyAdjbyLst, hourlyApplytoLst, hourlyAdjTxb, hourlyAdjDescTxb)
+                obj.flag_cap = If(hourlyCapChk.Checked, 1, 0)
+                obj.hourly_cap_amount = Val(hourlyAmountTxb.Text)
+        End Select
+        If IsNumeric(invoicesummarizebyLst.SelectedValue) Then obj.invoice_summarize_by = CShort(invoicesummarizebyLst.SelectedValue)
+        If IsNumeric(pmarkupLst.SelectedValue) Then
+            obj.expense_markup_by = CShort(pmarkupLst.SelectedValue)
+            ' Type "0" is a percent shown as 15 and stored as 0.15.
+            obj.expense_markup_amount = If(pmarkupLst.SelectedValue = "0", Val(expmarkupTxb.Text) / 100, Val(expmarkupTxb.Text))
+        End If
+        If IsNumeric(cmbShow.SelectedValue) Then obj.show_optional_report = CShort(cmbShow.SelectedValue)
+        obj.flag_include_statement = If(includeStatementChk.Checked, 1, 0)
+        obj.flag_show_retainer = If(showretainerChk.Checked, 1, 0)
+        obj.flag_show_fee_calc = If(showfeeCalculationChk.Checked, 1, 0)
+        obj.invoice_balance_due = If(showinvoicetotalRdo.Checked, 1, 0)
+        Dim report As Guid
+        If Guid.TryParse(invoicetemplateLst.SelectedValue, report) Then obj.invoice_report = report
+        obj.invoice_message = invoicemessageTxt.Text
+        obj.flag_invoice_msg_top = If(displayattopChk.Checked, 1, 0)
+        obj.invoice_title = invoicetitleTxt.Text
+        obj.invoice_output = If(rtfRdo.Checked, 1, 0)
+        obj.flag_invoice_time = If(invoicetimeslipChk.Checked, 1, 0)
+        obj.flag_invoice_exp = If(invoiceexpenceChk.Checked, 1, 0)
+        obj.Update_project_bill(Guid.Parse(billID))
+        fp_SaveTaxDets(New project_bill)
+        fp_SetCtrlVals()
+    End Sub
+
+    ''' <summary>The adjustment fields of one invoice method's panel.</summary>
+    Friend Shared Sub lf_SetAdjustment(ByVal obj As project_bill, ByVal typeLst As ListControl, ByVal byLst As ListControl, ByVal applyLst As ListControl, ByVal amountTxt As TextBox, ByVal descTxt As TextBox)
+        If IsNumeric(typeLst.SelectedValue) Then obj.adjustment_type = CShort(typeLst.SelectedValue)
+        If IsNumeric(byLst.SelectedValue) Then obj.adjustment_by = CShort(byLst.SelectedValue)
+        If IsNumeric(applyLst.SelectedValue) Then obj.adjustment_apply_to = CShort(applyLst.SelectedValue)
+        obj.adjustment_amount = Val(amountTxt.Text)
+        obj.adjustment_description = descTxt.Text
+    End Sub
+#End Region
 End Class

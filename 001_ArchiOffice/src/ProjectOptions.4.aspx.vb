@@ -109,7 +109,7 @@ Partial Public Class ProjectOptions
         ' The lookup matches only the row with flag_draft=1, so the ID must be read before
         ' finalizing. Afterwards it is still needed to delete the custom number setting.
         Dim query As String = "SELECT invoice_id from invoice WHERE project_id = '" & Replace(Session("pid").ToString(), "'", "''") & "' AND flag_draft=1"
-        Dim invid As String = gf_ExecuteQueryScalar(query, HttpContext.Current.Session("cnGlobal"))
+        Dim invid As String = mdlData.gf_ExecuteQueryScalar(query, HttpContext.Current.Session("cnGlobal"))
 
         ' On success all draft actions are hidden, because no draft remains. On failure they are
         ' shown again.
@@ -220,7 +220,7 @@ Partial Public Class ProjectOptions
         ' Captured before fp_FinalizeDraft for the same reason: the draft filter is what finds the
         ' invoice.
         Dim query As String = "SELECT invoice_id FROM invoice WHERE project_id = '" & Replace(Session("pid").ToString(), "'", "''") & "' AND flag_draft=1"
-        Dim invoiceID As String = gf_ExecuteQueryScalar(query, Context.Session("cnGlobal"))
+        Dim invoiceID As String = mdlData.gf_ExecuteQueryScalar(query, Context.Session("cnGlobal"))
         fp_FinalizeDraft()
         ' Currency formatting from PreRender has to be removed, or IsNumeric and TryParse reject
         ' the text.
@@ -296,7 +296,7 @@ Partial Public Class ProjectOptions
         Dim query As String = "SELECT ISNULL(SUM(ISNULL(amount, 0)), 0) FROM transaction_items TI WHERE flag_retainer_payment_to = 1 AND TI.project_id = '" + Replace(Session("pid").ToString, "'", "''") +
                               "' AND TI.create_date > (SELECT create_date FROM invoice WHERE flag_draft=1 AND project_id = '" + Replace(Session("pid").ToString, "'", "''") + "')"
 
-        retainerBalance = CDec(gf_ExecuteQueryScalar(query, Context.Session("cnGlobal")))
+        retainerBalance = CDec(mdlData.gf_ExecuteQueryScalar(query, Context.Session("cnGlobal")))
 
         ''Get Retainer Balance
         txtRetAvail.Text = If(tran.clc_retainer_balance.HasValue, tran.clc_retainer_balance.Value, 0)
@@ -312,7 +312,7 @@ Partial Public Class ProjectOptions
             txtRetAvail.Text = 0
         Else
             ''Get Invoice Amount
-            Dim strInvAmt = gf_ExecuteQueryScalar("SELECT invoice_amount FROM invoice WHERE project_id = '" + Replace(Session("pid").ToString, "'", "''") + "' AND flag_draft=1", Context.Session("cnGlobal"))
+            Dim strInvAmt = mdlData.gf_ExecuteQueryScalar("SELECT invoice_amount FROM invoice WHERE project_id = '" + Replace(Session("pid").ToString, "'", "''") + "' AND flag_draft=1", Context.Session("cnGlobal"))
 
             If IsNumeric(strInvAmt) Then
                 Dim amt As Decimal = Decimal.Round(CDec(strInvAmt), 2, MidpointRounding.AwayFromZero)
@@ -329,9 +329,9 @@ Partial Public Class ProjectOptions
         Dim invDate, cutOffEndDate, cutOffStartDate As String
         Dim SettingName As String = "", SettingGroup As String = ""
         ' An empty setting name with a group picks the stored default date for that group.
-        SettingGroup = "INVOICEDATE" : invDate = AOCulture.gf_ApplyDateFormat(mdlGlobalFunctions.gf_GetSettings(SettingName, SettingGroup, "", "String"))
-        SettingName = "" : SettingGroup = "CUTOFENDDATE" : cutOffEndDate = AOCulture.gf_ApplyDateFormat(mdlGlobalFunctions.gf_GetSettings(SettingName, SettingGroup, "", "String"))
-        SettingName = "" : SettingGroup = "CUTOFSTARTDATE" : cutOffStartDate = AOCulture.gf_ApplyDateFormat(mdlGlobalFunctions.gf_GetSettings(SettingName, SettingGroup, "", "String"))
+        SettingGroup = "INVOICEDATE" : invDate = AOCulture.gf_ApplyDateFormat(gf_GetSettings(SettingName, SettingGroup, "", "String"))
+        SettingName = "" : SettingGroup = "CUTOFENDDATE" : cutOffEndDate = AOCulture.gf_ApplyDateFormat(gf_GetSettings(SettingName, SettingGroup, "", "String"))
+        SettingName = "" : SettingGroup = "CUTOFSTARTDATE" : cutOffStartDate = AOCulture.gf_ApplyDateFormat(gf_GetSettings(SettingName, SettingGroup, "", "String"))
 
         hdncutofenddate.Value = cutOffEndDate
         hdninvoicedate.Value = invDate
@@ -345,12 +345,12 @@ Partial Public Class ProjectOptions
 
         Dim invNo As String
         Dim query As String = "SELECT invoice_id from invoice WHERE project_id = '" & Replace(Session("pid").ToString(), "'", "''") & "' AND flag_draft=1"
-        Dim invid As String = gf_ExecuteQueryScalar(query, HttpContext.Current.Session("cnGlobal"))
+        Dim invid As String = mdlData.gf_ExecuteQueryScalar(query, HttpContext.Current.Session("cnGlobal"))
         fp_FinalizeDraft()
 
         ' Looked up by the saved ID, because the invoice no longer matches the draft filter.
         query = "SELECT invoice_number FROM invoice WHERE invoice_id ='" & Replace(invid, "'", "''") & "';"
-        invNo = gf_ExecuteQueryScalar(query, HttpContext.Current.Session("cnGlobal"))
+        invNo = mdlData.gf_ExecuteQueryScalar(query, HttpContext.Current.Session("cnGlobal"))
 
         Invoice.gf_PreviewInvoice(invNo, False, "", False, False)
         ' The flag applies to one request only. It is reset here so the next print is not blocked,

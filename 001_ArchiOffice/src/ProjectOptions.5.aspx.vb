@@ -29,7 +29,7 @@ Partial Public Class ProjectOptions
         ' Formatting is stripped so IsNumeric and Decimal.TryParse see plain numbers. If the apply
         ' amount is not numeric, the draft stays finalised but no retainer payment or preview
         ' follows.
-        gf_RemoveFormat(AOCulture.Format.SubTotal, txtRetApply, txtRetAvail, txtInvAmt)
+        AOCulture.gf_RemoveFormat(AOCulture.Format.SubTotal, txtRetApply, txtRetAvail, txtInvAmt)
 
         If IsNumeric(txtRetApply.Text) Then
 

@@ -315,7 +315,7 @@ Public Class ProjectPerformance
     Private Sub ProjectPerformance_PreRender(ByVal sender As Object, ByVal e As EventArgs) Handles Me.PreRender
         ' Money format is applied in PreRender so it covers values set both on first load and
         ' after a mode change.
-        gf_ApplyFormat(AOCulture.Format.Money, lblBBilledToDate, lblBCostToDate, lblBTotalBilled, lblATotBudHours, lblATotOverBudHours, lblATotTotalHours, txtTotalCostToDate, txtNetBillPlusMarkup, txtTotalAccuredProfit)
+        AOCulture.gf_ApplyFormat(AOCulture.Format.Money, lblBBilledToDate, lblBCostToDate, lblBTotalBilled, lblATotBudHours, lblATotOverBudHours, lblATotTotalHours, txtTotalCostToDate, txtNetBillPlusMarkup, txtTotalAccuredProfit)
 
     End Sub
 

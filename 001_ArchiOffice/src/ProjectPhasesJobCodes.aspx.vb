@@ -42,7 +42,7 @@ Partial Public Class ProjectPhasesJobCodes
                 treeviewJobCodes.Attributes.Add("onclick", "_TreeCheckBoxPostBack()")
             End If
             If Not IsPostBack Then
-                AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Preferances, "Phases:ProjectPhasesJobCodes", "")
+                AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Preferances, "Phases:ProjectPhasesJobCodes", "")
             End If
         Catch Ex As Exception
         Finally
@@ -193,7 +193,7 @@ Partial Public Class ProjectPhasesJobCodes
             Return False
         End If
         Dim _sql As String = "SELECT COUNT(pref_phase_job_code_id) FROM pref_phases_job_codes WHERE pref_job_code_id='" + fp_SqlGuid(pValue) + "' AND pref_phase_id='" + fp_SqlGuid(treeviewPhases.SelectedNode.Value) + "'"
-        _sql = gf_ExecuteQueryScalar(_sql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+        _sql = mdlData.gf_ExecuteQueryScalar(_sql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         If CInt(_sql) = 1 Then Return True
         Return False
 
@@ -419,7 +419,7 @@ Partial Public Class ProjectPhasesJobCodes
             Dim sPrefphaseSortOrder As String
             Dim sSql As String
             sSql = "SELECT max(sort_order) FROM pref_phases WHERE ol_client_id = 1;"
-            sPrefphaseSortOrder = gf_ExecuteQueryScalar(sSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+            sPrefphaseSortOrder = mdlData.gf_ExecuteQueryScalar(sSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
             If sPrefphaseSortOrder = "" Then
                 p.sort_order = 1
             Else
@@ -462,7 +462,7 @@ Partial Public Class ProjectPhasesJobCodes
             Dim sPrefphaseSortOrder As String
             Dim sSql As String
             sSql = "SELECT max(sort_order) FROM pref_phases WHERE ol_client_id = 1;"
-            sPrefphaseSortOrder = gf_ExecuteQueryScalar(sSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+            sPrefphaseSortOrder = mdlData.gf_ExecuteQueryScalar(sSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
             If sPrefphaseSortOrder = "" Then
                 p.sort_order = 1
             Else
@@ -586,7 +586,7 @@ Partial Public Class ProjectPhasesJobCodes
                 Dim sPrefPhaseSortOrder As String
                 Dim _sSql As String
                 _sSql = "SELECT max(sort_order) FROM pref_job_codes WHERE ol_client_id = " & .ol_client_id & "  AND parent_id='" + fp_SqlGuid(_sJobcodeId) + "';"
-                sPrefPhaseSortOrder = gf_ExecuteQueryScalar(_sSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+                sPrefPhaseSortOrder = mdlData.gf_ExecuteQueryScalar(_sSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
                 If sPrefPhaseSortOrder = "" Then
                     p.sort_order = 1
                 Else
@@ -650,7 +650,7 @@ Partial Public Class ProjectPhasesJobCodes
         If treeviewJobCodes.SelectedNode.Parent IsNot Nothing Then
             Dim _sSql As String
             _sSql = "SELECT COUNT(pref_phase_id) FROM pref_phases WHERE parent_id='" + fp_SqlGuid(treeviewJobCodes.SelectedNode.Parent.Value) + "'"
-            _sSql = gf_ExecuteQueryScalar(_sSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+            _sSql = mdlData.gf_ExecuteQueryScalar(_sSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
             If CInt(_sSql) = 0 Then
                 Dim _jcbool As New pref_job_codes
                 _jcbool.Update_pref_job_codes(System.Guid.Parse(treeviewJobCodes.SelectedNode.Parent.Value))
@@ -772,7 +772,7 @@ Partial Public Class ProjectPhasesJobCodes
                 dr = dt.Rows(0)
                 'Phase Details
                 txtPhaseDetails.Text = CStr(dr("description") & "")
-                If gf_ExecuteQueryScalar("SELECT COUNT(*) FROM pref_phases WHERE parent_id = '" & _phaseval & "';", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection)) & "" = 0 Then
+                If mdlData.gf_ExecuteQueryScalar("SELECT COUNT(*) FROM pref_phases WHERE parent_id = '" & _phaseval & "';", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection)) & "" = 0 Then
                     txtBudgetHrs.Text = CStr(dr("allocated") & "")
                     txtBudgetHrs.Enabled = True
                 Else
@@ -797,7 +797,7 @@ Partial Public Class ProjectPhasesJobCodes
                     _sql += " FROM DirectReports"
                     _sql += " WHERE [pref_phase_id] = '" + _phaseval + "'"
 
-                    txtBudgetHrs.Text = gf_ExecuteQueryScalar(_sql, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+                    txtBudgetHrs.Text = mdlData.gf_ExecuteQueryScalar(_sql, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
                     txtBudgetHrs.Enabled = False
                 End If
                 If dt.Rows(0)("active_flag").ToString <> "0" Then chkActive.Checked = True Else chkActive.Checked = False
@@ -868,7 +868,7 @@ Partial Public Class ProjectPhasesJobCodes
         Dim sPrefphaseSortOrder As String
         Dim sSql As String
         sSql = "SELECT max(sort_order) FROM pref_phases WHERE ol_client_id = 1;"
-        sPrefphaseSortOrder = gf_ExecuteQueryScalar(sSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+        sPrefphaseSortOrder = mdlData.gf_ExecuteQueryScalar(sSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         If sPrefphaseSortOrder = "" Then
             p.sort_order = 1
         Else
@@ -914,7 +914,7 @@ Partial Public Class ProjectPhasesJobCodes
         Dim sPrefphaseSortOrder As String
         Dim sSql As String
         sSql = "SELECT max(sort_order) FROM pref_phases WHERE ol_client_id = 1;"
-        sPrefphaseSortOrder = gf_ExecuteQueryScalar(sSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+        sPrefphaseSortOrder = mdlData.gf_ExecuteQueryScalar(sSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         If sPrefphaseSortOrder = "" Then
             p.sort_order = 1
         Else
@@ -951,7 +951,7 @@ Partial Public Class ProjectPhasesJobCodes
             Dim sPrefphaseSortOrder As String
             Dim sSql As String
             sSql = "SELECT max(sort_order) FROM pref_phases WHERE ol_client_id = 1 AND parent_id='" & fp_SqlGuid(_sPhaseId) & "';"
-            sPrefphaseSortOrder = gf_ExecuteQueryScalar(sSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+            sPrefphaseSortOrder = mdlData.gf_ExecuteQueryScalar(sSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
             If sPrefphaseSortOrder = "" Then
                 p.sort_order = 1
             Else
@@ -1023,7 +1023,7 @@ Partial Public Class ProjectPhasesJobCodes
         Dim sPrefPhaseSortOrder As String
         Dim sSql As String
         sSql = "SELECT max(sort_order) FROM pref_job_codes WHERE ol_client_id = 1;"
-        sPrefPhaseSortOrder = gf_ExecuteQueryScalar(sSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+        sPrefPhaseSortOrder = mdlData.gf_ExecuteQueryScalar(sSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         If sPrefPhaseSortOrder = "" Then
             p.sort_order = 1
         Else
@@ -1186,7 +1186,7 @@ Partial Public Class ProjectPhasesJobCodes
         End If
 
         lsSql = "SELECT sort_order FROM " & pTable & " WHERE " & _for & " = '" + selNodeVal + "';"
-        lsSelSortOrder = gf_ExecuteQueryScalar(lsSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+        lsSelSortOrder = mdlData.gf_ExecuteQueryScalar(lsSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         If lsSelSortOrder = "" Then
             Exit Sub
         End If
@@ -1206,7 +1206,7 @@ Partial Public Class ProjectPhasesJobCodes
         End If
 
         lsSql = "SELECT " & _for & " FROM " & pTable & " WHERE sort_order='" & lsSortOrder & "'" & ls_parent_id + ";"
-        ls_sel_nodeID = gf_ExecuteQueryScalar(lsSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+        ls_sel_nodeID = mdlData.gf_ExecuteQueryScalar(lsSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         If ls_sel_nodeID = "" Then
             Exit Sub
         End If
@@ -1255,12 +1255,12 @@ Partial Public Class ProjectPhasesJobCodes
             Dim selSortOrder As Integer
 
             lsSql = "SELECT sort_order FROM pref_job_codes WHERE pref_job_code_id = '" + selNodeVal + "';"
-            lsSelSortOrder = gf_ExecuteQueryScalar(lsSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+            lsSelSortOrder = mdlData.gf_ExecuteQueryScalar(lsSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
             Dim _jParentID As String = treeviewJobCodes.SelectedNode.ValuePath
             selSortOrder = CInt(lsSelSortOrder)
             If _node.Parent Is Nothing Then
                 _maxSortOrder = "SELECT max(sort_order) FROM pref_job_codes WHERE ol_client_id = 1  AND parent_id IS NULL;"
-                _maxSortOrder = gf_ExecuteQueryScalar(_maxSortOrder, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+                _maxSortOrder = mdlData.gf_ExecuteQueryScalar(_maxSortOrder, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
                 fp_ManageSortOrder(selSortOrder)
                 If sortType = "MoveUp" Then
                     If lsSelSortOrder = "" Or lsSelSortOrder = "1" Then
@@ -1268,12 +1268,12 @@ Partial Public Class ProjectPhasesJobCodes
                         Exit Sub
                     End If
                     lsSql = " SELECT MAX(sort_order) FROM pref_job_codes WHERE sort_order <" + CInt(lsSelSortOrder).ToString() + " AND parent_id IS NULL;"
-                    lsSelSortOrder = gf_ExecuteQueryScalar(lsSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+                    lsSelSortOrder = mdlData.gf_ExecuteQueryScalar(lsSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
                     If lsSelSortOrder = "" Then
                         fp_ManageSortOrder(selSortOrder)
                     End If
                     lsSql = "SELECT pref_job_code_id FROM pref_job_codes WHERE sort_order=" + CInt(lsSelSortOrder).ToString() + " AND parent_id IS NULL;"
-                    ls_sel_nodeID = gf_ExecuteQueryScalar(lsSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+                    ls_sel_nodeID = mdlData.gf_ExecuteQueryScalar(lsSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
 
                     If ls_sel_nodeID = "" Then
                         Exit Sub
@@ -1288,13 +1288,13 @@ Partial Public Class ProjectPhasesJobCodes
                         Exit Sub
                     End If
                     lsSql = " SELECT MIN(sort_order) FROM pref_job_codes WHERE sort_order >" + CInt(lsSelSortOrder).ToString() + " AND parent_id IS NULL;"
-                    lsSelSortOrder = gf_ExecuteQueryScalar(lsSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+                    lsSelSortOrder = mdlData.gf_ExecuteQueryScalar(lsSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
                     If lsSelSortOrder = "" Then
                         fp_ManageSortOrder(selSortOrder)
                     End If
 
                     lsSql = "SELECT pref_job_code_id FROM pref_job_codes WHERE sort_order=" + CInt(lsSelSortOrder).ToString() + " AND parent_id IS NULL;"
-                    ls_sel_nodeID = gf_ExecuteQueryScalar(lsSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+                    ls_sel_nodeID = mdlData.gf_ExecuteQueryScalar(lsSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
 
                     If ls_sel_nodeID = "" Then
                         Exit Sub
@@ -1312,7 +1312,7 @@ Partial Public Class ProjectPhasesJobCodes
                     _maxSortOrder = "SELECT max(sort_order) FROM pref_job_codes WHERE ol_client_id = 1  AND parent_id IS NULL;"
                 Else
                     _maxSortOrder = "SELECT max(sort_order) FROM pref_job_codes WHERE ol_client_id = 1  AND parent_id='" + fp_SqlGuid(_node.Parent.Value) + "';"
-                    _maxSortOrder = gf_ExecuteQueryScalar(_maxSortOrder, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+                    _maxSortOrder = mdlData.gf_ExecuteQueryScalar(_maxSortOrder, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
                 End If
                 If sortType = "MoveUp" Then
                     If lsSelSortOrder = "" Or lsSelSortOrder = "1" Then
@@ -1320,13 +1320,13 @@ Partial Public Class ProjectPhasesJobCodes
                     End If
 
                     lsSql = " SELECT MAX(sort_order) FROM pref_job_codes WHERE sort_order <" + CInt(lsSelSortOrder).ToString() + " AND parent_id='" + fp_SqlGuid(_node.Parent.Value) + "';"
-                    lsSelSortOrder = gf_ExecuteQueryScalar(lsSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+                    lsSelSortOrder = mdlData.gf_ExecuteQueryScalar(lsSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
                     lsSql = "SELECT pref_job_code_id FROM pref_job_codes WHERE sort_order=" + CInt(lsSelSortOrder).ToString() + " AND parent_id='" + fp_SqlGuid(_node.Parent.Value) + "';"
                     If lsSelSortOrder = "" Then
                         fp_ManageSortOrder(selSortOrder, _node.Parent.Value)
                     End If
 
-                    ls_sel_nodeID = gf_ExecuteQueryScalar(lsSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+                    ls_sel_nodeID = mdlData.gf_ExecuteQueryScalar(lsSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
                     lsSql = "UPDATE pref_job_codes SET sort_order=" + selSortOrder.ToString() + " WHERE pref_job_code_id='" + ls_sel_nodeID + "';"
                     gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), lsSql)
 
@@ -1337,13 +1337,13 @@ Partial Public Class ProjectPhasesJobCodes
                         Exit Sub
                     End If
                     lsSql = " SELECT MIN(sort_order) FROM pref_job_codes WHERE sort_order >" + CInt(lsSelSortOrder).ToString() + " AND parent_id='" + fp_SqlGuid(_node.Parent.Value) + "';"
-                    lsSelSortOrder = gf_ExecuteQueryScalar(lsSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+                    lsSelSortOrder = mdlData.gf_ExecuteQueryScalar(lsSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
                     lsSql = "SELECT pref_job_code_id FROM pref_job_codes WHERE sort_order=" + CInt(lsSelSortOrder).ToString() + " AND parent_id='" + fp_SqlGuid(_node.Parent.Value) + "';"
                     If lsSelSortOrder = "" Then
                         fp_ManageSortOrder(selSortOrder, _node.Parent.Value)
                     End If
 
-                    ls_sel_nodeID = gf_ExecuteQueryScalar(lsSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+                    ls_sel_nodeID = mdlData.gf_ExecuteQueryScalar(lsSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
                     lsSql = "UPDATE pref_job_codes SET sort_order=" + selSortOrder.ToString() + " WHERE  pref_job_code_id='" + ls_sel_nodeID + "';"
                     gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), lsSql)
 
@@ -1378,7 +1378,7 @@ Partial Public Class ProjectPhasesJobCodes
                     lsSql = "SELECT max(sort_order) FROM pref_job_codes WHERE ol_client_id = 1 AND parent_id IS NULL;"
                 End If
 
-                maxSort = CInt(gf_ExecuteQueryScalar(lsSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection)))
+                maxSort = CInt(mdlData.gf_ExecuteQueryScalar(lsSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection)))
                 For k As Integer = 0 To dt.Rows.Count - 1
                     lsSql = "UPDATE pref_job_codes SET sort_order=" + (maxSort + 1).ToString() + " WHERE pref_job_code_id='" + dt.Rows(k)("pref_job_code_id").ToString() + "';"
                     gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), lsSql)

@@ -32,18 +32,18 @@ Public Class ProjectRFIDetail
             AOCulture.gf_AddDateFormatInfo(Me)
 
             If Not IsPostBack Then
-                If Session("RFISec") Is Nothing Then Session("RFISec") = Security.gf_getSecurity(Security.SecModules.RFIs)
-                If Session("RFISec")(Security.SecObjects.Contact) = Security.SecPerCode.AllowNoAccess Then
+                If Session("RFISec") Is Nothing Then Session("RFISec") = LorleNia.Security.gf_getSecurity(LorleNia.Security.SecModules.RFIs)
+                If Session("RFISec")(LorleNia.Security.SecObjects.Contact) = LorleNia.Security.SecPerCode.AllowNoAccess Then
                     hdnAssignRFIContact.Value = "false"
                 Else : hdnAssignRFIContact.Value = "true"
                 End If
 
-                If Session("RFISec")(Security.SecObjects.Document) = Security.SecPerCode.AllowNoAccess Then
+                If Session("RFISec")(LorleNia.Security.SecObjects.Document) = LorleNia.Security.SecPerCode.AllowNoAccess Then
                     hdnAssignRFIDocuments.Value = "false"
                 Else : hdnAssignRFIDocuments.Value = "true"
                 End If
 
-                If (Session("RFISec")(Security.SecObjects.RFIModule) = Security.SecPerCode.AllowNoAccess) And _
+                If (Session("RFISec")(LorleNia.Security.SecObjects.RFIModule) = LorleNia.Security.SecPerCode.AllowNoAccess) And _
                    ((Session("ActionMode") Is Nothing) Or (Session("ActionMode") = "")) Then
                     hdnEditRFI.Value = "true"
                     lnkAssignProject.Enabled = False
@@ -119,7 +119,7 @@ Public Class ProjectRFIDetail
             End If
 
             If Page.IsPostBack Then
-                gf_RemoveFormat(AOCulture.Format.DATE, txtDateReceived, txtDateReturned, txtCreatedDate, txtDueDate)
+                AOCulture.gf_RemoveFormat(AOCulture.Format.DATE, txtDateReceived, txtDateReturned, txtCreatedDate, txtDueDate)
             End If
 
             Dim sFunction As Object
@@ -143,7 +143,7 @@ Public Class ProjectRFIDetail
 
         Try
             Dim sDocumentPath As String = hdnStoreDocPath.Value
-            gf_DownloadFile(Me, sDocumentPath, "")
+            Document.gf_DownloadFile(Me, sDocumentPath, "")
         Catch ex As Exception
 
         End Try
@@ -185,7 +185,7 @@ Public Class ProjectRFIDetail
 
     Private Sub fp_Create_New_Record()
         Try
-            If Session("RFISec")(Security.SecObjects.RFIModule) = Security.SecPerCode.AllowNoAccess Then
+            If Session("RFISec")(LorleNia.Security.SecObjects.RFIModule) = LorleNia.Security.SecPerCode.AllowNoAccess Then
                 Session("ActionMode") = "insert"
                 fp_enableCntrls()
             End If
@@ -241,6 +241,9 @@ Public Class ProjectRFIDetail
                 .EventType = "RFI"
                 .ol_client_id = 1
                 .EventAllDay = False
+                ' The event row needs a start and end time, as the submittal page gives its event.
+                .EventStartTime = "12:00 AM"
+                .EventEndTime = "12:00 AM"
                 If (strProjectID & "" <> "") Then
                     .ProjectID = Guid.Parse(strProjectID)
                 End If
@@ -251,7 +254,7 @@ Public Class ProjectRFIDetail
 
             With rfi_varname
                 .rfi_id = rfi_varname.rfi_id
-                .event_id = gf_ExecuteQueryScalar("select event_id from event where GUIDevent_id = '" & ev.GUIDevent_id.ToString & "';", HttpContext.Current.Session("cnGlobal"))
+                .event_id = mdlData.gf_ExecuteQueryScalar("select event_id from event where GUIDevent_id = '" & ev.GUIDevent_id.ToString & "';", HttpContext.Current.Session("cnGlobal"))
                 .ol_client_id = 1
                 .create_date = CType(txtCreatedDate.Text, Date)
                 .user_id = Guid.Parse(Session("gs_user_id"))
@@ -296,7 +299,7 @@ Public Class ProjectRFIDetail
                 Else
                     Dim conctctid As String
                     conctctid = "SELECT contact_id FROM project WHERE project_id='" & strProjectID & "'"
-                    conctctid = gf_ExecuteQueryScalar(conctctid, Session("cnGlobal"))
+                    conctctid = mdlData.gf_ExecuteQueryScalar(conctctid, Session("cnGlobal"))
                     If conctctid <> "" Then
                         rfi_contact_varname.contact_id = Guid.Parse(conctctid)
                     End If
@@ -416,14 +419,14 @@ Public Class ProjectRFIDetail
             With rfi_varname
                 .ol_client_id = 1
                 If txtCreateTime.Text <> "" Then
-                    gf_ApplyFormat(AOCulture.Format.DATE, txtCreatedDate)
+                    AOCulture.gf_ApplyFormat(AOCulture.Format.DATE, txtCreatedDate)
                     If txtCreatedDate.Text <> "" Then
                         .create_date = Project.gf_getCompleteDate("create_date", "rfi", "rfi_id", ViewState("RFI_ID").ToString, txtCreatedDate.Text.Trim)
                     End If
 
                     .create_time = IsDate(txtCreateTime.Text)
 
-                    gf_RemoveFormat(AOCulture.Format.DATE, txtCreatedDate)
+                    AOCulture.gf_RemoveFormat(AOCulture.Format.DATE, txtCreatedDate)
                 End If
                 .user_id = Guid.Parse(Session("gs_user_id"))
                 .modify_date = Date.Now
@@ -550,7 +553,7 @@ Public Class ProjectRFIDetail
             "AND r.rfi_id = '" & ViewState("RFI_ID").ToString & "'" & _
             " AND r.contact_id = '" & Me.hdn_contact.Value.Replace("'", "''") & "';"
         Dim dl As New DataTable
-        ssvalue = gf_ExecuteQueryScalar(ssvalue, HttpContext.Current.Session("cnGlobal"))
+        ssvalue = mdlData.gf_ExecuteQueryScalar(ssvalue, HttpContext.Current.Session("cnGlobal"))
         If CType(ssvalue, Integer) = 0 Then
             With rfi_contact_varname
                 .rfi_contact_id = System.Guid.NewGuid
@@ -603,7 +606,7 @@ Public Class ProjectRFIDetail
                     "AND r.rfi_id = '" & ViewState("RFI_ID").ToString & "'" & _
                     " AND r.contact_id = '" & ddlprojectContact.Items(i).Value.ToString & "';"
 
-                sql = gf_ExecuteQueryScalar(sql, HttpContext.Current.Session("cnGlobal"))
+                sql = mdlData.gf_ExecuteQueryScalar(sql, HttpContext.Current.Session("cnGlobal"))
 
                 If CType(sql, Integer) = 0 Then
                     With rfi_contact_varname
@@ -639,7 +642,7 @@ Public Class ProjectRFIDetail
     Protected Sub gridContact_ItemDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs) Handles gridContact.ItemDataBound
         If e.Item.ItemType = ListItemType.Item Or e.Item.ItemType = ListItemType.AlternatingItem Then
 
-            If Session("RFISec")(Security.SecObjects.DeleteContact) = Security.SecPerCode.AllowNoAccess Then
+            If Session("RFISec")(LorleNia.Security.SecObjects.DeleteContact) = LorleNia.Security.SecPerCode.AllowNoAccess Then
                 DirectCast(e.Item.FindControl("lnkDelete"), ImageButton).Attributes.Add("onclick", "javascript:ShowSecurityMessage('Delete RFI Contacts','RFIs');return false;")
             Else : DirectCast(e.Item.FindControl("lnkDelete"), ImageButton).Attributes.Add("onclick", "return confirm('Are you sure you want to delete this link?');")
             End If
@@ -650,7 +653,7 @@ Public Class ProjectRFIDetail
     Private Sub fp_CreateRFIForDueDate()
         Try
 
-            ViewState("sEventID") = gf_ExecuteQueryScalar("select event_id  from event where rfi_id='" & _
+            ViewState("sEventID") = mdlData.gf_ExecuteQueryScalar("select event_id  from event where rfi_id='" & _
               ViewState("RFI_ID").ToString() & "' ", clsEvents.Connection)
             Dim strProjectID As String
 
@@ -722,7 +725,7 @@ Public Class ProjectRFIDetail
 
 
     Private Sub Page_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
-        gf_ApplyFormat(AOCulture.Format.DATE, txtCreatedDate, txtDateReceived, txtDateReturned, txtDueDate)
+        AOCulture.gf_ApplyFormat(AOCulture.Format.DATE, txtCreatedDate, txtDateReceived, txtDateReturned, txtDueDate)
     End Sub
 
     Private Sub fp_getProjectdetails()
@@ -778,7 +781,7 @@ Public Class ProjectRFIDetail
             Else
                 DirectCast(e.Item.FindControl("lnkEditDoc"), Image).Attributes.Add("onclick", "parent.window.location='../Project/ProjectDocumentInfoView.aspx?docId=" & sdocId & "&Page=" & Request.QueryString("LogPage") & Session("CancelTo") & "&docPath=" & HttpUtility.UrlEncode(sPath) & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=600,width=1080,left=80,top=50';")
             End If
-            If Session("RFISec")(Security.SecObjects.DeleteDocument) = Security.SecPerCode.AllowNoAccess Then
+            If Session("RFISec")(LorleNia.Security.SecObjects.DeleteDocument) = LorleNia.Security.SecPerCode.AllowNoAccess Then
                 DirectCast(e.Item.FindControl("cmd_deleteDoc"), ImageButton).Attributes.Add("onclick", "javascript:ShowSecurityMessage('Delete RFI Documents','RFIs');return false;")
             Else : DirectCast(e.Item.FindControl("cmd_deleteDoc"), ImageButton).Attributes.Add("onclick", "return confirm('Are you sure you want to delete this link?');")
             End If

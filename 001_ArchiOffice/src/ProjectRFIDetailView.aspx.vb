@@ -72,16 +72,16 @@ Public Class ProjectRFIDetailView
                 ScriptManager.RegisterStartupScript(Me, Me.GetType, "_func", "RefreshbottomGrid('" + HttpUtility.JavaScriptStringEncode(Me.ViewState.Item("Project_ID").ToString) + "','" + HttpUtility.JavaScriptStringEncode(Me.ViewState.Item("RFI_ID").ToString) + "')", True)
 
             End If
-            gf_AddDateFormatInfo(Me)
+            AOCulture.gf_AddDateFormatInfo(Me)
         Catch ex As Exception
 
         End Try
 
         'Fix for AO-133: Set start date and end date controls' format as the Date pattern from hidden fields
-        gf_AddDateFormatInfo(Me)
+        AOCulture.gf_AddDateFormatInfo(Me)
         If Page.IsPostBack Then
             'AO-4607: Left textboxes auto format date values only when focus out
-            gf_RemoveFormat(AOCulture.Format.Date, txtfilterRFIFrom, txtfilterRFITo)
+            AOCulture.gf_RemoveFormat(AOCulture.Format.Date, txtfilterRFIFrom, txtfilterRFITo)
         End If
 
     End Sub
@@ -162,7 +162,7 @@ Public Class ProjectRFIDetailView
 		End If
 
         'Fix for AO-133
-        gf_ApplyFormat(AOCulture.Format.Date, txtfilterRFIFrom, txtfilterRFITo)
+        AOCulture.gf_ApplyFormat(AOCulture.Format.Date, txtfilterRFIFrom, txtfilterRFITo)
     End Sub
 
 End Class

@@ -167,7 +167,7 @@ Partial Public Class ProjectRoles
             ' Apostrophes are doubled so a description containing ' stays inside the SQL string
             ' literal.
             str = "SELECT count(description) from value_lists_values WHERE description='" & Replace(lObj_RL.description, "'", "''") & "' and vl_values_id = 5"
-            str = gf_ExecuteQueryScalar(str, clsEvents.Connection)
+            str = mdlData.gf_ExecuteQueryScalar(str, clsEvents.Connection)
             ' An empty scalar counts as zero so CInt does not throw.
             If str = "" Then str = "0"
             ' A duplicate stops the whole save. Rows before this one are already updated, rows

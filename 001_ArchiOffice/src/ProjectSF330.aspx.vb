@@ -129,7 +129,7 @@ Public Class ProjectSF330
         lsSQL = "Select [vl_values_id], code, [description] FROM [value_lists_values] WHERE vl_id= " & liListId & " ORDER BY " & ViewState("orderby") & ";"
 
         lsCount = ""
-        lsCount = gf_ExecuteQueryScalar("SELECT COUNT(*) FROM [value_lists_values] WHERE vl_id= " & liListId & ";", HttpContext.Current.Session("cnGlobal")) & ""
+        lsCount = mdlData.gf_ExecuteQueryScalar("SELECT COUNT(*) FROM [value_lists_values] WHERE vl_id= " & liListId & ";", HttpContext.Current.Session("cnGlobal")) & ""
 
         ' An empty or "0" count gives the grid a VirtualItemCount of 0.
         If lsCount <> "" And lsCount <> "0" Then

@@ -38,12 +38,12 @@ Partial Public Class ProjectSlips
                 AOCulture.gf_AddDateFormatAndCurrencyInfo(Me)
                 ' Clears any team member filter left from an earlier visit.
                 Session("EmpName") = Nothing
-                AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Projects, "ProjectSlips", CType(Session("pid"), String))
+                AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Projects, "ProjectSlips", CType(Session("pid"), String))
             End If
             ' Runs on postbacks too, unlike the date format info, which is added only on first
             ' load.
             AOCulture.gf_AddSystemCurrencyInfo(Me)
-            If Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_values") = False Then
+            If LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_values") = False Then
                 hdnviewslipvalue.Value = "false"
             End If
         Catch eh As Exception
@@ -247,7 +247,7 @@ Partial Public Class ProjectSlips
         End If
 
         ' Without view_values, the amount labels are hidden with display:none.
-        If Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_values") = "0" Then
+        If LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_values") = "0" Then
             CType(e.Row.FindControl("lblHoursTimeBudget"), Label).Style.Add("display", "none")
             CType(e.Row.FindControl("lblHoursTimeActual"), Label).Style.Add("display", "none")
             CType(e.Row.FindControl("lblHoursTimeRem"), Label).Style.Add("display", "none")
@@ -313,7 +313,7 @@ Partial Public Class ProjectSlips
         End If
 
         If e.Row.RowType <> DataControlRowType.DataRow Then Exit Sub
-        If Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_values") = "0" Then
+        If LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_values") = "0" Then
             CType(e.Row.FindControl("lblTETotal"), Label).Style.Add("display", "none")
         End If
     End Sub
@@ -351,7 +351,7 @@ Partial Public Class ProjectSlips
 
     Private Sub gridexpense_RowDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles gridexpense.RowDataBound
         If e.Row.RowType <> DataControlRowType.DataRow Then Exit Sub
-        If Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_values") = "0" Then
+        If LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_values") = "0" Then
             CType(e.Row.FindControl("lblEmployeeExpenseAmount"), Label).Style.Add("display", "none")
         End If
 
@@ -376,14 +376,14 @@ Partial Public Class ProjectSlips
 
     Protected Sub gridEmployee_ItemDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles gridEmployee.RowDataBound
         If e.Row.RowType <> DataControlRowType.DataRow Then Exit Sub
-        If Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_values") = "0" Then
+        If LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_values") = "0" Then
             CType(e.Row.FindControl("lblEmployeeTimeAmount"), Label).Style.Add("display", "none")
         End If
     End Sub
 
     Protected Sub gridHours_RowDataBound(sender As Object, e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles gridHours.RowDataBound
         If e.Row.RowType <> DataControlRowType.DataRow Then Exit Sub
-        If Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_values") = "0" Then
+        If LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_values") = "0" Then
             CType(e.Row.FindControl("lblHoursTimeBudget"), Label).Style.Add("display", "none")
             CType(e.Row.FindControl("lblHoursTimeActual"), Label).Style.Add("display", "none")
             CType(e.Row.FindControl("lblHoursTimeRem"), Label).Style.Add("display", "none")
@@ -419,7 +419,7 @@ Partial Public Class ProjectSlips
             Exit Sub
         End If
 
-        If Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_values") = "0" Then
+        If LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_values") = "0" Then
             CType(e.Row.FindControl("lblHoursTimeBudget"), Label).Style.Add("display", "none")
             CType(e.Row.FindControl("lblHoursTimeActual"), Label).Style.Add("display", "none")
             CType(e.Row.FindControl("lblHoursTimeRem"), Label).Style.Add("display", "none")

@@ -77,7 +77,7 @@ Partial Public Class ProjectSlipsFilters
 
         ' Without view_values, the hidden field is set to "false". Otherwise it keeps its markup
         ' value.
-        If Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_values") = False Then
+        If LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_values") = False Then
             hdnviewslipvalue.Value = "false"
         End If
 
@@ -144,7 +144,7 @@ Partial Public Class ProjectSlipsFilters
         End If
 
         If (e.Item.ItemType = ListItemType.AlternatingItem) Or (e.Item.ItemType = ListItemType.Item) Or (e.Item.ItemType = ListItemType.SelectedItem) Then
-            If Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_values") = False Then
+            If LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_values") = False Then
                 CType(e.Item.FindControl("cmd_CompStatus"), ImageButton).Style.Add("display", "none")
             End If
         End If
@@ -164,7 +164,7 @@ Partial Public Class ProjectSlipsFilters
         End If
 
         If (e.Item.ItemType = ListItemType.AlternatingItem) Or (e.Item.ItemType = ListItemType.Item) Or (e.Item.ItemType = ListItemType.SelectedItem) Then
-            If Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_values") = False Then
+            If LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_values") = False Then
                 CType(e.Item.FindControl("cmd_CompStatus"), ImageButton).Style.Add("display", "none")
             End If
         End If
@@ -187,7 +187,7 @@ Partial Public Class ProjectSlipsFilters
             ' exception is discarded, and the labels keep their earlier text.
             lblTEHrs.Text = dt.AsEnumerable().Select(Function(tbl) Convert.ToDecimal(If(String.IsNullOrEmpty(tbl("hours").ToString()), 0, tbl("hours")))).Sum()
 
-            If Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_values") = True Then
+            If LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_values") = True Then
                 ' The money total is computed and shown only with view_values, so lblTETotal keeps
                 ' its previous text for users without it.
                 TimeTotal = dt.AsEnumerable().Select(Function(tbl) Convert.ToDecimal(If(String.IsNullOrEmpty(tbl("total").ToString()), 0, tbl("total")))).Sum()
@@ -348,6 +348,68 @@ Partial Public Class ProjectSlipsFilters
     ''' Restores the user's saved sort for one grid. pParam must be "ProjectTimeSortOrder" or
     ''' "ProjectExpenseSortOrder". Any other name leaves ViewState unchanged.
     ''' </summary>
+    ''' <summary>
+    ''' Fills the project's time slips (gridDetails) and expense slips (gridExpense) of the Slips
+    ''' tab's lower part: the project in Session("pid"), the team member chosen above
+    ''' (Session("EmpName")), the dates, the slip status and the invoice status, ddlrowsno rows a
+    ''' page, ordered by pSortBy or the grid's saved order.
+    ''' </summary>
+    Private Sub bindBottomGrid(ByVal pSortBy As String)
+        Try
+            Dim slips As New Dictionary(Of Integer, DataTable)
+            For Each slipType As Integer In {1, 2}
+                Dim cmd As SqlCommand = CType(Session("cnGlobal"), SqlConnection).CreateCommand()
+                Dim sql As String = "SELECT T.time_expense_id, T.slip_date, u.clc_user_name, pp.phase_name, pjc.job_code_name, ac.name AS expense_type, T.description, T.hours, T.bill_rate, T.total, T.completion_image " &
+                    "FROM time_expense T LEFT JOIN user_table u ON u.user_id = T.user_id LEFT JOIN project_phase pp ON pp.project_phase_id = T.phase_id " &
+                    "LEFT JOIN project_job_code pjc ON pjc.project_job_code_id = T.job_code_id LEFT JOIN account_code ac ON ac.account_code_id = T.account_code_id " &
+                    "WHERE T.project_id = @project AND T.slip_type_id = @type"
+                cmd.Parameters.AddWithValue("@project", New Guid(Session("pid").ToString()))
+                cmd.Parameters.AddWithValue("@type", slipType)
+                If Session("EmpName") IsNot Nothing AndAlso CStr(Session("EmpName")) <> "All Team Members" Then
+                    sql &= " AND u.clc_user_name = @employee"
+                    cmd.Parameters.AddWithValue("@employee", CStr(Session("EmpName")))
+                End If
+                Session("dtfrom") = drsslip_date.FromDate
+                Session("dtto") = drsslip_date.ToDate
+                If drsslip_date.FromDate.HasValue Then
+                    sql &= " AND T.slip_date >= @from"
+                    cmd.Parameters.AddWithValue("@from", drsslip_date.FromDate.Value.Date)
+                End If
+                If drsslip_date.ToDate.HasValue Then
+                    sql &= " AND T.slip_date < @to"
+                    cmd.Parameters.AddWithValue("@to", drsslip_date.ToDate.Value.Date.AddDays(1))
+                End If
+                Select Case ddlStatus.SelectedValue
+                    Case "Approved" : sql &= " AND T.completion_image LIKE '%slip_approved%'"
+                    Case "UnApproved" : sql &= " AND ISNULL(T.flag_approved, 0) = 0"
+                    Case "Complete" : sql &= " AND T.completion_image LIKE '%slip_complete%'"
+                    Case "Incomplete" : sql &= " AND T.completion_image LIKE '%slip_incomplete%'"
+                    Case "Charge" : sql &= " AND T.charge_status_id = 1"
+                    Case "NoCharge" : sql &= " AND T.charge_status_id = 0"
+                    Case "Hold" : sql &= " AND T.charge_status_id = -1"
+                End Select
+                Select Case ddInvStatus.SelectedValue
+                    Case "Billed" : sql &= " AND T.completion_image LIKE '%slip_billed%'"
+                    Case "Draft" : sql &= " AND T.completion_image LIKE '%slip_draft%'"
+                    Case "Current" : sql &= " AND (T.completion_image LIKE '%slip_complete%' OR T.completion_image LIKE '%slip_approved%')"
+                End Select
+                Dim sortBy As String = If(slipType = 1, CStr(ViewState("sortTEBy")), CStr(ViewState("sortELBy")))
+                cmd.CommandText = sql & " ORDER BY " & If(String.IsNullOrEmpty(sortBy), "T.slip_date", sortBy)
+                slips(slipType) = New DataTable
+                Call New SqlDataAdapter(cmd).Fill(slips(slipType))
+            Next
+            ViewState("TotalSlips") = slips(1).Rows.Count
+            ViewState("TotalExp") = slips(2).Rows.Count
+            For Each grid As DataGrid In {gridDetails, gridExpense}
+                grid.PageSize = CInt(ddlrowsno.SelectedValue)
+                grid.DataSource = slips(If(grid Is gridDetails, 1, 2))
+                If grid.CurrentPageIndex * grid.PageSize >= CType(grid.DataSource, DataTable).Rows.Count Then grid.CurrentPageIndex = 0
+                grid.DataBind()
+            Next
+        Catch ex As Exception
+        End Try
+    End Sub
+
     Private Sub fp_getGridSortOrder(ByVal grid_name As DataGrid, ByVal pParam As String)
         Try
 

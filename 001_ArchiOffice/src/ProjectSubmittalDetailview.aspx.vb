@@ -36,18 +36,18 @@ Public Class ProjectSubmittalDetailview
                 If String.Concat(Request.QueryString("SubmittalID"), "") <> "" Then
                     Me.ViewState("SubmittalID") = Request.QueryString("SubmittalID")
                     sSQLQuery = "SELECT contact_id FROM [submittal_contact] WHERE [submittal_id] = '" & fp_SqlText(Me.ViewState("SubmittalID")) & "';"
-                    sSQLQuery = gf_ExecuteQueryScalar(sSQLQuery, clsEvents.Connection())
+                    sSQLQuery = mdlData.gf_ExecuteQueryScalar(sSQLQuery, clsEvents.Connection())
                     If sSQLQuery <> "" Then
                         Me.ViewState("Contact_ID") = sSQLQuery.Trim
                     End If
                     sSQLQuery = "SELECT [project_id] FROM [submittal_project] WHERE [submittal_id] = '" & fp_SqlText(Me.ViewState("SubmittalID")) & "';"
-                    sSQLQuery = gf_ExecuteQueryScalar(sSQLQuery, clsEvents.Connection())
+                    sSQLQuery = mdlData.gf_ExecuteQueryScalar(sSQLQuery, clsEvents.Connection())
                     If sSQLQuery <> "" Then
                         Me.ViewState("Project_ID") = sSQLQuery.Trim
                     End If
 
 
-                    Me.ViewState("sEventID") = gf_ExecuteQueryScalar("select max(event_id) from event WHERE event_type_id = '00000002-0000-0000-0000-000000000000' AND  Submittal_ID = '" & fp_SqlText(Me.ViewState("SubmittalID")) & "';", clsEvents.Connection())
+                    Me.ViewState("sEventID") = mdlData.gf_ExecuteQueryScalar("select max(event_id) from event WHERE event_type_id = '00000002-0000-0000-0000-000000000000' AND  Submittal_ID = '" & fp_SqlText(Me.ViewState("SubmittalID")) & "';", clsEvents.Connection())
 
                     If (Me.ViewState("sEventID") & "") <> "" Then
                         lnkViewToDo.Attributes.Add("onclick", "window.close();parent.opener.parent.window.location = '../cal/CalendarDetailView.aspx?pEventID=" & Me.ViewState("sEventID") & "&SelectedTab=EventDetails&Page=Calendar'")
@@ -404,7 +404,7 @@ Public Class ProjectSubmittalDetailview
                 End If
 
                 sSQLQuery = "SELECT Count(s.submittal_id) FROM submittal s inner join  event e on s.submittal_id=e.submittal_id  WHERE s.submittal_id='" + fp_SqlText(Me.ViewState("SubmittalID").ToString) + "' AND e.event_type_id = '00000002-0000-0000-0000-000000000000';"
-                sSQLQuery = gf_ExecuteQueryScalar(sSQLQuery, clsEvents.Connection())
+                sSQLQuery = mdlData.gf_ExecuteQueryScalar(sSQLQuery, clsEvents.Connection())
                 If Integer.Parse(sSQLQuery) > 0 Then
                     chkToDo.Checked = True
                     chkToDo.Enabled = False
@@ -519,7 +519,7 @@ Public Class ProjectSubmittalDetailview
             strQuery = ""
             Dim id As String
             strQuery = "Select flag_csi_format FROM preferences;"
-            user_language = gf_ExecuteQueryScalar(strQuery, HttpContext.Current.Session("cnGlobal"))
+            user_language = mdlData.gf_ExecuteQueryScalar(strQuery, HttpContext.Current.Session("cnGlobal"))
             If user_language = 0 Then
                 id = 13
             ElseIf user_language = "1" Then
@@ -699,7 +699,7 @@ Public Class ProjectSubmittalDetailview
             End With
 
             strQuery = "SELECT event_id FROM [event] where GUIDevent_id = '" + clsEvent.GUIDevent_id.ToString + "';"
-            oSubmittal.event_id = gf_ExecuteQueryScalar(strQuery, HttpContext.Current.Session("cnGlobal"))
+            oSubmittal.event_id = mdlData.gf_ExecuteQueryScalar(strQuery, HttpContext.Current.Session("cnGlobal"))
             With oSubmittal
                 .ol_client_id = 1
                 .create_date = CType(txtCreatedDate.Text, Date).Date & " " & txtCreateTime.Text
@@ -761,7 +761,7 @@ Public Class ProjectSubmittalDetailview
                 End If
             End With
             strQuery = "SELECT COUNT(submittal_id) FROM submittal_status_history Where submittal_id='" + oSubmittal.submittal_id.ToString + "'"
-            strQuery = gf_ExecuteQueryScalar(strQuery, HttpContext.Current.Session("cnGlobal"))
+            strQuery = mdlData.gf_ExecuteQueryScalar(strQuery, HttpContext.Current.Session("cnGlobal"))
             If CType(strQuery, Integer) = 0 Then
                 With oSubmittal_StatusHistory
                     .submittal_status_history_id = System.Guid.NewGuid
@@ -794,7 +794,7 @@ Public Class ProjectSubmittalDetailview
             Dim oSubmittal_Project As New submittal_project
             Dim sEventId As String
             AOCulture.gf_ApplyFormat(AOCulture.Format.ApplyCultureOnly, txtCreatedDate)
-            sEventId = gf_ExecuteQueryScalar("SELECT event_id FROM event where event_type_id = '00000004-0000-0000-0000-000000000000' AND submittal_id='" + fp_SqlText(Me.ViewState("SubmittalID").ToString()) + "';", HttpContext.Current.Session("cnGlobal"))
+            sEventId = mdlData.gf_ExecuteQueryScalar("SELECT event_id FROM event where event_type_id = '00000004-0000-0000-0000-000000000000' AND submittal_id='" + fp_SqlText(Me.ViewState("SubmittalID").ToString()) + "';", HttpContext.Current.Session("cnGlobal"))
             If sEventId <> "" Then
                 With oEvent
                     If txtCreatedDate.Text <> "" Then
@@ -997,7 +997,7 @@ Public Class ProjectSubmittalDetailview
             "s.submittal_id = '" + fp_SqlText(Me.ViewState("SubmittalID").ToString()) + "' AND " & _
             "s.contact_id = '" + fp_SqlText(hdn_contact.Value) & "'"
 
-            Result = gf_ExecuteQueryScalar(cmd_get, HttpContext.Current.Session("cnGlobal"))
+            Result = mdlData.gf_ExecuteQueryScalar(cmd_get, HttpContext.Current.Session("cnGlobal"))
 
             If CType(Result, Integer) = 0 Then
                 With oSubmittal_Contact
@@ -1043,7 +1043,7 @@ Public Class ProjectSubmittalDetailview
 
                         cmd_get = "SELECT COUNT(submittal_id) FROM submittal_contact WHERE submittal_id='" + fp_SqlText(Me.ViewState("SubmittalID").ToString()) + "' AND contact_id='" + fp_SqlText(mytable.Rows(iContactCount)("contactid").ToString()) + "';"
 
-                        cmd_get = gf_ExecuteQueryScalar(cmd_get, HttpContext.Current.Session("cnGlobal"))
+                        cmd_get = mdlData.gf_ExecuteQueryScalar(cmd_get, HttpContext.Current.Session("cnGlobal"))
 
                         If CType(cmd_get, Integer) > 0 Then
                             Continue For
@@ -1195,7 +1195,7 @@ Public Class ProjectSubmittalDetailview
 
 
                 wstatus = "SELECT COUNT(status_id) from submittal_status_history WHERE submittal_id='" & fp_SqlText(Me.ViewState("SubmittalID")) & "' and status_id='" & fp_SqlText(ddlStatus.SelectedValue.ToString) & "'"
-                wstatus = gf_ExecuteQueryScalar(wstatus, clsEvents.Connection())
+                wstatus = mdlData.gf_ExecuteQueryScalar(wstatus, clsEvents.Connection())
                 If wstatus = "" Then
                     wstatus = "0"
                 End If
@@ -1340,14 +1340,14 @@ Public Class ProjectSubmittalDetailview
                 .submittal_id = System.Guid.Parse(Me.ViewState("SubmittalID").ToString)
                 Dim eventtype_ID As String
                 eventtype_ID = "SELECT event_type_id from event_type WHERE [name]='" & .EventType & "'"
-                eventtype_ID = gf_ExecuteQueryScalar(eventtype_ID, clsEvents.Connection())
+                eventtype_ID = mdlData.gf_ExecuteQueryScalar(eventtype_ID, clsEvents.Connection())
 
                 .Event_Type_ID = System.Guid.Parse(eventtype_ID)
 
                 .create_date = DateTime.Now
                 .GUIDevent_id = System.Guid.NewGuid()
                 .SaveRecord("", "")
-                Me.ViewState("sEventID") = gf_ExecuteQueryScalar("select event_id from event where GUIDevent_id = '" + oEvent.GUIDevent_id.ToString() + "';", clsEvents.Connection())
+                Me.ViewState("sEventID") = mdlData.gf_ExecuteQueryScalar("select event_id from event where GUIDevent_id = '" + oEvent.GUIDevent_id.ToString() + "';", clsEvents.Connection())
                 chkToDo.Checked = True
                 chkToDo.Enabled = False
 
@@ -1366,7 +1366,7 @@ Public Class ProjectSubmittalDetailview
             If _type = "ToDo" Then
                 If Me.ViewState("SubmittalID").ToString <> String.Empty Then
                     Dim objEvent As New clsEvents
-                    Dim wdstr As String = gf_ExecuteQueryScalar("SELECT event_id FROM [event] where submittal_id = '" & Me.ViewState("SubmittalID").ToString & "'", HttpContext.Current.Session("cnGlobal"))
+                    Dim wdstr As String = mdlData.gf_ExecuteQueryScalar("SELECT event_id FROM [event] where submittal_id = '" & Me.ViewState("SubmittalID").ToString & "'", HttpContext.Current.Session("cnGlobal"))
                     If wdstr <> String.Empty Then
                         objEvent.Event_id = CLng(wdstr)
                         objEvent.Delete_Event()

@@ -152,7 +152,7 @@ Public Class ProjectSubmittals
 
         lsSQLString = "Select [vl_values_id], [description], code FROM [value_lists_values] WHERE vl_id= " & liOrder & " ORDER BY " & Me.ViewState("orderby") & ";"
         liRowCount = ""
-        liRowCount = gf_ExecuteQueryScalar("SELECT COUNT(*) FROM [value_lists_values] WHERE vl_id= " & liOrder & ";", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection)) & ""
+        liRowCount = mdlData.gf_ExecuteQueryScalar("SELECT COUNT(*) FROM [value_lists_values] WHERE vl_id= " & liOrder & ";", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection)) & ""
 
         If ddList.SelectedItem.Text <> "CSI Codes" Then gridSubmittals.Columns(1).Visible = False
 
@@ -195,7 +195,7 @@ Public Class ProjectSubmittals
         Dim lsFlag As String
 
         lsQuery = "SELECT flag_csi_format FROM preferences WHERE ol_client_id = '" & Replace(CStr(Session("gs_ol_client")), "'", "''") & "';"
-        lsFlag = gf_ExecuteQueryScalar(lsQuery, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
+        lsFlag = mdlData.gf_ExecuteQueryScalar(lsQuery, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
 
         ' An empty or "0" preference means 1995 format; any other value means 2004. This matches
         ' the 0/1 written on save.
@@ -255,7 +255,7 @@ Public Class ProjectSubmittals
         End If
 
         lsQuery = "SELECT pref_id FROM preferences WHERE ol_client_id = '" & Replace(CStr(Session("gs_ol_client")), "'", "''") & "';"
-        lsQuery = gf_ExecuteQueryScalar(lsQuery, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
+        lsQuery = mdlData.gf_ExecuteQueryScalar(lsQuery, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
 
         ' No preferences row for this client yet, so one is inserted with a new id; otherwise the
         ' existing row is updated.

@@ -33,12 +33,12 @@ Partial Public Class ProjectTasks
             cmdDeleteTaskType.Attributes.Add("OnClick", " return false;")
 
             Dim sSQL As String = "SELECT flag_use_tasks_for_time FROM preferences WHERE ol_client_id = '" & Session("gs_ol_client") & "';"
-            Dim flag_use_tasks_for_time As String = gf_ExecuteQueryScalar(sSQL, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+            Dim flag_use_tasks_for_time As String = mdlData.gf_ExecuteQueryScalar(sSQL, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
             If flag_use_tasks_for_time = "" Then flag_use_tasks_for_time = "0"
             chkUse.Checked = CBool(flag_use_tasks_for_time)
         End If
 
-        If Not IsPostBack Then gf_SaveUserPageView(Me, Security.SecModules.Preferances, "Tasks:ProjectTasks", "")
+        If Not IsPostBack Then AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Preferances, "Tasks:ProjectTasks", "")
     End Sub
 
     Private Sub fp_PopulateRootLevelPhase()
@@ -255,7 +255,7 @@ Partial Public Class ProjectTasks
         Dim new_preferences As New preferences
         new_preferences.flag_use_tasks_for_time = Math.Abs(CInt(chkUse.Checked))
         Dim sSQL As String = "SELECT pref_id FROM preferences WHERE ol_client_id = '" & Session("gs_ol_client") & "';"
-        Dim flagexists As String = gf_ExecuteQueryScalar(sSQL, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+        Dim flagexists As String = mdlData.gf_ExecuteQueryScalar(sSQL, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         If flagexists = "" Then
             new_preferences.ol_client_id = Session("gs_ol_client")
             new_preferences.pref_id = Guid.NewGuid

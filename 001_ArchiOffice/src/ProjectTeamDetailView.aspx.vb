@@ -37,7 +37,7 @@ Partial Public Class ProjectTeamDetailView
         Dim strcriteria As String
 
         strcriteria = "SELECT user_id FROM project_member where project_member_id='" & Replace(Request.QueryString("pass_id"), "'", "''") & "'"
-        strcriteria = gf_ExecuteQueryScalar(strcriteria, HttpContext.Current.Session("cnGlobal"))
+        strcriteria = mdlData.gf_ExecuteQueryScalar(strcriteria, HttpContext.Current.Session("cnGlobal"))
         If Not strcriteria = "" Then
             hdn_UserId.Value = strcriteria
         End If
@@ -267,7 +267,7 @@ Partial Public Class ProjectTeamDetailView
             strCriteria = ""
 
             strCriteria = "SELECT picture_image FROM user_hr WHERE user_id='" & Replace(hdn_UserId.Value, "'", "''") & "'"
-            strCriteria = gf_ExecuteQueryScalar(strCriteria, HttpContext.Current.Session("cnGlobal"))
+            strCriteria = mdlData.gf_ExecuteQueryScalar(strCriteria, HttpContext.Current.Session("cnGlobal"))
 
             If Not strCriteria = "" Then
                 ImgMember.ImageUrl = ""
@@ -291,7 +291,7 @@ Partial Public Class ProjectTeamDetailView
             Dim strCriteria As String = ""
             strCriteria = ""
             strCriteria = "SELECT user_photo FROM project_member WHERE project_member_id='" & Replace(hdn_MemberId.Value, "'", "''") & "'"
-            strCriteria = gf_ExecuteQueryScalar(strCriteria, HttpContext.Current.Session("cnGlobal"))
+            strCriteria = mdlData.gf_ExecuteQueryScalar(strCriteria, HttpContext.Current.Session("cnGlobal"))
             If Not strCriteria = "" Then
                 Return strCriteria
             End If

@@ -35,7 +35,7 @@ Partial Public Class ProjectTeams
             fillAjaxSessions()
         End If
         If Not IsPostBack Then
-            AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Preferances, "Teams:ProjectTeams:" & ViewState("SelectedTeamsId"), "")
+            AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Preferances, "Teams:ProjectTeams:" & ViewState("SelectedTeamsId"), "")
         End If
 
         If Page.IsPostBack AndAlso Not IsNothing(Request.Form(postEventSourceID)) Then
@@ -56,7 +56,7 @@ Partial Public Class ProjectTeams
             strSql = "SELECT COUNT(*) FROM pref_project_team_member WHERE user_id ='" & uId.Replace("'", "''") & "'"
             strSql += " AND pref_project_team_id = '" & gridTeams.SelectedItem.Cells(0).Text & "';"
 
-            strResult = gf_ExecuteQueryScalar(strSql, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
+            strResult = mdlData.gf_ExecuteQueryScalar(strSql, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
             If (strResult = "" OrElse strResult = "0") Then
                 blResult = False
             Else
@@ -129,7 +129,7 @@ Partial Public Class ProjectTeams
         pr_tm.pref_project_team_id = System.Guid.Parse(gridTeams.SelectedItem.Cells(0).Text)
 
         Dim strSql As String = "SELECT max(sort_order) FROM pref_project_team_member WHERE ol_client_id = 1;"
-        Dim strResult As String = gf_ExecuteQueryScalar(strSql, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
+        Dim strResult As String = mdlData.gf_ExecuteQueryScalar(strSql, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
         If (strResult = "") Then
             pr_tm.sort_order = 0
         Else
@@ -224,7 +224,7 @@ Partial Public Class ProjectTeams
         pr_t.description = ""
 
         Dim strSql As String = "SELECT max(sort_order) FROM pref_project_team WHERE ol_client_id = 1;"
-        Dim strResult As String = gf_ExecuteQueryScalar(strSql, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
+        Dim strResult As String = mdlData.gf_ExecuteQueryScalar(strSql, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
         If (strResult = "") Then
             pr_t.sort_order = 1
         Else
@@ -733,7 +733,7 @@ Partial Public Class ProjectTeams
                 strSql = "SELECT COUNT(*) FROM pref_project_team_member WHERE user_id ='" & CType(gridMembers.Items(i).FindControl("HiddenMember"), HiddenField).Value.Replace("'", "''") & "'"
                 strSql += " AND pref_project_team_id = '" & gridTeams.SelectedItem.Cells(0).Text & "'" & " AND pref_project_team_member_id <> '" & gridMembers.Items(i).Cells(0).Text & "';"
 
-                strResult = gf_ExecuteQueryScalar(strSql, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
+                strResult = mdlData.gf_ExecuteQueryScalar(strSql, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
                 If (strResult = "" OrElse strResult = "0") Then
                     blResult = False
                 Else
@@ -794,7 +794,7 @@ Partial Public Class ProjectTeams
         pr_tm.pref_project_team_id = System.Guid.Parse(gridTeams.SelectedItem.Cells(0).Text)
 
         Dim strSql As String = "SELECT max(sort_order) FROM pref_project_team_member WHERE ol_client_id = 1;"
-        Dim strResult As String = gf_ExecuteQueryScalar(strSql, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
+        Dim strResult As String = mdlData.gf_ExecuteQueryScalar(strSql, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
         If (strResult = "") Then
             pr_tm.sort_order = 0
         Else
@@ -835,7 +835,7 @@ Partial Public Class ProjectTeams
                     pr_tm.pref_project_team_id = System.Guid.Parse(gridTeams.SelectedItem.Cells(0).Text)
 
                     strsql = "SELECT max(sort_order) FROM pref_project_team_member WHERE ol_client_id = 1;"
-                    Dim strResult As String = gf_ExecuteQueryScalar(strsql, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
+                    Dim strResult As String = mdlData.gf_ExecuteQueryScalar(strsql, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
                     If (strResult = "") Then
                         pr_tm.sort_order = 0
                     Else
@@ -845,7 +845,7 @@ Partial Public Class ProjectTeams
                     strsql = "SELECT COUNT(*) FROM pref_project_team_member WHERE user_id ='" & oDataTable.Rows(index)("user_id").ToString() & "'"
                     strsql = strsql & " AND pref_project_team_id = '" & gridTeams.SelectedItem.Cells(0).Text & "';"
 
-                    strResult = gf_ExecuteQueryScalar(strsql, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
+                    strResult = mdlData.gf_ExecuteQueryScalar(strsql, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
 
                     If (strResult = "" OrElse strResult = "0") Then
                     Else

@@ -450,7 +450,7 @@ Partial Public Class Project_Documents
                     .clc_project_name = Session("pname")
                     .clc_project_id = Guid.Parse(Session("pid"))
                     sSql = "SELECT  document_id from document where file_unc_path='" & tvDocuments.SelectedNode.Value.Split(CChar("^"))(2).Replace("/", "\").Replace("'", "''") & "' AND clc_project_id='" & Session("pid") & "';"
-                    .parent_id = Guid.Parse(gf_ExecuteQueryScalar(sSql, Session("cnGlobal")).ToString)
+                    .parent_id = Guid.Parse(mdlData.gf_ExecuteQueryScalar(sSql, Session("cnGlobal")).ToString)
 
                     .clc_project_name_full = .clc_project_number & ": " & .clc_project_name
                     .document_status = "Active"

@@ -151,9 +151,9 @@ Partial Public Class Project_Documents
         If String.IsNullOrEmpty(targetPath) Then Return False
         If String.IsNullOrEmpty(baseFolder) Then baseFolder = "."
         ' An empty base folder is resolved against the process's current directory.
-        Dim root As String = Path.GetFullPath(baseFolder).TrimEnd("\"c, "/"c) & "\"
-        Dim target As String = Path.GetFullPath(targetPath).TrimEnd("\"c, "/"c) & "\"
-        ' Both paths are normalised and given one trailing backslash so that a sibling with a
+        Dim root As String = Path.GetFullPath(baseFolder).TrimEnd("\"c, "/"c) & Path.DirectorySeparatorChar
+        Dim target As String = Path.GetFullPath(targetPath).TrimEnd("\"c, "/"c) & Path.DirectorySeparatorChar
+        ' Both paths are normalised and given one trailing separator so that a sibling with a
         ' shared prefix is not counted as inside. With root "D:\Store\P1\", the target
         ' "D:\Store\P1\Plans" gives true and "D:\Store\P1x" gives false. The length test also
         ' makes the base folder itself return false.

@@ -45,7 +45,7 @@ Partial Public Class RFISearch
             If Not IsPostBack Then
                 If Session("ProjectSec") Is Nothing Then
                     'Fill security for the According to Type 
-                    Session("ProjectSec") = Security.gf_getSecurity(Security.SecModules.Projects)
+                    Session("ProjectSec") = LorleNia.Security.gf_getSecurity(LorleNia.Security.SecModules.Projects)
                 End If
 
                 'Load the page controls on intial load
@@ -128,7 +128,7 @@ Partial Public Class RFISearch
                 Else
                     dtSearchedRecordsTobeExtended = DirectCast(Session("dtPreviousSearchTableRFI"), DataTable)
                 End If
-                dtSearchedRecords = searchDO.SearchResultSet(Me, RFIList.gs_SQL, "rfi", RFIList.gs_JoinClaus, sProjectSecurityPrefix, sSQLQuery, "EXTEND", "")
+                dtSearchedRecords = searchDO.SearchResultSet(Me, ElriTec.RFIList.gs_SQL, "rfi", ElriTec.RFIList.gs_JoinClaus, sProjectSecurityPrefix, sSQLQuery, "EXTEND", "")
 
                 If Not dtSearchedRecords Is Nothing Then
                     Session("PreviousSearchQueryRFI") = sSQLQuery
@@ -148,7 +148,7 @@ Partial Public Class RFISearch
                 Else
                     dtSearchedRecordsTobeReduced = DirectCast(Session("dtPreviousSearchTableRFI"), DataTable)
                 End If
-                dtSearchedRecords = searchDO.SearchResultSet(Me, RFIList.gs_SQL, "rfi", RFIList.gs_JoinClaus, sProjectSecurityPrefix, sSQLQuery, "", "")
+                dtSearchedRecords = searchDO.SearchResultSet(Me, ElriTec.RFIList.gs_SQL, "rfi", ElriTec.RFIList.gs_JoinClaus, sProjectSecurityPrefix, sSQLQuery, "", "")
 
                 If Not dtSearchedRecords Is Nothing Then
                     Session("PreviousSearchQueryRFI") = sSQLQuery
@@ -176,7 +176,7 @@ Partial Public Class RFISearch
             ElseIf pSearchType = "NEW" Then
 
                 Session("PreviousSearchQueryRFI") = Nothing
-                dtSearchedRecords = searchDO.SearchResultSet(Me, RFIList.gs_SQL, "rfi", RFIList.gs_JoinClaus, sProjectSecurityPrefix, sSQLQuery, "", "")
+                dtSearchedRecords = searchDO.SearchResultSet(Me, ElriTec.RFIList.gs_SQL, "rfi", ElriTec.RFIList.gs_JoinClaus, sProjectSecurityPrefix, sSQLQuery, "", "")
                 Session("PreviousSearchQueryRFI") = sSQLQuery
                 ' The cached table is cleared so a later widen or narrow rebuilds it from the
                 ' query just stored.

@@ -15,7 +15,7 @@ Public Class RFPDefaults
         JS.RegisterHiddenField("hdnMode", gs_ProductMode)
         If Not IsPostBack Then fp_fillControls()
         If Not IsPostBack Then
-            AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Preferances, "Defaults:RFPDefaults", "")
+            AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Preferances, "Defaults:RFPDefaults", "")
         End If
     End Sub
     Private Sub fp_fillControls()
@@ -35,7 +35,7 @@ Public Class RFPDefaults
         lrcUser.rfp_number = txtRFPNumber.Text
         lrcUser.use_contact_address_rfp = Math.Abs(CInt(chkUseContactsAddress.Checked))
         Dim lsPrefID As String = "SELECT pref_id FROM preferences WHERE ol_client_id = '" & Session("gs_ol_client") & "';"
-        lsPrefID = gf_ExecuteQueryScalar(lsPrefID, HttpContext.Current.Session("cnGlobal"))
+        lsPrefID = mdlData.gf_ExecuteQueryScalar(lsPrefID, HttpContext.Current.Session("cnGlobal"))
         If lsPrefID = "" Then
             lrcUser.ol_client_id = Session("gs_ol_client")
             lrcUser.pref_id = Guid.NewGuid

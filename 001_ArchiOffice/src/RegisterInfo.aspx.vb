@@ -42,7 +42,7 @@ Partial Public Class RegisterInfo
         lrcClient.license = txtClientLicenseCode.Text
         lrcClient.license_count = If(txtLicenseCount.Text.Trim = "", 0, txtLicenseCount.Text)
         Dim lsPrefID As String = "SELECT id FROM ol_client WHERE ol_client_id = '" & Session("gs_ol_client") & "';"
-        lsPrefID = gf_ExecuteQueryScalar(lsPrefID, HttpContext.Current.Session("cnGlobal"))
+        lsPrefID = mdlData.gf_ExecuteQueryScalar(lsPrefID, HttpContext.Current.Session("cnGlobal"))
 
         If lsPrefID = "" Then
             lrcClient.ol_client_id = Session("gs_ol_client")
@@ -83,7 +83,7 @@ Partial Public Class RegisterInfo
         If pCompanyName.Trim = "" Or pLicKey.Trim = "" Then
             Return "Company Name and License Key cannot be blank"
         End If
-        liLicenseOK = gf_CheckLicensing(Session("CnGlobal"), pCompanyName, "AO2015", "ArchiOffice2015", "2015V160", pLicKey)
+        liLicenseOK = LorleNia.TimeLockRegLic.gf_CheckLicensing(Session("CnGlobal"), pCompanyName, "AO2015", "ArchiOffice2015", "2015V160", pLicKey)
 
         If liLicenseOK <> 0 Then
             Return "Invalid License Key"

@@ -49,7 +49,7 @@ Partial Class SubmittalsList
 
         If Not Page.IsPostBack Then
             ' security for the submittals
-            Session("Submittal") = Security.gf_getSecurity(Security.SecModules.Submittals)
+            Session("Submittal") = LorleNia.Security.gf_getSecurity(LorleNia.Security.SecModules.Submittals)
             lf_BindGrid()
         End If
     End Sub

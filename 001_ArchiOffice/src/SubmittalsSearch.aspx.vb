@@ -43,7 +43,7 @@ Public Class SubmittalsSearch
                 ' FZ00717: the security level should NOT be read again if it is already in the session variable.
                 If Session("ProjectSec") Is Nothing Then
                     ' Security is read once per session and then reused.
-                    Session("ProjectSec") = Security.gf_getSecurity(Security.SecModules.Projects)
+                    Session("ProjectSec") = LorleNia.Security.gf_getSecurity(LorleNia.Security.SecModules.Projects)
                 End If
 
                 Search.gf_InitilizeControlsValues(Me, "SubmittalsSearchFindControl")

@@ -193,7 +193,7 @@ Public Class SystemBackup
             ol_client.backup_hourly_weekdays = strWeekDays
         End If
         strResult = "SELECT id FROM ol_client WHERE ol_client_id = '" & Replace(CStr(Session("gs_ol_client")), "'", "''") & "';"
-        strResult = gf_ExecuteQueryScalar(strResult, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+        strResult = mdlData.gf_ExecuteQueryScalar(strResult, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
         ' An empty result means this account has no row yet, so one is inserted with a new Guid.
         ' Otherwise the existing id is parsed and that row is updated.
         If strResult = "" Then

@@ -27,7 +27,7 @@ Public Class SystemDefaults
             Dim gSQLString As String = "SELECT start_of_week_day_number FROM invoice_defaults WHERE ol_client_id = '" & Session("gs_ol_client") & "';"
             Dim lsValue As Object
 
-            lsValue = gf_ExecuteQueryScalar(gSQLString, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+            lsValue = mdlData.gf_ExecuteQueryScalar(gSQLString, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
 
             ' With no stored value, day 1 is selected.
             If lsValue <> "" Then
@@ -45,7 +45,7 @@ Public Class SystemDefaults
         'SET THE LAST PAGE VIEW
         If Not IsPostBack Then
             'Save each user's page access.
-            gf_SaveUserPageView(Me, Security.SecModules.Preferances, "Defaults:SystemDefaults", "")
+            AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Preferances, "Defaults:SystemDefaults", "")
         End If
 
     End Sub
@@ -167,7 +167,7 @@ Public Class SystemDefaults
             lldefaults.start_of_week_day_number = CInt(ddStartOfWeek.SelectedValue)
 
             gSQLString = "SELECT invoice_defaults_id FROM invoice_defaults WHERE ol_client_id = '" & Session("gs_ol_client") & "';"
-            returnValue = gf_ExecuteQueryScalar(gSQLString, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+            returnValue = mdlData.gf_ExecuteQueryScalar(gSQLString, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
 
             ' Only an existing invoice_defaults row is updated. With no row for this client, the
             ' choice is not stored.

@@ -27,7 +27,7 @@ Public Class SystemFormats
         End If
 
         ' The page view is logged only on the first request, not on postbacks.
-        If Not IsPostBack Then AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Preferances, "Formats:SystemFormats", "")
+        If Not IsPostBack Then AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Preferances, "Formats:SystemFormats", "")
     End Sub
 #End Region
 #Region "FillDropdown"

@@ -26,7 +26,7 @@ Public Class SystemInvoiceLogos
         End If
         ' Logged only on the first load, so postbacks from the buttons add no further page views.
         If Not Page.IsPostBack Then
-            AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Preferances, "Invoice:SystemInvoiceLogos", "")
+            AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Preferances, "Invoice:SystemInvoiceLogos", "")
         End If
     End Sub
 

@@ -42,7 +42,7 @@ Public Class SystemPrintSetUp
             chkReportPrint.Checked = CBool(gf_GetSettings(lsSection, lsSetting, 0, "String"))
         End If
         If Not (IsPostBack) Then
-            AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Preferances, "Print:SystemPrintSetUp", "")
+            AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Preferances, "Print:SystemPrintSetUp", "")
         End If
     End Sub
     Private Sub fp_SelectInDropdowns()
@@ -101,7 +101,7 @@ Public Class SystemPrintSetUp
         myPrinterPreference.standard_envelope = ddStandardEnvelope.SelectedItem.Text
 
         lsSQL = "SELECT preferences_printer_id FROM preferences_printer WHERE ol_client_id = '" & Replace(CStr(Session.Item("gs_ol_client")), "'", "''") & "';"
-        lsID = gf_ExecuteQueryScalar(lsSQL, HttpContext.Current.Session.Item("cnGlobal"))
+        lsID = mdlData.gf_ExecuteQueryScalar(lsSQL, HttpContext.Current.Session.Item("cnGlobal"))
         ' An empty result means the account has no row yet, so a new one is inserted with a fresh
         ' id.
         If (lsID = "") Then

@@ -36,7 +36,7 @@ Public Class SystemSMTPSetting
 
         End If
         If Not IsPostBack Then
-            gf_SaveUserPageView(Me, SecModules.Preferances, "Email Settings:SystemSMTPSetting", "")
+            AOCulture.gf_SaveUserPageView(Me, SecModules.Preferances, "Email Settings:SystemSMTPSetting", "")
         End If
 
 

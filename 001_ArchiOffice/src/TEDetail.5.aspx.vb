@@ -96,7 +96,7 @@ Partial Public Class TEDetail
     ''' fields added to ParamList there are written. All other slips go through the full create or
     ''' update.
     ''' </summary>
-    Protected Sub Save_Click(sender As Object, e As System.EventArgs, Optional ByVal isBtnSaveNewClicked As Boolean = False)
+    Protected Sub Save_Click(sender As Object, e As System.EventArgs, Optional ByVal isBtnSaveNewClicked As Boolean = False) Handles saveBtn.Click
         Try
             Dim obj2 As Time_Expense = CType(Session.Item("_timeExpObj"), Time_Expense)
             If (obj2 IsNot Nothing AndAlso obj2.completion_image IsNot Nothing AndAlso (obj2.completion_image.Contains("slip_draft") OrElse obj2.completion_image.Contains("slip_billed") OrElse obj2.completion_image.Contains("slip_approved"))) Then

@@ -50,11 +50,11 @@ Public Class TEFilter
                 Try
                     'Restore the filter values stored in the session
                     If Not Session("TEFilter_txtFromDate") Is Nothing Then
-                        CType(drSlipsDate.FindControl("txtfromdate"), TextBox).Text = gf_ApplyDateFormat(CStr(Session("TEFilter_txtFromDate")))
+                        CType(drSlipsDate.FindControl("txtfromdate"), TextBox).Text = AOCulture.gf_ApplyDateFormat(CStr(Session("TEFilter_txtFromDate")))
                     End If
 
                     If Not Session("TEFilter_txtdateto") Is Nothing Then
-                        CType(drSlipsDate.FindControl("txttodate"), TextBox).Text = gf_ApplyDateFormat(CStr(Session("TEFilter_txtdateto")))
+                        CType(drSlipsDate.FindControl("txttodate"), TextBox).Text = AOCulture.gf_ApplyDateFormat(CStr(Session("TEFilter_txtdateto")))
                     End If
 
                     If Session("TEFilter_ddlStatus") <> "" Then
@@ -97,10 +97,10 @@ Public Class TEFilter
             drSlipsDate.PostBackRequired = True
 
 
-            gf_AddDateFormatInfo(Me)
+            AOCulture.gf_AddDateFormatInfo(Me)
 
             If IsPostBack = False Then
-                gf_SaveUserPageView(Me, SecModules.TimeExpense, "TEFilter", "")
+                AOCulture.gf_SaveUserPageView(Me, SecModules.TimeExpense, "TEFilter", "")
             End If
         Catch ex As Exception
         Finally
@@ -153,7 +153,7 @@ Public Class TEFilter
                 txttime.Style.Add("display", "none")
                 txtexpense.Style.Add("display", "none")
             End If
-            gf_ApplyFormat(AOCulture.Format.Currency, txttime, txtexpense)
+            AOCulture.gf_ApplyFormat(AOCulture.Format.Currency, txttime, txtexpense)
 
         Catch ex As Exception
 
@@ -626,6 +626,68 @@ Public Class TEFilter
 
     End Sub
 
+    ''' <summary>
+    ''' Lists the slips that match the criteria (dates, project, phase, job code, status, type and
+    ''' employee) in ViewState("OrderBy") order, ddlrowsno rows a page (pageIndex: the pager's page
+    ''' number, 0 for the first), with the totals of all of them. The matching slips are the ones the
+    ''' list actions change (Session("SLISPIDLIST")), and the criteria stay in the session for the
+    ''' next visit.
+    ''' </summary>
+    Private Sub fp_FillGrid(ByVal pageIndex As Integer)
+        Try
+            Dim fromDate As String = CType(drSlipsDate.FindControl("txtfromdate"), TextBox).Text.Trim
+            Dim toDate As String = CType(drSlipsDate.FindControl("txttodate"), TextBox).Text.Trim
+            Dim cmd As SqlClient.SqlCommand = CType(Session("cnGlobal"), SqlClient.SqlConnection).CreateCommand()
+            Dim sSQL As String = "SELECT t.time_expense_id, t.clc_display_receipt_attached, t.slip_date, p.project_number, p.project_name, pp.phase_name, pjc.job_code_name, t.description, u.clc_user_name AS user_name, t.hours, t.bill_rate, t.total, t.completion_image, t.slip_type_id, t.project_id " &
+                "FROM time_expense t LEFT JOIN project p ON p.project_id = t.project_id LEFT JOIN project_phase pp ON pp.project_phase_id = t.phase_id " &
+                "LEFT JOIN project_job_code pjc ON pjc.project_job_code_id = t.job_code_id LEFT JOIN user_table u ON u.user_id = t.user_id WHERE 1 = 1"
+            Dim addCriterion = Sub(condition As String, name As String, value As Object)
+                                   sSQL &= " AND " & condition
+                                   cmd.Parameters.AddWithValue(name, value)
+                               End Sub
+            Session("TEFilter_txtFromDate") = Nothing
+            Session("TEFilter_txtdateto") = Nothing
+            If fromDate <> "" Then
+                Session("TEFilter_txtFromDate") = AOCulture.gf_ConvertToSystemDate(fromDate)
+                addCriterion("t.slip_date >= @from", "@from", CDate(Session("TEFilter_txtFromDate")).Date)
+            End If
+            If toDate <> "" Then
+                Session("TEFilter_txtdateto") = AOCulture.gf_ConvertToSystemDate(toDate)
+                addCriterion("t.slip_date < @to", "@to", CDate(Session("TEFilter_txtdateto")).Date.AddDays(1))
+            End If
+            If ddProject.SelectedValue <> "" Then addCriterion("t.project_id = @project", "@project", New Guid(ddProject.SelectedValue))
+            If ddProjectPhase.SelectedValue <> "" Then addCriterion("pp.phase_name = @phase", "@phase", ddProjectPhase.SelectedValue)
+            If ddProjectJobcode.SelectedValue <> "" Then addCriterion("pjc.job_code_name = @jobcode", "@jobcode", ddProjectJobcode.SelectedValue)
+            If ddStatus.SelectedValue <> "" Then addCriterion("t.completion_image LIKE @status", "@status", "%" & ddStatus.SelectedValue & ".png%")
+            If ddType.SelectedValue <> "" Then addCriterion("t.slip_type_id = @type", "@type", CInt(ddType.SelectedValue))
+            If ddEmployee.SelectedValue <> "" Then addCriterion("t.user_id = @user", "@user", New Guid(ddEmployee.SelectedValue))
+            Session("TEFilter_ddlProjectNo") = ddProject.SelectedValue
+            Session("TEFilter_ddlProjectPhase") = ddProjectPhase.SelectedValue
+            Session("TEFilter_ddlProjectJobcode") = ddProjectJobcode.SelectedValue
+            Session("TEFilter_ddlStatus") = ddStatus.SelectedValue
+            Session("TEFilter_ddlType") = ddType.SelectedValue
+            Session("TEFilter_ddEmployee") = ddEmployee.SelectedValue
+            cmd.CommandText = sSQL & " ORDER BY " & CStr(ViewState("OrderBy"))
+
+            Dim slips As New DataTable
+            Call New SqlClient.SqlDataAdapter(cmd).Fill(slips)
+            Dim amount = Function(r As DataRow, column As String) If(IsDBNull(r(column)), 0D, CDec(r(column)))
+            Dim times = slips.AsEnumerable().Where(Function(r) Not IsDBNull(r("slip_type_id")) AndAlso CInt(r("slip_type_id")) = 1)
+            time_agg_time_hours = times.Sum(Function(r) amount(r, "hours"))
+            time_agg_time_total = times.Sum(Function(r) amount(r, "total"))
+            time_agg_exp_total = slips.AsEnumerable().Where(Function(r) Not IsDBNull(r("slip_type_id")) AndAlso CInt(r("slip_type_id")) = 2).Sum(Function(r) amount(r, "total"))
+            totalSlips = slips.Rows.Count
+            hndslipCount.Value = totalSlips
+            Session("SLISPIDLIST") = If(totalSlips = 0, "'" & Guid.Empty.ToString & "'", String.Join(",", slips.AsEnumerable().Select(Function(r) "'" & r("time_expense_id").ToString & "'").ToArray()))
+            Time_Expense.gf_SetSessionSlipsID(Me, slips, "time_expense_id", False, Nothing, Nothing)
+
+            gridTimeExpense.PageSize = CInt(ddlrowsno.SelectedValue)
+            gridTimeExpense.PageIndex = Math.Max(pageIndex - 1, 0)
+            BindGrid(gridTimeExpense, slips)
+            PopulatePager(totalSlips, pageIndex)
+        Catch ex As Exception
+        End Try
+    End Sub
     Private Sub fp_FillProjectPhase()
         Try
             Dim sSQL As String

@@ -613,6 +613,27 @@ Partial Public Class TEList
         Next
         Return lf_IsGridSortExpression(tOrder)
     End Function
+    ''' <summary>Where PrintReport shows the report (its formula-count argument).</summary>
+    Private Enum ReportOutput As Short
+        Screen = 0
+    End Enum
+    ''' <summary>
+    ''' Keeps the listed slips for the list actions (Session("SLISPIDLIST"): quoted ids, as
+    ''' Time_Expense.gf_Update reads them) and their totals for the boxes below the list: time hours,
+    ''' time amount and expense amount.
+    ''' </summary>
+    Private Sub lf_SetGlobalTEInfo(ByVal slips As DataTable)
+        If slips Is Nothing OrElse slips.Rows.Count = 0 Then
+            Session("SLISPIDLIST") = "'" & Guid.Empty.ToString & "'"
+            Exit Sub
+        End If
+        Session("SLISPIDLIST") = String.Join(",", slips.AsEnumerable().Select(Function(r) "'" & r("time_expense_id").ToString & "'").ToArray())
+        Dim amount = Function(r As DataRow, column As String) If(IsDBNull(r(column)), 0D, CDec(r(column)))
+        Dim times = slips.AsEnumerable().Where(Function(r) r("slip_type_id").ToString = "Time")
+        time_agg_time_hours = times.Sum(Function(r) amount(r, "hours"))
+        time_agg_time_total = times.Sum(Function(r) amount(r, "total"))
+        time_agg_exp_total = slips.AsEnumerable().Where(Function(r) r("slip_type_id").ToString = "Expense").Sum(Function(r) amount(r, "total"))
+    End Sub
     Private Sub lnkPrintTElist_Click(sender As Object, e As EventArgs) Handles lnkPrintTElist.Click
         Try
             Dim reportName As String

@@ -280,7 +280,7 @@ End Sub
     ''' ViewState as a side effect.
     ''' </summary>
     Private Function fp_GetWeekStartDate(ByVal pDate As Date, _
-                                         Optional pStartOfWeek As FirstDayOfWeek = FirstDayOfWeek.Sunday) As Date
+                                         Optional pStartOfWeek As Microsoft.VisualBasic.FirstDayOfWeek = Microsoft.VisualBasic.FirstDayOfWeek.Sunday) As Date
         Dim ld_Start As Date
 
 

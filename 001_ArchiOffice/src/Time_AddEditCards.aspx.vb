@@ -81,9 +81,9 @@ Partial Public Class Time1
             If Not (String.IsNullOrEmpty(HiddenContextDayDate.Value)) AndAlso (HiddenContextDayDate.Value.Contains("Div")) AndAlso (IsPostBack) Then
 
             Else
-                HiddenContextDayDate.Value = gf_ApplyDateFormat(dt.ToShortDateString) & "*" & sunDayDivId
+                HiddenContextDayDate.Value = AOCulture.gf_ApplyDateFormat(dt.ToShortDateString) & "*" & sunDayDivId
             End If
-            gf_ApplyFormat(AOCulture.Format.Date, Sun_Date, Mon_Date, Tue_Date, Wed_Date, Thu_Date, Fri_Date, Sat_Date)
+            AOCulture.gf_ApplyFormat(AOCulture.Format.Date, Sun_Date, Mon_Date, Tue_Date, Wed_Date, Thu_Date, Fri_Date, Sat_Date)
         Catch ex As Exception
         End Try
     End Sub

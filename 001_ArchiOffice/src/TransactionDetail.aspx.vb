@@ -64,7 +64,7 @@ Public Class TransactionDetail
                     _contactid = Me.Page.Request.QueryString("ContactID")
                 Else
                     ' other wise get client_id from project table
-                    _contactid = gf_ExecuteQueryScalar("SELECT contact_id FROM project WHERE project_id = '" & _projectId.ToString() & "'", System.Web.HttpContext.Current.Session("cnGlobal"))
+                    _contactid = mdlData.gf_ExecuteQueryScalar("SELECT contact_id FROM project WHERE project_id = '" & _projectId.ToString() & "'", System.Web.HttpContext.Current.Session("cnGlobal"))
                 End If
                 ' A missing or empty contact leaves _clientid unset and stores Guid.Empty as a
                 ' string in Session("clientid").
@@ -79,7 +79,7 @@ Public Class TransactionDetail
 
             If Me.Page.IsPostBack = False Then
                 If Session("ProjectSec") Is Nothing Then
-                    Session("ProjectSec") = Security.gf_getSecurity(Security.SecModules.Projects)
+                    Session("ProjectSec") = LorleNia.Security.gf_getSecurity(LorleNia.Security.SecModules.Projects)
                 End If
                 ' Only a "0" at index 74 of the project security value changes hdnDelTran; any
                 ' other value keeps whatever the markup sets.
@@ -172,15 +172,15 @@ Public Class TransactionDetail
             ' Formatting is stripped from posted dates and amounts so the server reads raw values.
             ' Page_PreRender applies the format again before output.
             If Me.Page.IsPostBack Then
-                gf_RemoveFormat(Format.Date_sh, transDate)
-                gf_RemoveFormat(Format.Money, amountTxt)
+                AOCulture.gf_RemoveFormat(AOCulture.Format.Date_sh, transDate)
+                AOCulture.gf_RemoveFormat(AOCulture.Format.Money, amountTxt)
             End If
 
         Catch ex As Exception
         Finally
             ' This sits in Finally so the date and currency hidden fields are written even when
             ' the load above fails.
-            gf_AddDateFormatAndCurrencyInfo(Me)
+            AOCulture.gf_AddDateFormatAndCurrencyInfo(Me)
 
 
         End Try
@@ -545,7 +545,7 @@ Public Class TransactionDetail
         _obj = panelcontrol.FindControl("_transDate")
 
         If Not String.IsNullOrEmpty(_obj.Value) Then
-            _obj.Value = gf_ConvertToSystemDate(_obj.Value)
+            _obj.Value = AOCulture.gf_ConvertToSystemDate(_obj.Value)
             Dim tempstring As String = _obj.Value
             ' The date is converted to system format before parsing. A value that still fails to
             ' parse writes Date.MinValue, and failed decimals write 0.
@@ -655,7 +655,8 @@ Public Class TransactionDetail
     ''' matching row, leaves the hidden field unchanged.
     ''' </summary>
     Public Shared Sub gf_setProjectAmount(ByVal project_id As Guid, ByVal _tbl As DataTable, ByRef _projbalancefld As HiddenField, ByRef _projectretainerfld As HiddenField)
-        On Error Resume Next
+        ' A failure leaves the fields as they are (VB allows no On Error with a query here).
+        Try
         Dim _obj As Object
         Dim qr = From pr As DataRow In _tbl.AsEnumerable
                  Where pr.Field(Of Guid)("project_id") = project_id
@@ -673,12 +674,14 @@ Public Class TransactionDetail
                 _projectretainerfld.Value = CDec(_obj).ToString("c")
             End If
         End If
+        Catch
+        End Try
     End Sub
 
 
     Private Sub Page_PreRender(sender As Object, e As System.EventArgs) Handles Me.PreRender
-        gf_ApplyFormat(Format.Money, amountbalanceTxt, retainerbalanceTxt)
-        gf_ApplyFormat(Format.Date_sh, transDate)
+        AOCulture.gf_ApplyFormat(AOCulture.Format.Money, amountbalanceTxt, retainerbalanceTxt)
+        AOCulture.gf_ApplyFormat(AOCulture.Format.Date_sh, transDate)
     End Sub
 
     Private Sub lf_SetTransactionBalance()
@@ -694,7 +697,7 @@ Public Class TransactionDetail
 
                 ' A NULL sum, when there are no finalized invoices, becomes "" and Val turns it
                 ' into 0. Example: 1500 invoiced and 600 paid gives an account balance of 900.
-                _invoiceAmount = Val(gf_ExecuteQueryScalar(_select1, Session("cnGlobal")) & "")
+                _invoiceAmount = Val(mdlData.gf_ExecuteQueryScalar(_select1, Session("cnGlobal")) & "")
 
                 _transaction.clc_account_balance = _invoiceAmount - _paid
             End If
@@ -738,5 +741,127 @@ Public Class TransactionDetail
         Catch ex As Exception
 
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Takes an item off the transaction (a new one is dropped, a saved one marked Deleted), and
+    ''' its invoice and the project balance get its amount back.
+    ''' </summary>
+    Public Shared Sub deleteTransactionItem(ByRef _transaction As Transaction, ByVal _itemID As Guid, ByRef _items As List(Of TransactionItem),
+                                            ByRef _invoices As List(Of Invoice), ByRef _table As DataTable)
+        Dim item As TransactionItem = _items.FirstOrDefault(Function(t) t IsNot Nothing AndAlso t.transaction_item_id = _itemID)
+        If item Is Nothing Then Return
+        Dim amt As Decimal = If(item.amount, 0)
+        If item.State = BoState.New Then
+            _items.Remove(item)
+        Else
+            item.State = BoState.Deleted
+        End If
+        If item.invoice_id.HasValue AndAlso _invoices IsNot Nothing Then
+            Dim inv As Invoice = _invoices.FirstOrDefault(Function(i) i.invoice_id = item.invoice_id.Value)
+            If inv IsNot Nothing Then
+                inv.invoice_paid = If(inv.invoice_paid, 0) - amt
+                inv.invoice_remaining = If(inv.invoice_remaining, 0) + amt
+                inv.flag_fully_paid = 0
+                inv.State = BoState.Dirty
+                If _transaction.AfecttedInvoices Is Nothing Then _transaction.AfecttedInvoices = New List(Of Invoice)
+                If Not _transaction.AfecttedInvoices.Contains(inv) Then _transaction.AfecttedInvoices.Add(inv)
+            End If
+        End If
+        If item.project_id.HasValue AndAlso _table IsNot Nothing Then
+            updateTransactionProjectTbl(_transaction, _table, "project_id", item.project_id.Value, amt, Transaction.gf_GetTransactionType(_transaction.clc_transaction_type))
+        End If
+        _transaction.clc_amount_remaining = If(_transaction.clc_amount_remaining, 0) + amt
+    End Sub
+
+    ''' <summary>
+    ''' Done: the form's fields go into the transaction held in the session (its items were applied
+    ''' in the invoice list), it is saved, and the window closes.
+    ''' </summary>
+    Protected Sub donBtn_Click(sender As Object, e As EventArgs) Handles donBtn.Click
+        ' No transaction in the session: the session expired (transactionDetailExists says so).
+        If _transaction Is Nothing Then
+            transactionDetailExists()
+            Return
+        End If
+        Dim amount As Decimal
+        Decimal.TryParse(amountTxt.Text, amount)
+        _transaction.amount = amount
+        Dim tDate As Date
+        If Date.TryParse(transDate.Text, tDate) Then _transaction.transaction_date = tDate
+        _transaction.notes = notesTxt.Text
+        _transaction.reference_no = refernceTxt.Text
+        _transaction.flag_exported_to_accounting = If(chkexported.Checked, 1, 0)
+        lf_SetTransactionType()
+        _transaction.modified_by_id = New Guid(Session("gs_user_id").ToString())
+        _transaction.Modify_date = Date.Now
+        Dim applied As Decimal = 0
+        For Each item As TransactionItem In _transaction.TransactionItems
+            If item.State <> BoState.Deleted Then applied += If(item.amount, 0)
+        Next
+        _transaction.clc_amount_remaining = amount - applied
+        _transaction.gf_save()
+        Session("transObj") = Nothing
+        ClientScript.RegisterStartupScript(Me.Page.GetType(), "close", "<script>closeMe();</script>")
+    End Sub
+
+    ''' <summary>A new transaction takes the type picked on the form (and a credit its account).</summary>
+    Private Sub lf_SetTransactionType()
+        If _transaction.State <> BoState.New Then Return
+        _transaction.flag_payment = 0 : _transaction.flag_credit = 0 : _transaction.flag_retainer = 0 : _transaction.flag_refund = 0
+        Select Case selectedtranstype.Value
+            Case "paymentRdo"
+                _transaction.clc_transaction_type = "Payment" : _transaction.flag_payment = 1
+            Case "retainerRdo"
+                _transaction.clc_transaction_type = "Retainer" : _transaction.flag_retainer = 1
+                _transaction.flag_payment_to_retainer = If(_paymentToRetainer.Value = "0", 0, 1)
+            Case "creditRdo"
+                _transaction.clc_transaction_type = "Credit" : _transaction.flag_credit = 1
+                _transaction.account_code = creditaccountlst.SelectedValue
+                If creditaccountlst.SelectedItem IsNot Nothing Then _transaction.account_name = creditaccountlst.SelectedItem.Text
+            Case "refundRdo"
+                _transaction.clc_transaction_type = "Refund" : _transaction.flag_refund = 1
+        End Select
+        _transaction.cl_client_id = 1
+        _transaction.created_by_id = New Guid(Session("gs_user_id").ToString())
+    End Sub
+
+    ''' <summary>
+    ''' Allocates what is left of the amount to the project picked in the project lists, as an item
+    ''' with no invoice (an overpayment or retainer amount kept on the project).
+    ''' </summary>
+    Protected Sub btnallocatfund_Click(sender As Object, e As EventArgs) Handles btnallocatfund.Click
+        ' No transaction in the session: the session expired (transactionDetailExists says so).
+        If _transaction Is Nothing Then
+            transactionDetailExists()
+            Return
+        End If
+        Dim amount As Decimal
+        Decimal.TryParse(amounttoapplyTxt.Text, amount)
+        If amount = 0 OrElse String.IsNullOrEmpty(ddlproject.SelectedValue) Then Return
+        lf_SetTransactionType()
+        Dim projectID As New Guid(ddlproject.SelectedValue)
+        Dim item As New TransactionItem
+        item.trans_id = _transaction.trans_id
+        item.project_id = projectID
+        item._tProjectnumber = ddlproject.SelectedItem.Text
+        If ddlprojectname.SelectedItem IsNot Nothing Then item._tProjectName = ddlprojectname.SelectedItem.Text
+        item.contact_id = _transaction.contact_id
+        item.ol_client_id = 1
+        item.amount = amount
+        item.flag_payment = _transaction.flag_payment
+        item.flag_credit = _transaction.flag_credit
+        item.flag_retainer = _transaction.flag_retainer
+        item.trans_type = If(_transaction.flag_payment = 1, "Overpayment", _transaction.clc_transaction_type)
+        item.tran_item_date = _transaction.transaction_date
+        item.created_by_id = New Guid(Session("gs_user_id").ToString())
+        item.State = BoState.New
+        _transaction.TransactionItems.Add(item)
+        updateTransactionProjectTbl(_transaction, _transaction.HelperTable, "project_id", projectID, -amount, Transaction.gf_GetTransactionType(If(_transaction.clc_transaction_type, "Payment")))
+        Dim total As Decimal
+        Decimal.TryParse(amountTxt.Text, total)
+        _transaction.clc_amount_remaining = total - _transaction.TransactionItems.Where(Function(t) t.State <> BoState.Deleted).Sum(Function(t) If(t.amount, 0))
+        amounttoapplyTxt.Text = _transaction.clc_amount_remaining.ToString()
+        Session("transObj") = _transaction
     End Sub
 End Class

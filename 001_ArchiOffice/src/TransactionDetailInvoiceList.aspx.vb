@@ -284,6 +284,121 @@ Public Class TransactionDetailInvoiceList
         ff_FillInvoiceGrd()
     End Sub
 
+    ''' <summary>Footer totals of the invoice grid: amount, paid and due of the project's invoices.</summary>
+    Private Sub setinvoiceFooter()
+        _invtotal = 0 : _paidtotal = 0 : _duetotal = 0
+        If _transaction Is Nothing OrElse _transaction.InvoiceCollection Is Nothing Then Return
+        For Each inv As Invoice In _transaction.InvoiceCollection
+            _invtotal += If(inv.invoice_amount, 0)
+            _paidtotal += If(inv.invoice_paid, 0)
+            _duetotal += If(inv.invoice_remaining, 0)
+        Next
+    End Sub
 
+    ''' <summary>Footer totals of the project grid: the client's project and retainer balances.</summary>
+    Private Sub seProjectFooter()
+        _projectbalance = 0 : _retainderbalance = 0
+        If _transaction Is Nothing OrElse _transaction.HelperTable Is Nothing Then Return
+        For Each row As DataRow In _transaction.HelperTable.Rows
+            If Not IsDBNull(row("clc_t_project_balance")) Then _projectbalance += CDec(row("clc_t_project_balance"))
+            If Not IsDBNull(row("clc_project_retainer_balance")) Then _retainderbalance += CDec(row("clc_project_retainer_balance"))
+        Next
+    End Sub
 
+    ''' <summary>
+    ''' Applies the transaction's amount to apply (the posted transaction fields) to an invoice, at
+    ''' most pRemaining: a new transaction item on the invoice, and the invoice's paid and remaining
+    ''' amounts and the project balance follow. pTransaction Nothing means the session's transaction.
+    ''' </summary>
+    Public Sub applyToInvoice(ByVal pInvoiceID As Guid, ByVal pRemaining As Decimal, ByVal pTransaction As Transaction)
+        Dim tran As Transaction = pTransaction
+        If tran Is Nothing Then
+            tran = _transaction
+            TransactionDetail.setMainTransactionData(tran, transFieldspnl)
+        End If
+        If tran.TransactionItems Is Nothing Then tran.TransactionItems = New List(Of TransactionItem)
+        If tran.AfecttedInvoices Is Nothing Then tran.AfecttedInvoices = New List(Of Invoice)
+
+        Dim inv As Invoice = tran.InvoiceCollection.FirstOrDefault(Function(i) i.invoice_id = pInvoiceID)
+        If inv Is Nothing Then Return
+        Dim amt As Decimal = Math.Abs(tran.amounttoapply)
+        If amt = 0 OrElse amt > pRemaining Then amt = pRemaining
+        If amt <= 0 Then Return
+
+        Dim item As New TransactionItem
+        item.trans_id = tran.trans_id
+        item.invoice_id = inv.invoice_id
+        item.TInvoice_Number = inv.invoice_number
+        item.project_id = inv.project_id
+        item.contact_id = tran.contact_id
+        item.ol_client_id = 1
+        item.amount = amt
+        item.flag_payment = tran.flag_payment
+        item.flag_credit = tran.flag_credit
+        item.flag_retainer = tran.flag_retainer
+        item.flag_refund = tran.flag_refund
+        item.account_code = tran.account_code
+        item.account_text = tran.account_name
+        item.trans_type = tran.clc_transaction_type
+        item.tran_item_date = tran.transaction_date
+        item.created_by_id = New Guid(HttpContext.Current.Session("gs_user_id").ToString())
+        item.State = BoState.New
+        tran.TransactionItems.Add(item)
+
+        inv.invoice_paid = If(inv.invoice_paid, 0) + amt
+        inv.invoice_remaining = If(inv.invoice_remaining, inv.invoice_amount) - amt
+        inv.flag_fully_paid = If(inv.invoice_remaining <= 0, 1, 0)
+        inv.State = BoState.Dirty
+        If Not tran.AfecttedInvoices.Contains(inv) Then tran.AfecttedInvoices.Add(inv)
+
+        If tran.HelperTable IsNot Nothing AndAlso inv.project_id.HasValue Then
+            TransactionDetail.updateTransactionProjectTbl(tran, tran.HelperTable, "project_id", inv.project_id.Value, -amt, Transaction.gf_GetTransactionType(tran.clc_transaction_type))
+        End If
+        tran.amounttoapply = amt
+        If pTransaction Is Nothing Then
+            setTransactionControlData(tran, transFieldspnl)
+            Session("transObj") = tran
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Allocates the amount to apply to the project picked in the project grid (an item with no
+    ''' invoice: an overpayment or a retainer amount), and the project balance follows.
+    ''' </summary>
+    Private Sub applyToProject(ByVal pProjectName As String, ByVal pProjectNumber As String)
+        TransactionDetail.setMainTransactionData(_transaction, transFieldspnl)
+        Dim amt As Decimal = Math.Abs(_transaction.amounttoapply)
+        If amt = 0 OrElse Not _projectId.HasValue Then Return
+        If _transaction.TransactionItems Is Nothing Then _transaction.TransactionItems = New List(Of TransactionItem)
+
+        Dim item As New TransactionItem
+        item.trans_id = _transaction.trans_id
+        item.project_id = _projectId
+        item._tProjectName = pProjectName
+        item._tProjectnumber = pProjectNumber
+        item.contact_id = _transaction.contact_id
+        item.ol_client_id = 1
+        item.amount = amt
+        item.flag_payment = _transaction.flag_payment
+        item.flag_credit = _transaction.flag_credit
+        item.flag_retainer = _transaction.flag_retainer
+        item.flag_refund = _transaction.flag_refund
+        item.account_code = _transaction.account_code
+        item.account_text = _transaction.account_name
+        item.trans_type = If(_transaction.flag_payment = 1, "Overpayment", _transaction.clc_transaction_type)
+        item.tran_item_date = _transaction.transaction_date
+        item.created_by_id = New Guid(Session("gs_user_id").ToString())
+        item.State = BoState.New
+        _transaction.TransactionItems.Add(item)
+
+        TransactionDetail.updateTransactionProjectTbl(_transaction, _transaction.HelperTable, "project_id", _projectId.Value, -amt, Transaction.gf_GetTransactionType(_transaction.clc_transaction_type))
+        setTransactionControlData(_transaction, transFieldspnl)
+        Session("transObj") = _transaction
+    End Sub
+
+    ''' <summary>Keeps the transaction, after an item was taken off, with its remaining amount posted back.</summary>
+    Private Sub lf_SetPbalance()
+        setTransactionControlData(_transaction, transFieldspnl)
+        Session("transObj") = _transaction
+    End Sub
 End Class

@@ -40,7 +40,7 @@ Partial Public Class TransactionDetailPojectList
         If Not Page.IsPostBack Then
             ff_FillGrd()
         End If
-        Call gf_AddDateFormatAndCurrencyInfo(Me)
+        Call AOCulture.gf_AddDateFormatAndCurrencyInfo(Me)
     End Sub
     Public Sub ff_FillGrd()
         Try
@@ -168,5 +168,53 @@ Partial Public Class TransactionDetailPojectList
         lblretainerbalance.Text = _retainderbalance.ToString("c")
         lbltransactiontotal.Text = _transaitemtotla.ToString("c")
         lblprojectbalance.Text = _projectbalance.ToString("c")
+    End Sub
+
+    ''' <summary>Footer totals: the client's project and retainer balances and the items' total.</summary>
+    Private Sub setinvoiceFooter()
+        _projectbalance = 0 : _retainderbalance = 0 : _transaitemtotla = 0
+        For Each row As DataRow In _transaction.HelperTable.Rows
+            If Not IsDBNull(row("clc_t_project_balance")) Then _projectbalance += CDec(row("clc_t_project_balance"))
+            If Not IsDBNull(row("clc_project_retainer_balance")) Then _retainderbalance += CDec(row("clc_project_retainer_balance"))
+        Next
+        For Each item As TransactionItem In _transaction.TransactionItems
+            If item IsNot Nothing AndAlso item.State <> BoState.Deleted Then _transaitemtotla += If(item.amount, 0)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Allocates the amount to apply (the posted transaction fields) to the project picked in the
+    ''' grid, as an item with no invoice, and the project balance follows.
+    ''' </summary>
+    Private Sub applyToProject(ByVal pProjectName As String, ByVal pProjectNumber As String)
+        TransactionDetail.setMainTransactionData(_transaction, transFieldspnl)
+        Dim amt As Decimal = Math.Abs(_transaction.amounttoapply)
+        If amt = 0 Then Return
+        If _transaction.TransactionItems Is Nothing Then _transaction.TransactionItems = New List(Of TransactionItem)
+
+        Dim item As New TransactionItem
+        item.trans_id = _transaction.trans_id
+        item.project_id = _projectId
+        item._tProjectName = pProjectName
+        item._tProjectnumber = pProjectNumber
+        item.contact_id = _transaction.contact_id
+        item.ol_client_id = 1
+        item.amount = amt
+        item.flag_payment = _transaction.flag_payment
+        item.flag_credit = _transaction.flag_credit
+        item.flag_retainer = _transaction.flag_retainer
+        item.flag_refund = _transaction.flag_refund
+        item.account_code = _transaction.account_code
+        item.account_text = _transaction.account_name
+        item.trans_type = _transaction.clc_transaction_type
+        item.tran_item_date = _transaction.transaction_date
+        item.created_by_id = New Guid(Session("gs_user_id").ToString())
+        item.State = BoState.New
+        _transaction.TransactionItems.Add(item)
+
+        updateProjectTable(amt)
+        TransactionDetailInvoiceList.setTransactionControlData(_transaction, transFieldspnl)
+        Session("transObj") = _transaction
+        ff_FillGrd()
     End Sub
 End Class

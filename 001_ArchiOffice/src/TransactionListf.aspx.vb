@@ -149,7 +149,7 @@ Public Class TransactionListf
             ' Every bind replaces Session("TransactionIDs") with the trans_id values now bound.
             ' The print link builds its report filter from this list, so it prints whatever was
             ' bound last.
-            gf_SetSessionListID(.DataSource, "trans_id", "TransactionIDs", ",")
+            TypeHelper.gf_SetSessionListID(.DataSource, "trans_id", "TransactionIDs", ",")
         End With
     End Sub
 
@@ -352,7 +352,7 @@ Public Class TransactionListf
             strSessionName = "ReportDocument_" & strReportName
             ' An empty return is treated as success. The window opens only if a report document
             ' was stored in the session under "ReportDocument_Transaction List".
-            If report.PrintReport(strReportName, 0, strReportPath, , , , , strSelectionFormula) = String.Empty Then
+            If report.PrintReport(strReportName, 0, strReportPath, Nothing, Nothing, Nothing, False, strSelectionFormula) = String.Empty Then
 
 
                 If Not Session(strSessionName) Is Nothing Then

@@ -90,7 +90,7 @@ Public Class TransactionSearch
                 If Session("dtPreviousSearchTableTransaction") Is Nothing Then
                     ' The cached table is missing after a new search, so the earlier results are
                     ' rebuilt from the saved query.
-                    dtPreviousTable = gf_GetDataTable(Session("PreviousSearchQueryTransaction").ToString())
+                    dtPreviousTable = TypeHelper.gf_GetDataTable(Session("PreviousSearchQueryTransaction").ToString())
                 Else
                     dtPreviousTable = CType(Session("dtPreviousSearchTableTransaction"), DataTable)
                 End If
@@ -109,7 +109,7 @@ Public Class TransactionSearch
             ElseIf pSearchType = "REDUCE" Then ' To reduce the searched data table
                 Dim dtPreviousTable As DataTable = Nothing
                 If Session("dtPreviousSearchTableTransaction") Is Nothing Then
-                    dtPreviousTable = gf_GetDataTable(Session("PreviousSearchQueryTransaction").ToString())
+                    dtPreviousTable = TypeHelper.gf_GetDataTable(Session("PreviousSearchQueryTransaction").ToString())
                 Else
                     dtPreviousTable = CType(Session("dtPreviousSearchTableTransaction"), DataTable)
                 End If

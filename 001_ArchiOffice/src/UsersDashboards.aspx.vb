@@ -130,7 +130,7 @@ Partial Public Class UsersDashboards
         Dim ls_CheckSql As String
 
         ls_CheckSql = "SELECT COUNT(*) FROM [security_group] WHERE [is_default] <> 0;"
-        ls_CheckSql = gf_ExecuteQueryScalar(ls_CheckSql, HttpContext.Current.Session("cnGlobal"))
+        ls_CheckSql = mdlData.gf_ExecuteQueryScalar(ls_CheckSql, HttpContext.Current.Session("cnGlobal"))
 
         ' hdnSecChk is True when no security group is marked default, or when the count comes back
         ' empty.
@@ -309,7 +309,7 @@ Partial Public Class UsersDashboards
             ' An empty result keeps the list's first item selected. The catch also covers a stored
             ' home_screen_id that is not among this user's homes, because SelectedValue throws for
             ' a value missing from the bound list.
-            ds = gf_ExecuteQueryScalar(ssql, HttpContext.Current.Session("cnGlobal"))
+            ds = mdlData.gf_ExecuteQueryScalar(ssql, HttpContext.Current.Session("cnGlobal"))
             If ds <> "" Then
                 ddHomeDefault.SelectedValue = ds
             End If

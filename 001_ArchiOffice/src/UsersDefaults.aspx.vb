@@ -33,7 +33,7 @@ Public Class UsersDefaults
         End If
 
         If Not IsPostBack Then 'Make a page view entry in user journal
-            AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Preferances, "Defaults:UsersDefaults", "")
+            AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Preferances, "Defaults:UsersDefaults", "")
         End If
         AOCulture.gf_AddDateFormatAndCurrencyInfo(Me)
     End Sub
@@ -119,7 +119,7 @@ Public Class UsersDefaults
 
         Dim sqlquery As String
         sqlquery = "SELECT preferences_user_default_id FROM preferences_user_defaults WHERE ol_client_id = '" & Replace(CStr(Session("gs_ol_client")), "'", "''") & "';"
-        sqlquery = gf_ExecuteQueryScalar(sqlquery, DirectCast(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+        sqlquery = mdlData.gf_ExecuteQueryScalar(sqlquery, DirectCast(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         ' An empty result means the client has no defaults row yet, so one is inserted with a new
         ' id. Otherwise the existing row is updated by its id.
         If sqlquery = "" Then

@@ -194,13 +194,13 @@ Partial Public Class UsersDetails
     Protected WithEvents lblPrivileges As Global.System.Web.UI.WebControls.Label
 
     '''<summary>
-    '''ScriptManager control.
+    '''ScriptManager1 control.
     '''</summary>
     '''<remarks>
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents ScriptManager As Global.System.Web.UI.ScriptManager
+    Protected WithEvents ScriptManager1 As Global.System.Web.UI.ScriptManager
 
     '''<summary>
     '''lblUserName control.

@@ -71,13 +71,13 @@ Partial Class UsersDetails
             JS.RegisterHiddenField("IsOwner", HttpContext.Current.Session("IsOwner"))
         End If
 
-        If ScriptManager.IsInAsyncPostBack = True Then
+        If ScriptManager1.IsInAsyncPostBack = True Then
             System.Web.UI.ScriptManager.RegisterStartupScript(Me.Page, Me.GetType(), "", "javascript: RebindOnHover();", True)
         End If
 
         bFirstLoad = False
 
-        If Not IsPostBack Then gf_SaveUserPageView(Me, SecModules.Preferances, "Details:UsersDetails", "")
+        If Not IsPostBack Then AOCulture.gf_SaveUserPageView(Me, SecModules.Preferances, "Details:UsersDetails", "")
     End Sub
     Private Sub fp_GetFormat()
         Try
@@ -343,7 +343,7 @@ Partial Class UsersDetails
         Dim gvr As GridViewRow = TryCast(ddl.Parent.Parent, GridViewRow)
         Dim lsImage As String
 
-        lsImage = gf_ExecuteQueryScalar("Select item_image FROM pref_communication_types where communication_type_id='" & Replace(ddl.SelectedItem.Value.ToString, "'", "''") & "'", Session.Item("cnGlobal"))
+        lsImage = mdlData.gf_ExecuteQueryScalar("Select item_image FROM pref_communication_types where communication_type_id='" & Replace(ddl.SelectedItem.Value.ToString, "'", "''") & "'", Session.Item("cnGlobal"))
 
 
         If gvr.RowType = DataControlRowType.DataRow Then
@@ -357,7 +357,7 @@ Partial Class UsersDetails
         Dim gvr As GridViewRow = TryCast(ddl.Parent.Parent, GridViewRow)
         Dim lsImage As String
 
-        lsImage = gf_ExecuteQueryScalar("Select item_image FROM pref_communication_types where communication_type_id='" & Replace(ddl.SelectedItem.Value.ToString, "'", "''") & "'", Session.Item("cnGlobal"))
+        lsImage = mdlData.gf_ExecuteQueryScalar("Select item_image FROM pref_communication_types where communication_type_id='" & Replace(ddl.SelectedItem.Value.ToString, "'", "''") & "'", Session.Item("cnGlobal"))
 
 
         If gvr.RowType = DataControlRowType.Footer Then
@@ -483,7 +483,7 @@ Partial Class UsersDetails
             fs_InnerSql += " WHERE UH.ol_client_id=" & Session("gs_ol_client")
             fs_InnerSql = fs_InnerSql & " AND U.user_id = '" & Replace(gridUser.SelectedItem.Cells(0).Text, "'", "''") & "';"
 
-            fs_InnerSql = gf_ExecuteQueryScalar(fs_InnerSql, System.Web.HttpContext.Current.Session("cnGlobal"))
+            fs_InnerSql = mdlData.gf_ExecuteQueryScalar(fs_InnerSql, System.Web.HttpContext.Current.Session("cnGlobal"))
             If Not IsNumeric(fs_InnerSql) Then fs_InnerSql = "0"
 
             If hdnType.Value = "Project" Then

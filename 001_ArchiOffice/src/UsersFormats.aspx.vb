@@ -24,7 +24,7 @@ Partial Class UsersFormats
         If Not IsPostBack Then
             fp_fillControls()
         End If
-        If Not IsPostBack Then gf_SaveUserPageView(Me, SecModules.Preferances, "Formats:UsersFormats", "")
+        If Not IsPostBack Then AOCulture.gf_SaveUserPageView(Me, SecModules.Preferances, "Formats:UsersFormats", "")
 
     End Sub
     Private Sub fp_fillControls()

@@ -138,7 +138,7 @@ Public Class UsersHR
 
         If Not IsPostBack Then
             'Code to save user view.
-            AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Preferances, "HR:UsersHR", "")
+            AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Preferances, "HR:UsersHR", "")
         End If
     End Sub 'End Page_Load.
 
@@ -193,7 +193,7 @@ Public Class UsersHR
         lc_Sql = "SELECT COUNT(*) FROM [security_group] WHERE [is_default] <> 0;"
 
         'Call the gf_ExecuteScalar function in the mdlData Module returns 0 if no Data exists or > 0 if Data exists.
-        lc_SqlResult = gf_ExecuteQueryScalar(lc_Sql, HttpContext.Current.Session("cnGlobal"))
+        lc_SqlResult = mdlData.gf_ExecuteQueryScalar(lc_Sql, HttpContext.Current.Session("cnGlobal"))
 
         If lc_SqlResult = "" Or lc_SqlResult = "0" Then
             hdnSecChk.Value = True
@@ -431,7 +431,7 @@ Public Class UsersHR
                     lc_StrSql = "SELECT security_group_id FROM security_group WHERE is_default<>0"
 
                     'Call the gf_GetDataTable2 function in the mdlData Module returns 0 if no Data exists or > 0 if Data exists (11-02-2008).
-                    lc_StrSql = gf_ExecuteQueryScalar(lc_StrSql, HttpContext.Current.Session("cnGlobal"))
+                    lc_StrSql = mdlData.gf_ExecuteQueryScalar(lc_StrSql, HttpContext.Current.Session("cnGlobal"))
 
 
                     If lc_StrSql <> "" Then
@@ -479,7 +479,7 @@ Public Class UsersHR
 
         If gridUser.SelectedIndex <> -1 AndAlso gridUser.Items.Count > 0 Then
             Dim lc_Sql = "SELECT COUNT(*) FROM Contact WHERE Contact_ID ='" & Replace(gridUser.SelectedItem.Cells(9).Text, "'", "''") & "';"
-            lc_Sql = gf_ExecuteQueryScalar(lc_Sql, HttpContext.Current.Session("cnGlobal"))
+            lc_Sql = mdlData.gf_ExecuteQueryScalar(lc_Sql, HttpContext.Current.Session("cnGlobal"))
             If lc_Sql = "" Or lc_Sql = "0" Then
                 btnGoToContact.Attributes.Add("onclick", "javascript: alert('Contact record does not exist for this user.'); return false;")
             Else
@@ -521,7 +521,7 @@ Public Class UsersHR
 
             ' See if we need to INSERT or UPDATE.
             lc_Sql = "SELECT user_hr_id FROM user_hr WHERE user_hr_id = '" & Replace(txtUserHRID.Value, "'", "''") & "';"
-            lc_Sql = gf_ExecuteQueryScalar(lc_Sql, HttpContext.Current.Session("cnGlobal"))
+            lc_Sql = mdlData.gf_ExecuteQueryScalar(lc_Sql, HttpContext.Current.Session("cnGlobal"))
 
             If lc_Sql = "" Then
                 'INSERT.
@@ -615,7 +615,7 @@ Public Class UsersHR
 
         ' See if we need to INSERT or UPDATE.
         Dim lc_Sql As String = "SELECT user_hr_id FROM user_hr WHERE user_hr_id = '" & Replace(txtUserHRID.Value, "'", "''") & "';"
-        lc_Sql = gf_ExecuteQueryScalar(lc_Sql, HttpContext.Current.Session("cnGlobal"))
+        lc_Sql = mdlData.gf_ExecuteQueryScalar(lc_Sql, HttpContext.Current.Session("cnGlobal"))
 
         If lc_Sql = "" Then
             'INSERT.
@@ -672,7 +672,7 @@ Public Class UsersHR
         lc_Result = ""
 
         'Call the gf_ExecuteScalar function in the mdlData Module returns 0 if no Data exists or > 0 if Data exists.
-        lc_Result = gf_ExecuteQueryScalar(lc_StrSql, HttpContext.Current.Session("cnGlobal"))
+        lc_Result = mdlData.gf_ExecuteQueryScalar(lc_StrSql, HttpContext.Current.Session("cnGlobal"))
 
         'Condition added to check contact id exist or not.
         If lc_Result = "" Then

@@ -65,7 +65,7 @@ Partial Class UsersOtherOptions
         End If
 
         'Add Page View in Audit Log
-        If Not IsPostBack Then gf_SaveUserPageView(Me, Security.SecModules.Preferances, "Other:UsersOtherOptions", "")
+        If Not IsPostBack Then AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Preferances, "Other:UsersOtherOptions", "")
     End Sub
 #End Region
 #End Region
@@ -105,7 +105,7 @@ Partial Class UsersOtherOptions
 #Region "Modules And Functions: Check For Default Group"
     Sub fp_CheckForDefaultGroup()
         Dim strSQL As String = "SELECT COUNT(*) FROM [security_group] WHERE [is_default] <> 0;"
-        strSQL = gf_ExecuteQueryScalar(strSQL, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+        strSQL = mdlData.gf_ExecuteQueryScalar(strSQL, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
 
         If strSQL = "" Or strSQL = "0" Then
             hdnSecChk.Value = CStr(True)
@@ -287,7 +287,7 @@ Partial Class UsersOtherOptions
             Dim Contact_id As String
             Dim strsql As String
             strsql = "SELECT COUNT(*) FROM Contact WHERE Contact_ID ='" & Replace(gridUser.SelectedItem.Cells(9).Text, "'", "''") & "';"
-            Contact_id = gf_ExecuteQueryScalar(strsql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+            Contact_id = mdlData.gf_ExecuteQueryScalar(strsql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
 
             If Contact_id = "" Or Contact_id = "0" Then
                 btnGoToContact.Attributes.Add("onclick", "javascript: alert('Contact record does not exist for this user.'); return false;")
@@ -354,7 +354,7 @@ Partial Class UsersOtherOptions
         strSQL = "SELECT contact_id FROM user_table WHERE user_id = " &
             "'" & Replace(pUserID, "'", "''") & "';"
         contactID = ""
-        contactID = gf_ExecuteQueryScalar(strSQL, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+        contactID = mdlData.gf_ExecuteQueryScalar(strSQL, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
 
         If contactID <> "" Then
             ''************GetData************8

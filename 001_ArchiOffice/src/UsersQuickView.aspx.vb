@@ -29,7 +29,7 @@ Public Class UsersQuickView
                 lnkSave.Visible = False
             End If
 
-            Call gf_SaveUserPageView(Me, SecModules.Preferances, "Performance:UsersQuickView", "")
+            Call AOCulture.gf_SaveUserPageView(Me, SecModules.Preferances, "Performance:UsersQuickView", "")
 
         End If
     End Sub
@@ -45,22 +45,22 @@ Public Class UsersQuickView
         Dim edate As String
         Dim strSQL As String = ""
         If hdnRange.Value.Split(",")(1) <> "" Then
-            Sdate = gf_ConvertToSystemDate(hdnRange.Value.Split(",")(1))
+            Sdate = AOCulture.gf_ConvertToSystemDate(hdnRange.Value.Split(",")(1))
             If Not IsDate(Sdate) Then
                 Sdate = ""
             End If
         End If
         If hdnRange.Value.Split(",")(2) <> "" Then
-            edate = gf_ConvertToSystemDate(hdnRange.Value.Split(",")(2))
+            edate = AOCulture.gf_ConvertToSystemDate(hdnRange.Value.Split(",")(2))
             If Not IsDate(edate) Then
                 edate = ""
             End If
         End If
 
         If Sdate = "" AndAlso edate = "" Then
-            Sdate = gf_ExecuteQueryScalar("Select MIN(slip_date) FROM time_expense", Session("cnGlobal"))
+            Sdate = mdlData.gf_ExecuteQueryScalar("Select MIN(slip_date) FROM time_expense", Session("cnGlobal"))
             If Not IsDate(edate) Then
-                edate = gf_ExecuteQueryScalar("Select MAX(slip_date) FROM time_expense", Session("cnGlobal"))
+                edate = mdlData.gf_ExecuteQueryScalar("Select MAX(slip_date) FROM time_expense", Session("cnGlobal"))
             End If
             If Not IsDate(edate) Then
                 edate = DateAdd(DateInterval.Year, 10, Today.Date)
@@ -128,8 +128,8 @@ Public Class UsersQuickView
         If hdnRange.Value = String.Empty Then
             hdnRange.Value = gf_GetSettings(Session("gs_user_id"), "QUICKVIEW_RANGE", "", "String")
         Else
-            Dim Sdate = gf_ConvertToSystemDate(hdnRange.Value.Split(",")(1))
-            Dim edate = gf_ConvertToSystemDate(hdnRange.Value.Split(",")(2))
+            Dim Sdate = AOCulture.gf_ConvertToSystemDate(hdnRange.Value.Split(",")(1))
+            Dim edate = AOCulture.gf_ConvertToSystemDate(hdnRange.Value.Split(",")(2))
             gf_WriteSettings(Session("gs_user_id"), "QUICKVIEW_RANGE", drsslip_date.ddRange & "," & Sdate & "," & edate)
         End If
 
@@ -143,9 +143,9 @@ Public Class UsersQuickView
 
         drsslip_date.ddRange = hdnRange.Value.Split(",")(0)
         If Not Me.Page.IsPostBack Then
-            drsslip_date.lf_SetTextBoxDate(DateTimeRangeSelector.DateType.StartDate, gf_ApplyDateFormat(hdnRange.Value.Split(",")(1)))
-            drsslip_date.lf_SetTextBoxDate(DateTimeRangeSelector.DateType.EndDate, gf_ApplyDateFormat(hdnRange.Value.Split(",")(2)))
-            hdnRange.Value = drsslip_date.ddRange & "," & gf_ApplyDateFormat(hdnRange.Value.Split(",")(1)) & "," & gf_ApplyDateFormat(hdnRange.Value.Split(",")(2))
+            drsslip_date.lf_SetTextBoxDate(DateTimeRangeSelector.DateType.FromDate, AOCulture.gf_ApplyDateFormat(hdnRange.Value.Split(",")(1)))
+            drsslip_date.lf_SetTextBoxDate(DateTimeRangeSelector.DateType.ToDate, AOCulture.gf_ApplyDateFormat(hdnRange.Value.Split(",")(2)))
+            hdnRange.Value = drsslip_date.ddRange & "," & AOCulture.gf_ApplyDateFormat(hdnRange.Value.Split(",")(1)) & "," & AOCulture.gf_ApplyDateFormat(hdnRange.Value.Split(",")(2))
         End If
 
     End Sub

@@ -68,7 +68,7 @@ Partial Public Class UsersReports
         End If
 
         ' The page view is recorded on first load only.
-        If Not IsPostBack Then AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Preferances, "Reports:UsersReports", "")
+        If Not IsPostBack Then AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Preferances, "Reports:UsersReports", "")
 
     End Sub
 
@@ -167,7 +167,7 @@ Partial Public Class UsersReports
         Dim ls_Temp As String
         '// Check for Default Group
         ls_Temp = "SELECT COUNT(*) FROM [security_group] WHERE [is_default] <> 0;"
-        ls_Temp = gf_ExecuteQueryScalar(ls_Temp, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+        ls_Temp = mdlData.gf_ExecuteQueryScalar(ls_Temp, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
         If ls_Temp = "" Or ls_Temp = "0" Then
             ' True when no security group is flagged as default. A count of 0 or an empty result
             ' both count.
@@ -262,7 +262,7 @@ Partial Public Class UsersReports
             If ls_Allowed <> ls_Group Then
                 lblMsg.Text = "Custom security settings based on Security Workgroup: " & DirectCast(gridUser.SelectedItem.FindControl("ddGroup"), DropDownList).SelectedItem.Text
                 fb_ShowCustomSettingMsg = True
-                e.Item.Cells(2).BackColor = Drawing.Color.LightSeaGreen
+                e.Item.Cells(2).BackColor = System.Drawing.Color.LightSeaGreen
             End If
         End If
     End Sub
@@ -277,7 +277,7 @@ Partial Public Class UsersReports
             ' This check runs on every render, so the contact button matches the currently
             ' selected user. Cells(9) holds the contact ID.
             ls_Temp = "SELECT COUNT(*) FROM Contact WHERE Contact_ID ='" & Replace(gridUser.SelectedItem.Cells(9).Text, "'", "''") & "';"
-            ls_Temp = gf_ExecuteQueryScalar(ls_Temp, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+            ls_Temp = mdlData.gf_ExecuteQueryScalar(ls_Temp, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
             If ls_Temp = "" Or ls_Temp = "0" Then
                 btnGoToContact.Attributes.Add("onclick", "javascript: alert('Contact record does not exist for this user.'); return false;")
             Else
@@ -390,7 +390,7 @@ Partial Public Class UsersReports
         Dim ls_SqlSelect As String
         ls_SqlSelect = "SELECT contact_id FROM user_table WHERE user_id = '" & Replace(pUserID, "'", "''") & "';"
         ls_CKCntId = ""
-        ls_CKCntId = gf_ExecuteQueryScalar(ls_SqlSelect, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+        ls_CKCntId = mdlData.gf_ExecuteQueryScalar(ls_SqlSelect, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
         ' When no contact or no matching row is found, the fields keep whatever they held before.
         ' Only the first row is used.
         If Not ls_CKCntId = "" Then

@@ -60,14 +60,14 @@ Public Class UsersSecurity
             JS.RegisterHiddenField("IsOwner", HttpContext.Current.Session("IsOwner"))
         End If
         If Not IsPostBack Then
-            AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Preferances, "Security:UsersSecurity", "")
+            AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Preferances, "Security:UsersSecurity", "")
         End If
 
     End Sub
     Sub fp_CheckForDefaultGroup()
         Dim sSQl As String
         sSQl = "SELECT COUNT(*) FROM [security_group] WHERE [is_default] <> 0;"
-        sSQl = gf_ExecuteQueryScalar(sSQl, HttpContext.Current.Session("cnGlobal"))
+        sSQl = mdlData.gf_ExecuteQueryScalar(sSQl, HttpContext.Current.Session("cnGlobal"))
         If (sSQl = "" Or sSQl = "0") Then
             hdnSecChk.Value = True
         Else
@@ -81,7 +81,7 @@ Public Class UsersSecurity
     '~ Description	:   This method bind Grid's main data table and Detail data table
     '~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
     Protected Sub bindGridUser()
-        sOwner = gf_ExecuteQueryScalar("SELECT user_id FROM user_table WHERE OnlineActID IS NOT NULL", HttpContext.Current.Session("cnGlobal"))
+        sOwner = mdlData.gf_ExecuteQueryScalar("SELECT user_id FROM user_table WHERE OnlineActID IS NOT NULL", HttpContext.Current.Session("cnGlobal"))
         pref_User_functions.bindGridUser(gridUser, chkFilter, txtStart, txtContains, ddOrAnd, chkActive, chkOnLeave, chkTerminated, ddFGroup, False, ViewState("OrderBy").ToString())
     End Sub
     '~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
@@ -321,7 +321,7 @@ Public Class UsersSecurity
     Protected Sub fp_Save_user_security_privilege()
         Dim obj As user_security_privilege
         Dim i As Integer
-        Dim lc_Security_Object As Security
+        Dim lc_Security_Object As LorleNia.Security
 
         If CBool(hdngridUserUpdated.Value) = True Then
             pref_User_functions.gridUserUpdate(gridUser)
@@ -343,7 +343,7 @@ Public Class UsersSecurity
         Next
         bindPrivilegeGrid(gridUser.SelectedItem.Cells(0).Text, gridUser.SelectedItem.Cells(1).Text)
         If gridUser.SelectedItem.Cells(0).Text.ToUpper = Session("gs_user_id").ToString.ToUpper Then
-            lc_Security_Object = New Security(Session("gs_user_id").ToString)
+            lc_Security_Object = New LorleNia.Security(Session("gs_user_id").ToString)
         End If
     End Sub
     '~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
@@ -390,7 +390,7 @@ Public Class UsersSecurity
         If gridUser.SelectedIndex = -1 Then Exit Sub
         Dim sSQLCheck As String
         sSQLCheck = "SELECT COUNT(*) FROM [user_table] WHERE user_logon ='" & Replace(txtNewUsername.Text, "'", "''") & "';"
-        sSQLCheck = gf_ExecuteQueryScalar(sSQLCheck, HttpContext.Current.Session("cnGlobal"))
+        sSQLCheck = mdlData.gf_ExecuteQueryScalar(sSQLCheck, HttpContext.Current.Session("cnGlobal"))
         If Not (sSQLCheck = "" Or sSQLCheck = "0") Then
             Alert.Show("Username already in use. Try different username")
             pnlChangeUserName.Style.Add("display", "block")
@@ -432,7 +432,7 @@ Public Class UsersSecurity
 
         If gridUser.SelectedIndex = -1 OrElse gridUser.Items.Count <= 0 Then Exit Sub
         sSQL = "SELECT COUNT(*) FROM Contact WHERE Contact_ID ='" & Replace(gridUser.SelectedItem.Cells(9).Text, "'", "''") & "';"
-        sSQL = gf_ExecuteQueryScalar(sSQL, HttpContext.Current.Session("cnGlobal"))
+        sSQL = mdlData.gf_ExecuteQueryScalar(sSQL, HttpContext.Current.Session("cnGlobal"))
         If (sSQL = "" Or sSQL = "0") Then
             btnGoToContact.Attributes.Add("onclick", "javascript: alert('Contact record does not exist for this user.'); return false;")
         Else
@@ -457,7 +457,7 @@ Public Class UsersSecurity
 
         sSQL = "SELECT contact_id FROM user_table WHERE user_id = '" & Replace(pUserID, "'", "''") & "';"
         sContactId = ""
-        sContactId = gf_ExecuteQueryScalar(sSQL, HttpContext.Current.Session("cnGlobal"))
+        sContactId = mdlData.gf_ExecuteQueryScalar(sSQL, HttpContext.Current.Session("cnGlobal"))
         If sContactId <> "" Then
             sSQL = "SELECT A.first_name AS firstName, A.last_name AS lastName, " & _
                     "description FROM contact C INNER JOIN address A ON C.contact_id = A.contact_id " & _

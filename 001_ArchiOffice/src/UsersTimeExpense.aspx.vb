@@ -85,7 +85,7 @@ Partial Public Class UsersTimeExpense
             JS.RegisterHiddenField("IsOwner", CStr(System.Web.HttpContext.Current.Session("IsOwner")))
         End If
         If Not IsPostBack Then
-            AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Preferances, "Time:UsersTimeExpense", "")
+            AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Preferances, "Time:UsersTimeExpense", "")
         End If
     End Sub
 
@@ -104,7 +104,7 @@ Partial Public Class UsersTimeExpense
     Public Sub fp_CheckForDefaultGroup()
         Dim strSQL As String
         strSQL = "SELECT COUNT(*) FROM [security_group] WHERE [is_default] <> 0;"
-        strSQL = gf_ExecuteQueryScalar(strSQL, System.Web.HttpContext.Current.Session("cnGlobal"))
+        strSQL = mdlData.gf_ExecuteQueryScalar(strSQL, System.Web.HttpContext.Current.Session("cnGlobal"))
         If strSQL = "" Or strSQL = "0" Then
             'No Default specified
             hdnSecChk.Value = CStr(True)
@@ -212,7 +212,7 @@ Partial Public Class UsersTimeExpense
         Dim strSQL As String
         If (gridUser.SelectedIndex <> -1 AndAlso gridUser.Items.Count > 0) Then
             strSQL = "SELECT COUNT(*) FROM Contact WHERE Contact_ID ='" & Replace(gridUser.SelectedItem.Cells(9).Text, "'", "''") & "';"
-            strSQL = gf_ExecuteQueryScalar(strSQL, System.Web.HttpContext.Current.Session("cnGlobal"))
+            strSQL = mdlData.gf_ExecuteQueryScalar(strSQL, System.Web.HttpContext.Current.Session("cnGlobal"))
 
             If strSQL = "" Or strSQL = "0" Then
                 btnGoToContact.Attributes.Add("onclick", "javascript: alert('Contact Record does not exist for this user.'); return false;")
@@ -357,7 +357,7 @@ Partial Public Class UsersTimeExpense
             End If
             user_hr.overhead_tag = -chkOverhead.Checked
             strSQL = "SELECT user_hr_id FROM user_hr WHERE user_hr_id = '" & Replace(txtUserHRID.Value, "'", "''") & "';"
-            strSQL = gf_ExecuteQueryScalar(strSQL, System.Web.HttpContext.Current.Session("cnGlobal"))
+            strSQL = mdlData.gf_ExecuteQueryScalar(strSQL, System.Web.HttpContext.Current.Session("cnGlobal"))
 
             If strSQL = "" Then
                 user_hr.user_id = System.Guid.Parse(gridUser.SelectedItem.Cells(0).Text)
@@ -403,7 +403,7 @@ Partial Public Class UsersTimeExpense
 
         strSQL = "SELECT contact_id FROM user_table WHERE user_id = '" & Replace(pUserID, "'", "''") & "';"
         contactId = ""
-        contactId = gf_ExecuteQueryScalar(strSQL, System.Web.HttpContext.Current.Session("cnGlobal"))
+        contactId = mdlData.gf_ExecuteQueryScalar(strSQL, System.Web.HttpContext.Current.Session("cnGlobal"))
         If contactId <> "" Then
             strSQL = "SELECT A.first_name AS firstName, A.last_name AS lastName, description FROM contact C INNER JOIN address A ON C.contact_id = A.contact_id " & _
                     " INNER JOIN communications COM ON A.address_id = COM.address_id WHERE tab_number = 1 AND C.contact_id='" & Replace(contactId, "'", "''") & "' AND communication_type_id = '00000002-0000-0000-0000-000000000000';"

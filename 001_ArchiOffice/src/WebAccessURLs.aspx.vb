@@ -38,7 +38,7 @@ Partial Class WebAccessURLs
             If Request.Form(postEventSourceID).Equals("fp_addNewUrl") Then fp_addNewUrl(Request.Form(postEventArgumentID))
         End If
 
-        If Not Page.IsPostBack Then AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Preferances, "URLs:WebAccessURLs", "")
+        If Not Page.IsPostBack Then AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Preferances, "URLs:WebAccessURLs", "")
 
     End Sub
 
@@ -62,7 +62,7 @@ Partial Class WebAccessURLs
         lvl_value.Insert_value_lists_values()
 
         wpref_id = "SELECT preferences_web_id FROM preferences_web WHERE ol_client_id = '" & fp_SqlLiteral(Session("gs_ol_client")) & "';"
-        wpref_id = gf_ExecuteQueryScalar(wpref_id, Context.Session("cnGlobal"))
+        wpref_id = mdlData.gf_ExecuteQueryScalar(wpref_id, Context.Session("cnGlobal"))
         ' The newly added entry becomes the client's default.
         pWeb.default_preferences_web_map_id = newVlId
 
@@ -98,7 +98,7 @@ Partial Class WebAccessURLs
         strSQL += "ON vl_values_id=default_preferences_web_map_id " + _
         "WHERE value_lists_values.ol_client_id = '" & fp_SqlLiteral(Session("gs_ol_client")) & "' " + _
         "AND value_lists_values.vl_id = 22;"
-        strSQL = gf_ExecuteQueryScalar(strSQL, Context.Session("cnGlobal"))
+        strSQL = mdlData.gf_ExecuteQueryScalar(strSQL, Context.Session("cnGlobal"))
         ' Setting SelectedValue throws when the stored default is empty or not in the list. The
         ' error is ignored and the list keeps its own first item.
         Try
@@ -163,7 +163,7 @@ Partial Class WebAccessURLs
         ' The lookup is limited to this client. A selected ID not found for the client is inserted
         ' as a new entry instead of updated.
         id = "SELECT vl_values_id FROM value_lists_values WHERE ol_client_id = '" & fp_SqlLiteral(Session("gs_ol_client")) & "' AND vl_values_id = '" & fp_SqlLiteral(ddDefaultWebSite.SelectedValue) & "';"
-        id = gf_ExecuteQueryScalar(id, Context.Session("cnGlobal"))
+        id = mdlData.gf_ExecuteQueryScalar(id, Context.Session("cnGlobal"))
 
         If id = "" Then
             newID = Guid.NewGuid()
@@ -177,7 +177,7 @@ Partial Class WebAccessURLs
         End If
 
         wpref_id = "SELECT preferences_web_id FROM preferences_web WHERE ol_client_id = '" & fp_SqlLiteral(Session("gs_ol_client")) & "';"
-        wpref_id = gf_ExecuteQueryScalar(wpref_id, Context.Session("cnGlobal"))
+        wpref_id = mdlData.gf_ExecuteQueryScalar(wpref_id, Context.Session("cnGlobal"))
         ' Saving also makes the saved entry the client's default.
         wp.default_preferences_web_map_id = Guid.Parse(id)
 

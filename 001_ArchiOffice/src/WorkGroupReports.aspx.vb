@@ -34,7 +34,7 @@ Public Class WorkGroupReports
             End If
         End If
         If Not IsPostBack Then
-            AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Preferances, "Reports:WorkGroupReports", "")
+            AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Preferances, "Reports:WorkGroupReports", "")
         End If
     End Sub
 
@@ -313,9 +313,9 @@ Public Class WorkGroupReports
 
                 lo_US_R.is_allowed = If(CType(gridReport.Items(li_Row).FindControl("chkAllowed"), CheckBox).Checked, 1, 0)
                 lo_US_R.is_custom = 0
-                ' Cells(3) and Cells(0) must both hold GUID text, or Guid.Parse throws. User
-                ' permissions set from here are marked not custom.
-                lo_US_R.Update_by_security_report_id(Guid.Parse(gridReport.Items(li_Row).Cells(3).Text), Guid.Parse(gridReport.Items(li_Row).Cells(0).Text))
+                ' The report (Cells(3)) for the users of the selected workgroup. User permissions set
+                ' from here are marked not custom.
+                lo_US_R.Update_by_security_report_id(Guid.Parse(gridReport.Items(li_Row).Cells(3).Text), Guid.Parse(gridGroup.SelectedItem.Cells(0).Text))
 
             End If
         Next

@@ -31,7 +31,7 @@ Partial Public Class WorkGroupSecurity
         End If
         'Page View Code starts
         If Not Page.IsPostBack Then
-            AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Preferances, "Security:WorkGroupSecurity", "")
+            AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Preferances, "Security:WorkGroupSecurity", "")
         End If
         'Page View Code ends
     End Sub

@@ -80,22 +80,22 @@ Public Class TimeExpense
                 '==== Set&Apply a Chart Properties ==================================================
                 chargeSeries.LegendText = "Charge"
                 chargeSeries.ChartType = SeriesChartType.Column
-                chargeSeries.Color = Drawing.ColorTranslator.FromHtml("#2F9143")
-                chargeSeries.BackSecondaryColor = Drawing.ColorTranslator.FromHtml("#96C440")
+                chargeSeries.Color = System.Drawing.ColorTranslator.FromHtml("#2F9143")
+                chargeSeries.BackSecondaryColor = System.Drawing.ColorTranslator.FromHtml("#96C440")
                 chargeSeries.BackGradientStyle = GradientStyle.TopBottom
                 noChargeSeries.LegendText = "No Charge"
-                noChargeSeries.Color = Drawing.Color.Red
+                noChargeSeries.Color = System.Drawing.Color.Red
                 noChargeSeries.ChartType = SeriesChartType.Column
                 internalSeries.LegendText = "Internal"
                 internalSeries.ChartType = SeriesChartType.Column
-                internalSeries.Color = Drawing.ColorTranslator.FromHtml("#3D89C8")
-                internalSeries.BackSecondaryColor = Drawing.ColorTranslator.FromHtml("#28AAE6")
+                internalSeries.Color = System.Drawing.ColorTranslator.FromHtml("#3D89C8")
+                internalSeries.BackSecondaryColor = System.Drawing.ColorTranslator.FromHtml("#28AAE6")
                 internalSeries.BackGradientStyle = GradientStyle.TopBottom
                 reimbSeries.LegendText = "Reimb"
                 reimbSeries.ChartType = SeriesChartType.Column
-                reimbSeries.Color = Drawing.ColorTranslator.FromHtml("#00d300")
+                reimbSeries.Color = System.Drawing.ColorTranslator.FromHtml("#00d300")
                 nonReimbSeries.LegendText = "Non-Reimb"
-                nonReimbSeries.Color = Drawing.ColorTranslator.FromHtml("#E46E17")
+                nonReimbSeries.Color = System.Drawing.ColorTranslator.FromHtml("#E46E17")
                 nonReimbSeries.ChartType = SeriesChartType.Column
 
                 ' ItemArray(2) is series_sql_query by the SELECT column order. Every label must

@@ -904,10 +904,9 @@ Public Class clsEvents
             If Not IsNothing(EventHrs) AndAlso EventHrs > 0 Then dr_row("Duration") = EventHrs
 
             Dim compare As Date = CDate("#12:00:00 AM#")
-            ' With create_date Nothing, the lifted comparison yields Nothing, which converts to
-            ' False. create_date is written only when it has a value whose date part differs from
-            ' compare.
-            Dim DateNotDefaultValue As Boolean = create_date?.Date <> compare
+            ' With create_date Nothing, the lifted comparison yields Nothing, taken as False.
+            ' create_date is written only when it has a value whose date part differs from compare.
+            Dim DateNotDefaultValue As Boolean = If(create_date?.Date <> compare, False)
 
             Dim dateNotNothing As Boolean? =
                 If(IsNothing(create_date), False, DateNotDefaultValue)

@@ -164,7 +164,7 @@ Partial Class ContactEdit
     Public Function fp_IsClient() As Boolean
         Try
             If ViewState("ContactId") IsNot Nothing AndAlso ViewState("ContactId").ToString <> "" Then
-                Dim resutlt As String = gf_ExecuteQueryScalar("select COUNT(isnull(billing_flag,0)) from address where contact_id='" & ViewState("ContactId").ToString() & "' and billing_flag=1", Session("cnGlobal"))
+                Dim resutlt As String = mdlData.gf_ExecuteQueryScalar("select COUNT(isnull(billing_flag,0)) from address where contact_id='" & ViewState("ContactId").ToString() & "' and billing_flag=1", Session("cnGlobal"))
                 If CInt(resutlt) > 0 Then Return True
                 Return False
             End If

@@ -35,7 +35,7 @@ Partial Public Class contact_documents : Inherits System.Web.UI.Page
             getAssignedProject()
             fp_GetContactDocuments()
             fp_populatefilterdropdowns()
-            AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Contacts, "Contact_Documents", Session("Contactid"))
+            AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Contacts, "Contact_Documents", Session("Contactid"))
         End If
 
         If Not DDproj Is Nothing Then
@@ -455,7 +455,7 @@ Partial Public Class contact_documents : Inherits System.Web.UI.Page
 
         fs_CurrentOrder = fs_CurrentArrow & "|" & Me.ViewState("orderby")
 
-        Call mdlGlobalFunctions.gf_WriteSettings("", fs_NewSearchOrder, fs_CurrentOrder)
+        Call gf_WriteSettings("", fs_NewSearchOrder, fs_CurrentOrder)
 
         fp_GetContactDocuments()
     End Sub

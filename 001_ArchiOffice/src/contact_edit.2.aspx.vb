@@ -96,7 +96,7 @@ Partial Public Class ContactEdit
             chkDirectory.Attributes.Add("onclick", "javascript: SaveContactBillingCheckbox('chkDirectory','" & ViewState("ContactId") & "');")
             chkMailing.Attributes.Add("onclick", "javascript: SaveContactBillingCheckbox('chkMailing','" & ViewState("ContactId") & "');")
             chkSync.Attributes.Add("onclick", "javascript: SaveContactBillingCheckbox('chkSync','" & ViewState("ContactId") & "');")
-            If (Session("SecContact") Is Nothing) Then Session("SecContact") = Security.gf_getSecurity(Security.SecModules.Contacts)
+            If (Session("SecContact") Is Nothing) Then Session("SecContact") = LorleNia.Security.gf_getSecurity(LorleNia.Security.SecModules.Contacts)
             If Session("SecContact")(38).ToString() <> "1" Then
                 invoicesTab.Style.Add("display", "none")
                 transactiontab.Style.Add("display", "none")

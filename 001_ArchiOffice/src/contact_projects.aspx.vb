@@ -35,7 +35,7 @@ Public Class contact_projects
 
             Call fp_getprojectdetails()
             Call fp_populatefilterdropdowns()
-            gf_SaveUserPageView(Me, Security.SecModules.Contacts, "Contact_Projects", Session("Contactid"))
+            AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Contacts, "Contact_Projects", Session("Contactid"))
 
         Else
             ' The client script posts the event name "delete" with the project id as the argument.
@@ -193,7 +193,7 @@ Public Class contact_projects
         ' A contact may be linked to a project only once. An existing link shows an alert and
         ' stops the insert.
         ls_sql = "SELECT COUNT(project_id) FROM project_contact WHERE contact_id='" & Guid.Parse(CStr(Session("ContactId"))).ToString & "' AND project_id='" & Guid.Parse(ddprjno.SelectedItem.Value).ToString & "'"
-        ls_sql = gf_ExecuteQueryScalar(ls_sql, HttpContext.Current.Session("cnGlobal"))
+        ls_sql = mdlData.gf_ExecuteQueryScalar(ls_sql, HttpContext.Current.Session("cnGlobal"))
         If CInt(ls_sql) <> 0 Then
             System.Web.UI.ScriptManager.RegisterStartupScript(Me, Me.GetType(), "alertme", "alert('This contact has already been added to the selected project')", True)
             Exit Sub
@@ -222,11 +222,11 @@ Public Class contact_projects
             ' break this.
             If String.Concat(e.Item.Cells(7).Text, "") <> "" Then
                 ls_Sql = "SELECT contact_name from contact where user_id = '" & e.Item.Cells(7).Text & "'"
-                e.Item.Cells(7).Text = TypeHelper.TruncateString(gf_ExecuteQueryScalar(ls_Sql, HttpContext.Current.Session("cnGlobal")), 15, True)
+                e.Item.Cells(7).Text = TypeHelper.TruncateString(mdlData.gf_ExecuteQueryScalar(ls_Sql, HttpContext.Current.Session("cnGlobal")), 15, True)
             End If
             If String.Concat(e.Item.Cells(8).Text, "") <> "" Then
                 ls_Sql = "SELECT contact_name from contact where user_id = '" & e.Item.Cells(8).Text & "'"
-                e.Item.Cells(8).Text = TypeHelper.TruncateString(gf_ExecuteQueryScalar(ls_Sql, HttpContext.Current.Session("cnGlobal")), 14, True)
+                e.Item.Cells(8).Text = TypeHelper.TruncateString(mdlData.gf_ExecuteQueryScalar(ls_Sql, HttpContext.Current.Session("cnGlobal")), 14, True)
             End If
             e.Item.Attributes.Add("onmouseover", "javascript:this.style.cursor='pointer';")
 

@@ -47,10 +47,10 @@ Partial Public Class frmLicense
 
         If lvs_ValidKey <> "OK" Then
             lblMessage.Text = lvs_ValidKey
-            lblMessage.ForeColor = Drawing.Color.Maroon
+            lblMessage.ForeColor = System.Drawing.Color.Maroon
         Else
             lblMessage.Text = "License key is valid.<BR>Total Licenses = " & TimeLockRegLic.gvi_NumOfPaidUsers & "<BR> Product Type = " & TimeLockRegLic.gs_ProdFlavorFullName & "<BR> Application Mode = " & gs_ProductMode
-            lblMessage.ForeColor = Drawing.Color.Green
+            lblMessage.ForeColor = System.Drawing.Color.Green
             HttpContext.Current.Session("ProdFlavorFullName") = TimeLockRegLic.gs_ProdFlavorFullName
 
         End If
@@ -96,7 +96,7 @@ Partial Public Class frmLicense
 
         If lvs_ValidKey <> "OK" Then
             lblMessage.Text = lvs_ValidKey
-            lblMessage.ForeColor = Drawing.Color.Maroon
+            lblMessage.ForeColor = System.Drawing.Color.Maroon
         Else
             Session("gvi_NumOfPaidWebUsers") = TimeLockRegLic.gvi_NumOfPaidUsers
             Session("gs_ProdFlavor") = TimeLockRegLic.gs_ProdFlavor
@@ -104,11 +104,11 @@ Partial Public Class frmLicense
             Session("gs_ProdName") = TimeLockRegLic.gs_ProdName
             'save License keys
             Dim lvs_Tstamp As String = String.Empty
-            lvs_Tstamp &= "'" & MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "'"
+            lvs_Tstamp &= "'" & mdlGlobalFunctions.MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "'"
             lvs_Sql = "SELECT COUNT(id) FROM ol_client;"
 
 
-            If CInt(gf_ExecuteQueryScalar(lvs_Sql, CType(Session("cnGlobal"), SqlConnection))) > 0 Then
+            If CInt(mdlData.gf_ExecuteQueryScalar(lvs_Sql, CType(Session("cnGlobal"), SqlConnection))) > 0 Then
                 lvs_Sql = "UPDATE ol_client "
                 lvs_Sql &= "SET company_name = '" & gf_CleanString(txtCompName.Text.Trim) & "',"
                 lvs_Sql &= " license = '" & txtLicKey.Text.Trim.Replace("'", "''") & "',"
@@ -129,7 +129,7 @@ Partial Public Class frmLicense
             lvs_Sql = "SELECT COUNT(user_id) FROM [user_table];"
 
 
-            If CInt(gf_ExecuteQueryScalar(lvs_Sql, CType(Session("cnGlobal"), SqlConnection))) > 0 Then
+            If CInt(mdlData.gf_ExecuteQueryScalar(lvs_Sql, CType(Session("cnGlobal"), SqlConnection))) > 0 Then
 
 
             Else

@@ -212,4 +212,25 @@ Module mdlGlobalProcsHost
     End Sub
 #End Region
 
+#Region "Licence count"
+    ''' <summary>
+    ''' True when the active licensed users fit the number of paid users the checked key carries;
+    ''' otherwise pMessage tells how many there are against how many are paid.
+    ''' </summary>
+    Public Function gf_ValidatePaidUserLicenseCount(ByRef pMessage As String) As Boolean
+        Dim lCount As Integer = CInt(gf_ExecuteQueryScalar("SELECT COUNT(*) FROM [user_table] WHERE is_licensed <> 0 AND status = 'Active' AND (is_deleted = 0 OR is_deleted IS NULL);", _
+                                                           CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection)))
+        If lCount <= LorleNia.TimeLockRegLic.gvi_NumOfPaidUsers Then Return True
+        pMessage = lCount & " licensed users, " & LorleNia.TimeLockRegLic.gvi_NumOfPaidUsers & " paid."
+        Return False
+    End Function
+
+    ''' <summary>The company's stored licence count back to the paid count of the checked key.</summary>
+    Public Sub gp_ResetAdditionalLicenceKeys()
+        Dim cmd As New SqlClient.SqlCommand("UPDATE ol_client SET license_count = @count;", CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+        cmd.Parameters.Add("@count", SqlDbType.Int).Value = LorleNia.TimeLockRegLic.gvi_NumOfPaidUsers
+        cmd.ExecuteNonQuery()
+    End Sub
+#End Region
+
 End Module

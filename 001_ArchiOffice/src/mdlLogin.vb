@@ -12,7 +12,8 @@ Public Module mdlLogin
     ''' Checks a user and password against user_table and starts the user's session. pUser is the
     ''' logon typed on the login page (Default.aspx) or, when gp_HandleSessionTimeout logs in again
     ''' with Session("gs_UserID"), the user's user_id. Sets gs_user_id and gs_UserID (the user_id,
-    ''' as the host start and the Report Center keep it), gs_UserPassword, user_logon, UserPwd and
+    ''' as the host start and the Report Center keep it), gs_UserPassword, user_logon, UserName (the user's
+    ''' display name, as the Report Center sets it), UserPwd and
     ''' ID (the session mark every page checks). pValidationInfo gets subscription messages (none
     ''' here); pErrMsg says why a login was refused.
     ''' </summary>
@@ -27,7 +28,7 @@ Public Module mdlLogin
         Dim userKey As Guid
         Dim byKey As Boolean = Guid.TryParse(pUser, userKey)
         Dim dt As New DataTable
-        Using cmd As New SqlCommand("SELECT user_id, user_logon FROM user_table WHERE " & If(byKey, "user_id = @user", "user_logon = @user"), cn)
+        Using cmd As New SqlCommand("SELECT user_id, user_logon, clc_user_name FROM user_table WHERE " & If(byKey, "user_id = @user", "user_logon = @user"), cn)
             If byKey Then
                 cmd.Parameters.Add("@user", SqlDbType.UniqueIdentifier).Value = userKey
             Else
@@ -47,6 +48,7 @@ Public Module mdlLogin
         session("gs_UserID") = dt.Rows(0)("user_id").ToString()
         session("gs_UserPassword") = pPassword
         session("user_logon") = dt.Rows(0)("user_logon").ToString()
+        session("UserName") = dt.Rows(0)("clc_user_name").ToString()
         session("UserPwd") = pPassword
         session("UserTEPref") = Nothing
         session("ID") = session.SessionID

@@ -455,7 +455,7 @@ Public Class UsersSync
         oSync.flag_upload_attachment_on_server = If(chkUploadAtt.Checked, 1, 0)
         oSync.flag_auto_sync_emails = -chkArchive.Checked
 
-        sUserSyncOptionsId = gf_ExecuteQueryScalar("SELECT user_sync_options_id FROM user_sync_options WHERE user_sync_options_id = '" & Replace(txtUserSyncOptionsID.Value, "'", "''") & "';", Current.Session("cnGlobal"))
+        sUserSyncOptionsId = mdlData.gf_ExecuteQueryScalar("SELECT user_sync_options_id FROM user_sync_options WHERE user_sync_options_id = '" & Replace(txtUserSyncOptionsID.Value, "'", "''") & "';", Current.Session("cnGlobal"))
 
         If sUserSyncOptionsId = "" Then
             'insert

@@ -164,4 +164,11 @@ Public Class projectInvoicesList
         projectinvoicesGrd.PageIndex = e.NewPageIndex
         Call lf_FillInvoiceGrid()
     End Sub
+
+    ''' <summary>The company (ol_client) of the logged-in user.</summary>
+    Private ReadOnly Property ol_GetClientID As Integer
+        Get
+            Return CInt(Session("gs_ol_client"))
+        End Get
+    End Property
 End Class

@@ -25,7 +25,7 @@ Public Class UsersDashBoardsDefault
             End If
             'Fill User Name 
             strSQL = "SELECT clc_user_name FROM user_table WHERE user_id ='" & fp_SqlText(ViewState("user_id")) & "';"
-            strSQL = gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"))
+            strSQL = mdlData.gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"))
             lblUserName.Text = strSQL
 
             fp_fillDefaultDropDownNExistingGrid()
@@ -75,7 +75,7 @@ Public Class UsersDashBoardsDefault
         Try
 
             strSQL = "SELECT home_screen_id FROM user_table WHERE user_id ='" & fp_SqlText(ViewState("user_id")) & "';"
-            strUser_home_screen_id = gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"))
+            strUser_home_screen_id = mdlData.gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"))
             'Now selected the Value 
             If strUser_home_screen_id <> "" Then
                 ddHomeDefault.SelectedValue = strUser_home_screen_id
@@ -155,7 +155,7 @@ Public Class UsersDashBoardsDefault
         Dim strsql As String
         'Display the number of possible Elements 
         strsql = "SELECT SUM([nr_windows]) FROM [home_master_tabs] WHERE [home_master_id] = '" & fp_SqlText(ddLayoutUsed.SelectedValue) & "'"
-        strsql = gf_ExecuteQueryScalar(strsql, Session("cnGlobal"))
+        strsql = mdlData.gf_ExecuteQueryScalar(strsql, Session("cnGlobal"))
         txtallowedElements.Text = strsql
         If txtallowedElements.Text = "" Then
             txtallowedElements.Text = "0"
@@ -272,7 +272,7 @@ Public Class UsersDashBoardsDefault
 
         'Always read default template that is being populated now . 
         strSQL = "SELECT home_master_id FROM home_master WHERE description = '3x2 Grid';"
-        strHome_master_id = gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"))
+        strHome_master_id = mdlData.gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"))
         'Create a new home in Home table pointing to home_master_id 
 
         home.home_id = Guid.NewGuid

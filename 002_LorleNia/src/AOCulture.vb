@@ -106,7 +106,7 @@ Public Class AOCulture
             If System.Web.HttpContext.Current.Session(_AoCultureID) Is Nothing Then
                 System.Web.HttpContext.Current.Session(_AoCultureID) = New AOCulture
             End If
-            Return CType(System.Web.HttpContext.Current.Session(_AoCultureID), CultureInfo)
+            Return TryCast(System.Web.HttpContext.Current.Session(_AoCultureID), CultureInfo)
 
         End Get
         Set(value As CultureInfo)
@@ -694,6 +694,8 @@ Public Class AOCulture
                     Else
                         Return _value
                     End If
+                Case Format.Number2Decimal
+                    _value = gf_ApplyDecimalFormat(CObj(_value), 2)
             End Select
         End If
         Return _value
@@ -728,6 +730,8 @@ Public Class AOCulture
                     Return gf_ConvertToSystemDate(_value)
                 Case Format.AODateTime
                     Return gf_ConvertToSystemDate(_value)
+                Case Format.Number2Decimal
+                    Return gf_ConvertAODecToSysDecValue(_value)
             End Select
         End If
         Return _value
@@ -939,5 +943,41 @@ Public Class AOCulture
         AODateTime
         AODateLong
         AOCurrency
+        ' The names 001's pages use for the same formats.
+        [Date] = AODate
+        Date2 = AODate
+        Currency = AOCurrency
+        DateFormat = AODate
+        Date_sh = AODate
+        Date_Long = AODateLong
+        CurrencyFormat = AOCurrency
+        CurrencyAbbreviated = AOCurrency
+        CURRENCY_TYPE = AOCurrency
+        Money = AOCurrency
+        SubTotal = AOCurrency
+        ' A number with two decimals in the user's format.
+        Number2Decimal
+        ' Left as it is.
+        None
+        ' The date filters of 001's contact and calendar pages.
+        Date_Format = AODate
+        FTP_DateTxtFromTo = AODate
+        NoFormat = None
+        ' Contact_Invoice's filter dates: no format of its own, so the text is left as it is.
+        CurrencyNoDollar = None
+        ' The project general and performance pages' totals; percentages are shown as entered.
+        CurrencyDollarNoCent = AOCurrency
+        Percentage = None
+        Amount = AOCurrency
+        Text = None
+        ' Dates and currency as 001's project log, task and budget pages name them.
+        ShortDate = AODate
+        Dates = AODate
+        ApplyCultureOnly = AODate
+        RegularExpressions = AODate
+        IsMaskValueCurrency = AOCurrency
+        ' The document pages' dates.
+        DateFormats = AODate
+        DateTime = AODateTime
     End Enum
 End Class

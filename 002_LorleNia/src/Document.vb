@@ -208,6 +208,22 @@ Public Class Document
         lLink.Insert_document_project()
     End Sub
 
+    ''' <summary>
+    ''' The file name of a new document made from a template: the preferences' project document prefix
+    ''' (contact document prefix when no project "number^name" is given), the title, and the template
+    ''' file's extension.
+    ''' </summary>
+    Public Shared Function getDocumentPrefix(ByVal pTemplateName As String, ByVal pTitle As String, ByVal pProjectNumName As String, ByVal pNodePath As String) As String
+        Dim lPrefix As String = lf_Scalar("SELECT " & If(String.IsNullOrEmpty(pProjectNumName), "contact_document_prefix", "project_document_prefix") & " FROM [preferences] WHERE ol_client_id = 1")
+        Return lPrefix & pTitle & Path.GetExtension(pTemplateName)
+    End Function
+
+    ''' <summary>Removes the document record (and its project links) stored at a folder path.</summary>
+    Public Sub Delete_document_Template(ByVal pPath As String)
+        lf_Scalar("DELETE FROM document_project WHERE document_id IN (SELECT document_id FROM document WHERE file_unc_path = @p0)", pPath)
+        lf_Scalar("DELETE FROM document WHERE file_unc_path = @p0", pPath)
+    End Sub
+
     Public Shared Sub gf_DownloadFile(ByVal pPage As Page, ByVal pFilePath As String, ByVal pAttachmentName As String)
         gf_DownloadFile(pPage.Response, pFilePath, pAttachmentName)
     End Sub
@@ -218,6 +234,10 @@ Public Class Document
         pResponse.ContentType = "application/octet-stream"
         pResponse.AddHeader("Content-Disposition", "attachment; filename=""" & lName & """")
         pResponse.TransmitFile(pFilePath)
+        ' Nothing the page writes after this reaches the file (Mono lets a caller's On Error Resume Next
+        ' swallow the end of the response).
+        pResponse.Flush()
+        pResponse.SuppressContent = True
         pResponse.End()
     End Sub
 

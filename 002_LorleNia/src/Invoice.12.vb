@@ -312,146 +312,192 @@ Partial Public Class Invoice
         End Try
     End Function
 
+    ' Carried over from 001 (its callers pass the permission and custom invoice number), with
+    ' 001's launcher gf_PreviewInvoice below, which opens the Report Center on the invoice.
     ''' <summary>
-    ''' Midnight (#12:00:00 AM#) for a cut-off means "not given". Any other value counts as a real
-    ''' date.
+    ''' Builds the Invoice from the project's project_bill row and passes it to gf_CreateInvoice.
+    ''' Any exception, including a pProjId that is not a GUID or a missing session user, returns "".
     ''' </summary>
-    Public Shared Function gf_GenerateInvoice(ByVal pProjId As String, ByVal pPage As System.Web.UI.Page, ByVal sDate As DateTime, Optional ByVal pCutOffStart As DateTime = #12:00:00 AM#, Optional ByVal pCutOffEnd As DateTime = #12:00:00 AM#, Optional ByVal pPreview As Boolean = False, Optional ByVal pShowMsg As Boolean = False) As String
+    Public Shared Function gf_GenerateInvoice(ByVal pProjId As String, ByVal pPage As Web.UI.Page, ByVal sDate As DateTime, Optional ByVal pCutOffStart As Date = Nothing,
+                                            Optional ByVal pCutOffEnd As Date = Nothing, Optional ByVal pPreview As Boolean = False,
+                                            Optional ByVal pShowMsg As Boolean = False, Optional ByVal pIsPermitted As Boolean = False, Optional ByVal sCustInvNum As String = "") As String
 
-        Dim tmpDsProjBill As New DataTable
-        Dim tmpInvoice As New Invoice
-        Dim tmpString As String = "Project Balance"
-        Dim tmpSqlConn As SqlConnection
-        Dim tmpInvoiceID As String
-        Dim tmpChargeReimburseExpense As Boolean = False
-        Dim tmpShowRetainer As Boolean
-        Dim tmpShowInvoiceAmount As Boolean
-        Dim tmpCreateInvoice As Integer
+        Dim baseOnAmount As String = "Project Balance"
+        Dim blnCutOff As Boolean = False
+        Dim showRetainer, showBalanceDue As Boolean
+        Dim objInv As Invoice = New Invoice()
+        Dim dtProjectInfo As DataTable = New DataTable
+        Dim invNo As Integer
+        Dim pOutInvoiceNumber As String
+        Dim cnGlobal As SqlConnection
+        Dim ReturnFlag As Integer
 
         Try
-            tmpSqlConn = HttpContext.Current.Session("cnGlobal")
-            tmpDsProjBill = gf_GetDataTable2(tmpSqlConn, "SELECT * FROM project_bill WHERE project_id = '" & Replace(pProjId, "'", "''") & "'")
 
-            If Not tmpDsProjBill Is Nothing And tmpDsProjBill.Rows.Count > 0 Then
+            ' The session connection is shared and is neither opened nor closed here.
+            cnGlobal = Web.HttpContext.Current.Session("cnGlobal")
 
-                'get the text for the total amount
-                If tmpDsProjBill.Rows(0).Item("invoice_balance_due") & "" <> "0" Then
-                    tmpString = "Invoice Total"
+            dtProjectInfo = gf_GetDataTable2(cnGlobal, "SELECT * FROM project_bill WHERE project_id = '" & Replace(pProjId, "'", "''") & "'")
+
+            If dtProjectInfo IsNot Nothing And dtProjectInfo.Rows.Count > 0 Then
+
+                If dtProjectInfo.Rows(0)("invoice_balance_due") & "" <> "0" Then
+                    baseOnAmount = "Invoice Total"
                 End If
 
-                ' Blank caps and markups are set to 0 in the row itself, so later reads of these
-                ' columns see a number.
-                If IsNumeric(tmpDsProjBill.Rows(0).Item("hourly_cap_amount").ToString) = False Then
-                    tmpDsProjBill.Rows(0).Item("hourly_cap_amount") = 0
-                End If
+                ' Non-numeric cap and markup values are replaced with 0 in the row itself, so the
+                ' later reads of these columns see a number.
+                If Not IsNumeric(dtProjectInfo.Rows(0)("hourly_cap_amount").ToString) Then dtProjectInfo.Rows(0)("hourly_cap_amount") = 0
+                If Not IsNumeric(dtProjectInfo.Rows(0)("expense_markup_amount").ToString) Then dtProjectInfo.Rows(0)("expense_markup_amount") = 0
 
-                If IsNumeric(tmpDsProjBill.Rows(0).Item("expense_markup_amount").ToString) = False Then
-                    tmpDsProjBill.Rows(0).Item("expense_markup_amount") = 0
-                End If
+                objInv.project_id = Guid.Parse(pProjId)
+                objInv.ol_client_id = Web.HttpContext.Current.Session("gs_ol_client")
 
-                tmpInvoice.project_id = Guid.Parse(pProjId)
-                tmpInvoice.ol_client_id = HttpContext.Current.Session("gs_ol_client")
-
-                ' Only an explicit start cut-off turns on charging reimbursable expenses. Without
-                ' one, the window starts at 01/01/2000 and ends today.
-                If pCutOffStart <> CType(#12:00:00 AM#, Date) Then
-                    tmpInvoice.cutOffStart = gf_GetMeDate(pCutOffStart)
-                    tmpChargeReimburseExpense = True
+                ' An omitted optional Date equals Date.MinValue. In that case there is no cut-off,
+                ' and the range falls back to 01/01/2000 through today.
+                If pCutOffStart <> Date.MinValue Then
+                    objInv.cutOffStart = gf_GetMeDate(pCutOffStart)
+                    blnCutOff = True
                 Else
-                    tmpInvoice.cutOffStart = CDate("01/01/2000")
+                    objInv.cutOffStart = CDate("01/01/2000")
                 End If
 
-                If pCutOffEnd <> CType(#12:00:00 AM#, Date) Then
-                    tmpInvoice.cutOffEnd = gf_GetMeDate(pCutOffEnd)
+                If pCutOffEnd <> Date.MinValue Then
+                    objInv.cutOffEnd = gf_GetMeDate(pCutOffEnd)
                 Else
-                    tmpInvoice.cutOffEnd = Today.Date
+                    objInv.cutOffEnd = Today.Date
                 End If
 
+                objInv.invoice_date = gf_GetMeDate(sDate.ToString)
 
-                ' Only the date part of sDate is kept.
-                tmpInvoice.invoice_date = AOCulture.gf_ConvertToSystemDate(gf_GetMeDate(DateTime.Parse(sDate.ToString).Date))
-                tmpInvoice.invoice_method = tmpDsProjBill.Rows(0).Item("invoice_method").ToString
-                tmpInvoice.user_id = Guid.Parse(HttpContext.Current.Session("gs_user_id").ToString)
-                tmpInvoice.expense_markup_by = tmpDsProjBill.Rows(0).Item("expense_markup_by").ToString
-                tmpInvoice.invoice_message = tmpDsProjBill.Rows(0).Item("invoice_message").ToString
-                If IsNumeric(tmpDsProjBill.Rows(0).Item("expense_markup_amount").ToString) Then
-                    tmpInvoice.expenseMarkup = CType(tmpDsProjBill.Rows(0).Item("expense_markup_amount").ToString(), Double)
+                objInv.invoice_method = dtProjectInfo.Rows(0)("invoice_method").ToString()
+
+                objInv.user_id = Guid.Parse(Web.HttpContext.Current.Session("gs_user_id").ToString)
+
+
+                objInv.expense_markup_by = dtProjectInfo.Rows(0)("expense_markup_by").ToString()
+
+                objInv.invoice_message = dtProjectInfo.Rows(0)("invoice_message").ToString()
+                objInv.alt_invoice_number = sCustInvNum
+
+                If IsNumeric(dtProjectInfo.Rows(0)("expense_markup_amount").ToString) Then
+                    objInv.expenseMarkup = dtProjectInfo.Rows(0)("expense_markup_amount").ToString
                 End If
 
-                If tmpDsProjBill.Rows(0).Item("flag_invoice_time").ToString = "1" Then
-                    tmpInvoice.timeShow = True
+                If dtProjectInfo.Rows(0)("flag_invoice_time").ToString() = "1" Then
+                    objInv.timeShow = True
                 End If
 
-                If tmpDsProjBill.Rows(0).Item("flag_invoice_exp").ToString = "1" Then
-                    tmpInvoice.expenseShow = True
+                If dtProjectInfo.Rows(0)("flag_invoice_exp").ToString = "1" Then
+                    objInv.expenseShow = True
                 End If
 
-                ' adjustment_by "0" means a percent adjustment. Any other value means a dollar
-                ' amount.
-                If tmpDsProjBill.Rows(0).Item("adjustment_by").ToString = "0" Then
-                    tmpInvoice.adjustmentBy = "%"
+                'Adjustments
+                If dtProjectInfo.Rows(0)("adjustment_by").ToString = "0" Then
+                    ' Only "0" means percent. Any other value, including empty, means dollars.
+                    objInv.adjustmentBy = "%"
                 Else
-                    tmpInvoice.adjustmentBy = "$"
+                    objInv.adjustmentBy = "$"
                 End If
 
-                tmpInvoice.adjustmentApplyTo = IIf(IsNumeric(tmpDsProjBill.Rows(0).Item("adjustment_apply_to").ToString), tmpDsProjBill.Rows(0).Item("adjustment_apply_to").ToString, 0)
-                tmpInvoice.adjustmentValue = IIf(IsNumeric(tmpDsProjBill.Rows(0).Item("adjustment_amount").ToString), tmpDsProjBill.Rows(0).Item("adjustment_amount").ToString(), 0)
-                tmpInvoice.adjustmentMethod = IIf(IsNumeric(tmpDsProjBill.Rows(0).Item("adjustment_type").ToString), tmpDsProjBill.Rows(0).Item("adjustment_type").ToString, 0)
+                objInv.adjustmentApplyTo = IIf(IsNumeric(dtProjectInfo.Rows(0)("adjustment_apply_to").ToString), dtProjectInfo.Rows(0)("adjustment_apply_to").ToString, 0)
+                objInv.adjustmentValue = IIf(IsNumeric(dtProjectInfo.Rows(0)("adjustment_amount").ToString), dtProjectInfo.Rows(0)("adjustment_amount").ToString, 0)
+                objInv.adjustmentMethod = IIf(IsNumeric(dtProjectInfo.Rows(0)("adjustment_type").ToString), dtProjectInfo.Rows(0)("adjustment_type").ToString, 0)
 
-                'Get CAP DPES_RATE DPES_TYPE
-                tmpInvoice.cap = 0
-                tmpInvoice.capAmount = 0.0
+                objInv.cap = 0
+                objInv.capAmount = 0
+                ' Both branches set the cap the same way. Only DSE/DPE also sets the multiplier
+                ' and type.
+                Select Case objInv.invoice_method
+                    Case "Multiple of DSE/DPE" 'Special Case
+                        objInv.cap = IIf(IsNumeric(dtProjectInfo.Rows(0)("flag_cap").ToString), dtProjectInfo.Rows(0)("flag_cap").ToString, 0)
+                        objInv.capAmount = IIf(IsNumeric(dtProjectInfo.Rows(0)("hourly_cap_amount")), dtProjectInfo.Rows(0)("hourly_cap_amount"), 0)
 
-                ' Only the "Multiple of DSE/DPE" method carries a multiplier and type. Every
-                ' method reads the cap.
-                Select Case tmpInvoice.invoice_method
-                    Case "Multiple of DSE/DPE"
-                        tmpInvoice.cap = IIf(IsNumeric(tmpDsProjBill.Rows(0).Item("flag_cap").ToString), tmpDsProjBill.Rows(0).Item("flag_cap").ToString, 0)
-                        tmpInvoice.capAmount = IIf(IsNumeric(tmpDsProjBill.Rows(0).Item("hourly_cap_amount")), tmpDsProjBill.Rows(0).Item("hourly_cap_amount"), 0)
-                        tmpInvoice.dpesMult = IIf(IsNumeric(tmpDsProjBill.Rows(0).Item("dsedpe_rate").ToString), tmpDsProjBill.Rows(0).Item("dsedpe_rate").ToString(), 0)
-                        tmpInvoice.dpesType = tmpDsProjBill.Rows(0).Item("dsedpe_type").ToString
+                        objInv.dpesMult = IIf(IsNumeric(dtProjectInfo.Rows(0)("dsedpe_rate").ToString), dtProjectInfo.Rows(0)("dsedpe_rate").ToString, 0)
+                        objInv.dpesType = dtProjectInfo.Rows(0)("dsedpe_type").ToString()
                     Case Else
-                        tmpInvoice.cap = IIf(IsNumeric(tmpDsProjBill.Rows(0).Item("flag_cap").ToString), tmpDsProjBill.Rows(0).Item("flag_cap").ToString, 0)
-                        tmpInvoice.capAmount = IIf(IsNumeric(tmpDsProjBill.Rows(0).Item("hourly_cap_amount")), tmpDsProjBill.Rows(0).Item("hourly_cap_amount"), 0)
+                        objInv.cap = IIf(IsNumeric(dtProjectInfo.Rows(0)("flag_cap").ToString), dtProjectInfo.Rows(0)("flag_cap").ToString, 0)
+                        objInv.capAmount = IIf(IsNumeric(dtProjectInfo.Rows(0)("hourly_cap_amount")), dtProjectInfo.Rows(0)("hourly_cap_amount"), 0)
                 End Select
 
-                If tmpDsProjBill.Rows(0).Item("flag_show_retainer") & "" <> "0" Then
-                    tmpShowRetainer = True
+                ' Appending "" turns DBNull into an empty string, so a null flag counts as not "0"
+                ' and turns the retainer on. Balance due below works the same way.
+                If dtProjectInfo.Rows(0)("flag_show_retainer") & "" <> "0" Then
+                    showRetainer = True
                 Else
-                    tmpShowRetainer = False
+                    showRetainer = False
                 End If
 
-                ' Any value other than "0", including blank, shows the invoice amount.
-                If tmpDsProjBill.Rows(0).Item("invoice_balance_due") & "" <> "0" Then
-                    tmpShowInvoiceAmount = True
+                If dtProjectInfo.Rows(0)("invoice_balance_due") & "" <> "0" Then
+                    showBalanceDue = True
                 Else
-                    tmpShowInvoiceAmount = False
+                    showBalanceDue = False
                 End If
 
-                tmpCreateInvoice = gf_CreateInvoice(True, tmpInvoice, tmpChargeReimburseExpense, tmpShowRetainer, tmpShowInvoiceAmount, tmpInvoiceID, False, pPreview)
+                objInv.flag_detaileddraft = If(dtProjectInfo.Rows(0)("flag_show_detailed_draft").ToString & "" = "1", 1, 0)
 
-                ' gf_CreateInvoice returns 0 on success, with the new ID in tmpInvoiceID, and 1
-                ' when a draft invoice already exists.
-                If tmpCreateInvoice = 0 Then
-                    Return tmpInvoiceID
-                ElseIf tmpCreateInvoice = 1 Then
+                ' A result of 0 returns the new invoice number. A result of 1 means a draft
+                ' already exists.
+                ReturnFlag = gf_CreateInvoice(True, objInv, blnCutOff, showRetainer, showBalanceDue, pOutInvoiceNumber, pIsPermitted, pPreview)
+                If ReturnFlag = 0 Then
+                    Return pOutInvoiceNumber
+                ElseIf ReturnFlag = 1 Then
                     Alert.Show("Draft Invoice already there")
                     Return ""
                 End If
 
             End If
-
-            ' Other result codes are returned as text only when pShowMsg is set. Any exception
-            ' returns an empty string.
-            If pShowMsg = False Then
-                gf_GenerateInvoice = ""
+            ' With no billing row, ReturnFlag is still 0, so this returns "0" when pShowMsg is
+            ' set. Other create results are only returned when pShowMsg is set.
+            If pShowMsg Then
+                Return ReturnFlag
             Else
-                gf_GenerateInvoice = tmpCreateInvoice
+                Return ""
             End If
+
         Catch ex As Exception
-            gf_GenerateInvoice = ""
+            Return ""
+
         End Try
 
+    End Function
+
+    Public Shared Function gf_PreviewInvoice(ByVal pInvNo As String, Optional ByVal pIsEmail As Boolean = False, Optional ByVal pEmailString As String = "",
+                                             Optional ByVal pAttachIntoSingle As Boolean = False, Optional pOpenMultiWindow As Boolean = False) As Boolean
+
+        Dim pPage As Web.UI.Page
+        Dim lSql As String
+        Dim lApps, pIdentity, pValue As String
+
+        If pAttachIntoSingle Or pOpenMultiWindow Then
+            ' The row picked is the one whose ParamValue sorts highest as text, not the key with
+            ' the highest number.
+            lSql = "SELECT TOP 1 ParamName FROM AOSTable WHERE ParamName LIKE 'MUL_INV_EMAIL_" & HttpContext.Current.Session("gs_UserID") & "_%' ORDER BY CAST(ParamValue AS NVARCHAR(MAX)) DESC"
+            lApps = gf_ExecuteQueryScalar(lSql, HttpContext.Current.Session("cnGlobal"))
+            If lApps = String.Empty Then
+                lApps = 1
+            Else
+                ' Only the last character of the highest key is used, so a suffix of 9 gives 10,
+                ' but a suffix of 10 reads as 0 and gives 1.
+                lApps = lApps.Substring(lApps.Length - 1)
+                If IsNumeric(lApps) Then lApps = Val(lApps) + 1 Else lApps = 1
+            End If
+            pIdentity = "MUL_INV_EMAIL_" & HttpContext.Current.Session("gs_UserID") & "_" & lApps
+            pValue = pInvNo & "||.." & gf_CleanString(pEmailString)
+            gf_WriteSettings("", pIdentity, pValue)
+        Else
+            ' A single invoice passes its number straight through, with nothing stored in
+            ' settings.
+            pIdentity = pInvNo
+        End If
+
+        ' The current handler must be a Page, or this assignment throws.
+        pPage = HttpContext.Current.Handler
+        ' ASP.NET registers a block only once per type and key, so a second "MyWin" script in the
+        ' same request is dropped. The Boolean values go into the URL as True or False.
+        pPage.ClientScript.RegisterClientScriptBlock(pPage.GetType(), "MyWin", "<script language=Javascript>window.open('../Main/ReportCenter.aspx?LoadApp=INVOICE&InvoiceNo=" & pIdentity & "&IsEmail=" & pIsEmail & "&EmailString=" & HttpUtility.UrlEncode(pEmailString) & "&AttachIntoSingle=" & pAttachIntoSingle & "&UniqueKeyInvoice=" & HttpContext.Current.Session("UniqueKeyInvoice") & "','_Blank','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');</script>")
+        HttpContext.Current.Session("AbortTemplateLoad") = True
+        Return True
     End Function
 
 #End Region

@@ -84,9 +84,7 @@ Partial Public Class ReportsCustomInvoices
 
         If strFiles.Length > 0 Then
             For I As Integer = 0 To strFiles.Length - 1
-                ' Keeps the file name without its folder and without the four-character ".rpc".
-                ' For example, "C:\R\Custom\Inv.rpc" has length 19 and its last "\" at 11, so the
-                ' substring starts at 12 with length 19 - 11 - 5 = 3, giving "Inv".
+                ' Keeps the file name without its folder and without ".rpc": ".../Custom/Inv.rpc" gives "Inv".
                 strFiles(I) = Path.GetFileNameWithoutExtension(strFiles(I))
                 ' Single quotes are doubled because the name is placed inside a DataTable.Select
                 ' filter string.

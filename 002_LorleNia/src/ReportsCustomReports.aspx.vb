@@ -32,6 +32,12 @@ Public Class ReportsCustomReports
         If Not Page.IsPostBack Then
             lblCustomReports2.Text = lblCustomReports2.Text.Replace("CALDAFEN servers", gs_ProductMode & " servers")
 
+            ' The report tree's categories (root rows without a query): the parent of an added report.
+            ddCategory.DataSource = gf_GetDataTable2(HttpContext.Current.Session("cnGlobal"), "SELECT report_id, name FROM report WHERE parent_id IS NULL AND sql_query IS NULL AND name IS NOT NULL ORDER BY name")
+            ddCategory.DataValueField = "report_id"
+            ddCategory.DataTextField = "name"
+            ddCategory.DataBind()
+
             fp_FillDataset()
             fp_Refresh()
         End If

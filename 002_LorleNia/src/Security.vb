@@ -158,6 +158,20 @@ Public Class Security
         share
         view_shared
     End Enum
+    ''' <summary>Slots of the RFIs array of gf_getSecurity (its privileges in code order) that 001's RFI page reads.</summary>
+    Public Enum SecObjects
+        Contact = 0
+        Document = 1
+        RFIModule = 7
+        DeleteContact = 5
+        DeleteDocument = 6
+    End Enum
+
+    ''' <summary>The value a slot holds for a privilege that is not allowed.</summary>
+    Public Enum SecPerCode
+        AllowNoAccess = 0
+    End Enum
+
     ''' <summary>
     ''' Member names are compared with the stored category names, apart from the three mapped in
     ''' gf_GetOneSecurity and gf_getSecurity, so renaming one breaks its lookups.

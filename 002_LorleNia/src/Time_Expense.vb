@@ -2273,7 +2273,7 @@ Public Class Time_Expense
 
     End Function
 
-    Public Function CreateUpdateTimeExpense(ByVal pIsUpdate As Boolean, Optional ByVal createduplicate As Boolean = False) As Short
+    Public Function CreateUpdateTimeExpense(Optional ByVal pIsUpdate As Boolean = False, Optional ByVal createduplicate As Boolean = False) As Short
 
         Dim gf As SQLNative = New SQLNative()
         Dim sb As StringBuilder = New StringBuilder()

@@ -181,7 +181,7 @@ Public Class account_code
 
         '   Open connection to the database
 
-        _da_account_code = New SqlDataAdapter("SELECT * FROM account_code WHERE 1=2;", CStr(HttpContext.Current.Session("cnGlobal")))
+        _da_account_code = New SqlDataAdapter("SELECT * FROM account_code WHERE 1=2;", CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
 
         '   Build Insert,Delete,Update command automatically by the CommandBuilder
 
@@ -229,7 +229,7 @@ Public Class account_code
 
         '   Open connection to the database
 
-        _da_account_code = New SqlDataAdapter("SELECT * FROM account_code WHERE account_code_id = '" & p_id.ToString & "';", CStr(HttpContext.Current.Session("cnGlobal")))
+        _da_account_code = New SqlDataAdapter("SELECT * FROM account_code WHERE account_code_id = '" & p_id.ToString & "';", CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
 
         '   Build Insert,Delete,Update command automatically by the CommandBuilder
 

@@ -24,9 +24,7 @@ Partial Public Class frmEmail
 
     Private f_EmailFormat As String
     Public f_AttachmentName As New ArrayList
-    ' Set when the form opens and read when Send posts back, so it outlives the page instance (as
-    ' g_ReportObject does).
-    Private Shared f_ReportObj As CrystalDecisions.CrystalReports.Engine.ReportDocument
+    Private f_ReportObj As CrystalDecisions.CrystalReports.Engine.ReportDocument
 
 
     Protected Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
@@ -102,6 +100,8 @@ Partial Public Class frmEmail
             End If
 
         Else
+            ' Send posts back: the report is the one the form was opened with, as on the first load.
+            f_ReportObj = If(Request.QueryString.Item("ReportDoc") IsNot Nothing, Session(Request.QueryString.Item("ReportDoc")), Session.Item("RptInEmail"))
             If AttachmentTempName.Value <> "" Then
                 fp_AddAttachments(AttachmentTempName.Value)
             End If
@@ -319,9 +319,9 @@ Partial Public Class frmEmail
                 If Not arrMailMsg(1) = "" Then MailMsg.CC.Add(arrMailMsg(1))
 
                 If Not arrMailMsg(2) = "" Then MailMsg.Subject = arrMailMsg(2)
-                If Not arrMailMsg(3) = "" Then
-                    MailMsg.Body = arrMailMsg(3).Replace(Environment.NewLine, "<br/>")
-                End If
+                ' Set even when empty: Mono's SmtpClient refuses a message with attachments and no body
+                ' (.NET reads a missing body as "").
+                MailMsg.Body = arrMailMsg(3).Replace(Environment.NewLine, "<br/>")
 
                 If Not arrMailMsg(4) = "" Then MailMsg.Bcc.Add(arrMailMsg(4))
 
@@ -598,7 +598,7 @@ Partial Public Class frmEmail
     Private Function fp_IsInReportExportsFolder(ByVal pFilePath As String) As Boolean
         Try
             Dim l_BasePath As String = Path.GetFullPath(gf_GetReportExportsPhysicalFolderPath(True))
-            If Not l_BasePath.EndsWith("\") Then l_BasePath = l_BasePath + "\"
+            If Not l_BasePath.EndsWith(Path.DirectorySeparatorChar) Then l_BasePath = l_BasePath + Path.DirectorySeparatorChar
             Dim l_FullPath As String = Path.GetFullPath(pFilePath)
             Return l_FullPath.StartsWith(l_BasePath, StringComparison.OrdinalIgnoreCase)
         Catch ex As Exception
@@ -664,14 +664,14 @@ Partial Public Class frmEmail
             If (arrMailElements(1) <> Nothing) Then
                 f_AttachmentName.Add(arrMailElements(1))
             Else
-                f_AttachmentName.Add(pReportObj.FileName.Substring(pReportObj.FileName.LastIndexOf("\") + 1).Replace(".rpc", ""))
+                f_AttachmentName.Add(Path.GetFileName(pReportObj.FileName).Replace(".rpc", ""))
             End If
 
             If arrMailElements(2) <> "" Then
                 txtMessage.Text = arrMailElements(2)
             End If
 
-            Dim l_SingleInvoice As String = pReportObj.FileName.Substring(pReportObj.FileName.LastIndexOf("\") + 1).Replace(".rpc", ".pdf")
+            Dim l_SingleInvoice As String = Path.GetFileName(pReportObj.FileName).Replace(".rpc", ".pdf")
             txtAttachment.Text = g_ReportObject.Count.ToString & " Attachments of " & l_SingleInvoice
             Exit Sub
 
@@ -841,6 +841,8 @@ Partial Public Class frmEmail
         Dim postedFile As HttpPostedFile = fuFile.PostedFile
         If Not postedFile Is Nothing AndAlso postedFile.FileName <> "" Then
             Dim lpath As String = gf_GetReportExportsPhysicalFolderPath(True)
+            ' The session's folder exists only once a mail was sent from it (fp_SendMail makes it).
+            Directory.CreateDirectory(lpath)
 
 
             If Not lpath.EndsWith("\") Then

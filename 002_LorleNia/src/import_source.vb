@@ -174,7 +174,7 @@ Public Class import_source
         '----------------------------------------------------------
 
         _da_import_source = New SqlClient.SqlDataAdapter("SELECT * FROM import_source WHERE 1=2;",
-                                                        CStr(HttpContext.Current.Session("cnGlobal")))
+                                                        CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         _ds_import_source = New DataSet()
         ' WHERE 1=2 returns no rows but still loads the table's columns. NewRow and the command
         ' builder need those columns to build the INSERT.
@@ -223,7 +223,7 @@ Public Class import_source
         '----------------------------------------------------------
 
         _da_import_source = New SqlClient.SqlDataAdapter("SELECT * FROM import_source WHERE import_source_id = '" & p_id.ToString & "';",
-                                                      CStr(HttpContext.Current.Session("cnGlobal")))
+                                                      CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         _ds_import_source = New DataSet()
         ' The SELECT must return the primary key column, or the command builder cannot generate
         ' the UPDATE used below.

@@ -287,7 +287,7 @@ Public Class invoice_defaults
 
         '   Open connection to the database
 
-        _da_invoice_defaults = New SqlDataAdapter("SELECT * FROM invoice_defaults WHERE 1=2;", CStr(HttpContext.Current.Session("cnGlobal")))
+        _da_invoice_defaults = New SqlDataAdapter("SELECT * FROM invoice_defaults WHERE 1=2;", CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
 
         '   Build Insert,Delete,Update command automatically by the CommandBuilder
 
@@ -351,7 +351,7 @@ Public Class invoice_defaults
 
         '   Open connection to the database
 
-        _da_invoice_defaults = New SqlDataAdapter("SELECT * FROM invoice_defaults WHERE invoice_defaults_id = '" & p_id.ToString & "';", CStr(HttpContext.Current.Session("cnGlobal")))
+        _da_invoice_defaults = New SqlDataAdapter("SELECT * FROM invoice_defaults WHERE invoice_defaults_id = '" & p_id.ToString & "';", CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
 
         '   Build Insert,Delete,Update command automatically by the CommandBuilder
 

@@ -45,5 +45,50 @@ Public Module mdlGlobalFunctions
         Return TypeHelper.gf_GetDataTable(cmd)
     End Function
 
+    ''' <summary>
+    ''' The web map of an address, for window.open: a contact's address tab (pTabName given) or a
+    ''' project's address (pTabName empty); pMapType "StreetMap" shows the place, "Direction" the way there.
+    ''' </summary>
+    Public Function gf_getMapURL(ByVal pID As Object, ByVal pMapType As String, ByVal pTabName As String) As String
+        Dim cmd As New SqlClient.SqlCommand()
+        If String.IsNullOrEmpty(pTabName) Then
+            cmd.CommandText = "SELECT TOP 1 project_address1, project_city, project_state, project_zip, project_country FROM project_address WHERE project_id = @id"
+        Else
+            cmd.CommandText = "SELECT TOP 1 address1, city, state, zip, country FROM address WHERE contact_id = @id AND tab_name = @tab"
+            cmd.Parameters.Add("@tab", SqlDbType.NVarChar).Value = pTabName
+        End If
+        cmd.Parameters.Add("@id", SqlDbType.UniqueIdentifier).Value = New Guid(pID.ToString())
+        Dim lTable As DataTable = TypeHelper.gf_GetDataTable(cmd)
+        Dim lPlace As String = ""
+        If lTable.Rows.Count > 0 Then lPlace = String.Join(" ", lTable.Rows(0).ItemArray.Select(Function(v) v.ToString().Trim()).Where(Function(v) v <> ""))
+        If pMapType = "Direction" Then Return "https://www.google.com/maps/dir/?api=1&destination=" & Uri.EscapeDataString(lPlace)
+        Return "https://www.google.com/maps/search/?api=1&query=" & Uri.EscapeDataString(lPlace)
+    End Function
+
+
+    ''' <summary>The highest pColumn of pTable's rows that pWhere (" WHERE ..." or "") and pExtra select; 0 when there are none.</summary>
+    Public Function gf_GetSortOrder(ByVal pTable As String, ByVal pWhere As String, ByVal pExtra As String, ByVal pColumn As String) As Integer
+        Dim lValue As String = gf_ExecuteQueryScalar("SELECT MAX(" & pColumn & ") FROM " & pTable & " " & pWhere & " " & pExtra, HttpContext.Current.Session("cnGlobal")) & ""
+        Return If(lValue = "", 0, CInt(lValue))
+    End Function
+
+
+    ' The settings, clean-string and error-page helpers that 001 calls as mdlGlobalFunctions stand
+    ' once, in the Admin app's mdlGProc.
+    Public Function gf_GetSettings(ByRef AppName As String, ByRef KeyName As String, Optional ByVal pDefault As String = "", Optional ByVal pType As String = "String") As String
+        Return ArchiOfficeAdmin.mdlGProc.gf_GetSettings(AppName, KeyName, pDefault, pType)
+    End Function
+
+    Public Function gf_WriteSettings(ByVal AppName As String, ByVal KeyName As String, ByVal value As String)
+        Return ArchiOfficeAdmin.mdlGProc.gf_WriteSettings(AppName, KeyName, value)
+    End Function
+
+    Public Function gf_CleanString(ByVal sInput As String) As String
+        Return ArchiOfficeAdmin.mdlGProc.gf_CleanString(sInput)
+    End Function
+
+    Public Function gf_BuildHTMLErrMsg(ByVal pErrMessage As String, Optional ByVal pErrSuggestion As String = "", Optional ByVal pReturnPage As String = "") As String
+        Return ArchiOfficeAdmin.mdlGProc.gf_BuildHTMLErrMsg(pErrMessage, pErrSuggestion, pReturnPage)
+    End Function
 
 End Module

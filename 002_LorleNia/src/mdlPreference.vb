@@ -73,7 +73,7 @@ Public Module mdlPreference
             If Not (file.FileName = "") Then
                 Dim x As Integer
                 Dim sName As String = System.IO.Path.GetTempPath()
-                If Not sName.EndsWith("\") Then sName = sName & "\"
+                If Not sName.EndsWith(System.IO.Path.DirectorySeparatorChar) Then sName = sName & System.IO.Path.DirectorySeparatorChar
                 Dim sBaseFileName As String = System.IO.Path.GetFileName(file.FileName),
                     sfileExtension As String,
                     strSaveLocAndName As String = sName & sBaseFileName,

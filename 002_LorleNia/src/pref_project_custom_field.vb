@@ -90,13 +90,13 @@ Public Class pref_project_custom_field
 
     ''' <summary>
     ''' Adds one row with only the set fields. It returns True whenever no exception is thrown. The
-    ''' connection string is read from the ASP.NET session, so a live request with a session is
+    ''' open connection is read from the ASP.NET session, so a live request with a session is
     ''' required.
     ''' </summary>
     Function Insert() As Boolean
         ' WHERE 1=2 loads the column schema with no rows, giving NewRow and the command builder
         ' the table layout.
-        _da_pref_project_custom_field = New System.Data.SqlClient.SqlDataAdapter("SELECT * FROM pref_project_custom_field WHERE 1=2;", CStr(System.Web.HttpContext.Current.Session("cnGlobal")))
+        _da_pref_project_custom_field = New System.Data.SqlClient.SqlDataAdapter("SELECT * FROM pref_project_custom_field WHERE 1=2;", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         _ds_pref_project_custom_field = New DataSet()
         _da_pref_project_custom_field.Fill(_ds_pref_project_custom_field)
         _cmdBuilder = New SqlClient.SqlCommandBuilder(_da_pref_project_custom_field)
@@ -143,7 +143,7 @@ Public Class pref_project_custom_field
     ''' is cleared when unset. It returns False if the id matches no row.
     ''' </summary>
     Function Update(ByVal p_id As Guid) As Boolean
-        _da_pref_project_custom_field = New System.Data.SqlClient.SqlDataAdapter("SELECT * FROM pref_project_custom_field WHERE pref_project_custom_field_id = '" & p_id.ToString & "';", CStr(System.Web.HttpContext.Current.Session("cnGlobal")))
+        _da_pref_project_custom_field = New System.Data.SqlClient.SqlDataAdapter("SELECT * FROM pref_project_custom_field WHERE pref_project_custom_field_id = '" & p_id.ToString & "';", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         _ds_pref_project_custom_field = New DataSet()
         _da_pref_project_custom_field.Fill(_ds_pref_project_custom_field)
         _cmdBuilder = New SqlClient.SqlCommandBuilder(_da_pref_project_custom_field)

@@ -345,7 +345,7 @@ Public Class preferences_locale
         '----------------------------------------------------------
 
         _da_preferences_locale = New SqlClient.SqlDataAdapter("SELECT * FROM preferences_locale WHERE 1=2;",
-                                                        CStr(HttpContext.Current.Session("cnGlobal")))
+                                                        CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         _ds_preferences_locale = New DataSet()
         ' WHERE 1=2 returns no rows but loads the column layout needed by NewRow and the generated
         ' INSERT.
@@ -433,7 +433,7 @@ Public Class preferences_locale
         '----------------------------------------------------------
 
         _da_preferences_locale = New SqlClient.SqlDataAdapter("SELECT * FROM preferences_locale WHERE preferences_locale_id = '" & p_id.ToString & "';",
-                                                      CStr(HttpContext.Current.Session("cnGlobal")))
+                                                      CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         _ds_preferences_locale = New DataSet()
         ' The command builder needs the primary key in this result to generate the UPDATE.
         _da_preferences_locale.Fill(_ds_preferences_locale)

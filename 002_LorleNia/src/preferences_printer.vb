@@ -128,7 +128,7 @@ Public Class preferences_printer
         '----------------------------------------------------------
 
         _da_preferences_printer = New SqlClient.SqlDataAdapter("SELECT * FROM preferences_printer WHERE 1=2;",
-                                                        CStr(HttpContext.Current.Session("cnGlobal")))
+                                                        CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         _ds_preferences_printer = New DataSet()
         ' WHERE 1=2 loads only the column layout, which the new row and the command builder's
         ' INSERT depend on.
@@ -175,7 +175,7 @@ Public Class preferences_printer
         '----------------------------------------------------------
 
         _da_preferences_printer = New SqlClient.SqlDataAdapter("SELECT * FROM preferences_printer WHERE preferences_printer_id = '" & p_id.ToString & "';",
-                                                      CStr(HttpContext.Current.Session("cnGlobal")))
+                                                      CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         _ds_preferences_printer = New DataSet()
         ' The command builder needs the primary key in this result to generate an UPDATE.
         _da_preferences_printer.Fill(_ds_preferences_printer)

@@ -172,7 +172,7 @@ Public Class preferences_user_defaults
         '----------------------------------------------------------
 
         _da_preferences_user_defaults = New SqlClient.SqlDataAdapter("SELECT * FROM preferences_user_defaults WHERE 1=2;",
-                                                        CStr(HttpContext.Current.Session("cnGlobal")))
+                                                        CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         _ds_preferences_user_defaults = New DataSet()
         ' WHERE 1=2 loads only the column layout, which NewRow and the command builder's INSERT
         ' rely on.
@@ -221,7 +221,7 @@ Public Class preferences_user_defaults
         '----------------------------------------------------------
 
         _da_preferences_user_defaults = New SqlClient.SqlDataAdapter("SELECT * FROM preferences_user_defaults WHERE preferences_user_default_id = '" & p_id.ToString & "';",
-                                                      CStr(HttpContext.Current.Session("cnGlobal")))
+                                                      CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         _ds_preferences_user_defaults = New DataSet()
         ' This result must include the primary key, or the command builder cannot generate the
         ' UPDATE.

@@ -667,7 +667,7 @@ Public Class project_job_code
     Public Function Insert_project_job_code() As Boolean
         Try
             'connect to database
-            _da_project_job_code = New SqlDataAdapter("SELECT * FROM project_job_code WHERE 1=2;", CStr(Web.HttpContext.Current.Session("cnGlobal")))
+            _da_project_job_code = New SqlDataAdapter("SELECT * FROM project_job_code WHERE 1=2;", CType(Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
             _ds_project_job_code = New DataSet
             _da_project_job_code.Fill(_ds_project_job_code)
             ' The builder attaches to the adapter and creates the INSERT and UPDATE commands that
@@ -740,7 +740,7 @@ Public Class project_job_code
         Dim _original_project_job_code_id As Guid
         Try
             'connect to database
-            _da_project_job_code = New SqlDataAdapter("SELECT * FROM project_job_code WHERE project_job_code_id = '" & p_id.ToString & "';", CStr(Web.HttpContext.Current.Session("cnGlobal")))
+            _da_project_job_code = New SqlDataAdapter("SELECT * FROM project_job_code WHERE project_job_code_id = '" & p_id.ToString & "';", CType(Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
             _ds_project_job_code = New DataSet
             _da_project_job_code.Fill(_ds_project_job_code)
             _cmdBuilder = New SqlCommandBuilder(_da_project_job_code)

@@ -54,6 +54,12 @@ Public Class project_misc
         End Try
 
     End Sub
+    ''' <summary>
+    ''' Used for new records (001's pages). Every property starts as Nothing or Guid.Empty.
+    ''' </summary>
+    Public Sub New()
+
+    End Sub
     Private _ds_project_misc As DataSet
     Private _da_project_misc As SqlDataAdapter
     Private _cmdBuilder As SqlCommandBuilder

@@ -466,6 +466,18 @@ Partial Public Class report
             If dsViewReport IsNot Nothing Then RptDoc_view_report.SetDataSource(dsViewReport.ToTable())
             ' ReportView keeps and closes the current report under this key.
             HttpContext.Current.Session("currentReport") = RptDoc_view_report
+            ' Invoices to e-mail: frmEmail attaches every report of g_ReportObject. One invoice mailed on
+            ' its own opens frmEmail here, with the address and subject of pEmailString ("to|.subject.|").
+            If sViewOption = "EMAIL" Then
+                If HttpContext.Current.Session("gbAttachInvtoSingleEmail") & "" = "True" Then
+                    g_ReportObject.Add(RptDoc_view_report)
+                Else
+                    HttpContext.Current.Session("RptInEmail") = RptDoc_view_report
+                    Dim lMail As String() = (pEmailString & "").Split(New String() {"|."}, StringSplitOptions.None)
+                    HttpContext.Current.Response.Redirect("../ReportCenter/ReportCenter/frmEmail.aspx?ReportDoc=RptInEmail&EmailType=0&EmailTo=" & HttpUtility.UrlEncode(lMail(0).Trim()) &
+                        "&pSubject=" & HttpUtility.UrlEncode(If(lMail.Length > 1, lMail(1).Replace(".|", "").Trim(), "")) & "&pInvNumber=" & HttpUtility.UrlEncode(HttpContext.Current.Session("UniqueKeyInvoice") & ""), False)
+                End If
+            End If
             ' PDF, RTF and EXPORT (CSV) go to ReportExport under the name ReportView sends the browser
             ' to: "<report>_<date>.<ext>" for a report, "<project number>_Inv<invoice number>.<ext>"
             ' for an invoice (spaces as "_"); the viewer shows the document itself.
@@ -477,7 +489,9 @@ Partial Public Class report
                 Dim lFile As String
                 If pIsInvoice Then
                     Dim lInvNum As String = (HttpContext.Current.Session("IR_InvNum") & "").Replace("<", "").Replace(">", "")
-                    Dim lProjectNumber As String = gf_ExecuteQueryScalar("SELECT [Project_Number] FROM [Project] WHERE [Project_ID] = (SELECT TOP 1 project_ID FROM invoice WHERE invoice_number='" & Replace(lInvNum, "'", "''") & "')", HttpContext.Current.Session("cnGlobal"))
+                    Dim lData As New SQLNative
+                    lData.AddParameter("@invoice_number", SqlDbType.NVarChar, lInvNum)
+                    Dim lProjectNumber As String = lData.ExecuteScalar("SELECT project_number FROM project WHERE project_id = (SELECT TOP 1 project_id FROM invoice WHERE invoice_number = @invoice_number)") & ""
                     lFile = If(lProjectNumber <> "", lProjectNumber & "_Inv", "") & lInvNum & "." & lExt
                 Else
                     lFile = Path.GetFileName(lPath).Replace(".rpt", "_" & Date.Today & "." & lExt)

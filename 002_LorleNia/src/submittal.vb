@@ -184,6 +184,9 @@ Public Class submittal
 		End Set
 	End Property	
 
+	''' <summary>The date the submittal came in (001's submittal page sets it).</summary>
+	Public Property received_date As Nullable(Of DateTime)
+
 	Public Property planned_submittal_date() As Nullable(Of DateTime)
 		Get
 			Return _planned_submittal_date
@@ -400,6 +403,7 @@ Public Class submittal
         If Not nr_copies_referred Is Nothing Then _Row("nr_copies_referred") = nr_copies_referred
         If Not nr_copies_returned_to_gc Is Nothing Then _Row("nr_copies_returned_to_gc") = nr_copies_returned_to_gc
         If Not planned_submittal_date Is Nothing Then _Row("planned_submittal_date") = planned_submittal_date
+        If Not received_date Is Nothing Then _Row("received_date") = received_date
         If Not user_id = System.Guid.Empty Then _Row("user_id") = user_id
         If Not referred_to Is Nothing Then _Row("referred_to") = referred_to
         If Not comments Is Nothing Then _Row("comments") = comments
@@ -463,6 +467,7 @@ Public Class submittal
             If Not nr_copies_referred Is Nothing Then _Row("nr_copies_referred") = nr_copies_referred
             If Not nr_copies_returned_to_gc Is Nothing Then _Row("nr_copies_returned_to_gc") = nr_copies_returned_to_gc
             If Not planned_submittal_date Is Nothing Then _Row("planned_submittal_date") = planned_submittal_date
+        If Not received_date Is Nothing Then _Row("received_date") = received_date
             If Not user_id = System.Guid.Empty Then _Row("user_id") = user_id
             If Not referred_to Is Nothing Then _Row("referred_to") = referred_to
             If Not comments Is Nothing Then _Row("comments") = comments

@@ -403,9 +403,9 @@ Public Class user_hr
     ''' </summary>
     Function Insert_user_hr() As Boolean
         ' WHERE 1=2 matches no row. Fill therefore loads only the column schema, which NewRow and
-        ' the command builder need. The connection string comes from the ASP.NET session, so this
+        ' the command builder need. The open connection comes from the ASP.NET session, so this
         ' must run inside a request that has a session.
-        _da_user_hr = New System.Data.SqlClient.SqlDataAdapter("SELECT * FROM user_hr WHERE 1=2;", CStr(System.Web.HttpContext.Current.Session("cnGlobal")))
+        _da_user_hr = New System.Data.SqlClient.SqlDataAdapter("SELECT * FROM user_hr WHERE 1=2;", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         _ds_user_hr = New DataSet()
         _da_user_hr.Fill(_ds_user_hr)
         ' The builder generates the INSERT command from the SELECT above when the adapter calls
@@ -570,7 +570,7 @@ Public Class user_hr
     ''' False when no such row exists and True after a successful write.
     ''' </summary>
     Function Update_user_hr(ByVal p_id As Guid) As Boolean
-        _da_user_hr = New System.Data.SqlClient.SqlDataAdapter("SELECT * FROM user_hr WHERE user_hr_id = '" & p_id.ToString & "';", CStr(System.Web.HttpContext.Current.Session("cnGlobal")))
+        _da_user_hr = New System.Data.SqlClient.SqlDataAdapter("SELECT * FROM user_hr WHERE user_hr_id = '" & p_id.ToString & "';", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         _ds_user_hr = New DataSet()
         _da_user_hr.Fill(_ds_user_hr)
         ' The builder can produce an UPDATE only if the SELECT returns the table's primary key or
@@ -761,7 +761,7 @@ Public Class user_hr
     ' 		and  time_expense_slip_proj_option
     '------------------------------------------------------------
     Public Shared Function gf_getTimeExpenseSettings(ByVal userid As Guid) As DataTable
-        ' Uses SQLNative's connection string, not the session string used above, so this method
+        ' Uses SQLNative's connection string, not the session connection used above, so this method
         ' also works where the session value is absent.
         Try
             Using cn As New SqlClient.SqlConnection(New SQLNative().ConnectionString)

@@ -151,13 +151,7 @@ Public Class Encryption
             currentPosition = 0
 
             Try
-                Do Until totalBytes < currentPosition
-
-                    _fsDecryptedWriter.Write(rawData, 0, rawData.Length)
-
-                    currentPosition = fsdecrypted.Length + Convert.ToUInt32((rawData.Length \ des.BlockSize * des.BlockSize))
-
-                Loop
+                _fsDecryptedWriter.Write(rawData, 0, rawData.Length)
                 _fsDecryptedWriter.FlushFinalBlock()
 
                 'Convert the decrypted data into the original data.

@@ -12,7 +12,18 @@ public partial class Engine
     static readonly HashSet<string> TextTypes = new(StringComparer.OrdinalIgnoreCase) { "char", "varchar", "nchar", "nvarchar", "text", "ntext", "uniqueidentifier", "sysname", "xml" };
 
     // ------------------------------------------------------------ RPC
-    public void RunRpc(string proc, int procId, List<Param> ps)
+    /// <summary>SET options a procedure or sp_executesql sets last until it returns, as in SQL Server (the client's
+    /// schema query "SET FMTONLY ON; SELECT ..." through sp_executesql sends no FMTONLY OFF after it).</summary>
+    T KeepSetOptions<T>(Func<T> run)
+    {
+        bool nc = NoCount, fo = FmtOnly, br = Browse; int df = DateFirst;
+        try { return run(); }
+        finally { NoCount = nc; FmtOnly = fo; Browse = br; DateFirst = df; }
+    }
+
+    public void RunRpc(string proc, int procId, List<Param> ps) => KeepSetOptions(() => { RunRpcCall(proc, procId, ps); return 0; });
+
+    void RunRpcCall(string proc, int procId, List<Param> ps)
     {
         if (proc == null && procId == 10 || proc != null && proc.TrimStart('[').StartsWith("sp_executesql", StringComparison.OrdinalIgnoreCase))
         {
@@ -182,7 +193,7 @@ public partial class Engine
         try
         {
             var stmts = new Parser(Lexer.Lex(body)).ParseAll();
-            try { RunList(stmts, true); } catch (ReturnSignal r) { status = r.Status; }
+            KeepSetOptions(() => { try { RunList(stmts, true); } catch (ReturnSignal r) { status = r.Status; } return 0; });
         }
         finally { procDepth--; vars = saved; }
         for (int k = 0; k < args.Count; k++)
@@ -195,7 +206,7 @@ public partial class Engine
         var saved = vars;
         vars = ps ?? new(StringComparer.OrdinalIgnoreCase);
         procDepth++;
-        try { try { RunList(new Parser(Lexer.Lex(sql)).ParseAll(), true); } catch (ReturnSignal) { } }
+        try { KeepSetOptions(() => { try { RunList(new Parser(Lexer.Lex(sql)).ParseAll(), true); } catch (ReturnSignal) { } return 0; }); }
         finally { procDepth--; vars = saved; }
     }
 
@@ -208,6 +219,61 @@ public partial class Engine
             Exec("ALTER TABLE " + Q(parts[0]) + " RENAME COLUMN " + Q(parts[^1]) + " TO " + Q(to)); return;
         }
         Exec("ALTER TABLE " + Q(from) + " RENAME TO " + Q(to));
+    }
+
+    // ------------------------------------------------------------ SELECT ... INTO table
+    /// <summary>The INTO of "SELECT list INTO table FROM ...", or -1.</summary>
+    static int IntoAt(List<Tok> t)
+    {
+        int d = 0;
+        for (int i = 1; i < t.Count; i++)
+        {
+            if (t[i].IsOp("(")) d++; else if (t[i].IsOp(")")) d--;
+            else if (d == 0 && (t[i].Is("FROM") || t[i].Is("WHERE") || t[i].Is("UNION"))) return -1;
+            else if (d == 0 && t[i].Is("INTO")) return i;
+        }
+        return -1;
+    }
+
+    /// <summary>SELECT ... INTO table creates the table with the columns and types of the result and fills it.</summary>
+    void SelectInto(List<Tok> t, bool rpc)
+    {
+        int into = IntoAt(t), j = into + 1;
+        string name = t[j].Text; while (j + 2 < t.Count && t[j + 1].IsOp(".")) { j += 2; name = t[j].Text; }
+        var sel = t.Take(into).Concat(t.Skip(j + 1)).ToList();
+        if (ObjectExists(name, "table") || ObjectExists(name, "view")) throw new TSqlException("There is already an object named '" + name + "' in the database.", 2714);
+        var rw = Tr.FixOrderByNames(FixBlankVsNumber(Tr.Rewrite(sel)));
+        var sql = Tr.Emit(rw);
+        var defs = new List<string>();
+        using (var cmd = Lite.CreateCommand())
+        {
+            cmd.CommandText = sql; Bind(cmd, sql, null);
+            using var r = cmd.ExecuteReader();
+            var cols = Describe(r);
+            var its = ItemTypes(rw);
+            for (int i = 0; i < cols.Count; i++)
+            {
+                var c = cols[i];
+                if (string.IsNullOrEmpty(c.Name)) throw new TSqlException("An object or column name is missing or empty. For SELECT INTO statements, verify each column has a name.", 1038);
+                string decl = c.BaseTable != null ? DeclOf(c.BaseTable, c.BaseColumn) : null;
+                var ct = decl != null ? ColType.FromDeclared(decl) : c.Type ?? (its != null && its.Count == cols.Count ? its[i] : null);
+                decl ??= ct == null ? "" : ct.T switch
+                {
+                    TT.Guid => "uniqueidentifier", TT.Int1 => "tinyint", TT.Int2 => "smallint", TT.Int4 => "int", TT.Int8 => "bigint", TT.Bit => "bit",
+                    TT.Float4 => "real", TT.Float8 => "float", TT.Money => "money", TT.SmallMoney => "smallmoney", TT.Decimal => "decimal(" + ct.Prec + ", " + ct.Scale + ")",
+                    TT.DateTime => "datetime", TT.SmallDateTime => "smalldatetime", TT.Date => "date", TT.DateTime2 => "datetime2",
+                    TT.NVarChar or TT.VarChar => "nvarchar(" + (ct.MaxLen > 0 ? ct.MaxLen : 4000) + ")", TT.NText or TT.Text => "ntext", TT.Image => "image",
+                    TT.VarBinary => "varbinary(" + (ct.MaxLen > 0 ? ct.MaxLen : 8000) + ")", _ => "sql_variant"
+                };
+                decl = decl.Replace(" identity", "");
+                defs.Add(Q(c.Name) + " " + decl + (ct != null && (ct.IsText || ct.T == TT.Guid) ? " COLLATE NOCASE" : ""));
+            }
+        }
+        EnsureTran();
+        Exec("CREATE TABLE " + Q(name) + " (" + string.Join(", ", defs) + ")");
+        using var ins = Lite.CreateCommand();
+        ins.CommandText = "INSERT INTO " + Q(name) + " " + sql; Bind(ins, sql, null); ins.CommandTimeout = 1;
+        DoneCount(rpc, 0xC3, Busy(() => ins.ExecuteNonQuery()));
     }
 
     // ------------------------------------------------------------ CREATE

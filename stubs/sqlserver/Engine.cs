@@ -31,6 +31,12 @@ public partial class Engine
 
     public Engine(TdsWriter w) { W = w; }
 
+    // a request still running after this long is interrupted, so a runaway statement cannot hold a session
+    // (and SQLite's write lock) for good
+    const long RequestLimitMs = 300_000;
+    public long RequestStart; // set by the session while a request runs
+    SQLitePCL.delegate_progress progress;
+
     // ------------------------------------------------------------ databases
     public static string DbPath(string db)
     {
@@ -63,8 +69,11 @@ public partial class Engine
         Lite?.Close(); Lite?.Dispose();
         Lite = new SqliteConnection("Data Source=" + path + ";Pooling=False;Default Timeout=60");
         Lite.Open();
+        SQLitePCL.raw.sqlite3_progress_handler(Lite.Handle, 100000, progress ??= _ => RequestStart != 0 && Environment.TickCount64 - RequestStart > RequestLimitMs ? 1 : 0, null);
         Db = Path.GetFileNameWithoutExtension(path);
-        Exec("PRAGMA busy_timeout=60000; PRAGMA journal_mode=WAL; PRAGMA synchronous=NORMAL; PRAGMA case_sensitive_like=OFF; PRAGMA recursive_triggers=OFF;");
+        dbPath = path;
+        // SQLite waits 1 s for a lock; Microsoft.Data.Sqlite retries a busy statement until its command timeout (60 s)
+        Exec("PRAGMA busy_timeout=1000; PRAGMA journal_mode=WAL; PRAGMA synchronous=NORMAL; PRAGMA case_sensitive_like=OFF; PRAGMA recursive_triggers=OFF;");
         Exec("CREATE TABLE IF NOT EXISTS __procs(name TEXT PRIMARY KEY COLLATE NOCASE, body TEXT);");
         Functions.Register(this);
         Exec(SysViews);
@@ -157,8 +166,10 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
     /// <summary>Runs one batch; writes its tokens to W ending with a final DONE (or DONEPROC for RPC).</summary>
     public void RunBatch(string sql, Dictionary<string, Var> ps, bool rpc, List<Param> outs = null)
     {
+        if (Trace) TraceOut.WriteLine("[" + Spid + "] " + (rpc ? "rpc" : "batch") + ": " + sql);
         LastError = null;
         bool err = false; int ret = 0;
+        if (rpc || procDepth == 0) statementFailed = false;
         var saved = vars;
         vars = new(StringComparer.OrdinalIgnoreCase);
         if (ps != null) foreach (var kv in ps) vars[kv.Key] = kv.Value;
@@ -179,9 +190,9 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
                 for (int i = 0; i < outs.Count; i++)
                     if (outs[i].Output && vars.TryGetValue(outs[i].Name, out var v))
                         W.ReturnValue(i, outs[i].Name, outs[i].Type, Functions.ToClr(v.V, outs[i].Type));
-            W.Done(TdsWriter.DONEPROC, err ? 2 : 0, 0, 0);
+            W.Done(TdsWriter.DONEPROC, err || statementFailed ? 2 : 0, 0, 0);
         }
-        else W.Done(TdsWriter.DONE, err ? 2 : 0, 0, 0);
+        else W.Done(TdsWriter.DONE, err || statementFailed ? 2 : 0, 0, 0);
         vars = saved;
     }
 
@@ -190,7 +201,7 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
         int num = ex is TSqlException te ? te.Number : ex is SqliteException se ? MapSqliteError(se) : 245;
         string msg = ex is SqliteException se2 ? MapSqliteMessage(se2) : ex.Message;
         LastError = msg; lastErrorMessage = msg; lastErrorNumber = num;
-        if (Trace) Console.Error.WriteLine("[" + Spid + "] error: " + ex);
+        if (Trace) TraceOut.WriteLine("[" + Spid + "] error: " + ex);
         W.Message(true, num, 1, 16, msg);
     }
 
@@ -201,8 +212,11 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
         if (e.Message.Contains("no such column")) return 207;
         if (e.Message.Contains("already exists")) return 2714;
         if (e.Message.Contains("ambiguous column name")) return 209;
+        if (e.Message.Contains("maximum recursion")) return 530;
+        if (e.Message.Contains("Conversion failed")) return 245;
         if (e.Message.Contains("duplicate column name")) return 2705;
         if (e.SqliteErrorCode == 5 || e.SqliteErrorCode == 6) return 1205;
+        if (e.SqliteErrorCode == 9) return 3617;
         return 102;
     }
     static string MapSqliteMessage(SqliteException e)
@@ -218,14 +232,21 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
         if (dc.Success) return "Column names in each table must be unique. Column name '" + dc.Groups[1].Value + "' is specified more than once.";
         var ae = Regex.Match(m, "^(?:table|index|view|trigger) \"?([^\" ]+)\"? already exists");
         if (ae.Success) return "There is already an object named '" + ae.Groups[1].Value + "' in the database.";
+        if (e.SqliteErrorCode == 9) return "The request ran longer than " + RequestLimitMs / 1000 + " s and was stopped by the SQL Server stand-in.";
         if (m.Contains("UNIQUE constraint failed")) return "Violation of PRIMARY KEY or UNIQUE constraint. Cannot insert duplicate key (" + m + ").";
         if (m.Contains("NOT NULL constraint failed")) return "Cannot insert the value NULL into column (" + m + "); column does not allow nulls.";
         return m;
     }
 
+    // A constraint violation ends its statement only, and the batch goes on (outside TRY), as in SQL Server.
+    int tryDepth; bool statementFailed;
     void RunList(List<Stmt> list, bool rpc)
     {
-        foreach (var s in list) Run(s, rpc);
+        foreach (var s in list)
+        {
+            try { Run(s, rpc); }
+            catch (SqliteException se) when (tryDepth == 0 && se.SqliteErrorCode == 19) { Error(se); statementFailed = true; }
+        }
     }
 
     void Run(Stmt s, bool rpc)
@@ -234,10 +255,15 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
         {
             case BlockStmt b:
                 if (!b.Try) { RunList(b.Body, rpc); return; }
+                Exception caught = null;
+                tryDepth++;
                 try { RunList(b.Body, rpc); }
-                catch (Exception ex) when (ex is not ReturnSignal && ex is not BreakSignal)
+                catch (Exception ex) when (ex is not ReturnSignal && ex is not BreakSignal) { caught = ex; }
+                finally { tryDepth--; }
+                if (caught != null)
                 {
-                    lastErrorMessage = ex.Message; lastErrorNumber = ex is TSqlException te ? te.Number : 50000;
+                    lastErrorMessage = caught is SqliteException cs ? MapSqliteMessage(cs) : caught.Message;
+                    lastErrorNumber = caught is TSqlException te ? te.Number : caught is SqliteException cs2 ? MapSqliteError(cs2) : 50000;
                     if (b.Catch != null) RunList(b.Catch, rpc);
                 }
                 return;
@@ -275,11 +301,12 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
     {
         if (t.Count == 0) return;
         string k = t[0].Up, k2 = t.Count > 1 ? t[1].Up : "";
-        if (tranPending && k is "INSERT" or "UPDATE" or "DELETE" or "MERGE" or "TRUNCATE" or "CREATE" or "ALTER" or "DROP" or "WITH") EnsureTran();
+        if (tranPending && (k is "INSERT" or "UPDATE" or "DELETE" or "MERGE" or "TRUNCATE" or "CREATE" or "ALTER" or "DROP" || k == "WITH" && BodyAfterCte(t) is int b && b >= 0 && !t[b].Is("SELECT"))) EnsureTran();
         switch (k)
         {
             case "SELECT":
                 if (IsAssignSelect(t)) { AssignSelect(t); return; }
+                if (IntoAt(t) > 0) { SelectInto(t, rpc); return; }
                 Query(t, rpc); return;
             case "WITH":
                 {
@@ -452,23 +479,30 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
     {
         var rw = Tr.FixOrderByNames(FixBlankVsNumber(Tr.Rewrite(t)));
         if (rw[0].Is("WITH") && !(rw.Count > 1 && rw[1].Is("RECURSIVE"))) rw.Insert(1, new Tok(K.Word, "RECURSIVE"));
-        var sql = Tr.Emit(rw);
+        rw = Tr.LimitRecursion(rw);
+        var sql = Tr.Emit(rw[0].Is("SELECT") ? Tr.HoistOuterAggregates(rw) : rw);
         SendQuery(sql, rpc, rw);
     }
 
-    static readonly bool Trace = Environment.GetEnvironmentVariable("SQLSTANDIN_TRACE") == "1";
+    // SQLSTANDIN_TRACE=1 prints each batch and translated statement to stderr; SQLSTANDIN_TRACE=<file> appends them there
+    static readonly TextWriter TraceOut = Environment.GetEnvironmentVariable("SQLSTANDIN_TRACE") switch
+    {
+        null or "" or "0" => null, "1" => Console.Error, var f => TextWriter.Synchronized(new StreamWriter(f, true) { AutoFlush = true })
+    };
+    static bool Trace => TraceOut != null;
 
     public void SendQuery(string sql, bool rpc, List<Tok> rw = null)
     {
-        if (Trace) Console.Error.WriteLine("[" + Spid + "] " + sql);
+        if (Trace) TraceOut.WriteLine("[" + Spid + "] " + sql);
         using var cmd = Lite.CreateCommand(); cmd.CommandText = sql; Bind(cmd, sql, null);
         using var r = cmd.ExecuteReader();
         var cols = Describe(r);
+        var inferred = new bool[cols.Count];
         if (rw != null && cols.Any(c => c.Type == null))
         {
             var its = ItemTypes(rw);
             if (its != null && its.Count == cols.Count)
-                for (int i = 0; i < cols.Count; i++) cols[i].Type ??= its[i];
+                for (int i = 0; i < cols.Count; i++) if (cols[i].Type == null && its[i] != null) { cols[i].Type = its[i]; inferred[i] = true; }
         }
         var rows = new List<object[]>();
         if (!FmtOnly)
@@ -478,7 +512,11 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
                 r.GetValues(row);
                 rows.Add(row);
             }
+        // a type inferred from the statement that a value does not fit gives way to typing from the values
+        for (int i = 0; i < cols.Count; i++)
+            if (inferred[i] && rows.Any(row => row[i] != null && row[i] is not DBNull && Functions.ToClr(row[i], cols[i].Type) == null)) cols[i].Type = null;
         TypeUntyped(cols, rows);
+        if (Trace) TraceOut.WriteLine("[" + Spid + "] -> " + rows.Count + " rows");
         W.ColMetadata(cols);
         if (Browse) W.BrowseInfo(cols);
         foreach (var row in rows)
@@ -496,15 +534,11 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
         var cols = new List<ResultCol>();
         System.Data.DataTable schema;
         // the reader's schema probes the base table of each column, which fails for a column of a
-        // recursive CTE; such columns are typed from the declared type alone
+        // recursive CTE; such columns are typed from the select list or their values
         try { schema = r.GetSchemaTable(); }
         catch (SqliteException)
         {
-            for (int i = 0; i < r.FieldCount; i++)
-            {
-                var decl = r.GetDataTypeName(i);
-                cols.Add(new ResultCol { Name = r.GetName(i), Type = decl == "INTEGER" ? ColType.Of(TT.Int4) : ColType.FromDeclared(decl) });
-            }
+            for (int i = 0; i < r.FieldCount; i++) cols.Add(new ResultCol { Name = r.GetName(i) });
             return cols;
         }
         for (int i = 0; i < r.FieldCount; i++)
@@ -581,9 +615,9 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
             case "DELETE": sql = TranslateDelete(t); break;
             default: throw new TSqlException(kind + " is not supported by the SQL Server stand-in.", 156);
         }
-        if (Trace) Console.Error.WriteLine("[" + Spid + "] " + sql);
-        using var cmd = Lite.CreateCommand(); cmd.CommandText = sql; Bind(cmd, sql, null);
-        int n = cmd.ExecuteNonQuery();
+        if (Trace) TraceOut.WriteLine("[" + Spid + "] " + sql);
+        using var cmd = Lite.CreateCommand(); cmd.CommandText = sql; Bind(cmd, sql, null); cmd.CommandTimeout = 1;
+        int n = Busy(() => cmd.ExecuteNonQuery());
         DoneCount(rpc, kind == "INSERT" ? 0xC3 : kind == "UPDATE" ? 0xC5 : 0xC4, n);
     }
 
@@ -594,7 +628,9 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
         int b = BodyAfterCte(t);
         rest = t.Skip(b).ToList();
         var head = t.Take(b).ToList();
-        return "WITH RECURSIVE " + Tr.Emit(Tr.Rewrite(head.Skip(head.Count > 1 && head[1].Is("RECURSIVE") ? 2 : 1).ToList())) + " ";
+        var ctes = new List<Tok> { new Tok(K.Word, "WITH"), new Tok(K.Word, "RECURSIVE") };
+        ctes.AddRange(Tr.Rewrite(head.Skip(head.Count > 1 && head[1].Is("RECURSIVE") ? 2 : 1).ToList()));
+        return Tr.Emit(Tr.LimitRecursion(ctes)) + " ";
     }
 
     string TranslateInsert(List<Tok> t0)
@@ -602,6 +638,7 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
         var cte = Cte(t0, out var t);
         var rw = FixBlankVsNumber(Tr.Rewrite(t));
         if (!rw[1].Is("INTO")) rw.Insert(1, new Tok(K.Word, "INTO"));
+        rw = FixInsertValues(rw);
         int ex = Tr.FirstTopLevel(rw, "EXEC"); if (ex < 0) ex = Tr.FirstTopLevel(rw, "EXECUTE");
         if (ex >= 0) throw new TSqlException("INSERT ... EXEC is not supported by the SQL Server stand-in.", 156);
         return cte + Tr.Emit(rw);
@@ -721,8 +758,52 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
     bool tranPending;
     void EnsureTran()
     {
-        if (TranCount > 0 && tranPending) { Exec("BEGIN IMMEDIATE"); tranPending = false; }
+        if (TranCount > 0 && tranPending)
+        {
+            using var cmd = Lite.CreateCommand(); cmd.CommandText = "BEGIN IMMEDIATE"; cmd.CommandTimeout = 1;
+            Busy(() => cmd.ExecuteNonQuery());
+            tranPending = false; lock (Writers) Writers[dbPath] = this;
+        }
     }
+
+    // SQL Server locks rows, SQLite the whole file: a connection that leaves its transaction open (the web app's
+    // Session("cnGlobal"), or a transaction the program never ends) would make every other writer wait. A writer
+    // kept waiting on the lock for a second makes a holder that has been idle (no request running) for a second
+    // commit what it has written so far; the holder's transaction goes on and takes the lock again at its next write.
+    public readonly object Gate = new();          // held by the session while it runs a request
+    public long IdleSince = Environment.TickCount64;
+    string dbPath;
+    static readonly Dictionary<string, Engine> Writers = new(StringComparer.Ordinal); // database file -> engine in a write transaction
+
+    /// <summary>Runs a write whose command waits about a second for the lock, retrying for up to 60 s and making an idle
+    /// holder of the lock commit between tries.</summary>
+    T Busy<T>(Func<T> write)
+    {
+        long start = Environment.TickCount64;
+        while (true)
+        {
+            try { return write(); }
+            catch (SqliteException e) when ((e.SqliteErrorCode == 5 || e.SqliteErrorCode == 6) && Environment.TickCount64 - start < 60000) { YieldIdleWriter(); }
+        }
+    }
+
+    void YieldIdleWriter()
+    {
+        Engine h;
+        lock (Writers) if (!Writers.TryGetValue(dbPath, out h) || h == this) return;
+        if (!Monitor.TryEnter(h.Gate)) return;
+        try
+        {
+            if (h.RequestStart != 0 || Environment.TickCount64 - h.IdleSince < 1000 || h.TranCount == 0 || h.tranPending) return;
+            h.Exec("COMMIT"); h.tranPending = true;
+            lock (Writers) if (Writers.TryGetValue(dbPath, out var x) && x == h) Writers.Remove(dbPath);
+            if (Trace) TraceOut.WriteLine("[" + Spid + "] made idle session " + h.Spid + " commit its open transaction");
+        }
+        catch (SqliteException) { }
+        finally { Monitor.Exit(h.Gate); }
+    }
+
+    void LeftWriteLock() { lock (Writers) if (dbPath != null && Writers.TryGetValue(dbPath, out var x) && x == this) Writers.Remove(dbPath); }
 
     public void Begin()
     {
@@ -739,14 +820,14 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
     {
         if (TranCount == 0) throw new TSqlException("The COMMIT TRANSACTION request has no corresponding BEGIN TRANSACTION.", 3902);
         if (!tranPending) Exec("COMMIT");
-        TranCount = 0; tranPending = false;
+        TranCount = 0; tranPending = false; LeftWriteLock();
         W.EnvChangeBin(9, Array.Empty<byte>(), BitConverter.GetBytes(tranDesc));
     }
     public void Rollback()
     {
         if (TranCount == 0) return;
         if (!tranPending) try { Exec("ROLLBACK"); } catch (SqliteException) { }
-        TranCount = 0; tranPending = false;
+        TranCount = 0; tranPending = false; LeftWriteLock();
         W?.EnvChangeBin(10, Array.Empty<byte>(), BitConverter.GetBytes(tranDesc));
     }
 

@@ -126,6 +126,7 @@ public static class Functions
             using var cmd = e.Lite.CreateCommand(); cmd.CommandText = "SELECT seq FROM sqlite_sequence WHERE name = @t COLLATE NOCASE"; cmd.Parameters.AddWithValue("@t", Unquote(Str(t)));
             return cmd.ExecuteScalar();
         }, isDeterministic: false);
+        c.CreateFunction("tsql_maxrec", (object n) => ToLong(n) <= 100 ? n : throw new TSqlException("The statement terminated. The maximum recursion 100 has been exhausted before statement completion.", 530), isDeterministic: true);
         c.CreateFunction("tsql_getvar", (string n) => e.GetVar(n), isDeterministic: false);
         c.CreateFunction("tsql_setvar", (string n, object v) => { e.SetVar(n, v); return 1L; }, isDeterministic: false);
     }
@@ -165,7 +166,7 @@ public static class Functions
     static object Add(object a, object b)
     {
         if (a == null || b == null) return null;
-        if (IsNum(a) && IsNum(b)) return a is long x && b is long y ? x + y : ToDouble(a) + ToDouble(b);
+        if (IsNum(a) && IsNum(b)) return a is long x && b is long y ? (object)(x + y) : ToDouble(a) + ToDouble(b);
         if (a is string sa && b is string sb) return sa + sb;
         // date + number adds days
         if (a is string da && Iso.IsMatch(da) && IsNum(b)) return Tr.FormatDate(ToDate(da).Value.AddDays(ToDouble(b)));
@@ -435,7 +436,7 @@ public static class Functions
                 case TT.Int1: case TT.Int2: case TT.Int4: case TT.Int8:
                     if (v is bool bb) return bb ? 1L : 0L;
                     if (v is string s && s.Trim().Length == 0) return 0L;
-                    if (v is double dd) return (long)Math.Round(dd);
+                    if (v is double dd) return (long)Math.Truncate(dd); // int from float truncates (AVG of ints, a float stored in an int column)
                     return Convert.ToInt64(v, Inv);
                 case TT.Bit:
                     if (v is bool) return v;
@@ -448,6 +449,7 @@ public static class Functions
                     return Convert.ToDecimal(v, Inv);
                 case TT.DateTime: case TT.SmallDateTime: case TT.Date: case TT.DateTime2:
                     if (v is DateTime) return v;
+                    if (v is string sd && sd.Trim().Length == 0) return new DateTime(1900, 1, 1); // '' as a date is 1900-01-01
                     return ToDate(v);
                 case TT.NVarChar: case TT.VarChar: case TT.NText: case TT.Text: case TT.Variant:
                     if (v is Guid gg) return gg.ToString();

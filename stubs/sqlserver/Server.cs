@@ -81,9 +81,9 @@ public class Session
                 {
                     case 18: PreLogin(body); break;
                     case 16: if (!Login(body)) return; break;
-                    case 1: Batch(body, status); break;
-                    case 3: Rpc(body, status); break;
-                    case 14: TransMgr(body, status); break;
+                    case 1: lock (eng.Gate) { Batch(body, status); eng.IdleSince = Environment.TickCount64; } break;
+                    case 3: lock (eng.Gate) { Rpc(body, status); eng.IdleSince = Environment.TickCount64; } break;
+                    case 14: lock (eng.Gate) { TransMgr(body, status); eng.IdleSince = Environment.TickCount64; } break;
                     case 6: { var w = new TdsWriter(); w.Done(TdsWriter.DONE, 0x20, 0, 0); io.Send(4, w.Ms.ToArray()); break; }
                     default: { var w = new TdsWriter(); w.Message(true, 40000, 1, 16, "Unsupported TDS message type " + type); w.Done(TdsWriter.DONE, 2, 0, 0); io.Send(4, w.Ms.ToArray()); break; }
                 }
@@ -94,7 +94,7 @@ public class Session
         catch (Exception ex) { Console.Error.WriteLine("session " + spid + ": " + ex); }
         finally
         {
-            try { eng?.Close(); } catch { }
+            try { if (eng != null) lock (eng.Gate) eng.Close(); } catch { }
             try { client.Close(); } catch { }
         }
     }
@@ -159,7 +159,8 @@ public class Session
         var sql = Encoding.Unicode.GetString(body, r.Pos, body.Length - r.Pos);
         var w = new TdsWriter(); eng.W = w;
         Reset(status);
-        eng.RunBatch(sql, null, false);
+        eng.RequestStart = Environment.TickCount64;
+        try { eng.RunBatch(sql, null, false); } finally { eng.RequestStart = 0; }
         io.Send(4, w.Ms.ToArray());
     }
 
@@ -185,7 +186,8 @@ public class Session
                     ps.Add(p);
                 }
                 if (!r.Eof) r.B();
-                eng.RunRpc(proc, procId, ps);
+                eng.RequestStart = Environment.TickCount64;
+                try { eng.RunRpc(proc, procId, ps); } finally { eng.RequestStart = 0; }
             }
         }
         catch (NotSupportedException ex)

@@ -1,7 +1,8 @@
 // Stand-in for Microsoft SQL Server for this project's tests and start.
 // Typing.cs: what SQL Server knows from the schema and SQLite does not: the declared types of the
 // columns a statement names. Used to type computed result columns (SUM(money) -> money, COUNT -> int,
-// CONVERT/CAST -> the target type) and to compare '' with a numeric column as 0.
+// CONVERT/CAST -> the target type, CASE and arithmetic by type precedence) and to convert text compared
+// with a column as SQL Server does ('' with a numeric column is 0, a date string with a date column).
 using Microsoft.Data.Sqlite;
 
 namespace SqlServerStandIn;
@@ -29,7 +30,11 @@ public partial class Engine
     }
 
     /// <summary>The tables a statement names (after FROM, JOIN, UPDATE, INTO and commas in a FROM list) and their aliases.</summary>
-    class Scope { public Dictionary<string, string> Alias = new(StringComparer.OrdinalIgnoreCase); public List<string> Tables = new(); }
+    class Scope
+    {
+        public Dictionary<string, string> Alias = new(StringComparer.OrdinalIgnoreCase); public List<string> Tables = new();
+        public Dictionary<string, List<Tok>> Derived = new(StringComparer.OrdinalIgnoreCase); // alias -> "SELECT ..." of a derived table
+    }
 
     static readonly HashSet<string> JoinWords = new(StringComparer.OrdinalIgnoreCase) { "INNER", "LEFT", "RIGHT", "OUTER", "CROSS", "FULL" };
 
@@ -40,7 +45,16 @@ public partial class Engine
         for (int i = 0; i < t.Count; i++)
         {
             var x = t[i];
-            if (x.IsOp("(")) { inFrom.Push(from); from = false; expect = false; continue; }
+            if (x.IsOp("("))
+            {
+                if (expect && i + 1 < t.Count && t[i + 1].Is("SELECT"))
+                {
+                    int c = Tr.Close(t, i), a = c + 1;
+                    if (a < t.Count && t[a].Is("AS")) a++;
+                    if (a < t.Count && t[a].IsName && !Tr.IsKeyword(t[a])) sc.Derived.TryAdd(t[a].Text, t.GetRange(i + 1, c - i - 1));
+                }
+                inFrom.Push(from); from = false; expect = false; continue;
+            }
             if (x.IsOp(")")) { from = inFrom.Count > 0 && inFrom.Pop(); expect = false; continue; }
             if (x.Is("FROM") || x.Is("JOIN") || x.Is("UPDATE") || x.Is("INTO")) { from = true; expect = true; continue; }
             if (x.IsOp(",") && from) { expect = true; continue; }
@@ -59,8 +73,37 @@ public partial class Engine
 
     ColType Resolve(Scope sc, string qual, string col)
     {
-        if (qual != null) return ColType.FromDeclared(DeclOf(sc.Alias.TryGetValue(qual, out var tn) ? tn : qual, col));
+        if (qual != null)
+            return sc.Derived.TryGetValue(qual, out var dq) ? DerivedColType(dq, col) : ColType.FromDeclared(DeclOf(sc.Alias.TryGetValue(qual, out var tn) ? tn : qual, col));
         foreach (var tb in sc.Tables) { var d = DeclOf(tb, col); if (d != null) return ColType.FromDeclared(d); }
+        foreach (var dq in sc.Derived.Values) { var ct = DerivedColType(dq, col); if (ct != null) return ct; }
+        return null;
+    }
+
+    int derivedDepth;
+    /// <summary>The type of a derived table's column: its select item of that name, typed as a select item.</summary>
+    ColType DerivedColType(List<Tok> sub, string col)
+    {
+        if (derivedDepth > 8) return null;
+        if (sub.Count < 2 || !sub[0].Is("SELECT")) return null;
+        int end = sub.Count, d = 0;
+        for (int i = 1; i < sub.Count; i++)
+        {
+            if (sub[i].IsOp("(")) d++; else if (sub[i].IsOp(")")) d--;
+            else if (d == 0 && (sub[i].Is("FROM") || sub[i].Is("UNION") || sub[i].Is("WHERE") || sub[i].Is("GROUP") || sub[i].Is("ORDER") || sub[i].Is("LIMIT"))) { end = i; break; }
+        }
+        int s0 = sub[1].Is("DISTINCT") || sub[1].Is("ALL") ? 2 : 1;
+        foreach (var it in Tr.SplitTop(sub.GetRange(s0, end - s0), ","))
+        {
+            List<Tok> e = null;
+            bool named = it.Count >= 1 && it[^1].IsName && string.Equals(it[^1].Text, col, StringComparison.OrdinalIgnoreCase);
+            if (named && it.Count >= 3 && it[^2].Is("AS")) e = it.GetRange(0, it.Count - 2);
+            else if (named && (it.Count == 1 || it[^2].IsOp("."))) e = it;
+            else if (named && it.Count >= 2) e = it.GetRange(0, it.Count - 1);
+            if (e == null) continue;
+            derivedDepth++;
+            try { return ExprType(e, ScopeOf(sub)); } finally { derivedDepth--; }
+        }
         return null;
     }
 
@@ -73,7 +116,7 @@ public partial class Engine
         if (e.Count == 1 && e[0].IsName && !Tr.IsKeyword(e[0])) return Resolve(sc, null, e[0].Text);
         if (e.Count == 3 && e[0].IsName && e[1].IsOp(".") && e[2].IsName) return Resolve(sc, e[0].Text, e[2].Text);
         // numeric literals: int, or decimal with the literal's digits
-        if (e.Count == 2 && e[0].IsOp("-") && e[1].Kind == K.Num) e = e.GetRange(1, 1);
+        if (e.Count >= 2 && (e[0].IsOp("-") || e[0].IsOp("+")) && SplitArith(e.GetRange(1, e.Count - 1)) == null) return ExprType(e.GetRange(1, e.Count - 1), sc);
         if (e.Count == 1 && e[0].Kind == K.Num)
         {
             var n = e[0].Text;
@@ -83,6 +126,8 @@ public partial class Engine
             return new ColType { T = TT.Decimal, Name = "decimal", Prec = (byte)Math.Min(38, Math.Max(1, n.Length - 1)), Scale = (byte)(n.Length - dot - 1) };
         }
         if (e.Count >= 3 && e[0].Is("CASE") && e[^1].Is("END")) return CaseType(e, sc);
+        var operands = SplitArith(e);
+        if (operands != null) return ArithType(operands.Select(o => ExprType(o, sc)).ToList());
         if (e.Count < 3 || e[0].Kind != K.Word || !e[1].IsOp("(")) return null;
         int close = Tr.Close(e, 1);
         if (close != e.Count - 1 && !(e[close + 1].Is("OVER") && e.Count > close + 2 && Tr.Close(e, close + 2) == e.Count - 1)) return null;
@@ -116,10 +161,13 @@ public partial class Engine
             case "tsql_getdate": case "tsql_getutcdate": case "tsql_dateadd": return ColType.Of(TT.DateTime);
             case "tsql_datediff": case "tsql_datepart": case "tsql_year": case "tsql_month": case "tsql_day": case "tsql_len": case "tsql_charindex": return ColType.Of(TT.Int4);
             case "tsql_newid": return ColType.Of(TT.Guid);
-            case "tsql_add":
-                // '+' with a text operand joins text
-                if (args.Any(a => a.Count == 1 && a[0].Kind == K.Str || ExprType(a, sc) is ColType at && at.IsText)) return new ColType { T = TT.NVarChar, MaxLen = 4000, Name = "nvarchar" };
-                return null;
+            case "tsql_add": case "tsql_sub":
+                {
+                    // '+' with a text operand joins text; numbers (and dates) take the higher type
+                    var ts = args.Select(a => a.Count == 1 && a[0].Kind == K.Str ? new ColType { T = TT.NVarChar, MaxLen = 4000, Name = "nvarchar" } : ExprType(a, sc)).ToList();
+                    if (e[0].Is("tsql_add") && ts.Any(x => x != null && x.IsText)) return new ColType { T = TT.NVarChar, MaxLen = 4000, Name = "nvarchar" };
+                    return ArithType(ts);
+                }
             case "tsql_concat": case "tsql_left": case "tsql_right": case "tsql_substring": case "tsql_replace": case "tsql_stuff": case "tsql_reverse":
             case "lower": case "upper": case "ltrim": case "rtrim": case "tsql_str": case "tsql_space": case "tsql_replicate": case "tsql_datename":
                 return new ColType { T = TT.NVarChar, MaxLen = 4000, Name = "nvarchar" };
@@ -163,6 +211,34 @@ public partial class Engine
         return best;
     }
 
+    static readonly HashSet<string> ArithOps = new() { "+", "-", "*", "/", "%" };
+
+    /// <summary>The operands of a top-level arithmetic expression (a * b - c), or null when it is not one.</summary>
+    static List<List<Tok>> SplitArith(List<Tok> e)
+    {
+        var r = new List<List<Tok>> { new() }; int d = 0, cd = 0;
+        for (int i = 0; i < e.Count; i++)
+        {
+            var x = e[i];
+            if (x.IsOp("(")) d++; else if (x.IsOp(")")) d--;
+            else if (x.Is("CASE")) cd++; else if (x.Is("END") && cd > 0) cd--;
+            bool binary = d == 0 && cd == 0 && x.Kind == K.Op && ArithOps.Contains(x.Text) && r[^1].Count > 0;
+            if (binary) { r.Add(new()); continue; }
+            r[^1].Add(x);
+        }
+        return r.Count >= 2 && r.All(o => o.Count > 0) ? r : null;
+    }
+
+    /// <summary>The type of arithmetic over operands of these types: the highest by precedence (null if one is unknown or text).</summary>
+    static ColType ArithType(List<ColType> ts)
+    {
+        if (ts.Count == 0 || ts.Any(x => x == null || !(IsNumeric(x) || x.IsDate))) return null;
+        var best = ts.OrderBy(x => Array.IndexOf(Precedence, x.T)).First();
+        if (best.T == TT.Decimal) return new ColType { T = TT.Decimal, Name = "decimal", Prec = 38, Scale = ts.Where(x => x.T == TT.Decimal).Max(x => x.Scale) };
+        if (best.T is TT.Int1 or TT.Int2 or TT.Bit) return ColType.Of(TT.Int4);
+        return best;
+    }
+
     /// <summary>Types of the items of the outermost select list (null where unknown), or null when it holds a *.</summary>
     List<ColType> ItemTypes(List<Tok> t)
     {
@@ -183,6 +259,14 @@ public partial class Engine
             else if (d == 0 && (x.Is("FROM") || x.Is("INTO") || x.Is("WHERE") || x.Is("UNION") || x.Is("ORDER") || x.Is("GROUP") || x.Is("HAVING") || x.Is("LIMIT") || x.Is("EXCEPT") || x.Is("INTERSECT"))) break;
         }
         var items = Tr.SplitTop(t.GetRange(s, k - s), ",");
+        // SELECT * FROM (SELECT ...) alias: the derived table's items
+        if (items.Count == 1 && items[0].Count == 1 && items[0][0].IsOp("*") && k + 1 < t.Count && t[k].Is("FROM") && t[k + 1].IsOp("(") && k + 2 < t.Count && t[k + 2].Is("SELECT"))
+        {
+            int c = Tr.Close(t, k + 1), a = c + 1;
+            if (a < t.Count && t[a].Is("AS")) a++;
+            if (a < t.Count && t[a].IsName) a++;
+            if (a == t.Count || t[a].Is("WHERE") || t[a].Is("ORDER") || t[a].Is("LIMIT")) return ItemTypes(t.GetRange(k + 2, c - k - 2));
+        }
         if (items.Any(it => it.Count > 0 && it[^1].IsOp("*"))) return null;
         var sc = ScopeOf(t);
         var res = new List<ColType>();
@@ -199,6 +283,53 @@ public partial class Engine
     }
 
     static readonly HashSet<string> CmpOps = new() { "=", "<>", "!=", "<", ">", "<=", ">=" };
+
+    /// <summary>Text as SQL Server converts it for a column of this type: '' is 0 for numbers and 1900-01-01
+    /// for dates, a date string is a date (in the stored form); null where nothing changes.</summary>
+    static Tok ConvertFor(ColType ct, string text)
+    {
+        if (ct == null) return null;
+        if (text.Trim().Length == 0) return IsNumeric(ct) ? new Tok(K.Num, "0") : ct.IsDate ? new Tok(K.Str, Tr.FormatDate(new DateTime(1900, 1, 1))) : null;
+        return ct.IsDate && Tr.ParseDate(text, true) is DateTime dt ? new Tok(K.Str, Tr.FormatDate(ct.T == TT.Date ? dt.Date : dt)) : null;
+    }
+
+    /// <summary>INSERT INTO t (cols) VALUES (...): a text variable or '' given for a numeric or date column is
+    /// converted as SQL Server converts it (a date string such as "12/14/2024" is stored as a date).</summary>
+    List<Tok> FixInsertValues(List<Tok> t)
+    {
+        int vi = Tr.FirstTopLevel(t, "VALUES");
+        if (vi < 0 || t.Count < 4) return t;
+        int n = 2; string table = t[n].Text; while (n + 2 < vi && t[n + 1].IsOp(".")) { n += 2; table = t[n].Text; }
+        List<string> cols;
+        if (n + 1 < vi && t[n + 1].IsOp("(")) cols = Tr.SplitTop(t.GetRange(n + 2, Tr.Close(t, n + 1) - n - 2), ",").Select(c => c.LastOrDefault(x => x.IsName)?.Text).ToList();
+        else
+        {
+            cols = new List<string>();
+            using var cmd = Lite.CreateCommand(); cmd.CommandText = "SELECT name FROM pragma_table_info(@t)"; cmd.Parameters.AddWithValue("@t", table);
+            using var r = cmd.ExecuteReader(); while (r.Read()) cols.Add(r.GetString(0));
+        }
+        for (int i = vi + 1; i < t.Count; i++)
+        {
+            if (!t[i].IsOp("(")) continue;
+            int c = Tr.Close(t, i), k = 0, start = i + 1;
+            for (int j = i + 1; j <= c; j++)
+            {
+                if (t[j].IsOp("(")) { j = Tr.Close(t, j); continue; }
+                if (!t[j].IsOp(",") && j != c) continue;
+                // one value: a lone literal or variable (COLLATE NOCASE may follow)
+                int len = j - start;
+                if (k < cols.Count && (len == 1 || len == 3 && t[start + 1].Is("COLLATE")))
+                {
+                    var x = t[start];
+                    string text = x.Kind == K.Str ? x.Text : x.Kind == K.Var && vars.TryGetValue(x.Text, out var v) && v.V is string vs ? vs : null;
+                    if (text != null && (x.Kind == K.Var || text.Trim().Length == 0) && ConvertFor(ColType.FromDeclared(DeclOf(table, cols[k])), text) is Tok nt) t[start] = nt;
+                }
+                k++; start = j + 1;
+            }
+            i = c;
+        }
+        return t;
+    }
 
     /// <summary>SQL Server converts the text it compares with a column to the column's type: '' (or blanks)
     /// with a numeric column is 0 ("col = ''" matches 0), and a text variable with a date column is a date.</summary>
@@ -231,8 +362,7 @@ public partial class Engine
             if (col == null) continue;
             sc ??= ScopeOf(t);
             var ct = Resolve(sc, qual, col);
-            if (text.Trim().Length == 0) { if (IsNumeric(ct)) t[i] = new Tok(K.Num, "0"); }
-            else if (ct != null && ct.IsDate && Tr.ParseDate(text, true) is DateTime dt) t[i] = new Tok(K.Str, Tr.FormatDate(ct.T == TT.Date ? dt.Date : dt));
+            if (ConvertFor(ct, text) is Tok nt) t[i] = nt;
         }
         return t;
     }

@@ -7,8 +7,9 @@ set -e
 here="$(cd "$(dirname "$0")" && pwd)"
 out="$here/out"
 cecil=/usr/lib/mono/gac/Mono.Cecil/0.11.0.0__0738eb9f132ed756/Mono.Cecil.dll
+mkdir -p "$out"
+exec 9> "$out/.build.lock"; flock 9
 if [ ! -f "$out/xsp4.exe" ] || [ "$here/TlsShim.cs" -nt "$out/xsp4.exe" ]; then
-  mkdir -p "$out"
   mcs -nologo -target:library -out:"$out/XspTlsShim.dll" "$here/TlsShim.cs"
   mcs -nologo -r:"$cecil" -out:"$out/Repoint.exe" "$here/Repoint.cs"
   cp /usr/lib/mono/4.5/Mono.WebServer2.dll "$out/"
@@ -16,5 +17,7 @@ if [ ! -f "$out/xsp4.exe" ] || [ "$here/TlsShim.cs" -nt "$out/xsp4.exe" ]; then
 fi
 # Mono's OleDb throws from Dispose; without this a finalized OleDbConnection ends the server.
 [ -f "$out/xsp4.exe.config" ] || echo '<configuration><runtime><legacyUnhandledExceptionPolicy enabled="1"/></runtime></configuration>' > "$out/xsp4.exe.config"
+flock -u 9; exec 9>&-
+[ "${1:-}" = "--build" ] && exit 0
 export MONO_PATH="$out${MONO_PATH:+:$MONO_PATH}"
 exec mono "$out/xsp4.exe" "$@"

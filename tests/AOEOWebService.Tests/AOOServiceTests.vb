@@ -20,6 +20,8 @@ Public Class AOOServiceTests
         Dim answer = _f.SignIn(ServiceFixture.UserPassword)
         Assert.Equal("Successful", answer("StatusMessage"))
         Assert.Equal(_f.UserID.ToString(), answer("EmployeeID").ToString().ToLowerInvariant())
+        Dim token() As String = Uri.UnescapeDataString(answer("TokenString")).Split({"|]"}, StringSplitOptions.None)
+        Assert.Equal({"AOEOTest", "sa", "sa"}, token.Skip(1).Take(3).Select(Function(t) EvvaNex.Encryption.DecryptData(t)).ToArray())
 
         Dim projects = _f.GetJson($"GetProjectList?tokenid={answer("TokenString")}&empid={_f.UserID}&lastupdated=&pwhereclause=")
         Assert.Equal("Library Wing", projects(0)("ProjName"))

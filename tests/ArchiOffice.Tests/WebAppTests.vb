@@ -41,7 +41,7 @@ Public Class WebAppTests
         Dim b = New Browser(_f).Login("Admin", "Admin")
         b.Get("AOAjax.ashx?CustomCall=typeAhead&tableName=PROJECT_AJAX&ID=" & _f.AdminID.ToString())
         Assert.StartsWith("application/json", b.ContentType)
-        Assert.Contains("""project_number"":""P-1001""", b.Html)
+        Assert.Contains("""Project_number"":""P-1001""", b.Html)
     End Sub
 
     <Fact>

@@ -19,11 +19,12 @@ Public Class SchemaTests
     End Sub
 
     <Fact>
-    Public Sub NewDatabase_HasTheTablesAndAnAdministratorGroupWithEveryPrivilege()
+    Public Sub NewDatabase_HasTheTablesAndAnAdminUserAllowedEveryPrivilege()
         Assert.True(S.CreateTablesResult, S.CreateTablesMessage)
         Dim privileges As Integer = CInt(S.Scalar("SELECT COUNT(*) FROM security_privilege"))
         Assert.True(privileges > 0)
-        Assert.Equal(privileges, CInt(S.Scalar("SELECT COUNT(*) FROM security_group_privilege WHERE security_group_id = '00000001-0000-0000-0000-000000000000' AND is_allowed = 1")))
+        ' Security.fsGetSecuritySQL's join, for the Admin user the setup finds in place.
+        Assert.Equal(privileges, CInt(S.Scalar("SELECT COUNT(*) FROM user_security_privilege USP INNER JOIN security_privilege SP ON USP.security_privilege_id = SP.security_privilege_id INNER JOIN security_privilege_category SPC ON SP.security_privilege_category_id = SPC.security_privilege_category_id INNER JOIN user_table U ON USP.user_id = U.user_id WHERE U.user_logon = 'Admin' AND USP.is_allowed = 1")))
     End Sub
 
     <Fact>

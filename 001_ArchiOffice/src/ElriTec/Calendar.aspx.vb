@@ -33,7 +33,7 @@ Public Class Calendar
 
             fp_filldropdown()
 
-            lsLastView = gf_ExecuteQueryScalar("SELECT calendar_view FROM [user_table] WHERE [user_id] = '" & Replace(CStr(Session("gs_user_id")), "'", "''") & "';", Session("cnGlobal"))
+            lsLastView = mdlData.gf_ExecuteQueryScalar("SELECT calendar_view FROM [user_table] WHERE [user_id] = '" & Replace(CStr(Session("gs_user_id")), "'", "''") & "';", Session("cnGlobal"))
 
             If lsLastView = "Weekly" Then
                 HiddenLastView.Value = "agendaWeek"
@@ -73,10 +73,10 @@ Public Class Calendar
 
         End If
 
-        hdnStartofWeek.Value = gf_ExecuteQueryScalar("SELECT start_of_week_day_number - 1 FROM invoice_defaults WHERE ol_client_id = '" & Replace(CStr(Session("gs_ol_client")), "'", "''") & "';", System.Web.HttpContext.Current.Session("cnGlobal"))
+        hdnStartofWeek.Value = mdlData.gf_ExecuteQueryScalar("SELECT start_of_week_day_number - 1 FROM invoice_defaults WHERE ol_client_id = '" & Replace(CStr(Session("gs_ol_client")), "'", "''") & "';", System.Web.HttpContext.Current.Session("cnGlobal"))
 
         If IsPostBack = False Then
-            AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Calendar, "Calendar", Me.ViewState("sEventID"))
+            AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Calendar, "Calendar", Me.ViewState("sEventID"))
         End If
     End Sub
 

@@ -66,7 +66,7 @@ Public Class Contact_Invoice
             fp_fillActiveProjects()
             fp_fillgrid()
 
-            gf_SaveUserPageView(Me, Security.SecModules.Contacts, "Contact_Invoice", CStr(Session("Contactid")))
+            AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Contacts, "Contact_Invoice", CStr(Session("Contactid")))
 
         Else
             'Check for hidden buttons. 
@@ -77,7 +77,7 @@ Public Class Contact_Invoice
             End If
         End If
         ' Runs on first load and on every postback, including the hidden-button ones above.
-        gf_AddDateFormatAndCurrencyInfo(Me)
+        AOCulture.gf_AddDateFormatAndCurrencyInfo(Me)
 
     End Sub
 
@@ -118,7 +118,7 @@ Public Class Contact_Invoice
             ' The text box is overwritten with the converted date. That converted text is what the
             ' user sees and what posts back next time.
             If Not String.IsNullOrEmpty(InvoiceFilter_FromDate.Text) Then
-                InvoiceFilter_FromDate.Text = gf_ConvertToSystemDate(InvoiceFilter_FromDate.Text) 'convert date in correct format to store in database
+                InvoiceFilter_FromDate.Text = AOCulture.gf_ConvertToSystemDate(InvoiceFilter_FromDate.Text) 'convert date in correct format to store in database
                 fromDate = InvoiceFilter_FromDate.Text.Trim()
             Else
                 ' An empty From date means no lower bound in practice.
@@ -126,7 +126,7 @@ Public Class Contact_Invoice
             End If
 
             If Not String.IsNullOrEmpty(InvoiceFilter_ToDate.Text) Then
-                InvoiceFilter_ToDate.Text = gf_ConvertToSystemDate(InvoiceFilter_ToDate.Text)
+                InvoiceFilter_ToDate.Text = AOCulture.gf_ConvertToSystemDate(InvoiceFilter_ToDate.Text)
                 toDate = InvoiceFilter_ToDate.Text.Trim()
             Else
                 ' An empty To date becomes tomorrow, so invoices dated today stay inside the
@@ -163,7 +163,7 @@ Public Class Contact_Invoice
             ' a null scalar into 0.
             fdc_ContactPaidVal = CDec(Val(CStr(Contact.gf_ContactTotalPaid(fs_grdConId, 1) & "")))
             fs_ConAcctBalSql = "SELECT  SUM(ROUND(isnull( I.invoice_amount,0),2))   FROM 	invoice I  WHERE  I.contact_id ='" & Session("ContactId").ToString() & "' AND I.flag_finalized =1"
-            Dim fd_ConAcctBalSum As Double = Val(CStr(gf_ExecuteQueryScalar(fs_ConAcctBalSql, DirectCast(Session("cnGlobal"), SqlConnection)) & ""))
+            Dim fd_ConAcctBalSum As Double = Val(CStr(mdlData.gf_ExecuteQueryScalar(fs_ConAcctBalSql, DirectCast(Session("cnGlobal"), SqlConnection)) & ""))
             fd_acct_Balance = CDec(fd_ConAcctBalSum - fdc_ContactPaidVal)
 
             ' Sums Retainer items only. Amounts paid to the retainer (flag 1) add, amounts paid
@@ -174,7 +174,7 @@ Public Class Contact_Invoice
             fs_consql &= "T.amount * -1 WHEN T.trans_type = 'Retainer' AND T1.flag_payment_from_retainer = 2 THEN T.amount  "
             fs_consql &= " ELSE NULL END) AS 'Retainer' FROM [transaction_items] T INNER JOIN [transaction_table] t1 ON t.trans_id = t1.trans_id WHERE "
             fs_consql += "T.ol_client_id = '" & Session("gs_ol_client").ToString() & "' AND T1.Contact_id='" & Session("ContactId").ToString() & "';"
-            fd_Ret_Balance = CDec(Val(CStr(gf_ExecuteQueryScalar(fs_consql, DirectCast(Session("cnGlobal"), SqlConnection)) & "")))
+            fd_Ret_Balance = CDec(Val(CStr(mdlData.gf_ExecuteQueryScalar(fs_consql, DirectCast(Session("cnGlobal"), SqlConnection)) & "")))
             grid_invoice.DataSource = ldt_filter_invoice
             grid_invoice.DataBind()
         End If
@@ -229,11 +229,11 @@ Public Class Contact_Invoice
                     CType(e.Item.FindControl("cmd_detail"), ImageButton).Attributes.Add("onclick", "javascript: ShowSecurityMessage('Edit Invoice','Billing & Payments');return false;")
                 End If
             Case ListItemType.Footer
-                CType(e.Item.FindControl("txtAcctBalValue"), TextBox).Text = gf_ApplyCurrencyFormat(fd_acct_Balance.ToString(), 2)
-                CType(e.Item.FindControl("txtRetBal"), TextBox).Text = gf_ApplyCurrencyFormat(fd_Ret_Balance.ToString(), 2)
-                CType(e.Item.FindControl("txtamount"), TextBox).Text = gf_ApplyCurrencyFormat(fd_total_amt.ToString(), 2)
-                CType(e.Item.FindControl("txtpaid"), TextBox).Text = gf_ApplyCurrencyFormat(fd_total_paid.ToString(), 2)
-                CType(e.Item.FindControl("txtbalance"), TextBox).Text = gf_ApplyCurrencyFormat(fd_total_balance.ToString(), 2)
+                CType(e.Item.FindControl("txtAcctBalValue"), TextBox).Text = AOCulture.gf_ApplyCurrencyFormat(fd_acct_Balance.ToString(), 2)
+                CType(e.Item.FindControl("txtRetBal"), TextBox).Text = AOCulture.gf_ApplyCurrencyFormat(fd_Ret_Balance.ToString(), 2)
+                CType(e.Item.FindControl("txtamount"), TextBox).Text = AOCulture.gf_ApplyCurrencyFormat(fd_total_amt.ToString(), 2)
+                CType(e.Item.FindControl("txtpaid"), TextBox).Text = AOCulture.gf_ApplyCurrencyFormat(fd_total_paid.ToString(), 2)
+                CType(e.Item.FindControl("txtbalance"), TextBox).Text = AOCulture.gf_ApplyCurrencyFormat(fd_total_balance.ToString(), 2)
         End Select
     End Sub
 
@@ -247,7 +247,7 @@ Public Class Contact_Invoice
     End Sub
 
     Private Sub Page_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.PreRender
-        gf_ApplyFormat(AOCulture.Format.CurrencyNoDollar, InvoiceFilter_FromDate, InvoiceFilter_ToDate)
+        AOCulture.gf_ApplyFormat(AOCulture.Format.CurrencyNoDollar, InvoiceFilter_FromDate, InvoiceFilter_ToDate)
         lnkFind.Attributes.Add("OnClick", "window.parent.parent.document.location = '../Search/BillingSearch.aspx'")
         Dim Script As Object = "window.parent.parent.document.location = '../ListForms/InvoiceList.aspx?page=Contact&ReturnPage=Contact_Invoices&Contact_id=" & Session("ContactId") & "';return false;"
 
@@ -577,7 +577,7 @@ Public Class Contact_Invoice
                         ' Project.|" and is appended to the running list.
                         strMailto &= "|."
                         strSQLCmd = "SELECT Project_Name FROM Project WHERE Project_ID='" & selectProjectID & "';"
-                        strMailto = strMailto & " Invoice No. " & invoice_number & " from " & strAuthorName & " for " & gf_ExecuteQueryScalar(strSQLCmd, DirectCast(Session("cnGlobal"), SqlConnection))
+                        strMailto = strMailto & " Invoice No. " & invoice_number & " from " & strAuthorName & " for " & mdlData.gf_ExecuteQueryScalar(strSQLCmd, DirectCast(Session("cnGlobal"), SqlConnection))
 
                         activeinvids = activeinvids & strMailto & ".|"
                     End If

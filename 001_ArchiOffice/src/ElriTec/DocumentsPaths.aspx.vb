@@ -46,7 +46,7 @@ Public Class DocumentsPaths
 
         'Save the Current View mode to the Cache
         If Not IsPostBack Then
-            AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Preferances, "Paths:DocumentsPaths", "")
+            AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Preferances, "Paths:DocumentsPaths", "")
         End If
     End Sub
 
@@ -78,7 +78,7 @@ Public Class DocumentsPaths
 
         strE = "SELECT pref_id FROM preferences WHERE ol_client_id = '" & Session("gs_ol_client") & "';"
 
-        strE = gf_ExecuteQueryScalar(strE, DirectCast(Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
+        strE = mdlData.gf_ExecuteQueryScalar(strE, DirectCast(Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
         ' An empty result means this client has no preferences row yet, so one is inserted under a
         ' new GUID; otherwise the existing row is updated by its pref_id.
         If strE = "" Then

@@ -36,7 +36,7 @@ Namespace Global.ElriTec
                 bindGrid()
             End If
 
-            If Not IsPostBack Then gf_SaveUserPageView(Me, SecModules.Preferances, "Milestones:ProjectMilestones:" & ViewState("ID").ToString(), "")
+            If Not IsPostBack Then AOCulture.gf_SaveUserPageView(Me, SecModules.Preferances, "Milestones:ProjectMilestones:" & ViewState("ID").ToString(), "")
 
         End Sub
 

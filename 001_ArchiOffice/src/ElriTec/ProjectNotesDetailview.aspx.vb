@@ -34,7 +34,7 @@ Partial Public Class ProjectNotesDetailview_aspx
                     Session("pname") = Nothing
                 End If
 
-                Session("NotesSec") = Security.gf_getSecurity(Security.SecModules.Notes)
+                Session("NotesSec") = LorleNia.Security.gf_getSecurity(LorleNia.Security.SecModules.Notes)
                 If CType(Session("NotesSec"), Object)(0) = 0 Then
                     hdnAssignNotesContact.Value = "false"
                 Else
@@ -554,14 +554,14 @@ Partial Public Class ProjectNotesDetailview_aspx
                 If Session("ContactId") <> Nothing Then
                     .contact_id = Guid.Parse(Session("ContactId"))
                     Query = "SELECT contact_name FROM contact WHERE contact_id='" & .contact_id.ToString & "'"
-                    noteObj.clc_contact_name = gf_ExecuteQueryScalar(Query, CType(Session("cnGlobal"), SqlConnection))
+                    noteObj.clc_contact_name = mdlData.gf_ExecuteQueryScalar(Query, CType(Session("cnGlobal"), SqlConnection))
                 Else
                     Query = "SELECT contact_id FROM project WHERE project_id='" & fp_SqlText(Project_ID) & "'"
-                    Query = gf_ExecuteQueryScalar(Query, CType(Session("cnGlobal"), SqlConnection))
+                    Query = mdlData.gf_ExecuteQueryScalar(Query, CType(Session("cnGlobal"), SqlConnection))
                     If Query <> "" Then
                         .contact_id = Guid.Parse(Query)
                         Query = "SELECT contact_name FROM contact WHERE contact_id='" & .contact_id.ToString & "'"
-                        noteObj.clc_contact_name = gf_ExecuteQueryScalar(Query, CType(Session("cnGlobal"), SqlConnection))
+                        noteObj.clc_contact_name = mdlData.gf_ExecuteQueryScalar(Query, CType(Session("cnGlobal"), SqlConnection))
                     End If
                 End If
                 .ol_client_id = 1
@@ -603,7 +603,7 @@ Partial Public Class ProjectNotesDetailview_aspx
                                 " WHERE n.ol_client_id = 1 AND n.note_id = '" & fp_SqlText(Me.ViewState("noteID").ToString) & "'" &
                                 " AND n.contact_id = '" & fp_SqlText(hdn_contact.Value) & "'"
             Dim strDublicateCheck As String
-            strDublicateCheck = gf_ExecuteQueryScalar(existingQuery, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
+            strDublicateCheck = mdlData.gf_ExecuteQueryScalar(existingQuery, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
             If CInt(strDublicateCheck) = 0 Then
 
 
@@ -628,7 +628,7 @@ Partial Public Class ProjectNotesDetailview_aspx
             existingQuery = "SELECT 	COUNT(n.note_id) FROM  note_contact n" &
                                 " WHERE n.ol_client_id = 1 AND n.note_id = '" & fp_SqlText(Me.ViewState("noteID").ToString) & "'"
 
-            existingQuery = gf_ExecuteQueryScalar(existingQuery, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
+            existingQuery = mdlData.gf_ExecuteQueryScalar(existingQuery, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
             If CInt(existingQuery) > 1 Then
                 noteObj.note_id = projcontactObj.note_id
                 noteObj.clc_contact_name = "Multiple"
@@ -663,7 +663,7 @@ Partial Public Class ProjectNotesDetailview_aspx
                     Query = "SELECT COUNT(note_id) FROM note_contact WHERE note_id='" _
                     & fp_SqlText(Me.ViewState("noteID").ToString) & "' AND contact_id='" & dt_contacts.Rows(i).Item("contactid").ToString() _
                     & "';"
-                    Query = gf_ExecuteQueryScalar(Query, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
+                    Query = mdlData.gf_ExecuteQueryScalar(Query, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
                     If Query <> "" AndAlso CInt(Query) > 0 Then Continue For
                     projcontactObj.note_contact_id = Guid.NewGuid()
                     If Not dt_contacts.Rows(i).Item("contactid").ToString = "" Then projcontactObj.contact_id = dt_contacts.Rows(i).Item("contactid")
@@ -680,7 +680,7 @@ Partial Public Class ProjectNotesDetailview_aspx
             Query = "SELECT 	COUNT(n.note_id) FROM  note_contact n" &
                                 " WHERE n.ol_client_id = 1 AND n.note_id = '" & fp_SqlText(Me.ViewState("noteID").ToString) & "'"
 
-            Query = gf_ExecuteQueryScalar(Query, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
+            Query = mdlData.gf_ExecuteQueryScalar(Query, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
             If CInt(Query) > 1 Then
                 noteObj.clc_contact_name = "Multiple"
                 noteObj.Update_note(projcontactObj.note_id)
@@ -737,14 +737,14 @@ Partial Public Class ProjectNotesDetailview_aspx
             Query = "SELECT 	COUNT(n.note_id) FROM  note_contact n" &
                           " WHERE n.ol_client_id = 1 AND n.note_id = '" & fp_SqlText(Me.ViewState("noteID").ToString) & "'"
 
-            Query = gf_ExecuteQueryScalar(Query, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
+            Query = mdlData.gf_ExecuteQueryScalar(Query, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
             If CInt(Query) > 1 Then
                 Query = "Update Note Set clc_contact_name='Multiple' WHERE note_id = '" & fp_SqlText(Me.ViewState("noteID").ToString) & "'"
                 gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection), Query)
             Else
                 Query = "Select Contact_name  from note_contact NC INNER JOIN Contact C  ON NC.Contact_id=C.Contact_ID WHERE NC.note_id = '" & fp_SqlText(Me.ViewState("noteID").ToString) & "'"
                 Dim ContactName As String
-                ContactName = gf_ExecuteQueryScalar(Query, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection)) & ""
+                ContactName = mdlData.gf_ExecuteQueryScalar(Query, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection)) & ""
                 Query = "Update Note Set clc_contact_name='" & fp_SqlText(ContactName) & "' WHERE note_id = '" & fp_SqlText(Me.ViewState("noteID").ToString) & "'"
                 gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection), Query)
             End If
@@ -803,7 +803,7 @@ Partial Public Class ProjectNotesDetailview_aspx
         End If
 
         'Check the current noteID and send it back
-        If Me.ViewState("Project_ID") Is Nothing OrElse Me.ViewState("Project_ID") = "" Then Me.ViewState("Project_ID") = gf_ExecuteQueryScalar("SELECT Project_Id from Note_Project WHERE Note_Id='" & fp_SqlText(Request.QueryString("NoteID")) & "';", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
+        If Me.ViewState("Project_ID") Is Nothing OrElse Me.ViewState("Project_ID") = "" Then Me.ViewState("Project_ID") = mdlData.gf_ExecuteQueryScalar("SELECT Project_Id from Note_Project WHERE Note_Id='" & fp_SqlText(Request.QueryString("NoteID")) & "';", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
 
         If Not Me.ViewState("Project_ID") Is Nothing AndAlso Not Me.ViewState("Project_ID").ToString.Trim = "" Then
             Dim tmpp As String

@@ -77,12 +77,12 @@ Public Class ProjectSummary
                     lnkCreateInv.Disabled = True
                     lnkFinDraft.Visible = True
                 End If
-                If Not Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_values") Then
+                If Not LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_values") Then
                     hdnviewslipvalue.Value = "false"
                 End If
                 hdnHelper.Value = mdlData.gf_ExecuteQueryScalar("SELECT project_type_display from project WHERE project_id = '" & id.ToString() & "'", Context.Session("cnGlobal"))
                 fp_fillDates()
-                AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Projects, "ProjectBilling&BillingTab=btnsummary", Session("pid"))
+                AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Projects, "ProjectBilling&BillingTab=btnsummary", Session("pid"))
 
             Else
                 If Request.Form(postEventSourceID).Trim() = "fp_FinalizeDraft" Then
@@ -485,12 +485,12 @@ Public Class ProjectSummary
             Dim lstrStartDate As Date
             Dim lstrEndDate As Date
 
-            mdlGlobalFunctions.gf_WriteSettings("", "INVOICEDATE", AOCulture.gf_ConvertToSystemDate(hdninvoicedate.Value))
-            mdlGlobalFunctions.gf_WriteSettings("", "CUTOFENDDATE", AOCulture.gf_ConvertToSystemDate(hdncutofenddate.Value))
+            gf_WriteSettings("", "INVOICEDATE", AOCulture.gf_ConvertToSystemDate(hdninvoicedate.Value))
+            gf_WriteSettings("", "CUTOFENDDATE", AOCulture.gf_ConvertToSystemDate(hdncutofenddate.Value))
             If Not hdncutofstartdate.Value = "" Then
-                mdlGlobalFunctions.gf_WriteSettings("", "CUTOFSTARTDATE", AOCulture.gf_ConvertToSystemDate(hdncutofstartdate.Value))
+                gf_WriteSettings("", "CUTOFSTARTDATE", AOCulture.gf_ConvertToSystemDate(hdncutofstartdate.Value))
             Else
-                mdlGlobalFunctions.gf_WriteSettings("", "CUTOFSTARTDATE", hdncutofstartdate.Value)
+                gf_WriteSettings("", "CUTOFSTARTDATE", hdncutofstartdate.Value)
             End If
             fp_fillDates()
             If cutofstartdateTxt.Text <> "" Then
@@ -593,9 +593,9 @@ Public Class ProjectSummary
         End Try
     End Sub
     Private Sub fp_fillDates()
-        Dim sInvoiceDate As String = AOCulture.gf_ApplyDateFormat(mdlGlobalFunctions.gf_GetSettings("", "INVOICEDATE", "", "String"))
-        Dim sEndDate As String = AOCulture.gf_ApplyDateFormat(mdlGlobalFunctions.gf_GetSettings("", "CUTOFENDDATE", "", "String"))
-        Dim sStartDate As String = AOCulture.gf_ApplyDateFormat(mdlGlobalFunctions.gf_GetSettings("", "CUTOFSTARTDATE", "", "String"))
+        Dim sInvoiceDate As String = AOCulture.gf_ApplyDateFormat(gf_GetSettings("", "INVOICEDATE", "", "String"))
+        Dim sEndDate As String = AOCulture.gf_ApplyDateFormat(gf_GetSettings("", "CUTOFENDDATE", "", "String"))
+        Dim sStartDate As String = AOCulture.gf_ApplyDateFormat(gf_GetSettings("", "CUTOFSTARTDATE", "", "String"))
         hdncutofenddate.Value = sEndDate
         hdninvoicedate.Value = sInvoiceDate
         invoicedateTxt.Text = sInvoiceDate

@@ -50,7 +50,7 @@ Public Class ProjectTransaction
                 fp_getGridSortOrder()
 
                 'save last page views by user
-                AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Projects, "ProjectBilling&BillingTab=TransactionBtn", Session("pid"))
+                AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Projects, "ProjectBilling&BillingTab=TransactionBtn", Session("pid"))
                 Dim _pid As Guid = Guid.Parse(Session("pid"))
 
 
@@ -68,7 +68,7 @@ Public Class ProjectTransaction
 
                 fp_fillDates()
 
-                hdnHelper.Value = gf_ExecuteQueryScalar("SELECT project_type_display FROM project WHERE project_id = '" & _pid.ToString & "'", Context.Session("cnGlobal"))
+                hdnHelper.Value = mdlData.gf_ExecuteQueryScalar("SELECT project_type_display FROM project WHERE project_id = '" & _pid.ToString & "'", Context.Session("cnGlobal"))
 
 
             Else
@@ -595,5 +595,23 @@ Public Class ProjectTransaction
     End Sub
 #End Region
 
+    ''' <summary>
+    ''' Binds the project's transaction items in the date range (the filter boxes), sorted as
+    ''' chosen; the transactions shown are kept in Session("transID") for the list.
+    ''' </summary>
+    Private Sub lf_FillInvoiceGrid()
+        ' An empty box means no bound (the list's own defaults).
+        Dim onDate1, onDate2 As Date?
+        If transactionfromdateTxt.Text <> "" AndAlso Date.TryParse(AOCulture.gf_ConvertToSystemDate(transactionfromdateTxt.Text), fdate) Then onDate1 = fdate
+        If transactiontodateTxt.Text <> "" AndAlso Date.TryParse(AOCulture.gf_ConvertToSystemDate(transactiontodateTxt.Text), tdate) Then onDate2 = tdate
+        Dim dt As DataTable = Transaction.gf_GetProjectTransactions(New Guid(Session("Pid").ToString), CInt(Session("gs_ol_client")), onDate1, onDate2)
+        If ViewState("sortBy") IsNot Nothing Then
+            dt.DefaultView.Sort = ViewState("sortBy").ToString
+            dt = dt.DefaultView.ToTable
+        End If
+        Session("transID") = dt.AsEnumerable.Select(Function(r) "'" & r("trans_id").ToString & "'").Distinct.ToArray
+        projecttransactionGrd.DataSource = dt
+        projecttransactionGrd.DataBind()
+    End Sub
 End Class
 End Namespace

@@ -57,7 +57,7 @@ Partial Public Class ProjectInvoiceBase
             Session("ProjectTotalPaid") = _totalpaid
             fp_getGridSortOrder()
             lf_FillInvoiceGrid()
-            AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Projects, "ProjectBilling&BillingTab=InvoiceBtn", Session("pid"))
+            AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Projects, "ProjectBilling&BillingTab=InvoiceBtn", Session("pid"))
             If Invoice.HasDraftInvoice(Guid.Parse(Session("pid")).ToString, "1") = "0" Then
                 lnkCreateInv.Visible = True
                 lnkDeleteDraft.Visible = False
@@ -74,7 +74,7 @@ Partial Public Class ProjectInvoiceBase
             '03-11-2014
             fp_fillDates()
             '03-11-2014
-            hdnHelper.Value = gf_ExecuteQueryScalar("SELECT project_type_display FROM project WHERE project_id = '" & Context.Session("pid") & "'", Context.Session("cnGlobal"))
+            hdnHelper.Value = mdlData.gf_ExecuteQueryScalar("SELECT project_type_display FROM project WHERE project_id = '" & Context.Session("pid") & "'", Context.Session("cnGlobal"))
 
         Else ' partial post back
             Select Case Me.Page.Request.Params.Get(postEventSourceID)
@@ -113,7 +113,7 @@ Partial Public Class ProjectInvoiceBase
             Dim ReportFormula As String
             Dim sReport As String
             Dim tSQLQuery As String = "select project_number from project where project_id='" & Session("pid").ToString & "'"
-            Dim project_number As String = gf_ExecuteQueryScalar(tSQLQuery, System.Web.HttpContext.Current.Session("cnGlobal"))
+            Dim project_number As String = mdlData.gf_ExecuteQueryScalar(tSQLQuery, System.Web.HttpContext.Current.Session("cnGlobal"))
             ReportOption = "PROJNO = '" & project_number & "'"
             sReport = "ReportDocument_" & ReportTitle
             If report.PrintReport(ReportTitle, PrintSelection, ReportFormula, Nothing, Nothing, Nothing, False, ReportOption, "") = String.Empty Then
@@ -403,7 +403,7 @@ Partial Public Class ProjectInvoiceBase
             Dim ReportFormula As String
             Dim sReport As String
             Dim tSQLQuery As String = "select project_number from project where project_id='" & Session("pid").ToString & "'"
-            Dim project_number As String = gf_ExecuteQueryScalar(tSQLQuery, System.Web.HttpContext.Current.Session("cnGlobal"))
+            Dim project_number As String = mdlData.gf_ExecuteQueryScalar(tSQLQuery, System.Web.HttpContext.Current.Session("cnGlobal"))
             ReportOption = "PROJNO = '" & project_number & "'"
             sReport = "ReportDocument_" & ReportTitle
             If report.PrintReport(ReportTitle, PrintSelection, ReportFormula, Nothing, Nothing, Nothing, False, ReportOption, "") = String.Empty Then
@@ -722,7 +722,7 @@ Partial Public Class ProjectInvoiceBase
                 strClientEmail = strClientEmail + "|."
 
                 strSQL = "SELECT Project_Name FROM Project WHERE Project_ID='" & strProjId & "';"
-                strClientEmail = strClientEmail & " Invoice No. " & invoice_number & " from " & strCompanyShortName & " for " & gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"))
+                strClientEmail = strClientEmail & " Invoice No. " & invoice_number & " from " & strCompanyShortName & " for " & mdlData.gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"))
                 tempString = tempString & strClientEmail & ".|"
             End If
             If strOption = "No Preview" Then

@@ -100,7 +100,7 @@ Public Class RFIList
 
     Private Sub grid_RFIList_DataBinding(ByVal sender As Object, ByVal e As System.EventArgs) Handles grid_RFIList.DataBinding
         With grid_RFIList
-            gf_SetSessionListID(.DataSource, "rfi_id", "rfiIDs", ",")
+            TypeHelper.gf_SetSessionListID(.DataSource, "rfi_id", "rfiIDs", ",")
         End With
     End Sub
 

@@ -7,7 +7,6 @@ Imports System.Web.UI.WebControls
 
 #End Region
 
-Namespace Global.ElriTec
 Partial Public Class Time1
     Inherits System.Web.UI.Page
 
@@ -124,7 +123,7 @@ Partial Public Class Time1
 #End Region
 
 #Region "Display Current User System"
-    Protected Sub cmdMe_Click(ByVal sender As System.Object, ByVal e As System.EventArgs, Optional ByVal hassession As Boolean = False)
+    Protected Sub cmdMe_Click(ByVal sender As System.Object, ByVal e As System.EventArgs, Optional ByVal hassession As Boolean = False) Handles cmdMe.Click
         Dim lGuid_UserID As String
         Try
             lGuid_UserID = Session("gs_user_id").ToString
@@ -331,7 +330,7 @@ Partial Public Class Time1
                 UsrTaskFlag = True
             End If
 
-            If gf_setProjectInfo(gridTE_HiddenProjectHeader.Value, objTimeExpense, listTE) = False Then
+            If TimeAndExpense.gf_setProjectInfo(gridTE_HiddenProjectHeader.Value, objTimeExpense, listTE) = False Then
                 bIsClientStatusChangeToCharge = True
             End If
 
@@ -452,7 +451,7 @@ Partial Public Class Time1
 
             newstr = "ReportDocument_" & rptname
 
-            If report.PrintReport(rptname, CShort(i), , whereclause) = String.Empty Then
+            If report.PrintReport(rptname, CShort(i), Nothing, whereclause, Nothing, Nothing, False) = String.Empty Then
             End If
         Catch ex As Exception
 
@@ -494,4 +493,3 @@ Partial Public Class Time1
 #End Region
 
 End Class
-End Namespace

@@ -7,6 +7,13 @@
 </head>
 <body>
 <form id="form1" runat="server">
+  <div id="nav">
+    <a href="../Contact/ContactList.aspx">Contacts</a> | <a href="../Project/ProjectList.aspx">Projects</a> |
+    <a href="../Cal/Calendar.aspx">Calendar</a> | <a href="../TimeExpense/TimeAndExpense.aspx?Page=Time">Time &amp; Expense</a> |
+    <a href="../Billing/Billing.aspx">Billing</a> | <a href="../ListForms/DocumentList.aspx">Documents</a> |
+    <a href="ReportCenter.aspx">Report Center</a> | <a href="../Preference/Preference.aspx?Page=Preference">Preferences</a> |
+    <a href="../Search/BillingSearch.aspx">Find invoices</a> | <a href="../Search/TransactionSearch.aspx">Find payments</a>
+  </div>
   <div id="info" runat="server"></div>
   <asp:Label ID="lblMainMessage" runat="server" />
   <asp:Panel ID="pnlBottom" runat="server" />
@@ -41,9 +48,9 @@
   <div id="divInfoContacts" runat="server"></div>
   <asp:TextBox ID="txt_AandM" runat="server" AutoPostBack="true" />
   <span id="Label2" runat="server"></span>
-  <asp:LinkButton ID="lnk_NewAppointment" runat="server" Text="lnk_NewAppointment" />
-  <asp:LinkButton ID="lnk_ListAppointment" runat="server" Text="lnk_ListAppointment" />
-  <asp:LinkButton ID="lnk_FindAppointment" runat="server" Text="lnk_FindAppointment" />
+  <asp:LinkButton ID="lnk_NewAppointment" runat="server" Text="lnk_NewAppointment" OnClientClick="location.href='../Cal/EventDetails.aspx'; return false;" />
+  <asp:LinkButton ID="lnk_ListAppointment" runat="server" Text="lnk_ListAppointment" OnClientClick="location.href='../Cal/EventList.aspx'; return false;" />
+  <asp:LinkButton ID="lnk_FindAppointment" runat="server" Text="lnk_FindAppointment" OnClientClick="location.href='../Search/CalendarEventSearch.aspx'; return false;" />
   <asp:GridView ID="grid_Appointments_Dashboard" runat="server" AutoGenerateColumns="false" AllowSorting="true" CssClass="grid">
     <Columns>
       <asp:BoundField DataField="event_id" HeaderText="ID" SortExpression="event_id"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundField>
@@ -57,18 +64,18 @@
   <asp:Label ID="lblTotalEvents" runat="server" />
   <asp:Label ID="lblTotalEventsDisplay" runat="server" />
   <span id="Label3" runat="server"></span>
-  <iframe id="frameInv" runat="server"></iframe>
+  <iframe id="frameInv" runat="server" src="Invoicing.aspx"></iframe>
   <span id="Label6" runat="server"></span>
-  <iframe id="frameAR" runat="server"></iframe>
+  <iframe id="frameAR" runat="server" src="AR_Chart.aspx"></iframe>
   <span id="Label11" runat="server"></span>
   <iframe id="frameHR" runat="server"></iframe>
   <span id="Label12" runat="server"></span>
-  <iframe id="frameTE" runat="server"></iframe>
+  <iframe id="frameTE" runat="server" src="cht_time_expense.aspx"></iframe>
   <asp:TextBox ID="txt_TEDate" runat="server" AutoPostBack="true" />
   <span id="lblcurrentform" runat="server"></span>
-  <asp:LinkButton ID="lnk_NewTE" runat="server" Text="lnk_NewTE" />
+  <asp:LinkButton ID="lnk_NewTE" runat="server" Text="lnk_NewTE" OnClientClick="location.href='../TimeExpense/TimeAndExpense.aspx?Page=Time'; return false;" />
   <asp:LinkButton ID="lnk_ListTE" runat="server" Text="lnk_ListTE" />
-  <asp:LinkButton ID="lnk_FindTE" runat="server" Text="lnk_FindTE" />
+  <asp:LinkButton ID="lnk_FindTE" runat="server" Text="lnk_FindTE" OnClientClick="location.href='../Search/TimeSearch.aspx'; return false;" />
   <asp:GridView ID="grid_TimeAndExpense_Dashboard" runat="server" AutoGenerateColumns="false" AllowSorting="true" CssClass="grid">
     <Columns>
       <asp:BoundField DataField="time_expense_id" HeaderText="ID" SortExpression="time_expense_id"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundField>
@@ -98,8 +105,8 @@
   <asp:TextBox ID="txt_TodoDate" runat="server" AutoPostBack="true" />
   <span id="Label1" runat="server"></span>
   <asp:LinkButton ID="lnk_NewToDo" runat="server" Text="lnk_NewToDo" />
-  <asp:LinkButton ID="lnk_ListToDo" runat="server" Text="lnk_ListToDo" />
-  <asp:LinkButton ID="lnk_FindToDo" runat="server" Text="lnk_FindToDo" />
+  <asp:LinkButton ID="lnk_ListToDo" runat="server" Text="lnk_ListToDo" OnClientClick="location.href='../ListForms/TaskList.aspx'; return false;" />
+  <asp:LinkButton ID="lnk_FindToDo" runat="server" Text="lnk_FindToDo" OnClientClick="location.href='../Search/ChecklistTaskSearch.aspx'; return false;" />
   <asp:GridView ID="grid_ToDo_Dashboard" runat="server" AutoGenerateColumns="false" AllowSorting="true" CssClass="grid">
     <Columns>
       <asp:BoundField DataField="event_id" HeaderText="ID" SortExpression="event_id"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundField>
@@ -114,9 +121,9 @@
   <asp:Label ID="lblTotalsToDo" runat="server" />
   <asp:Label ID="lblTotalsToDoDisplay" runat="server" />
   <span id="Label4" runat="server"></span>
-  <iframe id="frameProfitability" runat="server"></iframe>
+  <iframe id="frameProfitability" runat="server" src="Profitability.aspx"></iframe>
   <span id="Label9" runat="server"></span>
-  <iframe id="frameRealization" runat="server"></iframe>
+  <iframe id="frameRealization" runat="server" src="Realisation.aspx"></iframe>
   <span id="Label10" runat="server"></span>
   <asp:GridView ID="grid_project_performance" runat="server" AutoGenerateColumns="false" AllowSorting="true" CssClass="grid">
     <Columns>
@@ -138,7 +145,7 @@
     </Columns>
   </asp:GridView>
   <span id="Label15" runat="server"></span>
-  <iframe id="frmPayments" runat="server"></iframe>
+  <iframe id="frmPayments" runat="server" src="Payments.aspx"></iframe>
   <asp:Label ID="lblDateRange" runat="server" />
   <uc:DateTimeRangeSelector ID="ChartsDateRange" runat="server" />
   <asp:CheckBox ID="chkExcludeCM" runat="server" />

@@ -10,11 +10,11 @@
 <body>
 <form id="form1" runat="server" enctype="multipart/form-data">
   <asp:Panel ID="pnlTB" runat="server" />
-  <asp:ImageButton ID="cmdSave" runat="server" />
+  <asp:ImageButton ID="cmdSave" runat="server" AlternateText="Save" OnClientClick="__doPostBack('lnkSave', ''); return false;" />
   <asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
   <asp:Label ID="lblCustomReports" runat="server" />
   <asp:Panel ID="pnlMain" runat="server" />
-  <asp:ImageButton ID="btnNew" runat="server" />
+  <asp:ImageButton ID="btnNew" runat="server" AlternateText="Add a file" OnClientClick="document.getElementById('pnlAddFile').style.display = 'block'; return false;" />
   <div id="pnlReportPanel" runat="server"></div>
   <asp:DataGrid ID="gridInvoices" runat="server" AutoGenerateColumns="false">
     <Columns>
@@ -44,10 +44,11 @@
   <asp:TextBox ID="txtDescription" runat="server" TextMode="MultiLine" />
   <asp:HiddenField ID="hiddenSearchTable" runat="server" />
   <asp:Label ID="lblCustomReports2" runat="server" />
-  <asp:Panel ID="pnlAddFile" runat="server" />
-  <asp:FileUpload ID="fuFile" runat="server" />
-  <asp:Button ID="cmdAddFile" runat="server" Text="Add File" />
-  <asp:Button ID="cmdCancelFile" runat="server" Text="Cancel" OnClientClick="return false;" />
+  <asp:Panel ID="pnlAddFile" runat="server">
+    <asp:FileUpload ID="fuFile" runat="server" />
+    <asp:Button ID="cmdAddFile" runat="server" Text="Add File" />
+    <asp:Button ID="cmdCancelFile" runat="server" Text="Cancel" OnClientClick="document.getElementById('pnlAddFile').style.display = 'none'; return false;" />
+  </asp:Panel>
   <asp:HiddenField ID="hdnBufferState" runat="server" />
 </form>
 </body>

@@ -5,7 +5,7 @@
 <head runat="server"><title>ReportView</title></head>
 <body>
 <form id="form1" runat="server">
-  <asp:Label ID="lblReportIndex" runat="server" />
+  <asp:Label ID="lblReportIndex" runat="server" style="display:none" />
   <CR:CrystalReportViewer ID="CrystalReportViewer1" runat="server" />
 </form>
 </body>

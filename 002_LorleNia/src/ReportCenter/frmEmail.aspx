@@ -25,10 +25,10 @@
   <asp:TextBox ID="txtSubject" runat="server" />
   <asp:Label ID="lblAttachment" runat="server" Text="Attachment" />
   <asp:TextBox ID="txtAttachment" runat="server" />
-  <asp:Panel ID="pnlUserAttachments" runat="server" />
+  <asp:Panel ID="pnlUserAttachments" runat="server" Height="20px" />
   <asp:HiddenField ID="AttachmentTempName" runat="server" />
   <asp:HiddenField ID="DynamicCheckBoxState" runat="server" />
-  <asp:TextBox ID="txtMessage" runat="server" TextMode="MultiLine" />
+  <asp:TextBox ID="txtMessage" runat="server" TextMode="MultiLine" style="position:relative; top:0px; height:200px; width:600px" />
   <asp:HiddenField ID="hdnChangeInMailMsg" runat="server" Value="false" />
   <asp:FileUpload ID="fuFile" runat="server" />
   <asp:Button ID="cmdAddFile" runat="server" Text="Add File" />

@@ -17,29 +17,29 @@
   <asp:Button ID="Button2" runat="server" />
   <asp:Panel ID="pnlmain" runat="server">
     <asp:Panel ID="panelBillingSearch" runat="server">
-      <asp:Label ID="Label10" runat="server" />
+      <asp:Label ID="Label10" runat="server" Text="Invoice Date" />
       <uc:DateTimeRangeSelector ID="drsinvoice_date" runat="server" />
-      <asp:Label ID="Label13" runat="server" />
+      <asp:Label ID="Label13" runat="server" Text="Invoice Number" />
       <asp:TextBox ID="txtinvoice_number" runat="server" />
-      <asp:Label ID="Label1" runat="server" />
+      <asp:Label ID="Label1" runat="server" Text="Invoice Method" />
       <asp:TextBox ID="txtinvoice_method" runat="server" />
-      <asp:Label ID="Label6" runat="server" />
+      <asp:Label ID="Label6" runat="server" Text="Days Past Due" />
       <asp:TextBox ID="txtclc_days_past_due" runat="server" />
-      <asp:CheckBox ID="chkclc_outstanding" runat="server" />
+      <asp:CheckBox ID="chkclc_outstanding" runat="server" Text="Outstanding" />
       <asp:Label ID="Label5" runat="server" />
-      <asp:CheckBox ID="chkflag_accounting_export" runat="server" />
+      <asp:CheckBox ID="chkflag_accounting_export" runat="server" Text="Accounting Export" />
       <asp:Label ID="Label24" runat="server" />
-      <asp:Label ID="Label2" runat="server" />
+      <asp:Label ID="Label2" runat="server" Text="Project Number" />
       <asp:TextBox ID="txtproject_number_ft" runat="server" />
-      <asp:Label ID="Label3" runat="server" />
+      <asp:Label ID="Label3" runat="server" Text="Project Name" />
       <asp:TextBox ID="txtproject_name_ft" runat="server" />
-      <asp:Label ID="Label8" runat="server" />
+      <asp:Label ID="Label8" runat="server" Text="Project Leader" />
       <asp:TextBox ID="txtproject_leader_id_fm" runat="server" />
-      <asp:Label ID="Label11" runat="server" />
+      <asp:Label ID="Label11" runat="server" Text="Principle" />
       <asp:TextBox ID="txtprinciple_id_fm" runat="server" />
-      <asp:Label ID="Label9" runat="server" />
+      <asp:Label ID="Label9" runat="server" Text="Originator" />
       <asp:TextBox ID="txtoriginator_id_fm" runat="server" />
-      <asp:Label ID="Label4" runat="server" />
+      <asp:Label ID="Label4" runat="server" Text="Contact Name" />
       <asp:TextBox ID="txtcontact_name_fm" runat="server" />
       <asp:HiddenField ID="hdnproject_leader_id_fm" runat="server" />
       <asp:HiddenField ID="hdnoriginator_id_fm" runat="server" />

@@ -17,27 +17,27 @@
   <asp:Button ID="Button2" runat="server" />
   <asp:Panel ID="pnlmain" runat="server">
     <asp:Panel ID="panelCalEventSearch" runat="server">
-      <asp:Label ID="Label10" runat="server" />
+      <asp:Label ID="Label10" runat="server" Text="Project Number" />
       <asp:TextBox ID="txtproject_number_fm" runat="server" />
-      <asp:Label ID="Label1" runat="server" />
+      <asp:Label ID="Label1" runat="server" Text="Project Name" />
       <asp:TextBox ID="txtproject_name_fm" runat="server" />
-      <asp:Label ID="Label12" runat="server" />
+      <asp:Label ID="Label12" runat="server" Text="Start Datetime" />
       <uc:DateTimeRangeSelector ID="drsstart_datetime" runat="server" />
-      <asp:Label ID="Label2" runat="server" />
+      <asp:Label ID="Label2" runat="server" Text="Name" />
       <asp:TextBox ID="txtname" runat="server" />
-      <asp:Label ID="Label3" runat="server" />
+      <asp:Label ID="Label3" runat="server" Text="Name" />
       <asp:TextBox ID="txtname_fm" runat="server" />
-      <asp:Label ID="Label4" runat="server" />
+      <asp:Label ID="Label4" runat="server" Text="Duration" />
       <asp:TextBox ID="txtduration" runat="server" />
-      <asp:Label ID="Label5" runat="server" />
+      <asp:Label ID="Label5" runat="server" Text="Created By" />
       <asp:TextBox ID="txtcreated_by_id" runat="server" />
-      <asp:Label ID="Label6" runat="server" />
+      <asp:Label ID="Label6" runat="server" Text="Event Status" />
       <asp:TextBox ID="txtclc_eventstatus" runat="server" />
       <asp:Label ID="Label9" runat="server" />
-      <asp:CheckBox ID="chkflag_for_search_ft" runat="server" />
-      <asp:Label ID="Label11" runat="server" />
+      <asp:CheckBox ID="chkflag_for_search_ft" runat="server" Text="For Search" />
+      <asp:Label ID="Label11" runat="server" Text="User Name" />
       <asp:TextBox ID="txtclc_user_name_ft" runat="server" />
-      <asp:Label ID="Label8" runat="server" />
+      <asp:Label ID="Label8" runat="server" Text="Description" />
       <asp:TextBox ID="txtdescription" runat="server" />
     </asp:Panel>
   </asp:Panel>

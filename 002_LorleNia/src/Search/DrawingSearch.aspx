@@ -16,29 +16,29 @@
   <asp:Panel ID="pnlmain" runat="server">
     <asp:Panel ID="panelDrawingSearch" runat="server">
       <asp:Label ID="lblProjNo" runat="server" />
-      <asp:Label ID="lblProjNm" runat="server" />
+      <asp:Label ID="lblProjNm" runat="server" Text="Project Number" />
       <asp:TextBox ID="txtproject_number_fm" runat="server" />
       <asp:TextBox ID="txtproject_name_fm" runat="server" />
-      <asp:Label ID="lblContact" runat="server" />
+      <asp:Label ID="lblContact" runat="server" Text="Contact" />
       <asp:TextBox ID="txtcontact_id_ft" runat="server" />
-      <asp:Label ID="lblDateIssued" runat="server" />
+      <asp:Label ID="lblDateIssued" runat="server" Text="Date Issued" />
       <asp:TextBox ID="txtdate_issued" runat="server" />
-      <asp:Label ID="lblStatus" runat="server" />
+      <asp:Label ID="lblStatus" runat="server" Text="Description" />
       <asp:TextBox ID="txtdescription_fm" runat="server" />
-      <asp:Label ID="lblDrawNo" runat="server" />
+      <asp:Label ID="lblDrawNo" runat="server" Text="Drawing Nr" />
       <asp:TextBox ID="txtdrawing_nr" runat="server" />
-      <asp:Label ID="lblLatestRev" runat="server" />
+      <asp:Label ID="lblLatestRev" runat="server" Text="Latest Revision" />
       <asp:TextBox ID="txtlatest_revision" runat="server" />
-      <asp:Label ID="lblDrawTitle" runat="server" />
+      <asp:Label ID="lblDrawTitle" runat="server" Text="Title" />
       <asp:TextBox ID="txttitle" runat="server" />
-      <asp:Label ID="lblComments" runat="server" />
+      <asp:Label ID="lblComments" runat="server" Text="Comments" />
       <asp:TextBox ID="txtcomments" runat="server" />
       <asp:Label ID="lblCreateDate" runat="server" />
-      <asp:Label ID="lblBy" runat="server" />
+      <asp:Label ID="lblBy" runat="server" Text="Create Date" />
       <asp:TextBox ID="txtcreate_date" runat="server" />
       <asp:TextBox ID="txt_created_by_id" runat="server" />
       <asp:Label ID="lblModifDate" runat="server" />
-      <asp:Label ID="lblModifBy" runat="server" />
+      <asp:Label ID="lblModifBy" runat="server" Text="Modify Date" />
       <asp:TextBox ID="txtmodify_date" runat="server" />
       <asp:TextBox ID="txtmodified_by_id" runat="server" />
       <asp:HiddenField ID="hdncontact_id_ft" runat="server" />

@@ -19,21 +19,21 @@
     <asp:Panel ID="panelNotesSearch" runat="server">
       <asp:Label ID="lblProjNo" runat="server" />
       <asp:Label ID="lblProjNm" runat="server" />
-      <asp:Label ID="lblProjType" runat="server" />
+      <asp:Label ID="lblProjType" runat="server" Text="Project Number" />
       <asp:TextBox ID="txtproject_number_ft" runat="server" />
       <asp:TextBox ID="txtproject_name_ft" runat="server" />
       <asp:TextBox ID="txtclc_note_type" runat="server" />
-      <asp:Label ID="lblContact" runat="server" />
+      <asp:Label ID="lblContact" runat="server" Text="Contact" />
       <asp:TextBox ID="txtcontact_id_ft" runat="server" />
-      <asp:Label ID="lblDesc" runat="server" />
+      <asp:Label ID="lblDesc" runat="server" Text="Note Comment" />
       <asp:TextBox ID="txtnote_comment" runat="server" />
-      <asp:Label ID="lblCreatedDate" runat="server" />
+      <asp:Label ID="lblCreatedDate" runat="server" Text="Create Date" />
       <uc:DateTimeRangeSelector ID="drscreate_date" runat="server" />
-      <asp:Label ID="lblModifdate" runat="server" />
+      <asp:Label ID="lblModifdate" runat="server" Text="Modify Date" />
       <uc:DateTimeRangeSelector ID="drsmodify_date" runat="server" />
-      <asp:Label ID="lblCreatedBy" runat="server" />
+      <asp:Label ID="lblCreatedBy" runat="server" Text="User Name" />
       <asp:TextBox ID="txtclc_user_name_ft" runat="server" />
-      <asp:Label ID="lblModifBy" runat="server" />
+      <asp:Label ID="lblModifBy" runat="server" Text="Modified By" />
       <asp:TextBox ID="txtmodified_by_id" runat="server" />
       <asp:HiddenField ID="hdncontact_id_ft" runat="server" />
     </asp:Panel>

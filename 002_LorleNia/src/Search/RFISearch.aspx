@@ -18,25 +18,25 @@
   <asp:Panel ID="pnlmain" runat="server">
     <asp:Panel ID="panelRFISearch" runat="server">
       <asp:Label ID="lblprojNo" runat="server" />
-      <asp:Label ID="lblProjNm" runat="server" />
+      <asp:Label ID="lblProjNm" runat="server" Text="Project Number" />
       <asp:TextBox ID="txtproject_number_ft" runat="server" />
       <asp:TextBox ID="txtproject_name_ft" runat="server" />
-      <asp:Label ID="lblContact" runat="server" />
+      <asp:Label ID="lblContact" runat="server" Text="Contact" />
       <asp:TextBox ID="txtcontact_id_ft" runat="server" />
-      <asp:Label ID="lbldateRec" runat="server" />
+      <asp:Label ID="lbldateRec" runat="server" Text="Date Received" />
       <uc:DateTimeRangeSelector ID="drsdate_received" runat="server" />
-      <asp:Label ID="lblDueDate" runat="server" />
+      <asp:Label ID="lblDueDate" runat="server" Text="Due Date" />
       <uc:DateTimeRangeSelector ID="drsclc_due_date" runat="server" />
-      <asp:Label ID="lblDateRet" runat="server" />
+      <asp:Label ID="lblDateRet" runat="server" Text="Date Returned" />
       <uc:DateTimeRangeSelector ID="drsdate_returned" runat="server" />
-      <asp:Label ID="lbldesc" runat="server" />
+      <asp:Label ID="lbldesc" runat="server" Text="Description" />
       <asp:TextBox ID="txtdescription" runat="server" />
       <asp:Label ID="lblCreatedate" runat="server" />
-      <asp:Label ID="lbyCreatedBy" runat="server" />
+      <asp:Label ID="lbyCreatedBy" runat="server" Text="Create Date" />
       <asp:TextBox ID="txtcreate_date" runat="server" />
       <asp:TextBox ID="txtcreated_by_id" runat="server" />
       <asp:Label ID="lblModifDate" runat="server" />
-      <asp:Label ID="lblModifBy" runat="server" />
+      <asp:Label ID="lblModifBy" runat="server" Text="Modify Date" />
       <asp:TextBox ID="txtmodify_date" runat="server" />
       <asp:TextBox ID="txtmodified_by_id" runat="server" />
       <asp:HiddenField ID="hdncontact_id_ft" runat="server" />

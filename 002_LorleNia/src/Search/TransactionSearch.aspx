@@ -17,19 +17,19 @@
   <asp:Button ID="Button2" runat="server" />
   <asp:Panel ID="pnlmain" runat="server">
     <asp:Panel ID="p" runat="server">
-      <asp:Label ID="Label10" runat="server" />
+      <asp:Label ID="Label10" runat="server" Text="Transaction Date" />
       <uc:DateTimeRangeSelector ID="drstransaction_date" runat="server" />
       <asp:Label ID="Label24" runat="server" />
-      <asp:CheckBox ID="chkflag_exported_to_accounting" runat="server" />
-      <asp:Label ID="Label13" runat="server" />
+      <asp:CheckBox ID="chkflag_exported_to_accounting" runat="server" Text="Exported To Accounting" />
+      <asp:Label ID="Label13" runat="server" Text="Amount" />
       <asp:TextBox ID="txtamount" runat="server" />
       <asp:Label ID="Label2" runat="server" />
-      <asp:Label ID="Label3" runat="server" />
+      <asp:Label ID="Label3" runat="server" Text="Project Number" />
       <asp:TextBox ID="txtproject_number_ft" runat="server" />
       <asp:TextBox ID="txtproject_name_ft" runat="server" />
-      <asp:Label ID="Label4" runat="server" />
+      <asp:Label ID="Label4" runat="server" Text="Contact Name" />
       <asp:TextBox ID="txtcontact_name_fm" runat="server" />
-      <asp:Label ID="Label5" runat="server" />
+      <asp:Label ID="Label5" runat="server" Text="Transaction Type" />
       <asp:TextBox ID="txtclc_transaction_type" runat="server" />
     </asp:Panel>
   </asp:Panel>

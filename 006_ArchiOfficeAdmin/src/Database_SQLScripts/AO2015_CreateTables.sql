@@ -39,30 +39,30 @@ CREATE TABLE [dbo].[accounting] (
 GO
 
 CREATE TABLE [dbo].[address] (
-    [address_id] uniqueidentifier NOT NULL,
+    [mailing_flag] int NULL,
     [contact_id] uniqueidentifier NULL,
-    [billing_flag] int NULL,
     [ol_client_id] int NULL,
     [tab_number] int NULL,
+    [address_id] uniqueidentifier NOT NULL,
+    [address1] nvarchar(255) NULL,
+    [modify_date] datetime NULL,
+    [billing_flag] int NULL,
+    [zip] nvarchar(255) NULL,
+    [city] nvarchar(255) NULL,
+    [tab_name] nvarchar(255) NULL,
+    [create_date] datetime NULL,
+    [address2] nvarchar(255) NULL,
+    [directory_flag] int NULL,
+    [sync_flag] int NULL,
     [first_name] nvarchar(255) NULL,
     [last_name] nvarchar(255) NULL,
-    [address1] nvarchar(255) NULL,
-    [address2] nvarchar(255) NULL,
-    [city] nvarchar(255) NULL,
-    [state] nvarchar(255) NULL,
-    [country] nvarchar(255) NULL,
-    [zip] nvarchar(255) NULL,
-    [company_name] nvarchar(255) NULL,
-    [salutation] nvarchar(255) NULL,
     [middle_initial] nvarchar(255) NULL,
-    [tab_name] nvarchar(255) NULL,
-    [sync_flag] int NULL,
-    [directory_flag] int NULL,
-    [mailing_flag] int NULL,
-    [modify_date] datetime NULL,
-    [create_date] datetime NULL,
+    [company_name] nvarchar(255) NULL,
     [created_by_id] uniqueidentifier NULL,
     [modified_by_id] uniqueidentifier NULL,
+    [salutation] nvarchar(255) NULL,
+    [country] nvarchar(255) NULL,
+    [state] nvarchar(255) NULL,
     [qblinkid] nvarchar(255) NULL,
     CONSTRAINT [PK_address] PRIMARY KEY ([address_id])
 )
@@ -141,54 +141,54 @@ GO
 
 CREATE TABLE [dbo].[communications] (
     [communication_id] uniqueidentifier NOT NULL,
-    [description] nvarchar(max) NULL,
-    [address_id] uniqueidentifier NULL,
-    [communication_type_id] uniqueidentifier NULL,
-    [system_type_id] int NULL,
-    [sort_order] int NULL,
-    [contact_id] uniqueidentifier NULL,
-    [extension] nvarchar(255) NULL,
     [ol_Client_ID] int NULL,
+    [description] nvarchar(max) NULL,
+    [extension] nvarchar(255) NULL,
+    [communication_type_id] uniqueidentifier NULL,
+    [sort_order] int NULL,
     [shuffle] int NULL,
+    [address_id] uniqueidentifier NULL,
+    [contact_id] uniqueidentifier NULL,
+    [system_type_id] int NULL,
     [qblinkid] nvarchar(255) NULL,
     CONSTRAINT [PK_communications] PRIMARY KEY ([communication_id])
 )
 GO
 
 CREATE TABLE [dbo].[contact] (
-    [contact_id] uniqueidentifier NOT NULL,
     [contact_name] nvarchar(255) NULL,
+    [ol_client_id] int NULL,
     [company_name] nvarchar(255) NULL,
-    [clc_contact_name_display] nvarchar(255) NULL,
+    [contact_id] uniqueidentifier NOT NULL,
+    [category] nvarchar(255) NULL,
     [user_id] uniqueidentifier NULL,
+    [terms] uniqueidentifier NULL,
+    [account_number] nvarchar(255) NULL,
+    [job_title] nvarchar(255) NULL,
+    [clc_primarycommunication] nvarchar(255) NULL,
     [first_name] nvarchar(255) NULL,
     [last_name] nvarchar(255) NULL,
-    [middle_initial] nvarchar(255) NULL,
-    [job_title] nvarchar(255) NULL,
-    [misc_comments] nvarchar(max) NULL,
-    [contact_type] nvarchar(255) NULL,
-    [ol_client_id] int NULL,
-    [clc_flag_active] int NULL,
-    [created_by_id] uniqueidentifier NULL,
-    [clc_flag_billing] nvarchar(255) NULL,
     [salutation] nvarchar(255) NULL,
+    [name_suffix] nvarchar(255) NULL,
+    [middle_initial] nvarchar(255) NULL,
+    [clc_flag_active] int NULL,
     [clc_flag_sync] int NULL,
     [flag_lock] int NULL,
-    [terms] uniqueidentifier NULL,
-    [clc_account_balance] float NULL,
-    [modify_date] datetime NULL,
-    [account_number] nvarchar(255) NULL,
-    [category] nvarchar(255) NULL,
-    [clc_primarycommunication] nvarchar(255) NULL,
-    [name_suffix] nvarchar(255) NULL,
+    [clc_contact_name_display] nvarchar(255) NULL,
     [clc_sync_method] nvarchar(255) NULL,
+    [misc_comments] nvarchar(max) NULL,
     [misc_keywords] nvarchar(255) NULL,
     [misc_referred] nvarchar(255) NULL,
     [misc_assignedto] uniqueidentifier NULL,
     [misc_image] nvarchar(max) NULL,
     [create_date] datetime NULL,
+    [modify_date] datetime NULL,
+    [created_by_id] uniqueidentifier NULL,
     [modified_by_id] uniqueidentifier NULL,
+    [clc_flag_billing] nvarchar(255) NULL,
     [qb_id] nvarchar(255) NULL,
+    [clc_account_balance] float NULL,
+    [contact_type] nvarchar(255) NULL,
     [old_fmp_id] uniqueidentifier NULL,
     [qblinkid] nvarchar(255) NULL,
     [clc_primary_communication] nvarchar(255) NULL,
@@ -211,14 +211,14 @@ GO
 
 CREATE TABLE [dbo].[contact_misc] (
     [contacts_misc_id] uniqueidentifier NOT NULL,
-    [contact_id] uniqueidentifier NULL,
     [field_name] nvarchar(255) NULL,
     [field_value] nvarchar(max) NULL,
-    [notes_secure] nvarchar(max) NULL,
     [sort_order] int NULL,
     [shuffle] int NULL,
     [image] nvarchar(max) NULL,
     [ol_client_id] int NULL,
+    [contact_id] uniqueidentifier NULL,
+    [notes_secure] nvarchar(max) NULL,
     CONSTRAINT [PK_contact_misc] PRIMARY KEY ([contacts_misc_id])
 )
 GO
@@ -803,6 +803,8 @@ CREATE TABLE [dbo].[invoice_options] (
     [poc_value] float NULL,
     [poc_percent] float NULL,
     [poc_fees_clc] float NULL,
+    [date_range_from] datetime NULL,
+    [date_range_to] datetime NULL,
     CONSTRAINT [PK_invoice_options] PRIMARY KEY ([invoice_options_id])
 )
 GO
@@ -1223,6 +1225,13 @@ CREATE TABLE [dbo].[preferences_printer] (
     [standard_paper] nvarchar(255) NULL,
     [standard_envelope] nvarchar(255) NULL,
     CONSTRAINT [PK_preferences_printer] PRIMARY KEY ([preferences_printer_id])
+)
+GO
+
+CREATE TABLE [dbo].[preferences_user] (
+    [preferences_user_id] uniqueidentifier NOT NULL,
+    [user_id] uniqueidentifier NULL,
+    CONSTRAINT [PK_preferences_user] PRIMARY KEY ([preferences_user_id])
 )
 GO
 

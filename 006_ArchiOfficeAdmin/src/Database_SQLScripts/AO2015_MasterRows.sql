@@ -214,20 +214,31 @@ INSERT INTO [dbo].[event_type] ([event_type_id], [name], [sort_order]) VALUES ('
 INSERT INTO [dbo].[event_type] ([event_type_id], [name], [sort_order]) VALUES ('00000004-0000-0000-0000-000000000000', N'Submittal', 4)
 INSERT INTO [dbo].[event_type] ([event_type_id], [name], [sort_order]) VALUES ('00000005-0000-0000-0000-000000000000', N'RFI', 5)
 GO
--- pref_document_type: the folder type (Session constant_DocumentTypeFolder, gf_GetDocType("", True)).
-INSERT INTO [dbo].[pref_document_type] ([pref_document_type_id], [ext_type], [ol_client_id]) VALUES ('00000016-0000-0000-0000-000000000000', N'Folder', 1)
+-- pref_document_type: the folder type (Session constant_DocumentTypeFolder, gf_GetDocType("", True));
+-- the document pages copy its clc_image_scaled into a String, so it has one, in the folder
+-- DocumentsTypes keeps type images in.
+INSERT INTO [dbo].[pref_document_type] ([pref_document_type_id], [ext_type], [ol_client_id], [clc_image_scaled]) VALUES ('00000016-0000-0000-0000-000000000000', N'Folder', 1, N'..\AOPhotos\DocumentTypes\Folder.png')
 GO
--- value_lists_values: the map site InsertUser gives each new user (vl_id 22, name 'Google Maps').
+-- value_lists_values: the map site InsertUser gives each new user (vl_id 22, name 'Google Maps'), and
+-- the contact address tabs (vl_id 19, addflag 1; contact.aspx needs at least one to count the tabs).
 INSERT INTO [dbo].[value_lists_values] ([vl_values_id], [vl_id], [ol_client_id], [name], [sort_order]) VALUES ('00000001-0000-0000-0000-000000000022', 22, 1, N'Google Maps', 1)
+INSERT INTO [dbo].[value_lists_values] ([vl_values_id], [vl_id], [ol_client_id], [name], [description], [sort_order], [addflag]) VALUES ('00000001-0000-0000-0000-000000000019', 19, 1, N'Business', N'Business', 1, 1)
+INSERT INTO [dbo].[value_lists_values] ([vl_values_id], [vl_id], [ol_client_id], [name], [description], [sort_order], [addflag]) VALUES ('00000002-0000-0000-0000-000000000019', 19, 1, N'Home', N'Home', 2, 1)
 GO
 -- preferences_locale: the client's locale, which AOCulture reads at every login (a missing row leaves
 -- the culture name empty); en_US and MM/DD/YYYY are the stored forms the code reads.
 INSERT INTO [dbo].[preferences_locale] ([preferences_locale_id], [currency_locale], [date_format], [ol_client_id]) VALUES ('00000001-0000-0000-0000-000000000000', N'en_US', N'MM/DD/YYYY', 1)
 GO
 -- preferences and invoice_defaults: the client's one row of each, which the setup's settings page
--- (frmOtherSettings) only updates (document paths, legacy invoices path).
-INSERT INTO [dbo].[preferences] ([pref_id], [ol_client_id], [preferences_locale_id]) VALUES ('00000001-0000-0000-0000-000000000000', 1, '00000001-0000-0000-0000-000000000000')
-INSERT INTO [dbo].[invoice_defaults] ([invoice_defaults_id], [ol_client_id]) VALUES ('00000001-0000-0000-0000-000000000000', 1)
+-- (frmOtherSettings) only updates (document paths, legacy invoices path); invoice_number is the
+-- number Invoice.invoiceNumber_increment counts on from (prefix, separator, digits). The Project, RFP
+-- and Billing Defaults pages read the other columns set here into controls without a NULL check.
+-- tax: the client's tax row BillingTax reads (no tax; every rate 0, which CDbl needs).
+INSERT INTO [dbo].[preferences] ([pref_id], [ol_client_id], [preferences_locale_id], [project_number], [rfp_number], [department], [default_area_unit_of_measure], [use_contact_address], [use_contact_address_rfp])
+    VALUES ('00000001-0000-0000-0000-000000000000', 1, '00000001-0000-0000-0000-000000000000', N'', N'', N'', N'', 0, 0)
+INSERT INTO [dbo].[invoice_defaults] ([invoice_defaults_id], [ol_client_id], [invoice_number], [flag_show_header_footer], [invoice_balance_due]) VALUES ('00000001-0000-0000-0000-000000000000', 1, N'INV-1000', 0, 0)
+INSERT INTO [dbo].[tax] ([tax_id], [ol_client_id], [tax_method], [flat_rate_percent], [rate1_percent], [rate2_percent], [time_slip_rate_percent], [expense_slip_rate_percent], [time_slip_rate_is_default], [expense_slip_rate_is_default])
+    VALUES ('00000001-0000-0000-0000-000000000000', 1, N'no_tax', 0, 0, 0, 0, 0, 0, 0)
 GO
 -- pref_project_types: the fixed ids and display names ProjectAddNewProject gives billable, RFP and
 -- internal projects (Project.gfgetProjectType looks them up by description).
@@ -244,4 +255,60 @@ GO
 INSERT INTO [dbo].[security_group] ([security_group_id], [ol_client_id], [name], [sort_order], [shuffle], [is_default]) VALUES ('00000001-0000-0000-0000-000000000000', 1, N'Administrator', 0, 0, 0)
 INSERT INTO [dbo].[security_group_privilege] ([security_group_privilege_id], [security_group_id], [security_privilege_id], [is_allowed], [ol_client_id])
     SELECT NEWID(), '00000001-0000-0000-0000-000000000000', [security_privilege_id], 1, 1 FROM [dbo].[security_privilege]
+GO
+-- report, report_category: the Report Center's "Project List" (the report 001 ProjectList prints by
+-- name, filtering PROJID; its sort choices in Reports.4/.5 are the columns below) under one heading,
+-- in the category the report rights pages (WorkGroupReports, UsersReports) list it by.
+INSERT INTO [dbo].[report_category] ([report_category_id], [name]) VALUES (N'c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a04', N'Project Reports')
+INSERT INTO [dbo].[report] ([report_id], [name], [sort_order], [flag_system], [IsCustom], [ol_client_id]) VALUES ('c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a01', N'Project Reports', 1, 1, 0, 1)
+INSERT INTO [dbo].[report] ([report_id], [parent_id], [name], [title], [sort_order], [flag_system], [IsCustom], [base_table_name], [ol_client_id], [report_category_id], [sql_query])
+    VALUES ('c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a02', 'c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a01', N'Project List', N'Project List', 1, 1, 0, N'project', 1, N'c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a04',
+    N'SELECT LOWER(CAST(P.project_id AS nvarchar(36))) AS PROJID, P.project_number AS PROJNO, P.project_name AS PROJNAME, P.project_type_display AS PROJTYPE, P.status AS STATUS, PC.first_name AS PRINCFIRST, PC.last_name AS PRINCLAST, LC.first_name AS LEADERFIRST, LC.last_name AS LEADERLAST, C.first_name AS CONFIRST, C.last_name AS CONLAST FROM project P LEFT JOIN user_table PU ON P.principle_id = PU.user_id LEFT JOIN contact PC ON PU.contact_id = PC.contact_id LEFT JOIN user_table LU ON P.project_leader_id = LU.user_id LEFT JOIN contact LC ON LU.contact_id = LC.contact_id LEFT JOIN contact C ON P.contact_id = C.contact_id')
+INSERT INTO [dbo].[security_group_report] ([security_group_report_id], [report_id], [security_group_id], [is_allowed], [ol_client_id])
+    SELECT NEWID(), [report_id], '00000001-0000-0000-0000-000000000000', 1, 1 FROM [dbo].[report]
+GO
+-- pref_document_template: the standard invoice layout "Invoice Type A" (a reserved name in
+-- mdlPreference; Invoice.13/14 print <file_name>.rpc from the Reports folder for is_invoice 1).
+INSERT INTO [dbo].[pref_document_template] ([pref_document_template_id], [file_name], [file_title], [is_invoice], [ol_client_id], [is_system_folder]) VALUES ('c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a03', N'Invoice Type A', N'Invoice Type A', 1, 1, 0)
+GO
+-- user_table: the Admin user as frmNewdatabase.fp_updateCompanyTable makes it (it adds its own only
+-- when user_table is empty), in the Administrator group and given that group's privileges, reports
+-- and home panels the way pref_User_functions.fp_Fill_Security_Group and fp_Fill_Homedetails give
+-- a new user theirs.
+INSERT INTO [dbo].[user_table] ([user_id], [user_logon], [user_password], [is_active], [status], [is_licensed], [ol_client_id], [security_group_id])
+    VALUES ('00000001-0000-0000-0000-000000000000', N'Admin', N'Admin', 1, N'Active', 1, 1, '00000001-0000-0000-0000-000000000000')
+INSERT INTO [dbo].[user_security_privilege] ([user_security_privilege_id], [security_privilege_id], [is_allowed], [user_id], [ol_client_id])
+    SELECT NEWID(), [security_privilege_id], [is_allowed], '00000001-0000-0000-0000-000000000000', 1 FROM [dbo].[security_group_privilege] WHERE [security_group_id] = '00000001-0000-0000-0000-000000000000'
+INSERT INTO [dbo].[user_security_report] ([users_security_report_id], [report_id], [user_id], [is_allowed], [ol_client_id])
+    SELECT NEWID(), [report_id], '00000001-0000-0000-0000-000000000000', [is_allowed], 1 FROM [dbo].[security_group_report] WHERE [security_group_id] = '00000001-0000-0000-0000-000000000000'
+INSERT INTO [dbo].[home] ([home_id], [home_name], [home_master_id], [user_id], [flag_system], [ol_client_id])
+    SELECT NEWID(), [form_name], [home_master_id], '00000001-0000-0000-0000-000000000000',
+        CASE WHEN [form_name] IN (N'News', N'TimeExpense', N'Appointments', N'ToDo', N'Invoicing', N'Profitability') THEN 1 ELSE 0 END, 1 FROM [dbo].[home_master]
+GO
+-- chart, chart_series: the Home-screen charts the Invoicing, AR, Payments, Profitability and
+-- Realization pages read by their fixed chart_id. Each page adds its filters by replacing the one WHERE of a series query, on aliases I
+-- (invoice) or T (transaction_table) and P (project); Invoicing reads MyMonthName and Amount, AR reads
+-- TOTAL from the series labelled Current, 31-60, 61-90 and >90; Payments reads MyMonthName and amount
+-- from 'Payments' and 'Retainer Payments' and the months from 'UnionQuery', and its default filter
+-- replaces the text "WHERE  T.ol_client_id = 1"; Profitability reads MyRevenue ('Gross') and TOTALCOST
+-- ('Cost') and Realization EFFICIENCY ('Charge', 'No Charge'), both with a 'UnionQuery' of the months.
+INSERT INTO [dbo].[chart] ([chart_id], [chart_name]) VALUES ('DE8315BC-5331-4B88-BAF3-D5A51A4C8D3D', N'Invoiced')
+INSERT INTO [dbo].[chart_series] ([series_id], [series_sql_query], [series_label], [chart_id]) VALUES ('DE8315BC-0001-4B88-BAF3-D5A51A4C8D3D', N'SELECT CONVERT(varchar(2), MONTH(I.invoice_date)) + ''/'' + CONVERT(varchar(4), YEAR(I.invoice_date)) AS MyMonthName, SUM(I.invoice_amount) AS Amount FROM invoice I INNER JOIN project P ON P.project_id = I.project_id WHERE I.flag_finalized = 1 GROUP BY YEAR(I.invoice_date), MONTH(I.invoice_date) ORDER BY YEAR(I.invoice_date), MONTH(I.invoice_date)', N'Invoices', 'DE8315BC-5331-4B88-BAF3-D5A51A4C8D3D')
+INSERT INTO [dbo].[chart] ([chart_id], [chart_name]) VALUES ('3B3B98B5-875A-40C0-8699-CFB5E29BA0A7', N'Accounts Receivable')
+INSERT INTO [dbo].[chart_series] ([series_id], [series_sql_query], [series_label], [chart_id]) VALUES ('3B3B98B5-0001-40C0-8699-CFB5E29BA0A7', N'SELECT ISNULL(SUM(I.invoice_amount - ISNULL(I.invoice_paid, 0)), 0) AS TOTAL FROM invoice I INNER JOIN project P ON P.project_id = I.project_id WHERE I.flag_finalized = 1 AND DATEDIFF(day, I.invoice_date, GETDATE()) <= 30', N'Current', '3B3B98B5-875A-40C0-8699-CFB5E29BA0A7')
+INSERT INTO [dbo].[chart_series] ([series_id], [series_sql_query], [series_label], [chart_id]) VALUES ('3B3B98B5-0002-40C0-8699-CFB5E29BA0A7', N'SELECT ISNULL(SUM(I.invoice_amount - ISNULL(I.invoice_paid, 0)), 0) AS TOTAL FROM invoice I INNER JOIN project P ON P.project_id = I.project_id WHERE I.flag_finalized = 1 AND DATEDIFF(day, I.invoice_date, GETDATE()) BETWEEN 31 AND 60', N'31-60', '3B3B98B5-875A-40C0-8699-CFB5E29BA0A7')
+INSERT INTO [dbo].[chart_series] ([series_id], [series_sql_query], [series_label], [chart_id]) VALUES ('3B3B98B5-0003-40C0-8699-CFB5E29BA0A7', N'SELECT ISNULL(SUM(I.invoice_amount - ISNULL(I.invoice_paid, 0)), 0) AS TOTAL FROM invoice I INNER JOIN project P ON P.project_id = I.project_id WHERE I.flag_finalized = 1 AND DATEDIFF(day, I.invoice_date, GETDATE()) BETWEEN 61 AND 90', N'61-90', '3B3B98B5-875A-40C0-8699-CFB5E29BA0A7')
+INSERT INTO [dbo].[chart_series] ([series_id], [series_sql_query], [series_label], [chart_id]) VALUES ('3B3B98B5-0004-40C0-8699-CFB5E29BA0A7', N'SELECT ISNULL(SUM(I.invoice_amount - ISNULL(I.invoice_paid, 0)), 0) AS TOTAL FROM invoice I INNER JOIN project P ON P.project_id = I.project_id WHERE I.flag_finalized = 1 AND DATEDIFF(day, I.invoice_date, GETDATE()) > 90', N'>90', '3B3B98B5-875A-40C0-8699-CFB5E29BA0A7')
+INSERT INTO [dbo].[chart] ([chart_id], [chart_name]) VALUES ('C369D719-AC6D-4004-96A3-5DE1B76E67B6', N'Payments')
+INSERT INTO [dbo].[chart_series] ([series_id], [series_sql_query], [series_label], [chart_id]) VALUES ('C369D719-0001-40C0-8699-CFB5E29BA0A7', N'SELECT CONVERT(varchar(2), MONTH(T.transaction_date)) + ''/'' + CONVERT(varchar(4), YEAR(T.transaction_date)) AS MyMonthName, SUM(T.amount) AS amount FROM transaction_table T INNER JOIN project P ON P.project_id = T.project_id WHERE  T.ol_client_id = 1 AND T.flag_payment = 1 GROUP BY YEAR(T.transaction_date), MONTH(T.transaction_date)', N'Payments', 'C369D719-AC6D-4004-96A3-5DE1B76E67B6')
+INSERT INTO [dbo].[chart_series] ([series_id], [series_sql_query], [series_label], [chart_id]) VALUES ('C369D719-0002-40C0-8699-CFB5E29BA0A7', N'SELECT CONVERT(varchar(2), MONTH(T.transaction_date)) + ''/'' + CONVERT(varchar(4), YEAR(T.transaction_date)) AS MyMonthName, SUM(T.amount) AS amount FROM transaction_table T INNER JOIN project P ON P.project_id = T.project_id WHERE  T.ol_client_id = 1 AND T.flag_retainer = 1 AND T.flag_payment_to_retainer = 1 GROUP BY YEAR(T.transaction_date), MONTH(T.transaction_date)', N'Retainer Payments', 'C369D719-AC6D-4004-96A3-5DE1B76E67B6')
+INSERT INTO [dbo].[chart_series] ([series_id], [series_sql_query], [series_label], [chart_id]) VALUES ('C369D719-0003-40C0-8699-CFB5E29BA0A7', N'SELECT DISTINCT CONVERT(varchar(2), MONTH(T.transaction_date)) + ''/'' + CONVERT(varchar(4), YEAR(T.transaction_date)) AS MyMonthName, YEAR(T.transaction_date) AS Y, MONTH(T.transaction_date) AS M FROM transaction_table T INNER JOIN project P ON P.project_id = T.project_id WHERE  T.ol_client_id = 1 AND (T.flag_payment = 1 OR (T.flag_retainer = 1 AND T.flag_payment_to_retainer = 1)) ORDER BY Y, M', N'UnionQuery', 'C369D719-AC6D-4004-96A3-5DE1B76E67B6')
+INSERT INTO [dbo].[chart] ([chart_id], [chart_name]) VALUES ('969EA518-5D3C-4FC1-AAF7-629D435A1206', N'Profitability')
+INSERT INTO [dbo].[chart_series] ([series_id], [series_sql_query], [series_label], [chart_id]) VALUES ('969EA518-0001-4FC1-AAF7-629D435A1206', N'SELECT CONVERT(varchar(2), MONTH(I.invoice_date)) + ''/'' + CONVERT(varchar(4), YEAR(I.invoice_date)) AS MyMonthName, SUM(I.invoice_amount) AS MyRevenue FROM invoice I INNER JOIN project P ON P.project_id = I.project_id WHERE I.flag_finalized = 1 GROUP BY YEAR(I.invoice_date), MONTH(I.invoice_date)', N'Gross', '969EA518-5D3C-4FC1-AAF7-629D435A1206')
+INSERT INTO [dbo].[chart_series] ([series_id], [series_sql_query], [series_label], [chart_id]) VALUES ('969EA518-0002-4FC1-AAF7-629D435A1206', N'SELECT CONVERT(varchar(2), MONTH(TE.slip_date)) + ''/'' + CONVERT(varchar(4), YEAR(TE.slip_date)) AS MyMonthName, SUM(CASE WHEN TE.slip_type_id = 1 THEN ISNULL(TE.hours, 0) * ISNULL(TE.cost_rate, 0) ELSE ISNULL(TE.total, 0) END) AS TOTALCOST FROM time_expense TE INNER JOIN project P ON P.project_id = TE.project_id WHERE TE.ol_client_id = 1 GROUP BY YEAR(TE.slip_date), MONTH(TE.slip_date)', N'Cost', '969EA518-5D3C-4FC1-AAF7-629D435A1206')
+INSERT INTO [dbo].[chart_series] ([series_id], [series_sql_query], [series_label], [chart_id]) VALUES ('969EA518-0003-4FC1-AAF7-629D435A1206', N'SELECT CONVERT(varchar(2), MONTH(I.invoice_date)) + ''/'' + CONVERT(varchar(4), YEAR(I.invoice_date)) AS MyMonthName FROM invoice I INNER JOIN project P ON P.project_id = I.project_id WHERE  I.ol_client_id = 1 AND I.flag_finalized = 1 UNION SELECT CONVERT(varchar(2), MONTH(TE.slip_date)) + ''/'' + CONVERT(varchar(4), YEAR(TE.slip_date)) AS MyMonthName FROM time_expense TE INNER JOIN project P ON P.project_id = TE.project_id WHERE TE.ol_client_id = 1', N'UnionQuery', '969EA518-5D3C-4FC1-AAF7-629D435A1206')
+INSERT INTO [dbo].[chart] ([chart_id], [chart_name]) VALUES ('1987C174-A270-481B-851C-950A984BC779', N'Realization')
+INSERT INTO [dbo].[chart_series] ([series_id], [series_sql_query], [series_label], [chart_id]) VALUES ('1987C174-0001-481B-851C-950A984BC779', N'SELECT CONVERT(varchar(2), MONTH(TE.slip_date)) + ''/'' + CONVERT(varchar(4), YEAR(TE.slip_date)) AS MyMonthName, ROUND(100.0 * SUM(CASE WHEN TE.charge_status_id = 1 THEN TE.hours ELSE 0 END) / SUM(TE.hours), 0) AS EFFICIENCY FROM time_expense TE INNER JOIN project P ON P.project_id = TE.project_id WHERE  TE.ol_client_id = 1 AND TE.slip_type_id = 1 AND TE.hours > 0 GROUP BY YEAR(TE.slip_date), MONTH(TE.slip_date)', N'Charge', '1987C174-A270-481B-851C-950A984BC779')
+INSERT INTO [dbo].[chart_series] ([series_id], [series_sql_query], [series_label], [chart_id]) VALUES ('1987C174-0002-481B-851C-950A984BC779', N'SELECT CONVERT(varchar(2), MONTH(TE.slip_date)) + ''/'' + CONVERT(varchar(4), YEAR(TE.slip_date)) AS MyMonthName, ROUND(100.0 * SUM(CASE WHEN TE.charge_status_id = 1 THEN 0 ELSE TE.hours END) / SUM(TE.hours), 0) AS EFFICIENCY FROM time_expense TE INNER JOIN project P ON P.project_id = TE.project_id WHERE  TE.ol_client_id = 1 AND TE.slip_type_id = 1 AND TE.hours > 0 GROUP BY YEAR(TE.slip_date), MONTH(TE.slip_date)', N'No Charge', '1987C174-A270-481B-851C-950A984BC779')
+INSERT INTO [dbo].[chart_series] ([series_id], [series_sql_query], [series_label], [chart_id]) VALUES ('1987C174-0003-481B-851C-950A984BC779', N'SELECT DISTINCT CONVERT(varchar(2), MONTH(TE.slip_date)) + ''/'' + CONVERT(varchar(4), YEAR(TE.slip_date)) AS MyMonthName, YEAR(TE.slip_date) AS Y, MONTH(TE.slip_date) AS M FROM time_expense TE INNER JOIN project P ON P.project_id = TE.project_id WHERE  TE.ol_client_id = 1 AND TE.slip_type_id = 1 AND TE.hours > 0 ORDER BY Y, M', N'UnionQuery', '1987C174-A270-481B-851C-950A984BC779')
 GO

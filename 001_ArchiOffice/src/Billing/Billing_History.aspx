@@ -1,0 +1,51 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="ArchiOffice.Billing_Histoyr" %>
+<!DOCTYPE html>
+<html>
+<head runat="server"><title>Billing_Histoyr</title><style>.hide { display: none; }</style></head>
+<body>
+<form id="form1" runat="server">
+  <asp:Label ID="Label7" runat="server" />
+  <asp:TextBox ID="txtFrom" runat="server" AutoPostBack="true" />
+  <asp:Label ID="Label9" runat="server" />
+  <asp:TextBox ID="txtTo" runat="server" AutoPostBack="true" />
+  <asp:Label ID="Label5" runat="server" />
+  <asp:DropDownList ID="ddlpaymentlst" runat="server" AutoPostBack="true"><asp:ListItem Value="0">All</asp:ListItem><asp:ListItem Value="1">Not fully paid</asp:ListItem><asp:ListItem Value="2">Fully paid</asp:ListItem></asp:DropDownList>
+  <asp:Label ID="Label6" runat="server" />
+  <asp:DropDownList ID="ddlExported" runat="server" AutoPostBack="true"><asp:ListItem Value="0">All</asp:ListItem><asp:ListItem Value="1">Exported</asp:ListItem><asp:ListItem Value="2">Not exported</asp:ListItem></asp:DropDownList>
+  <asp:Label ID="Label3" runat="server" />
+  <asp:DropDownList ID="ddlinvmethod" runat="server" AutoPostBack="true"><asp:ListItem Value="">All</asp:ListItem><asp:ListItem>Hourly Rate</asp:ListItem><asp:ListItem>Stipulated Sum</asp:ListItem><asp:ListItem>Multiple of DSE/DPE</asp:ListItem><asp:ListItem>Percent of Construction</asp:ListItem><asp:ListItem>Unit Cost</asp:ListItem></asp:DropDownList>
+  <asp:Label ID="Label1" runat="server" />
+  <asp:DropDownList ID="ddlprojects" runat="server" AutoPostBack="true"></asp:DropDownList>
+  <asp:Label ID="Label2" runat="server" />
+  <asp:DropDownList ID="ddlclients" runat="server" AutoPostBack="true"></asp:DropDownList>
+  <asp:Label ID="Label4" runat="server" />
+  <asp:DropDownList ID="ddlprincipal" runat="server" AutoPostBack="true"></asp:DropDownList>
+  <asp:TextBox ID="startTxt" runat="server" AutoPostBack="true" />
+  <asp:ImageButton ID="cmdclearfromdate" runat="server" AlternateText="cmdclearfromdate" />
+  <asp:TextBox ID="toTxt" runat="server" AutoPostBack="true" />
+  <asp:ImageButton ID="cmdcleartodate" runat="server" AlternateText="cmdcleartodate" />
+  <asp:DropDownList ID="ddlrowsno" runat="server" AutoPostBack="true"><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
+  <asp:LinkButton ID="lnkList" runat="server" Text="lnkList" />
+  <asp:LinkButton ID="lnkPrint" runat="server" Text="lnkPrint" />
+  <asp:GridView ID="historyGrd" runat="server" AutoGenerateColumns="false" AllowSorting="true" AllowPaging="true" PageSize="25">
+    <Columns>
+      <asp:BoundField DataField="invoice_number" HeaderText="Invoice #" SortExpression="invoice_number" />
+      <asp:BoundField DataField="invoice_date" HeaderText="Date" SortExpression="invoice_date" DataFormatString="{0:d}" />
+      <asp:BoundField DataField="invoice_method" HeaderText="Method" SortExpression="invoice_method" />
+      <asp:BoundField DataField="project_number" HeaderText="Project #" SortExpression="project_number" />
+      <asp:BoundField DataField="project_name" HeaderText="Project Name" SortExpression="project_name" />
+      <asp:BoundField DataField="contact_name" HeaderText="Client" SortExpression="contact_name" />
+      <asp:BoundField DataField="AMT" HeaderText="Amount" SortExpression="AMT" DataFormatString="{0:N2}" />
+      <asp:TemplateField HeaderText="Select"><ItemTemplate><asp:CheckBox ID="chkSelect" runat="server" /><asp:HiddenField ID="hdnInvNo" runat="server" Value='<%# Eval("invoice_number") %>' /><asp:HiddenField ID="invoiceid" runat="server" Value='<%# Eval("invoice_id") %>' /></ItemTemplate></asp:TemplateField>
+      <asp:BoundField DataField="INVREM" HeaderText="Balance" SortExpression="INVREM" DataFormatString="{0:N2}" />
+      <asp:TemplateField HeaderText="Lock"><ItemTemplate><asp:Image ID="lockImg" runat="server" AlternateText="Exported" /></ItemTemplate></asp:TemplateField>
+    </Columns>
+  </asp:GridView>
+  <asp:Label ID="lblNo" runat="server" />
+  <asp:Label ID="lblInvTotals" runat="server" />
+  <asp:Label ID="lblBalanceDue" runat="server" />
+  <asp:HiddenField ID="hdnPrintFinalizeInvoice" runat="server" />
+  <asp:HiddenField ID="hdnViewInv" runat="server" />
+</form>
+</body>
+</html>

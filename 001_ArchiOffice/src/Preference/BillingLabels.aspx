@@ -1,0 +1,29 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="ArchiOffice.BillingLabels" %>
+<%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
+<!DOCTYPE html>
+<html>
+<head runat="server"><title>BillingLabels</title><style>.hide { display: none; }</style><script type="text/javascript">
+  // A changed row is marked so the save writes it.
+  function fpSetRowChangedState(el) { var r = el; while (r && r.tagName != 'TR') r = r.parentNode; if (r) { var h = r.querySelectorAll('input[type=hidden][id$=hdnRowChanged]'); if (h.length) h[0].value = 'RowChanged'; } var u = document.getElementById('hdngridUserUpdated'); if (u) u.value = 'True'; }
+</script>
+</head>
+<body>
+<form id="form1" runat="server">
+  <asp:ScriptManager ID="ScriptManagerStartup" runat="server" />
+  <asp:Label ID="Label12" runat="server" />
+  <asp:Panel ID="Panel1" runat="server" />
+  <asp:Panel ID="Panel4" runat="server" />
+  <ao:MonoDataGrid ID="gridLabels" runat="server" AutoGenerateColumns="false">
+    <Columns>
+      <asp:BoundColumn DataField="paramvalue" HeaderText="Label" />
+      <asp:BoundColumn DataField="pref_bill_label_id"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundColumn>
+      <asp:TemplateColumn HeaderText="Display"><ItemTemplate><asp:TextBox ID="txtLabel" runat="server" Text='<%# Eval("display_label") %>' /><asp:HiddenField ID="hdnRowChanged" runat="server" /></ItemTemplate></asp:TemplateColumn>
+    </Columns>
+  </ao:MonoDataGrid>
+  <asp:Label ID="Label13" runat="server" />
+  <asp:DropDownList ID="ddCategory" runat="server" AutoPostBack="true"><asp:ListItem Value="InvoiceSlips">Invoice Slips</asp:ListItem></asp:DropDownList>
+  <asp:LinkButton ID="lnkSave" runat="server" Text="lnkSave" />
+  <asp:HiddenField ID="hdnBufferState" runat="server" />
+</form>
+</body>
+</html>

@@ -1,0 +1,30 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="ArchiOffice.ProjectSF330" %>
+<%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
+<!DOCTYPE html>
+<html>
+<head runat="server"><title>ProjectSF330</title><style>.hide { display: none; }</style><script type="text/javascript">
+  // A changed row is marked so the save writes it.
+  function fpSetRowChangedState(el) { var r = el; while (r && r.tagName != 'TR') r = r.parentNode; if (r) { var h = r.querySelectorAll('input[type=hidden][id$=hdnRowChanged]'); if (h.length) h[0].value = 'RowChanged'; } var u = document.getElementById('hdngridUserUpdated'); if (u) u.value = 'True'; }
+</script>
+</head>
+<body>
+<form id="form1" runat="server">
+  <asp:ScriptManager ID="ScriptManagerStartup" runat="server" />
+  <asp:Panel ID="Panel1" runat="server" />
+  <asp:DropDownList ID="ddList" runat="server" AutoPostBack="true"><asp:ListItem Value="15">Function Codes</asp:ListItem><asp:ListItem Value="16">Profile Codes</asp:ListItem></asp:DropDownList>
+  <asp:ImageButton ID="btnNew" runat="server" AlternateText="btnNew" />
+  <asp:Panel ID="Panel4" runat="server" />
+  <ao:MonoDataGrid ID="gridSF330" runat="server" AutoGenerateColumns="false">
+    <Columns>
+      <asp:BoundColumn DataField="vl_values_id"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundColumn>
+      <asp:TemplateColumn HeaderText="Code"><ItemTemplate><asp:TextBox ID="txtCode" runat="server" Text='<%# Eval("code") %>' /></ItemTemplate></asp:TemplateColumn>
+      <asp:TemplateColumn HeaderText="Description"><ItemTemplate><asp:TextBox ID="txtDescription" runat="server" Text='<%# Eval("description") %>' /><asp:HiddenField ID="hdnRowChanged" runat="server" /></ItemTemplate></asp:TemplateColumn>
+      <asp:ButtonColumn CommandName="Delete" Text="Delete" />
+    </Columns>
+  </ao:MonoDataGrid>
+  <asp:ImageButton ID="btnAddRecord" runat="server" AlternateText="btnAddRecord" />
+  <asp:LinkButton ID="lnkSave" runat="server" Text="lnkSave" />
+  <asp:HiddenField ID="hdnBufferState" runat="server" />
+</form>
+</body>
+</html>

@@ -1,0 +1,42 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="ArchiOffice.ProjectCheckListsFilters" %>
+<%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
+<!DOCTYPE html>
+<html>
+<head id="Head1" runat="server"><title>ProjectCheckListsFilters</title></head>
+<body>
+<form id="form1" runat="server">
+  <asp:ScriptManager ID="ScriptManager1" runat="server" />
+  <asp:Label ID="lblPhase" runat="server" />
+  <asp:DropDownList ID="cmbType" runat="server" />
+  <asp:DropDownList ID="cmbResp" runat="server" />
+  <asp:Label ID="Label1" runat="server" />
+  <asp:DropDownList ID="cmbStatus" runat="server" />
+  <asp:LinkButton ID="lnkSave" runat="server" Text="lnkSave" />
+  <asp:LinkButton ID="lnkMain" runat="server" Text="lnkMain" />
+  <asp:LinkButton ID="lnkSub" runat="server" Text="lnkSub" />
+  <asp:LinkButton ID="lnkMoveUp" runat="server" Text="lnkMoveUp" />
+  <asp:LinkButton ID="lnkMoveDown" runat="server" Text="lnkMoveDown" />
+  <a id="taskLst" runat="server">taskLst</a>
+  <asp:GridView ID="gridCheckListBottom" runat="server" AutoGenerateColumns="false" AllowSorting="true"><Columns><asp:TemplateField HeaderText="Task"><ItemTemplate><asp:HiddenField ID="hdntaskid" runat="server" Value='<%# Eval("project_task_id") %>' /><asp:ImageButton ID="cmd_copyitem" runat="server" AlternateText="Open" /> <%# Eval("task") %> <asp:TextBox ID="txtStartDate" runat="server" Text='<%# Eval("budget_start_date") %>' /><asp:TextBox ID="txtBudHours" runat="server" Text='<%# Eval("budget_hours") %>' /><asp:Label ID="txtStatus" runat="server" Text='<%# Eval("status") %>' /><asp:ImageButton ID="cmd_delete" runat="server" CommandName="deleterow" CommandArgument='<%# Eval("project_task_id") %>' AlternateText="Delete" /><asp:GridView ID="gridCheckListBottom1" runat="server" AutoGenerateColumns="false" ShowHeader="false" OnRowDataBound="gridCheckListBottomN_RowBound"><Columns><asp:TemplateField HeaderText="Task"><ItemTemplate><asp:HiddenField ID="hdntaskid" runat="server" Value='<%# Eval("project_task_id") %>' /><asp:ImageButton ID="cmd_copyitem" runat="server" AlternateText="Open" /> <%# Eval("task") %> <asp:TextBox ID="txtStartDate" runat="server" Text='<%# Eval("budget_start_date") %>' /><asp:TextBox ID="txtBudHours" runat="server" Text='<%# Eval("budget_hours") %>' /><asp:Label ID="txtStatus" runat="server" Text='<%# Eval("status") %>' /><asp:ImageButton ID="cmd_delete" runat="server" CommandName="deleterow" CommandArgument='<%# Eval("project_task_id") %>' AlternateText="Delete" /><asp:GridView ID="gridCheckListBottom2" runat="server" AutoGenerateColumns="false" ShowHeader="false" OnRowDataBound="gridCheckListBottomN_RowBound"><Columns><asp:TemplateField HeaderText="Task"><ItemTemplate><asp:HiddenField ID="hdntaskid" runat="server" Value='<%# Eval("project_task_id") %>' /><asp:ImageButton ID="cmd_copyitem" runat="server" AlternateText="Open" /> <%# Eval("task") %> <asp:TextBox ID="txtStartDate" runat="server" Text='<%# Eval("budget_start_date") %>' /><asp:TextBox ID="txtBudHours" runat="server" Text='<%# Eval("budget_hours") %>' /><asp:Label ID="txtStatus" runat="server" Text='<%# Eval("status") %>' /><asp:ImageButton ID="cmd_delete" runat="server" CommandName="deleterow" CommandArgument='<%# Eval("project_task_id") %>' AlternateText="Delete" /><asp:GridView ID="gridCheckListBottom3" runat="server" AutoGenerateColumns="false" ShowHeader="false" OnRowDataBound="gridCheckListBottomN_RowBound"><Columns><asp:TemplateField HeaderText="Task"><ItemTemplate><asp:HiddenField ID="hdntaskid" runat="server" Value='<%# Eval("project_task_id") %>' /><asp:ImageButton ID="cmd_copyitem" runat="server" AlternateText="Open" /> <%# Eval("task") %> <asp:TextBox ID="txtStartDate" runat="server" Text='<%# Eval("budget_start_date") %>' /><asp:TextBox ID="txtBudHours" runat="server" Text='<%# Eval("budget_hours") %>' /><asp:Label ID="txtStatus" runat="server" Text='<%# Eval("status") %>' /><asp:ImageButton ID="cmd_delete" runat="server" CommandName="deleterow" CommandArgument='<%# Eval("project_task_id") %>' AlternateText="Delete" /></ItemTemplate></asp:TemplateField></Columns></asp:GridView></ItemTemplate></asp:TemplateField></Columns></asp:GridView></ItemTemplate></asp:TemplateField></Columns></asp:GridView></ItemTemplate></asp:TemplateField></Columns></asp:GridView>
+  <asp:Label ID="lblTotBudHrs" runat="server" />
+  <asp:Label ID="lblTotActHrs" runat="server" />
+  <asp:Label ID="lnkPhaseName" runat="server" />
+  <asp:GridView ID="grdTaskType" runat="server" AutoGenerateColumns="true" />
+  <asp:Button ID="btnDone" runat="server" Text="btnDone" />
+  <asp:HiddenField ID="hdnSelectedTaskId" runat="server" />
+  <asp:HiddenField ID="hdnParentId" runat="server" />
+  <asp:HiddenField ID="hdnPhaseId" runat="server" />
+  <asp:HiddenField ID="hdnSortOrder" runat="server" />
+  <asp:HiddenField ID="hdnNewTaskID" runat="server" />
+  <asp:HiddenField ID="hdnPhaseHasChild" runat="server" />
+  <asp:HiddenField ID="hdnSubLimit" runat="server" />
+  <asp:HiddenField ID="hdnUsedinTE" runat="server" />
+  <asp:HiddenField ID="hdnBufferState" runat="server" />
+  <asp:Panel ID="sysInfocontainer" runat="server" />
+  <asp:HiddenField ID="sysDecimalSeperator" runat="server" />
+  <asp:HiddenField ID="sysGroupSeperator" runat="server" />
+  <asp:HiddenField ID="sysTestValue" runat="server" />
+  <asp:HiddenField ID="sysSymbol" runat="server" />
+</form>
+</body>
+</html>

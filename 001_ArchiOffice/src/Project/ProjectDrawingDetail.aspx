@@ -1,0 +1,48 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="ArchiOffice.ProjectDrawingDetail" %>
+<%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
+<!DOCTYPE html>
+<html>
+<head id="Head1" runat="server"><title>ProjectDrawingDetail</title></head>
+<body>
+<form id="form1" runat="server">
+  <asp:ScriptManager ID="ScriptManager1" runat="server" />
+  <div id="divright" runat="server"></div>
+  <asp:LinkButton ID="lnlkAssingProject" runat="server" Text="lnlkAssingProject" />
+  <asp:LinkButton ID="lnkbtnviewproject" runat="server" Text="lnkbtnviewproject" />
+  <asp:TextBox ID="txtclcprojectnamefull" runat="server" />
+  <asp:Label ID="Label1" runat="server" />
+  <ao:MonoDataGrid ID="gridContact" runat="server" AutoGenerateColumns="true" />
+  <asp:Label ID="Label5" runat="server" />
+  <asp:TextBox ID="txtCreatedDate" runat="server" />
+  <asp:Label ID="Label6" runat="server" />
+  <asp:TextBox ID="txtCreateTime" runat="server" />
+  <asp:Label ID="Label2" runat="server" />
+  <asp:TextBox ID="txtDateIssued" runat="server" />
+  <asp:Label ID="Label8" runat="server" />
+  <asp:DropDownList ID="ddlStatus" runat="server" />
+  <asp:Label ID="Label3" runat="server" />
+  <asp:TextBox ID="txtDrawingNo" runat="server" />
+  <asp:Label ID="Label12" runat="server" />
+  <asp:TextBox ID="txtLatestRevision" runat="server" />
+  <asp:Label ID="Label13" runat="server" />
+  <asp:TextBox ID="txtDrawingTitle" runat="server" />
+  <asp:Label ID="Label20" runat="server" />
+  <asp:TextBox ID="txtComments" runat="server" />
+  <asp:Label ID="Label4" runat="server" />
+  <asp:LinkButton ID="lnkbtnAssignDocs" runat="server" Text="lnkbtnAssignDocs" />
+  <ao:MonoDataGrid ID="gridDocs" runat="server" AutoGenerateColumns="true" />
+  <asp:Button ID="donBtn" runat="server" Text="donBtn" />
+  <asp:DropDownList ID="ddlprojectContact" runat="server" />
+  <asp:Button ID="btnContactSearch" runat="server" Text="btnContactSearch" />
+  <asp:Button ID="btnAddAllContact" runat="server" Text="btnAddAllContact" />
+  <asp:Button ID="btnAddContact" runat="server" Text="btnAddContact" />
+  <asp:HiddenField ID="hdndrawingID" runat="server" />
+  <asp:HiddenField ID="hdn_contact" runat="server" />
+  <asp:HiddenField ID="hdnAssignDrawingContact" runat="server" />
+  <asp:HiddenField ID="hdnAssignDrawingDocuments" runat="server" />
+  <asp:HiddenField ID="hdnStoreDocPath" runat="server" />
+  <asp:HiddenField ID="hdnEditSecurity" runat="server" />
+  <asp:HiddenField ID="hdnAOMode" runat="server" />
+</form>
+</body>
+</html>

@@ -1,0 +1,38 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="ArchiOffice.ProjectDrawingDetailView" %>
+<%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
+<!DOCTYPE html>
+<html>
+<head id="Head1" runat="server"><title>ProjectDrawingDetailView</title></head>
+<body>
+<form id="Form1" runat="server">
+  <asp:ScriptManager ID="ScriptManager1" runat="server" />
+  <asp:LinkButton ID="LnkDel" runat="server" Text="LnkDel" />
+  <asp:LinkButton ID="lnkcmd_mylist" runat="server" Text="lnkcmd_mylist" />
+  <asp:LinkButton ID="lnkfind" runat="server" Text="lnkfind" />
+  <asp:Label ID="Label7" runat="server" />
+  <asp:TextBox ID="txtFilterFrom" runat="server" />
+  <asp:Label ID="Label9" runat="server" />
+  <asp:TextBox ID="txtFilterTo" runat="server" />
+  <asp:Label ID="Label10" runat="server" />
+  <asp:DropDownList ID="ddlfilterCreatedBy" runat="server" />
+  <asp:DropDownList ID="ddlfilterStatus" runat="server" />
+  <ao:MonoDataGrid ID="gridDrawing" runat="server" AutoGenerateColumns="true" />
+  <asp:Label ID="Label11" runat="server" />
+  <asp:Button ID="donBtn" runat="server" Text="donBtn" />
+  <asp:DropDownList ID="ddlprojectContact" runat="server" />
+  <asp:Button ID="btnContactSearch" runat="server" Text="btnContactSearch" />
+  <asp:Button ID="btnAddAllContact" runat="server" Text="btnAddAllContact" />
+  <asp:Button ID="btnAddContact" runat="server" Text="btnAddContact" />
+  <asp:HiddenField ID="hdn_drawingID" runat="server" />
+  <asp:HiddenField ID="hdndel" runat="server" />
+  <asp:HiddenField ID="hdndelall" runat="server" />
+  <asp:HiddenField ID="hdnModule" runat="server" />
+  <asp:HiddenField ID="hdnAOMode" runat="server" />
+  <iframe id="frameDetail" name="frameDetail"></iframe>
+  <script>
+    // The record itself is edited in the detail page, with this page's query string.
+    document.getElementById('frameDetail').src = 'ProjectDrawingDetail.aspx' + location.search;
+  </script>
+</form>
+</body>
+</html>

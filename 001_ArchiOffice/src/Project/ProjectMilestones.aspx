@@ -1,0 +1,32 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="ElriTec.ProjectMilestones" %>
+<%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
+<!DOCTYPE html>
+<html>
+<head id="Head1" runat="server"><title>ProjectMilestones</title><style>.hide { display: none; }</style>
+  <script>function fpSetRowChangedState(el) { var id = el.id.replace(/_(txtDescription|chkAddFlag)$/, "_hdnRowChanged"); document.getElementById(id).value = "RowChanged"; }</script>
+</head>
+<body>
+<form id="form1" runat="server">
+  <asp:ScriptManager ID="ScriptManager1" runat="server" />
+  <asp:Label ID="Label1" runat="server" />
+  <asp:Panel ID="Panel1" runat="server" />
+  <asp:LinkButton ID="btnDefaults" runat="server" Text="btnDefaults" />
+  <asp:ImageButton ID="btnNew" runat="server" AlternateText="btnNew" />
+  <asp:Panel ID="Panel4" runat="server" />
+  <ao:MonoDataGrid ID="gridMilestones" runat="server" AutoGenerateColumns="false" AllowSorting="true">
+    <Columns>
+      <asp:BoundColumn DataField="pref_milestone_id"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundColumn>
+      <asp:BoundColumn DataField="sort_order" HeaderText="Order" SortExpression="sort_order" />
+      <asp:TemplateColumn HeaderText="Milestone" SortExpression="description"><ItemTemplate><asp:TextBox ID="txtDescription" runat="server" Text='<%# Eval("description") %>' /><asp:HiddenField ID="hdnRowChanged" runat="server" /></ItemTemplate></asp:TemplateColumn>
+      <asp:TemplateColumn HeaderText="Add to new projects"><ItemTemplate><asp:CheckBox ID="chkAddFlag" runat="server" Checked='<%# Convert.ToString(Eval("add_flag")) != "0" %>' /></ItemTemplate></asp:TemplateColumn>
+      <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="cmd_delete" runat="server" CommandName="Delete" AlternateText="Delete" /></ItemTemplate></asp:TemplateColumn>
+    </Columns>
+  </ao:MonoDataGrid>
+  <asp:ImageButton ID="btnAddRecord" runat="server" AlternateText="btnAddRecord" />
+  <asp:LinkButton ID="lnkSave" runat="server" Text="lnkSave" />
+  <asp:HiddenField ID="hdnSortOrderFirst" runat="server" />
+  <asp:HiddenField ID="hdnSortOrderSecond" runat="server" />
+  <asp:HiddenField ID="hdnBufferState" runat="server" />
+</form>
+</body>
+</html>

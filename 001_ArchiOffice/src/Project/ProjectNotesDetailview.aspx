@@ -1,0 +1,56 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="ElriTec.ProjectNotesDetailview_aspx" %>
+<%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
+<!DOCTYPE html>
+<html>
+<head id="Head1" runat="server"><title>ProjectNotesDetailview_aspx</title></head>
+<body>
+<form id="NotesDetailFrm" runat="server">
+  <asp:ScriptManager ID="ScriptManager1" runat="server" />
+  <a id="lnkfind" runat="server">lnkfind</a>
+  <a id="lnkrefind" runat="server">lnkrefind</a>
+  <asp:LinkButton ID="LnkDel" runat="server" Text="LnkDel" />
+  <asp:LinkButton ID="lnkPrintNote" runat="server" Text="lnkPrintNote" />
+  <asp:Label ID="Label7" runat="server" />
+  <asp:TextBox ID="txtfilterNoteFrom" runat="server" />
+  <asp:Label ID="Label9" runat="server" />
+  <asp:TextBox ID="txtfilterNoteTo" runat="server" />
+  <asp:ImageButton ID="clr_filter" runat="server" AlternateText="clr_filter" />
+  <asp:Label ID="Label10" runat="server" />
+  <asp:DropDownList ID="ddlfilterCreatedBy" runat="server" />
+  <asp:Label ID="Label11" runat="server" />
+  <asp:DropDownList ID="ddlfilterType" runat="server" />
+  <ao:MonoDataGrid ID="gridNotes" runat="server" AutoGenerateColumns="true" />
+  <asp:TextBox ID="txtfilterNoteComment" runat="server" />
+  <asp:Label ID="Label5" runat="server" />
+  <asp:TextBox ID="txtCreatedDate" runat="server" />
+  <asp:Label ID="Label6" runat="server" />
+  <asp:TextBox ID="txtCreateTime" runat="server" />
+  <asp:LinkButton ID="lnlkAssingProject" runat="server" Text="lnlkAssingProject" />
+  <asp:LinkButton ID="lnkbtnviewproject" runat="server" Text="lnkbtnviewproject" />
+  <asp:TextBox ID="txtclcprojectnamefull" runat="server" />
+  <asp:Label ID="Label8" runat="server" />
+  <asp:DropDownList ID="ddlNoteType" runat="server" />
+  <asp:Label ID="Label20" runat="server" />
+  <asp:TextBox ID="txtComments" runat="server" />
+  <asp:Label ID="Label1" runat="server" />
+  <ao:MonoDataGrid ID="gridContact" runat="server" AutoGenerateColumns="true" />
+  <asp:Label ID="Label4" runat="server" />
+  <ao:MonoDataGrid ID="gridDocs" runat="server" AutoGenerateColumns="true" />
+  <asp:Button ID="donBtn" runat="server" Text="donBtn" />
+  <asp:DropDownList ID="ddlprojectContact" runat="server" />
+  <asp:Button ID="btnContactSearch" runat="server" Text="btnContactSearch" />
+  <asp:Button ID="btnAddAllContact" runat="server" Text="btnAddAllContact" />
+  <asp:Button ID="btnAddContact" runat="server" Text="btnAddContact" />
+  <asp:HiddenField ID="hdn_contact" runat="server" />
+  <asp:HiddenField ID="hdnAssignNotesContact" runat="server" />
+  <asp:HiddenField ID="hdnAssignNotesDocument" runat="server" />
+  <asp:HiddenField ID="hdnDelNotes" runat="server" />
+  <asp:HiddenField ID="hdnDelNotesall" runat="server" />
+  <asp:HiddenField ID="hdnContactName" runat="server" />
+  <asp:HiddenField ID="hdnStoreDocPath" runat="server" />
+  <asp:HiddenField ID="hdnEditSecurity" runat="server" />
+  <asp:HiddenField ID="hdnModule" runat="server" />
+  <asp:HiddenField ID="hdnAOMode" runat="server" />
+</form>
+</body>
+</html>

@@ -1,0 +1,42 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="ArchiOffice.ProjectRFIDetail" %>
+<%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
+<!DOCTYPE html>
+<html>
+<head id="Head1" runat="server"><title>ProjectRFIDetail</title></head>
+<body>
+<form id="form1" runat="server">
+  <asp:ScriptManager ID="ScriptManager1" runat="server" />
+  <asp:Label ID="Label5" runat="server" />
+  <asp:TextBox ID="txtCreatedDate" runat="server" />
+  <asp:Label ID="Label6" runat="server" />
+  <asp:TextBox ID="txtCreateTime" runat="server" />
+  <asp:LinkButton ID="lnkAssignProject" runat="server" Text="lnkAssignProject" />
+  <asp:LinkButton ID="lnkViewProject" runat="server" Text="lnkViewProject" />
+  <asp:TextBox ID="txtclcprojectnamefull" runat="server" />
+  <asp:Label ID="Label20" runat="server" />
+  <asp:TextBox ID="txtDescription" runat="server" />
+  <asp:Button ID="donBtn" runat="server" Text="donBtn" />
+  <asp:Label ID="Label1" runat="server" />
+  <ao:MonoDataGrid ID="gridContact" runat="server" AutoGenerateColumns="true" />
+  <asp:Label ID="Label2" runat="server" />
+  <asp:TextBox ID="txtDateReceived" runat="server" />
+  <asp:LinkButton ID="lnkDueDate" runat="server" Text="lnkDueDate" />
+  <asp:TextBox ID="txtDueDate" runat="server" />
+  <asp:Label ID="Label12" runat="server" />
+  <asp:TextBox ID="txtDateReturned" runat="server" />
+  <asp:Label ID="Label4" runat="server" />
+  <asp:LinkButton ID="lnkbtnAssignDocs" runat="server" Text="lnkbtnAssignDocs" />
+  <ao:MonoDataGrid ID="gridDocs" runat="server" AutoGenerateColumns="true" />
+  <asp:DropDownList ID="ddlprojectContact" runat="server" />
+  <asp:Button ID="btnContactSearch" runat="server" Text="btnContactSearch" />
+  <asp:Button ID="btnAddAllContact" runat="server" Text="btnAddAllContact" />
+  <asp:Button ID="btnAddContact" runat="server" Text="btnAddContact" />
+  <asp:HiddenField ID="hdn_contact" runat="server" />
+  <asp:HiddenField ID="hdnAssignRFIContact" runat="server" />
+  <asp:HiddenField ID="hdnAssignRFIDocuments" runat="server" />
+  <asp:HiddenField ID="hdnStoreDocPath" runat="server" />
+  <asp:HiddenField ID="hdnEditRFI" runat="server" />
+  <asp:HiddenField ID="hdnAOMode" runat="server" />
+</form>
+</body>
+</html>

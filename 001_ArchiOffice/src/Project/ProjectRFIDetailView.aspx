@@ -1,0 +1,31 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="ArchiOffice.ProjectRFIDetailView" %>
+<%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
+<!DOCTYPE html>
+<html>
+<head id="Head1" runat="server"><title>ProjectRFIDetailView</title></head>
+<body>
+<form id="TransactionDetailFrm" runat="server">
+  <asp:ScriptManager ID="ScriptManager1" runat="server" />
+  <asp:LinkButton ID="LnkDel" runat="server" Text="LnkDel" />
+  <asp:LinkButton ID="lnkcmd_mylist" runat="server" Text="lnkcmd_mylist" />
+  <asp:LinkButton ID="lnkfind" runat="server" Text="lnkfind" />
+  <asp:Label ID="Label7" runat="server" />
+  <asp:TextBox ID="txtfilterRFITo" runat="server" />
+  <asp:Label ID="Label9" runat="server" />
+  <asp:TextBox ID="txtfilterRFIFrom" runat="server" />
+  <ao:MonoDataGrid ID="gridRFI" runat="server" AutoGenerateColumns="true" />
+  <asp:RadioButtonList ID="creditaccountlst" runat="server" />
+  <asp:HiddenField ID="hidden1" runat="server" />
+  <asp:HiddenField ID="hdnDelRfi" runat="server" />
+  <asp:HiddenField ID="hdnDelRfiall" runat="server" />
+  <asp:HiddenField ID="hdn_RFIID" runat="server" />
+  <asp:HiddenField ID="hdnModule" runat="server" />
+  <asp:HiddenField ID="hdnAOMode" runat="server" />
+  <iframe id="frameDetail" name="frameDetail"></iframe>
+  <script>
+    // The record itself is edited in the detail page, with this page's query string.
+    document.getElementById('frameDetail').src = 'ProjectRFIDetail.aspx' + location.search;
+  </script>
+</form>
+</body>
+</html>

@@ -1,0 +1,87 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="ArchiOffice.ProjectSubmittalDetailview" %>
+<%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
+<!DOCTYPE html>
+<html>
+<head id="Head1" runat="server"><title>ProjectSubmittalDetailview</title></head>
+<body>
+<form id="TransactionDetailFrm" runat="server">
+  <asp:ScriptManager ID="ScriptManager1" runat="server" />
+  <asp:LinkButton ID="lnkNew" runat="server" Text="lnkNew" />
+  <asp:LinkButton ID="LnkDel" runat="server" Text="LnkDel" />
+  <asp:LinkButton ID="lnkbtnassignproject" runat="server" Text="lnkbtnassignproject" />
+  <asp:LinkButton ID="lnkbtnviewproject" runat="server" Text="lnkbtnviewproject" />
+  <asp:TextBox ID="txtclcprojectnamefull" runat="server" />
+  <asp:Label ID="Label1" runat="server" />
+  <asp:LinkButton ID="lnkbtAssignContact" runat="server" Text="lnkbtAssignContact" />
+  <ao:MonoDataGrid ID="gridContact" runat="server" AutoGenerateColumns="true" />
+  <asp:Label ID="Label2" runat="server" />
+  <ao:MonoDataGrid ID="Gridhistory" runat="server" AutoGenerateColumns="true" />
+  <asp:Label ID="Label3" runat="server" />
+  <ao:MonoDataGrid ID="gridSubmittals" runat="server" AutoGenerateColumns="true" />
+  <asp:Label ID="Label4" runat="server" />
+  <asp:LinkButton ID="lnkbtnAssignDoc" runat="server" Text="lnkbtnAssignDoc" />
+  <ao:MonoDataGrid ID="gridDocs" runat="server" AutoGenerateColumns="true" />
+  <asp:Label ID="Label5" runat="server" />
+  <asp:TextBox ID="txtCreatedDate" runat="server" />
+  <asp:Label ID="Label6" runat="server" />
+  <asp:TextBox ID="txtCreateTime" runat="server" />
+  <asp:Label ID="Label7" runat="server" />
+  <asp:TextBox ID="txtSbmittalno" runat="server" />
+  <asp:Label ID="Label8" runat="server" />
+  <asp:DropDownList ID="ddlType" runat="server" />
+  <asp:Label ID="Label9" runat="server" />
+  <asp:DropDownList ID="ddlStatus" runat="server" />
+  <asp:Label ID="Label10" runat="server" />
+  <asp:TextBox ID="txtdescription" runat="server" />
+  <asp:Label ID="Label11" runat="server" />
+  <asp:TextBox ID="txtCSICode" runat="server" />
+  <asp:Label ID="Label12" runat="server" />
+  <asp:TextBox ID="txtCSIName" runat="server" />
+  <asp:Label ID="Label13" runat="server" />
+  <asp:TextBox ID="txtColorSel" runat="server" />
+  <asp:Label ID="Label14" runat="server" />
+  <asp:TextBox ID="txtMatSel" runat="server" />
+  <asp:LinkButton ID="lnkreceived" runat="server" Text="lnkreceived" />
+  <asp:TextBox ID="txtReceived" runat="server" />
+  <asp:TextBox ID="txtReturned" runat="server" />
+  <asp:TextBox ID="txtReferred" runat="server" />
+  <asp:TextBox ID="txtReturnedGC" runat="server" />
+  <asp:Label ID="Label15" runat="server" />
+  <asp:TextBox ID="txtCopyReceived" runat="server" />
+  <asp:TextBox ID="txtCopyReturned" runat="server" />
+  <asp:TextBox ID="txtCopyReferred" runat="server" />
+  <asp:TextBox ID="txtCopyGC" runat="server" />
+  <asp:LinkButton ID="lnkCreateToDo" runat="server" Text="lnkCreateToDo" />
+  <asp:LinkButton ID="lnkViewToDo" runat="server" Text="lnkViewToDo" />
+  <asp:CheckBox ID="chkToDo" runat="server" />
+  <asp:Label ID="Label16" runat="server" />
+  <asp:TextBox ID="txtPlanned" runat="server" />
+  <asp:Label ID="Label17" runat="server" />
+  <asp:DropDownList ID="ddlSubmittedby" runat="server" />
+  <asp:Label ID="Label18" runat="server" />
+  <asp:DropDownList ID="ddlResponsibleuser" runat="server" />
+  <asp:Label ID="Label19" runat="server" />
+  <asp:TextBox ID="txtReferredto" runat="server" />
+  <asp:Label ID="Label20" runat="server" />
+  <asp:TextBox ID="txtComments" runat="server" />
+  <asp:Button ID="btnBindData" runat="server" Text="btnBindData" />
+  <asp:Button ID="donBtn" runat="server" Text="donBtn" />
+  <asp:DropDownList ID="ddlprojectContact" runat="server" />
+  <asp:Button ID="btnContactSearch" runat="server" Text="btnContactSearch" />
+  <asp:Button ID="btnAddAllContact" runat="server" Text="btnAddAllContact" />
+  <asp:Button ID="btnAddContact" runat="server" Text="btnAddContact" />
+  <asp:HiddenField ID="HiddenCSICode" runat="server" />
+  <asp:HiddenField ID="HiddenCSIName" runat="server" />
+  <asp:HiddenField ID="hdn_contact" runat="server" />
+  <asp:HiddenField ID="hdn_selected_subID" runat="server" />
+  <asp:HiddenField ID="hdnCurrentDate" runat="server" />
+  <asp:HiddenField ID="hdnsecurity" runat="server" />
+  <asp:HiddenField ID="hdnStoreDocPath" runat="server" />
+  <asp:HiddenField ID="hdndisablelink" runat="server" />
+  <asp:HiddenField ID="hdnModule" runat="server" />
+  <asp:HiddenField ID="hdnDelSubmittal" runat="server" />
+  <asp:HiddenField ID="hdnDelSubmittalall" runat="server" />
+  <asp:HiddenField ID="hdnAOMode" runat="server" />
+</form>
+</body>
+</html>

@@ -1,0 +1,37 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="ArchiOffice.TransactionSearch" %>
+<%@ Register TagPrefix="uc" TagName="DateTimeRangeSelector" Src="~/DateTimeRangeSelector.ascx" %>
+<!DOCTYPE html>
+<html>
+<head id="Head1" runat="server"><title>TransactionSearch</title><style>.hide { display: none; }</style></head>
+<body>
+<form id="form1" runat="server">
+  <asp:LinkButton ID="lnkPrint" runat="server" Text="lnkPrint" />
+  <asp:Panel ID="PanelTop" runat="server" />
+  <asp:Label ID="Label7" runat="server" />
+  <asp:Button ID="Button1" runat="server" Text="Button1" />
+  <asp:Button ID="Button2" runat="server" Text="Button2" />
+  <asp:Panel ID="pnlmain" runat="server">
+    <asp:Panel ID="p" runat="server" />
+    <asp:Label ID="Label10" runat="server" />
+    <uc:DateTimeRangeSelector ID="drstransaction_date" runat="server" />
+    <asp:Label ID="Label24" runat="server" />
+    <asp:CheckBox ID="chkflag_exported_to_accounting" runat="server" />
+    <asp:Label ID="Label13" runat="server" />
+    <asp:TextBox ID="txtamount" runat="server" />
+    <asp:Label ID="Label2" runat="server" />
+    <asp:Label ID="Label3" runat="server" />
+    <asp:TextBox ID="txtproject_number_ft" runat="server" />
+    <asp:TextBox ID="txtproject_name_ft" runat="server" />
+    <asp:Label ID="Label4" runat="server" />
+    <asp:TextBox ID="txtcontact_name_fm" runat="server" />
+    <asp:Label ID="Label5" runat="server" />
+    <asp:TextBox ID="txtclc_transaction_type" runat="server" />
+  </asp:Panel>
+  <asp:Panel ID="panel1" runat="server" />
+  <asp:Button ID="btnextend" runat="server" Text="btnextend" />
+  <asp:Button ID="btnreduce" runat="server" Text="btnreduce" />
+  <asp:Button ID="btnsearch" runat="server" Text="btnsearch" />
+  <asp:HiddenField ID="hdnrequistfrom" runat="server" />
+</form>
+</body>
+</html>
