@@ -183,40 +183,7 @@ Public Module mdlGlobal
 
     ''' <summary>Decrypts a value the Admin app wrote to the INI with DoEncrypt (PWD, ProdCode).</summary>
     Public Function DoDecrypt(ByVal StringPassed As String) As String
-        Dim SavedString As String = String.Empty
-        If StringPassed Is Nothing Then StringPassed = ""
-        For counter As Integer = 0 To 100
-            SavedString = gf_crypt("D", "BRINOMEX", StringPassed).Replace(vbNullChar, "")
-            Dim StringReturned As String = gf_crypt("E", "BRINOMEX", SavedString).Replace(vbNullChar, "")
-            If SavedString = gf_crypt("D", "BRINOMEX", StringReturned) Then Return SavedString
-        Next
-        Return SavedString
-    End Function
-
-    Private Function gf_crypt(ByVal Action As String, ByVal Key As String, ByVal Src As String) As String
-        Dim w, ch, p, h As Short
-        Dim R As String = ""
-        Dim KeyLen As Short = Key.Length
-        If Action = "E" Then
-            Randomize()
-            p = Rnd() * 10000 Mod 255 + 1 : R = Hex(p)
-            For i As Short = 1 To Len(Src)
-                w = (Asc(Mid(Src, i, 1)) + p) Mod 255
-                If h < KeyLen Then h = h + 1 Else h = 1
-                w = w Xor Asc(Mid(Key, h, 1)) : R = R + Hex(w)
-                p = w
-            Next
-        Else
-            p = Val("&H" & Left(Src, 2))
-            For i As Short = 3 To Len(Src) Step 2
-                w = Val("&H" & Trim(Mid(Src, i, 2)))
-                If h < KeyLen Then h = h + 1 Else h = 1
-                ch = w Xor Asc(Mid(Key, h, 1))
-                If ch <= p Then ch = 255 + ch - p Else ch = ch - p
-                R = R & Chr(ch) : p = w
-            Next
-        End If
-        Return R
+        Return ArchiOfficeAdmin.mdlGProc.DoDecrypt(StringPassed)
     End Function
 
     ''' <summary>
