@@ -20,4 +20,7 @@ fi
 flock -u 9; exec 9>&-
 [ "${1:-}" = "--build" ] && exit 0
 export MONO_PATH="$out${MONO_PATH:+:$MONO_PATH}"
+# Each server compiles its pages in a temp folder of its own: servers of the same app side by side
+# (the tests) would otherwise replace each other's compiled pages.
+export TMPDIR="$(mktemp -d /tmp/xsp4.XXXXXX)"
 exec mono "$out/xsp4.exe" "$@"
