@@ -841,21 +841,10 @@ Public Class TransactionDetail
         If amount = 0 OrElse String.IsNullOrEmpty(ddlproject.SelectedValue) Then Return
         lf_SetTransactionType()
         Dim projectID As New Guid(ddlproject.SelectedValue)
-        Dim item As New TransactionItem
-        item.trans_id = _transaction.trans_id
+        Dim item As TransactionItem = TransactionDetail.gf_NewTransactionItem(_transaction, amount, If(_transaction.flag_payment = 1, "Overpayment", _transaction.clc_transaction_type))
         item.project_id = projectID
         item._tProjectnumber = ddlproject.SelectedItem.Text
         If ddlprojectname.SelectedItem IsNot Nothing Then item._tProjectName = ddlprojectname.SelectedItem.Text
-        item.contact_id = _transaction.contact_id
-        item.ol_client_id = 1
-        item.amount = amount
-        item.flag_payment = _transaction.flag_payment
-        item.flag_credit = _transaction.flag_credit
-        item.flag_retainer = _transaction.flag_retainer
-        item.trans_type = If(_transaction.flag_payment = 1, "Overpayment", _transaction.clc_transaction_type)
-        item.tran_item_date = _transaction.transaction_date
-        item.created_by_id = New Guid(Session("gs_user_id").ToString())
-        item.State = BoState.New
         _transaction.TransactionItems.Add(item)
         updateTransactionProjectTbl(_transaction, _transaction.HelperTable, "project_id", projectID, -amount, Transaction.gf_GetTransactionType(If(_transaction.clc_transaction_type, "Payment")))
         Dim total As Decimal
@@ -864,4 +853,24 @@ Public Class TransactionDetail
         amounttoapplyTxt.Text = _transaction.clc_amount_remaining.ToString()
         Session("transObj") = _transaction
     End Sub
+
+    ''' <summary>
+    ''' A new item of the transaction for the given amount and type, with the transaction's client,
+    ''' kind flags and date; the callers add the invoice or project it goes to.
+    ''' </summary>
+    Public Shared Function gf_NewTransactionItem(ByVal pTransaction As Transaction, ByVal pAmount As Decimal, ByVal pTransType As String) As TransactionItem
+        Dim item As New TransactionItem
+        item.trans_id = pTransaction.trans_id
+        item.contact_id = pTransaction.contact_id
+        item.ol_client_id = 1
+        item.amount = pAmount
+        item.flag_payment = pTransaction.flag_payment
+        item.flag_credit = pTransaction.flag_credit
+        item.flag_retainer = pTransaction.flag_retainer
+        item.trans_type = pTransType
+        item.tran_item_date = pTransaction.transaction_date
+        item.created_by_id = New Guid(HttpContext.Current.Session("gs_user_id").ToString())
+        item.State = BoState.New
+        Return item
+    End Function
 End Class

@@ -325,24 +325,13 @@ Public Class TransactionDetailInvoiceList
         If amt = 0 OrElse amt > pRemaining Then amt = pRemaining
         If amt <= 0 Then Return
 
-        Dim item As New TransactionItem
-        item.trans_id = tran.trans_id
+        Dim item As TransactionItem = TransactionDetail.gf_NewTransactionItem(tran, amt, tran.clc_transaction_type)
         item.invoice_id = inv.invoice_id
         item.TInvoice_Number = inv.invoice_number
         item.project_id = inv.project_id
-        item.contact_id = tran.contact_id
-        item.ol_client_id = 1
-        item.amount = amt
-        item.flag_payment = tran.flag_payment
-        item.flag_credit = tran.flag_credit
-        item.flag_retainer = tran.flag_retainer
         item.flag_refund = tran.flag_refund
         item.account_code = tran.account_code
         item.account_text = tran.account_name
-        item.trans_type = tran.clc_transaction_type
-        item.tran_item_date = tran.transaction_date
-        item.created_by_id = New Guid(HttpContext.Current.Session("gs_user_id").ToString())
-        item.State = BoState.New
         tran.TransactionItems.Add(item)
 
         inv.invoice_paid = If(inv.invoice_paid, 0) + amt
@@ -371,24 +360,13 @@ Public Class TransactionDetailInvoiceList
         If amt = 0 OrElse Not _projectId.HasValue Then Return
         If _transaction.TransactionItems Is Nothing Then _transaction.TransactionItems = New List(Of TransactionItem)
 
-        Dim item As New TransactionItem
-        item.trans_id = _transaction.trans_id
+        Dim item As TransactionItem = TransactionDetail.gf_NewTransactionItem(_transaction, amt, If(_transaction.flag_payment = 1, "Overpayment", _transaction.clc_transaction_type))
         item.project_id = _projectId
         item._tProjectName = pProjectName
         item._tProjectnumber = pProjectNumber
-        item.contact_id = _transaction.contact_id
-        item.ol_client_id = 1
-        item.amount = amt
-        item.flag_payment = _transaction.flag_payment
-        item.flag_credit = _transaction.flag_credit
-        item.flag_retainer = _transaction.flag_retainer
         item.flag_refund = _transaction.flag_refund
         item.account_code = _transaction.account_code
         item.account_text = _transaction.account_name
-        item.trans_type = If(_transaction.flag_payment = 1, "Overpayment", _transaction.clc_transaction_type)
-        item.tran_item_date = _transaction.transaction_date
-        item.created_by_id = New Guid(Session("gs_user_id").ToString())
-        item.State = BoState.New
         _transaction.TransactionItems.Add(item)
 
         TransactionDetail.updateTransactionProjectTbl(_transaction, _transaction.HelperTable, "project_id", _projectId.Value, -amt, Transaction.gf_GetTransactionType(_transaction.clc_transaction_type))

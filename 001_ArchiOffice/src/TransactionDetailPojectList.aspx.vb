@@ -192,24 +192,13 @@ Partial Public Class TransactionDetailPojectList
         If amt = 0 Then Return
         If _transaction.TransactionItems Is Nothing Then _transaction.TransactionItems = New List(Of TransactionItem)
 
-        Dim item As New TransactionItem
-        item.trans_id = _transaction.trans_id
+        Dim item As TransactionItem = TransactionDetail.gf_NewTransactionItem(_transaction, amt, _transaction.clc_transaction_type)
         item.project_id = _projectId
         item._tProjectName = pProjectName
         item._tProjectnumber = pProjectNumber
-        item.contact_id = _transaction.contact_id
-        item.ol_client_id = 1
-        item.amount = amt
-        item.flag_payment = _transaction.flag_payment
-        item.flag_credit = _transaction.flag_credit
-        item.flag_retainer = _transaction.flag_retainer
         item.flag_refund = _transaction.flag_refund
         item.account_code = _transaction.account_code
         item.account_text = _transaction.account_name
-        item.trans_type = _transaction.clc_transaction_type
-        item.tran_item_date = _transaction.transaction_date
-        item.created_by_id = New Guid(Session("gs_user_id").ToString())
-        item.State = BoState.New
         _transaction.TransactionItems.Add(item)
 
         updateProjectTable(amt)
