@@ -126,29 +126,6 @@ Public Class WebAppFixture
         Return folder
     End Function
 
-    Private Shared Function FreePort() As Integer
-        Dim l As New TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        Dim port As Integer = CType(l.LocalEndpoint, IPEndPoint).Port
-        l.Stop()
-        Return port
-    End Function
-
-    Private Shared Function NewBash(ByVal dir As String, ByVal command As String) As Process
-        Dim psi As New ProcessStartInfo("bash", "-c """ & command.Replace("""", "\""") & """") With {
-            .WorkingDirectory = dir, .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
-        Return Process.Start(psi)
-    End Function
-
-    Private Shared Sub RunToEnd(ByVal dir As String, ByVal command As String)
-        Using p As Process = NewBash(dir, command)
-            Dim errText = p.StandardError.ReadToEndAsync()
-            p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
-            If p.ExitCode <> 0 Then Throw New Exception(command & " failed: " & errText.Result)
-        End Using
-    End Sub
-
     Private Shared Function StartUntil(ByVal dir As String, ByVal command As String, ByVal readyText As String, ByVal logFile As String) As Process
         Dim p As Process = NewBash(dir, command)
         Dim ready As New System.Threading.ManualResetEventSlim()
