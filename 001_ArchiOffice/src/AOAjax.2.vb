@@ -58,15 +58,15 @@ Partial Public Class AOAjax
 
         Try
             lsFileList = ""
-            If System.IO.Directory.Exists(HttpContext.Current.Server.MapPath("../Sync/Landings")) = False Then
+            If System.IO.Directory.Exists(HttpContext.Current.Server.MapPath("~/Sync/Landings")) = False Then
                 lsFileList = ""
                 Exit Try
             End If
 
-            Dim Files() As String = System.IO.Directory.GetFiles(HttpContext.Current.Server.MapPath("../Sync/Landings"))
+            Dim Files() As String = System.IO.Directory.GetFiles(HttpContext.Current.Server.MapPath("~/Sync/Landings"))
             Dim file As String
             For Each file In Files
-                lsFileList = lsFileList & file.Substring(file.LastIndexOf("\") + 1) & ","
+                lsFileList = lsFileList & System.IO.Path.GetFileName(file) & ","
             Next
 
             If lsFileList <> "" AndAlso lsFileList.IndexOf(",") > -1 Then

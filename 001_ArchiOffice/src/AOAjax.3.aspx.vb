@@ -16,12 +16,12 @@ Partial Public Class AOAjax
     ''' </summary>
     Private Function fp_SetErrorSystem()
         Try
-            Dim eFile As New System.IO.FileInfo(System.Web.HttpContext.Current.Server.MapPath("../Sync/ErrorLog.txt"))
+            Dim eFile As New System.IO.FileInfo(System.Web.HttpContext.Current.Server.MapPath("~/Sync/ErrorLog.txt"))
             If eFile.Exists Then
                 eFile.Delete()
             End If
             System.Web.HttpContext.Current.Session("HasErrors") = False
-            Dim dirLandings As String = System.Web.HttpContext.Current.Server.MapPath("../Sync/Landings")
+            Dim dirLandings As String = System.Web.HttpContext.Current.Server.MapPath("~/Sync/Landings")
             If System.IO.Directory.Exists(dirLandings) Then
                 Dim filesToDelete As String() = System.IO.Directory.GetFiles(dirLandings)
                 Dim flToDel As String
@@ -200,9 +200,9 @@ Partial Public Class AOAjax
                 If Not Directory.Exists(strPath & filePath) Then
                     Directory.CreateDirectory(strPath & filePath)
                 End If
-                ' The trailing backslash stops a sibling folder that shares the prefix from
+                ' The trailing separator stops a sibling folder that shares the prefix from
                 ' passing the check, e.g. "D:\Docs\P1\" does not prefix "D:\Docs\P10\a.pdf".
-                Dim targetDir As String = Path.GetFullPath(strPath & filePath).TrimEnd("\"c) & "\"
+                Dim targetDir As String = Path.GetFullPath(strPath & filePath).TrimEnd("\"c, Path.DirectorySeparatorChar) & Path.DirectorySeparatorChar
                 Dim targetFile As String = Path.GetFullPath(strPath & filePath & "\" + storagePath.Split("^")(1))
                 ' The attachment name comes from the request, so a name whose relative
                 ' segments resolve outside the target folder is rejected here and nothing is
@@ -222,7 +222,7 @@ Partial Public Class AOAjax
     Private Sub fp_GenerateJnlp(ByVal pMagicString As String, ByVal pMode As String, ByVal pBaseURL As String)
         Try
             ' One launch file per user id, so users do not overwrite each other's file.
-            Dim strJnlpScriptPath As String = System.Web.HttpContext.Current.Server.MapPath("../Sync/JavaWebStart/Temp/SyncHelperApp_" & CStr(System.Web.HttpContext.Current.Session("gs_user_id")) & ".jnlp")
+            Dim strJnlpScriptPath As String = System.Web.HttpContext.Current.Server.MapPath("~/Sync/JavaWebStart/Temp/SyncHelperApp_" & CStr(System.Web.HttpContext.Current.Session("gs_user_id")) & ".jnlp")
             Dim strUrl As String = System.Web.HttpContext.Current.Request.Url.GetLeftPart(System.UriPartial.Authority) & _
                                    System.Web.HttpContext.Current.Request.ApplicationPath & _
                                    "/Sync/JavaWebStart/"
@@ -248,13 +248,13 @@ Partial Public Class AOAjax
                 End If
             Next
 
-            If Not Directory.Exists(System.Web.HttpContext.Current.Server.MapPath("../Sync/JavaWebStart/Temp")) Then
-                Directory.CreateDirectory(System.Web.HttpContext.Current.Server.MapPath("../Sync/JavaWebStart/Temp"))
+            If Not Directory.Exists(System.Web.HttpContext.Current.Server.MapPath("~/Sync/JavaWebStart/Temp")) Then
+                Directory.CreateDirectory(System.Web.HttpContext.Current.Server.MapPath("~/Sync/JavaWebStart/Temp"))
             End If
 
             ' Without the master template no file is written and no error is raised.
-            If System.IO.File.Exists(System.Web.HttpContext.Current.Server.MapPath("../Sync/JavaWebStart/SyncHelperAppMaster.jnlp")) Then
-                jnlpScript = System.IO.File.ReadAllText(System.Web.HttpContext.Current.Server.MapPath("../Sync/JavaWebStart/SyncHelperAppMaster.jnlp"))
+            If System.IO.File.Exists(System.Web.HttpContext.Current.Server.MapPath("~/Sync/JavaWebStart/SyncHelperAppMaster.jnlp")) Then
+                jnlpScript = System.IO.File.ReadAllText(System.Web.HttpContext.Current.Server.MapPath("~/Sync/JavaWebStart/SyncHelperAppMaster.jnlp"))
                 jnlpScript = jnlpScript.Replace("SAMPLEARGUMENT1", pMagicString)
                 jnlpScript = jnlpScript.Replace("SAMPLEARGUMENT2", pMode)
                 jnlpScript = jnlpScript.Replace("SAMPLEARGUMENT3", pBaseURL)

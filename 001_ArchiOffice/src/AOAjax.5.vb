@@ -239,11 +239,11 @@ Partial Public Class AOAjax
             End If
             iSearchedFilePath = iSearchedFilePath.Replace("/", "\")
             Dim iFileInfo As New FileInfo(iSearchedFilePath)
-            gp_ApplyFolderFilePermission(HttpContext.Current.Server.MapPath("../Sync"))
-            If Not Directory.Exists(HttpContext.Current.Server.MapPath("../Sync/Landings")) Then
-                Directory.CreateDirectory(HttpContext.Current.Server.MapPath("../Sync/Landings"))
+            gp_ApplyFolderFilePermission(HttpContext.Current.Server.MapPath("~/Sync"))
+            If Not Directory.Exists(HttpContext.Current.Server.MapPath("~/Sync/Landings")) Then
+                Directory.CreateDirectory(HttpContext.Current.Server.MapPath("~/Sync/Landings"))
             End If
-            iFileInfo.CopyTo(HttpContext.Current.Server.MapPath("../Sync/Landings") + "\" + pFileName)
+            iFileInfo.CopyTo(HttpContext.Current.Server.MapPath("~/Sync/Landings") + "\" + pFileName)
         Catch ex As Exception
             fp_LogSyncError(ex, "fp_findEmailsToSync")
         End Try
@@ -253,7 +253,7 @@ Partial Public Class AOAjax
 
         Dim iSW As StreamWriter = Nothing
         Try
-            Dim iFI As New FileInfo(HttpContext.Current.Server.MapPath("../Sync/ErrorLog.txt"))
+            Dim iFI As New FileInfo(HttpContext.Current.Server.MapPath("~/Sync/ErrorLog.txt"))
             If iFI.Exists = False Then
                 iSW = iFI.CreateText
             Else

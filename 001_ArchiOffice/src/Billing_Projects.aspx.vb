@@ -286,7 +286,7 @@ Public Class Billing_Projects
             For iIndex As Integer = 0 To lst.Count - 1
                 sListpID(iIndex) = "'" & lst(iIndex).ToString & "'"
             Next ' icnt
-            sSQL = ProjectList.sSQLALL + " Project "
+            sSQL = ProjectList.sSQLALL + " Project " + ProjectList.sJOINSTR
             sSQL = sSQL & " where project_id IN (" & String.Join(", ", sListpID) & ") ORDER BY project_number DESC"
             Search.SearchedDataTable = TypeHelper.gf_GetDataTable(sSQL)
             Search.currentTable = "Project"

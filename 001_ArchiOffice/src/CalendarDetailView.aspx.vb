@@ -187,13 +187,13 @@ Partial Public Class CalendarDetailView
 
             gf_ExecuteQuery(clsEvents.Connection, "DELETE FROM user_sync_event where event_id in (select event_id from event where event_recurrence_id='" & fp_SqlText(hdnRepeating.Value) & "')")
 
-            gf_ExecuteQuery(clsEvents.Connection, "delete from event where event_recurrence_id = '" & fp_SqlText(hdnRepeating.Value) & "'")
-
             gf_ExecuteQuery(clsEvents.Connection, "delete from event_attendee where event_id IN (select event_id from event where event_recurrence_id='" & fp_SqlText(hdnRepeating.Value) & "')")
 
             gf_ExecuteQuery(clsEvents.Connection, "delete from event_recurrence where event_recurrence_id = '" & fp_SqlText(hdnRepeating.Value) & "'")
 
             gf_ExecuteQuery(clsEvents.Connection, "delete from [event_document] where event_id IN (select event_id from event where event_recurrence_id='" & fp_SqlText(hdnRepeating.Value) & "')")
+
+            gf_ExecuteQuery(clsEvents.Connection, "delete from event where event_recurrence_id = '" & fp_SqlText(hdnRepeating.Value) & "'")
             result = fp_GetNextEID()
             hdnEventId.Value = ""
             hdnRepeating.Value = ""

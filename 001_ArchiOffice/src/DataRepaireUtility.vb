@@ -483,17 +483,17 @@ Public Class DataRepaireUtility
             If (ldt_project IsNot Nothing AndAlso ldt_project.Rows.Count > 0) Then
                 For Each row As DataRow In ldt_project.Rows
 
-                    ls_sql = "UPDATE invoice i SET i.invoice_paid = (SELECT ROUND(COALESCE(SUM(ti.amount),0),2) FROM transaction_items ti WHERE ti.invoice_id = i.invoice_id) WHERE i.project_id = '" + row("project_id").ToString + "'"
+                    ls_sql = "UPDATE i SET i.invoice_paid = (SELECT ROUND(COALESCE(SUM(ti.amount),0),2) FROM transaction_items ti WHERE ti.invoice_id = i.invoice_id) FROM invoice i WHERE i.project_id = '" + row("project_id").ToString + "'"
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_sql)
 
-                    ls_sql = "UPDATE invoice i SET i.invoice_remaining = ROUND(i.invoice_amount - i.invoice_paid,2) WHERE i.project_id = '" + row("project_id").ToString + "'"
+                    ls_sql = "UPDATE i SET i.invoice_remaining = ROUND(i.invoice_amount - i.invoice_paid,2) FROM invoice i WHERE i.project_id = '" + row("project_id").ToString + "'"
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_sql)
 
                     'Update Fully Paid flag
-                    ls_sql = "UPDATE invoice i SET i.flag_fully_paid = CASE WHEN ROUND(i.invoice_remaining,2) = 0 THEN 1 WHEN i.flag_fully_paid = 1 THEN 1 ELSE 0 END WHERE i.project_id = '" + row("project_id").ToString + "'"
+                    ls_sql = "UPDATE i SET i.flag_fully_paid = CASE WHEN ROUND(i.invoice_remaining,2) = 0 THEN 1 WHEN i.flag_fully_paid = 1 THEN 1 ELSE 0 END FROM invoice i WHERE i.project_id = '" + row("project_id").ToString + "'"
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_sql)
 
-                    ls_sql = "UPDATE invoice i SET i.clc_balance_due = ROUND(i.invoice_remaining, 2) WHERE i.project_id = '" + row("project_id").ToString + "'"
+                    ls_sql = "UPDATE i SET i.clc_balance_due = ROUND(i.invoice_remaining, 2) FROM invoice i WHERE i.project_id = '" + row("project_id").ToString + "'"
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_sql)
 
                     ls_sql = "UPDATE transaction_table SET clc_amount_remaining = 0, amount = COALESCE(SUM(ti.amount),0) from transaction_items ti INNER JOIN transaction_table t ON ti.trans_id = t.trans_id WHERE t.clc_amount_remaining <> 0 AND ti.project_id = '" + row("project_id").ToString + "'"

@@ -95,7 +95,7 @@ Public Class DocumentList
             gf_BindGrid(Me, grdDocus, "document", False, String.Empty, 15)
         ElseIf pFind = True Then
 
-            Dim gFindFields() As String = {"document.title", "document.description", "project.project_number", "project.project_name", "document.clc_file_type", "user_table.clc_user_name", "contact.contact_name"}
+            Dim gFindFields() As String = {"document.title", "document.description", "project.project_number", "project.project_name", "document.clc_file_type", "user_table.clc_user_name", "(SELECT MAX(c.contact_name) FROM document_contact dc INNER JOIN contact c ON c.contact_id = dc.contact_id WHERE dc.document_id = document.document_id)"}
             grdDocus.DataSource = gf_QuickSearchTable(gs_SQL + " document " + gs_JoinClaus, " document", gFindFields, txtFind.Text.Trim)
             grdDocus.DataBind()
         Else

@@ -850,7 +850,7 @@ Partial Class DocumentsTemplate
                 Dim lsDoc_Type_ID As String = pref_document_type.gf_GetDocType((lsext.Split(New Char() {"."c})(1)), False)
                 Dim lssql As String
                 lssql = "UPDATE pref_document_template SET file_unc_path='" & ExiFilePath.Replace("'", "''") & "',file_name='" & dlgFileUpload.FileName.Replace("'", "''") & "'  " _
-                & ",pref_document_type_id='" & lsDoc_Type_ID & "',clc_file_type_id='" & lsDoc_Type_ID & "'  where file_unc_path='" & OldFilePath.Replace("'", "''") & "';"
+                & ",pref_document_type_id='" & lsDoc_Type_ID & "',clc_file_type_id='" & lsDoc_Type_ID & "'  where Replace(file_unc_path,'/','\')='" & OldFilePath.Replace("/", "\").Replace("'", "''") & "';"
                 gf_ExecuteQuery(DirectCast(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), lssql)
                 dlgFileUpload.SaveAs(ExiFilePath)
                 tvTemplate.Nodes.Clear()
@@ -874,7 +874,7 @@ Partial Class DocumentsTemplate
                 Dim lsDoceID As String = pref_document_type.gf_GetDocType("Folder", True)
 
                 Dim lssql As String
-                lssql = "UPDATE pref_document_template SET file_unc_path=NULL where file_unc_path='" & OldFilePath.Replace("'", "''") & "';"
+                lssql = "UPDATE pref_document_template SET file_unc_path=NULL where Replace(file_unc_path,'/','\')='" & OldFilePath.Replace("/", "\").Replace("'", "''") & "';"
                 gf_ExecuteQuery(DirectCast(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), lssql)
 
                 Call fp_PopulateRootLevel()

@@ -73,7 +73,7 @@ Partial Class DocumentsTypes
 
             If Not Extensions.Contains(ext) Then Exit Sub
 
-            Document.gf_Create_Directory(Server.MapPath("~\AOPhotos\DocumentTypes"))
+            Document.gf_Create_Directory(Server.MapPath("~/AOPhotos/DocumentTypes"))
 
             Dim filename As String = Guid.NewGuid().ToString + ext
             Dim upload_filename As String = hdnPrefDocTypeId.Value + ext

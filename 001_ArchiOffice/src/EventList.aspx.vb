@@ -219,10 +219,6 @@ Partial Public Class EventList
                         sRecurrenceId, "')"))
 
         gf_ExecuteQuery(clsEvents.Connection(), String.Concat(
-                        "delete from event where event_recurrence_id = '",
-                        sRecurrenceId, "'"))
-
-        gf_ExecuteQuery(clsEvents.Connection(), String.Concat(
                         "delete from event_attendee where event_id in ",
                         "(select event_id from event where event_recurrence_id='",
                         sRecurrenceId, "')"))
@@ -235,6 +231,10 @@ Partial Public Class EventList
                         "delete from [event_document] where event_id in ",
                         "(select event_id from event where event_recurrence_id='",
                         sRecurrenceId, "')"))
+
+        gf_ExecuteQuery(clsEvents.Connection(), String.Concat(
+                        "delete from event where event_recurrence_id = '",
+                        sRecurrenceId, "'"))
         fp_FillListGrid(Me.Page.Request.QueryString("List") IsNot Nothing, False, False)
 
         ViewState("action") = ""

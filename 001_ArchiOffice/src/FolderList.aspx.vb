@@ -112,8 +112,8 @@ Public Class FolderList
             For Each strName In Directory.GetDirectories(strReportDir)
                 Dim childnode As New TreeNode
                 childnode.SelectAction = TreeNodeSelectAction.SelectExpand
-                childnode.Text = strName.Substring(strName.LastIndexOf("\") + 1, strName.Length - (strName.LastIndexOf("\") + 1))
-                childnode.Value = strName.Substring(strName.LastIndexOf("\") + 1, strName.Length - (strName.LastIndexOf("\") + 1))
+                childnode.Text = IO.Path.GetFileName(strName)
+                childnode.Value = IO.Path.GetFileName(strName)
                 childnode.Expanded = False
                 childnode.PopulateOnDemand = True
                 rootnode.ChildNodes.Add(childnode)

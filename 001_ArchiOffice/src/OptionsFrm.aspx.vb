@@ -505,6 +505,10 @@ Public Class OptionsFrm
                     sngTotWithTax += oTEItem.tax2 * oTEItem.total
                 End If
                 oTEItem.total_with_tax = tmr.Item("total") + sngTotWithTax
+                ' The slip is updated by its id, in its tax columns only (its other columns keep
+                ' their values).
+                oTEItem.time_expense_id = tmr.Item("time_expense_id")
+                oTEItem.ParamList = New ArrayList({"time_expense_id", "tax1", "tax2", "flag_tax1", "flag_tax2", "total_with_tax"})
                 oTEItem.CreateUpdateTimeExpense(True, False)
 
                 tmr = Nothing

@@ -340,14 +340,14 @@ Partial Public Class ProjectDocumentInfoView
             If txttype.Text.Trim.ToUpper = "IMAGE" Then
                 Dim strDocPath As String = fp_GetStoredDocPath().Trim
                 If Not strDocPath = "" Then
-                    Document.gf_Create_Directory(Server.MapPath("~\AOPhotos\Thumbnails"))
+                    Document.gf_Create_Directory(Server.MapPath("~/AOPhotos/Thumbnails"))
                     Dim ext As String = Path.GetExtension(strDocPath)
                     'Delete existing file before loading
-                    If System.IO.File.Exists(Server.MapPath("~\AOPhotos\Thumbnails") & "\thumbnail" + ext) Then
-                        System.IO.File.Delete(Server.MapPath("~\AOPhotos\Thumbnails") & "\thumbnail" + ext)
+                    If System.IO.File.Exists(Server.MapPath("~/AOPhotos/Thumbnails") & "/thumbnail" + ext) Then
+                        System.IO.File.Delete(Server.MapPath("~/AOPhotos/Thumbnails") & "/thumbnail" + ext)
                     End If
 
-                    Dim img As System.Drawing.Image = System.Drawing.Image.FromFile(strDocPath)
+                    Dim img As System.Drawing.Image = System.Drawing.Image.FromFile(strDocPath.Replace("\", "/"))
 
                     If flipval = "Left" Then
                         img.RotateFlip(System.Drawing.RotateFlipType.Rotate270FlipX)
@@ -358,7 +358,7 @@ Partial Public Class ProjectDocumentInfoView
                     ElseIf flipval = "Horizontal" Then
                         img.RotateFlip(System.Drawing.RotateFlipType.RotateNoneFlipX)
                     End If
-                    img.Save(Server.MapPath("~\AOPhotos\Thumbnails") & "\thumbnail" + ext)
+                    img.Save(Server.MapPath("~/AOPhotos/Thumbnails") & "/thumbnail" + ext)
 
                     fp_SetProportion(img.Width, img.Height)
                     img.Dispose()

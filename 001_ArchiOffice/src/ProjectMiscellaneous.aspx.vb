@@ -183,7 +183,7 @@ Public Class ProjectMiscellaneous
                             .project_id = dtProjectID.Rows(rwProjectID).Item(0)
                             .pref_project_custom_field_id = dtPrefs.Rows(rwPrefs).Item("pref_project_custom_field_id")
                             .ol_client_id = Session("gs_ol_client").ToString()
-                            .sort_order = dtPrefs.Rows(rwPrefs).Item("sort_order")
+                            .sort_order = CShort(dtPrefs.Rows(rwPrefs).Item("sort_order"))
                             .Insert_project_custom_field()
                         End With
                     ElseIf sSql > 0 AndAlso dtPrefs.Rows(rwPrefs).Item("flag_use").ToString = "0" Then

@@ -166,14 +166,14 @@ Partial Public Class ProjectRoles
             Dim str As String
             ' Apostrophes are doubled so a description containing ' stays inside the SQL string
             ' literal.
-            str = "SELECT count(description) from value_lists_values WHERE description='" & Replace(lObj_RL.description, "'", "''") & "' and vl_values_id = 5"
+            str = "SELECT count(description) from value_lists_values WHERE description='" & Replace(lObj_RL.description, "'", "''") & "' and vl_id = " & CInt(ddList.SelectedItem.Value)
             str = mdlData.gf_ExecuteQueryScalar(str, clsEvents.Connection)
             ' An empty scalar counts as zero so CInt does not throw.
             If str = "" Then str = "0"
             ' A duplicate stops the whole save. Rows before this one are already updated, rows
-            ' after it are not, and there is no rebind or message.
+            ' after it are not, and there is no rebind; only the alert tells of it.
             If CInt(str) > 0 Then
-                ScriptManager.RegisterStartupScript(Page, GetType(ContactEdit), "Alert Message", "alert('Project role already exists!'); return false;", True)
+                ScriptManager.RegisterStartupScript(Page, GetType(ContactEdit), "Alert Message", "alert('Project role already exists!');", True)
                 CType(gridRoles.Items(li_index).FindControl("txtDescription"), TextBox).Text = ""
                 Exit Sub
             End If

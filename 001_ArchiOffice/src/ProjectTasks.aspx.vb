@@ -283,7 +283,7 @@ Partial Public Class ProjectTasks
         For i As Integer = 0 To gridUser.Items.Count - 1
             If (String.Concat(gridUser.Items(i).Cells(0).Text, "") <> "&nbsp;") And (String.Concat(gridUser.Items(i).Cells(0).Text, "") <> "") AndAlso CType(gridUser.Items(i).FindControl("chkassigned_flag"), CheckBox).Checked = 0 Then
                 new_pref_task_user.Delete_pref_task_user(Guid.Parse(String.Concat(gridUser.Items(i).Cells(0).Text, "")))
-            ElseIf Not ((String.Concat(gridUser.Items(i).Cells(0).Text, "") = "&nbsp;") Or (String.Concat(gridUser.Items(i).Cells(0).Text, "") = "")) AndAlso CType(gridUser.Items(i).FindControl("chkassigned_flag"), CheckBox).Checked Then
+            ElseIf ((String.Concat(gridUser.Items(i).Cells(0).Text, "") = "&nbsp;") Or (String.Concat(gridUser.Items(i).Cells(0).Text, "") = "")) AndAlso CType(gridUser.Items(i).FindControl("chkassigned_flag"), CheckBox).Checked Then
                 new_pref_task_user.ol_client_id = Session("gs_ol_client")
                 new_pref_task_user.pref_task_user_id = Guid.NewGuid
                 new_pref_task_user.pref_task_id = Guid.Parse(lsID)

@@ -304,7 +304,7 @@ Partial Public Class Project_Documents
                 Exit Sub
             End If
 
-            parentID = Document.gf_GetIdFromPath(tvDocuments.SelectedNode.Value.Split(CChar("^"))(2), "")
+            parentID = Document.gf_GetIdFromPath(tvDocuments.SelectedNode.Value.Split(CChar("^"))(2).Replace("/", "\"), "")
 
             UncPath = UncPath.Replace("/", "\")
 

@@ -43,6 +43,7 @@ Partial Public Class Project_Documents
 
                 '*** Get Session Variables                        ***'
                 .title = tvDocuments.SelectedNode.Text
+                .is_folder = 1
                 .ol_client_id = 1
                 .clc_file_type_id = .pref_document_type_id
                 .clc_file_type = dt_docType.Rows(0)("ext_type")

@@ -262,7 +262,7 @@ Partial Public Class UsersDashboards
         If gridUser.Items.Count > 0 Then
 
             Call gp_gridUserRefresh(gridUser)
-            fp_FillControls(gridUser.SelectedItem.Cells(9).Text)
+            fp_FillControls(gridUser.SelectedItem.Cells(0).Text)
 
         End If
 
@@ -437,7 +437,7 @@ Partial Public Class UsersDashboards
         Call fp_bindChartCategoryGrid()
     End Sub
 
-    Protected Sub cmdSaveHomeDefault_Click1(sender As Object, e As EventArgs) Handles cmdSaveHomeDefault.Click
+    Protected Sub cmdSaveHomeDefault_Click1(sender As Object, e As EventArgs) Handles cmdSaveHomeDefault.Click, cmdSaveHomeDefault1.Click
         Dim oUsers As New users
         ' A blank or empty selection skips Guid.Parse, which would throw on "".
         If ddHomeDefault.SelectedValue <> "" Then

@@ -254,7 +254,7 @@ Public Class UsersQuickView
             sTitle = sReportName
             'Launch the Report
             If report.PrintReport(sReportName, iReportType, Nothing, Nothing,
-                                  asParamNames, asParamValues, False, sWindowName, sTitle) = String.Empty Then
+                                  asParamNames, asParamValues, False) = String.Empty Then
                 If Session(sWindowName) Is Nothing = False Then
                     Page.ClientScript.RegisterClientScriptBlock(Me.GetType(), "MyWin", "<script language=Javascript>window.open('../Main/ReportCenter.aspx?LoadApp=CONTEXTREPORT&SessionName=" & Server.UrlEncode(sWindowName) & "','_Blank','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');</script>")
                 End If

@@ -106,7 +106,7 @@ Public Class projectInvoicesList
 
                 ' Footer totals come from the project summary, not from the grid rows, so they
                 ' don't change with paging.
-                Dim dt = Invoice.gf_GetProjectInvoicesTotalDetail(projectId.Value, True)
+                Dim dt = Invoice.gf_GetProjectInvoicesTotalDetail(projectId.Value, 1)
 
 
                 If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then

@@ -152,16 +152,16 @@ Public Class report
                 ' filter and over formulas.
                 lsQuery = "CR_SELFOR_WHERE_" & Current.Session("gs_UserID") & "_" & lsQuery
 
-                gf_WriteSettings("", lsQuery, mdlGlobalFunctions.gf_CleanString(ls_WhereClause))
+                gf_WriteSettings("", lsQuery, ls_WhereClause)
             ElseIf ls_rowFilter <> String.Empty Then
-                gf_WriteSettings("", lsQuery, mdlGlobalFunctions.gf_CleanString(ls_rowFilter))
+                gf_WriteSettings("", lsQuery, ls_rowFilter)
             ElseIf ls_formulaName Is Nothing And ls_formulaValue.Length > 0 Then
                 ' With no formula names, only the values are stored, after a leading "|." marker.
-                gf_WriteSettings("", lsQuery, mdlGlobalFunctions.gf_CleanString("|." + String.Join(",", ls_formulaValue)))
+                gf_WriteSettings("", lsQuery, "|." + String.Join(",", ls_formulaValue))
             Else
                 ' Stored as names and values joined by commas around "|.". Names {a,b} with values
-                ' {1,2} give "a,b|.1,2" before cleaning.
-                gf_WriteSettings("", lsQuery, mdlGlobalFunctions.gf_CleanString(String.Join(",", ls_formulaName) + "|." + String.Join(",", ls_formulaValue)))
+                ' {1,2} give "a,b|.1,2".
+                gf_WriteSettings("", lsQuery, String.Join(",", ls_formulaName) + "|." + String.Join(",", ls_formulaValue))
             End If
 
             ' Callers receive the settings key in place of their filter text.

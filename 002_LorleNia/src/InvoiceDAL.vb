@@ -892,7 +892,7 @@ Public Class InvoiceDAL
             ' credit_payment is negated, so only a negative credit payment blocks. For example,
             ' credit_payment -75 gives 75 and blocks, while 0 or NULL gives 0 and lets the
             ' deletion through.
-            sqlPayments = "SELECT ISNULL(credit_payment, 0) * -1 AS CP FROM invoice I INNER JOIN transaction_items TT ON I.invoice_id = TT.invoice_id_on WHERE invoice_id = '" & sqlInvID & "'"
+            sqlPayments = "SELECT ISNULL(credit_payment, 0) * -1 AS CP FROM invoice I INNER JOIN transaction_items TT ON I.invoice_id = TT.invoice_id_on WHERE I.invoice_id = '" & sqlInvID & "'"
             strResult = mdlData.gf_ExecuteQueryScalar(sqlPayments, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         End If
 

@@ -74,12 +74,16 @@ Public Module mdlGlobalFunctions
 
 
     ' The settings, clean-string and error-page helpers that 001 calls as mdlGlobalFunctions stand
-    ' once, in the Admin app's mdlGProc.
+    ' once, in the Admin app's mdlGProc. Those read and write on cnGlobal as it is, so a connection
+    ' a helper has closed (project_phase.Get_Project_phases closes it) is opened again first, as
+    ' mdlData's helpers do.
     Public Function gf_GetSettings(ByRef AppName As String, ByRef KeyName As String, Optional ByVal pDefault As String = "", Optional ByVal pType As String = "String") As String
+        If TryCast(HttpContext.Current?.Session?("cnGlobal"), SqlClient.SqlConnection)?.State = ConnectionState.Closed Then HttpContext.Current.Session("cnGlobal").Open()
         Return ArchiOfficeAdmin.mdlGProc.gf_GetSettings(AppName, KeyName, pDefault, pType)
     End Function
 
     Public Function gf_WriteSettings(ByVal AppName As String, ByVal KeyName As String, ByVal value As String)
+        If TryCast(HttpContext.Current?.Session?("cnGlobal"), SqlClient.SqlConnection)?.State = ConnectionState.Closed Then HttpContext.Current.Session("cnGlobal").Open()
         Return ArchiOfficeAdmin.mdlGProc.gf_WriteSettings(AppName, KeyName, value)
     End Function
 

@@ -414,10 +414,10 @@ Public Module mdlGlobalProcs
     ''' <remarks></remarks>
     Public Sub gp_ApplyFolderPermission(ByVal pdInfo As DirectoryInfo)
         Dim directorySec As System.Security.AccessControl.DirectorySecurity
-        directorySec = pdInfo.GetAccessControl()
 
         'To apply permission to ASPNET name.
         Try
+            directorySec = pdInfo.GetAccessControl()
             directorySec.AddAccessRule( _
                 New System.Security.AccessControl.FileSystemAccessRule(Environment.MachineName.ToString & "\ASPNET", _
                     System.Security.AccessControl.FileSystemRights.FullControl, _

@@ -236,29 +236,29 @@ Public Class user_sync_options
         End Set
     End Property
 
-    Public Property last_sync_contacts() As Date
+    Public Property last_sync_contacts() As Date?
         Get
             Return _last_sync_contacts
         End Get
-        Set(value As Date)
+        Set(value As Date?)
             _last_sync_contacts = value
         End Set
     End Property
 
-    Public Property last_sync_events() As Date
+    Public Property last_sync_events() As Date?
         Get
             Return _last_sync_events
         End Get
-        Set(value As Date)
+        Set(value As Date?)
             _last_sync_events = value
         End Set
     End Property
 
-    Public Property last_sync_emails() As Date
+    Public Property last_sync_emails() As Date?
         Get
             Return _last_sync_emails
         End Get
-        Set(value As Date)
+        Set(value As Date?)
             _last_sync_emails = value
         End Set
     End Property

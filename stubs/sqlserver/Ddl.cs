@@ -412,6 +412,7 @@ public partial class Engine
                 j++;
                 if (e[j].IsOp("(")) { int c = SkipGroup(e, j); def = e.GetRange(j, c - j); j = c; }
                 else if ((e[j].IsOp("-") || e[j].IsOp("+")) && j + 1 < e.Count) { def = e.GetRange(j, 2); j += 2; }
+                else if (e[j].IsName && j + 1 < e.Count && e[j + 1].IsOp("(")) { int c = SkipGroup(e, j + 1); def = e.GetRange(j, c - j); j = c; } // NEWID(), GETDATE()
                 else { def = new List<Tok> { e[j] }; j++; }
                 continue;
             }

@@ -135,7 +135,7 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
             if (name.Equals("@__rowcount", StringComparison.OrdinalIgnoreCase)) v = rowCount;
             else if (name.Equals("@__trancount", StringComparison.OrdinalIgnoreCase)) v = TranCount;
             else if (name.Equals("@__spid", StringComparison.OrdinalIgnoreCase)) v = Spid;
-            else if (ps.TryGetValue(name, out var x)) v = ToLite(x.V);
+            else if (ps.TryGetValue(name, out var x)) v = x.V is string vs && verbatim != null && verbatim.Contains(name) ? vs : ToLite(x.V);
             else throw new TSqlException("Must declare the scalar variable \"" + name + "\".", 137);
             cmd.Parameters.AddWithValue(name, v ?? DBNull.Value);
         }
@@ -616,9 +616,37 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
             default: throw new TSqlException(kind + " is not supported by the SQL Server stand-in.", 156);
         }
         if (Trace) TraceOut.WriteLine("[" + Spid + "] " + sql);
-        using var cmd = Lite.CreateCommand(); cmd.CommandText = sql; Bind(cmd, sql, null); cmd.CommandTimeout = 1;
+        using var cmd = Lite.CreateCommand(); cmd.CommandText = sql;
+        verbatim = kind == "DELETE" ? null : TextColumnParams(t, kind); Bind(cmd, sql, null); verbatim = null; cmd.CommandTimeout = 1;
         int n = Busy(() => cmd.ExecuteNonQuery());
         DoneCount(rpc, kind == "INSERT" ? 0xC3 : kind == "UPDATE" ? 0xC5 : 0xC4, n);
+    }
+
+    HashSet<string> verbatim;
+
+    /// <summary>The parameters an INSERT or UPDATE stores in a text column: kept as sent, as SQL Server keeps nvarchar text
+    /// (a GUID-looking value is normalised only where it meets a uniqueidentifier).</summary>
+    HashSet<string> TextColumnParams(List<Tok> t, string kind)
+    {
+        var r = new HashSet<string>(StringComparer.OrdinalIgnoreCase);
+        bool IsText(string tbl, string col) => ColType.FromDeclared(DeclOf(tbl, col))?.IsText == true;
+        if (kind == "INSERT")
+        {
+            int open = t.FindIndex(x => x.IsOp("(")), vals = Tr.FirstTopLevel(t, "VALUES");
+            if (open < 2 || vals < open || vals + 3 > t.Count || !t[open - 1].IsName) return r;
+            var cols = Tr.SplitTop(t.GetRange(open + 1, vals - open - 2), ",");
+            var exprs = Tr.SplitTop(t.GetRange(vals + 2, t.Count - vals - 3), ",");
+            for (int i = 0; i < cols.Count && i < exprs.Count; i++)
+                if (exprs[i].Count == 1 && exprs[i][0].Kind == K.Var && IsText(t[open - 1].Text, cols[i][^1].Text)) r.Add(exprs[i][0].Text);
+        }
+        else
+        {
+            int set = Tr.FirstTopLevel(t, "SET");
+            if (set != 2) return r;
+            foreach (var a in Tr.SplitTop(t.Skip(set + 1).TakeWhile(x => !x.Is("WHERE") && !x.Is("FROM")).ToList(), ","))
+                if (a.Count == 3 && a[1].IsOp("=") && a[2].Kind == K.Var && IsText(t[1].Text, a[0].Text)) r.Add(a[2].Text);
+        }
+        return r;
     }
 
     string Cte(List<Tok> t, out List<Tok> rest)
@@ -702,6 +730,12 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
             if (lhs.Count == 2 && lhs[1].IsOp("=") == false && (lhs[1].IsOp("+") || lhs[1].IsOp("-")))
             { rhs = new List<Tok> { lhs[0], lhs[1], new Tok(K.Op, "(") }.Concat(rhs).Append(new Tok(K.Op, ")")).ToList(); lhs = lhs.Take(1).ToList(); }
             if (lhs.Count == 1 && lhs[0].Kind == K.Var) throw new TSqlException("UPDATE ... SET @variable is not supported by the SQL Server stand-in.", 156);
+            // an aggregate outside a subquery (SQL Server's Msg 157)
+            var sub = new Stack<bool>();
+            for (int k = 0; k + 1 < rhs.Count; k++)
+                if (rhs[k].IsOp("(")) sub.Push(rhs[k + 1].Is("SELECT") || sub.Count > 0 && sub.Peek()); else if (rhs[k].IsOp(")")) sub.TryPop(out _);
+                else if (!(sub.Count > 0 && sub.Peek()) && rhs[k + 1].IsOp("(") && (rhs[k].Is("SUM") || rhs[k].Is("COUNT") || rhs[k].Is("AVG") || rhs[k].Is("MIN") || rhs[k].Is("MAX")))
+                    throw new TSqlException("An aggregate may not appear in the set list of an UPDATE statement.", 157);
             cols.Add(lhs[^1].Text); exprs.Add(rhs);
         }
         var whereToks = where >= 0 ? rw.Skip(where + 1).ToList() : null;

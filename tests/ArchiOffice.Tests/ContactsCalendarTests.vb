@@ -163,6 +163,7 @@ Public Class ContactsCalendarTests
         b.Post("Cal/CalendarDetailView.aspx?SelectedTab=EventDetails&pEventID=" & first & "&Page=Calendar", "cmdPnlDeletewholeSeries=The whole series")
         Assert.Equal(302, b.Status)
         Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM event WHERE event_id IN (@p0, @p1)", first, second)))
+        Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM event_attendee WHERE event_id IN (@p0, @p1)", first, second)))
         Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM event WHERE event_id = @p0", other)))
         Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM event_recurrence WHERE event_recurrence_id = @p0", series)))
     End Sub
@@ -320,11 +321,11 @@ Public Class ContactsCalendarTests
     Public Sub CalendarFilter_ByEventName_ShowsOnlyTheMatchingEvents()
         Dim b = LoggedIn()
         NewEvent(b, "Zoning hearing", New Date(2030, 9, 17), "03:00 PM", "04:00 PM", "1")
+        NewEvent(b, "Zoning dinner", New Date(2030, 9, 18), "07:00 PM", "09:00 PM", "2")
         b.Get("Cal/CalendarFilter.aspx?Page=Calendar")
+        b.Post("Cal/CalendarFilter.aspx?Page=Calendar", "__EVENTTARGET=txtevent", "txtevent=Zoning hear", "ddlrowsno=25")
         Assert.Contains("Zoning hearing", b.Html)
-        b.Post("Cal/CalendarFilter.aspx?Page=Calendar", "__EVENTTARGET=txtevent", "txtevent=Zoning", "ddlrowsno=25")
-        Assert.Contains("Zoning hearing", b.Html)
-        Assert.DoesNotContain("Site visit", b.Html)
+        Assert.DoesNotContain("Zoning dinner", b.Html)
     End Sub
 
     <Fact>
@@ -623,7 +624,8 @@ Public Class ContactsCalendarTests
 
     <Fact>
     Public Sub Calendar_EventTypeFilter_LeavesOtherTypesOutOfTheView()
-        Dim b = LoggedIn()
+        ' A session of its own: the filter stays in the session and would hide the other tests' events.
+        Dim b = New Browser(_f).Login("Admin", "Admin").Get("Main/Dashboard.aspx")
         NewEvent(b, "Owner meeting", New Date(2031, 1, 14), "10:00 AM", "11:00 AM", "1")
         NewEvent(b, "Send specs", New Date(2031, 1, 15), "10:00 AM", "11:00 AM", "1", "00000002-0000-0000-0000-000000000000")
         b.Get("Cal/Calendar.aspx?Page=Calendar")
@@ -634,5 +636,328 @@ Public Class ContactsCalendarTests
         b.Get("Cal/CalendarEventFeed.ashx?start=2031-01-01&end=2031-01-31")
         Assert.Contains("Send specs", b.Html)
         Assert.DoesNotContain("Owner meeting", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub RepeatEvent_Weekly_SavesTheSeriesAndTheCalendarShowsEachWeek()
+        Dim b = LoggedIn()
+        Dim id = NewEvent(b, "Weekly OAC meeting", New Date(2031, 2, 4), "10:00 AM", "11:00 AM", "1")
+        ' The Repeat link of the event's details opens the dialog with the event's date, times and id.
+        b.Get("Cal/EventDetails.aspx?Page=Calendar&pEventID=" & id)
+        Dim link = Text.RegularExpressions.Regex.Match(Web.HttpUtility.HtmlDecode(b.Html), "OpenRepeatEventPopUpWindow\('([^']*)','([^']*)','([^']*)','([^']*)','([^']*)','True'")
+        Assert.True(link.Success, b.Html)
+        Dim dialog = "Cal/RepeatEvent.aspx?pEventID=" & link.Groups(4).Value & "&pRecurrenceID=" & link.Groups(5).Value & "&pDate=" & Uri.EscapeDataString(link.Groups(1).Value) &
+                     "&pStart=" & Uri.EscapeDataString(link.Groups(2).Value) & "&pEnd=" & Uri.EscapeDataString(link.Groups(3).Value)
+        b.Get(dialog)
+        b.Post(dialog, "__EVENTTARGET=lnkOk", "ddPattern=Weekly", "txtFrequency=1", "Range=rdoEndAfter", "txtOccurrences=4")
+        Assert.Contains("window.close()", b.Html)
+        Dim series = _f.Scalar("SELECT event_recurrence_id FROM event WHERE event_id = @p0", id)
+        Assert.Equal("Weekly", _f.Scalar("SELECT pattern FROM event_recurrence WHERE event_recurrence_id = @p0", series))
+        Assert.Equal(4, CInt(_f.Scalar("SELECT number_of_occurrences FROM event_recurrence WHERE event_recurrence_id = @p0", series)))
+        Assert.Equal(4, CInt(_f.Scalar("SELECT COUNT(*) FROM event WHERE event_recurrence_id = @p0 AND flag_repeating_event = 1 AND name = 'Weekly OAC meeting'", series)))
+        Assert.Equal(New Date(2031, 2, 25, 10, 0, 0), CDate(_f.Scalar("SELECT MAX(start_datetime) FROM event WHERE event_recurrence_id = @p0", series)))
+        ' The calendar shows the event every week.
+        b.Get("Cal/Calendar.aspx?Page=Calendar")
+        b.Get("Cal/CalendarEventFeed.ashx?start=2031-02-01&end=2031-02-28")
+        For Each dd In {"04", "11", "18", "25"}
+            Assert.Contains("""start"":""" & dd & "-02-2031 10:00:00 AM""", b.Html)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub RepeatEvent_NewPatternOfASeries_ReplacesTheSeriesOtherEvents()
+        Dim b = LoggedIn()
+        Dim id = NewEvent(b, "Daily standup", New Date(2031, 3, 3), "09:00 AM", "09:30 AM", "0.5")
+        Dim dialog = "Cal/RepeatEvent.aspx?pEventID=" & id & "&pRecurrenceID=&pDate=03%2F03%2F2031&pStart=09%3A00%20AM&pEnd=09%3A30%20AM"
+        b.Get(dialog)
+        b.Post(dialog, "__EVENTTARGET=lnkOk", "ddPattern=Weekly", "txtFrequency=1", "Range=rdoEndAfter", "txtOccurrences=5")
+        Dim first = _f.Scalar("SELECT event_recurrence_id FROM event WHERE event_id = @p0", id).ToString()
+        ' Opened again for the series: every day up to Friday.
+        dialog = dialog.Replace("pRecurrenceID=", "pRecurrenceID=" & first)
+        b.Get(dialog)
+        b.Post(dialog, "__EVENTTARGET=lnkOk", "ddPattern=Daily", "txtFrequency=1", "Range=rdoEndBy", "txtEndBy=03/07/2031")
+        Assert.Contains("window.close()", b.Html)
+        Dim series = _f.Scalar("SELECT event_recurrence_id FROM event WHERE event_id = @p0", id)
+        Assert.NotEqual(first, series.ToString())
+        Assert.Equal(5, CInt(_f.Scalar("SELECT COUNT(*) FROM event WHERE name = 'Daily standup'")))
+        Assert.Equal(5, CInt(_f.Scalar("SELECT COUNT(*) FROM event WHERE event_recurrence_id = @p0", series)))
+        Assert.Equal(New Date(2031, 3, 7, 9, 0, 0), CDate(_f.Scalar("SELECT MAX(start_datetime) FROM event WHERE event_recurrence_id = @p0", series)))
+        Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM event_recurrence WHERE event_recurrence_id = @p0", New Guid(first))))
+    End Sub
+
+    <Fact>
+    Public Sub ContactLog_ListsTheSubmittalsAndRFIsOfTheContact()
+        Dim b = LoggedIn()
+        Dim id = NewContact(b, "Sue", "Submitter", "Submittals Inc", "Dover")
+        Dim project As Guid = CType(_f.Scalar("SELECT project_id FROM project WHERE project_number = 'P-1001'"), Guid)
+        Dim submittal As Guid = Guid.NewGuid(), rfi As Guid = Guid.NewGuid()
+        _f.Scalar("INSERT INTO submittal (submittal_id, csi_nr, clc_event_description, created_by_id, ol_client_id) VALUES (@p0, '08 71 00', 'Door hardware schedule', @p1, 1)", submittal, _f.AdminID)
+        _f.Scalar("INSERT INTO submittal_contact (submittal_contact_id, submittal_id, contact_id, ol_client_id) VALUES (@p0, @p1, @p2, 1)", Guid.NewGuid(), submittal, New Guid(id))
+        _f.Scalar("INSERT INTO submittal_project (submittal_project_id, submittal_id, project_id, ol_client_id) VALUES (@p0, @p1, @p2, 1)", Guid.NewGuid(), submittal, project)
+        _f.Scalar("INSERT INTO event (name, submittal_id, event_date, start_datetime, end_datetime, ol_client_id) VALUES ('Submittal due', @p0, @p1, @p1, @p1, 1)", submittal, New Date(2030, 6, 3))
+        _f.Scalar("INSERT INTO rfi (rfi_id, description, created_by_id, ol_client_id) VALUES (@p0, 'Beam pocket depth at grid C', @p1, 1)", rfi, _f.AdminID)
+        _f.Scalar("INSERT INTO rfi_contact (rfi_contact_id, rfi_id, contact_id, ol_client_id) VALUES (@p0, @p1, @p2, 1)", Guid.NewGuid(), rfi, New Guid(id))
+        _f.Scalar("INSERT INTO event (name, rfi_id, event_date, start_datetime, end_datetime, ol_client_id) VALUES ('RFI due', @p0, @p1, @p1, @p1, 1)", rfi, New Date(2030, 6, 4))
+        OpenContactTab(b, id, "Contact_Log.aspx?InnerLink=pnlSubmitals")
+        Assert.Contains("Door hardware schedule", b.Html)
+        Assert.Contains("08 71 00", b.Html)
+        Assert.Contains("Beam pocket depth at grid C", b.Html)
+        ' The submittal's delete image removes it with its links.
+        Dim row = Text.RegularExpressions.Regex.Match(b.Html, "name=""(grid_Submittals\$ctl\d+)\$cmd_delete""").Groups(1).Value
+        Assert.NotEqual("", row)
+        b.Post("Contact/Contact_Log.aspx", row & "$cmd_delete.x=2", row & "$cmd_delete.y=2")
+        Assert.DoesNotContain("Door hardware schedule", b.Html)
+        Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM submittal_contact WHERE submittal_id = @p0", submittal)))
+        Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM submittal WHERE submittal_id = @p0", submittal)))
+    End Sub
+
+    <Fact>
+    Public Sub ContactDocuments_RemoveLink_TakesTheDocumentOffTheContactOnly()
+        Dim b = LoggedIn()
+        Dim id = NewContact(b, "Lin", "Unlinked", "Links Co", "Bucksport")
+        Dim doc As Guid = Guid.NewGuid()
+        _f.Scalar("INSERT INTO document (document_id, title, clc_file_type, document_status, ol_client_id) VALUES (@p0, 'Old survey', 'PDF', 'Active', 1)", doc)
+        _f.Scalar("INSERT INTO document_contact (document_contact_id, document_id, contact_id, ol_client_id) VALUES (@p0, @p1, @p2, 1)", Guid.NewGuid(), doc, New Guid(id))
+        OpenContactTab(b, id, "Contact_Documents.aspx")
+        Dim pick = Text.RegularExpressions.Regex.Match(Web.HttpUtility.HtmlDecode(b.Html), "BtnCallType\('(" & doc.ToString() & "[^']*)'\)", Text.RegularExpressions.RegexOptions.IgnoreCase)
+        Assert.True(pick.Success, b.Html)
+        b.Post("Contact/Contact_Documents.aspx", "__EVENTTARGET=Link", "hdnDocumentId=" & pick.Groups(1).Value)
+        Assert.True(b.Status = 200, b.Html)
+        Assert.DoesNotContain("Old survey", b.Html)
+        Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM document_contact WHERE document_id = @p0", doc)))
+        Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM document WHERE document_id = @p0", doc)))
+    End Sub
+
+    <Fact>
+    Public Sub ContactProjects_Delete_TakesTheContactOffTheProject()
+        Dim b = LoggedIn()
+        Dim id = NewContact(b, "Rex", "Removed", "Removal Co", "Calais")
+        Dim project As Guid = CType(_f.Scalar("SELECT project_id FROM project WHERE project_number = 'P-1001'"), Guid)
+        OpenContactTab(b, id, "Contact_Projects.aspx")
+        b.Post("Contact/Contact_Projects.aspx", "__EVENTTARGET=cmd_addProject", "ddprjno=" & project.ToString())
+        Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM project_contact WHERE contact_id = @p0", New Guid(id))))
+        b.Post("Contact/Contact_Projects.aspx", "__EVENTTARGET=delete", "__EVENTARGUMENT=" & project.ToString())
+        Assert.True(b.Status = 200, b.Html)
+        Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM project_contact WHERE contact_id = @p0", New Guid(id))))
+    End Sub
+
+    <Fact>
+    Public Sub EventList_DeleteWholeSeries_RemovesTheRepeatedEventsAndTheirAttendees()
+        Dim b = LoggedIn()
+        Dim id = NewEvent(b, "Weekly payroll review", New Date(2031, 4, 7), "02:00 PM", "03:00 PM", "1")
+        Dim dialog = "Cal/RepeatEvent.aspx?pEventID=" & id & "&pRecurrenceID=&pDate=04%2F07%2F2031&pStart=02%3A00%20PM&pEnd=03%3A00%20PM"
+        b.Get(dialog)
+        b.Post(dialog, "__EVENTTARGET=lnkOk", "ddPattern=Weekly", "txtFrequency=2", "Range=rdoEndAfter", "txtOccurrences=3")
+        Dim series = _f.Scalar("SELECT event_recurrence_id FROM event WHERE event_id = @p0", id).ToString()
+        Assert.Equal(New Date(2031, 5, 5, 14, 0, 0), CDate(_f.Scalar("SELECT MAX(start_datetime) FROM event WHERE event_recurrence_id = @p0", New Guid(series))))
+        b.Get("Cal/EventList.aspx?Page=Calendar")
+        b.Post("Cal/EventList.aspx?Page=Calendar", "hiddenEventID=" & id, "hiddenEventRecurrenceID=" & series, "cmdPnlDeletewholeSeries=The whole series")
+        Assert.True(b.Status = 200, b.Html)
+        Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM event WHERE name = 'Weekly payroll review'")))
+        Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM event_attendee WHERE event_id = @p0", id)))
+        Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM event_recurrence WHERE event_recurrence_id = @p0", New Guid(series))))
+    End Sub
+
+    <Fact>
+    Public Sub ContactEdit_CheckBoxes_AreSavedWithTheContactAndTickedLater()
+        Dim b = LoggedIn()
+        Dim box As Guid = Guid.NewGuid()
+        _f.Scalar("INSERT INTO value_lists_values (vl_values_id, vl_id, description, sort_order, ol_client_id) VALUES (@p0, 20, 'Holiday card', 1, 1)", box)
+        Dim id = NewContact(b, "Cara", "Checked", "Checks Co", "Rockland")
+        Assert.Equal(0, CInt(_f.Scalar("SELECT is_selected FROM contact_checkbox WHERE contact_id = @p0 AND vl_values_id = @p1", New Guid(id), box)))
+        ' Opened again, the contact's box is shown and ticking it saves it.
+        b.Get("Contact/ContactEdit.aspx?Page=Contact&ContactId=" & id)
+        Dim name = Text.RegularExpressions.Regex.Match(b.Html, "name=""(gridContactCheckBoxes\$ctl\d+\$chkIs_selected)""[^>]*/><label[^>]*>Holiday card<").Groups(1).Value
+        Assert.True(name <> "", b.Html)
+        b.Post("Contact/ContactEdit.aspx?Page=Contact&ContactId=" & id, "__EVENTTARGET=" & name, name & "=on", "hdnSelectedTab=#t1")
+        Assert.True(b.Status = 200, b.Html)
+        Assert.Equal(1, CInt(_f.Scalar("SELECT is_selected FROM contact_checkbox WHERE contact_id = @p0 AND vl_values_id = @p1", New Guid(id), box)))
+    End Sub
+
+    <Fact>
+    Public Sub ContactInvoice_PrintClientStatement_HandsTheClientsFilterToTheReportCenter()
+        Dim b = LoggedIn()
+        Dim id = NewContact(b, "Stu", "Statement", "Statement Bay", "Machias")
+        OpenContactTab(b, id, "Contact_Invoice.aspx")
+        b.Post("Contact/Contact_Invoice.aspx", "__EVENTTARGET=lnkPrintClientStatement")
+        ' The report window: the Report Center runs "Invoice Statement by Client" on the filter stored under the key.
+        Dim window = ReportWindow(b, "Invoice Statement by Client", "")
+        Assert.Equal("CONID = '" & id & "'", window.Filter)
+        b.Get(window.Url)
+        Assert.Equal(302, b.Status)
+        Dim info = Web.HttpUtility.ParseQueryString(b.Location.Substring(b.Location.IndexOf("?"c)))
+        Assert.Contains("&SessionName=ReportDocument_Invoice Statement by Client&sort=&SelectionFormula=CR_SELFOR_", LorleNia.mdlEncryption.DoDecryptSafeMode(info("ReportCenterReportInfo")))
+    End Sub
+
+    <Fact>
+    Public Sub ContactEdit_DeleteCommunication_RemovesTheEmailFromTheAddressTab()
+        Dim b = LoggedIn()
+        Dim id = NewContact(b, "Del", "Mail", "Delete Mail Co", "Eastport", "del@mail.test")
+        b.Get("Contact/ContactEdit.aspx?Page=Contact&ContactId=" & id)
+        Dim row = Text.RegularExpressions.Regex.Match(b.Html, "name=""(gridContactCommunication\$ctl\d+)\$cmd_DeleteComm""").Groups(1).Value
+        Assert.NotEqual("", row)
+        b.Post("Contact/ContactEdit.aspx?Page=Contact&ContactId=" & id, row & "$cmd_DeleteComm.x=2", row & "$cmd_DeleteComm.y=2",
+               "txt_name=Del Mail", "txt_company=Delete Mail Co", "chkActive=on", "hdnClc_Name_Display=Del|Mail", "txt_firstname=Del", "txt_lastname=Mail",
+               "txt_city=Eastport", "hdnSelectedTab=#t1", row & "$ddCommunication=00000002-0000-0000-0000-000000000000", row & "$txtDescription=del@mail.test")
+        Assert.True(b.Status = 200, b.Html)
+        Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM communications c JOIN address a ON a.address_id = c.address_id WHERE a.contact_id = @p0 AND a.tab_number = 1", New Guid(id))))
+        Assert.DoesNotContain("value=""del@mail.test""", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub Calendar_AddEvent_SavesTheNewEventWithTheUserAsAttendee()
+        Dim b = LoggedIn()
+        Dim project As String = _f.Scalar("SELECT project_id FROM project WHERE project_number = 'P-1001'").ToString()
+        b.Get("Cal/Calendar.aspx?Page=Calendar")
+        b.Get("Cal/CalendarEventFeed.ashx?start=2031-06-01&end=2031-06-30")
+        b.PostJson("Cal/Calendar.aspx/addEvent", "{""improperEvent"":{""title"":""Lunch and learn"",""description"":""Vendor talk"",""event_type"":""Appointment"",""start"":""10-06-2031 12:00:00 PM"",""end"":""10-06-2031 01:00:00 PM""," &
+                   """project_id"":""" & project & """,""alldayflag_chktype"":""off"",""project_Name"":""P-1001| Harbor Library"",""Duration"":1,""user_id"":""" & _f.AdminID.ToString() & """,""ol_client_id"":1,""event_type_id"":""00000003-0000-0000-0000-000000000000""}}")
+        Dim id = CInt(_f.Scalar("SELECT event_id FROM event WHERE name = 'Lunch and learn'"))
+        Assert.Equal("{""d"":" & id & "}", b.Html)
+        Assert.Equal(New Date(2031, 6, 10, 12, 0, 0), CDate(_f.Scalar("SELECT start_datetime FROM event WHERE event_id = @p0", id)))
+        Assert.Equal("P-1001", _f.Scalar("SELECT clc_project_number FROM event WHERE event_id = @p0", id))
+        Assert.Equal(_f.AdminID, _f.Scalar("SELECT user_id FROM event_attendee WHERE event_id = @p0", id))
+        ' The new event is the user's to change on the calendar: its title and description.
+        b.PostJson("Cal/Calendar.aspx/UpdateEvent", "{""cevent"":{""id"":" & id & ",""title"":""Lunch and learn (vendor)"",""description"":""Roofing vendor"",""Duration"":1.5,""project_id"":""" & project & """," &
+                   """project_Name"":""P-1001| Harbor Library"",""event_type"":""Appointment"",""event_type_id"":""00000003-0000-0000-0000-000000000000"",""alldayflag_chktype"":""0""}}")
+        Assert.Contains("updated event with id:" & id, b.Html)
+        Assert.Equal("Lunch and learn (vendor)", _f.Scalar("SELECT name FROM event WHERE event_id = @p0", id))
+        Assert.Equal(1.5, CDbl(_f.Scalar("SELECT duration FROM event WHERE event_id = @p0", id)))
+    End Sub
+
+    <Fact>
+    Public Sub Calendar_DeleteSeries_RemovesEveryEventOfTheSeries()
+        Dim b = LoggedIn()
+        Dim id = NewEvent(b, "Biweekly coordination", New Date(2031, 7, 1), "09:00 AM", "10:00 AM", "1")
+        Dim dialog = "Cal/RepeatEvent.aspx?pEventID=" & id & "&pRecurrenceID=&pDate=07%2F01%2F2031&pStart=09%3A00%20AM&pEnd=10%3A00%20AM"
+        b.Get(dialog)
+        b.Post(dialog, "__EVENTTARGET=lnkOk", "ddPattern=Weekly", "txtFrequency=2", "Range=rdoEndAfter", "txtOccurrences=2")
+        Assert.Equal(2, CInt(_f.Scalar("SELECT COUNT(*) FROM event WHERE name = 'Biweekly coordination'")))
+        ' The calendar's view of the month holds the event; its delete asks for the whole series (option 2).
+        b.Get("Cal/Calendar.aspx?Page=Calendar")
+        b.Get("Cal/CalendarEventFeed.ashx?start=2031-07-01&end=2031-07-31")
+        Assert.Contains("Biweekly coordination", b.Html)
+        b.PostJson("Cal/Calendar.aspx/deleteEvent", "{""id"":" & id & ",""pOptDeleteSeriesOrEventOnly"":""2""}")
+        Assert.Contains("deleted event with id:" & id, b.Html)
+        Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM event WHERE name = 'Biweekly coordination'")))
+    End Sub
+
+    <Fact>
+    Public Sub Calendar_OpensInTheUsersCalendarView()
+        Dim b = LoggedIn()
+        Dim saved = _f.Scalar("SELECT calendar_view FROM user_table WHERE user_id = @p0", _f.AdminID)
+        Try
+            _f.Scalar("UPDATE user_table SET calendar_view = 'Daily' WHERE user_id = @p0", _f.AdminID)
+            b.Get("Cal/CalendarDetailView.aspx?Page=Calendar")   ' the tab host, which opens the calendar
+            b.Get("Cal/Calendar.aspx?Page=Calendar")
+            Assert.Matches("id=""HiddenLastView""[^>]* value=""agendaDay""", b.Html)
+            _f.Scalar("UPDATE user_table SET calendar_view = 'Weekly' WHERE user_id = @p0", _f.AdminID)
+            b.Get("Cal/Calendar.aspx?Page=Calendar")
+            Assert.Matches("id=""HiddenLastView""[^>]* value=""agendaWeek""", b.Html)
+        Finally
+            _f.Scalar("UPDATE user_table SET calendar_view = @p1 WHERE user_id = @p0", _f.AdminID, saved)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub EventDetails_Attendee_NoteIsSavedAndTheAttendeeRemoved()
+        Dim b = LoggedIn()
+        Dim id = NewEvent(b, "Gutter and flashing inspection", New Date(2031, 8, 5), "08:00 AM", "09:00 AM", "1")
+        b.Get("Cal/EventDetails.aspx?Page=Calendar&pEventID=" & id)
+        Dim row = Text.RegularExpressions.Regex.Match(b.Html, "name=""(gridEventAttendee\$ctl\d+)\$lnkDelete""").Groups(1).Value
+        Assert.NotEqual("", row)
+        b.Post("Cal/EventDetails.aspx?Page=Calendar&pEventID=" & id, row & "$lnkUpdate.x=2", row & "$lnkUpdate.y=2", row & "$txtdescription=Bring the ladder")
+        Assert.Equal("Bring the ladder", _f.Scalar("SELECT description FROM event_attendee WHERE event_id = @p0 AND user_id = @p1", id, _f.AdminID))
+        b.Post("Cal/EventDetails.aspx?Page=Calendar&pEventID=" & id, row & "$lnkDelete.x=2", row & "$lnkDelete.y=2")
+        Assert.True(b.Status = 200, b.Html)
+        Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM event_attendee WHERE event_id = @p0", id)))
+    End Sub
+
+    <Fact>
+    Public Sub EventDetails_AssignTeam_TheUncheckedMemberLeavesAndTheCheckedOneJoins()
+        Dim b = LoggedIn()
+        Dim id = NewEvent(b, "Team huddle", New Date(2031, 8, 12), "08:00 AM", "08:30 AM", "0.5")
+        b.Get("Cal/EventDetails.aspx?Page=Calendar&pEventID=" & id)
+        Dim box = Text.RegularExpressions.Regex.Match(b.Html, "name=""(gridteam_projects\$ctl\d+\$chkAssignTeam)""").Groups(1).Value
+        Assert.True(box <> "", b.Html)
+        b.Post("Cal/EventDetails.aspx?Page=Calendar&pEventID=" & id, "__EVENTTARGET=LnkAssignTeam")
+        Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM event_attendee WHERE event_id = @p0 AND user_id = @p1", id, _f.AdminID)))
+        b.Post("Cal/EventDetails.aspx?Page=Calendar&pEventID=" & id, "__EVENTTARGET=LnkAssignTeam", box & "=on")
+        Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM event_attendee WHERE event_id = @p0 AND user_id = @p1", id, _f.AdminID)))
+    End Sub
+
+    <Fact>
+    Public Sub RepeatEvent_SamePatternAgain_LeavesTheSeriesAsItIs()
+        Dim b = LoggedIn()
+        Dim id = NewEvent(b, "Monthly board prep", New Date(2031, 9, 1), "03:00 PM", "04:00 PM", "1")
+        Dim dialog = "Cal/RepeatEvent.aspx?pEventID=" & id & "&pRecurrenceID=&pDate=09%2F01%2F2031&pStart=03%3A00%20PM&pEnd=04%3A00%20PM"
+        b.Get(dialog)
+        b.Post(dialog, "__EVENTTARGET=lnkOk", "ddPattern=Weekly", "txtFrequency=4", "Range=rdoEndAfter", "txtOccurrences=3")
+        Dim series = _f.Scalar("SELECT event_recurrence_id FROM event WHERE event_id = @p0", id).ToString()
+        dialog = dialog.Replace("pRecurrenceID=", "pRecurrenceID=" & series)
+        b.Get(dialog)
+        b.Post(dialog, "__EVENTTARGET=lnkOk", "ddPattern=Weekly", "txtFrequency=4", "Range=rdoEndAfter", "txtOccurrences=3")
+        Assert.Contains("window.close()", b.Html)
+        Assert.Equal(3, CInt(_f.Scalar("SELECT COUNT(*) FROM event WHERE event_recurrence_id = @p0", New Guid(series))))
+        Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM event_recurrence WHERE event_recurrence_id = @p0", New Guid(series))))
+    End Sub
+
+    ''' <summary>The report window the last page opens (001 report.PrintReport): its address and the filter stored under its key.</summary>
+    Private Function ReportWindow(b As Browser, report As String, sort As String) As (Url As String, Filter As String)
+        Dim open = Text.RegularExpressions.Regex.Match(b.Html, "window\.open\('\.\./(Main/ReportCenter\.aspx\?LoadApp=CONTEXTREPORT&SessionName=ReportDocument_" & report.Replace(" ", "\+") & "&sort=" & sort & "&SelectionFormula=(CR_SELFOR_[^']*))'")
+        Assert.True(open.Success, b.Html)
+        Return (open.Groups(1).Value, CStr(_f.Scalar("SELECT ParamValue FROM AOSTable WHERE ParamName = @p0", open.Groups(2).Value)))
+    End Function
+
+    <Fact>
+    Public Sub ContactList_Print_HandsTheListedContactsToTheReportCenter()
+        Dim b = LoggedIn()
+        Dim id = NewContact(b, "Pru", "Printed", "Print Shop", "Presque Isle")
+        b.Get("Contact/ContactList.aspx")
+        b.Post("Contact/ContactList.aspx", "txtFinder=Presque Isle", "cmdFind.x=3", "cmdFind.y=3")
+        b.Post("Contact/ContactList.aspx", "__EVENTTARGET=lnkPrintContactlist")
+        Assert.Equal("CONID IN ('" & id & "')", ReportWindow(b, "Contact List", "CONLAST").Filter)
+    End Sub
+
+    <Fact>
+    Public Sub EventList_Print_HandsTheListedEventsToTheReportCenter()
+        ' A session of its own: a search or filter kept in the session would decide the list.
+        Dim b = New Browser(_f).Login("Admin", "Admin").Get("Main/Dashboard.aspx")
+        Dim id = NewEvent(b, "Printed agenda", New Date(2031, 10, 7), "10:00 AM", "11:00 AM", "1")
+        b.Get("Cal/EventList.aspx?Page=Calendar")
+        b.Post("Cal/EventList.aspx?Page=Calendar", "txtFind=Printed agenda", "cmdFind.x=3", "cmdFind.y=3")
+        b.Post("Cal/EventList.aspx?Page=Calendar", "__EVENTTARGET=lnkPrintEventlist")
+        Assert.Equal("EVENTID IN (" & id & ")", ReportWindow(b, "Event List", "").Filter)
+    End Sub
+
+    <Fact>
+    Public Sub EventList_DeleteThisEventOnly_LeavesTheRestOfTheSeries()
+        Dim b = LoggedIn()
+        Dim id = NewEvent(b, "Weekly drawing check", New Date(2031, 11, 3), "01:00 PM", "02:00 PM", "1")
+        Dim dialog = "Cal/RepeatEvent.aspx?pEventID=" & id & "&pRecurrenceID=&pDate=11%2F03%2F2031&pStart=01%3A00%20PM&pEnd=02%3A00%20PM"
+        b.Get(dialog)
+        b.Post(dialog, "__EVENTTARGET=lnkOk", "ddPattern=Weekly", "txtFrequency=1", "Range=rdoEndAfter", "txtOccurrences=3")
+        b.Get("Cal/EventList.aspx?Page=Calendar")
+        b.Post("Cal/EventList.aspx?Page=Calendar", "hiddenEventID=" & id, "cmdPnlDeleteCurrentEvent=This event only")
+        Assert.True(b.Status = 200, b.Html)
+        Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM event WHERE event_id = @p0", id)))
+        Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM event_attendee WHERE event_id = @p0", id)))
+        Assert.Equal(2, CInt(_f.Scalar("SELECT COUNT(*) FROM event WHERE name = 'Weekly drawing check'")))
+    End Sub
+
+    <Fact>
+    Public Sub RepeatEvent_NewPatternOfASeriesSyncedWithOutlook_IsRefused()
+        Dim b = LoggedIn()
+        Dim id = NewEvent(b, "Synced weekly call", New Date(2031, 12, 1), "11:00 AM", "11:30 AM", "0.5")
+        Dim dialog = "Cal/RepeatEvent.aspx?pEventID=" & id & "&pRecurrenceID=&pDate=12%2F01%2F2031&pStart=11%3A00%20AM&pEnd=11%3A30%20AM"
+        b.Get(dialog)
+        b.Post(dialog, "__EVENTTARGET=lnkOk", "ddPattern=Weekly", "txtFrequency=1", "Range=rdoEndAfter", "txtOccurrences=2")
+        Dim series = _f.Scalar("SELECT event_recurrence_id FROM event WHERE event_id = @p0", id).ToString()
+        _f.Scalar("INSERT INTO user_sync_event (user_sync_event_id, event_id, user_id, sync_id_outlook, ol_client_id) VALUES (NEWID(), @p0, @p1, 'OL-1', 1)", id, _f.AdminID)
+        dialog = dialog.Replace("pRecurrenceID=", "pRecurrenceID=" & series)
+        b.Get(dialog)
+        b.Post(dialog, "__EVENTTARGET=lnkOk", "ddPattern=Daily", "txtFrequency=1", "Range=rdoEndAfter", "txtOccurrences=5")
+        Assert.Contains("Events of this series are synchronized with Outlook", b.Html)
+        Assert.Equal(2, CInt(_f.Scalar("SELECT COUNT(*) FROM event WHERE event_recurrence_id = @p0", New Guid(series))))
     End Sub
 End Class

@@ -89,6 +89,18 @@ Public Class DocumentsReportsSyncTests
     End Sub
 
     <Fact>
+    Public Sub ArchiveRestore_BillingTypeFilter_ListsOnlyThoseProjects()
+        _f.Scalar("INSERT INTO project (project_id, project_number, project_name, status, project_type_display, ol_client_id) VALUES (NEWID(), 'AR-7004', 'Kiln House', 'Completed', 'Billable', 1)")
+        _f.Scalar("INSERT INTO project (project_id, project_number, project_name, status, project_type_display, ol_client_id) VALUES (NEWID(), 'AR-7005', 'Staff Retreat', 'Completed', 'Non-Billable', 1)")
+        Dim b = LoggedIn()
+        b.Get("Preference/ArchiveRestore.aspx")
+        Assert.Contains("Staff Retreat", b.Html)
+        b.Post("Preference/ArchiveRestore.aspx", "__EVENTTARGET=rdlBillType$1", "__EVENTARGUMENT=", "RdlArcRest=Archive", "ArcBy=rdProject", "rdlBillType=Billable")
+        Assert.Contains("Kiln House", b.Html)
+        Assert.DoesNotContain("Staff Retreat", b.Html)
+    End Sub
+
+    <Fact>
     Public Sub ArchiveRestore_WhileAnotherUserIsLoggedIn_DoesNotStart()
         Dim other As Guid = Guid.NewGuid(), project As Guid = Guid.NewGuid()
         _f.Scalar("INSERT INTO user_table (user_id, user_logon, clc_user_name, is_active, status, ol_client_id) VALUES (@p0, 'pat', 'Pat Peer', 1, 'Active', 1)", other)
@@ -203,6 +215,35 @@ Public Class DocumentsReportsSyncTests
     End Sub
 
     <Fact>
+    Public Sub ProjectDocuments_NewSubfolder_MakesItUnderTheSelectedFolder()
+        Dim project = NewProject("DOC-120", "Hill Farm")
+        Dim root = Path.Combine(DocRoot(), "Storage", "Project Docs", "DOC-120")
+        Directory.CreateDirectory(Path.Combine(root, "Survey"))
+        Dim b = LoggedIn()
+        b.Get("Project/ProjectDetailView.aspx?pid=" & project.ToString() & "&Page=Project")
+        b.Get("Project/ProjectDocuments.aspx")
+        b.Post("Project/ProjectDocuments.aspx", "__EVENTTARGET=lnkSaveAll", "__EVENTARGUMENT=", "ddrowsel=15", "ddlOperator=AND")
+        PostForm(b, "Project/ProjectDocuments.aspx", "__EVENTTARGET=tvDocuments", "__EVENTARGUMENT=" & NodeArgument(b.Html, "tvDocuments", "Survey"), "ddrowsel=15", "ddlOperator=AND")
+        PostForm(b, "Project/ProjectDocuments.aspx", "__EVENTTARGET=cmdAddChild", "__EVENTARGUMENT=", "hdnNewFolder=Levels", "ddrowsel=15", "ddlOperator=AND")
+        Assert.True(Directory.Exists(Path.Combine(root, "Survey", "Levels")))
+        Assert.Equal(CType(_f.Scalar("SELECT document_id FROM document WHERE clc_project_id = @p0 AND title = 'Survey'", project), Guid),
+                     CType(_f.Scalar("SELECT parent_id FROM document WHERE clc_project_id = @p0 AND title = 'Levels' AND is_folder = 1", project), Guid))
+    End Sub
+
+    <Fact>
+    Public Sub ProjectDocuments_SaveNode_RecordsTheSelectedFolder()
+        Dim project = NewProject("DOC-119", "Bay Lodge")
+        Dim folder = Path.Combine(DocRoot(), "Storage", "Project Docs", "DOC-119", "Bids")
+        Directory.CreateDirectory(folder)
+        Dim b = LoggedIn()
+        b.Get("Project/ProjectDetailView.aspx?pid=" & project.ToString() & "&Page=Project")
+        b.Get("Project/ProjectDocuments.aspx")
+        PostForm(b, "Project/ProjectDocuments.aspx", "__EVENTTARGET=tvDocuments", "__EVENTARGUMENT=" & NodeArgument(b.Html, "tvDocuments", "Bids"), "ddrowsel=15", "ddlOperator=AND")
+        PostForm(b, "Project/ProjectDocuments.aspx", "__EVENTTARGET=lnkSaveNode", "__EVENTARGUMENT=", "ddrowsel=15", "ddlOperator=AND")
+        Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM document WHERE clc_project_id = @p0 AND title = 'Bids' AND is_folder = 1", project)))
+    End Sub
+
+    <Fact>
     Public Sub ProjectDocuments_DeleteFolder_RemovesTheFolderAndItsRecord()
         Dim project = NewProject("DOC-114", "Kiln Yard")
         Dim folder = Path.Combine(DocRoot(), "Storage", "Project Docs", "DOC-114", "Obsolete")
@@ -258,6 +299,55 @@ Public Class DocumentsReportsSyncTests
         b.Post("Project/ProjectDocumentInfoView.aspx?docId=" & Regex.Match(info.Groups(1).Value, "docId=([0-9a-fA-F-]{36})").Groups(1).Value, "__EVENTTARGET=", "__EVENTARGUMENT=", "txtTitle=Door schedule", "txtDescription=Rev B", "btnDone=Done")
         Assert.Equal("Rev B", CStr(_f.Scalar("SELECT description FROM document WHERE clc_project_id = @p0 AND title = 'Door schedule'", project)))
         Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM document_contact dc INNER JOIN document d ON d.document_id = dc.document_id WHERE d.title = 'Door schedule' AND dc.contact_id = @p0", contact)))
+    End Sub
+
+    <Fact>
+    Public Sub DocumentInfo_RemoveContact_TakesTheContactOffTheDocument()
+        Dim doc As Guid = Guid.NewGuid(), contact As Guid = Guid.NewGuid()
+        _f.Scalar("INSERT INTO document (document_id, title, file_unc_path, clc_file_type, document_status, created_by_id, document_date, ol_client_id) VALUES (@p0, 'Roof quote', '/tmp/roof.txt', 'Text', 'Active', @p1, GETDATE(), 1)", doc, _f.AdminID)
+        _f.Scalar("INSERT INTO contact (contact_id, contact_name, company_name) VALUES (@p0, 'Rhea Roofer', 'Rhea Roofs')", contact)
+        _f.Scalar("INSERT INTO document_contact (document_contact_id, document_id, contact_id, ol_client_id) VALUES (NEWID(), @p0, @p1, 1)", doc, contact)
+        Dim b = LoggedIn()
+        Dim url = "Project/ProjectDocumentInfoView.aspx?docId=" & doc.ToString()
+        b.Get(url)
+        Dim remove = Regex.Match(b.Html, "__doPostBack\(&#39;(grd_Contacts\$[^&]*)&#39;")
+        Assert.True(remove.Success, b.Html)
+        PostForm(b, url, "__EVENTTARGET=" & remove.Groups(1).Value, "__EVENTARGUMENT=")
+        Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM document_contact WHERE document_id = @p0", doc)))
+        Assert.DoesNotContain("Rhea Roofer", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub DocumentInfo_Download_SendsTheDocument()
+        Dim file = Path.Combine(DocRoot(), "Storage", "minutes.txt")
+        Directory.CreateDirectory(Path.GetDirectoryName(file))
+        IO.File.WriteAllText(file, "minutes of the meeting")
+        Dim doc As Guid = Guid.NewGuid()
+        _f.Scalar("INSERT INTO document (document_id, title, file_name, file_unc_path, clc_file_type, document_status, created_by_id, document_date, ol_client_id) VALUES (@p0, 'Minutes', 'minutes.txt', @p1, 'Text', 'Active', @p2, GETDATE(), 1)", doc, file.Replace("/", "\"), _f.AdminID)
+        Dim b = LoggedIn()
+        Dim url = "Project/ProjectDocumentInfoView.aspx?docId=" & doc.ToString()
+        b.Get(url)
+        PostForm(b, url, "__EVENTTARGET=DownloadFile", "__EVENTARGUMENT=")
+        Assert.Equal("minutes of the meeting", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub DocumentInfo_RotateRight_ShowsTheImageTurned()
+        Dim file = Path.Combine(DocRoot(), "Storage", "wide.png")
+        Directory.CreateDirectory(Path.GetDirectoryName(file))
+        IO.File.WriteAllBytes(file, Convert.FromBase64String("iVBORw0KGgoAAAANSUhEUgAAAAIAAAABCAIAAAB7QOjdAAAADUlEQVR4nGP4zwAE/wEHAAH/4iOeWQAAAABJRU5ErkJggg=="))   ' 2 x 1 pixels
+        Dim doc As Guid = Guid.NewGuid()   ' its path in the backslash form the program stores
+        _f.Scalar("INSERT INTO document (document_id, title, file_name, file_unc_path, clc_file_type, document_status, created_by_id, document_date, ol_client_id) VALUES (@p0, 'Wide view', 'wide.png', @p1, 'Image', 'Active', @p2, GETDATE(), 1)", doc, file.Replace("/", "\"), _f.AdminID)
+        Dim b = LoggedIn()
+        Dim url = "Project/ProjectDocumentInfoView.aspx?docId=" & doc.ToString()
+        b.Get(url)
+        PostForm(b, url, "__EVENTTARGET=btnRotateRight", "__EVENTARGUMENT=")
+        Dim src = Regex.Match(b.Html, "<img[^>]*id=""imgLoadDoc""[^>]*src=""([^""]*)""|<img[^>]*src=""([^""]*)""[^>]*id=""imgLoadDoc""")
+        Assert.True(src.Success, b.Html)
+        b.Get("Project/" & (src.Groups(1).Value & src.Groups(2).Value).Replace("\", "/"))
+        Assert.True(b.Status = 200, src.Value)
+        Dim png = Text.Encoding.GetEncoding(28591).GetBytes(b.Html)
+        Assert.Equal({1, 2}, {png(19), png(23)})   ' the width and height of the PNG header: 1 x 2
     End Sub
 
     ''' <summary>Posts the form back as a browser does: every hidden field of the page as it is, with the given fields.</summary>
@@ -321,6 +411,33 @@ Public Class DocumentsReportsSyncTests
     End Sub
 
     <Fact>
+    Public Sub NewDocument_FromATemplate_MakesTheDocumentInThePickedFolder()
+        Dim project = NewProject("DOC-121", "Quay Store")
+        Dim root = DocRoot()
+        Dim notes = Path.Combine(root, "Storage", "Project Docs", "DOC-121", "Notes")
+        Directory.CreateDirectory(notes)
+        Dim template = Path.Combine(root, "Storage", "Templates", "Memo.txt")
+        Directory.CreateDirectory(Path.GetDirectoryName(template))
+        IO.File.WriteAllText(template, "Memo body")
+        Dim type As Guid = Guid.NewGuid()
+        _f.Scalar("INSERT INTO pref_document_type (pref_document_type_id, ext_type, ext_pc, clc_image_scaled, ol_client_id) VALUES (@p0, 'Text', 'txt', 'txt.png', 1)", type)
+        ' The template's row, its path in the backslash form the program keeps paths in (the form it looks the template up by).
+        _f.Scalar("INSERT INTO pref_document_template (pref_document_template_id, file_name, file_title, file_description, file_unc_path, file_path_pc, is_quick_doc, clc_file_type_id, pref_document_type_id, sort_order, macro_created_file, ol_client_id) VALUES (NEWID(), 'Memo.txt', 'Memo', 'A memo', @p0, '', 0, @p1, @p1, 2, 0, 1)", template.Replace("/", "\"), type)
+        Dim b = LoggedIn()
+        b.Get("Project/ProjectDetailView.aspx?pid=" & project.ToString() & "&Page=Project")
+        b.Get("Project/ProjectDocuments.aspx")
+        b.Post("Project/ProjectDocuments.aspx", "__EVENTTARGET=lnkSaveAll", "__EVENTARGUMENT=", "ddrowsel=15", "ddlOperator=AND")
+        Dim folder = CStr(_f.Scalar("SELECT file_unc_path FROM document WHERE clc_project_id = @p0 AND title = 'Notes'", project))
+        Dim url = "DocumentManagement/NewContactDocument.aspx?Page=Project"
+        b.Get(url)
+        PostForm(b, url, "__EVENTTARGET=tv", "__EVENTARGUMENT=" & NodeArgument(b.Html, "tv", "Memo.txt"))
+        PostForm(b, url, "__EVENTTARGET=tvProjectStructure", "__EVENTARGUMENT=" & NodeArgument(b.Html, "tvProjectStructure", "Notes"))
+        PostForm(b, url, "__EVENTTARGET=", "__EVENTARGUMENT=", "btn_create=Create", "hdnDocType=AllDocks", "hdnNodePath=" & folder.Replace("\", "*|*"), "txt_title=Site memo", "rd_Dateoption=0")
+        Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM document d INNER JOIN document_project dp ON dp.document_id = d.document_id WHERE dp.project_id = @p0 AND d.title = 'Site memo'", project)))
+        Assert.Equal("Memo body", IO.File.ReadAllText(Directory.GetFiles(notes, "*Site memo.txt").Single()))
+    End Sub
+
+    <Fact>
     Public Sub NewDocument_Attachment_UploadsTheFileIntoThePickedFolder()
         Dim project = NewProject("DOC-109", "Tide Mill")
         Dim photos = Path.Combine(DocRoot(), "Storage", "Project Docs", "DOC-109", "Photos")
@@ -339,6 +456,28 @@ Public Class DocumentsReportsSyncTests
         PostForm(b, url, "__EVENTTARGET=", "__EVENTARGUMENT=", "btn_create=Create", "hdnDocType=AttachTab", "hdnNodePath=" & folder.Replace("\", "*|*"), "rb_attachfolders=Duplicate File", "rd_Dateoption=0")
         Assert.Equal("jpeg bytes", IO.File.ReadAllText(Path.Combine(photos, "north-wall.jpg")))
         Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM document d INNER JOIN document_project dp ON dp.document_id = d.document_id WHERE dp.project_id = @p0 AND d.file_name = 'north-wall.jpg'", project)))
+    End Sub
+
+    <Fact>
+    Public Sub NewDocument_MoveFolder_BringsTheFolderIntoTheProjectAndRemovesTheOriginal()
+        Dim project = NewProject("DOC-123", "Weir Cottage")
+        Dim intake = Path.Combine(DocRoot(), "Storage", "Project Docs", "DOC-123", "Intake")
+        Directory.CreateDirectory(intake)
+        Dim outside = Path.Combine(Path.GetTempPath(), "aomoved_" & Guid.NewGuid().ToString("N"), "Scans")
+        Directory.CreateDirectory(outside)
+        IO.File.WriteAllText(Path.Combine(outside, "deed.pdf"), "deed")
+        Dim b = LoggedIn()
+        b.Get("Project/ProjectDetailView.aspx?pid=" & project.ToString() & "&Page=Project")
+        b.Get("Project/ProjectDocuments.aspx")
+        b.Post("Project/ProjectDocuments.aspx", "__EVENTTARGET=lnkSaveAll", "__EVENTARGUMENT=", "ddrowsel=15", "ddlOperator=AND")
+        Dim folder = CStr(_f.Scalar("SELECT file_unc_path FROM document WHERE clc_project_id = @p0 AND title = 'Intake'", project))
+        Dim url = "DocumentManagement/NewContactDocument.aspx?Page=Project"
+        b.Get(url)
+        PostForm(b, url, "__EVENTTARGET=tvProjectStructure", "__EVENTARGUMENT=" & NodeArgument(b.Html, "tvProjectStructure", "Intake"))
+        PostForm(b, url, "__EVENTTARGET=", "__EVENTARGUMENT=", "btn_create=Create", "hdnDocType=AttachTab", "rb_attachfolders=Move Folder", "hdnAttachmentDocPath=" & outside, "hdnNodePath=" & folder.Replace("\", "*|*"), "rd_Dateoption=0")
+        Assert.Equal("deed", IO.File.ReadAllText(Path.Combine(intake, "Scans", "deed.pdf")))
+        Assert.False(Directory.Exists(outside))
+        Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM document WHERE clc_project_id = @p0 AND file_name = 'deed.pdf'", project)))
     End Sub
 
     <Fact>
@@ -397,6 +536,59 @@ Public Class DocumentsReportsSyncTests
     End Sub
 
     <Fact>
+    Public Sub DocumentList_UpdateThumbnails_MarksTheListedImages()
+        Dim project = NewProject("DOC-124", "Gate Lodge")
+        Dim photo As Guid = Guid.NewGuid(), memo As Guid = Guid.NewGuid()
+        For Each d In {(photo, "Gate photo", "Image"), (memo, "Gate memo", "Text")}
+            _f.Scalar("INSERT INTO document (document_id, title, file_unc_path, clc_file_type, document_status, clc_project_id, created_by_id, document_date, ol_client_id) VALUES (@p0, @p1, '/tmp/gate', @p2, 'Active', @p3, @p4, GETDATE(), 1)", d.Item1, d.Item2, d.Item3, project, _f.AdminID)
+        Next
+        Dim b = LoggedIn(fresh:=True)
+        Dim url = "ListForms/DocumentList.aspx?Page=Document&Project_Id=" & project.ToString()
+        b.Get(url)
+        PostForm(b, url, "__EVENTTARGET=updateAllThumbnails", "__EVENTARGUMENT=")
+        Assert.Equal("1", CStr(_f.Scalar("SELECT thumbnail FROM document WHERE document_id = @p0", photo)))
+        Assert.True(IsDBNull(_f.Scalar("SELECT thumbnail FROM document WHERE document_id = @p0", memo)))
+    End Sub
+
+    <Fact>
+    Public Sub DocumentList_QuickFind_ListsTheDocumentsThatMatch()
+        Dim project = NewProject("DOC-118", "Gull Point")
+        Dim contact As Guid = Guid.NewGuid(), memo As Guid = Guid.NewGuid()
+        _f.Scalar("INSERT INTO contact (contact_id, contact_name, company_name) VALUES (@p0, 'Tess Tern', 'Tern Co')", contact)
+        For Each title In {"Gull report", "Heron memo"}
+            _f.Scalar("INSERT INTO document (document_id, title, file_unc_path, clc_file_type, document_status, clc_project_id, created_by_id, document_date, ol_client_id) VALUES (@p0, @p1, '/tmp/gull.txt', 'Text', 'Active', @p2, @p3, GETDATE(), 1)", If(title = "Heron memo", memo, Guid.NewGuid()), title, project, _f.AdminID)
+        Next
+        _f.Scalar("INSERT INTO document_contact (document_contact_id, document_id, contact_id, is_default_contact, ol_client_id) VALUES (NEWID(), @p0, @p1, 1, 1)", memo, contact)
+        Dim b = LoggedIn(fresh:=True)
+        Dim url = "ListForms/DocumentList.aspx?Page=Document&Project_Id=" & project.ToString()
+        b.Get(url)
+        PostForm(b, url, "__EVENTTARGET=", "__EVENTARGUMENT=", "txtFind=Gull", "cmdFind.x=5", "cmdFind.y=5")
+        Assert.Contains("Gull report", b.Html)
+        Assert.DoesNotContain("Heron memo", b.Html)
+        PostForm(b, url, "__EVENTTARGET=", "__EVENTARGUMENT=", "txtFind=Tess Tern", "cmdFind.x=5", "cmdFind.y=5")   ' by the document's contact
+        Assert.Contains("Heron memo", b.Html)
+        Assert.DoesNotContain("Gull report", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub DocumentList_Print_HandsTheListedDocumentsToTheReportCenter()
+        Dim doc As Guid = Guid.NewGuid()
+        Dim project = NewProject("DOC-117", "Wren Court")
+        _f.Scalar("INSERT INTO document (document_id, title, file_unc_path, clc_file_type, document_status, clc_project_id, created_by_id, document_date, ol_client_id) VALUES (@p0, 'Wren survey', '/tmp/wren.txt', 'Text', 'Active', @p1, @p2, GETDATE(), 1)", doc, project, _f.AdminID)
+        Dim b = LoggedIn(fresh:=True)
+        Dim url = "ListForms/DocumentList.aspx?Page=Document&Project_Id=" & project.ToString()
+        b.Get(url)
+        PostForm(b, url, "__EVENTTARGET=lnkPrintDocumentlist", "__EVENTARGUMENT=")
+        ' The Report Center runs the "Document List" report on the rows of the filter stored under the key.
+        Dim open = Regex.Match(b.Html, "window\.open\('\.\./(Main/ReportCenter\.aspx\?LoadApp=CONTEXTREPORT&SessionName=ReportDocument_Document\+List&sort=&SelectionFormula=(CR_SELFOR_[^']*))'")
+        Assert.True(open.Success, b.Html)
+        Assert.Equal("DOCID IN ('" & doc.ToString() & "')", CStr(_f.Scalar("SELECT ParamValue FROM AOSTable WHERE ParamName = @p0", open.Groups(2).Value)))
+        b.Get(open.Groups(1).Value)
+        Dim info = Web.HttpUtility.ParseQueryString(b.Location.Substring(b.Location.IndexOf("?"c)))
+        Assert.Contains("&SelectionFormula=" & open.Groups(2).Value, LorleNia.mdlEncryption.DoDecryptSafeMode(info("ReportCenterReportInfo")))
+    End Sub
+
+    <Fact>
     Public Sub DocumentSearch_ListsTheDocumentsWhoseTitleMatches()
         For Each title In {"Quarry permit", "Harbor permit"}
             _f.Scalar("INSERT INTO document (document_id, title, file_unc_path, clc_file_type, document_status, created_by_id, document_date, ol_client_id) VALUES (NEWID(), @p0, '/tmp/x.pdf', 'PDF', 'Active', @p1, GETDATE(), 1)", title, _f.AdminID)
@@ -426,6 +618,17 @@ Public Class DocumentsReportsSyncTests
     End Sub
 
     <Fact>
+    Public Sub Finddocuments_OpensForTheUserAndSendsAnExpiredSessionToTheLogin()
+        Dim b = LoggedIn()
+        b.Get("DocumentManagement/Finddocuments.aspx")
+        Assert.True(b.Status = 200, b.Html)
+        Assert.Contains("name=""hdnFlavor""", b.Html)
+        Dim stranger = New Browser(_f).Get("DocumentManagement/Finddocuments.aspx")
+        Assert.Contains("parent.parent.location.href='../default.aspx'", stranger.Html)
+        Assert.DoesNotContain("hdnFlavor", stranger.Html)
+    End Sub
+
+    <Fact>
     Public Sub FolderList_ListsTheFoldersAndHandsThePickedOneBack()
         Dim root = Path.Combine(Path.GetTempPath(), "aofolders_" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Path.Combine(root, "Scratch"))
@@ -436,7 +639,7 @@ Public Class DocumentsReportsSyncTests
         Assert.True(b.Status = 200, b.Html)
         Assert.Contains("Exports", b.Html)
         ' The node's link posts back the tree's own argument for it.
-        Dim pick = Regex.Match(b.Html, "__doPostBack\(&#39;tv&#39;,&#39;([^&]*)&#39;\)"">[^<]*Scratch</a>")
+        Dim pick = Regex.Match(b.Html, "__doPostBack\(&#39;tv&#39;,&#39;([^&]*)&#39;\)"">Scratch</a>")   ' the folder, by its name
         Assert.True(pick.Success, b.Html)
         b.Post(url, "__EVENTTARGET=tv", "__EVENTARGUMENT=" & pick.Groups(1).Value)
         Assert.Matches("updateWin\('[^']*Scratch','txtScratchFolder'", b.Html)
@@ -523,6 +726,22 @@ Public Class DocumentsReportsSyncTests
     End Sub
 
     <Fact>
+    Public Sub EmailInfo_RemoveContact_TakesTheContactOffTheEmail()
+        Dim doc As Guid = Guid.NewGuid(), contact As Guid = Guid.NewGuid()
+        _f.Scalar("INSERT INTO document (document_id, title, clc_file_type, document_status, created_by_id, ol_client_id) VALUES (@p0, 'Re: gate', 'Email', 'Active', @p1, 1)", doc, _f.AdminID)
+        _f.Scalar("INSERT INTO email (email_id, document_id, email_from, email_to, email_subject, email_text_body, email_sent_on, ol_client_id) VALUES (NEWID(), @p0, 'gil@example.com', 'ann@example.com', 'Re: gate', 'Gate fixed.', GETDATE(), 1)", doc)
+        _f.Scalar("INSERT INTO contact (contact_id, contact_name, company_name) VALUES (@p0, 'Gil Gatesmith', 'Gate Co')", contact)
+        _f.Scalar("INSERT INTO document_contact (document_contact_id, document_id, contact_id, is_default_contact, ol_client_id) VALUES (NEWID(), @p0, @p1, 1, 1)", doc, contact)
+        Dim b = LoggedIn()
+        Dim url = "DocumentManagement/EmailInfo.aspx?Id=" & doc.ToString() & "&Page=Project"
+        b.Get(url)
+        Assert.Contains("Gil Gatesmith", b.Html)
+        PostForm(b, url, "__EVENTTARGET=grd_Contacts", "__EVENTARGUMENT=Select$0")
+        Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM document_contact WHERE document_id = @p0", doc)))
+        Assert.DoesNotContain("Gil Gatesmith", b.Html)
+    End Sub
+
+    <Fact>
     Public Sub UserSync_SavesTheUsersSyncOptions_WhichTheSyncPageThenOffers()
         Dim b = LoggedIn()
         b.Get("Preference/Preference.aspx?Page=Preference")   ' the preferences page, which opens the user's tabs
@@ -537,6 +756,43 @@ Public Class DocumentsReportsSyncTests
         b.Get("Sync/SyncOptions.aspx")
         Assert.Matches("<input id=""chkcontacts"" type=""checkbox"" name=""chkcontacts"" checked=""checked""", b.Html)
         Assert.DoesNotMatch("<input id=""chkemails"" type=""checkbox"" name=""chkemails"" checked", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub UserSync_ForAnotherUserWhoHasSynced_SavesTheOptionsAsTheirs()
+        Dim other As Guid = Guid.NewGuid()
+        _f.Scalar("INSERT INTO user_table (user_id, user_logon, clc_user_name, is_active, status, ol_client_id) VALUES (@p0, 'syncsam', 'Sam Syncer', 1, 'Active', 1)", other)
+        ' Sam has synced before: the options carry the time of the last sync.
+        _f.Scalar("INSERT INTO user_sync_options (user_sync_options_id, user_id, use_sync_flag, sync_folder, last_sync_contacts, ol_client_id) VALUES (NEWID(), @p0, 1, '/old', @p1, 1)", other, DateTime.Now.AddDays(-1))
+        Dim b = LoggedIn()
+        b.Get("Preference/Preference.aspx?Page=Preference")
+        b.Get("Preference/pref_User_Sync.aspx")
+        Dim ids = Regex.Matches(b.Html, "<tr[^>]*>\s*<td class=""hide"">([0-9a-fA-F-]{36})</td>").Cast(Of Match)().Select(Function(m) m.Groups(1).Value.ToLower()).ToList()
+        Assert.Contains(other.ToString(), ids)
+        PostForm(b, "Preference/pref_User_Sync.aspx", "__EVENTTARGET=SELECTROW", "__EVENTARGUMENT=", $"hdnSelRowId={other}^^{ids.IndexOf(other.ToString()) + 1}")
+        PostForm(b, "Preference/pref_User_Sync.aspx", "__EVENTTARGET=lnkSave", "__EVENTARGUMENT=", "chkUseSync=on", "chkSyncEmails=on", "txtScratchFolder=/tmp/samsync", "ddType=Text", "ddOrAnd=AND")
+        ' Sam's options, as the page shows them when Sam is picked again.
+        b.Get("Preference/pref_User_Sync.aspx")
+        PostForm(b, "Preference/pref_User_Sync.aspx", "__EVENTTARGET=SELECTROW", "__EVENTARGUMENT=", $"hdnSelRowId={other}^^{ids.IndexOf(other.ToString()) + 1}")
+        Assert.Matches("<input(?=[^>]*name=""txtScratchFolder"")[^>]*value=""/tmp/samsync""", b.Html)
+        Assert.Matches("<input(?=[^>]*name=""txtLastSyncContacts"")(?![^>]*value=)[^>]*>", b.Html)   ' saving starts the sync afresh
+        Assert.Matches("<input id=""chkSyncEmails"" type=""checkbox"" name=""chkSyncEmails"" checked=""checked""", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub SyncOptions_OnAMac_HandsTheAppleScriptHelperItsFilesAndLastSyncs()
+        _f.Scalar("DELETE FROM user_sync_options WHERE user_id = @p0", _f.AdminID)
+        _f.Scalar("INSERT INTO user_sync_options (user_sync_options_id, user_id, use_sync_flag, sync_contacts_flag, sync_emails_flag, sync_events_flag, mac_contacts_client, mac_events_client, mac_email_client, sync_folder, last_sync_contacts, ol_client_id) VALUES (NEWID(), @p0, 1, 1, 0, 1, 'AddrBook', 'iCal', 'AppleMail', '/Users/ann/Sync', @p1, 1)", _f.AdminID, New DateTime(2026, 3, 4, 14, 5, 6))
+        Dim b = LoggedIn()
+        b.UserAgent = "Mozilla/5.0 (Macintosh; Intel Mac OS X 14_1)"
+        b.Get("Sync/SyncOptions.aspx")
+        Dim hidden = Function(name As String) Web.HttpUtility.HtmlDecode(Regex.Match(b.Html, "name=""" & name & """[^>]*value=""([^""]*)""").Groups(1).Value)
+        Assert.True(hidden("hdnissyncenable") = "1", b.Html)
+        Assert.Equal("/Users/ann/Sync/Applescript/Exports/AO_Contact.mer", hidden("hdncontact"))
+        Assert.Equal("sync_id_apple", hidden("hdncontactSyncID"))
+        Assert.Equal("AddrBook", hidden("hdnContactSyncApp"))
+        Assert.Equal("03/04/2026 2:05:06 PM", hidden("hdnLastSyncContacts"))
+        Assert.Matches("<input id=""chkevents"" type=""checkbox"" name=""chkevents"" checked=""checked""", b.Html)
     End Sub
 
     <Fact>
@@ -563,6 +819,21 @@ Public Class DocumentsReportsSyncTests
     End Sub
 
     <Fact>
+    Public Sub SyncDeletedItems_HandsTheAppTheEventsDeletedHereAndThenForgetsThem()
+        _f.Scalar("INSERT INTO event (name, event_date, start_datetime, ol_client_id) VALUES ('Kiln firing', @p0, @p0, 1)", DateTime.Today.AddDays(5).AddHours(8))
+        Dim id = CInt(_f.Scalar("SELECT MAX(event_id) FROM event WHERE name = 'Kiln firing'"))
+        _f.Scalar("INSERT INTO user_sync_event (user_sync_event_id, user_id, event_id, sync_id_apple, flag_for_search, ol_client_id) VALUES (NEWID(), @p0, @p1, 'ical-kiln-77', 1, 1)", _f.AdminID, id)
+        Dim b = LoggedIn()
+        b.Get("Cal/EventList.aspx?Page=Calendar")
+        PostForm(b, "Cal/EventList.aspx?Page=Calendar", "__EVENTTARGET=cmdPnlDeleteCurrentEvent", "__EVENTARGUMENT=", "hiddenEventID=" & id)   ' the user deletes the synced event
+        Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM event WHERE event_id = @p0", id)))
+        b.Get("AOAjax.ashx?CustomCall=PrepDeletedItemsMERFileString&Type=Events&ContactSyncID=sync_id_apple&EventSyncID=sync_id_apple&EmailSyncID=sync_id_apple&ContextSyncApp=iCal")
+        Assert.Contains("""ical-kiln-77"",""Event""", b.Html)
+        b.Get("AOAjax.ashx?CustomCall=Delete_DeletedItems&Type=Events&ContextSyncApp=iCal")
+        Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM sync_deleted_items WHERE sync_id_apple = 'ical-kiln-77'")))
+    End Sub
+
+    <Fact>
     Public Sub SyncEmails_AnswersTheEmailToSyncAsAMerFile()
         Dim doc As Guid = Guid.NewGuid(), email As Guid = Guid.NewGuid()
         _f.Scalar("INSERT INTO document (document_id, title, clc_file_type, document_status, created_by_id, ol_client_id) VALUES (@p0, 'Gutter quote', 'Email', 'Active', @p1, 1)", doc, _f.AdminID)
@@ -572,6 +843,49 @@ Public Class DocumentsReportsSyncTests
         b.Get("AOAjax.ashx?CustomCall=FindEmailsToSync&MacEmail_Client=AppleMail&Attachments_Path=&LastSyncDate=&EmailID=" & email.ToString() & "&AttachmentList=&ClientCurrentTime=")
         Assert.Contains("Gutter quote", b.Html)
         Assert.Contains("gus@example.com", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub SyncEmails_PutsTheEmailsAttachmentWhereTheHelperDownloadsIt()
+        Dim project = NewProject("DOC-122", "Mast House")
+        Dim doc As Guid = Guid.NewGuid(), email As Guid = Guid.NewGuid()
+        _f.Scalar("INSERT INTO document (document_id, title, clc_file_type, document_status, clc_project_id, created_by_id, ol_client_id) VALUES (@p0, 'Mast drawings', 'Email', 'Active', @p1, @p2, 1)", doc, project, _f.AdminID)
+        _f.Scalar("INSERT INTO document_project (document_project_id, document_id, project_id, ol_client_id) VALUES (NEWID(), @p0, @p1, 1)", doc, project)
+        _f.Scalar("INSERT INTO email (email_id, document_id, email_from, email_to, email_subject, email_text_body, email_sent_on, ol_client_id) VALUES (@p0, @p1, 'max@example.com', 'ann@example.com', 'Mast drawings', 'See attached.', GETDATE(), 1)", email, doc)
+        _f.Scalar("INSERT INTO email_attachment (email_attachment_id, email_id, document_id, filepath, filename_original, filename_used, ol_client_id) VALUES (NEWID(), @p0, @p1, @p2, 'mast-dwg-4471.pdf', 'mast-dwg-4471.pdf', 1)", email, doc, "\EmailAttachments\EmailID_" & email.ToString())
+        _f.Scalar("INSERT INTO user_sync_email (user_sync_email_id, user_id, email_id, ol_client_id) VALUES (NEWID(), @p0, @p1, 1)", _f.AdminID, email)
+        Dim stored = Path.Combine(DocRoot(), "Storage", "Project Docs", "DOC-122", "EmailAttachments", "EmailID_" & email.ToString())
+        Directory.CreateDirectory(stored)
+        IO.File.WriteAllText(Path.Combine(stored, "mast-dwg-4471.pdf"), "drawing")
+        Dim b = LoggedIn()
+        b.Get("AOAjax.ashx?CustomCall=SetErrorSystem")   ' the helper's start: an empty download folder
+        b.Get("AOAjax.ashx?CustomCall=DownloadAttachmentsToClient")
+        Assert.Equal("", b.Html)
+        b.Get("AOAjax.ashx?CustomCall=FindEmailsToSync&MacEmail_Client=AppleMail&Attachments_Path=&LastSyncDate=&EmailID=" & email.ToString() & "&AttachmentList=&ClientCurrentTime=")
+        Assert.Contains("mast-dwg-4471.pdf", b.Html)
+        b.Get("AOAjax.ashx?CustomCall=DownloadAttachmentsToClient")
+        Assert.Contains("mast-dwg-4471.pdf", b.Html.Split(","c))
+        b.Get("Sync/Landings/mast-dwg-4471.pdf")
+        Assert.Equal("drawing", b.Html)
+        b.Get("AOAjax.ashx?CustomCall=SetErrorSystem")   ' the folder emptied again
+    End Sub
+
+    <Fact>
+    Public Sub SyncDone_StoresTheTimeOfTheUsersLastEventSync()
+        _f.Scalar("DELETE FROM user_sync_options WHERE user_id = @p0", _f.AdminID)
+        _f.Scalar("INSERT INTO user_sync_options (user_sync_options_id, user_id, use_sync_flag, mac_events_client, ol_client_id) VALUES (NEWID(), @p0, 1, 'iCal', 1)", _f.AdminID)
+        Dim b = LoggedIn()
+        b.Get("AOAjax.ashx?CustomCall=UpdateLastSyncDate&Type=Events")
+        Assert.InRange(CDate(_f.Scalar("SELECT last_sync_events FROM user_sync_options WHERE user_id = @p0", _f.AdminID)), DateTime.Now.AddMinutes(-5), DateTime.Now.AddMinutes(5))
+        Assert.True(IsDBNull(_f.Scalar("SELECT last_sync_contacts FROM user_sync_options WHERE user_id = @p0", _f.AdminID)))
+    End Sub
+
+    <Fact>
+    Public Sub SyncUpload_WritesTheHelpersFileWhereItNamesIt()
+        Dim target = Path.Combine(Path.GetTempPath(), "aoupload_" & Guid.NewGuid().ToString("N"), "Contacts", "card.vcf")
+        Dim b = LoggedIn()
+        b.PostJson("AOAjax.ashx?CustomCall=SaveUploadedFile&FileNamePath=" & Uri.EscapeDataString(target), "BEGIN:VCARD")
+        Assert.Equal("BEGIN:VCARD", IO.File.ReadAllText(target))
     End Sub
 
     <Fact>
@@ -585,14 +899,47 @@ Public Class DocumentsReportsSyncTests
     End Sub
 
     <Fact>
+    Public Sub SyncJnlp_AnswersTheUsersLaunchFileWithTheConnectionForTheHelper()
+        Dim b = LoggedIn()
+        b.UserAgent = "Mozilla/5.0 (Windows NT 10.0; Win64; x64)"
+        b.Get("Sync/SyncOptions.aspx")
+        ' What the Windows page hands the helper: the user and the encrypted connection (URL-encoded).
+        Dim connection = Regex.Match(b.Html, "name=""hdnhdnArchiOfficeConnection""[^>]*value=""([^""]*)""").Groups(1).Value
+        Assert.True(Uri.UnescapeDataString(connection).StartsWith("AO_ENCRYPTED_CONNECTION_"), b.Html)
+        b.Get("AOAjax.ashx?CustomCall=GenerateJnlp&Mode=Sync&BaseURL=" & Uri.EscapeDataString(_f.BaseUrl) & "&MagicString=" & _f.AdminID.ToString() & "~" & connection)
+        b.Get("Sync/JavaWebStart/Temp/SyncHelperApp_" & _f.AdminID.ToString() & ".jnlp")
+        Assert.True(b.Status = 200, b.Html)
+        Assert.Matches("<jnlp [^>]*codebase=""http://[^""]*/Sync/JavaWebStart/""", b.Html)
+        Dim args = Regex.Matches(b.Html, "<argument>([^<]*)</argument>").Cast(Of Match)().Select(Function(a) Web.HttpUtility.HtmlDecode(a.Groups(1).Value)).ToArray()
+        Dim magic = args(0).Split("~"c)
+        Assert.Equal(_f.AdminID.ToString(), magic(0))
+        Assert.Contains("Initial Catalog=AOTest", Text.Encoding.UTF8.GetString(Convert.FromBase64String(magic(1))))
+        Assert.Equal({"Sync", _f.BaseUrl}, args.Skip(1))
+    End Sub
+
+    <Fact>
     Public Sub SyncFinalize_AddsTheContactsMadeOnTheMac()
         Dim fields(59) As String
         For n As Integer = 0 To 59 : fields(n) = "" : Next
-        fields(0) = "0" : fields(1) = "apple-771" : fields(9) = "Maple Works" : fields(10) = "Mia Maple" : fields(12) = "Mia" : fields(13) = "Maple" : fields(17) = "Salem"
+        fields(0) = "0" : fields(1) = "apple-771" : fields(9) = "Maple Works" : fields(10) = "Mia Maple" : fields(12) = "Mia" : fields(13) = "Maple" : fields(17) = "Salem" : fields(25) = "555-0142"
         Dim mer = "header|^|" & String.Join("|<|", fields)
         Dim b = LoggedIn()
         b.Post("AOAjax.ashx?CustomCall=FinalizeSync&Type=Contacts&SyncApp=AddrBook&MoreEmailInfo=&FinalMERFile=" & Uri.EscapeDataString(mer))
         Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM contact c INNER JOIN address a ON a.contact_id = c.contact_id WHERE c.contact_name = 'Mia Maple' AND a.city = 'Salem'")))
+        Assert.Equal("555-0142", CStr(_f.Scalar("SELECT m.description FROM communications m INNER JOIN contact c ON c.contact_id = m.contact_id WHERE c.contact_name = 'Mia Maple' AND m.system_type_id = 1")))
+    End Sub
+
+    <Fact>
+    Public Sub SyncFinalize_AddsTheEventMadeOnTheMacToItsProject()
+        Dim project = NewProject("DOC-125", "Pond Barn")
+        Dim fields(24) As String
+        For n As Integer = 0 To 24 : fields(n) = "" : Next
+        Dim day = DateTime.Today.AddDays(2).ToString("MM/dd/yyyy", Globalization.CultureInfo.InvariantCulture)
+        fields(0) = "0" : fields(1) = "ical-pond-5" : fields(9) = "[DOC-125]:Site walk" : fields(10) = day & " 9:00:00 AM" : fields(11) = day & " 11:00:00 AM" : fields(13) = "Walk the site" : fields(14) = "0"
+        Dim b = LoggedIn()
+        b.Post("AOAjax.ashx?CustomCall=FinalizeSync&Type=Events&SyncApp=iCal&MoreEmailInfo=&FinalMERFile=" & Uri.EscapeDataString("header|^|" & String.Join("|<|", fields)))
+        Assert.Equal(2.0, CDbl(_f.Scalar("SELECT duration FROM event WHERE name = 'Site walk' AND project_id = @p0", project)))
+        Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM user_sync_event s INNER JOIN event e ON e.event_id = s.event_id WHERE e.name = 'Site walk' AND s.sync_id_apple = 'ical-pond-5'")))
     End Sub
 
     <Fact>
@@ -610,6 +957,10 @@ Public Class DocumentsReportsSyncTests
         Dim email = _f.Scalar("SELECT e.email_id FROM email e INNER JOIN document_project dp ON dp.document_id = e.document_id WHERE dp.project_id = @p0 AND e.email_subject = 'Revised plans'", project)
         Assert.NotNull(email)
         Assert.Equal("enc-plan-1", CStr(_f.Scalar("SELECT filename_encoded FROM email_attachment WHERE email_id = @p0 AND filename_original = 'plan.pdf'", email)))
+        ' The helper then uploads the attachment's bytes, which land in the project's e-mail attachments folder.
+        b.PostJson("AOAjax.ashx?CustomCall=SaveUploadedEmailAttachment&FileNamePath=" & Uri.EscapeDataString("EmailID_" & email.ToString() & "^plan.pdf"), "plan bytes")
+        Assert.Equal("True", b.Html)
+        Assert.Equal("plan bytes", IO.File.ReadAllText(Path.Combine(DocRoot(), "Storage", "Project Docs", "DOC-111", "EmailAttachments", "EmailID_" & email.ToString(), "plan.pdf")))
     End Sub
 
     <Fact>

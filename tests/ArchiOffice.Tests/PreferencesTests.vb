@@ -15,7 +15,7 @@ End Class
 ''' users and their privileges, system defaults and formats, the licence key and the SMTP test mail.
 ''' </summary>
 <Collection("Preferences")>
-Public Class PreferencesTests
+Partial Public Class PreferencesTests
     Private ReadOnly _f As WebAppFixture
 
     Public Sub New(f As WebAppFixture)

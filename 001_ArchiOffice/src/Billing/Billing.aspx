@@ -4,6 +4,8 @@
 <head id="Head1" runat="server"><title>Billing</title><style>.hide { display: none; }</style><script>function gf_SelectTab(t){ var ps=document.querySelectorAll("div[id$=Tab]"); for (var i=0;i<ps.length;i++) ps[i].style.display = ps[i]==t ? "" : "none"; }</script></head>
 <body>
 <form id="form1" runat="server">
+  <%-- The code registers scripts through ScriptManager, which under Mono needs one on the page. --%>
+  <asp:ScriptManager ID="ScriptManagerStartup" runat="server" />
   <asp:Panel ID="pnlMain" runat="server" />
   <asp:LinkButton ID="lnkPrint" runat="server" Text="lnkPrint" />
   <asp:LinkButton ID="lnkcmd_mylist" runat="server" Text="lnkcmd_mylist" />

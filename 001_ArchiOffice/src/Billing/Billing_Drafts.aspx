@@ -4,6 +4,8 @@
 <head runat="server"><title>Billing_Drafts</title><style>.hide { display: none; }</style></head>
 <body>
 <form id="form1" runat="server">
+  <%-- The code registers scripts through ScriptManager, which under Mono needs one on the page. --%>
+  <asp:ScriptManager ID="ScriptManagerStartup" runat="server" />
   <asp:Label ID="Label1" runat="server" />
   <asp:DropDownList ID="ddlprojects" runat="server" AutoPostBack="true"></asp:DropDownList>
   <asp:Label ID="Label2" runat="server" />
@@ -37,6 +39,7 @@
       <asp:BoundField DataField="invoice_amount" HeaderText="Amount" SortExpression="invoice_amount" DataFormatString="{0:N2}" />
       <asp:BoundField DataField="invoice_id" HeaderText="ID" SortExpression="invoice_id"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundField>
       <asp:BoundField DataField="PID" HeaderText="Project ID" SortExpression="PID"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundField>
+      <asp:ButtonField CommandName="Delete" Text="Delete" />
     </Columns>
   </asp:GridView>
   <asp:Label ID="lblNo" runat="server" />

@@ -4,6 +4,8 @@
 <head runat="server"><title>Billing_Histoyr</title><style>.hide { display: none; }</style></head>
 <body>
 <form id="form1" runat="server">
+  <%-- The code registers scripts through ScriptManager, which under Mono needs one on the page. --%>
+  <asp:ScriptManager ID="ScriptManagerStartup" runat="server" />
   <asp:Label ID="Label7" runat="server" />
   <asp:TextBox ID="txtFrom" runat="server" AutoPostBack="true" />
   <asp:Label ID="Label9" runat="server" />

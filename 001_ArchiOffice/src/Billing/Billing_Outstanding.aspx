@@ -4,6 +4,8 @@
 <head runat="server"><title>Billing_Outstanding</title><style>.hide { display: none; }</style></head>
 <body>
 <form id="form1" runat="server">
+  <%-- The code registers scripts through ScriptManager, which under Mono needs one on the page. --%>
+  <asp:ScriptManager ID="ScriptManagerStartup" runat="server" />
   <asp:Label ID="Label1" runat="server" />
   <asp:DropDownList ID="ddlprojects" runat="server" AutoPostBack="true"></asp:DropDownList>
   <asp:Label ID="Label2" runat="server" />

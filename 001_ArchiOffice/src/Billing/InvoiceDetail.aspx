@@ -4,6 +4,8 @@
 <head id="Head1" runat="server"><title>InvoiceDetail</title><style>.hide { display: none; }</style></head>
 <body>
 <form id="form1" runat="server">
+  <%-- The code registers scripts through ScriptManager, which under Mono needs one on the page. --%>
+  <asp:ScriptManager ID="ScriptManagerStartup" runat="server" />
   <asp:Label ID="invoicenoLbl" runat="server" />
   <asp:LinkButton ID="lnkSave" runat="server" Text="lnkSave" />
   <asp:LinkButton ID="LnkDel" runat="server" Text="LnkDel" />

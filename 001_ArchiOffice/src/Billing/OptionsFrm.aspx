@@ -8,35 +8,35 @@
   <asp:CheckBox ID="hourlyCapChk" runat="server" />
   <asp:Label ID="lblAmt" runat="server" />
   <asp:TextBox ID="hourlyAmountTxb" runat="server" />
-  <asp:DropDownList ID="hourlySlpAdjLst" runat="server" />
+  <asp:DropDownList ID="hourlySlpAdjLst" runat="server"><asp:ListItem Value="0">No Adjustment</asp:ListItem><asp:ListItem Value="1">Adjust Each Slip</asp:ListItem><asp:ListItem Value="2">Adjust Invoice</asp:ListItem></asp:DropDownList>
   <asp:Label ID="lblhAdj" runat="server" />
   <asp:DropDownList ID="hourlyAdjbyLst" runat="server"><asp:ListItem Value="0">%</asp:ListItem><asp:ListItem Value="1">$</asp:ListItem></asp:DropDownList>
   <asp:TextBox ID="hourlyAdjTxb" runat="server" />
   <asp:Label ID="Label3" runat="server" />
-  <asp:DropDownList ID="hourlyApplytoLst" runat="server" />
+  <asp:DropDownList ID="hourlyApplytoLst" runat="server"><asp:ListItem Value="0">Time</asp:ListItem><asp:ListItem Value="1">Expenses</asp:ListItem><asp:ListItem Value="2">Total</asp:ListItem></asp:DropDownList>
   <asp:TextBox ID="hourlyAdjDescTxb" runat="server" />
   <asp:TextBox ID="ssamountTxb" runat="server" />
   <asp:DropDownList ID="ssAdjbyLst" runat="server"><asp:ListItem Value="0">%</asp:ListItem><asp:ListItem Value="1">$</asp:ListItem></asp:DropDownList>
   <asp:TextBox ID="ssAdjTxb" runat="server" />
-  <asp:DropDownList ID="ssApplytoLst" runat="server" />
+  <asp:DropDownList ID="ssApplytoLst" runat="server"><asp:ListItem Value="0">Time</asp:ListItem><asp:ListItem Value="1">Expenses</asp:ListItem><asp:ListItem Value="2">Total</asp:ListItem></asp:DropDownList>
   <asp:TextBox ID="ssAdjDescTxb" runat="server" />
   <asp:CheckBox ID="modcapChk" runat="server" />
   <asp:Label ID="modAmountlbl" runat="server" />
   <asp:TextBox ID="modAmountTxb" runat="server" />
   <asp:TextBox ID="modrateTxb" runat="server" />
   <asp:DropDownList ID="modLst" runat="server" />
-  <asp:DropDownList ID="modAdjLst" runat="server" />
+  <asp:DropDownList ID="modAdjLst" runat="server"><asp:ListItem Value="0">No Adjustment</asp:ListItem><asp:ListItem Value="1">Adjust Each Slip</asp:ListItem><asp:ListItem Value="2">Adjust Invoice</asp:ListItem></asp:DropDownList>
   <asp:Label ID="TextBox2" runat="server" />
   <asp:DropDownList ID="modAdjbyLst" runat="server"><asp:ListItem Value="0">%</asp:ListItem><asp:ListItem Value="1">$</asp:ListItem></asp:DropDownList>
   <asp:TextBox ID="modAdjVal" runat="server" />
-  <asp:DropDownList ID="modApplytoLst" runat="server" />
+  <asp:DropDownList ID="modApplytoLst" runat="server"><asp:ListItem Value="0">Time</asp:ListItem><asp:ListItem Value="1">Expenses</asp:ListItem><asp:ListItem Value="2">Total</asp:ListItem></asp:DropDownList>
   <asp:TextBox ID="modAdjDescTxb" runat="server" />
   <asp:TextBox ID="pocPercentTxb" runat="server" />
   <asp:TextBox ID="pocValueTxb" runat="server" />
   <asp:TextBox ID="pocfeeTxb" runat="server" />
   <asp:DropDownList ID="pocAdjbyLst" runat="server"><asp:ListItem Value="0">%</asp:ListItem><asp:ListItem Value="1">$</asp:ListItem></asp:DropDownList>
   <asp:TextBox ID="pocAdjTxb" runat="server" />
-  <asp:DropDownList ID="pocApplyLst" runat="server" />
+  <asp:DropDownList ID="pocApplyLst" runat="server"><asp:ListItem Value="0">Time</asp:ListItem><asp:ListItem Value="1">Expenses</asp:ListItem><asp:ListItem Value="2">Total</asp:ListItem></asp:DropDownList>
   <asp:TextBox ID="pocDescTxb" runat="server" />
   <asp:TextBox ID="unitcostsizeTxb" runat="server" />
   <asp:DropDownList ID="unitcostsizeLst" runat="server" />
@@ -45,7 +45,7 @@
   <asp:TextBox ID="unitcostamountTxb" runat="server" />
   <asp:DropDownList ID="unitcostAdjbyLst" runat="server"><asp:ListItem Value="0">%</asp:ListItem><asp:ListItem Value="1">$</asp:ListItem></asp:DropDownList>
   <asp:TextBox ID="unitcostAdjTxt" runat="server" />
-  <asp:DropDownList ID="unitcostApplyLst" runat="server" />
+  <asp:DropDownList ID="unitcostApplyLst" runat="server"><asp:ListItem Value="0">Time</asp:ListItem><asp:ListItem Value="1">Expenses</asp:ListItem><asp:ListItem Value="2">Total</asp:ListItem></asp:DropDownList>
   <asp:TextBox ID="unitcostDescTxt" runat="server" />
   <asp:DropDownList ID="pmarkupLst" runat="server"><asp:ListItem Value="0">%</asp:ListItem><asp:ListItem Value="1">$</asp:ListItem></asp:DropDownList>
   <asp:TextBox ID="expmarkupTxb" runat="server" />
@@ -85,7 +85,7 @@
   <asp:HiddenField ID="hdncutofenddate" runat="server" />
   <asp:HiddenField ID="hdninvoicedate" runat="server" />
   <asp:Panel ID="pnlsliptax" runat="server" />
-  <asp:DropDownList ID="ddlTaxType" runat="server" />
+  <asp:DropDownList ID="ddlTaxType" runat="server"><asp:ListItem Value="no_tax">No Tax</asp:ListItem><asp:ListItem Value="flat_rate">Flat Rate</asp:ListItem><asp:ListItem Value="two_rates">Two Rates</asp:ListItem><asp:ListItem Value="slip_specific">Slip Specific</asp:ListItem></asp:DropDownList>
   <asp:Label ID="lblCstmTaxPST" runat="server" />
   <asp:TextBox ID="txtapplyPST" runat="server" />
   <asp:Label ID="lblCstmTaxGST" runat="server" />

@@ -4,6 +4,8 @@
 <head id="Head1" runat="server"><title>ProjectInvoiceBase</title><style>.hide { display: none; }</style></head>
 <body>
 <form id="form1" runat="server">
+  <%-- The code registers scripts through ScriptManager, which under Mono needs one on the page. --%>
+  <asp:ScriptManager ID="ScriptManagerStartup" runat="server" />
   <asp:TextBox ID="billingclientTxt" runat="server" />
   <asp:Label ID="lbl" runat="server" />
   <asp:TextBox ID="invoicefromdateTxt" runat="server" />
@@ -18,9 +20,21 @@
   <a id="lnkFinDraft" runat="server" href="#">lnkFinDraft</a>
   <asp:LinkButton ID="lnkList" runat="server" Text="lnkList" />
   <a id="lnkEmail" runat="server" href="#">lnkEmail</a>
-  <asp:GridView ID="projectinvoicesGrd" runat="server" AutoGenerateColumns="true">
+  <asp:GridView ID="projectinvoicesGrd" runat="server" AutoGenerateColumns="false" DataKeyNames="invoice_id" ShowFooter="true" AllowPaging="true" AllowSorting="true">
     <Columns>
-      <asp:TemplateField><ItemTemplate><asp:HiddenField ID="invoiceid" runat="server" /><asp:Label ID="invoicemethod" runat="server" /><asp:Label ID="islock" runat="server" /><input type="checkbox" id="chkSelect" runat="server" /></ItemTemplate></asp:TemplateField>
+      <asp:TemplateField><ItemTemplate><input type="checkbox" id="chkSelect" runat="server" /><asp:HiddenField ID="invoiceid" runat="server" Value='<%# Eval("invoice_id") %>' /></ItemTemplate></asp:TemplateField>
+      <asp:TemplateField><ItemTemplate><asp:ImageButton ID="cmdOpen" runat="server" CommandName="Select" AlternateText="Open" /></ItemTemplate></asp:TemplateField>
+      <asp:CheckBoxField DataField="FLAG" HeaderText="Paid" />
+      <asp:BoundField DataField="invoice_date" HeaderText="Date" SortExpression="invoice_date" DataFormatString="{0:d}" />
+      <asp:BoundField DataField="invoice_number" HeaderText="Invoice #" SortExpression="invoice_number" />
+      <asp:TemplateField HeaderText="Method" SortExpression="invoice_method"><ItemTemplate><asp:Label ID="invoicemethod" runat="server" Text='<%# Eval("invoice_method") %>' /></ItemTemplate></asp:TemplateField>
+      <asp:BoundField DataField="CAP" HeaderText="Cap" SortExpression="CAP" DataFormatString="{0:N2}" />
+      <asp:BoundField DataField="NOCAP" HeaderText="No Cap" SortExpression="NOCAP" DataFormatString="{0:N2}" />
+      <asp:BoundField DataField="EXP" HeaderText="Expenses" SortExpression="EXP" DataFormatString="{0:N2}" />
+      <asp:BoundField DataField="TOTAL" HeaderText="Total" SortExpression="TOTAL" DataFormatString="{0:N2}" />
+      <asp:BoundField DataField="Balance" HeaderText="Balance" SortExpression="Balance" DataFormatString="{0:N2}" />
+      <asp:BoundField DataField="TAX" HeaderText="Tax" SortExpression="TAX" DataFormatString="{0:N2}" />
+      <asp:TemplateField><ItemTemplate><asp:Label ID="islock" runat="server" CssClass="hide" Text='<%# Eval("Lock Icon") %>' /><asp:Image ID="imglock" runat="server" AlternateText="Exported" /></ItemTemplate></asp:TemplateField>
     </Columns>
   </asp:GridView>
   <asp:LinkButton ID="rptPrintStatement" runat="server" Text="rptPrintStatement" />

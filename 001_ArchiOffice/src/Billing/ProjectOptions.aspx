@@ -65,48 +65,48 @@
   <asp:Panel ID="divinvoiceformat" runat="server" />
   <asp:Panel ID="divinvoiceoutput" runat="server" />
   <asp:Label ID="Label10" runat="server" />
-  <asp:DropDownList ID="hourlySlpAdjLst" runat="server" />
+  <asp:DropDownList ID="hourlySlpAdjLst" runat="server"><asp:ListItem Value="0">No Adjustment</asp:ListItem><asp:ListItem Value="1">Adjust Each Slip</asp:ListItem><asp:ListItem Value="2">Adjust Invoice</asp:ListItem></asp:DropDownList>
   <asp:Label ID="lblhAdj" runat="server" />
   <asp:DropDownList ID="hourlyAdjbyLst" runat="server"><asp:ListItem Value="0">%</asp:ListItem><asp:ListItem Value="1">$</asp:ListItem></asp:DropDownList>
   <asp:TextBox ID="hourlyAdjTxb" runat="server" />
   <asp:Label ID="lblHlyAppTo" runat="server" />
-  <asp:DropDownList ID="hourlyApplytoLst" runat="server" />
+  <asp:DropDownList ID="hourlyApplytoLst" runat="server"><asp:ListItem Value="0">Time</asp:ListItem><asp:ListItem Value="1">Expenses</asp:ListItem><asp:ListItem Value="2">Total</asp:ListItem></asp:DropDownList>
   <asp:Label ID="lblHlyDesc" runat="server" />
   <asp:TextBox ID="hourlyAdjDescTxb" runat="server" />
   <asp:Label ID="Label13" runat="server" />
-  <asp:DropDownList ID="modAdjLst" runat="server" />
+  <asp:DropDownList ID="modAdjLst" runat="server"><asp:ListItem Value="0">No Adjustment</asp:ListItem><asp:ListItem Value="1">Adjust Each Slip</asp:ListItem><asp:ListItem Value="2">Adjust Invoice</asp:ListItem></asp:DropDownList>
   <asp:Label ID="Label5" runat="server" />
   <asp:DropDownList ID="modAdjbyLst" runat="server"><asp:ListItem Value="0">%</asp:ListItem><asp:ListItem Value="1">$</asp:ListItem></asp:DropDownList>
   <asp:TextBox ID="modAdjVal" runat="server" />
   <asp:Label ID="lblModAppTo" runat="server" />
-  <asp:DropDownList ID="modApplytoLst" runat="server" />
+  <asp:DropDownList ID="modApplytoLst" runat="server"><asp:ListItem Value="0">Time</asp:ListItem><asp:ListItem Value="1">Expenses</asp:ListItem><asp:ListItem Value="2">Total</asp:ListItem></asp:DropDownList>
   <asp:Label ID="lblModDesc" runat="server" />
   <asp:TextBox ID="modAdjDescTxb" runat="server" />
   <asp:Label ID="Label15" runat="server" />
-  <asp:DropDownList ID="pocAdjLst" runat="server" />
+  <asp:DropDownList ID="pocAdjLst" runat="server"><asp:ListItem Value="0">No Adjustment</asp:ListItem><asp:ListItem Value="1">Adjust Each Slip</asp:ListItem><asp:ListItem Value="2">Adjust Invoice</asp:ListItem></asp:DropDownList>
   <asp:Label ID="Label16" runat="server" />
   <asp:DropDownList ID="pocAdjbyLst" runat="server"><asp:ListItem Value="0">%</asp:ListItem><asp:ListItem Value="1">$</asp:ListItem></asp:DropDownList>
   <asp:TextBox ID="pocAdjTxb" runat="server" />
   <asp:Label ID="lblPocAppTo" runat="server" />
-  <asp:DropDownList ID="pocApplyLst" runat="server" />
+  <asp:DropDownList ID="pocApplyLst" runat="server"><asp:ListItem Value="0">Time</asp:ListItem><asp:ListItem Value="1">Expenses</asp:ListItem><asp:ListItem Value="2">Total</asp:ListItem></asp:DropDownList>
   <asp:Label ID="lblPocDesc" runat="server" />
   <asp:TextBox ID="pocDescTxb" runat="server" />
   <asp:Label ID="Label17" runat="server" />
-  <asp:DropDownList ID="ssAdjLst" runat="server" />
+  <asp:DropDownList ID="ssAdjLst" runat="server"><asp:ListItem Value="0">No Adjustment</asp:ListItem><asp:ListItem Value="1">Adjust Each Slip</asp:ListItem><asp:ListItem Value="2">Adjust Invoice</asp:ListItem></asp:DropDownList>
   <asp:Label ID="Label19" runat="server" />
   <asp:DropDownList ID="ssAdjbyLst" runat="server"><asp:ListItem Value="0">%</asp:ListItem><asp:ListItem Value="1">$</asp:ListItem></asp:DropDownList>
   <asp:TextBox ID="ssAdjTxb" runat="server" />
   <asp:Label ID="lblSSAppTo" runat="server" />
-  <asp:DropDownList ID="ssApplytoLst" runat="server" />
+  <asp:DropDownList ID="ssApplytoLst" runat="server"><asp:ListItem Value="0">Time</asp:ListItem><asp:ListItem Value="1">Expenses</asp:ListItem><asp:ListItem Value="2">Total</asp:ListItem></asp:DropDownList>
   <asp:Label ID="lblSSDesc" runat="server" />
   <asp:TextBox ID="ssAdjDescTxb" runat="server" />
   <asp:Label ID="Label4" runat="server" />
-  <asp:DropDownList ID="ucAdjLst" runat="server" />
+  <asp:DropDownList ID="ucAdjLst" runat="server"><asp:ListItem Value="0">No Adjustment</asp:ListItem><asp:ListItem Value="1">Adjust Each Slip</asp:ListItem><asp:ListItem Value="2">Adjust Invoice</asp:ListItem></asp:DropDownList>
   <asp:Label ID="Label21" runat="server" />
   <asp:DropDownList ID="unitcostAdjbyLst" runat="server"><asp:ListItem Value="0">%</asp:ListItem><asp:ListItem Value="1">$</asp:ListItem></asp:DropDownList>
   <asp:TextBox ID="unitcostAdjTxt" runat="server" />
   <asp:Label ID="lblUCtAppTo" runat="server" />
-  <asp:DropDownList ID="unitcostApplyLst" runat="server" />
+  <asp:DropDownList ID="unitcostApplyLst" runat="server"><asp:ListItem Value="0">Time</asp:ListItem><asp:ListItem Value="1">Expenses</asp:ListItem><asp:ListItem Value="2">Total</asp:ListItem></asp:DropDownList>
   <asp:Label ID="lblUCDes" runat="server" />
   <asp:TextBox ID="unitcostDescTxt" runat="server" />
   <asp:Label ID="lblexp" runat="server" />
@@ -126,7 +126,7 @@
   <asp:TextBox ID="txtannualrate" runat="server" />
   <asp:CheckBox ID="chkompoundintrest" runat="server" />
   <asp:Label ID="Label29" runat="server" />
-  <asp:DropDownList ID="ddlTaxType" runat="server" />
+  <asp:DropDownList ID="ddlTaxType" runat="server"><asp:ListItem Value="no_tax">No Tax</asp:ListItem><asp:ListItem Value="flat_rate">Flat Rate</asp:ListItem><asp:ListItem Value="two_rates">Two Rates</asp:ListItem><asp:ListItem Value="slip_specific">Slip Specific</asp:ListItem></asp:DropDownList>
   <asp:Label ID="lblCstmTaxPST" runat="server" />
   <asp:TextBox ID="txtapplyPST" runat="server" />
   <asp:Label ID="lblCstmTaxGST" runat="server" />

@@ -4,6 +4,8 @@
 <head id="Head1" runat="server"><title>ProjectTransaction</title><style>.hide { display: none; }</style></head>
 <body>
 <form id="form1" runat="server">
+  <%-- The code registers scripts through ScriptManager, which under Mono needs one on the page. --%>
+  <asp:ScriptManager ID="ScriptManagerStartup" runat="server" />
   <asp:TextBox ID="billingclientTxt" runat="server" />
   <asp:Label ID="lbl" runat="server" />
   <asp:TextBox ID="transactionfromdateTxt" runat="server" />

@@ -4,6 +4,8 @@
 <head id="Head1" runat="server"><title>TransactionDetail</title><style>.hide { display: none; }</style><script>function closeMe(){ if (window.opener) { try { window.opener.location.reload(); } catch (e) {} } window.close(); }</script></head>
 <body>
 <form id="TransactionDetailFrm" runat="server">
+  <%-- The code registers scripts through ScriptManager, which under Mono needs one on the page. --%>
+  <asp:ScriptManager ID="ScriptManagerStartup" runat="server" />
   <asp:LinkButton ID="lnklist" runat="server" Text="lnklist" />
   <asp:LinkButton ID="lnkfind" runat="server" Text="lnkfind" />
   <asp:TextBox ID="transnoTxt" runat="server" />

@@ -5,7 +5,7 @@
 <body>
 <form id="form1" runat="server">
   <asp:Panel ID="pnlsliptax" runat="server" />
-  <asp:DropDownList ID="ddlTaxType" runat="server" />
+  <asp:DropDownList ID="ddlTaxType" runat="server"><asp:ListItem Value="no_tax">No Tax</asp:ListItem><asp:ListItem Value="flat_rate">Flat Rate</asp:ListItem><asp:ListItem Value="two_rates">Two Rates</asp:ListItem><asp:ListItem Value="slip_specific">Slip Specific</asp:ListItem></asp:DropDownList>
   <asp:Label ID="Label30" runat="server" />
   <asp:Label ID="lblCstmTaxPST" runat="server" />
   <asp:CheckBox ID="chkapplyPST" runat="server" />

@@ -10,6 +10,14 @@
     var s = m(document.getElementById("txtStartTime").value), e = m(document.getElementById("txtEndTime").value);
     document.getElementById("txtHrs").value = (s == null || e == null) ? "" : ((e - s) / 60).toFixed(2);
   }
+  // The Repeat link: opens the repeat dialog for a saved event (the link is enabled once the event is saved).
+  function OpenRepeatEventPopUpWindow(pDate, pStart, pEnd, pEventID, pRecurrenceID, pEnabled, pHrs, pSelectedDate) {
+    if (pEnabled != "True" || pEventID == "") return;
+    var q = "pEventID=" + pEventID + "&pRecurrenceID=" + encodeURIComponent(pRecurrenceID) + "&pDate=" + encodeURIComponent(pDate) +
+            "&pStart=" + encodeURIComponent(pStart) + "&pEnd=" + encodeURIComponent(pEnd);
+    var w = window.open("../Cal/RepeatEvent.aspx?" + q, "RepeatEvent", "status=0,top=120,left=70,toolbar=0,width=520,height=320,scrollbars=0,resizable=0");
+    w.focus();
+  }
 </script>
 </head>
 <body>

@@ -3,6 +3,10 @@
 <html>
 <head runat="server"><title>contact_documents</title>
 <style>.hide { display: none; }</style>
+<script type="text/javascript">
+  // The delete image of a row: keeps the document id for the Remove link / Remove link and file buttons.
+  function BtnCallType(id) { document.getElementById('hdnDocumentId').value = id; }
+</script>
 </head>
 <body>
 <form id="form1" runat="server">
@@ -35,8 +39,8 @@
   <asp:Image ID="Image1" runat="server" />
   <asp:Image ID="Image2" runat="server" />
   <asp:Button ID="btnCancelDoc" runat="server" Text="btnCancelDoc" />
-  <asp:Button ID="btnLinkDoc" runat="server" Text="btnLinkDoc" />
-  <asp:Button ID="btnBothDoc" runat="server" Text="btnBothDoc" />
+  <asp:Button ID="btnLinkDoc" runat="server" Text="Remove link" OnClientClick="__doPostBack('Link','');return false;" />
+  <asp:Button ID="btnBothDoc" runat="server" Text="Remove link and file" OnClientClick="__doPostBack('Both','');return false;" />
   <asp:HiddenField ID="hdnDocumentId" runat="server" />
   <asp:HiddenField ID="hdnProjectId" runat="server" />
   <asp:HiddenField ID="hdnStoreDocPath" runat="server" />

@@ -112,6 +112,7 @@
     <Columns>
       <asp:BoundField DataField="rfi_id" ItemStyle-CssClass="hide" HeaderStyle-CssClass="hide" />
       <asp:BoundField DataField="event_date" HeaderText="Date" />
+      <asp:BoundField DataField="created_by_id" ItemStyle-CssClass="hide" HeaderStyle-CssClass="hide" />
       <asp:BoundField DataField="project_number" HeaderText="Project #" />
       <asp:BoundField DataField="project_name" HeaderText="Project Name" />
       <asp:BoundField DataField="description" HeaderText="Description" />

@@ -13,11 +13,11 @@
   <asp:Label ID="Label12" runat="server" />
   <asp:Panel ID="Panel1" runat="server" />
   <asp:Panel ID="Panel4" runat="server" />
-  <ao:MonoDataGrid ID="gridLabels" runat="server" AutoGenerateColumns="false">
+  <ao:MonoDataGrid ID="gridLabels" runat="server" AutoGenerateColumns="false" AllowSorting="true">
     <Columns>
-      <asp:BoundColumn DataField="paramvalue" HeaderText="Label" />
-      <asp:BoundColumn DataField="pref_bill_label_id"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundColumn>
-      <asp:TemplateColumn HeaderText="Display"><ItemTemplate><asp:TextBox ID="txtLabel" runat="server" Text='<%# Eval("display_label") %>' /><asp:HiddenField ID="hdnRowChanged" runat="server" /></ItemTemplate></asp:TemplateColumn>
+      <asp:BoundColumn DataField="display_label" HeaderText="Label" SortExpression="display_label" />
+      <asp:BoundColumn DataField="pref_bill_label_id" HeaderText="Id"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundColumn>
+      <asp:TemplateColumn HeaderText="Shown As" SortExpression="paramvalue"><ItemTemplate><asp:TextBox ID="txtLabel" runat="server" Text='<%# Eval("paramvalue") %>' /><asp:HiddenField ID="hdnRowChanged" runat="server" /></ItemTemplate></asp:TemplateColumn>
     </Columns>
   </ao:MonoDataGrid>
   <asp:Label ID="Label13" runat="server" />

@@ -2,7 +2,13 @@
 <%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
 <!DOCTYPE html>
 <html>
-<head runat="server"><title>DocumentsTemplate</title><style>.hide { display: none; }</style></head>
+<head runat="server"><title>DocumentsTemplate</title><style>.hide { display: none; }</style><script type="text/javascript">
+  // A new folder (at the top, or under the selected one) is named by the folder box.
+  // The file picker uploads a template into the selected folder, or (Attach File) replaces the selected template's file.
+  var fpUploadTarget = 'Attach_Document';
+  function fpAttachFile() { fpUploadTarget = 'AttachFile'; document.getElementById('dlgFileUpload').click(); return false; }
+  function fpNewFolder() { var n = document.getElementById('txtFolder').value; if (n == '') { alert('Enter a folder name'); return false; } document.getElementById('hdnNewFolder').value = n; return true; }
+</script></head>
 <body>
 <form id="form1" runat="server">
   <asp:ScriptManager ID="ScriptManagerStartup" runat="server" />
@@ -11,8 +17,8 @@
   <asp:TextBox ID="txtHiddenField" runat="server" />
   <asp:Label ID="Label1" runat="server" />
   <asp:LinkButton ID="lnkSaveAllTemplates" runat="server" Text="lnkSaveAllTemplates" />
-  <asp:ImageButton ID="cmdAddRoot" runat="server" AlternateText="cmdAddRoot" />
-  <asp:ImageButton ID="cmdAddChild" runat="server" AlternateText="cmdAddChild" />
+  <asp:ImageButton ID="cmdAddRoot" runat="server" AlternateText="cmdAddRoot" OnClientClick="return fpNewFolder();" />
+  <asp:ImageButton ID="cmdAddChild" runat="server" AlternateText="cmdAddChild" OnClientClick="return fpNewFolder();" />
   <asp:TreeView ID="tvTemplate" runat="server" />
   <asp:Label ID="lblJobCode" runat="server" />
   <asp:ImageButton ID="cmdSaveAs" runat="server" AlternateText="cmdSaveAs" />
@@ -74,7 +80,7 @@
   <asp:TextBox ID="txtFilePathMac" runat="server" />
   <asp:Label ID="lblFilePathPc" runat="server" />
   <asp:TextBox ID="txtFilePathPC" runat="server" />
-  <asp:LinkButton ID="lnkAttachFile" runat="server" Text="lnkAttachFile" />
+  <asp:LinkButton ID="lnkAttachFile" runat="server" Text="lnkAttachFile" OnClientClick="return fpAttachFile();" />
   <asp:LinkButton ID="lnkClearFile" runat="server" Text="lnkClearFile" />
   <asp:LinkButton ID="lnkEditTemplate" runat="server" Text="lnkEditTemplate" />
   <asp:LinkButton ID="lnkTestFile" runat="server" Text="lnkTestFile" />
@@ -90,13 +96,13 @@
   <asp:TextBox ID="txtFolder" runat="server" />
   <asp:Button ID="btnOk" runat="server" Text="btnOk" />
   <asp:Button ID="btnDlgCancel" runat="server" Text="btnDlgCancel" />
-  <asp:FileUpload ID="dlgFileUpload" runat="server" />
+  <asp:FileUpload ID="dlgFileUpload" runat="server" onchange="__doPostBack(fpUploadTarget,'')" />
   <asp:Button ID="btnUploadCancel" runat="server" Text="btnUploadCancel" />
   <asp:HiddenField ID="hdnPrefDocID" runat="server" />
   <asp:HiddenField ID="hdnParentID" runat="server" />
   <asp:HiddenField ID="hdnMainParentID" runat="server" />
   <asp:HiddenField ID="hdnNewFolder" runat="server" />
-  <asp:Button ID="btnUploadDoc" runat="server" Text="btnUploadDoc" />
+  <asp:Button ID="btnUploadDoc" runat="server" Text="btnUploadDoc" OnClientClick="fpUploadTarget = 'Attach_Document'; document.getElementById('dlgFileUpload').click(); return false;" />
   <asp:HiddenField ID="hdnhasNode" runat="server" />
   <asp:HiddenField ID="hdnSelnode" runat="server" />
   <asp:HiddenField ID="hdnAttachFile" runat="server" />

@@ -22,29 +22,32 @@
   <asp:ImageButton ID="btnAddTemplate" runat="server" AlternateText="btnAddTemplate" />
   <asp:ImageButton ID="btnRunTemplate" runat="server" AlternateText="btnRunTemplate" />
   <asp:ImageButton ID="btnRemoveTempalte" runat="server" AlternateText="btnRemoveTempalte" />
-  <asp:Panel ID="pnlSource" runat="server" />
-  <asp:Label ID="Label18" runat="server" />
-  <asp:ImageButton ID="btnDuplicateDestFields" runat="server" AlternateText="btnDuplicateDestFields" />
-  <asp:ImageButton ID="btnLoadSourceFields" runat="server" AlternateText="btnLoadSourceFields" />
-  <asp:ImageButton ID="btnDeleteNonMatched" runat="server" AlternateText="btnDeleteNonMatched" />
-  <asp:ImageButton ID="btnNew" runat="server" AlternateText="btnNew" />
-  <asp:GridView ID="gridSource" runat="server" AutoGenerateColumns="false" ShowFooter="true">
-    <Columns>
-      <asp:BoundField DataField="import_source_id"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundField>
-      <asp:TemplateField><ItemTemplate></ItemTemplate></asp:TemplateField>
-      <asp:TemplateField HeaderText="Source"><ItemTemplate><asp:TextBox ID="txtfield_name" runat="server" Text='<%# Eval("field_name") %>' /></ItemTemplate><FooterTemplate><asp:TextBox ID="txtFooterDescription" runat="server" /><asp:LinkButton ID="lnkInsert" runat="server" CommandName="Insert" Text="Add" /></FooterTemplate></asp:TemplateField>
-      <asp:CommandField ShowDeleteButton="true" />
-    </Columns>
-  </asp:GridView>
-  <asp:Panel ID="pnlDest" runat="server" />
-  <asp:Label ID="Label19" runat="server" />
-  <asp:GridView ID="gridDest" runat="server" AutoGenerateColumns="false">
-    <Columns>
-      <asp:BoundField DataField="import_destination_id"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundField>
-      <asp:BoundField DataField="field_name" HeaderText="Destination" />
-      <asp:BoundField DataField="field_type" HeaderText="Type" />
-    </Columns>
-  </asp:GridView>
+  <asp:Panel ID="pnlSource" runat="server">
+    <asp:Label ID="Label18" runat="server" />
+    <asp:ImageButton ID="btnDuplicateDestFields" runat="server" AlternateText="btnDuplicateDestFields" />
+    <asp:ImageButton ID="btnLoadSourceFields" runat="server" AlternateText="btnLoadSourceFields" />
+    <asp:ImageButton ID="btnDeleteNonMatched" runat="server" AlternateText="btnDeleteNonMatched" />
+    <asp:ImageButton ID="btnNew" runat="server" AlternateText="btnNew" />
+    <asp:GridView ID="gridSource" runat="server" AutoGenerateColumns="false" ShowFooter="true">
+      <Columns>
+        <asp:BoundField DataField="import_source_id"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundField>
+        <asp:TemplateField><ItemTemplate></ItemTemplate></asp:TemplateField>
+        <asp:TemplateField HeaderText="Source"><ItemTemplate><asp:TextBox ID="txtfield_name" runat="server" Text='<%# Eval("field_name") %>' /></ItemTemplate><FooterTemplate><asp:TextBox ID="txtFooterDescription" runat="server" /><asp:LinkButton ID="lnkInsert" runat="server" CommandName="Insert" Text="Add" /></FooterTemplate></asp:TemplateField>
+        <asp:CommandField ShowDeleteButton="true" />
+        <asp:ButtonField CommandName="Update" Text="Save" />
+      </Columns>
+    </asp:GridView>
+  </asp:Panel>
+  <asp:Panel ID="pnlDest" runat="server">
+    <asp:Label ID="Label19" runat="server" />
+    <asp:GridView ID="gridDest" runat="server" AutoGenerateColumns="false">
+      <Columns>
+        <asp:BoundField DataField="import_destination_id"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundField>
+        <asp:BoundField DataField="field_name" HeaderText="Destination" />
+        <asp:BoundField DataField="field_type" HeaderText="Type" />
+      </Columns>
+    </asp:GridView>
+  </asp:Panel>
 </form>
 </body>
 </html>

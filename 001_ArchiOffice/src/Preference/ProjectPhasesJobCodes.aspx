@@ -2,7 +2,10 @@
 <%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
 <!DOCTYPE html>
 <html>
-<head runat="server" id="Head1"><title>ProjectPhasesJobCodes</title><style>.hide { display: none; }</style></head>
+<head runat="server" id="Head1"><title>ProjectPhasesJobCodes</title><style>.hide { display: none; }</style><script type="text/javascript">
+  // A job code box ticked or cleared in the tree posts back, so the phase's job codes are saved.
+  function _TreeCheckBoxPostBack() { var o = window.event ? window.event.srcElement : null; if (o && o.type == 'checkbox') __doPostBack('', ''); }
+</script></head>
 <body>
 <form id="form1" runat="server">
   <asp:ScriptManager ID="ScriptManagerStartup" runat="server" />
@@ -67,7 +70,7 @@
 
     </Columns>
   </ao:MonoDataGrid>
-  <asp:TreeView ID="treeviewJobCodes" runat="server" />
+  <ao:MonoTreeView ID="treeviewJobCodes" runat="server" ShowCheckBoxes="All" />
   <div id="divJobcodes" runat="server"></div>
   <asp:Panel ID="pnlJobCodesTop" runat="server" />
   <asp:Label ID="lbljobtemp" runat="server" />

@@ -15,10 +15,10 @@
   <asp:DropDownList ID="ddList" runat="server" AutoPostBack="true"><asp:ListItem Value="4">Team Member Roles</asp:ListItem><asp:ListItem Value="5">Contact Roles</asp:ListItem></asp:DropDownList>
   <asp:ImageButton ID="btnNew" runat="server" AlternateText="btnNew" />
   <asp:Panel ID="Panel4" runat="server" />
-  <ao:MonoDataGrid ID="gridRoles" runat="server" AutoGenerateColumns="false">
+  <ao:MonoDataGrid ID="gridRoles" runat="server" AutoGenerateColumns="false" AllowSorting="true">
     <Columns>
       <asp:BoundColumn DataField="vl_values_id"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundColumn>
-      <asp:TemplateColumn HeaderText="Role"><ItemTemplate><asp:TextBox ID="txtDescription" runat="server" Text='<%# Eval("description") %>' /><asp:HiddenField ID="hdnRowChanged" runat="server" /></ItemTemplate></asp:TemplateColumn>
+      <asp:TemplateColumn HeaderText="Role" SortExpression="description"><ItemTemplate><asp:TextBox ID="txtDescription" runat="server" Text='<%# Eval("description") %>' /><asp:HiddenField ID="hdnRowChanged" runat="server" /></ItemTemplate></asp:TemplateColumn>
       <asp:ButtonColumn CommandName="Delete" Text="Delete" />
     </Columns>
   </ao:MonoDataGrid>

@@ -14,11 +14,11 @@
   <asp:DropDownList ID="ddList" runat="server" AutoPostBack="true"><asp:ListItem Value="15">Function Codes</asp:ListItem><asp:ListItem Value="16">Profile Codes</asp:ListItem></asp:DropDownList>
   <asp:ImageButton ID="btnNew" runat="server" AlternateText="btnNew" />
   <asp:Panel ID="Panel4" runat="server" />
-  <ao:MonoDataGrid ID="gridSF330" runat="server" AutoGenerateColumns="false">
+  <ao:MonoDataGrid ID="gridSF330" runat="server" AutoGenerateColumns="false" AllowSorting="true">
     <Columns>
       <asp:BoundColumn DataField="vl_values_id"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundColumn>
-      <asp:TemplateColumn HeaderText="Code"><ItemTemplate><asp:TextBox ID="txtCode" runat="server" Text='<%# Eval("code") %>' /></ItemTemplate></asp:TemplateColumn>
-      <asp:TemplateColumn HeaderText="Description"><ItemTemplate><asp:TextBox ID="txtDescription" runat="server" Text='<%# Eval("description") %>' /><asp:HiddenField ID="hdnRowChanged" runat="server" /></ItemTemplate></asp:TemplateColumn>
+      <asp:TemplateColumn HeaderText="Code" SortExpression="code"><ItemTemplate><asp:TextBox ID="txtCode" runat="server" Text='<%# Eval("code") %>' /></ItemTemplate></asp:TemplateColumn>
+      <asp:TemplateColumn HeaderText="Description" SortExpression="description"><ItemTemplate><asp:TextBox ID="txtDescription" runat="server" Text='<%# Eval("description") %>' /><asp:HiddenField ID="hdnRowChanged" runat="server" /></ItemTemplate></asp:TemplateColumn>
       <asp:ButtonColumn CommandName="Delete" Text="Delete" />
     </Columns>
   </ao:MonoDataGrid>

@@ -11,21 +11,21 @@
 <form id="form1" runat="server">
   <asp:ScriptManager ID="ScriptManagerStartup" runat="server" />
   <asp:Panel ID="Panel1" runat="server" />
-  <asp:DropDownList ID="ddList" runat="server" AutoPostBack="true"><asp:ListItem Value="13">CSI Codes</asp:ListItem><asp:ListItem Value="23">Submittal Status</asp:ListItem><asp:ListItem Value="12">Submittal Types</asp:ListItem><asp:ListItem Value="17">Submitted By</asp:ListItem></asp:DropDownList>
+  <asp:DropDownList ID="ddList" runat="server" AutoPostBack="true"><asp:ListItem Value="13">CSI Codes</asp:ListItem><asp:ListItem Value="17">Submittal Status</asp:ListItem><asp:ListItem Value="12">Submittal Types</asp:ListItem><asp:ListItem Value="23">Submitted By</asp:ListItem></asp:DropDownList>
   <asp:LinkButton ID="btnDefaults" runat="server" Text="btnDefaults" />
   <asp:ImageButton ID="btnNew" runat="server" AlternateText="btnNew" />
   <asp:Panel ID="pnlCSI" runat="server" />
   <asp:Label ID="Label1" runat="server" />
   <asp:Panel ID="Panel2" runat="server" />
-  <asp:RadioButton ID="opt1995" runat="server" AutoPostBack="true" />
-  <asp:RadioButton ID="opt2004" runat="server" AutoPostBack="true" />
+  <asp:RadioButton ID="opt1995" runat="server" AutoPostBack="true" GroupName="csiFormat" />
+  <asp:RadioButton ID="opt2004" runat="server" AutoPostBack="true" GroupName="csiFormat" />
   <asp:ImageButton ID="cmdSave" runat="server" AlternateText="cmdSave" />
   <asp:Panel ID="Panel4" runat="server" />
-  <ao:MonoDataGrid ID="gridSubmittals" runat="server" AutoGenerateColumns="false">
+  <ao:MonoDataGrid ID="gridSubmittals" runat="server" AutoGenerateColumns="false" AllowSorting="true">
     <Columns>
       <asp:BoundColumn DataField="vl_values_id"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundColumn>
-      <asp:TemplateColumn HeaderText="Code"><ItemTemplate><asp:TextBox ID="txtCode" runat="server" Text='<%# Eval("code") %>' /></ItemTemplate></asp:TemplateColumn>
-      <asp:TemplateColumn HeaderText="Description"><ItemTemplate><asp:TextBox ID="txtDescription" runat="server" Text='<%# Eval("description") %>' /><asp:HiddenField ID="hdnRowChanged" runat="server" /></ItemTemplate></asp:TemplateColumn>
+      <asp:TemplateColumn HeaderText="Code" SortExpression="code"><ItemTemplate><asp:TextBox ID="txtCode" runat="server" Text='<%# Eval("code") %>' /></ItemTemplate></asp:TemplateColumn>
+      <asp:TemplateColumn HeaderText="Description" SortExpression="description"><ItemTemplate><asp:TextBox ID="txtDescription" runat="server" Text='<%# Eval("description") %>' /><asp:HiddenField ID="hdnRowChanged" runat="server" /></ItemTemplate></asp:TemplateColumn>
       <asp:ButtonColumn CommandName="Delete" Text="Delete" />
     </Columns>
   </ao:MonoDataGrid>

@@ -1,10 +1,13 @@
-<%@ Page Language="C#" AutoEventWireup="false" Inherits="ArchiOffice.ProjectTeams" %>
+<%@ Page Language="C#" AutoEventWireup="false" EnableEventValidation="false" Inherits="ArchiOffice.ProjectTeams" %>
+<%-- FillBillRate rebinds the member grid in Page_Load; Mono then validates the replaced row's changed fields, which ASP.NET skips. --%>
 <%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
 <!DOCTYPE html>
 <html>
 <head runat="server"><title>ProjectTeams</title><style>.hide { display: none; }</style><script type="text/javascript">
   // A changed row is marked so the save writes it.
   function fpSetRowChangedState(el) { var r = el; while (r && r.tagName != 'TR') r = r.parentNode; if (r) { var h = r.querySelectorAll('input[type=hidden][id$=hdnRowChanged]'); if (h.length) h[0].value = 'RowChanged'; } var u = document.getElementById('hdngridUserUpdated'); if (u) u.value = 'True'; }
+  // The assign dialog's choice: a project type or one project, and which.
+  function fpSetAssignTo() { var t = document.getElementById('radProjectType').checked; document.getElementById('hdnType').value = t ? 'Project Type' : 'Project'; document.getElementById('hdnprojectLst').value = document.getElementById(t ? 'ddListProjectTypes' : 'ddListProject').value; }
 </script>
 </head>
 <body>
@@ -51,12 +54,12 @@
   <asp:Panel ID="pnlAssignProject" runat="server" />
   <asp:Label ID="lblTN" runat="server" />
   <asp:Panel ID="Panel2" runat="server" />
-  <asp:RadioButton ID="radProjectType" runat="server" />
-  <asp:RadioButton ID="radProject" runat="server" />
+  <asp:RadioButton ID="radProjectType" runat="server" GroupName="assignTo" />
+  <asp:RadioButton ID="radProject" runat="server" GroupName="assignTo" />
   <asp:Label ID="lblCaption" runat="server" />
   <asp:DropDownList ID="ddListProject" runat="server" />
   <asp:DropDownList ID="ddListProjectTypes" runat="server" />
-  <asp:Button ID="btnAPOK" runat="server" Text="btnAPOK" />
+  <asp:Button ID="btnAPOK" runat="server" Text="btnAPOK" OnClientClick="fpSetAssignTo();" />
   <asp:Button ID="btnAPCancel" runat="server" Text="btnAPCancel" />
   <asp:HiddenField ID="HiddenDialog" runat="server" />
   <asp:HiddenField ID="hdnprojectLst" runat="server" />

@@ -20,29 +20,33 @@
   <asp:ImageButton ID="imgBackupPath" runat="server" AlternateText="imgBackupPath" />
   <asp:Label ID="Label5" runat="server" />
   <asp:Panel ID="Panel2" runat="server" />
-  <asp:RadioButton ID="optDaily" runat="server" />
-  <asp:RadioButton ID="optHourly" runat="server" />
-  <asp:Panel ID="pnlDaily" runat="server" />
-  <asp:Label ID="Label6" runat="server" />
-  <asp:DropDownList ID="ddBackupHour" runat="server" />
-  <asp:Panel ID="pnlHourly" runat="server" />
-  <asp:Label ID="Label7" runat="server" />
-  <asp:Label ID="Label9" runat="server" />
-  <asp:DropDownList ID="ddFrequency" runat="server" />
-  <asp:Label ID="Label10" runat="server" />
-  <asp:Label ID="Label11" runat="server" />
-  <asp:Panel ID="pnlDays" runat="server" />
-  <asp:CheckBox ID="chkMonday" runat="server" />
-  <asp:CheckBox ID="chkTuesday" runat="server" />
-  <asp:CheckBox ID="chkWednesday" runat="server" />
-  <asp:CheckBox ID="chkThursday" runat="server" />
-  <asp:CheckBox ID="chkFriday" runat="server" />
-  <asp:CheckBox ID="chkSaturday" runat="server" />
-  <asp:CheckBox ID="chkSunday" runat="server" />
-  <asp:Panel ID="Panel4" runat="server" />
-  <asp:DropDownList ID="ddBetweenA" runat="server" />
-  <asp:DropDownList ID="ddBetweenB" runat="server" />
-  <asp:Label ID="Label8" runat="server" />
+  <asp:RadioButton ID="optDaily" runat="server" GroupName="BackupType" AutoPostBack="true" />
+  <asp:RadioButton ID="optHourly" runat="server" GroupName="BackupType" AutoPostBack="true" />
+  <asp:Panel ID="pnlDaily" runat="server">
+    <asp:Label ID="Label6" runat="server" />
+    <asp:DropDownList ID="ddBackupHour" runat="server" />
+  </asp:Panel>
+  <asp:Panel ID="pnlHourly" runat="server">
+    <asp:Label ID="Label7" runat="server" />
+    <asp:Label ID="Label9" runat="server" />
+    <asp:DropDownList ID="ddFrequency" runat="server" />
+    <asp:Label ID="Label10" runat="server" />
+    <asp:Label ID="Label11" runat="server" />
+    <asp:Panel ID="pnlDays" runat="server">
+      <asp:CheckBox ID="chkMonday" runat="server" />
+      <asp:CheckBox ID="chkTuesday" runat="server" />
+      <asp:CheckBox ID="chkWednesday" runat="server" />
+      <asp:CheckBox ID="chkThursday" runat="server" />
+      <asp:CheckBox ID="chkFriday" runat="server" />
+      <asp:CheckBox ID="chkSaturday" runat="server" />
+      <asp:CheckBox ID="chkSunday" runat="server" />
+    </asp:Panel>
+    <asp:Panel ID="Panel4" runat="server">
+      <asp:DropDownList ID="ddBetweenA" runat="server" />
+      <asp:DropDownList ID="ddBetweenB" runat="server" />
+      <asp:Label ID="Label8" runat="server" />
+    </asp:Panel>
+  </asp:Panel>
   <asp:Label ID="Label12" runat="server" />
 </form>
 </body>

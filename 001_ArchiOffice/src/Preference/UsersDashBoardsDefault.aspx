@@ -8,8 +8,8 @@
   <asp:ScriptManager ID="ScriptManagerStartup" runat="server" />
   <asp:Panel ID="pnlTB" runat="server" />
   <asp:LinkButton ID="lnkSave" runat="server" Text="lnkSave" />
-  <asp:ImageButton ID="cmdClose" runat="server" AlternateText="cmdClose" />
-  <asp:LinkButton ID="lnkClose" runat="server" Text="lnkClose" />
+  <asp:ImageButton ID="cmdClose" runat="server" AlternateText="cmdClose" OnClientClick="window.close(); return false;" />
+  <asp:LinkButton ID="lnkClose" runat="server" Text="lnkClose" OnClientClick="window.close(); return false;" />
   <asp:Panel ID="pnlMain" runat="server" />
   <asp:Label ID="Label1" runat="server" />
   <asp:Label ID="Label2" runat="server" />

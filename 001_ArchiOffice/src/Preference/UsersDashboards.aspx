@@ -43,17 +43,18 @@
       <asp:TemplateColumn><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:TemplateColumn>
     </Columns>
   </ao:MonoDataGrid>
-  <div id="divDashFilterUsers" runat="server"></div>
-  <asp:CheckBox ID="chkFilter" runat="server" AutoPostBack="true" />
-  <asp:Label ID="Label10" runat="server" />
-  <asp:TextBox ID="txtStart" runat="server" />
-  <asp:TextBox ID="txtContains" runat="server" />
-  <asp:DropDownList ID="ddFGroup" runat="server" />
-  <asp:Label ID="Label11" runat="server" />
-  <asp:CheckBox ID="chkActive" runat="server" />
-  <asp:CheckBox ID="chkOnLeave" runat="server" />
-  <asp:CheckBox ID="chkTerminated" runat="server" />
-  <asp:DropDownList ID="ddOrAnd" runat="server"><asp:ListItem Value="OR">Or</asp:ListItem><asp:ListItem Value="AND">And</asp:ListItem></asp:DropDownList>
+  <div id="divDashFilterUsers" runat="server">
+    <asp:CheckBox ID="chkFilter" runat="server" AutoPostBack="true" />
+    <asp:Label ID="Label10" runat="server" />
+    <asp:TextBox ID="txtStart" runat="server" />
+    <asp:TextBox ID="txtContains" runat="server" />
+    <asp:DropDownList ID="ddFGroup" runat="server" />
+    <asp:Label ID="Label11" runat="server" />
+    <asp:CheckBox ID="chkActive" runat="server" />
+    <asp:CheckBox ID="chkOnLeave" runat="server" />
+    <asp:CheckBox ID="chkTerminated" runat="server" />
+    <asp:DropDownList ID="ddOrAnd" runat="server"><asp:ListItem Value="OR">Or</asp:ListItem><asp:ListItem Value="AND">And</asp:ListItem></asp:DropDownList>
+  </div>
   <asp:Label ID="Label12" runat="server" />
   <asp:Label ID="Label13" runat="server" />
   <asp:Label ID="Label14" runat="server" />
@@ -62,7 +63,7 @@
   <asp:Label ID="lblDefault" runat="server" />
   <asp:Label ID="lblCalendarView" runat="server" />
   <asp:DropDownList ID="ddHomeDefault" runat="server" />
-  <ao:MonoDataGrid ID="gridChartCategory" runat="server" AutoGenerateColumns="false">
+  <ao:MonoDataGrid ID="gridChartCategory" runat="server" AutoGenerateColumns="false" ShowFooter="true">
     <Columns>
       <asp:BoundColumn DataField="chart_category_id"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundColumn>
       <asp:BoundColumn DataField="flag_system"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundColumn>

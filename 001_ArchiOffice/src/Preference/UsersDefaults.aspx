@@ -2,9 +2,16 @@
 <%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
 <!DOCTYPE html>
 <html>
-<head runat="server"><title>UsersDefaults</title><style>.hide { display: none; }</style></head>
+<head runat="server"><title>UsersDefaults</title><style>.hide { display: none; }</style><script type="text/javascript">
+  // The number of users ticked for update notices goes back with the form (the page shows "n Selected").
+  function fpCountSelected() {
+    var n = 0, boxes = document.querySelectorAll('#gridUsersForNotification input[type=checkbox]');
+    for (var i = 0; i < boxes.length; i++) if (boxes[i].checked) n++;
+    document.getElementById('CountHiddenField').value = n;
+  }
+</script></head>
 <body>
-<form id="form1" runat="server">
+<form id="form1" runat="server" onsubmit="fpCountSelected();">
   <asp:ScriptManager ID="ScriptManagerStartup" runat="server" />
   <asp:Panel ID="pnlTB" runat="server" />
   <asp:ImageButton ID="cmdSave" runat="server" AlternateText="cmdSave" />

@@ -44,17 +44,18 @@
       <asp:TemplateColumn><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:TemplateColumn>
     </Columns>
   </ao:MonoDataGrid>
-  <div id="divOtherOptionsFilterUsers" runat="server"></div>
-  <asp:CheckBox ID="chkFilter" runat="server" AutoPostBack="true" />
-  <asp:Label ID="Label10" runat="server" />
-  <asp:TextBox ID="txtStart" runat="server" />
-  <asp:TextBox ID="txtContains" runat="server" />
-  <asp:DropDownList ID="ddFGroup" runat="server" />
-  <asp:Label ID="Label11" runat="server" />
-  <asp:CheckBox ID="chkActive" runat="server" />
-  <asp:CheckBox ID="chkOnLeave" runat="server" />
-  <asp:CheckBox ID="chkTerminated" runat="server" />
-  <asp:DropDownList ID="ddOrAnd" runat="server"><asp:ListItem Value="OR">Or</asp:ListItem><asp:ListItem Value="AND">And</asp:ListItem></asp:DropDownList>
+  <div id="divOtherOptionsFilterUsers" runat="server">
+    <asp:CheckBox ID="chkFilter" runat="server" AutoPostBack="true" />
+    <asp:Label ID="Label10" runat="server" />
+    <asp:TextBox ID="txtStart" runat="server" />
+    <asp:TextBox ID="txtContains" runat="server" />
+    <asp:DropDownList ID="ddFGroup" runat="server" />
+    <asp:Label ID="Label11" runat="server" />
+    <asp:CheckBox ID="chkActive" runat="server" />
+    <asp:CheckBox ID="chkOnLeave" runat="server" />
+    <asp:CheckBox ID="chkTerminated" runat="server" />
+    <asp:DropDownList ID="ddOrAnd" runat="server"><asp:ListItem Value="OR">Or</asp:ListItem><asp:ListItem Value="AND">And</asp:ListItem></asp:DropDownList>
+  </div>
   <asp:Label ID="Label12" runat="server" />
   <asp:Label ID="Label13" runat="server" />
   <asp:Label ID="Label14" runat="server" />

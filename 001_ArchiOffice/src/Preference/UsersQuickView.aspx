@@ -14,16 +14,16 @@
   <asp:Panel ID="pnlMain" runat="server" />
   <asp:LinkButton ID="lnkPrint" runat="server" Text="lnkPrint" />
   <div id="divEmployeeQuickView" runat="server"></div>
-  <ao:MonoDataGrid ID="gridEmployeeQuickView" runat="server" AutoGenerateColumns="false">
+  <ao:MonoDataGrid ID="gridEmployeeQuickView" runat="server" AutoGenerateColumns="false" AllowSorting="true">
     <Columns>
       <asp:BoundColumn DataField="user_id"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundColumn>
-      <asp:BoundColumn DataField="UserName" HeaderText="Employee" />
-      <asp:BoundColumn DataField="CHrs" HeaderText="Chargeable" />
-      <asp:BoundColumn DataField="NCHrs" HeaderText="Non-chargeable" />
-      <asp:BoundColumn DataField="IHrs" HeaderText="Internal" />
-      <asp:BoundColumn DataField="THrs" HeaderText="Total" />
-      <asp:BoundColumn DataField="RequiredHrs" HeaderText="Required" />
-      <asp:TemplateColumn HeaderText="Efficiency"><ItemTemplate><asp:Label ID="lblWKEfficiency" runat="server" Text='<%# string.Format("{0:0}%", Convert.ToDouble(Eval("Efficiency")) * 100) %>' /></ItemTemplate></asp:TemplateColumn>
+      <asp:BoundColumn DataField="UserName" HeaderText="Employee" SortExpression="UserName" />
+      <asp:BoundColumn DataField="CHrs" HeaderText="Chargeable" SortExpression="CHrs" />
+      <asp:BoundColumn DataField="NCHrs" HeaderText="Non-chargeable" SortExpression="NCHrs" />
+      <asp:BoundColumn DataField="IHrs" HeaderText="Internal" SortExpression="IHrs" />
+      <asp:BoundColumn DataField="THrs" HeaderText="Total" SortExpression="THrs" />
+      <asp:BoundColumn DataField="RequiredHrs" HeaderText="Required" SortExpression="RequiredHrs" />
+      <asp:TemplateColumn HeaderText="Efficiency" SortExpression="Efficiency"><ItemTemplate><asp:Label ID="lblWKEfficiency" runat="server" Text='<%# string.Format("{0:0}%", Convert.ToDouble(Eval("Efficiency")) * 100) %>' /></ItemTemplate></asp:TemplateColumn>
     </Columns>
   </ao:MonoDataGrid>
   <asp:Label ID="Label2" runat="server" />
@@ -31,11 +31,12 @@
   <asp:Label ID="Label4" runat="server" />
   <asp:TextBox ID="txtWeekEfficiency" runat="server" />
   <asp:Panel ID="pnlTextBoxes" runat="server" />
-  <asp:Panel ID="UpperControls" runat="server" />
-  <asp:Label ID="Label5" runat="server" />
-  <asp:TextBox ID="txtControlHours" runat="server" />
-  <asp:Label ID="Label1" runat="server" />
-  <asp:TextBox ID="txtEfficiencyThreshold" runat="server" />
+  <asp:Panel ID="UpperControls" runat="server">
+    <asp:Label ID="Label5" runat="server" />
+    <asp:TextBox ID="txtControlHours" runat="server" />
+    <asp:Label ID="Label1" runat="server" />
+    <asp:TextBox ID="txtEfficiencyThreshold" runat="server" />
+  </asp:Panel>
   <asp:Label ID="lbldate" runat="server" />
   <asp:Panel ID="LowerControls" runat="server" />
   <uc:DateTimeRangeSelector ID="drsslip_date" runat="server" />

@@ -11,21 +11,22 @@
   <asp:Button ID="Button1" runat="server" Text="Button1" />
   <asp:Button ID="Button2" runat="server" Text="Button2" />
   <asp:Panel ID="pnlmain" runat="server">
-    <asp:Panel ID="p" runat="server" />
-    <asp:Label ID="Label10" runat="server" />
-    <uc:DateTimeRangeSelector ID="drstransaction_date" runat="server" />
-    <asp:Label ID="Label24" runat="server" />
-    <asp:CheckBox ID="chkflag_exported_to_accounting" runat="server" />
-    <asp:Label ID="Label13" runat="server" />
-    <asp:TextBox ID="txtamount" runat="server" />
-    <asp:Label ID="Label2" runat="server" />
-    <asp:Label ID="Label3" runat="server" />
-    <asp:TextBox ID="txtproject_number_ft" runat="server" />
-    <asp:TextBox ID="txtproject_name_ft" runat="server" />
-    <asp:Label ID="Label4" runat="server" />
-    <asp:TextBox ID="txtcontact_name_fm" runat="server" />
-    <asp:Label ID="Label5" runat="server" />
-    <asp:TextBox ID="txtclc_transaction_type" runat="server" />
+    <asp:Panel ID="p" runat="server">
+      <asp:Label ID="Label10" runat="server" />
+      <uc:DateTimeRangeSelector ID="drstransaction_date" runat="server" />
+      <asp:Label ID="Label24" runat="server" />
+      <asp:CheckBox ID="chkflag_exported_to_accounting" runat="server" />
+      <asp:Label ID="Label13" runat="server" />
+      <asp:TextBox ID="txtamount" runat="server" />
+      <asp:Label ID="Label2" runat="server" />
+      <asp:Label ID="Label3" runat="server" />
+      <asp:TextBox ID="txtproject_number_ft" runat="server" />
+      <asp:TextBox ID="txtproject_name_ft" runat="server" />
+      <asp:Label ID="Label4" runat="server" />
+      <asp:TextBox ID="txtcontact_name_fm" runat="server" />
+      <asp:Label ID="Label5" runat="server" />
+      <asp:TextBox ID="txtclc_transaction_type" runat="server" />
+    </asp:Panel>
   </asp:Panel>
   <asp:Panel ID="panel1" runat="server" />
   <asp:Button ID="btnextend" runat="server" Text="btnextend" />

@@ -92,9 +92,13 @@ CREATE TABLE [dbo].[BQLicense] (
 )
 GO
 
+-- chart_type, chart_category, user_id: the charts the dashboard setup of a user offers (Preference/UsersDashBoardsDefault)
 CREATE TABLE [dbo].[chart] (
     [chart_id] uniqueidentifier NOT NULL,
     [chart_name] nvarchar(255) NULL,
+    [chart_type] nvarchar(255) NULL,
+    [chart_category] nvarchar(255) NULL,
+    [user_id] uniqueidentifier NULL,
     CONSTRAINT [PK_chart] PRIMARY KEY ([chart_id])
 )
 GO
@@ -460,10 +464,21 @@ CREATE TABLE [dbo].[event_document] (
 )
 GO
 
+-- pattern .. MonthofYear: the repeat pattern the event repeat dialog (001 Cal/RepeatEvent) saves through clsEvents.InsertRecurrenceEntry
 CREATE TABLE [dbo].[event_recurrence] (
     [event_recurrence_id] uniqueidentifier NOT NULL,
     [range_type] nvarchar(255) NULL,
     [number_of_occurrences] int NULL,
+    [pattern] nvarchar(255) NULL,
+    [frequency] int NULL,
+    [pattern_type] int NULL,
+    [days_of_week] nvarchar(255) NULL,
+    [qualifier] nvarchar(255) NULL,
+    [start_datetime] datetime NULL,
+    [stop_datetime] datetime NULL,
+    [occurrence_end_by] datetime NULL,
+    [DayofMonth] int NULL,
+    [MonthofYear] int NULL,
     CONSTRAINT [PK_event_recurrence] PRIMARY KEY ([event_recurrence_id])
 )
 GO
@@ -2319,8 +2334,10 @@ CREATE TABLE [dbo].[user_hr] (
 )
 GO
 
+-- user_registry_id DEFAULT NEWID(): AOCulture.gf_SaveUserPageView inserts rows without the key (the
+-- "maintain state" option of Preference/UsersOtherOptions)
 CREATE TABLE [dbo].[user_registry] (
-    [user_registry_id] uniqueidentifier NOT NULL,
+    [user_registry_id] uniqueidentifier NOT NULL DEFAULT NEWID(),
     [selected_tab] nvarchar(255) NULL,
     [selectedID] nvarchar(255) NULL,
     [user_id] uniqueidentifier NULL,
