@@ -7,3 +7,5 @@ done
 export STUBS_NATIVE="$_stubs/native-out"
 export LD_LIBRARY_PATH="$STUBS_NATIVE${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}"
 export MONO_IOMAP=all
+# the regional setting of the server the app runs on (Mono takes the culture from LANG; C gives no currency sign)
+export LANG=en_US.UTF-8
