@@ -30,7 +30,7 @@
   </asp:DataGrid>
   <asp:Label ID="lblAcctBalance" runat="server" />
   <asp:Label ID="lnkrefundAmount" runat="server" />
-  <asp:LinkButton ID="lnkrefund" runat="server" Text="lnkrefund" />
+  <asp:LinkButton ID="lnkrefund" runat="server" Text="lnkrefund" OnClientClick="if (document.getElementById('hdnrefunmsg').value == '0') window.open('../Billing/TransactionDetail.aspx?ContactID=' + document.getElementById('hdncontactid').value + '&TransID=New&Refund=' + document.getElementById('hdnrefundamount').value + '&RQF=CONTACT'); return false;" />
   <asp:TextBox ID="txtPayment" runat="server" />
   <asp:TextBox ID="txtCredit" runat="server" />
   <asp:TextBox ID="txtRetainer" runat="server" />

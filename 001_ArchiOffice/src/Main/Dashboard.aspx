@@ -9,7 +9,7 @@
 <form id="form1" runat="server">
   <div id="nav">
     <a href="../Contact/ContactList.aspx">Contacts</a> | <a href="../Project/ProjectList.aspx">Projects</a> |
-    <a href="../Cal/Calendar.aspx">Calendar</a> | <a href="../TimeExpense/TimeAndExpense.aspx?Page=Time">Time &amp; Expense</a> |
+    <a href="../Cal/CalendarDetailView.aspx?Page=Calendar">Calendar</a> | <a href="../TimeExpense/TimeAndExpense.aspx?Page=Time">Time &amp; Expense</a> |
     <a href="../Billing/Billing.aspx">Billing</a> | <a href="../ListForms/DocumentList.aspx">Documents</a> |
     <a href="ReportCenter.aspx">Report Center</a> | <a href="../Preference/Preference.aspx?Page=Preference">Preferences</a> |
     <a href="../Search/BillingSearch.aspx">Find invoices</a> | <a href="../Search/TransactionSearch.aspx">Find payments</a>
