@@ -272,14 +272,14 @@ Public Class ProjectAwardDetailView
             End If
             Dim awardFileName As String = awardId.ToString() & Extention
 
-            Call Document.gf_Create_Directory(Server.MapPath("~\AOPhotos\ProjectAwards"))
+            Call Document.gf_Create_Directory(Server.MapPath("~/AOPhotos/ProjectAwards"))
 
-            path = Server.MapPath("~\AOPhotos\ProjectAwards\" & awardFileName)
+            path = Server.MapPath("~/AOPhotos/ProjectAwards/" & awardFileName)
             If System.IO.File.Exists(path) Then
                 IO.File.Delete(path)
             End If
 
-            fileUploaddocument.SaveAs(Server.MapPath("~\AOPhotos\ProjectAwards\" & awardFileName))
+            fileUploaddocument.SaveAs(Server.MapPath("~/AOPhotos/ProjectAwards/" & awardFileName))
 
             ImgAward.ImageUrl = Nothing
             ImgAward.ImageUrl = "..\AOPhotos\ProjectAwards\" & awardFileName

@@ -179,12 +179,12 @@ Partial Public Class ProjectTeamDetailView
 
             If Not strArrExt.Contains(strExt) Then Exit Sub
 
-            Document.gf_Create_Directory(Server.MapPath("~\AOPhotos\ProjectTeam"))
-            strOldFilePath = Server.MapPath("~\AOPhotos\ProjectTeam\" + hdn_MemberId.Value + strExt)
+            Document.gf_Create_Directory(Server.MapPath("~/AOPhotos/ProjectTeam"))
+            strOldFilePath = Server.MapPath("~/AOPhotos/ProjectTeam/" + hdn_MemberId.Value + strExt)
             If IO.File.Exists(strOldFilePath) = True Then
                 IO.File.Delete(strOldFilePath)
             End If
-            fileUploaddocument.SaveAs(Server.MapPath("~\AOPhotos\ProjectTeam\" + hdn_MemberId.Value + strExt))
+            fileUploaddocument.SaveAs(Server.MapPath("~/AOPhotos/ProjectTeam/" + hdn_MemberId.Value + strExt))
             hdn_imgpath.Value = "..\AOPhotos\ProjectTeam\" + hdn_MemberId.Value + strExt
             ImgMember.ImageUrl = hdn_imgpath.Value
             fp_SaveData()
@@ -240,7 +240,7 @@ Partial Public Class ProjectTeamDetailView
     End Sub
 
     Private Function fp_IsInPhotoFolder(ByVal strFullPath As String) As Boolean
-        Dim strBase As String = IO.Path.GetFullPath(Server.MapPath("~\AOPhotos\ProjectTeam")).TrimEnd(IO.Path.DirectorySeparatorChar) & IO.Path.DirectorySeparatorChar
+        Dim strBase As String = IO.Path.GetFullPath(Server.MapPath("~/AOPhotos/ProjectTeam")).TrimEnd(IO.Path.DirectorySeparatorChar) & IO.Path.DirectorySeparatorChar
         Return IO.Path.GetFullPath(strFullPath).StartsWith(strBase, StringComparison.OrdinalIgnoreCase)
     End Function
 

@@ -603,7 +603,7 @@ Public Class UsersHR
     End Sub
 
     Private Sub cmdAddPicture_Click(sender As Object, e As EventArgs) Handles cmdAddPicture.Click
-        Document.gf_Create_Directory(Server.MapPath("~\AOPhotos\User_Photos"))
+        Document.gf_Create_Directory(Server.MapPath("~/AOPhotos/User_Photos"))
 
         Dim lc_FilePath As String = gp_AddPicture(fuPicture, gridUser.SelectedItem.Cells(0).Text, "~\AOPhotos\User_Photos")
 

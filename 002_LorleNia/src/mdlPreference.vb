@@ -139,10 +139,10 @@ Public Module mdlPreference
             imgLogo.ImageUrl = "~/Preference/frmDisplayImage.aspx?pField=" & pField
             sDestination = sDestination.Replace(System.IO.Path.GetFileName(sDestination), pField & ".bmp")
 
-            If Not (System.IO.Directory.Exists(HttpContext.Current.Server.MapPath("~\AOPhotos\Logos\"))) Then
-                System.IO.Directory.CreateDirectory(HttpContext.Current.Server.MapPath("~\AOPhotos\Logos\"))
+            If Not (System.IO.Directory.Exists(HttpContext.Current.Server.MapPath("~/AOPhotos/Logos/"))) Then
+                System.IO.Directory.CreateDirectory(HttpContext.Current.Server.MapPath("~/AOPhotos/Logos/"))
             End If
-            Dim sLogoSavePath As String = HttpContext.Current.Server.MapPath("~\AOPhotos\Logos\")
+            Dim sLogoSavePath As String = HttpContext.Current.Server.MapPath("~/AOPhotos/Logos/")
             Try
                 If System.IO.File.Exists(sDestination) Then
                     System.IO.File.Delete(sDestination)
