@@ -78,14 +78,18 @@ Public Module mdlGlobalFunctions
     ' a helper has closed (project_phase.Get_Project_phases closes it) is opened again first, as
     ' mdlData's helpers do.
     Public Function gf_GetSettings(ByRef AppName As String, ByRef KeyName As String, Optional ByVal pDefault As String = "", Optional ByVal pType As String = "String") As String
-        If TryCast(HttpContext.Current?.Session?("cnGlobal"), SqlClient.SqlConnection)?.State = ConnectionState.Closed Then HttpContext.Current.Session("cnGlobal").Open()
+        OpenClosedGlobalConnection()
         Return ArchiOfficeAdmin.mdlGProc.gf_GetSettings(AppName, KeyName, pDefault, pType)
     End Function
 
     Public Function gf_WriteSettings(ByVal AppName As String, ByVal KeyName As String, ByVal value As String)
-        If TryCast(HttpContext.Current?.Session?("cnGlobal"), SqlClient.SqlConnection)?.State = ConnectionState.Closed Then HttpContext.Current.Session("cnGlobal").Open()
+        OpenClosedGlobalConnection()
         Return ArchiOfficeAdmin.mdlGProc.gf_WriteSettings(AppName, KeyName, value)
     End Function
+
+    Private Sub OpenClosedGlobalConnection()
+        If TryCast(HttpContext.Current?.Session?("cnGlobal"), SqlClient.SqlConnection)?.State = ConnectionState.Closed Then HttpContext.Current.Session("cnGlobal").Open()
+    End Sub
 
     Public Function gf_CleanString(ByVal sInput As String) As String
         Return ArchiOfficeAdmin.mdlGProc.gf_CleanString(sInput)

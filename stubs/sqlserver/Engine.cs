@@ -126,7 +126,8 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
 
     static readonly Regex ParamRx = new(@"(?<![\w@])@[\w@#$]+", RegexOptions.Compiled);
 
-    void Bind(SqliteCommand cmd, string sql, Dictionary<string, Var> ps)
+    /// <param name="verbatim">parameters bound as sent, not normalised (see TextColumnParams)</param>
+    void Bind(SqliteCommand cmd, string sql, Dictionary<string, Var> ps, HashSet<string> verbatim = null)
     {
         ps ??= vars;
         foreach (var name in StripLiterals(sql).Let(s => ParamRx.Matches(s)).Select(m => m.Value).Distinct(StringComparer.OrdinalIgnoreCase))
@@ -616,13 +617,10 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
             default: throw new TSqlException(kind + " is not supported by the SQL Server stand-in.", 156);
         }
         if (Trace) TraceOut.WriteLine("[" + Spid + "] " + sql);
-        using var cmd = Lite.CreateCommand(); cmd.CommandText = sql;
-        verbatim = kind == "DELETE" ? null : TextColumnParams(t, kind); Bind(cmd, sql, null); verbatim = null; cmd.CommandTimeout = 1;
+        using var cmd = Lite.CreateCommand(); cmd.CommandText = sql; Bind(cmd, sql, null, kind == "DELETE" ? null : TextColumnParams(t, kind)); cmd.CommandTimeout = 1;
         int n = Busy(() => cmd.ExecuteNonQuery());
         DoneCount(rpc, kind == "INSERT" ? 0xC3 : kind == "UPDATE" ? 0xC5 : 0xC4, n);
     }
-
-    HashSet<string> verbatim;
 
     /// <summary>The parameters an INSERT or UPDATE stores in a text column: kept as sent, as SQL Server keeps nvarchar text
     /// (a GUID-looking value is normalised only where it meets a uniqueidentifier).</summary>

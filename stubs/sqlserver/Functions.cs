@@ -95,10 +95,10 @@ public static class Functions
             return Convert.ToString(DatePart(part, d), Inv);
         }, isDeterministic: true);
         c.CreateFunction("tsql_convert", (string type, object v) => ConvertTo(type, v, null, false), isDeterministic: true);
-        c.CreateFunction("tsql_decstr", (object v, long scale) => v == null ? null : ToDouble(v).ToString("F" + scale, Inv), isDeterministic: true);
         c.CreateFunction("tsql_convert", (string type, object v, object style) => ConvertTo(type, v, style, false), isDeterministic: true);
         c.CreateFunction("tsql_try_convert", (string type, object v) => ConvertTo(type, v, null, true), isDeterministic: true);
         c.CreateFunction("tsql_try_convert", (string type, object v, object style) => ConvertTo(type, v, style, true), isDeterministic: true);
+        c.CreateFunction("tsql_decstr", (object v, long scale) => v == null ? null : ToDouble(v).ToString("F" + scale, Inv), isDeterministic: true);
 
         c.CreateFunction("tsql_db_name", () => e.Db, isDeterministic: false);
         c.CreateFunction("tsql_db_name", (object id) => e.Db, isDeterministic: false);
