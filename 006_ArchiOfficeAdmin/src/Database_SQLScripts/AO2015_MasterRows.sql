@@ -218,12 +218,58 @@ GO
 -- the document pages copy its clc_image_scaled into a String, so it has one, in the folder
 -- DocumentsTypes keeps type images in.
 INSERT INTO [dbo].[pref_document_type] ([pref_document_type_id], [ext_type], [ol_client_id], [clc_image_scaled]) VALUES ('00000016-0000-0000-0000-000000000000', N'Folder', 1, N'..\AOPhotos\DocumentTypes\Folder.png')
+-- The common file types, each with its icon: the document pages look a file's type up by its extension
+-- in ext_pc or ext_mac (pref_document_type.gf_GetDocType) and save no file whose type has none or has no
+-- icon. The icons are blank placeholders, named by type id as DocumentsTypes names an uploaded one.
+INSERT INTO [dbo].[pref_document_type] ([pref_document_type_id], [ext_type], [ext_pc], [ext_mac], [ol_client_id], [clc_image_scaled]) VALUES ('00000001-0000-0000-0000-000000000000', N'PDF', N'pdf', N'pdf', 1, N'..\AOPhotos\DocumentTypes\00000001-0000-0000-0000-000000000000.png')
+INSERT INTO [dbo].[pref_document_type] ([pref_document_type_id], [ext_type], [ext_pc], [ext_mac], [ol_client_id], [clc_image_scaled]) VALUES ('00000002-0000-0000-0000-000000000000', N'Word', N'doc, docx, rtf', N'doc, docx, rtf', 1, N'..\AOPhotos\DocumentTypes\00000002-0000-0000-0000-000000000000.png')
+INSERT INTO [dbo].[pref_document_type] ([pref_document_type_id], [ext_type], [ext_pc], [ext_mac], [ol_client_id], [clc_image_scaled]) VALUES ('00000003-0000-0000-0000-000000000000', N'Excel', N'xls, xlsx, csv', N'xls, xlsx, csv', 1, N'..\AOPhotos\DocumentTypes\00000003-0000-0000-0000-000000000000.png')
+INSERT INTO [dbo].[pref_document_type] ([pref_document_type_id], [ext_type], [ext_pc], [ext_mac], [ol_client_id], [clc_image_scaled]) VALUES ('00000004-0000-0000-0000-000000000000', N'PowerPoint', N'ppt, pptx', N'ppt, pptx', 1, N'..\AOPhotos\DocumentTypes\00000004-0000-0000-0000-000000000000.png')
+INSERT INTO [dbo].[pref_document_type] ([pref_document_type_id], [ext_type], [ext_pc], [ext_mac], [ol_client_id], [clc_image_scaled]) VALUES ('00000005-0000-0000-0000-000000000000', N'Text', N'txt', N'txt', 1, N'..\AOPhotos\DocumentTypes\00000005-0000-0000-0000-000000000000.png')
+INSERT INTO [dbo].[pref_document_type] ([pref_document_type_id], [ext_type], [ext_pc], [ext_mac], [ol_client_id], [clc_image_scaled]) VALUES ('00000006-0000-0000-0000-000000000000', N'Image', N'jpg, jpeg, png, gif, bmp, tif, tiff', N'jpg, jpeg, png, gif, bmp, tif, tiff', 1, N'..\AOPhotos\DocumentTypes\00000006-0000-0000-0000-000000000000.png')
+INSERT INTO [dbo].[pref_document_type] ([pref_document_type_id], [ext_type], [ext_pc], [ext_mac], [ol_client_id], [clc_image_scaled]) VALUES ('00000007-0000-0000-0000-000000000000', N'CAD', N'dwg, dxf', N'dwg, dxf', 1, N'..\AOPhotos\DocumentTypes\00000007-0000-0000-0000-000000000000.png')
+INSERT INTO [dbo].[pref_document_type] ([pref_document_type_id], [ext_type], [ext_pc], [ext_mac], [ol_client_id], [clc_image_scaled]) VALUES ('00000008-0000-0000-0000-000000000000', N'Email', N'eml, msg', N'eml, msg', 1, N'..\AOPhotos\DocumentTypes\00000008-0000-0000-0000-000000000000.png')
+INSERT INTO [dbo].[pref_document_type] ([pref_document_type_id], [ext_type], [ext_pc], [ext_mac], [ol_client_id], [clc_image_scaled]) VALUES ('00000009-0000-0000-0000-000000000000', N'Archive', N'zip', N'zip', 1, N'..\AOPhotos\DocumentTypes\00000009-0000-0000-0000-000000000000.png')
 GO
 -- value_lists_values: the map site InsertUser gives each new user (vl_id 22, name 'Google Maps'), and
 -- the contact address tabs (vl_id 19, addflag 1; contact.aspx needs at least one to count the tabs).
 INSERT INTO [dbo].[value_lists_values] ([vl_values_id], [vl_id], [ol_client_id], [name], [sort_order]) VALUES ('00000001-0000-0000-0000-000000000022', 22, 1, N'Google Maps', 1)
 INSERT INTO [dbo].[value_lists_values] ([vl_values_id], [vl_id], [ol_client_id], [name], [description], [sort_order], [addflag]) VALUES ('00000001-0000-0000-0000-000000000019', 19, 1, N'Business', N'Business', 1, 1)
 INSERT INTO [dbo].[value_lists_values] ([vl_values_id], [vl_id], [ol_client_id], [name], [description], [sort_order], [addflag]) VALUES ('00000002-0000-0000-0000-000000000019', 19, 1, N'Home', N'Home', 2, 1)
+-- The lists pages bind and then read SelectedItem from, or offer with no row: payment terms in days
+-- (vl_id 6, numeric descriptions, which BillingDefaults lists), phone number formats (vl_id 21, which
+-- SystemFormats stores by description), note types (7), drawing statuses (14) and submittal statuses
+-- (17; a new submittal shows its blank first choice as "Pending").
+INSERT INTO [dbo].[value_lists_values] ([vl_values_id], [vl_id], [ol_client_id], [name], [description], [sort_order]) VALUES ('00000001-0000-0000-0000-000000000006', 6, 1, N'0', N'0', 1)
+INSERT INTO [dbo].[value_lists_values] ([vl_values_id], [vl_id], [ol_client_id], [name], [description], [sort_order]) VALUES ('00000002-0000-0000-0000-000000000006', 6, 1, N'15', N'15', 2)
+INSERT INTO [dbo].[value_lists_values] ([vl_values_id], [vl_id], [ol_client_id], [name], [description], [sort_order]) VALUES ('00000003-0000-0000-0000-000000000006', 6, 1, N'30', N'30', 3)
+INSERT INTO [dbo].[value_lists_values] ([vl_values_id], [vl_id], [ol_client_id], [name], [description], [sort_order]) VALUES ('00000004-0000-0000-0000-000000000006', 6, 1, N'45', N'45', 4)
+INSERT INTO [dbo].[value_lists_values] ([vl_values_id], [vl_id], [ol_client_id], [name], [description], [sort_order]) VALUES ('00000005-0000-0000-0000-000000000006', 6, 1, N'60', N'60', 5)
+INSERT INTO [dbo].[value_lists_values] ([vl_values_id], [vl_id], [ol_client_id], [name], [description], [sort_order]) VALUES ('00000001-0000-0000-0000-000000000021', 21, 1, N'(###) ###-####', N'(###) ###-####', 1)
+INSERT INTO [dbo].[value_lists_values] ([vl_values_id], [vl_id], [ol_client_id], [name], [description], [sort_order]) VALUES ('00000002-0000-0000-0000-000000000021', 21, 1, N'###-###-####', N'###-###-####', 2)
+INSERT INTO [dbo].[value_lists_values] ([vl_values_id], [vl_id], [ol_client_id], [name], [description], [sort_order]) VALUES ('00000003-0000-0000-0000-000000000021', 21, 1, N'###.###.####', N'###.###.####', 3)
+INSERT INTO [dbo].[value_lists_values] ([vl_values_id], [vl_id], [ol_client_id], [name], [description], [sort_order]) VALUES ('00000001-0000-0000-0000-000000000007', 7, 1, N'General', N'General', 1)
+INSERT INTO [dbo].[value_lists_values] ([vl_values_id], [vl_id], [ol_client_id], [name], [description], [sort_order]) VALUES ('00000002-0000-0000-0000-000000000007', 7, 1, N'Phone Call', N'Phone Call', 2)
+INSERT INTO [dbo].[value_lists_values] ([vl_values_id], [vl_id], [ol_client_id], [name], [description], [sort_order]) VALUES ('00000003-0000-0000-0000-000000000007', 7, 1, N'Meeting', N'Meeting', 3)
+INSERT INTO [dbo].[value_lists_values] ([vl_values_id], [vl_id], [ol_client_id], [name], [description], [sort_order]) VALUES ('00000004-0000-0000-0000-000000000007', 7, 1, N'Email', N'Email', 4)
+INSERT INTO [dbo].[value_lists_values] ([vl_values_id], [vl_id], [ol_client_id], [name], [description], [sort_order]) VALUES ('00000005-0000-0000-0000-000000000007', 7, 1, N'Letter', N'Letter', 5)
+INSERT INTO [dbo].[value_lists_values] ([vl_values_id], [vl_id], [ol_client_id], [name], [description], [sort_order]) VALUES ('00000001-0000-0000-0000-000000000014', 14, 1, N'Preliminary', N'Preliminary', 1)
+INSERT INTO [dbo].[value_lists_values] ([vl_values_id], [vl_id], [ol_client_id], [name], [description], [sort_order]) VALUES ('00000002-0000-0000-0000-000000000014', 14, 1, N'For Review', N'For Review', 2)
+INSERT INTO [dbo].[value_lists_values] ([vl_values_id], [vl_id], [ol_client_id], [name], [description], [sort_order]) VALUES ('00000003-0000-0000-0000-000000000014', 14, 1, N'Approved', N'Approved', 3)
+INSERT INTO [dbo].[value_lists_values] ([vl_values_id], [vl_id], [ol_client_id], [name], [description], [sort_order]) VALUES ('00000004-0000-0000-0000-000000000014', 14, 1, N'Issued for Construction', N'Issued for Construction', 4)
+INSERT INTO [dbo].[value_lists_values] ([vl_values_id], [vl_id], [ol_client_id], [name], [description], [sort_order]) VALUES ('00000005-0000-0000-0000-000000000014', 14, 1, N'Superseded', N'Superseded', 5)
+INSERT INTO [dbo].[value_lists_values] ([vl_values_id], [vl_id], [ol_client_id], [name], [description], [sort_order]) VALUES ('00000001-0000-0000-0000-000000000017', 17, 1, N'Approved', N'Approved', 1)
+INSERT INTO [dbo].[value_lists_values] ([vl_values_id], [vl_id], [ol_client_id], [name], [description], [sort_order]) VALUES ('00000002-0000-0000-0000-000000000017', 17, 1, N'Approved as Noted', N'Approved as Noted', 2)
+INSERT INTO [dbo].[value_lists_values] ([vl_values_id], [vl_id], [ol_client_id], [name], [description], [sort_order]) VALUES ('00000003-0000-0000-0000-000000000017', 17, 1, N'Revise and Resubmit', N'Revise and Resubmit', 3)
+INSERT INTO [dbo].[value_lists_values] ([vl_values_id], [vl_id], [ol_client_id], [name], [description], [sort_order]) VALUES ('00000004-0000-0000-0000-000000000017', 17, 1, N'Rejected', N'Rejected', 4)
+-- pref_bill_label: the invoice slip columns Preferences > Billing Labels renames (display_label is the
+-- column, paramvalue the label printed).
+INSERT INTO [dbo].[pref_bill_label] ([pref_bill_label_id], [display_label], [paramvalue], [rep_section], [sort_order], [ol_client_id]) VALUES ('00000001-0000-0000-0000-0000000000b1', N'Date', N'Date', N'InvoiceSlips', 1, 1)
+INSERT INTO [dbo].[pref_bill_label] ([pref_bill_label_id], [display_label], [paramvalue], [rep_section], [sort_order], [ol_client_id]) VALUES ('00000002-0000-0000-0000-0000000000b1', N'Employee', N'Employee', N'InvoiceSlips', 2, 1)
+INSERT INTO [dbo].[pref_bill_label] ([pref_bill_label_id], [display_label], [paramvalue], [rep_section], [sort_order], [ol_client_id]) VALUES ('00000003-0000-0000-0000-0000000000b1', N'Description', N'Description', N'InvoiceSlips', 3, 1)
+INSERT INTO [dbo].[pref_bill_label] ([pref_bill_label_id], [display_label], [paramvalue], [rep_section], [sort_order], [ol_client_id]) VALUES ('00000004-0000-0000-0000-0000000000b1', N'Hours', N'Hours', N'InvoiceSlips', 4, 1)
+INSERT INTO [dbo].[pref_bill_label] ([pref_bill_label_id], [display_label], [paramvalue], [rep_section], [sort_order], [ol_client_id]) VALUES ('00000005-0000-0000-0000-0000000000b1', N'Rate', N'Rate', N'InvoiceSlips', 5, 1)
+INSERT INTO [dbo].[pref_bill_label] ([pref_bill_label_id], [display_label], [paramvalue], [rep_section], [sort_order], [ol_client_id]) VALUES ('00000006-0000-0000-0000-0000000000b1', N'Amount', N'Amount', N'InvoiceSlips', 6, 1)
 GO
 -- preferences_locale: the client's locale, which AOCulture reads at every login (a missing row leaves
 -- the culture name empty); en_US and MM/DD/YYYY are the stored forms the code reads.
@@ -236,7 +282,10 @@ GO
 -- tax: the client's tax row BillingTax reads (no tax; every rate 0, which CDbl needs).
 INSERT INTO [dbo].[preferences] ([pref_id], [ol_client_id], [preferences_locale_id], [project_number], [rfp_number], [department], [default_area_unit_of_measure], [use_contact_address], [use_contact_address_rfp])
     VALUES ('00000001-0000-0000-0000-000000000000', 1, '00000001-0000-0000-0000-000000000000', N'', N'', N'', N'', 0, 0)
-INSERT INTO [dbo].[invoice_defaults] ([invoice_defaults_id], [ol_client_id], [invoice_number], [flag_show_header_footer], [invoice_balance_due]) VALUES ('00000001-0000-0000-0000-000000000000', 1, N'INV-1000', 0, 0)
+-- The new-project code copies invoice_defaults into the project's project_bill row (payment terms of 30
+-- days, expense markup 0 %, PDF output, the standard invoice layout) and reads each without a NULL check.
+INSERT INTO [dbo].[invoice_defaults] ([invoice_defaults_id], [ol_client_id], [invoice_number], [flag_show_header_footer], [invoice_balance_due], [payment_terms_days], [slips_require_approval], [timer_round_to_minutes], [expense_markup_use_percent], [expense_markup], [billing_eff_target_prcnt], [billing_period_timespan], [pref_invoice_output], [invoice_report])
+    VALUES ('00000001-0000-0000-0000-000000000000', 1, N'INV-1000', 0, 0, '00000003-0000-0000-0000-000000000006', 0, 0, 1, 0, 0, N'Monthly', 0, 'c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a03')
 INSERT INTO [dbo].[tax] ([tax_id], [ol_client_id], [tax_method], [flat_rate_percent], [rate1_percent], [rate2_percent], [time_slip_rate_percent], [expense_slip_rate_percent], [time_slip_rate_is_default], [expense_slip_rate_is_default])
     VALUES ('00000001-0000-0000-0000-000000000000', 1, N'no_tax', 0, 0, 0, 0, 0, 0, 0)
 GO
@@ -326,8 +375,8 @@ GO
 -- when user_table is empty), in the Administrator group and given that group's privileges, reports
 -- and home panels the way pref_User_functions.fp_Fill_Security_Group and fp_Fill_Homedetails give
 -- a new user theirs.
-INSERT INTO [dbo].[user_table] ([user_id], [user_logon], [user_password], [is_active], [status], [is_licensed], [ol_client_id], [security_group_id])
-    VALUES ('00000001-0000-0000-0000-000000000000', N'Admin', N'Admin', 1, N'Active', 1, 1, '00000001-0000-0000-0000-000000000000')
+INSERT INTO [dbo].[user_table] ([user_id], [user_logon], [user_password], [is_active], [status], [is_licensed], [ol_client_id], [security_group_id], [clc_user_name], [initials], [contact_id], [user_hr_id], [user_sync_options_id], [calendar_view], [todo_look_ahead], [web_map_url_id], [time_project_vl_format], [skype_default_option], [flag_maintain_state])
+    VALUES ('00000001-0000-0000-0000-000000000000', N'Admin', N'Admin', 1, N'Active', 1, 1, '00000001-0000-0000-0000-000000000000', N'Admin', N'A', '00000001-0000-0000-0000-0000000000c1', '00000001-0000-0000-0000-0000000000a1', '00000001-0000-0000-0000-0000000000a2', N'Weekly', 7, '00000001-0000-0000-0000-000000000022', 1, 0, 1)
 INSERT INTO [dbo].[user_security_privilege] ([user_security_privilege_id], [security_privilege_id], [is_allowed], [user_id], [ol_client_id])
     SELECT NEWID(), [security_privilege_id], [is_allowed], '00000001-0000-0000-0000-000000000000', 1 FROM [dbo].[security_group_privilege] WHERE [security_group_id] = '00000001-0000-0000-0000-000000000000'
 INSERT INTO [dbo].[user_security_report] ([users_security_report_id], [report_id], [user_id], [is_allowed], [ol_client_id])
@@ -335,6 +384,32 @@ INSERT INTO [dbo].[user_security_report] ([users_security_report_id], [report_id
 INSERT INTO [dbo].[home] ([home_id], [home_name], [home_master_id], [user_id], [flag_system], [ol_client_id])
     SELECT NEWID(), [form_name], [home_master_id], '00000001-0000-0000-0000-000000000000',
         CASE WHEN [form_name] IN (N'News', N'TimeExpense', N'Appointments', N'ToDo', N'Invoicing', N'Profitability') THEN 1 ELSE 0 END, 1 FROM [dbo].[home_master]
+-- The Admin user's name, rates and time-slip defaults (user_hr), sync options, and contact with an
+-- address per address tab and its e-mail, as pref_User_functions.InsertUser gives every user: time
+-- slips read the cost rate from user_hr, invoices and employee lists join the user's contact.
+INSERT INTO [dbo].[user_hr] ([user_hr_id], [user_id], [ol_client_id], [bill_rate], [cost_rate], [dpe_salary], [dse_salary], [req_hours1], [req_hours2], [req_hours3], [req_hours4], [req_hours5], [req_hours6], [req_hours7], [is_te_prefilled], [time_expense_slip_date_option], [time_expense_slip_proj_option], [time_expense_slip_emp_option], [time_expense_slip_type_option])
+    VALUES ('00000001-0000-0000-0000-0000000000a1', '00000001-0000-0000-0000-000000000000', 1, 0, 0, 0, 0, 0, 8, 8, 8, 8, 8, 0, 1, N'Current Date', N'Blank', N'Current User', N'Time')
+INSERT INTO [dbo].[user_sync_options] ([user_sync_options_id], [user_id], [ol_client_id], [mac_contacts_client], [mac_events_client], [email_signature_type], [sync_emails_flag], [use_sync_flag], [mac_email_client], [pc_client], [flag_attachments_encoded])
+    VALUES ('00000001-0000-0000-0000-0000000000a2', '00000001-0000-0000-0000-000000000000', 1, N'AddrBook', N'iCal', N'Text', 1, 1, N'AppleMail', N'Outlook', 1)
+INSERT INTO [dbo].[contact] ([contact_id], [contact_name], [ol_client_id], [company_name], [category], [user_id], [account_number], [first_name], [last_name], [name_suffix], [clc_flag_active], [clc_flag_sync], [flag_lock], [clc_contact_name_display], [clc_sync_method], [misc_comments], [misc_keywords], [misc_referred], [misc_assignedto], [create_date], [modify_date], [created_by_id], [modified_by_id], [clc_account_balance], [old_fmp_id], [clc_primary_communication], [clc_retainer_balance])
+    VALUES ('00000001-0000-0000-0000-0000000000c1', N'Admin', 1, N'', N'', '00000001-0000-0000-0000-000000000000', N'', N'Admin', N'', N'', 0, 0, 0, N'Admin', N'Outlook', N'', N'', N'', '00000000-0000-0000-0000-000000000000', GETDATE(), GETDATE(), '00000001-0000-0000-0000-000000000000', '00000001-0000-0000-0000-000000000000', 0, NEWID(), N'', 0)
+INSERT INTO [dbo].[address] ([address_id], [contact_id], [ol_client_id], [tab_number], [tab_name], [first_name], [last_name], [company_name], [billing_flag], [directory_flag], [sync_flag], [qblinkid], [create_date], [modify_date], [created_by_id], [modified_by_id])
+    VALUES ('00000001-0000-0000-0000-0000000000d1', '00000001-0000-0000-0000-0000000000c1', 1, 1, N'Business', N'Admin', N'', N'', 0, 0, 0, N'', GETDATE(), GETDATE(), '00000000-0000-0000-0000-000000000000', '00000000-0000-0000-0000-000000000000')
+INSERT INTO [dbo].[address] ([address_id], [contact_id], [ol_client_id], [tab_number], [tab_name], [first_name], [last_name], [company_name], [billing_flag], [directory_flag], [sync_flag], [qblinkid], [create_date], [modify_date], [created_by_id], [modified_by_id])
+    VALUES ('00000002-0000-0000-0000-0000000000d1', '00000001-0000-0000-0000-0000000000c1', 1, 2, N'Home', N'Admin', N'', N'', 0, 0, 0, N'', GETDATE(), GETDATE(), '00000000-0000-0000-0000-000000000000', '00000000-0000-0000-0000-000000000000')
+INSERT INTO [dbo].[communications] ([communication_id], [ol_Client_ID], [description], [extension], [communication_type_id], [sort_order], [shuffle], [address_id], [contact_id], [system_type_id], [qblinkid])
+    VALUES (NEWID(), 1, N'', N'', '00000002-0000-0000-0000-000000000000', 1, 0, '00000001-0000-0000-0000-0000000000d1', '00000001-0000-0000-0000-0000000000c1', 4, N'')
+INSERT INTO [dbo].[communications] ([communication_id], [ol_Client_ID], [description], [extension], [communication_type_id], [sort_order], [shuffle], [address_id], [contact_id], [system_type_id], [qblinkid])
+    VALUES (NEWID(), 1, N'', N'', '00000002-0000-0000-0000-000000000000', 1, 0, '00000002-0000-0000-0000-0000000000d1', '00000001-0000-0000-0000-0000000000c1', 4, N'')
+GO
+-- security_group: "Staff", the default workgroup a new user joins (pref_User_functions.InsertUser and
+-- the Users pages read the one with is_default), allowed every privilege but the System ones and every
+-- report.
+INSERT INTO [dbo].[security_group] ([security_group_id], [ol_client_id], [name], [sort_order], [shuffle], [is_default]) VALUES ('00000002-0000-0000-0000-000000000000', 1, N'Staff', 1, 0, 1)
+INSERT INTO [dbo].[security_group_privilege] ([security_group_privilege_id], [security_group_id], [security_privilege_id], [is_allowed], [ol_client_id])
+    SELECT NEWID(), '00000002-0000-0000-0000-000000000000', [security_privilege_id], CASE WHEN [security_privilege_category_id] = '00000001-0000-0000-0000-000000000000' THEN 0 ELSE 1 END, 1 FROM [dbo].[security_privilege]
+INSERT INTO [dbo].[security_group_report] ([security_group_report_id], [report_id], [security_group_id], [is_allowed], [ol_client_id])
+    SELECT NEWID(), [report_id], '00000002-0000-0000-0000-000000000000', 1, 1 FROM [dbo].[report]
 GO
 -- chart, chart_series: the Home-screen charts the Invoicing, AR, Payments, Profitability and
 -- Realization pages read by their fixed chart_id. Each page adds its filters by replacing the one WHERE of a series query, on aliases I
