@@ -42,15 +42,43 @@ Partial Public Class AOOService
                     Result.Message = "An account with this User ID already exists"
                     Return Result
                 End If
-                Dim newID As Guid = Guid.NewGuid()
-                Cmd = New SqlCommand("INSERT INTO user_table (user_id, user_logon, user_password, clc_user_name, is_active, status, is_licensed, ol_client_id, create_date, modify_date) " &
-                                     "VALUES (@user_id, @user_logon, @user_password, @clc_user_name, 1, 'Active', 0, 1, @create_date, @create_date)", cnGlobal)
-                Cmd.Parameters.AddWithValue("@user_id", newID)
-                Cmd.Parameters.AddWithValue("@user_logon", pAccount.UserID)
-                Cmd.Parameters.AddWithValue("@user_password", pAccount.Password)
-                Cmd.Parameters.AddWithValue("@clc_user_name", (pAccount.FirstName & " " & pAccount.LastName).Trim())
-                Cmd.Parameters.AddWithValue("@create_date", Now)
-                Cmd.ExecuteNonQuery()
+                Dim newID As Guid = Guid.NewGuid(), contactID As Guid = Guid.NewGuid(), hrID As Guid = Guid.NewGuid(), syncID As Guid = Guid.NewGuid()
+                ' The user as the program's user creation (pref_User_functions.InsertUser) makes one: in
+                ' the default workgroup with its rights, reports and home panels, a user_hr row (the rates
+                ' and time-slip defaults time entries read), sync options, and a contact (which invoices
+                ' and employee lists join) with an address per address tab holding the default
+                ' communication types.
+                For Each sSQL As String In {
+                    "INSERT INTO user_table (user_id, user_logon, user_password, clc_user_name, is_active, status, is_licensed, ol_client_id, create_date, modify_date, security_group_id, contact_id, user_hr_id, user_sync_options_id, calendar_view, todo_look_ahead, web_map_url_id, time_project_vl_format, skype_default_option, flag_maintain_state) " &
+                        "SELECT @user_id, @user_logon, @user_password, @clc_user_name, 1, 'Active', 0, 1, @create_date, @create_date, (SELECT TOP 1 security_group_id FROM security_group WHERE is_default <> 0 AND ol_client_id = 1), @contact_id, @user_hr_id, @user_sync_options_id, 'Weekly', 7, " &
+                        "(SELECT TOP 1 vl_values_id FROM value_lists_values WHERE vl_id = 22 AND name = 'Google Maps' AND ol_client_id = 1), 1, ISNULL((SELECT TOP 1 use_skype FROM preferences_user_defaults WHERE ol_client_id = 1), 0), 1",
+                    "INSERT INTO user_hr (user_hr_id, user_id, ol_client_id, bill_rate, cost_rate, dpe_salary, dse_salary, req_hours1, req_hours2, req_hours3, req_hours4, req_hours5, req_hours6, req_hours7, is_te_prefilled, time_expense_slip_date_option, time_expense_slip_proj_option, time_expense_slip_emp_option, time_expense_slip_type_option) " &
+                        "SELECT @user_hr_id, @user_id, 1, ISNULL(MAX(charge_rate), 0), ISNULL(MAX(cost_rate), 0), ISNULL(MAX(dpe_salary), 0), ISNULL(MAX(dse_salary), 0), 0, 8, 8, 8, 8, 8, 0, 1, 'Current Date', 'Blank', 'Current User', 'Time' FROM preferences_user_defaults WHERE ol_client_id = 1",
+                    "INSERT INTO user_sync_options (user_sync_options_id, user_id, ol_client_id, mac_contacts_client, mac_events_client, email_signature_type, sync_emails_flag, use_sync_flag, mac_email_client, pc_client, flag_attachments_encoded) " &
+                        "VALUES (@user_sync_options_id, @user_id, 1, 'AddrBook', 'iCal', 'Text', 1, 1, 'AppleMail', 'Outlook', 1)",
+                    "INSERT INTO contact (contact_id, contact_name, ol_client_id, company_name, category, user_id, account_number, first_name, last_name, name_suffix, clc_contact_name_display, clc_sync_method, misc_comments, misc_keywords, misc_referred, misc_assignedto, create_date, modify_date, created_by_id, modified_by_id, clc_account_balance, old_fmp_id, clc_primary_communication, clc_retainer_balance) " &
+                        "SELECT @contact_id, @clc_user_name, 1, ISNULL((SELECT TOP 1 company_name FROM ol_client WHERE ol_client_id = 1), ''), '', @user_id, '', @first_name, @last_name, '', @clc_user_name, 'Outlook', '', '', '', @empty, @create_date, @create_date, @user_id, @user_id, 0, NEWID(), '', 0",
+                    "INSERT INTO address (address_id, contact_id, ol_client_id, tab_number, tab_name, first_name, last_name, company_name, billing_flag, directory_flag, sync_flag, qblinkid, create_date, modify_date, created_by_id, modified_by_id) " &
+                        "SELECT NEWID(), @contact_id, 1, RANK() OVER (ORDER BY sort_order), CONVERT(varchar(100), description), @first_name, @last_name, ISNULL((SELECT TOP 1 company_name FROM ol_client WHERE ol_client_id = 1), ''), 0, 0, 0, '', @create_date, @create_date, @empty, @empty FROM value_lists_values WHERE vl_id = 19 AND ISNULL(description, '') <> ''",
+                    "INSERT INTO communications (communication_id, ol_Client_ID, description, extension, communication_type_id, sort_order, shuffle, address_id, contact_id, system_type_id, qblinkid) " &
+                        "SELECT NEWID(), 1, '', '', CT.communication_type_id, CT.sort_order, 0, A.address_id, A.contact_id, CT.system_type_id, '' FROM address A, pref_communication_types CT WHERE A.contact_id = @contact_id AND CT.addflag <> 0",
+                    "INSERT INTO user_security_report (users_security_report_id, report_id, user_id, is_allowed, ol_client_id) SELECT NEWID(), report_id, @user_id, ISNULL(is_allowed, 0), 1 FROM security_group_report WHERE security_group_id = (SELECT security_group_id FROM user_table WHERE user_id = @user_id)",
+                    "INSERT INTO user_security_privilege (user_security_privilege_id, security_privilege_id, user_id, is_allowed, ol_client_id) SELECT NEWID(), security_privilege_id, @user_id, ISNULL(is_allowed, 0), 1 FROM security_group_privilege WHERE security_group_id = (SELECT security_group_id FROM user_table WHERE user_id = @user_id)",
+                    "INSERT INTO home (home_id, home_name, home_master_id, user_id, flag_system, ol_client_id) SELECT NEWID(), form_name, home_master_id, @user_id, CASE WHEN form_name IN ('News', 'TimeExpense', 'Appointments', 'ToDo', 'Invoicing', 'Profitability') THEN 1 ELSE 0 END, 1 FROM home_master"}
+                    Cmd = New SqlCommand(sSQL, cnGlobal)
+                    Cmd.Parameters.AddWithValue("@user_id", newID)
+                    Cmd.Parameters.AddWithValue("@user_logon", pAccount.UserID)
+                    Cmd.Parameters.AddWithValue("@user_password", pAccount.Password)
+                    Cmd.Parameters.AddWithValue("@clc_user_name", (pAccount.FirstName & " " & pAccount.LastName).Trim())
+                    Cmd.Parameters.AddWithValue("@first_name", pAccount.FirstName & "")
+                    Cmd.Parameters.AddWithValue("@last_name", pAccount.LastName & "")
+                    Cmd.Parameters.AddWithValue("@create_date", Now)
+                    Cmd.Parameters.AddWithValue("@contact_id", contactID)
+                    Cmd.Parameters.AddWithValue("@user_hr_id", hrID)
+                    Cmd.Parameters.AddWithValue("@user_sync_options_id", syncID)
+                    Cmd.Parameters.AddWithValue("@empty", Guid.Empty)
+                    Cmd.ExecuteNonQuery()
+                Next
                 Result.ID = newID
                 Result.Message = "Account Created Successfully"
             End Using
