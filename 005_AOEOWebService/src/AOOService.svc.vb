@@ -661,10 +661,12 @@ Partial Public Class AOOService
                 .CommandType = CommandType.Text
             End With
 
-            Dim objTimeExpense As EvvaNex.Time_Expense = New EvvaNex.Time_Expense(sConnect, False)
+            Dim objTimeExpense As EvvaNex.Time_Expense
             Dim insertResult As Boolean
             Dim sScreenMessage As String = String.Empty
             For iRecords = 0 To pTimeEntryList.Count - 1
+                ' A fresh slip per entry: only the values that parse are assigned below.
+                objTimeExpense = New EvvaNex.Time_Expense(sConnect, False)
                 If pTimeEntryList(iRecords).ToBeDeleted Then
                     objTimeExpense.TEID = pTimeEntryList(iRecords).TEID
                     objTimeExpense.DeleteTE()
