@@ -375,8 +375,8 @@ GO
 -- when user_table is empty), in the Administrator group and given that group's privileges, reports
 -- and home panels the way pref_User_functions.fp_Fill_Security_Group and fp_Fill_Homedetails give
 -- a new user theirs.
-INSERT INTO [dbo].[user_table] ([user_id], [user_logon], [user_password], [is_active], [status], [is_licensed], [ol_client_id], [security_group_id], [clc_user_name], [initials], [contact_id], [user_hr_id], [user_sync_options_id], [calendar_view], [todo_look_ahead], [web_map_url_id], [time_project_vl_format], [skype_default_option], [flag_maintain_state])
-    VALUES ('00000001-0000-0000-0000-000000000000', N'Admin', N'Admin', 1, N'Active', 1, 1, '00000001-0000-0000-0000-000000000000', N'Admin', N'A', '00000001-0000-0000-0000-0000000000c1', '00000001-0000-0000-0000-0000000000a1', '00000001-0000-0000-0000-0000000000a2', N'Weekly', 7, '00000001-0000-0000-0000-000000000022', 1, 0, 1)
+INSERT INTO [dbo].[user_table] ([user_id], [user_logon], [user_password], [is_active], [status], [is_licensed], [ol_client_id], [security_group_id], [clc_user_name], [initials], [contact_id], [user_hr_id], [user_sync_options_id], [calendar_view], [todo_look_ahead], [web_map_url_id], [time_project_vl_format], [skype_default_option])
+    VALUES ('00000001-0000-0000-0000-000000000000', N'Admin', N'Admin', 1, N'Active', 1, 1, '00000001-0000-0000-0000-000000000000', N'Admin', N'A', '00000001-0000-0000-0000-0000000000c1', '00000001-0000-0000-0000-0000000000a1', '00000001-0000-0000-0000-0000000000a2', N'Weekly', 7, '00000001-0000-0000-0000-000000000022', 1, 0)
 INSERT INTO [dbo].[user_security_privilege] ([user_security_privilege_id], [security_privilege_id], [is_allowed], [user_id], [ol_client_id])
     SELECT NEWID(), [security_privilege_id], [is_allowed], '00000001-0000-0000-0000-000000000000', 1 FROM [dbo].[security_group_privilege] WHERE [security_group_id] = '00000001-0000-0000-0000-000000000000'
 INSERT INTO [dbo].[user_security_report] ([users_security_report_id], [report_id], [user_id], [is_allowed], [ol_client_id])
