@@ -113,12 +113,12 @@ Partial Public Class PreferencesTests
     Public Sub ProjectSubmittals_ANewStatus_IsOfferedAsTheSubmittalsStatus()
         Dim b = OpenAs("Admin", "Admin", "Preference/ProjectSubmittals.aspx")
         Dim list = Regex.Match(b.Html, "<option value=""(\d+)"">Submittal Status</option>").Groups(1).Value
-        b = AddListRow("Preference/ProjectSubmittals.aspx", "gridSubmittals", list, "txtDescription=Revise and resubmit")
-        Dim id = _f.Scalar("SELECT vl_values_id FROM value_lists_values WHERE description = 'Revise and resubmit'")
+        b = AddListRow("Preference/ProjectSubmittals.aspx", "gridSubmittals", list, "txtDescription=Held for review")
+        Dim id = _f.Scalar("SELECT vl_values_id FROM value_lists_values WHERE description = 'Held for review'")
 
         Dim project = OpenNewProject(b, "SU-3001", "Sail Shed")
         Ok(b.Get("Project/ProjectSubmittalDetailview.aspx?Page=Project&LogPage=Project&Project_ID=" & project.ToString()))
-        Assert.Contains($"<option value=""{id}"">Revise and resubmit</option>", Regex.Match(b.Html, "<select name=""ddlStatus"".*?</select>", RegexOptions.Singleline).Value)
+        Assert.Contains($"<option value=""{id}"">Held for review</option>", Regex.Match(b.Html, "<select name=""ddlStatus"".*?</select>", RegexOptions.Singleline).Value)
     End Sub
 
     <Fact>

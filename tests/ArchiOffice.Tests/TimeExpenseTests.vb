@@ -12,10 +12,8 @@ Public Class TimeExpenseTests
 
     Public Sub New(f As WebAppFixture)
         _f = f
-        ' The Admin user's name and HR record (rates, required hours), as the Users pages save them.
-        _f.Scalar("INSERT INTO user_hr (user_hr_id, user_id, cost_rate, bill_rate, req_hours1, req_hours2, req_hours3, req_hours4, req_hours5, req_hours6, req_hours7, ol_client_id) " &
-                  "SELECT NEWID(), @p0, 40, 100, 0, 8, 8, 8, 8, 8, 0, 1 WHERE NOT EXISTS (SELECT 1 FROM user_hr WHERE user_id = @p0)", f.AdminID)
-        _f.Scalar("UPDATE user_table SET user_hr_id = (SELECT user_hr_id FROM user_hr WHERE user_id = @p0), clc_user_name = ISNULL(clc_user_name, 'Admin') WHERE user_id = @p0", f.AdminID)
+        ' The Admin user's rates, as the Users pages save them.
+        _f.Scalar("UPDATE user_hr SET cost_rate = 40, bill_rate = 100 WHERE user_id = @p0", f.AdminID)
         ' A project whose slips need approval, with a phase and a job code (as the project pages save them).
         _f.Scalar("INSERT INTO project (project_id, project_number, project_name, status, flag_slip_approval, ol_client_id) SELECT @p0, 'TE-2001', 'Pier Pavilion', 'Active', 1, 1 WHERE NOT EXISTS (SELECT 1 FROM project WHERE project_id = @p0)", Pier)
         _f.Scalar("INSERT INTO project_member (project_member_id, project_id, user_id, flag_active, flag_approve_slips, bill_rate, ol_client_id) SELECT NEWID(), @p0, @p1, 1, 1, 90, 1 WHERE NOT EXISTS (SELECT 1 FROM project_member WHERE project_id = @p0)", Pier, f.AdminID)

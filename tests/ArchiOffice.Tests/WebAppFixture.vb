@@ -6,7 +6,7 @@ Imports System.Text.RegularExpressions
 
 ''' <summary>
 ''' Starts the SQL Server stand-in with a new company database (CreateTables + MasterRows, then the
-''' company row and the Admin user the Admin app's frmNewdatabase makes) and xsp4 serving 001 twice:
+''' company row the Admin app's open makes: as the README's first run leaves it) and xsp4 serving 001 twice:
 ''' at / with Setting/AO2015Setting.ini written the way the Admin app writes it, and at /fresh with
 ''' no settings yet. Each app folder is a temp folder linking 001's files. Stops both at the end.
 ''' What both print goes to xsp4.log and sqlserver.log in LogFolder.
@@ -74,23 +74,19 @@ Public Class WebAppFixture
         End Using
     End Function
 
-    ''' <summary>The company and Admin user (as the Admin app makes them) and this user's day.</summary>
+    ''' <summary>The company row (as the Admin app's open makes it) and the Admin user's day: the
+    ''' database starts as the README's first run leaves it.</summary>
     Private Sub Seed(ByVal connectionString As String)
         Dim otherUser As Guid = Guid.NewGuid(), project As Guid = Guid.NewGuid()
         Dim contact As Guid = Guid.NewGuid(), other As Guid = Guid.NewGuid()
         Using cn As New SqlConnection(connectionString)
             cn.Open()
-            ' The Admin user as frmNewdatabase makes it when the master rows bring none; its
-            ' privileges and the locale row are what the master rows are to bring (requested).
-            Using cmd As New SqlCommand("INSERT INTO user_table (user_id, user_logon, user_password, is_active, status, is_licensed, ol_client_id) SELECT NEWID(), 'Admin', 'Admin', 1, 'Active', 1, 1 WHERE NOT EXISTS (SELECT 1 FROM user_table)", cn)
-                cmd.ExecuteNonQuery()
-                cmd.CommandText = "SELECT user_id FROM user_table WHERE user_logon = 'Admin'"
+            ' The Admin user the master rows bring.
+            Using cmd As New SqlCommand("SELECT user_id FROM user_table WHERE user_logon = 'Admin'", cn)
                 AdminID = CType(cmd.ExecuteScalar(), Guid)
             End Using
             For Each statement In {
                 "INSERT INTO ol_client (id, company_name, ol_client_id, eo_version) VALUES (NEWID(), 'Harbor Architects', 1, 0)",
-                "INSERT INTO preferences_locale (preferences_locale_id, currency_locale, date_format, time_format, ol_client_id) SELECT NEWID(), 'en_US', 'MM/DD/YYYY', 'hh:mm tt', 1 WHERE NOT EXISTS (SELECT 1 FROM preferences_locale)",
-                "INSERT INTO user_security_privilege (user_security_privilege_id, security_privilege_id, user_id, is_allowed, ol_client_id) SELECT NEWID(), security_privilege_id, @admin, 1, 1 FROM security_privilege WHERE NOT EXISTS (SELECT 1 FROM user_security_privilege WHERE user_id = @admin)",
                 "INSERT INTO project (project_id, project_number, project_name, status, folder, ol_client_id) VALUES (@project, 'P-1001', 'Harbor Library', 'Active', 'P-1001', 1)",
                 "INSERT INTO project_member (project_member_id, project_id, user_id, flag_active, ol_client_id) VALUES (NEWID(), @project, @admin, 1, 1)",
                 "INSERT INTO time_expense (time_expense_id, project_id, user_id, slip_date, slip_type_id, hours, total, ol_client_id) VALUES (NEWID(), @project, @admin, @today, 1, 3.5, 350, 1)",
@@ -182,11 +178,11 @@ Public Class Browser
         Dim body As New List(Of String)
         For Each m As Match In Regex.Matches(Html, "<input type=""hidden"" name=""(__[A-Z]+)"" id=""\1"" value=""([^""]*)""")
             If fields.Any(Function(x) x.StartsWith(m.Groups(1).Value & "=")) Then Continue For ' given: __EVENTTARGET
-            body.Add(m.Groups(1).Value & "=" & Uri.EscapeDataString(Web.HttpUtility.HtmlDecode(m.Groups(2).Value)))
+            body.Add(m.Groups(1).Value & "=" & Net.WebUtility.UrlEncode(Web.HttpUtility.HtmlDecode(m.Groups(2).Value)))
         Next
         For Each field In fields
             Dim i As Integer = field.IndexOf("="c)
-            body.Add(field.Substring(0, i) & "=" & Uri.EscapeDataString(field.Substring(i + 1)))
+            body.Add(field.Substring(0, i) & "=" & Net.WebUtility.UrlEncode(field.Substring(i + 1)))
         Next
         Dim req = CType(WebRequest.Create(_base & pathAndQuery), HttpWebRequest)
         req.Method = "POST"
@@ -200,9 +196,9 @@ Public Class Browser
         Dim body As New List(Of String)
         For Each m As Match In Regex.Matches(Html, "<input type=""hidden"" name=""(__[A-Z]+)"" id=""\1"" value=""([^""]*)""")
             If fields.Any(Function(x) x.StartsWith(m.Groups(1).Value & "=")) Then Continue For
-            body.Add(m.Groups(1).Value & "=" & Uri.EscapeDataString(Web.HttpUtility.HtmlDecode(m.Groups(2).Value)))
+            body.Add(m.Groups(1).Value & "=" & Net.WebUtility.UrlEncode(Web.HttpUtility.HtmlDecode(m.Groups(2).Value)))
         Next
-        body.AddRange(fields.Select(Function(f) f.Substring(0, f.IndexOf("="c)) & "=" & Uri.EscapeDataString(f.Substring(f.IndexOf("="c) + 1))))
+        body.AddRange(fields.Select(Function(f) f.Substring(0, f.IndexOf("="c)) & "=" & Net.WebUtility.UrlEncode(f.Substring(f.IndexOf("="c) + 1))))
         Dim req = CType(WebRequest.Create(_base & pathAndQuery), HttpWebRequest)
         req.Method = "POST"
         req.ContentType = "application/x-www-form-urlencoded"
@@ -276,7 +272,7 @@ Public Class Browser
         Dim req = CType(WebRequest.Create(_base & pathAndQuery), HttpWebRequest)
         req.Method = "POST"
         req.ContentType = "application/x-www-form-urlencoded"
-        Return Send(req, Text.Encoding.UTF8.GetBytes(String.Join("&", values.Select(Function(v) Uri.EscapeDataString(v.Key) & "=" & Uri.EscapeDataString(If(v.Value, ""))))))
+        Return Send(req, Text.Encoding.UTF8.GetBytes(String.Join("&", values.Select(Function(v) Net.WebUtility.UrlEncode(v.Key) & "=" & Net.WebUtility.UrlEncode(If(v.Value, ""))))))
     End Function
 
     ''' <summary>Logs in on /Default.aspx the way the login form posts (the OK image button).</summary>
