@@ -1,7 +1,8 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="ArchiOffice._Default" %>
 <!DOCTYPE html>
 <html>
-<head runat="server"><title>Login</title></head>
+<head runat="server"><title>Login</title>
+<script type="text/javascript" src="Scripts/aocommon.js"></script></head>
 <body>
 <%-- The form is not "form": under Mono that name matches Page.Form as well (case-insensitive) and fails. --%>
 <form id="frmLogin" runat="server">

@@ -3,6 +3,7 @@
 <html>
 <head runat="server">
     <title>Company Data File</title>
+<script type="text/javascript" src="Scripts/aocommon.js"></script>
     <script type="text/javascript">
         function ShowLoadingImage(msg) {
             document.getElementById('txtMessage').innerHTML = msg;

@@ -3,6 +3,7 @@
 <html>
 <head runat="server">
     <title>Document Paths</title>
+<script type="text/javascript" src="Scripts/aocommon.js"></script>
     <script type="text/javascript">
         function fp_Redirect(isNew, msg) {
             if (msg) alert(msg);

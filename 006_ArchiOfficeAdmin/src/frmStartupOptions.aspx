@@ -3,6 +3,7 @@
 <html>
 <head runat="server">
     <title>Company File Options</title>
+<script type="text/javascript" src="Scripts/aocommon.js"></script>
 </head>
 <body>
     <form id="Form1" runat="server">

@@ -1,7 +1,8 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="ArchiOffice.ProjectOptions" %>
 <!DOCTYPE html>
 <html>
-<head id="Head1" runat="server"><title>ProjectOptions</title><style>.hide { display: none; }</style></head>
+<head id="Head1" runat="server"><title>ProjectOptions</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style></head>
 <body>
 <form id="form1" runat="server">
   <asp:DropDownList ID="InvoiceMethodLst" runat="server"><asp:ListItem Value="HourlyRate">Hourly Rate</asp:ListItem><asp:ListItem Value="ss">Stipulated Sum</asp:ListItem><asp:ListItem Value="mod/DPE">Multiple of DSE/DPE</asp:ListItem><asp:ListItem Value="poc">Percent of Construction</asp:ListItem><asp:ListItem Value="UnitCost">Unit Cost</asp:ListItem></asp:DropDownList>

@@ -4,7 +4,8 @@
      ?arguments=<project id>,<event id>[,True]): the phase and job code to use, and with True the team
      member; OK writes one slip per attendee (or for the member) and closes the window. --%>
 <html>
-<head runat="server"><title>Create Slip</title></head>
+<head runat="server"><title>Create Slip</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script></head>
 <body>
 <form id="form1" runat="server">
   <asp:Label ID="Label3" runat="server" Text="Please select a Project Phase and Code to be used on the Time Sheet" />
@@ -22,7 +23,6 @@
   <asp:ImageButton ID="cmdClose" runat="server" AlternateText="Close" />
   <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
 </form>
-<script type="text/javascript" src="../TimeExpense/typeahead.js"></script>
 <script type="text/javascript">
   teTypeAhead('txt_projectphase', 'Hidden_projectphase', 'Project_Phase_ajax', teValueOf('Hidden_Project_id'));
   teTypeAhead('txt_jobcode', 'Hidden_jobcode', 'ProjectJob_Code_ajax', teValueOf('Hidden_projectphase'));

@@ -2,6 +2,7 @@
 <!DOCTYPE html>
 <html>
 <head runat="server"><title>EventDetails</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script>
 <style>.hide { display: none; }</style>
 <script type="text/javascript">
   // Hours of the event from its start and end times (txtHrs is read-only and saved as it stands).
@@ -22,6 +23,7 @@
 </head>
 <body>
 <form id="form1" runat="server">
+  <div id="divMessage"></div>
   <%-- The code registers scripts through ScriptManager, which under Mono needs one on the page. --%>
   <asp:ScriptManager ID="ScriptManagerStartup" runat="server" />
   <asp:Panel ID="PnlMainPanel" runat="server" />

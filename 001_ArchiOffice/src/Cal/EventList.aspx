@@ -2,6 +2,7 @@
 <!DOCTYPE html>
 <html>
 <head runat="server"><title>EventList</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script>
 <script type="text/javascript">
   // The delete image of a row: a repeating event asks whether to delete this event only or its whole series.
   function ShowConfirmationDialog(img) {

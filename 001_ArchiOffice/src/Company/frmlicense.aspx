@@ -1,7 +1,8 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="ArchiOffice.frmLicense" %>
 <!DOCTYPE html>
 <html>
-<head runat="server"><title>frmLicense</title><style>.hide { display: none; }</style></head>
+<head runat="server"><title>frmLicense</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style></head>
 <body>
 <form id="form1" runat="server">
   <asp:ScriptManager ID="ScriptManagerStartup" runat="server" />

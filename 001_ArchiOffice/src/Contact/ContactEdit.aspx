@@ -2,6 +2,7 @@
 <!DOCTYPE html>
 <html>
 <head runat="server" id="Head1"><title>ContactEdit</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script>
 <style>.hide { display: none; }</style>
 <script type="text/javascript">
   // The tab pages of the contact (documents, logs, events, projects, misc, invoices, transactions) open in the frame.
@@ -30,6 +31,7 @@
 </head>
 <body>
 <form id="contact_detail" runat="server">
+  <div id="divMessage"></div>
 <asp:ScriptManager ID="ScriptManager_Contact" runat="server" EnablePartialRendering="true" />
   <asp:HiddenField ID="Hidden_chkDirectory" runat="server" />
   <asp:HiddenField ID="Hidden_flag_sync" runat="server" />

@@ -2,6 +2,7 @@
 <!DOCTYPE html>
 <html>
 <head runat="server"><title>ContactList</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script>
 <style>.hide { display: none; }</style>
 <script type="text/javascript">
   // The Active box of a row: adds the contact to the user's list or takes it off (ContactAjax).

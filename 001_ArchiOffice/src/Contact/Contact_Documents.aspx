@@ -2,6 +2,7 @@
 <!DOCTYPE html>
 <html>
 <head runat="server"><title>contact_documents</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script>
 <style>.hide { display: none; }</style>
 <script type="text/javascript">
   // The delete image of a row: keeps the document id for the Remove link / Remove link and file buttons.

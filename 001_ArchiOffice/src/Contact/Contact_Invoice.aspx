@@ -2,6 +2,7 @@
 <!DOCTYPE html>
 <html>
 <head runat="server"><title>Contact_Invoice</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script>
 <style>.hide { display: none; }</style>
 <script type="text/javascript">
   // E-mails the selected invoices to their clients (the page posts back as "sendEmails").

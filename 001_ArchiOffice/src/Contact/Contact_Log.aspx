@@ -2,6 +2,7 @@
 <!DOCTYPE html>
 <html>
 <head runat="server" id="Head1"><title>Contact_Log</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script>
 <style>.hide { display: none; }</style>
 </head>
 <body>

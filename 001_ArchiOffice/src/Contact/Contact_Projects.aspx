@@ -2,6 +2,7 @@
 <!DOCTYPE html>
 <html>
 <head runat="server" id="Head1"><title>contact_projects</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script>
 <style>.hide { display: none; }</style>
 <script type="text/javascript">
   // Takes the contact off the project of the row.

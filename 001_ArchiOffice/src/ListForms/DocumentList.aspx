@@ -1,7 +1,8 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="ArchiOffice.DocumentList" %>
 <!DOCTYPE html>
 <html>
-<head id="Head1" runat="server"><title>Documents</title><style>.hide { display: none; }</style></head>
+<head id="Head1" runat="server"><title>Documents</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style></head>
 <body>
 <form id="form1" runat="server">
   <asp:ScriptManager ID="ScriptManager1" runat="server" />
@@ -41,8 +42,6 @@
   <script>
     // Delete asks whether to remove only the document's record or its file too.
     function BtnCallType(id) { document.getElementById('hdnDocumentId').value = id; document.getElementById('divDeleteDoc').style.display = ''; }
-    function ShowSecurityMessage(action, module) { alert('You do not have the permission to ' + action + ' ' + module + '.'); }
-    function gf_SetGridTotalRecords(grid, total, size) { }
     function _openAssignedWindows(url) { if (url) window.location = url; }
   </script>
 </form>

@@ -1,7 +1,8 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="ArchiOffice.InvoiceList" %>
 <!DOCTYPE html>
 <html>
-<head id="Head1" runat="server"><title>InvoiceList</title><style>.hide { display: none; }</style></head>
+<head id="Head1" runat="server"><title>InvoiceList</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style></head>
 <body>
 <form id="form1" runat="server">
   <%-- The code registers scripts through ScriptManager, which under Mono needs one on the page. --%>

@@ -1,7 +1,8 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="ArchiOffice.TransactionListf" %>
 <!DOCTYPE html>
 <html>
-<head runat="server"><title>TransactionListf</title><style>.hide { display: none; }</style></head>
+<head runat="server"><title>TransactionListf</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style></head>
 <body>
 <form id="form1" runat="server">
   <%-- The code registers scripts through ScriptManager, which under Mono needs one on the page. --%>

@@ -1,7 +1,8 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="ArchiOffice.ContactFormats" %>
 <!DOCTYPE html>
 <html>
-<head runat="server"><title>ContactFormats</title><style>.hide { display: none; }</style><script type="text/javascript">
+<head runat="server"><title>ContactFormats</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style><script type="text/javascript">
   // A name part button adds its token to the format; the sample shows the format on the user's own name (st[] the page writes).
   var fpTokens = { btnFirstInitial: ['{first-initial}', 1], btnFirstName: ['{firstname}', 2], btnMiddleInitial: ['{middle-initial}', 3], btnLastName: ['{lastname}', 4], btnLastInitial: ['{last-initial}', 5] };
   function fpAddToken(id) {
@@ -14,6 +15,7 @@
 </script></head>
 <body>
 <form id="form1" runat="server">
+  <div id="divMessage"></div>
   <asp:ScriptManager ID="ScriptManagerStartup" runat="server" />
   <asp:Panel ID="pnlTB" runat="server" />
   <asp:ImageButton ID="cmdSave" runat="server" AlternateText="cmdSave" />

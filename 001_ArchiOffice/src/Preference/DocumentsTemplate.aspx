@@ -2,7 +2,8 @@
 <%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
 <!DOCTYPE html>
 <html>
-<head runat="server"><title>DocumentsTemplate</title><style>.hide { display: none; }</style><script type="text/javascript">
+<head runat="server"><title>DocumentsTemplate</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style><script type="text/javascript">
   // A new folder (at the top, or under the selected one) is named by the folder box.
   // The file picker uploads a template into the selected folder, or (Attach File) replaces the selected template's file.
   var fpUploadTarget = 'Attach_Document';
@@ -11,6 +12,7 @@
 </script></head>
 <body>
 <form id="form1" runat="server">
+  <div id="divMessage"></div>
   <asp:ScriptManager ID="ScriptManagerStartup" runat="server" />
   <asp:Label ID="l1" runat="server" />
   <asp:Label ID="lblMissingDoc" runat="server" />

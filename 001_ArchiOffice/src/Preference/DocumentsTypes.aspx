@@ -2,7 +2,8 @@
 <%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
 <!DOCTYPE html>
 <html>
-<head runat="server"><title>DocumentsTypes</title><style>.hide { display: none; }</style><script type="text/javascript">
+<head runat="server"><title>DocumentsTypes</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style><script type="text/javascript">
   // The file name prefix being edited (txtHiddenFilePrefix 1: projects', else contacts') takes the tag of the button.
   function fpAddPrefixTag(n) { var p = document.getElementById('txtHiddenFilePrefix').value == '1' ? 'txtProjectFilePrefix' : 'txtContactFilePrefix'; document.getElementById(p).value += '\x3c' + n + '\x3e'; return false; }
   function fpPickPrefix(which) { document.getElementById('txtHiddenFilePrefix').value = which; return false; }
@@ -11,6 +12,7 @@
 </script></head>
 <body>
 <form id="form1" runat="server">
+  <div id="divMessage"></div>
   <asp:ScriptManager ID="ScriptManagerStartup" runat="server" />
   <asp:Label ID="l1" runat="server" />
   <asp:Label ID="Label1" runat="server" />

@@ -2,12 +2,14 @@
 <%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
 <!DOCTYPE html>
 <html>
-<head runat="server" id="Head1"><title>ProjectPhasesJobCodes</title><style>.hide { display: none; }</style><script type="text/javascript">
+<head runat="server" id="Head1"><title>ProjectPhasesJobCodes</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style><script type="text/javascript">
   // A job code box ticked or cleared in the tree posts back, so the phase's job codes are saved.
   function _TreeCheckBoxPostBack() { var o = window.event ? window.event.srcElement : null; if (o && o.type == 'checkbox') __doPostBack('', ''); }
 </script></head>
 <body>
 <form id="form1" runat="server">
+  <div id="divMessage"></div>
   <asp:ScriptManager ID="ScriptManagerStartup" runat="server" />
   <asp:LinkButton ID="lnkbtnSavePhases" runat="server" Text="lnkbtnSavePhases" />
   <asp:LinkButton ID="linkAddMainphase" runat="server" Text="linkAddMainphase" />

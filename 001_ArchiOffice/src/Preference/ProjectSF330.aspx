@@ -2,13 +2,15 @@
 <%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
 <!DOCTYPE html>
 <html>
-<head runat="server"><title>ProjectSF330</title><style>.hide { display: none; }</style><script type="text/javascript">
+<head runat="server"><title>ProjectSF330</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style><script type="text/javascript">
   // A changed row is marked so the save writes it.
   function fpSetRowChangedState(el) { var r = el; while (r && r.tagName != 'TR') r = r.parentNode; if (r) { var h = r.querySelectorAll('input[type=hidden][id$=hdnRowChanged]'); if (h.length) h[0].value = 'RowChanged'; } var u = document.getElementById('hdngridUserUpdated'); if (u) u.value = 'True'; }
 </script>
 </head>
 <body>
 <form id="form1" runat="server">
+  <div id="divMessage"></div>
   <asp:ScriptManager ID="ScriptManagerStartup" runat="server" />
   <asp:Panel ID="Panel1" runat="server" />
   <asp:DropDownList ID="ddList" runat="server" AutoPostBack="true"><asp:ListItem Value="15">Function Codes</asp:ListItem><asp:ListItem Value="16">Profile Codes</asp:ListItem></asp:DropDownList>

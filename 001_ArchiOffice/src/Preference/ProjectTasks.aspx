@@ -2,9 +2,11 @@
 <%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
 <!DOCTYPE html>
 <html>
-<head runat="server"><title>ProjectTasks</title><style>.hide { display: none; }</style></head>
+<head runat="server"><title>ProjectTasks</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style></head>
 <body>
 <form id="form1" runat="server">
+  <div id="divMessage"></div>
   <asp:ScriptManager ID="ScriptManagerStartup" runat="server" />
   <asp:Label ID="Label1" runat="server" />
   <asp:TreeView ID="tvPhase" runat="server" />

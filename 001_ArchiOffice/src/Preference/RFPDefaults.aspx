@@ -1,9 +1,11 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="ArchiOffice.RFPDefaults" %>
 <!DOCTYPE html>
 <html>
-<head runat="server"><title>RFPDefaults</title><style>.hide { display: none; }</style></head>
+<head runat="server"><title>RFPDefaults</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style></head>
 <body>
 <form id="form1" runat="server">
+  <div id="divMessage"></div>
   <asp:ScriptManager ID="ScriptManagerStartup" runat="server" />
   <asp:Panel ID="pnlTB" runat="server" />
   <asp:ImageButton ID="cmdSave" runat="server" AlternateText="cmdSave" />

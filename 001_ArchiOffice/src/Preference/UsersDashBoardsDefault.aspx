@@ -2,9 +2,11 @@
 <%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
 <!DOCTYPE html>
 <html>
-<head runat="server"><title>security_access_UserDashBoards2_Default</title><style>.hide { display: none; }</style></head>
+<head runat="server"><title>security_access_UserDashBoards2_Default</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style></head>
 <body>
 <form id="form1" runat="server">
+  <div id="divMessage"></div>
   <asp:ScriptManager ID="ScriptManagerStartup" runat="server" />
   <asp:Panel ID="pnlTB" runat="server" />
   <asp:LinkButton ID="lnkSave" runat="server" Text="lnkSave" />

@@ -2,7 +2,8 @@
 <%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
 <!DOCTYPE html>
 <html>
-<head runat="server"><title>UsersDefaults</title><style>.hide { display: none; }</style><script type="text/javascript">
+<head runat="server"><title>UsersDefaults</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style><script type="text/javascript">
   // The number of users ticked for update notices goes back with the form (the page shows "n Selected").
   function fpCountSelected() {
     var n = 0, boxes = document.querySelectorAll('#gridUsersForNotification input[type=checkbox]');
@@ -12,6 +13,7 @@
 </script></head>
 <body>
 <form id="form1" runat="server" onsubmit="fpCountSelected();">
+  <div id="divMessage"></div>
   <asp:ScriptManager ID="ScriptManagerStartup" runat="server" />
   <asp:Panel ID="pnlTB" runat="server" />
   <asp:ImageButton ID="cmdSave" runat="server" AlternateText="cmdSave" />

@@ -2,7 +2,8 @@
 <%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
 <!DOCTYPE html>
 <html>
-<head runat="server"><title>UsersHR</title><style>.hide { display: none; }</style><script type="text/javascript">
+<head runat="server"><title>UsersHR</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style><script type="text/javascript">
   // The new user's entries as the code reads them: name^initials^login^password.
   function fpSetNewUser() {
     var v = function (id) { return document.getElementById(id).value; };
@@ -22,6 +23,7 @@
 </head>
 <body>
 <form id="form1" runat="server">
+  <div id="divMessage"></div>
   <asp:ScriptManager ID="ScriptManagerStartup" runat="server" />
   <asp:HiddenField ID="hdnCurrentDate" runat="server" />
   <asp:Label ID="Label1" runat="server" />

@@ -2,7 +2,8 @@
 <%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
 <!DOCTYPE html>
 <html>
-<head runat="server"><title>WorkGroupSecurity</title><style>.hide { display: none; }</style><script type="text/javascript">
+<head runat="server"><title>WorkGroupSecurity</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style><script type="text/javascript">
   // A changed row is marked so the save writes it (hdnRowChanged beside the row's name box).
   function fpSetRowChangedState(el) { var r = el; while (r && r.tagName != 'TR') r = r.parentNode; if (!r) return; var h = r.querySelectorAll('input[type=hidden][id$=hdnRowChanged]'); if (h.length) h[0].value = 'RowChanged'; }
   // One default workgroup: checking one box clears the others.
@@ -11,6 +12,7 @@
 </head>
 <body>
 <form id="form1" runat="server">
+  <div id="divMessage"></div>
   <asp:ScriptManager ID="ScriptManagerStartup" runat="server" />
   <asp:Label ID="Label1" runat="server" />
   <asp:ImageButton ID="btnNew" runat="server" AlternateText="btnNew" />

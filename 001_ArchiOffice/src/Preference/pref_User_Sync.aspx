@@ -2,9 +2,11 @@
 <%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
 <!DOCTYPE html>
 <html>
-<head runat="server"><title>User Sync</title><style>.hide { display: none; }</style></head>
+<head runat="server"><title>User Sync</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style></head>
 <body>
 <form id="form1" runat="server">
+  <div id="divMessage"></div>
   <asp:ScriptManager ID="ScriptManager1" runat="server" />
   <asp:Label ID="Label1" runat="server" />
   <asp:ImageButton ID="btnGoToContact" runat="server" AlternateText="btnGoToContact" />
@@ -102,7 +104,6 @@
     // A row's name or status selects that user (hdnSelRowId: id^^row number).
     function fp_SelRow(i) { var g = document.getElementById('gridUser'); document.getElementById('hdnSelRowId').value = g.rows[i + 1].cells[0].innerText + '^^' + (i + 1); __doPostBack('SELECTROW', ''); }
     function fpSetRowChangedState(el) { document.getElementById('hdngridUserUpdated').value = 'True'; }
-    function gf_DisplayUpdateAddMessage(msg, pos) { }
   </script>
 </form>
 </body>

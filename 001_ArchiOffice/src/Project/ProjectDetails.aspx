@@ -3,12 +3,11 @@
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server"><title>Project details</title>
-  <script>
-    function gf_DisplayUpdateAddMessage(msg, pos) { var d = document.createElement('div'); d.className = 'message'; d.innerHTML = msg; document.body.appendChild(d); }
-  </script>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script>
 </head>
 <body>
 <form id="form1" runat="server">
+  <div id="divMessage"></div>
   <asp:ScriptManager ID="ScriptManager1" runat="server" />
   <asp:Panel ID="pnlbox" runat="server" />
   <asp:LinkButton ID="lnkSave" runat="server" Text="lnkSave" />

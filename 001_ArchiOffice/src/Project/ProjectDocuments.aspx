@@ -2,7 +2,8 @@
 <%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
 <!DOCTYPE html>
 <html>
-<head id="Head1" runat="server"><title>Project Documents</title><style>.hide { display: none; }</style></head>
+<head id="Head1" runat="server"><title>Project Documents</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style></head>
 <body>
 <form id="form1" runat="server">
   <asp:ScriptManager ID="ScriptManager1" runat="server" />
@@ -91,7 +92,6 @@
     // A folder picked in the tree shows its documents (the page reloads its grid for that node).
     function BtnCallType(id) { document.getElementById('hdnDocumentId').value = id; }
     function deleteReddocsAlert(path) { document.getElementById('hdnStoreDocPath').value = path; }
-    function ShowSecurityMessage(action, module) { alert('You do not have the permission to ' + action + ' ' + module + '.'); }
   </script>
 </form>
 </body>

@@ -3,13 +3,14 @@
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server"><title>Project general</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script>
   <script>
-    function gf_DisplayUpdateAddMessage(msg, pos) { var d = document.createElement('div'); d.innerHTML = msg; document.body.appendChild(d); }
     function refreshPage(what) { __doPostBack(what, ''); }
   </script>
 </head>
 <body>
 <form id="form1" runat="server" enctype="multipart/form-data">
+  <div id="divMessage"></div>
   <asp:ScriptManager ID="ScriptManager1" runat="server" />
   <ao:MonoDataGrid ID="gridInfoprjMilestone" runat="server" AutoGenerateColumns="false" AllowPaging="true" PageSize="10">
     <Columns>

@@ -2,11 +2,13 @@
 <%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
 <!DOCTYPE html>
 <html>
-<head id="Head1" runat="server"><title>ProjectMilestones</title><style>.hide { display: none; }</style>
+<head id="Head1" runat="server"><title>ProjectMilestones</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style>
   <script>function fpSetRowChangedState(el) { var id = el.id.replace(/_(txtDescription|chkAddFlag)$/, "_hdnRowChanged"); document.getElementById(id).value = "RowChanged"; }</script>
 </head>
 <body>
 <form id="form1" runat="server">
+  <div id="divMessage"></div>
   <asp:ScriptManager ID="ScriptManager1" runat="server" />
   <asp:Label ID="Label1" runat="server" />
   <asp:Panel ID="Panel1" runat="server" />

@@ -4,7 +4,8 @@
      expenses by expense type, budget and actual hours by phase (sub-phases in the numbered inner
      grids), expenses by phase; "New slip" opens the slip page for this project. --%>
 <html>
-<head id="Head1" runat="server"><title>Project Slips</title><style>.hide { display: none; }</style>
+<head id="Head1" runat="server"><title>Project Slips</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style>
 <script type="text/javascript">
   // The slips below (ProjectSlipsFilters.aspx) follow the team member or phase picked here.
   function RefreshbottomGrid() { var f = window.frames['frameSlips']; if (f && f.__doPostBack) f.__doPostBack('RefreshGrid', ''); }
@@ -13,6 +14,7 @@
 </head>
 <body>
 <form id="form1" runat="server">
+  <div id="divMessage"></div>
   <div id="Div_TopToolbar" runat="server">
     <asp:Label ID="lblSlipType" runat="server" Text="Show" />
     <asp:RadioButton ID="radTime" runat="server" GroupName="SlipType" Text="Time" Checked="true" />

@@ -2,7 +2,8 @@
 <%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
 <!DOCTYPE html>
 <html>
-<head id="Head1" runat="server"><title>ProjectSubmittalDetailview</title></head>
+<head id="Head1" runat="server"><title>ProjectSubmittalDetailview</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script></head>
 <body>
 <form id="TransactionDetailFrm" runat="server">
   <asp:ScriptManager ID="ScriptManager1" runat="server" />

@@ -2,7 +2,8 @@
 <%@ Register TagPrefix="uc" TagName="DateTimeRangeSelector" Src="~/DateTimeRangeSelector.ascx" %>
 <!DOCTYPE html>
 <html>
-<head runat="server"><title>BillingSearch</title><style>.hide { display: none; }</style></head>
+<head runat="server"><title>BillingSearch</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style></head>
 <body>
 <form id="form1" runat="server">
   <asp:LinkButton ID="lnkPrint" runat="server" Text="lnkPrint" />

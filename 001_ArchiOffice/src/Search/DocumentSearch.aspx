@@ -2,7 +2,8 @@
 <%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
 <!DOCTYPE html>
 <html>
-<head runat="server"><title>Find Documents</title></head>
+<head runat="server"><title>Find Documents</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script></head>
 <body>
 <form id="form1" runat="server">
   <asp:LinkButton ID="lnkPrint" runat="server" Text="lnkPrint" />

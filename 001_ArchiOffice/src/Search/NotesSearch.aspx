@@ -3,7 +3,8 @@
 <%@ Register TagPrefix="uc" TagName="DateTimeRangeSelector" Src="~/DateTimeRangeSelector.ascx" %>
 <!DOCTYPE html>
 <html>
-<head id="Head1" runat="server"><title>NotesSearch</title></head>
+<head id="Head1" runat="server"><title>NotesSearch</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script></head>
 <body>
 <form id="form1" runat="server">
   <asp:ScriptManager ID="ScriptManager1" runat="server" />

@@ -2,7 +2,8 @@
 <%@ Register TagPrefix="uc" TagName="DateTimeRangeSelector" Src="~/DateTimeRangeSelector.ascx" %>
 <!DOCTYPE html>
 <html>
-<head id="Head1" runat="server"><title>ProjectSearch</title></head>
+<head id="Head1" runat="server"><title>ProjectSearch</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script></head>
 <body>
 <form id="form1" runat="server">
   <asp:LinkButton ID="lnkPrint" runat="server" Text="lnkPrint" />

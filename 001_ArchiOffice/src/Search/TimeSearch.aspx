@@ -4,7 +4,8 @@
 <%-- Find time and expense slips: the fields of pnlmain are the criteria (Search reads them by ID);
      Search, Extend and Reduce list the found slips in TimeExpense/TEList.aspx. --%>
 <html>
-<head runat="server"><title>Time Search</title></head>
+<head runat="server"><title>Time Search</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script></head>
 <body>
 <form id="form1" runat="server">
   <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" OnClientClick="window.print(); return false;" />

@@ -2,7 +2,8 @@
 <%@ Register TagPrefix="uc" TagName="DateTimeRangeSelector" Src="~/DateTimeRangeSelector.ascx" %>
 <!DOCTYPE html>
 <html>
-<head id="Head1" runat="server"><title>TransactionSearch</title><style>.hide { display: none; }</style></head>
+<head id="Head1" runat="server"><title>TransactionSearch</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style></head>
 <body>
 <form id="form1" runat="server">
   <asp:LinkButton ID="lnkPrint" runat="server" Text="lnkPrint" />

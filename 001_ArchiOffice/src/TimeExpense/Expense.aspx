@@ -5,9 +5,7 @@
      reimbursable, quantity, cost, receipt) and the expense slips of the chosen day or week. --%>
 <html>
 <head runat="server"><title>Expense</title>
-<script type="text/javascript">
-  function gf_DisplayUpdateAddMessage(msg, pos) { document.getElementById('divMessage').innerHTML = msg; }
-</script>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script>
 </head>
 <body>
 <form id="ExpenseCard" runat="server" enctype="multipart/form-data">
@@ -144,7 +142,6 @@
     </Columns>
   </asp:GridView>
 </form>
-<script type="text/javascript" src="typeahead.js"></script>
 <script type="text/javascript">
   teTypeAhead('txtProjectHeader', 'gridTE_HiddenProjectHeader', 'PROJECT_AJAX', teValueOf('gridTE_HiddenuserID'));
   teTypeAhead('txtPhaseHeader', 'gridTE_HiddenPhaseHeader', 'Project_Phase_ajax', teValueOf('gridTE_HiddenProjectHeader'));

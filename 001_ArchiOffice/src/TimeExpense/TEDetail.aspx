@@ -5,9 +5,7 @@
      charge status, tax, receipt and approval; the day's slips in gridDetails. --%>
 <html>
 <head runat="server"><title>Slip</title>
-<script type="text/javascript">
-  function gf_DisplayUpdateAddMessage(msg, pos) { document.getElementById('divMessage').innerHTML = msg; }
-</script>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script>
 </head>
 <body>
 <form id="TeDeailForm" runat="server" enctype="multipart/form-data">
@@ -182,7 +180,6 @@
     </Columns>
   </asp:GridView>
 </form>
-<script type="text/javascript" src="typeahead.js"></script>
 <script type="text/javascript">
   teLocalList('txtEmpName', 'HiddenEmpName', 'ddlteemployee');
   // The slip's tax as the save reads it: method, rates in percent, which rates apply.

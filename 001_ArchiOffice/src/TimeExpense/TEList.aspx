@@ -6,6 +6,7 @@
      the slip (teselectedid) and its project (hdnProjectID) for duplicate, delete and bill. --%>
 <html>
 <head id="Head1" runat="server"><title>Time and Expense List</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script>
 <style>.dialog { display: none; }</style>
 <script type="text/javascript">
   function lf_pickSlip(id, project) {
@@ -13,7 +14,6 @@
     document.getElementById('hdnProjectID').value = project;
   }
   function lf_showDialog(id) { document.getElementById(id).style.display = 'block'; }
-  function gf_SetGridTotalRecords(grid, total, pageSize) { }
 </script>
 </head>
 <body>

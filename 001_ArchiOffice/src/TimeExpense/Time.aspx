@@ -5,9 +5,7 @@
      of the chosen day or week. --%>
 <html>
 <head runat="server"><title>Time</title>
-<script type="text/javascript">
-  function gf_DisplayUpdateAddMessage(msg, pos) { document.getElementById('divMessage').innerHTML = msg; }
-</script>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script>
 </head>
 <body>
 <form id="TimeCard" runat="server">
@@ -198,7 +196,6 @@
   <asp:Label ID="lbltotaltxt" runat="server" Text="Total" />
   <asp:TextBox ID="txttotaltime" runat="server" />
 </form>
-<script type="text/javascript" src="typeahead.js"></script>
 <script type="text/javascript">
   teTypeAhead('txtProjectHeader', 'gridTE_HiddenProjectHeader', 'PROJECT_AJAX', teValueOf('gridTE_HiddenuserID'));
   teTypeAhead('txtPhaseHeader', 'gridTE_HiddenPhaseHeader', 'Project_Phase_ajax', teValueOf('gridTE_HiddenProjectHeader'));

@@ -3,14 +3,15 @@
 <!DOCTYPE html>
 <html>
 <head runat="server"><title>Reports</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script>
 <script type="text/javascript">
-  // Called by the scripts the page registers after saving a report and for a report the edition lacks.
-  function gf_DisplayUpdateAddMessage(message) { alert(message); }
+  // Called by the script the page registers for a report the edition lacks.
   function js_FlavourAlert(level) { alert('This report is not available in the ' + document.getElementById('hdnFlavor').value + ' edition.'); }
 </script>
 </head>
 <body>
 <form id="form1" runat="server">
+  <div id="divMessage"></div>
   <asp:Panel ID="pnlMain" runat="server">
     <asp:Label ID="Label1" runat="server" Text="Standard Reports" />
     <asp:TreeView ID="tvStandardReports" runat="server" />

@@ -2,10 +2,7 @@
 <!DOCTYPE html>
 <html>
 <head runat="server"><title>DocumentsSearch</title>
-<script type="text/javascript">
-  // Called after a search started from the Report Center: the opener posts back and reads the found set.
-  function fp_SetRecordCount(count) { if (window.opener && !window.opener.closed) { window.opener.__doPostBack('', ''); } window.close(); }
-</script>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script>
 </head>
 <body>
 <form id="form1" runat="server">

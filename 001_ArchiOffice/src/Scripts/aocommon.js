@@ -1,0 +1,136 @@
+// The client functions that the code-behind of several pages registers or attaches. Each page that
+// calls one links this file.
+var aoRoot = document.currentScript.src.replace(/Scripts\/[^\/]*$/, '');
+
+// The user's right is missing for an action of a module.
+function ShowSecurityMessage(action, module) {
+  alert('You do not have the permission to ' + action + ' ' + module + '.');
+}
+
+// A save's message in the page's #divMessage (pos: where the page shows it, e.g. 'MID').
+function gf_DisplayUpdateAddMessage(msg, pos) {
+  var div = document.getElementById('divMessage');
+  if (div) div.innerHTML = msg; else alert(msg);
+}
+
+// The number of records of a paged grid, beside the grid.
+function gf_SetGridTotalRecords(gridId, total, pageSize) {
+  var grid = document.getElementById(gridId);
+  if (!grid) return;
+  var span = document.getElementById(gridId + '_TotalRecords');
+  if (!span) {
+    span = document.createElement('span');
+    span.id = gridId + '_TotalRecords';
+    grid.parentNode.insertBefore(span, grid.nextSibling);
+  }
+  span.innerHTML = total + ' record(s)';
+}
+
+// A search window has found its records: the list that opened it shows the found set.
+function fp_SetRecordCount(count) {
+  if (window.opener && !window.opener.closed) { window.opener.__doPostBack('', ''); }
+  window.close();
+}
+
+// The help page of a form in its own window.
+function DisplayHelp(url, modal, productMode) {
+  window.open(url, 'Help', 'width=800,height=600,scrollbars=1,resizable=1');
+}
+
+// A box that validation() marked takes its own colour again when clicked.
+function changeColor(box) {
+  box.style.backgroundColor = '';
+}
+
+// A communication's number or address: its type's name while empty (the server saves that as empty,
+// clear_default_text clears it on focus); a number is written in the preferences' phone format
+// (phone_format, '#' a digit) unless phone_format_flag turns the format off.
+function showformat(box, isFooter) {
+  var row = box.parentNode;
+  while (row && row.tagName != 'TR') row = row.parentNode;
+  var type = row ? row.querySelector('select') : null;
+  if (box.value.trim() == '') {
+    if (type && type.selectedIndex >= 0) box.value = type.options[type.selectedIndex].text;
+    return;
+  }
+  var format = document.getElementById('phone_format'), off = document.getElementById('phone_format_flag');
+  if (!format || !format.value || (off && (off.value == '1' || off.value.toLowerCase() == 'true'))) return;
+  var digits = box.value.replace(/\D/g, '');
+  if (!/^[\d\s().+\-]+$/.test(box.value) || digits.length != format.value.split('#').length - 1) return;
+  var i = 0;
+  box.value = format.value.replace(/#/g, function () { return digits.charAt(i++); });
+}
+
+// The contact's address tabs after a post-back: the tab in hdnSelectedTab ('#tN') is shown, with
+// isNew the page is ready for a new address.
+function InitialSetup(isNew) {
+  var selected = document.getElementById('hdnSelectedTab'), tabs = document.getElementById('ddtabs');
+  if (selected && tabs && selected.value) {
+    for (var i = 0; i < tabs.options.length; i++)
+      if (tabs.options[i].value == selected.value) tabs.selectedIndex = i;
+  }
+  var previous = document.getElementById('hdnPreviousTab');
+  if (previous && selected) previous.value = selected.value;
+}
+
+// A page of the settings in its own window.
+function OpenCustomizedPage(url, name, features) {
+  window.open(url, name, features);
+}
+
+// A document (a receipt) at its path on the company's file share.
+function fp_LaunchDoc(path) {
+  if (path) window.open('file:///' + String(path).replace(/\\/g, '/'));
+}
+
+// Type-ahead: a text box offers the rows AOAjax.ashx answers (the employee's projects, the
+// project's phases and job codes, ...) and keeps the chosen row's id in the hidden field the
+// page's code reads.
+function teTypeAhead(textId, hiddenId, table, keyOf) {
+  var box = document.getElementById(textId), hidden = document.getElementById(hiddenId);
+  if (!box) return;
+  var list = document.createElement('datalist'), ids = {};
+  list.id = textId + '_list';
+  document.body.appendChild(list);
+  box.setAttribute('list', list.id);
+  box.setAttribute('autocomplete', 'off');
+  box.aoLoad = function () {
+    var xhr = new XMLHttpRequest();
+    xhr.open('GET', aoRoot + 'AOAjax.ashx?CustomCall=typeAhead&tableName=' + table + '&ID=' + encodeURIComponent(keyOf ? keyOf() : ''));
+    xhr.onload = function () {
+      list.innerHTML = ''; ids = {};
+      var rows = xhr.responseText ? JSON.parse(xhr.responseText).Value : [];
+      for (var i = 0; i < rows.length; i++) {
+        // Rows are {text, value: "id |. ..."} or {ID: "name |. id"}.
+        var label, id;
+        if (rows[i].text !== undefined) { label = rows[i].text; id = String(rows[i].value).split('|.')[0]; }
+        else { var parts = String(rows[i].ID).split('|.'); label = parts[0]; id = parts[1]; }
+        label = String(label).trim(); ids[label] = String(id).trim();
+        var option = document.createElement('option'); option.value = label; list.appendChild(option);
+      }
+    };
+    xhr.send();
+  };
+  box.addEventListener('focus', box.aoLoad);
+  if (hidden) box.addEventListener('change', function () { hidden.value = ids[box.value.trim()] || ''; });
+}
+// The same for a list the page already holds (a hidden drop-down list of employees).
+function teLocalList(textId, hiddenId, selectId) {
+  var box = document.getElementById(textId), hidden = document.getElementById(hiddenId), select = document.getElementById(selectId);
+  if (!box || !hidden || !select) return;
+  box.addEventListener('change', function () {
+    hidden.value = '';
+    for (var i = 0; i < select.options.length; i++)
+      if (select.options[i].text == box.value.trim()) hidden.value = select.options[i].value;
+  });
+}
+function teValueOf(id) { return function () { var f = document.getElementById(id); return f ? f.value.split('|.')[0].trim() : ''; }; }
+
+// The type-ahead the code-behind attaches (onfocus/onkeyup): the list of tableName for the box,
+// the chosen id in the box's hidden field (txt_project -> Hidden_project); keyId names the field
+// whose value the list is for (the employee, the project, the phase).
+function GetItems(box, e, tableName, showAll, keyId) {
+  if (box.aoLoad) return;
+  teTypeAhead(box.id, box.id.replace(/^txt/, 'Hidden'), tableName, keyId ? teValueOf(keyId) : null);
+  box.aoLoad();
+}

@@ -1,0 +1,14 @@
+// The client functions that the code-behind of several Report Center pages registers. Each page
+// that calls one links this file.
+
+// A save's message in the page's #divMessage (pos: where the page shows it, e.g. 'MID').
+function gf_DisplayUpdateAddMessage(msg, pos) {
+  var div = document.getElementById('divMessage');
+  if (div) div.innerHTML = msg; else alert(msg);
+}
+
+// A search window has found its records: the list that opened it shows the found set.
+function fp_SetRecordCount(count) {
+  if (window.opener && !window.opener.closed) { window.opener.__doPostBack('', ''); }
+  window.close();
+}
