@@ -3,11 +3,7 @@
 <!DOCTYPE html>
 <html>
 <head runat="server" id="Head1"><title>BillingTax</title>
-<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style><script type="text/javascript">
-  // A changed row is marked so the save writes it.
-  function fpSetRowChangedState(el) { var r = el; while (r && r.tagName != 'TR') r = r.parentNode; if (r) { var h = r.querySelectorAll('input[type=hidden][id$=hdnRowChanged]'); if (h.length) h[0].value = 'RowChanged'; } var u = document.getElementById('hdngridUserUpdated'); if (u) u.value = 'True'; }
-</script>
-</head>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style></head>
 <body>
 <form id="form1" runat="server">
   <div id="divMessage"></div>

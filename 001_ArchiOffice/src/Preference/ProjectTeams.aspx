@@ -5,8 +5,6 @@
 <html>
 <head runat="server"><title>ProjectTeams</title>
 <script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style><script type="text/javascript">
-  // A changed row is marked so the save writes it.
-  function fpSetRowChangedState(el) { var r = el; while (r && r.tagName != 'TR') r = r.parentNode; if (r) { var h = r.querySelectorAll('input[type=hidden][id$=hdnRowChanged]'); if (h.length) h[0].value = 'RowChanged'; } var u = document.getElementById('hdngridUserUpdated'); if (u) u.value = 'True'; }
   // The assign dialog's choice: a project type or one project, and which.
   function fpSetAssignTo() { var t = document.getElementById('radProjectType').checked; document.getElementById('hdnType').value = t ? 'Project Type' : 'Project'; document.getElementById('hdnprojectLst').value = document.getElementById(t ? 'ddListProjectTypes' : 'ddListProject').value; }
 </script>

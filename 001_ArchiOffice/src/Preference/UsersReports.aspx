@@ -18,7 +18,6 @@
     __doPostBack('SELECTROW', '');
     return false;
   }
-  function fpSetRowChangedState(el) { var r = el; while (r && r.tagName != 'TR') r = r.parentNode; if (!r) return; var h = r.querySelectorAll('input[type=hidden][id$=hdnRowChanged]'); if (h.length) h[0].value = 'RowChanged'; document.getElementById('hdngridUserUpdated').value = 'True'; }
 </script>
 </head>
 <body>

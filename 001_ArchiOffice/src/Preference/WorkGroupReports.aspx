@@ -4,10 +4,8 @@
 <html>
 <head runat="server"><title>WorkGroupReports</title>
 <script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style><script type="text/javascript">
-  // A changed row is marked so the save writes it (hdnRowChanged beside the row's name box).
-  function fpSetRowChangedState(el) { var r = el; while (r && r.tagName != 'TR') r = r.parentNode; if (!r) return; var h = r.querySelectorAll('input[type=hidden][id$=hdnRowChanged]'); if (h.length) h[0].value = 'RowChanged'; }
   // One default workgroup: checking one box clears the others.
-  function fnCheckUnCheck(id) { var c = document.getElementById(id); if (!c.checked) return; var all = document.querySelectorAll('input[type=checkbox][id$=chkDefault]'); for (var i = 0; i < all.length; i++) if (all[i].id != id && all[i].checked) { all[i].checked = false; fpSetRowChangedState(all[i]); } }
+  function fnCheckUnCheck(id) { var c = document.getElementById(id); if (!c.checked) return; var all = document.querySelectorAll('input[type=checkbox][id*=chkDefault]'); for (var i = 0; i < all.length; i++) if (all[i].id != id && all[i].checked) { all[i].checked = false; fpSetRowChangedState(all[i]); } }
 </script>
 </head>
 <body>

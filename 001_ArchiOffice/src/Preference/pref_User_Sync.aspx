@@ -103,7 +103,6 @@
   <script>
     // A row's name or status selects that user (hdnSelRowId: id^^row number).
     function fp_SelRow(i) { var g = document.getElementById('gridUser'); document.getElementById('hdnSelRowId').value = g.rows[i + 1].cells[0].innerText + '^^' + (i + 1); __doPostBack('SELECTROW', ''); }
-    function fpSetRowChangedState(el) { document.getElementById('hdngridUserUpdated').value = 'True'; }
   </script>
 </form>
 </body>

@@ -4,7 +4,6 @@
 <html>
 <head id="Head1" runat="server"><title>ProjectMilestones</title>
 <script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style>
-  <script>function fpSetRowChangedState(el) { var id = el.id.replace(/_(txtDescription|chkAddFlag)$/, "_hdnRowChanged"); document.getElementById(id).value = "RowChanged"; }</script>
 </head>
 <body>
 <form id="form1" runat="server">
