@@ -25,8 +25,74 @@
       "&selectedtab=" + encodeURIComponent(document.getElementById("hdnSelectedTab").value));
     if (objId == "chkBilling") ShowInvoiceAndTransactionTabs(document.getElementById(objId).checked);
   }
-  // An address tab: "#tN" opens tab N, "#cN" deletes it (the update panel posts back).
-  function selectAddressTab(arg) { __doPostBack("UpdatePanel_contact", arg); }
+  // An address tab: "#tN" opens tab N, "#cN" deletes it (the update panel posts back); the tab
+  // being left is saved first when its fields were edited.
+  function selectAddressTab(arg) {
+    if (arg.indexOf("#t") == 0) document.getElementById("hdnPreviousTab").value = document.getElementById("hdnSelectedTab").value;
+    __doPostBack("UpdatePanel_contact", arg);
+  }
+  // The name as the code saves it: first|middle|last, and the display name in the locale's
+  // format ({firstname}, {lastname}, {first-initial}, {last-initial}, {middle-initial}).
+  function fpSetContactName() {
+    var v = function (id) { var e = document.getElementById(id); return e ? e.value.trim() : ""; };
+    var first = v("txt_firstname"), middle = v("txt_middleintial"), last = v("txt_lastname");
+    document.getElementById("hdnClc_Name_Display").value = first + "|" + middle + "|" + last;
+    var name = v("hdnContactFormat");
+    if (name == "") name = "{firstname} {lastname}";
+    name = name.replace("{firstname}", first).replace("{lastname}", last).replace("{first-initial}", first.charAt(0))
+      .replace("{last-initial}", last.charAt(0)).replace("{middle-initial}", middle).trim();
+    if (name.charAt(0) == ",") name = name.substring(1); else if (name.charAt(name.length - 1) == ",") name = name.substring(0, name.length - 1);
+    document.getElementById("hdnFormatedName").value = name;
+  }
+  // An edited address field is saved when another tab is opened.
+  function fpAddressEdited(e) {
+    if (e.target.id && e.target.id.indexOf("txt_") == 0) document.getElementById("hdnConfirmTabChange").value = "true";
+    fpSetContactName();
+  }
+  // A communication's type: its description box shows the type's name while empty.
+  function clear_default_text(box) {
+    var r = box.parentNode; while (r && r.tagName != "TR") r = r.parentNode;
+    var type = r ? r.querySelector("select") : null;
+    if (type && type.selectedIndex >= 0 && box.value == type.options[type.selectedIndex].text) box.value = "";
+  }
+  function ChangeImage(type) {
+    var r = type.parentNode; while (r && r.tagName != "TR") r = r.parentNode;
+    var image = r ? r.querySelector("input[type=image]") : null, text = type.options[type.selectedIndex].text;
+    if (image) image.alt = image.title = text;
+  }
+  // Move: the first row clicked is kept (sort order^communication id), the second posts back
+  // and the two swap places.
+  function fpMoveComm(button) {
+    var first = document.getElementById("hdnSortOrderFirst");
+    if (first.value != "") return true;
+    var r = button.parentNode; while (r.tagName != "TR") r = r.parentNode;
+    first.value = r.cells[8].innerText.trim() + "^" + r.cells[1].innerText.trim();
+    return false;
+  }
+  // Label and envelope: the chosen template's copy (hdndocPath) is filled with the contact.
+  function fpPrintTemplate(list, target) {
+    document.getElementById("hdndocPath").value = document.getElementById(list).value;
+    __doPostBack(target, "");
+  }
+  // After an async post-back the update panel holds new boxes and tabs.
+  function ReassignList() {
+    document.getElementById("hdnSortOrderFirst").value = "";
+    InitialSetup();
+    fpSetContactName();
+  }
+  // Next (N) or previous (P) contact of the found set (hdnIDcollection: 'id','id',...).
+  var fpContactIds = [], fpContactAt = -1;
+  function initilize() {
+    var all = document.getElementById("hdnIDcollection").value.replace(/'/g, "").split(/[,|]/), current = document.getElementById("hdncurrentID").value;
+    fpContactIds = [];
+    for (var i = 0; i < all.length; i++) if (all[i].trim() != "") fpContactIds.push(all[i].trim());
+    fpContactAt = fpContactIds.indexOf(current);
+  }
+  function navigate(direction) {
+    var at = direction == "P" ? fpContactAt - 1 : fpContactAt + 1;
+    if (at < 0 || at >= fpContactIds.length) at = 0;
+    if (fpContactIds.length) location.href = "ContactEdit.aspx?ContactId=" + fpContactIds[at];
+  }
 </script>
 </head>
 <body>
@@ -135,7 +201,7 @@
         <asp:TemplateField HeaderText="Number / Address"><ItemTemplate><asp:TextBox ID="txtDescription" runat="server" Text='<%# Eval("description") %>' /></ItemTemplate></asp:TemplateField>
         <asp:TemplateField HeaderText="Ext."><ItemTemplate><asp:TextBox ID="txtExtension" runat="server" Text='<%# Eval("extension") %>' /></ItemTemplate></asp:TemplateField>
         <asp:TemplateField><ItemTemplate><asp:ImageButton ID="cmd_DeleteComm" runat="server" AlternateText="Delete" CommandName="deleterow" /></ItemTemplate></asp:TemplateField>
-        <asp:TemplateField><ItemTemplate><asp:ImageButton ID="cmd_MoveComm" runat="server" AlternateText="Move" CommandName="Moveupdown" /></ItemTemplate></asp:TemplateField>
+        <asp:TemplateField><ItemTemplate><asp:ImageButton ID="cmd_MoveComm" runat="server" AlternateText="Move" CommandName="Moveupdown" OnClientClick="return fpMoveComm(this);" /></ItemTemplate></asp:TemplateField>
         <asp:BoundField DataField="sort_order" ItemStyle-CssClass="hide" HeaderStyle-CssClass="hide" FooterStyle-CssClass="hide" />
       </Columns>
     </asp:GridView>
@@ -158,8 +224,8 @@
   <asp:HiddenField ID="hdnDelContact" runat="server" />
   <asp:HiddenField ID="hdnDelConatctall" runat="server" />
   <asp:HiddenField ID="hdnAOMode" runat="server" />
-  <asp:DropDownList ID="ddLabel" runat="server" />
-  <asp:DropDownList ID="ddEnvelope" runat="server" />
+  <asp:DropDownList ID="ddLabel" runat="server" /> <a href="#" id="imgLabel" onclick="fpPrintTemplate('ddLabel', 'imgLabel'); return false;">Label</a>
+  <asp:DropDownList ID="ddEnvelope" runat="server" /> <a href="#" id="imgEnvelope" onclick="fpPrintTemplate('ddEnvelope', 'imgEnvelope'); return false;">Envelope</a>
   <asp:Label ID="lblFN" runat="server" />
   <input type="text" id="txtFirstName" runat="server" />
   <asp:Label ID="LblMI" runat="server" />
@@ -170,5 +236,10 @@
   <asp:HiddenField ID="Hidden_flag_mailing" runat="server" />
   <asp:HiddenField ID="Hidden_flag_directory" runat="server" />
 </form>
+<script type="text/javascript">
+  document.getElementById("contact_detail").addEventListener("input", fpAddressEdited);
+  InitialSetup();
+  fpSetContactName();
+</script>
 </body>
 </html>

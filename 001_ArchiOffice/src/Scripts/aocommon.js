@@ -7,8 +7,13 @@ function ShowSecurityMessage(action, module) {
   alert('You do not have the permission to ' + action + ' ' + module + '.');
 }
 
-// A save's message in the page's #divMessage (pos: where the page shows it, e.g. 'MID').
+// A save's message in the page's #divMessage (pos: where the page shows it, e.g. 'MID'); a
+// message registered before the page's body is shown once the page is there.
 function gf_DisplayUpdateAddMessage(msg, pos) {
+  if (document.readyState == 'loading') {
+    document.addEventListener('DOMContentLoaded', function () { gf_DisplayUpdateAddMessage(msg, pos); });
+    return;
+  }
   var div = document.getElementById('divMessage');
   if (div) div.innerHTML = msg; else alert(msg);
 }
@@ -61,16 +66,19 @@ function showformat(box, isFooter) {
   box.value = format.value.replace(/#/g, function () { return digits.charAt(i++); });
 }
 
-// The contact's address tabs after a post-back: the tab in hdnSelectedTab ('#tN') is shown, with
-// isNew the page is ready for a new address.
+// The contact's address tabs (hdnTabName: name#name#...) in addressTabsDiv, the one in
+// hdnSelectedTab ('#tN') marked; a tab opens with selectAddressTab('#tN'). isNew: after a new tab.
 function InitialSetup(isNew) {
-  var selected = document.getElementById('hdnSelectedTab'), tabs = document.getElementById('ddtabs');
-  if (selected && tabs && selected.value) {
-    for (var i = 0; i < tabs.options.length; i++)
-      if (tabs.options[i].value == selected.value) tabs.selectedIndex = i;
+  var div = document.getElementById('addressTabsDiv'), names = document.getElementById('hdnTabName');
+  if (!div || !names) return;
+  var selected = document.getElementById('hdnSelectedTab').value || '#t1', html = '';
+  var list = names.value ? names.value.split('#') : [];
+  for (var i = 0; i < list.length; i++) {
+    var tab = '#t' + (i + 1);
+    html += '<a href="#" id="tab' + (i + 1) + '" onclick="selectAddressTab(\'' + tab + '\'); return false;"' +
+      (tab == selected ? ' style="font-weight:bold"' : '') + '>' + list[i] + '</a> ';
   }
-  var previous = document.getElementById('hdnPreviousTab');
-  if (previous && selected) previous.value = selected.value;
+  div.innerHTML = html;
 }
 
 // A page of the settings in its own window.
