@@ -24,8 +24,8 @@
   <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
 </form>
 <script type="text/javascript">
-  teTypeAhead('txt_projectphase', 'Hidden_projectphase', 'Project_Phase_ajax', teValueOf('Hidden_Project_id'));
-  teTypeAhead('txt_jobcode', 'Hidden_jobcode', 'ProjectJob_Code_ajax', teValueOf('Hidden_projectphase'));
+  teTypeAhead('txt_projectphase', function (id) { document.getElementById('Hidden_projectphase').value = id; }, 'Project_Phase_ajax', teValueOf('Hidden_Project_id'));
+  teTypeAhead('txt_jobcode', function (id) { document.getElementById('Hidden_jobcode').value = id; }, 'ProjectJob_Code_ajax', teValueOf('Hidden_projectphase'));
 </script>
 </body>
 </html>

@@ -93,9 +93,13 @@ function fp_LaunchDoc(path) {
 
 // Type-ahead: a text box offers the rows AOAjax.ashx answers (the employee's projects, the
 // project's phases and job codes, ...) and keeps the chosen row's id in the hidden field the
-// page's code reads.
+// page's code reads (hiddenId: the field's id, or a function given the id).
 function teTypeAhead(textId, hiddenId, table, keyOf) {
-  var box = document.getElementById(textId), hidden = document.getElementById(hiddenId);
+  var box = document.getElementById(textId);
+  var pick = typeof hiddenId == 'function' ? hiddenId : function (id) {
+    var hidden = document.getElementById(hiddenId);
+    if (hidden) hidden.value = id;
+  };
   if (!box) return;
   var list = document.createElement('datalist'), ids = {};
   list.id = textId + '_list';
@@ -120,7 +124,7 @@ function teTypeAhead(textId, hiddenId, table, keyOf) {
     xhr.send();
   };
   box.addEventListener('focus', box.aoLoad);
-  if (hidden) box.addEventListener('change', function () { hidden.value = ids[box.value.trim()] || ''; });
+  box.addEventListener('change', function () { pick(ids[box.value.trim()] || ''); });
 }
 // The same for a list the page already holds (a hidden drop-down list of employees).
 function teLocalList(textId, hiddenId, selectId) {

@@ -118,7 +118,7 @@
   <asp:GridView ID="gridEL" runat="server" AutoGenerateColumns="false" DataKeyNames="time_expense_id">
     <Columns>
       <asp:TemplateField>
-        <ItemTemplate><asp:HiddenField ID="slipid" runat="server" /><asp:Image ID="imgHasAtchmnt" runat="server" AlternateText="Receipt" /></ItemTemplate>
+        <ItemTemplate><asp:HiddenField ID="slipid" runat="server" /><asp:Image ID="imgHasAtchmnt" runat="server" AlternateText="Receipt" /><a href="#" onclick="fpEditSlip(this, '<%# Eval("project_id") %>', '<%# Eval("phase_id") %>', '<%# Eval("job_code_id") %>', '<%# Eval("account_code_id") %>', '<%# Eval("clc_display_receipt_attached") %>'); return false;">Edit</a></ItemTemplate>
       </asp:TemplateField>
       <asp:BoundField DataField="Slip_Date" HeaderText="Date" />
       <asp:BoundField DataField="EmpName" HeaderText="Employee" />
@@ -146,7 +146,45 @@
   teTypeAhead('txtProjectHeader', 'gridTE_HiddenProjectHeader', 'PROJECT_AJAX', teValueOf('gridTE_HiddenuserID'));
   teTypeAhead('txtPhaseHeader', 'gridTE_HiddenPhaseHeader', 'Project_Phase_ajax', teValueOf('gridTE_HiddenProjectHeader'));
   teTypeAhead('txtJobCodeHeader', 'gridTE_HiddenJobCodeHeader', 'ProjectJob_Code_ajax', teValueOf('gridTE_HiddenPhaseHeader'));
-  teTypeAhead('txtExpenseTypeHeader', 'gridEL_HiddenExpenseTypeHeader', 'Account_Code_ajax');
+  // The expense type: its id, and its amount, quantity and cost rate (hndBrate) from getRateTax.
+  teTypeAhead('txtExpenseTypeHeader', function (id) {
+    document.getElementById('gridEL_HiddenExpenseTypeHeader').value = id;
+    if (!id) return;
+    var xhr = new XMLHttpRequest();
+    xhr.open('GET', '../AOAjax.ashx?CustomCall=getRateTax&RateType=Accountcode&userID=' + encodeURIComponent(teValueOf('gridTE_HiddenuserID')()) + '&account_id=' + encodeURIComponent(id));
+    xhr.onload = function () {
+      var rate = xhr.responseText ? JSON.parse(xhr.responseText) : {};
+      if (rate.costrate != null) document.getElementById('hndBrate').value = rate.costrate;
+      if (rate.billRate != null && !document.getElementById('txtCostHeader').value) document.getElementById('txtCostHeader').value = rate.billRate;
+      if (rate.quantity != null && !document.getElementById('txtQtyHeader').value) document.getElementById('txtQtyHeader').value = rate.quantity;
+    };
+    xhr.send();
+  }, 'Account_Code_ajax');
+  // The receipt: the chosen file's name, cleared by the delete image.
+  document.getElementById('floadreceipt').addEventListener('change', function () {
+    document.getElementById('hdnreceiptName').value = this.files.length ? this.files[0].name : '';
+  });
+  document.getElementById('cmd_DeleteRecipt').addEventListener('click', function () {
+    document.getElementById('hdnreceiptName').value = '';
+  });
+  // Edit: the row's slip goes into the entry line and Save updates it (Hidden_TEID).
+  function fpEditSlip(link, project, phase, jobCode, expenseType, receipt) {
+    var r = link.parentNode; while (r.tagName != 'TR') r = r.parentNode;
+    var cell = function (i) { return r.cells[i].innerText.trim(); };
+    var set = function (id, value) { document.getElementById(id).value = value; };
+    document.getElementById('Hidden_TEID').value = r.querySelector('input[type=hidden]').value;
+    set('HiddenTE_UpdateType', 'EDIT');
+    set('txtSlipDateheader', cell(1));
+    set('txtProjectHeader', cell(4)); set('gridTE_HiddenProjectHeader', project);
+    set('txtPhaseHeader', cell(5)); set('gridTE_HiddenPhaseHeader', phase); set('hdnOldPhaseID', phase);
+    set('txtJobCodeHeader', cell(6)); set('gridTE_HiddenJobCodeHeader', jobCode);
+    set('txtExpenseTypeHeader', cell(7)); set('gridEL_HiddenExpenseTypeHeader', expenseType);
+    set('txtDescriptionHeader', cell(8));
+    document.getElementById('chkNRIHeader').checked = cell(9) == '1';
+    document.getElementById('chkERHeader').checked = cell(10) == '1';
+    set('txtQtyHeader', cell(11)); set('txtCostHeader', cell(12));
+    document.getElementById('hdnreceiptName').value = receipt;
+  }
 </script>
 </body>
 </html>

@@ -195,6 +195,28 @@
   teTypeAhead('txtProjectName', 'HiddenProjectName', 'PROJECT_AJAX', teValueOf('HiddenEmpName'));
   teTypeAhead('txtPhaseName', 'HiddenPhaseName', 'Project_Phase_ajax', teValueOf('HiddenProjectName'));
   teTypeAhead('txtJobCodeName', 'HiddenJobCodeName', 'ProjectJob_Code_ajax', teValueOf('HiddenPhaseName'));
+  // The job code's bill rate in the rate box (AOAjax's getRateTax).
+  document.getElementById('txtJobCodeName').addEventListener('change', function () {
+    var jobCode = teValueOf('HiddenJobCodeName')(), user = teValueOf('HiddenEmpName')();
+    if (!jobCode || !user) return;
+    var xhr = new XMLHttpRequest();
+    xhr.open('GET', '../AOAjax.ashx?CustomCall=getRateTax&RateType=JobCode&userID=' + encodeURIComponent(user) + '&job_code_id=' + encodeURIComponent(jobCode));
+    xhr.onload = function () {
+      var rate = xhr.responseText ? JSON.parse(xhr.responseText).billRate : null;
+      if (rate != null) document.getElementById('txtRate').value = rate;
+    };
+    xhr.send();
+  });
+  // A click on one of the day's slips opens it (rowid: the row's index).
+  (function () {
+    var rows = document.getElementById('gridDetails') ? document.getElementById('gridDetails').rows : [];
+    for (var i = 1; i < rows.length; i++) rows[i].onclick = (function (index) {
+      return function (e) {
+        if (e.target.tagName == 'A') return;
+        document.getElementById('rowid').value = index; __doPostBack('selctrowid', '');
+      };
+    })(i - 1);
+  })();
 </script>
 </body>
 </html>

@@ -5,6 +5,7 @@
      code, status, type and employee, with totals and the actions on the filtered slips. --%>
 <html>
 <head runat="server"><title>Time and Expense Filter</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script>
 <style>.dialog { display: none; }</style>
 <script type="text/javascript">
   function lf_pickSlip(id, project) {
@@ -12,6 +13,14 @@
     document.getElementById('hdnProjectID').value = project;
   }
   function lf_showDialog(id) { document.getElementById(id).style.display = 'block'; }
+  // The slips' new phase (1), job code (2) or both (0), picked from the selected slip's project.
+  function lf_changePhaseJobCode(option) {
+    document.getElementById('hdnoptionChose').value = option;
+    document.getElementById('txtPhase').style.display = option == '2' ? 'none' : '';
+    document.getElementById('txtjobCode').style.display = option == '1' ? 'none' : '';
+    lf_showDialog('divChangePhJb');
+    return false;
+  }
 </script>
 </head>
 <body>
@@ -80,20 +89,24 @@
   <asp:HiddenField ID="teselectedid" runat="server" />
   <asp:HiddenField ID="newProjectID" runat="server" />
   <asp:HiddenField ID="hndslipCount" runat="server" />
-  <asp:Label ID="lblMsg" runat="server" />
-  <asp:DropDownList ID="ddlProject" runat="server" />
-  <asp:Button ID="btnUpdateProject" runat="server" Text="Update" />
-  <asp:Button ID="Button4" runat="server" Text="Cancel" />
-  <asp:Label ID="lblphjbMsg" runat="server" />
-  <asp:Label ID="lbltxt" runat="server" />
-  <asp:TextBox ID="txtPhase" runat="server" />
-  <asp:HiddenField ID="newPhaseID" runat="server" />
-  <asp:Label ID="Label7" runat="server" />
-  <asp:TextBox ID="txtjobCode" runat="server" />
-  <asp:HiddenField ID="newJobCode" runat="server" />
-  <asp:HiddenField ID="hdnoptionChose" runat="server" />
-  <asp:Button ID="btnUpdatePhJb" runat="server" Text="Update" />
-  <asp:Button ID="Button3" runat="server" Text="Cancel" />
+  <div id="divChangeProject" class="dialog">
+    <asp:Label ID="lblMsg" runat="server" />
+    <asp:DropDownList ID="ddlProject" runat="server" />
+    <asp:Button ID="btnUpdateProject" runat="server" Text="Update" />
+    <asp:Button ID="Button4" runat="server" Text="Cancel" OnClientClick="document.getElementById('divChangeProject').style.display='none'; return false;" />
+  </div>
+  <div id="divChangePhJb" class="dialog">
+    <asp:Label ID="lblphjbMsg" runat="server" />
+    <asp:Label ID="lbltxt" runat="server" Text="Phase" />
+    <asp:TextBox ID="txtPhase" runat="server" />
+    <asp:HiddenField ID="newPhaseID" runat="server" />
+    <asp:Label ID="Label7" runat="server" Text="Job code" />
+    <asp:TextBox ID="txtjobCode" runat="server" />
+    <asp:HiddenField ID="newJobCode" runat="server" />
+    <asp:HiddenField ID="hdnoptionChose" runat="server" />
+    <asp:Button ID="btnUpdatePhJb" runat="server" Text="Update" />
+    <asp:Button ID="Button3" runat="server" Text="Cancel" OnClientClick="document.getElementById('divChangePhJb').style.display='none'; return false;" />
+  </div>
   <asp:Label ID="lbleditcostrate" runat="server" />
   <asp:TextBox ID="txtCostRate" runat="server" />
   <asp:HiddenField ID="HiddenField1" runat="server" />
@@ -104,9 +117,9 @@
   <asp:Button ID="btnUpdateUpdateChrgStatus" runat="server" Text="Update" />
   <asp:Button ID="Button9" runat="server" Text="Cancel" />
   <asp:LinkButton ID="lnkProject" runat="server" Text="Change project" />
-  <asp:LinkButton ID="lnkPahse" runat="server" Text="Change phase" />
-  <asp:LinkButton ID="lnkJobCode" runat="server" Text="Change job code" />
-  <asp:LinkButton ID="lnkBoth" runat="server" Text="Change phase and job code" />
+  <asp:LinkButton ID="lnkPahse" runat="server" Text="Change phase" OnClientClick="return lf_changePhaseJobCode('1');" />
+  <asp:LinkButton ID="lnkJobCode" runat="server" Text="Change job code" OnClientClick="return lf_changePhaseJobCode('2');" />
+  <asp:LinkButton ID="lnkBoth" runat="server" Text="Change phase and job code" OnClientClick="return lf_changePhaseJobCode('0');" />
   <asp:LinkButton ID="lnkBillRate" runat="server" Text="Update bill rate" />
   <asp:LinkButton ID="lnkCostRate" runat="server" Text="Update cost rate" />
   <asp:LinkButton ID="lnkChrgStatus" runat="server" Text="Update charge status" />
@@ -119,5 +132,9 @@
   <asp:LinkButton ID="lnkApplyMarkUP" runat="server" Text="Apply markup" />
   <asp:LinkButton ID="lnkRemoveMarkUp" runat="server" Text="Remove markup" />
 </form>
+<script type="text/javascript">
+  teTypeAhead('txtPhase', function (id) { document.getElementById('newPhaseID').value = id; }, 'Project_Phase_ajax', teValueOf('hdnProjectID'));
+  teTypeAhead('txtjobCode', function (id) { document.getElementById('newJobCode').value = id; }, 'ProjectJob_Code_ajax', teValueOf('newPhaseID'));
+</script>
 </body>
 </html>

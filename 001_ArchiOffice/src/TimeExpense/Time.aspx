@@ -177,7 +177,7 @@
   <asp:GridView ID="gridTE" runat="server" AutoGenerateColumns="false" DataKeyNames="time_expense_id">
     <Columns>
       <asp:TemplateField>
-        <ItemTemplate><asp:HiddenField ID="SlipID" runat="server" /></ItemTemplate>
+        <ItemTemplate><asp:HiddenField ID="SlipID" runat="server" /><a href="#" onclick="fpEditSlip(this, '<%# Eval("project_id") %>', '<%# Eval("phase_id") %>', '<%# Eval("job_code_id") %>', '<%# Eval("task_id") %>', '<%# Eval("clc_display_taskname") %>', '<%# Eval("tedesc") %>'); return false;">Edit</a></ItemTemplate>
       </asp:TemplateField>
       <asp:BoundField DataField="Slip_Date" HeaderText="Date" />
       <asp:BoundField DataField="EmpName" HeaderText="Employee" />
@@ -200,6 +200,28 @@
   teTypeAhead('txtProjectHeader', 'gridTE_HiddenProjectHeader', 'PROJECT_AJAX', teValueOf('gridTE_HiddenuserID'));
   teTypeAhead('txtPhaseHeader', 'gridTE_HiddenPhaseHeader', 'Project_Phase_ajax', teValueOf('gridTE_HiddenProjectHeader'));
   teTypeAhead('txtJobCodeHeader', 'gridTE_HiddenJobCodeHeader', 'ProjectJob_Code_ajax', teValueOf('gridTE_HiddenPhaseHeader'));
+  // A task of the project: the slip is saved with it (Hiddenusertaskfortask).
+  teTypeAhead('txttask', 'Hiddentask', 'ProjectJob_Task', teValueOf('gridTE_HiddenProjectHeader'));
+  document.getElementById('txttask').addEventListener('change', function () {
+    document.getElementById('Hiddenusertaskfortask').value = document.getElementById('Hiddentask').value ? '1' : '0';
+  });
+  // Edit: the row's slip goes into the entry line and Save updates it (Hidden_TEID).
+  function fpEditSlip(link, project, phase, jobCode, task, taskName, description) {
+    var r = link.parentNode; while (r.tagName != 'TR') r = r.parentNode;
+    var cell = function (i) { return r.cells[i].innerText.trim(); };
+    var set = function (id, value) { document.getElementById(id).value = value; };
+    document.getElementById('Hidden_TEID').value = r.querySelector('input[type=hidden]').value;
+    set('HiddenTE_UpdateType', 'EDIT');
+    set('txtSlipDateheader', cell(1));
+    set('txtProjectHeader', cell(4)); set('gridTE_HiddenProjectHeader', project);
+    set('txtPhaseHeader', cell(5)); set('gridTE_HiddenPhaseHeader', phase); set('hdnOldPhaseID', phase);
+    set('txtJobCodeHeader', cell(6)); set('gridTE_HiddenJobCodeHeader', jobCode);
+    set('txttask', taskName); set('Hiddenusertaskfortask', task ? '1' : '0');
+    document.getElementById('Hiddentask').value = task;
+    set('txtDescriptionHeader', description);
+    document.getElementById('chkChargeHeader').checked = cell(8) == '1';
+    set('txtHoursHeader', cell(9));
+  }
 </script>
 </body>
 </html>
