@@ -138,22 +138,21 @@ function teLocalList(textId, hiddenId, selectId) {
 }
 function teValueOf(id) { return function () { var f = document.getElementById(id); return f ? f.value.split('|.')[0].trim() : ''; }; }
 
+// The lists that AOAjax.ashx's typeAhead knows by no name of its own: it builds them from a table
+// and its text and value columns (buildQuery).
+var aoLists = {
+  ProjectTeams_Members: { tableName: 'user_table', textFld: 'clc_user_name', valueFld: 'user_id' },
+  ProjectTeams_Role: { tableName: 'value_lists_values WHERE vl_id = 4', textFld: 'description', valueFld: 'vl_values_id' }
+};
+
 // The type-ahead the code-behind attaches (onfocus/onkeyup): the list of tableName for the box,
-// the chosen id in the box's hidden field (txt_project -> Hidden_project); keyId names the field
-// whose value the list is for (the employee, the project, the phase).
+// the chosen id in the box's hidden field (txt_project -> Hidden_project, a grid row's
+// ..._txtMember_0 -> ..._HiddenMember_0); keyId names the field whose value the list is for (the
+// employee, the project, the phase).
 function GetItems(box, e, tableName, showAll, keyId) {
   if (box.aoLoad) return;
-  teTypeAhead(box.id, box.id.replace(/^txt/, 'Hidden'), tableName, keyId ? teValueOf(keyId) : null);
+  var list = aoLists[tableName], table = tableName;
+  if (list) table = encodeURIComponent(list.tableName) + '&buildQuery=true&textFld=' + list.textFld + '&valueFld=' + list.valueFld;
+  teTypeAhead(box.id, box.id.replace(/txt(?!.*txt)/, 'Hidden'), table, keyId ? teValueOf(keyId) : null);
   box.aoLoad();
-}
-
-// A changed grid row is marked so the save writes it: the row's hdnRowChanged (rendered as
-// grid_ctlNN_hdnRowChanged_N) and, where the page has it, hdngridUserUpdated.
-function fpSetRowChangedState(el) {
-  var r = el;
-  while (r && r.tagName != 'TR') r = r.parentNode;
-  var h = r ? r.querySelector('input[type=hidden][id*=hdnRowChanged]') : null;
-  if (h) h.value = 'RowChanged';
-  var u = document.getElementById('hdngridUserUpdated');
-  if (u) u.value = 'True';
 }
