@@ -156,3 +156,14 @@ function GetItems(box, e, tableName, showAll, keyId) {
   teTypeAhead(box.id, box.id.replace(/txt(?!.*txt)/, 'Hidden'), table, keyId ? teValueOf(keyId) : null);
   box.aoLoad();
 }
+
+// A changed grid row is marked so the save writes it: the row's hdnRowChanged (rendered as
+// grid_ctlNN_hdnRowChanged_N) and, where the page has it, hdngridUserUpdated.
+function fpSetRowChangedState(el) {
+  var r = el;
+  while (r && r.tagName != 'TR') r = r.parentNode;
+  var h = r ? r.querySelector('input[type=hidden][id*=hdnRowChanged]') : null;
+  if (h) h.value = 'RowChanged';
+  var u = document.getElementById('hdngridUserUpdated');
+  if (u) u.value = 'True';
+}
