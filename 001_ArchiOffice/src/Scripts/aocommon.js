@@ -107,11 +107,14 @@ function teTypeAhead(textId, hiddenId, table, keyOf) {
   box.setAttribute('list', list.id);
   box.setAttribute('autocomplete', 'off');
   box.aoLoad = function () {
+    // A list that belongs to another field's choice (the project's phases) waits for that choice.
+    var key = keyOf ? keyOf() : '';
+    list.innerHTML = ''; ids = {};
+    if (keyOf && !key) return;
     var xhr = new XMLHttpRequest();
-    xhr.open('GET', aoRoot + 'AOAjax.ashx?CustomCall=typeAhead&tableName=' + table + '&ID=' + encodeURIComponent(keyOf ? keyOf() : ''));
+    xhr.open('GET', aoRoot + 'AOAjax.ashx?CustomCall=typeAhead&tableName=' + table + '&ID=' + encodeURIComponent(key));
     xhr.onload = function () {
-      list.innerHTML = ''; ids = {};
-      var rows = xhr.responseText ? JSON.parse(xhr.responseText).Value : [];
+      var rows = xhr.status == 200 && xhr.responseText ? JSON.parse(xhr.responseText).Value : [];
       for (var i = 0; i < rows.length; i++) {
         // Rows are {text, value: "id |. ..."} or {ID: "name |. id"}.
         var label, id;
