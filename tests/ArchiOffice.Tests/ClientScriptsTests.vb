@@ -42,6 +42,21 @@ Public Class ClientScriptsTests
     End Sub
 
     <Fact>
+    Public Sub WorkGroupSecurity_RowHandlers_AreDefinedByThePageOrItsSharedScript()
+        Dim b = Start().Get("Preference/WorkGroupSecurity.aspx")
+        ' The default box and the name box mark their row; the row's marker is a hidden field beside them.
+        Dim row As String = Regex.Match(b.Html, "<tr>(?:(?!</tr>).)*chkDefault(?:(?!</tr>).)*</tr>", RegexOptions.Singleline).Value
+        Assert.Matches("<input type=""hidden"" id=""gridGroup_ctl\d+_hdnRowChanged_\d+""", row)
+        Dim boxes As String = String.Concat(Regex.Matches(row, "<input[^>]*_(?:txtname|chkDefault)_[^>]*>").Cast(Of Match)().Select(Function(m) m.Value))
+        Dim called = Regex.Matches(boxes, "\son\w+=""([^""]*)""").Cast(Of Match)().SelectMany(Function(m) Regex.Matches(m.Groups(1).Value, "(\w+)\(").Cast(Of Match)()).
+            Select(Function(m) m.Groups(1).Value).Distinct().ToList()
+        Assert.Equal({"fnCheckUnCheck", "fpSetRowChangedState"}, called.OrderBy(Function(n) n))
+        Dim scripts As String = b.Html & String.Concat(Regex.Matches(b.Html, "<script type=""text/javascript"" src=""\.\./([^""]+)""></script>").Cast(Of Match)().
+            Select(Function(m) New Browser(_f).Get(m.Groups(1).Value).Html))
+        Assert.All(called, Sub(n) Assert.Contains("function " & n & "(", scripts))
+    End Sub
+
+    <Fact>
     Public Sub ContactEdit_EditedContact_KeepsTheNameTheScriptFormatted()
         Dim b = Start()
         b.Get("Contact/ContactEdit.aspx?Page=Contact")
