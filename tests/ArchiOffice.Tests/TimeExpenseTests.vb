@@ -350,7 +350,7 @@ Public Class TimeExpenseTests
     Public Sub TypeAhead_OffersTheProjectsPhasesAndThePhasesJobCodes()
         Dim b = Start()
         b.Get("TimeExpense/Time.aspx")
-        Assert.Contains("src=""typeahead.js""", b.Html)
+        Assert.Contains("src=""../Scripts/aocommon.js""", b.Html)
         b.Get("AOAjax.ashx?CustomCall=typeAhead&tableName=Project_Phase_ajax&ID=" & Pier.ToString())
         Assert.Contains("""text"":""Design"",""value"":""" & PierPhase.ToString(), b.Html)
         b.Get("AOAjax.ashx?CustomCall=typeAhead&tableName=ProjectJob_Code_ajax&ID=" & PierPhase.ToString())
