@@ -2,6 +2,7 @@
 <!DOCTYPE html>
 <html>
 <head runat="server"><title>ContactList</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script>
 <style>.hide { display: none; }</style>
 <script type="text/javascript">
   // The Active box of a row: adds the contact to the user's list or takes it off (ContactAjax).
@@ -11,6 +12,10 @@
     x.setRequestHeader("Content-Type", "application/x-www-form-urlencoded");
     x.send("hiddenContactId=" + encodeURIComponent(contactId) + "&clc_flag_active=" + document.getElementById(chkId).checked + "&selectedtab=");
   }
+  // A row's Edit image opens the contact (its onclick sets the location); the image does not post the list back.
+  document.addEventListener("click", function (e) {
+    if (e.target.id && e.target.id.indexOf("cmd_editContact") >= 0) e.preventDefault();
+  }, true);
 </script>
 </head>
 <body>

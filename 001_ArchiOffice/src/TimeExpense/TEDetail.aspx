@@ -5,9 +5,7 @@
      charge status, tax, receipt and approval; the day's slips in gridDetails. --%>
 <html>
 <head runat="server"><title>Slip</title>
-<script type="text/javascript">
-  function gf_DisplayUpdateAddMessage(msg, pos) { document.getElementById('divMessage').innerHTML = msg; }
-</script>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script>
 </head>
 <body>
 <form id="TeDeailForm" runat="server" enctype="multipart/form-data">
@@ -182,7 +180,6 @@
     </Columns>
   </asp:GridView>
 </form>
-<script type="text/javascript" src="typeahead.js"></script>
 <script type="text/javascript">
   teLocalList('txtEmpName', 'HiddenEmpName', 'ddlteemployee');
   // The slip's tax as the save reads it: method, rates in percent, which rates apply.
@@ -198,6 +195,28 @@
   teTypeAhead('txtProjectName', 'HiddenProjectName', 'PROJECT_AJAX', teValueOf('HiddenEmpName'));
   teTypeAhead('txtPhaseName', 'HiddenPhaseName', 'Project_Phase_ajax', teValueOf('HiddenProjectName'));
   teTypeAhead('txtJobCodeName', 'HiddenJobCodeName', 'ProjectJob_Code_ajax', teValueOf('HiddenPhaseName'));
+  // The job code's bill rate in the rate box (AOAjax's getRateTax).
+  document.getElementById('txtJobCodeName').addEventListener('change', function () {
+    var jobCode = teValueOf('HiddenJobCodeName')(), user = teValueOf('HiddenEmpName')();
+    if (!jobCode || !user) return;
+    var xhr = new XMLHttpRequest();
+    xhr.open('GET', '../AOAjax.ashx?CustomCall=getRateTax&RateType=JobCode&userID=' + encodeURIComponent(user) + '&job_code_id=' + encodeURIComponent(jobCode));
+    xhr.onload = function () {
+      var rate = xhr.responseText ? JSON.parse(xhr.responseText).billRate : null;
+      if (rate != null) document.getElementById('txtRate').value = rate;
+    };
+    xhr.send();
+  });
+  // A click on one of the day's slips opens it (rowid: the row's index).
+  (function () {
+    var rows = document.getElementById('gridDetails') ? document.getElementById('gridDetails').rows : [];
+    for (var i = 1; i < rows.length; i++) rows[i].onclick = (function (index) {
+      return function (e) {
+        if (e.target.tagName == 'A') return;
+        document.getElementById('rowid').value = index; __doPostBack('selctrowid', '');
+      };
+    })(i - 1);
+  })();
 </script>
 </body>
 </html>
