@@ -70,7 +70,7 @@
 
     </Columns>
   </ao:MonoDataGrid>
-  <ao:MonoTreeView ID="treeviewJobCodes" runat="server" ShowCheckBoxes="All" />
+  <asp:TreeView ID="treeviewJobCodes" runat="server" ShowCheckBoxes="All" />
   <div id="divJobcodes" runat="server"></div>
   <asp:Panel ID="pnlJobCodesTop" runat="server" />
   <asp:Label ID="lbljobtemp" runat="server" />
