@@ -59,6 +59,11 @@ Partial Class frmOtherSettings
                 sDBMode = Request.QueryString("Mode")
                 If sDBMode = "SavePrefDocPaths" Then
                     fp_GetSetPaths("open")
+                ElseIf sDBMode = "SavePrefInvoicePaths" Then
+                    fp_GetSetPaths("open")
+                    txtPrefInvPath.Text = txtLegacyInvoicesLoc.Text
+                    pnlPrefDocPaths.Visible = False
+                    pnlPrefInvPath.Visible = True
                 End If
             End If
 
@@ -84,6 +89,7 @@ Partial Class frmOtherSettings
         cmdBrowseTemplateLocation.Attributes.Add("onClick", "javascript:var Nwnd= window.open('folderlist.aspx?frm=frmOtherSettings&txtBox=txtTemplateLocation&RootFolder=&FileType=mdb&SelMode=Folder&IsAbsolutePath=True','List_Form','status=0,top=20,left=70,toolbar=0,width=580,height=600,scrollbars=1,resizable=1');Nwnd.focus();")
         cmdBrowseDocLocationPath.Attributes.Add("onClick", "javascript:var Nwnd= window.open('folderlist.aspx?frm=frmOtherSettings&txtBox=txtProjContactLocation&RootFolder=&FileType=mdb&SelMode=Folder&IsAbsolutePath=True','List_Form','status=0,top=20,left=70,toolbar=0,width=580,height=600,scrollbars=1,resizable=1');Nwnd.focus();")
         cmdBrowseLegacyInvoicesLocPath.Attributes.Add("onClick", "javascript:var Nwnd= window.open('folderlist.aspx?frm=frmOtherSettings&txtBox=txtLegacyInvoicesLoc&RootFolder=&FileType=mdb&SelMode=Folder&IsAbsolutePath=True','List_Form','status=0,top=20,left=70,toolbar=0,width=580,height=600,scrollbars=1,resizable=1');Nwnd.focus();")
+        cmdBrowsePrefInvPath.Attributes.Add("onClick", "javascript:var Nwnd= window.open('folderlist.aspx?frm=frmOtherSettings&txtBox=txtPrefInvPath&RootFolder=&FileType=mdb&SelMode=Folder&IsAbsolutePath=True','List_Form','status=0,top=20,left=70,toolbar=0,width=580,height=600,scrollbars=1,resizable=1');Nwnd.focus();")
         cmdCancel.OnClientClick = "javascript:window.close(); return false;"
         If gs_ProductMode.ToUpper = "ENGINEEROFFICE" Then
             lblPathTip.Text = lblPathTip.Text.Replace("ArchiOffice", gs_ProductMode)
@@ -170,8 +176,15 @@ Partial Class frmOtherSettings
     Private Sub cmdSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdSave.Click
         Dim strMessage As String
         Dim sSQL As String
+        ' Opened from Billing Defaults, the page holds the invoices path alone.
+        Dim bInvoicePathOnly As Boolean = Request.QueryString("Mode") = "SavePrefInvoicePaths"
+        If bInvoicePathOnly Then txtLegacyInvoicesLoc.Text = txtPrefInvPath.Text
         sSQL = "UPDATE invoice_defaults SET invoices_path_pc = '" & txtLegacyInvoicesLoc.Text.Replace("'", "''") & "'"
         gf_ExecuteQuery(CType(Web.HttpContext.Current.Session("cnGlobal"), SqlConnection), sSQL)
+        If bInvoicePathOnly Then
+            ClientScript.RegisterStartupScript(Me.GetType(), "Close-n-Refresh", "window.close(); parent.window.opener.document.location.reload();", True)
+            Exit Sub
+        End If
         Dim lsSQLQuery As String = String.Empty
         If Session("cnGlobal") Is Nothing OrElse CType(Web.HttpContext.Current.Session("cnGlobal"), SqlConnection).State <> ConnectionState.Open Then
             gp_cnGlobal(True)

@@ -1,7 +1,10 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="ElriTec.DocumentsPaths" %>
 <!DOCTYPE html>
 <html>
-<head runat="server"><title>DocumentsPaths</title><style>.hide { display: none; }</style></head>
+<head runat="server"><title>DocumentsPaths</title><style>.hide { display: none; }</style><script type="text/javascript">
+  // Opens the Admin app's paths page in its own window.
+  function OpenCustomizedPage(url, name, features) { var w = window.open(url, name, features); if (w) w.focus(); }
+</script></head>
 <body>
 <form id="form1" runat="server">
   <asp:ScriptManager ID="ScriptManagerStartup" runat="server" />
