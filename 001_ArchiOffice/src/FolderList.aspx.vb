@@ -56,7 +56,7 @@ Public Class FolderList
         If Session("pIsAbsolutePath") = True Then
             Dim strPort As String
 
-            strPort = Server.MapPath(".")
+            strPort = Server.MapPath(".").Replace("/", "\")
             strPort = strPort.Substring(0, strPort.IndexOf("\"))
             Session("pRootFolder") = strPort & "\" & Session("pRootFolder")
         Else
