@@ -196,14 +196,15 @@ Partial Public Class ProjectCheckLists
         Dim dt As New DataTable
         Dim cmdCheck As New SqlCommand, str, ProjectType As String
 
-        If CType(Me.ViewState("PhaseTable"), DataTable).Rows.Count > 0 _
-            AndAlso CType(Me.ViewState("PhaseTable"), DataTable).Select("project_phase_id = '" & hdnSelectedPhaseId.Value.ToString & "'")(0).ToString() = "" Then
+        Dim selectedPhaseId As Guid
+        ' The hidden phase id must be a GUID, since it is parsed for every insert below; with no
+        ' phase picked there is nothing to look up.
+        If Not Guid.TryParse(hdnSelectedPhaseId.Value, selectedPhaseId) Then
             Exit Sub
         End If
 
-        Dim selectedPhaseId As Guid
-        ' The hidden phase id must be a GUID, since it is parsed for every insert below.
-        If Not Guid.TryParse(hdnSelectedPhaseId.Value, selectedPhaseId) Then
+        If CType(Me.ViewState("PhaseTable"), DataTable).Rows.Count > 0 _
+            AndAlso CType(Me.ViewState("PhaseTable"), DataTable).Select("project_phase_id = '" & hdnSelectedPhaseId.Value.ToString & "'")(0).ToString() = "" Then
             Exit Sub
         End If
 
