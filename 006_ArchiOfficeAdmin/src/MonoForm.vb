@@ -4,8 +4,8 @@
 ''' registered script without a closing ';' (gf_SetGridTotalRecords(...) before
 ''' Sys.Application.initialize();) makes the whole block a syntax error and none of it runs.
 ''' ASP.NET gives each script its own line. This one ends every such script with ';' and a line
-''' before the form writes them. 006's Web.config maps the form to it (a copy of 002's MonoForm, as 006
-''' references no other part); the pages' fields stay HtmlForm.
+''' before the form writes them. The Web.config of 001, 002 and 006 maps the form to it (006 is the part
+''' all three load); the pages' fields stay HtmlForm.
 ''' </summary>
 Public Class MonoForm
     Inherits HtmlForm
