@@ -1,8 +1,9 @@
 // Stand-in for Microsoft SQL Server for this project's tests and start.
 // Typing.cs: what SQL Server knows from the schema and SQLite does not: the declared types of the
 // columns a statement names. Used to type computed result columns (SUM(money) -> money, COUNT -> int,
-// CONVERT/CAST -> the target type, CASE and arithmetic by type precedence) and to convert text compared
-// with a column as SQL Server does ('' with a numeric column is 0, a date string with a date column).
+// CONVERT/CAST -> the target type, ISNULL -> its first argument's type, CASE, COALESCE and arithmetic by
+// type precedence) and to convert text compared with a column as SQL Server does ('' with a numeric column
+// is 0, a date string with a date column).
 using Microsoft.Data.Sqlite;
 
 namespace SqlServerStandIn;
@@ -153,9 +154,9 @@ public partial class Engine
                 }
             case "min": case "max": case "tsql_round": case "abs": case "tsql_floor": case "tsql_ceiling":
                 return a0.Count > 0 ? ExprType(a0, sc) : null;
-            case "ifnull": case "coalesce":
-                foreach (var a in args) { var ct = ExprType(a, sc); if (ct != null) return ct; }
-                return null;
+            // ISNULL has the type of its first argument (ifnull is ISNULL translated; T-SQL has no IFNULL)
+            case "ifnull": return ExprType(args[0], sc);
+            case "coalesce": return HighestType(args, sc);
             case "tsql_convert": case "tsql_try_convert":
                 return args[0].Count == 1 && args[0][0].Kind == K.Str ? ColType.FromDeclared(args[0][0].Text) : null;
             case "tsql_getdate": case "tsql_getutcdate": case "tsql_dateadd": return ColType.Of(TT.DateTime);
@@ -197,6 +198,13 @@ public partial class Engine
             }
             cur?.Add(x);
         }
+        return HighestType(results, sc);
+    }
+
+    /// <summary>The highest-precedence type of the expressions (a NULL counts for none), as SQL Server types a
+    /// CASE's results and COALESCE's arguments; null when one is unknown.</summary>
+    ColType HighestType(List<List<Tok>> results, Scope sc)
+    {
         ColType best = null; int bestRank = int.MaxValue;
         foreach (var r in results)
         {

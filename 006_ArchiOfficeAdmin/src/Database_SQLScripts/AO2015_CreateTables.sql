@@ -1629,7 +1629,7 @@ CREATE TABLE [dbo].[project_phase] (
     [flag_hourly_fee] smallint NULL,
     [phase_name] nvarchar(255) NULL,
     [project_id] uniqueidentifier NULL,
-    [flag_show_on_invoice] smallint NULL,
+    [flag_show_on_invoice] int NULL,
     [sort_order] smallint NULL,
     [shuffle] smallint NULL,
     [phase_type] nvarchar(255) NULL,
