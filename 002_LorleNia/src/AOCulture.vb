@@ -946,7 +946,6 @@ Public Class AOCulture
         ' The names 001's pages use for the same formats.
         [Date] = AODate
         Date2 = AODate
-        Currency = AOCurrency
         DateFormat = AODate
         Date_sh = AODate
         Date_Long = AODateLong
@@ -959,6 +958,9 @@ Public Class AOCulture
         Number2Decimal
         ' Left as it is.
         None
+        ' Rates and totals on most pages, the start and completion dates on the project's General
+        ' tab: a kind that fits both is none.
+        Currency = None
         ' The date filters of 001's contact and calendar pages.
         Date_Format = AODate
         FTP_DateTxtFromTo = AODate
