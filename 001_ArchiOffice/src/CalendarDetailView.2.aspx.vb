@@ -957,6 +957,7 @@ endof:
                 ' So that the repeat link gets enabled without change to the existing code 
                 ViewState("Mode") = "Update"
                 hdnEventId.Value = ViewState("sEventID").ToString
+                chkOutlook_CheckedChanged(Nothing, Nothing)
 
                 'make it enabled.
                 LnkRepeatEvent.Enabled = True

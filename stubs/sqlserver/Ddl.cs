@@ -441,6 +441,13 @@ public partial class Engine
             trigger = "CREATE TRIGGER " + Q("__identity_" + table + "_" + col) + " AFTER INSERT ON " + Q(table) + " WHEN NEW." + Q(col) + " IS NULL BEGIN UPDATE " + Q(table) +
                       " SET " + Q(col) + " = (SELECT ifnull(max(" + Q(col) + "), 0) + 1 FROM " + Q(table) + ") WHERE rowid = NEW.rowid; END";
         }
+        if (tn == "bit")
+        {
+            // SQL Server stores any value other than 0 in a bit as 1 (255, -1, 'TRUE'); 'FALSE' is 0
+            string fix = " ON " + Q(table) + " WHEN NEW." + Q(col) + " NOT IN (0, 1) BEGIN UPDATE " + Q(table) + " SET " + Q(col) + " = CASE WHEN upper(NEW." + Q(col) +
+                         ") = 'FALSE' OR NEW." + Q(col) + " = 0 THEN 0 ELSE 1 END WHERE rowid = NEW.rowid; END";
+            trigger = "CREATE TRIGGER " + Q("__bit_ins_" + table + "_" + col) + " AFTER INSERT" + fix + "; CREATE TRIGGER " + Q("__bit_upd_" + table + "_" + col) + " AFTER UPDATE OF " + Q(col) + fix;
+        }
         sbOut.Append(decl);
         if (inlinePk && !forAdd) sbOut.Append(" PRIMARY KEY");
         if (unique && !forAdd) sbOut.Append(" UNIQUE");
