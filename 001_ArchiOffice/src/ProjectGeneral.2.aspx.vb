@@ -146,7 +146,7 @@ Partial Public Class ProjectGeneral
                 End If
 
             End If
-            AOCulture.gf_RemoveFormat(AOCulture.Format.Currency, txtComplete, txtDateStarted)
+            AOCulture.gf_RemoveFormat(AOCulture.Format.Percentage, txtComplete, txtDateStarted)
         Catch ex As Exception
         Finally
             If Session("pid") IsNot Nothing Then

@@ -946,6 +946,7 @@ Public Class AOCulture
         ' The names 001's pages use for the same formats.
         [Date] = AODate
         Date2 = AODate
+        Currency = AOCurrency
         DateFormat = AODate
         Date_sh = AODate
         Date_Long = AODateLong
@@ -958,17 +959,15 @@ Public Class AOCulture
         Number2Decimal
         ' Left as it is.
         None
-        ' Rates and totals on most pages, the start and completion dates on the project's General
-        ' tab: a kind that fits both is none.
-        Currency = None
         ' The date filters of 001's contact and calendar pages.
         Date_Format = AODate
         FTP_DateTxtFromTo = AODate
         NoFormat = None
         ' Contact_Invoice's filter dates: no format of its own, so the text is left as it is.
         CurrencyNoDollar = None
-        ' The project general and performance pages' totals; percentages are shown as entered.
+        ' The project general and performance pages' totals.
         CurrencyDollarNoCent = AOCurrency
+        ' The General tab's start and completion dates, read and shown as typed.
         Percentage = None
         Amount = AOCurrency
         Text = None
