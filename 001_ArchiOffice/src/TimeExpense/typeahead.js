@@ -10,8 +10,11 @@ function teTypeAhead(textId, hiddenId, table, keyOf) {
   box.setAttribute('list', list.id);
   box.setAttribute('autocomplete', 'off');
   box.addEventListener('focus', function () {
+    // A list keyed by the row chosen before it (a project's phases, a phase's job codes) waits for that choice.
+    var key = keyOf ? keyOf() : '';
+    if (keyOf && !key) { list.innerHTML = ''; ids = {}; return; }
     var xhr = new XMLHttpRequest();
-    xhr.open('GET', '../AOAjax.ashx?CustomCall=typeAhead&tableName=' + table + '&ID=' + encodeURIComponent(keyOf ? keyOf() : ''));
+    xhr.open('GET', '../AOAjax.ashx?CustomCall=typeAhead&tableName=' + table + '&ID=' + encodeURIComponent(key));
     xhr.onload = function () {
       list.innerHTML = ''; ids = {};
       var rows = xhr.responseText ? JSON.parse(xhr.responseText).Value : [];
