@@ -143,7 +143,7 @@
       <asp:BoundColumn DataField="job_code_name" />
     </Columns>
   </ao:MonoDataGrid>
-  <asp:TreeView ID="treeviewJobCodes" runat="server" />
+  <ao:MonoTreeView ID="treeviewJobCodes" runat="server" />
   <div id="divJobcodes" runat="server"></div>
   <asp:Panel ID="pnlJobCodesTop" runat="server" />
   <asp:Label ID="lbljobtemp" runat="server" />
