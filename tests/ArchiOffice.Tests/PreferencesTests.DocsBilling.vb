@@ -22,12 +22,10 @@ Partial Public Class PreferencesTests
     End Sub
 
     ''' <summary>
-    ''' Project/ProjectAddNewProject: a billable project for a new client; its id. (The expense
-    ''' markup is a billing default a new company's setup gives.)
+    ''' Project/ProjectAddNewProject: a billable project for a new client; its id.
     ''' </summary>
     Private Function AddProject(ByVal client As String, ByVal number As String, ByVal name As String) As Object
         SeedSetupValues()
-        _f.Scalar("UPDATE invoice_defaults SET expense_markup_use_percent = ISNULL(expense_markup_use_percent, 0), expense_markup = ISNULL(expense_markup, 0)")
         Dim id As Guid = Guid.NewGuid()
         _f.Scalar("INSERT INTO contact (contact_id, contact_name, company_name) VALUES (@p0, @p1, @p1)", id, client)
         _f.Scalar("INSERT INTO address (address_id, contact_id, billing_flag, tab_number, ol_client_id) VALUES (NEWID(), @p0, 1, 1, 1)", id)

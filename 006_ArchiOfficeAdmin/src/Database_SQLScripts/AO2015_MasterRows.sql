@@ -236,7 +236,8 @@ GO
 -- tax: the client's tax row BillingTax reads (no tax; every rate 0, which CDbl needs).
 INSERT INTO [dbo].[preferences] ([pref_id], [ol_client_id], [preferences_locale_id], [project_number], [rfp_number], [department], [default_area_unit_of_measure], [use_contact_address], [use_contact_address_rfp])
     VALUES ('00000001-0000-0000-0000-000000000000', 1, '00000001-0000-0000-0000-000000000000', N'', N'', N'', N'', 0, 0)
-INSERT INTO [dbo].[invoice_defaults] ([invoice_defaults_id], [ol_client_id], [invoice_number], [flag_show_header_footer], [invoice_balance_due]) VALUES ('00000001-0000-0000-0000-000000000000', 1, N'INV-1000', 0, 0)
+-- expense_markup_use_percent: 1, the "%" Billing Defaults shows; a new project's billing row is made from it as a number.
+INSERT INTO [dbo].[invoice_defaults] ([invoice_defaults_id], [ol_client_id], [invoice_number], [flag_show_header_footer], [invoice_balance_due], [expense_markup_use_percent]) VALUES ('00000001-0000-0000-0000-000000000000', 1, N'INV-1000', 0, 0, 1)
 INSERT INTO [dbo].[tax] ([tax_id], [ol_client_id], [tax_method], [flat_rate_percent], [rate1_percent], [rate2_percent], [time_slip_rate_percent], [expense_slip_rate_percent], [time_slip_rate_is_default], [expense_slip_rate_is_default])
     VALUES ('00000001-0000-0000-0000-000000000000', 1, N'no_tax', 0, 0, 0, 0, 0, 0, 0)
 GO
