@@ -965,8 +965,9 @@ Public Class AOCulture
         NoFormat = None
         ' Contact_Invoice's filter dates: no format of its own, so the text is left as it is.
         CurrencyNoDollar = None
-        ' The project general and performance pages' totals; percentages are shown as entered.
+        ' The project general and performance pages' totals.
         CurrencyDollarNoCent = AOCurrency
+        ' The General tab's start and completion dates, read and shown as typed.
         Percentage = None
         Amount = AOCurrency
         Text = None
