@@ -26,8 +26,13 @@ Partial Public Class Reports
         Dim ReportName As String = ""
         SQLOrder = ""
         ' The report id must already be in Session, because ToString on a missing entry throws
-        ' NullReferenceException.
-        ReportName = report.GetReportName(Session("Reports_report_id").ToString())
+        ' NullReferenceException. A custom report sorts as its parent report, as fp_SelectSort
+        ' offers the parent's sorts.
+        If Me.ViewState("CustomReportSelected") = True Then
+            ReportName = report.GetReportName(Session("Reports_Parent_report_id").ToString())
+        Else
+            ReportName = report.GetReportName(Session("Reports_report_id").ToString())
+        End If
         Select Case ReportName
             Case "Accounts Receivable Report", "Accounts Receivable 8 Steps", "Accounts Receivable Detail"
                 ' Outside the slip reports, the sort value is only a key. Only the fixed column
