@@ -29,6 +29,10 @@ Partial Public Class Invoice
         Dim StrClientSelect As String
         Dim StrInvoiceNumber As String
 
+        ' Called from 001, whose viewer would run in the Report Center's application with another
+        ' session: hand the numbers over as 001 does (its Invoice.13), and the Report Center's
+        ' landing page runs this again.
+        If Not TypeOf HttpContext.Current.Handler Is ContextReportLanding Then Return fp_LaunchBulkPreview(pInvNo)
 
         dtTemp = New DataTable
 
@@ -170,6 +174,37 @@ Partial Public Class Invoice
             Return True
         End If
 
+    End Function
+
+    ''' <summary>
+    ''' 001's gf_BulkPreviewInvoice: stores the numbers under an INV_NUMS_ key and opens the Report
+    ''' Center on them (LoadApp BULKINVOICE). Returns False when the array is empty.
+    ''' </summary>
+    Private Shared Function fp_LaunchBulkPreview(ByVal pInvNo As String()) As Boolean
+        Dim lpage As System.Web.UI.Page = System.Web.HttpContext.Current.Handler
+        If pInvNo.Length > 0 Then
+            Dim lRptPath As String = "SELECT TOP 1 ParamName FROM AOSTable WHERE ParamName LIKE 'INV_LIST_" & Replace(CStr(HttpContext.Current.Session("gs_UserID")), "'", "''") & "_%' ORDER BY CAST(ParamValue AS NVARCHAR(MAX)) DESC"
+            lRptPath = mdlData.gf_ExecuteQueryScalar(lRptPath, HttpContext.Current.Session("cnGlobal"))
+            If lRptPath = String.Empty Then
+                lRptPath = 1
+            Else
+                lRptPath = lRptPath.Substring(lRptPath.Length - 1)
+                If IsNumeric(lRptPath) Then
+                    lRptPath = Val(lRptPath) + 1
+                Else
+                    lRptPath = 1
+                End If
+            End If
+
+            lRptPath = "INV_NUMS_" & HttpContext.Current.Session("gs_UserID") & "_" & lRptPath
+
+            gf_WriteSettings("", lRptPath, gf_CleanString(String.Join(",", pInvNo)))
+
+            lpage.ClientScript.RegisterClientScriptBlock(lpage.GetType(), "MyWin", "<script language=Javascript>window.open('../Main/ReportCenter.aspx?LoadApp=BULKINVOICE" & "&InvoiceNos=" & lRptPath & "','_Blank','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');</script>")
+            Return True
+        Else
+            Return False
+        End If
     End Function
 
     Public Enum Action

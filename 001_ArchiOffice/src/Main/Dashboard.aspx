@@ -11,7 +11,7 @@
     <a href="../Contact/ContactList.aspx">Contacts</a> | <a href="../Project/ProjectList.aspx">Projects</a> |
     <a href="../Cal/CalendarDetailView.aspx?Page=Calendar">Calendar</a> | <a href="../TimeExpense/TimeAndExpense.aspx?Page=Time">Time &amp; Expense</a> |
     <a href="../Billing/Billing.aspx">Billing</a> | <a href="../ListForms/DocumentList.aspx">Documents</a> |
-    <a href="ReportCenter.aspx">Report Center</a> | <a href="../Preference/Preference.aspx?Page=Preference">Preferences</a> |
+    <a href="ReportCenter.aspx?LoadApp=REPORTCENTER">Report Center</a> | <a href="../Preference/Preference.aspx?Page=Preference">Preferences</a> |
     <a href="../Search/BillingSearch.aspx">Find invoices</a> | <a href="../Search/TransactionSearch.aspx">Find payments</a>
   </div>
   <div id="info" runat="server"></div>
