@@ -506,10 +506,13 @@ Partial Public Class frmEmail
                     msgClient.Send(MailMsg)
                 Catch ex As Exception
                     Page.ClientScript.RegisterClientScriptBlock(GetType(frmEmail), "Info!", "<script language=Javascript> alert('Unable to send email, Please ensure your internet connection is up and credentials are correct'); </script>")
+                    ' Not sent: the report stays in the session for another Send.
+                    Exit Sub
                 End Try
 
             Catch ex As Exception
                 Page.ClientScript.RegisterClientScriptBlock(GetType(frmEmail), "Info!", "<script language=Javascript> alert('Unable to send email, Please ensure your internet connection is up and credentials are correct'); </script>")
+                Exit Sub
             Finally
                 Try
                     MailMsg.Dispose()

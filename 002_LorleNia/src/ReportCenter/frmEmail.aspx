@@ -30,6 +30,7 @@
   <asp:HiddenField ID="DynamicCheckBoxState" runat="server" />
   <asp:TextBox ID="txtMessage" runat="server" TextMode="MultiLine" style="position:relative; top:0px; height:200px; width:600px" />
   <asp:HiddenField ID="hdnChangeInMailMsg" runat="server" Value="false" />
+  <input type="hidden" id="hid_f" name="hid_f" value="1" />
   <asp:FileUpload ID="fuFile" runat="server" />
   <asp:Button ID="cmdAddFile" runat="server" Text="Add File" />
   <asp:Button ID="cmdCancelFile" runat="server" Text="Cancel" OnClientClick="return false;" />
