@@ -2,6 +2,16 @@
 <asp:DropDownList ID="ddlrange" runat="server">
   <asp:ListItem Value="-None-" />
   <asp:ListItem Value="Custom" />
+  <asp:ListItem Value="This Week to Date" />
+  <asp:ListItem Value="This Month to Date" />
+  <asp:ListItem Value="This Quarter to Date" />
+  <asp:ListItem Value="This Year to Date" />
+  <asp:ListItem Value="This Year" />
+  <asp:ListItem Value="Last Week" />
+  <asp:ListItem Value="Last Month" />
+  <asp:ListItem Value="Last Quarter" />
+  <asp:ListItem Value="Last Year" />
+  <asp:ListItem Value="Last 12 Month" />
 </asp:DropDownList>
 <asp:TextBox ID="txtfromdate" runat="server" />
 <asp:TextBox ID="txttodate" runat="server" />

@@ -107,6 +107,13 @@ Partial Public Class DateTimeRangeSelector
     ''' Only dates that were set are written, in the current culture's short date format.
     ''' </summary>
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        ' A named range gives its dates by its name, as gp_selStaticDate computes them.
+        If ddlrange.SelectedValue <> "-None-" AndAlso ddlrange.SelectedValue <> "Custom" Then
+            Dim lFrom, lTo As DateTime
+            gp_selStaticDate(ddlrange.SelectedValue, lFrom, lTo)
+            _fromeDate = lFrom
+            _toDate = lTo
+        End If
         If _fromeDate.HasValue Then
             txtfromdate.Text = _fromeDate.Value.ToShortDateString
         End If
