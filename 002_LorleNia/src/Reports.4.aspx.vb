@@ -26,13 +26,8 @@ Partial Public Class Reports
         Dim ReportName As String = ""
         SQLOrder = ""
         ' The report id must already be in Session, because ToString on a missing entry throws
-        ' NullReferenceException. A custom report sorts as its parent report, as fp_SelectSort
-        ' offers the parent's sorts.
-        If Me.ViewState("CustomReportSelected") = True Then
-            ReportName = report.GetReportName(Session("Reports_Parent_report_id").ToString())
-        Else
-            ReportName = report.GetReportName(Session("Reports_report_id").ToString())
-        End If
+        ' NullReferenceException.
+        ReportName = fp_SortReportName()
         Select Case ReportName
             Case "Accounts Receivable Report", "Accounts Receivable 8 Steps", "Accounts Receivable Detail"
                 ' Outside the slip reports, the sort value is only a key. Only the fixed column
@@ -262,6 +257,18 @@ Partial Public Class Reports
                 End Select
         End Select
         Return SQLOrder
+    End Function
+
+    ''' <summary>
+    ''' The name the sorts are listed under: a saved custom report (IsCustom 3) sorts as the report
+    ''' it was saved from, whose sorts fp_SelectSort offers it.
+    ''' </summary>
+    Private Function fp_SortReportName() As String
+        Dim lData As New SQLNative
+        lData.AddParameter("@report_id", SqlDbType.UniqueIdentifier, Guid.Parse(Session("Reports_report_id").ToString()))
+        Dim lParentID As Object = lData.ExecuteScalar("SELECT parent_id FROM report WHERE report_id = @report_id AND IsCustom = 3")
+        If lParentID IsNot Nothing AndAlso Not IsDBNull(lParentID) Then Return report.GetReportName(lParentID.ToString())
+        Return report.GetReportName(Session("Reports_report_id").ToString())
     End Function
 
     ''' <summary>

@@ -19,11 +19,7 @@ Partial Public Class Reports
         Dim SortBy() As String
         Dim ln_RptID As String = ""
 
-        If Me.ViewState("CustomReportSelected") = True Then
-            ln_RptID = report.GetReportName(Session("Reports_Parent_report_id").ToString)
-        Else
-            ln_RptID = report.GetReportName(Session("Reports_report_id").ToString)
-        End If
+        ln_RptID = fp_SortReportName()
 
 
         ' OrderBy must end with a trailing comma, which is dropped here. An empty string makes
