@@ -29,6 +29,8 @@ Partial Public Class DateTimeRangeSelector
             End Try
 
             _ddRange = value
+            ' A named range shows its dates at once, as the date setters show theirs.
+            Page_Load(Nothing, Nothing)
         End Set
     End Property
 
