@@ -13,7 +13,8 @@
   <asp:ListItem Value="Last Year" />
   <asp:ListItem Value="Last 12 Month" />
 </asp:DropDownList>
-<asp:TextBox ID="txtfromdate" runat="server" />
-<asp:TextBox ID="txttodate" runat="server" />
+<%-- Dates typed make the range Custom; a named range gives its own dates (gp_selStaticDate). --%>
+<asp:TextBox ID="txtfromdate" runat="server" onchange="document.getElementById(this.id.replace(/txtfromdate$/, 'ddlrange')).value = 'Custom';" />
+<asp:TextBox ID="txttodate" runat="server" onchange="document.getElementById(this.id.replace(/txttodate$/, 'ddlrange')).value = 'Custom';" />
 <asp:HiddenField ID="AODateFormat" runat="server" />
 <asp:TextBox ID="txtPostback" runat="server" />

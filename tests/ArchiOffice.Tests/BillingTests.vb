@@ -372,7 +372,14 @@ Public Class BillingTests
         Dim project = NewProject("B-3021", True, 75D)
         Dim b = Generate(Start(), project)
         OnDraft(b, project, "lnkPrint")
-        Assert.Contains("window.open('../ReportCenter/ReportCenter/ReportView.aspx?SessionName=1'", b.Html)
+        ' The viewer runs in the Report Center's application: the numbers go to it under a key.
+        Dim open As Match = Regex.Match(b.Html, "window\.open\('\.\./(Main/ReportCenter\.aspx\?LoadApp=BULKINVOICE&InvoiceNos=(INV_NUMS_[^']*))'")
+        Assert.True(open.Success, b.Html)
+        Assert.Contains(CStr(_f.Scalar("SELECT invoice_number FROM invoice WHERE project_id = @p0", project)), CStr(_f.Scalar("SELECT ParamValue FROM AOSTable WHERE ParamName = @p0", open.Groups(2).Value)))
+        b.Get(open.Groups(1).Value)
+        Assert.Contains("/ReportCenter/Default.aspx?LoadApp=BULKINVOICE&ReportCenterReportInfo=", b.Location)
+        Dim info = Web.HttpUtility.ParseQueryString(b.Location.Substring(b.Location.IndexOf("?"c)))
+        Assert.Contains("&InvoiceNos=" & open.Groups(2).Value, LorleNia.mdlEncryption.DoDecryptSafeMode(info("ReportCenterReportInfo")))
     End Sub
 
 
@@ -636,7 +643,7 @@ Public Class BillingTests
         Dim box As Match = Regex.Match(h.Item1.Html, "name=""(historyGrd\$ctl\d+)\$chkSelect""")   ' its one row
         Assert.True(box.Success, h.Item1.Html)
         h.Item1.Post("Billing/Billing_History.aspx", "ddlprojects=" & h.Item3.ToString(), box.Groups(1).Value & "$chkSelect=on", "__EVENTTARGET=lnkPrint")
-        Assert.Contains("window.open('../ReportCenter/ReportCenter/ReportView.aspx?SessionName=", h.Item1.Html)
+        Assert.Contains("window.open('../Main/ReportCenter.aspx?LoadApp=BULKINVOICE&InvoiceNos=INV_NUMS_", h.Item1.Html)
     End Sub
 
     ''' <summary>The project's invoice options form (OptionsFrm), reached from its detail view.</summary>
@@ -810,7 +817,7 @@ Public Class BillingTests
         Dim project = NewProject("B-3059", True, 175D)
         Dim b = OnDraft(Generate(Start(), project), project, "lnkPrintAndFinalize")
         Assert.Equal(1, CInt(_f.Scalar("SELECT flag_finalized FROM invoice WHERE project_id = @p0", project)))
-        Assert.Contains("window.open('../ReportCenter/ReportCenter/ReportView.aspx?SessionName=", b.Html)
+        Assert.Contains("window.open('../Main/ReportCenter.aspx?LoadApp=BULKINVOICE&InvoiceNos=INV_NUMS_", b.Html)
     End Sub
 
     <Fact>

@@ -351,7 +351,7 @@ Partial Public Class PreferencesTests
     <Fact>
     Public Sub UsersQuickView_Print_HandsTheFiguresAndRangeToTheReportCenter()
         Dim b = AdminAt("Preference/UsersQuickView.aspx")
-        Ok(b.Submit("Preference/UsersQuickView.aspx", "drsslip_date$txtfromdate=02/02/2026", "drsslip_date$txttodate=02/02/2026", "__EVENTTARGET=lnkPrint"))
+        Ok(b.Submit("Preference/UsersQuickView.aspx", "drsslip_date$txtfromdate=02/02/2026", "drsslip_date$txttodate=02/02/2026", "drsslip_date$ddlrange=Custom", "__EVENTTARGET=lnkPrint"))   ' typed dates make the range Custom
         Dim open = Regex.Match(b.Html, "window\.open\('\.\./(Main/ReportCenter\.aspx\?LoadApp=CONTEXTREPORT&SessionName=ReportDocument_Employee\+Performance&sort=&SelectionFormula=(CR_SELFOR_[^']*))'")
         Assert.True(open.Success, b.Html)
         Dim stored As String = CStr(_f.Scalar("SELECT ParamValue FROM AOSTable WHERE ParamName = @p0", open.Groups(2).Value))
