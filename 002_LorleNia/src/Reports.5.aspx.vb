@@ -19,7 +19,7 @@ Partial Public Class Reports
         Dim SortBy() As String
         Dim ln_RptID As String = ""
 
-        ln_RptID = report.GetReportName(Session("Reports_report_id").ToString)
+        ln_RptID = fp_SortReportName()
 
 
         ' OrderBy must end with a trailing comma, which is dropped here. An empty string makes
