@@ -205,7 +205,7 @@ Partial Public Class AOAjax
             Case "DeleteTasksOfType"
                 context.Response.Write(ff_DeleteTasksOfType(context.Request.QueryString("TaskTypeId")))
             Case "GetNewProjectNumber"
-                context.Response.Write(fp_GetNewProjectNumber(context.Request.QueryString("ProjectNumber")))
+                context.Response.Write(fp_GetNewProjectNumber(Q(context, "ProjectNumber")))
             ' The sync helper's calls: CustomCall is the member's name without its prefix; the query
             ' keys are the parameter names without their "p"; ClientCurrentTime gives the client's
             ' clock offset (fp_SetDifferenceVariable).

@@ -18,6 +18,18 @@
     var w = window.open("../Cal/RepeatEvent.aspx?" + q, "RepeatEvent", "status=0,top=120,left=70,toolbar=0,width=520,height=320,scrollbars=0,resizable=0");
     w.focus();
   }
+  // The project number list and the project name list show the same project.
+  function OnChangeProjectID(pFrom) {
+    document.getElementById("ddProjectName").value = document.getElementById("DDProjectID").value;
+  }
+  // Create slip when several attendees are on the project's team: the slip is for one of them, picked in the dialog
+  // (the dialog's third argument), or for the user.
+  function ShowConfirmationDialog(link) {
+    var pick = confirm("Several team members attend this event. Choose the team member the slip is for?\n(Cancel: the slip is yours.)");
+    var w = window.open("../Cal/CalendarSlips.aspx?arguments=" + document.getElementById("DDProjectID").value + "," + document.getElementById("hdnEventId").value + "," + (pick ? "True" : "False"),
+      "calenderslipDailogue", "status=0,top=120,left=70,toolbar=0,width=630,height=350,scrollbars=0,resizable=0");
+    w.focus();
+  }
 </script>
 </head>
 <body>

@@ -3,6 +3,17 @@
 <html>
 <head runat="server"><title>Contact_Miscellaneous</title>
 <style>.hide { display: none; }</style>
+<script type="text/javascript">
+  // A line's picture: the file picked is uploaded for that row (ChangePic), or the row's picture is removed (DeletePic).
+  function ChangePhoto(rowIndex) {
+    var file = document.getElementById('fileUploaddocument');
+    file.onchange = function () { __doPostBack('ChangePic', rowIndex); };
+    file.click();
+  }
+  function DeletePhoto(rowIndex) {
+    if (confirm('Delete this picture?')) __doPostBack('DeletePic', rowIndex);
+  }
+</script>
 </head>
 <body>
 <form id="form1" runat="server">

@@ -4,9 +4,55 @@
 <html>
 <head runat="server"><title>Dashboard</title>
 <style>.hide { display: none; }</style>
+<script type="text/javascript">
+  function aoAjax(query, done) {
+    var x = new XMLHttpRequest();
+    x.open("GET", "../AOAjax.ashx?CustomCall=" + query, true);
+    x.onload = function () { if (done) done(x.responseText); };
+    x.send();
+  }
+  // A to-do's Done box: marks the event done (fp_CompleteTask splits "id,number,name,project id") and shows the list again.
+  function CompleteToDo(chk, eventId, projectNumber, projectName, projectId) {
+    if (!chk.checked) return false;
+    PageMethods.fp_CompleteTask([eventId, projectNumber, projectName, projectId].join(","), function () { location.href = location.pathname; });
+    return true;
+  }
+  // A panel's box on the Dashboard is kept in the user's home rows.
+  document.addEventListener("change", function (e) {
+    var t = e.target;
+    if (t.type == "checkbox" && t.parentNode.parentNode == document.forms[0] && /^chk/.test(t.id) && t.id != "chkExcludeCM" && t.id != "chkActiveProjects")
+      aoAjax("SaveDashboardSettings&chk_id=" + t.id + "&flag_checked=" + (t.checked ? 1 : 0));
+  });
+  // A chart's Filters link: the chart's saved filters fill the filter boxes; Save posts them for that chart.
+  function OpenChartFilters(chartId, flagField) {
+    document.getElementById("hdnFilters_Invoicing").value = flagField == "hdnFilters_Invoicing" ? "True" : "";
+    document.getElementById("hdnFilters_Profitability").value = flagField == "hdnFilters_Profitability" ? "True" : "";
+    document.getElementById("hdnFilters_AR").value = flagField == "hdnFilters_AR" ? "True" : "";
+    document.getElementById("hdnFilters_TE").value = flagField == "hdnFilters_TE" ? "True" : "";
+    document.getElementById("hdnFilters_Hrs").value = flagField == "hdnFilters_Hrs" ? "True" : "";
+    document.getElementById("hdnFilters_Realization").value = flagField == "hdnFilters_Realization" ? "True" : "";
+    document.getElementById("hdnFilters_Payments").value = flagField == "hdnFilters_Payments" ? "True" : "";
+    document.getElementById("hdnFilters_ProjPerformance").value = flagField == "hdnFilters_ProjPerformance" ? "True" : "";
+    document.getElementById("hdn_charId").value = chartId;
+    aoAjax("GetDashboardFilters&chart_id=" + chartId + "&form_name=Dashboard", function (text) {
+      var row = text == "0" ? {} : JSON.parse(text).DashboardChartFilters[0];
+      var tick = function (listId, values) {
+        var list = (values || "").toLowerCase().split(","), boxes = document.querySelectorAll("#" + listId + " input");
+        for (var i = 0; i < boxes.length; i++) boxes[i].checked = list.indexOf(boxes[i].parentNode.getAttribute("ID").toLowerCase()) >= 0;
+      };
+      tick("chkPrincipal", row.userfilter); tick("chkPrincipalPP", row.userfilter);
+      tick("chkDepartment", row.departmentfilter); tick("chkLeader", row.leaderFilter);
+      document.getElementById("chkExcludeCM").checked = row.flagExcludeCurMonth == 1;
+      document.getElementById("chkActiveProjects").checked = row.flagActiveProjects == 1;
+      document.getElementById("pnlChartFilters").style.display = "";
+    });
+    return false;
+  }
+</script>
 </head>
 <body>
 <form id="form1" runat="server">
+<asp:ScriptManager ID="ScriptManager1" runat="server" EnablePageMethods="true" />
   <div id="nav">
     <a href="../Contact/ContactList.aspx">Contacts</a> | <a href="../Project/ProjectList.aspx">Projects</a> |
     <a href="../Cal/CalendarDetailView.aspx?Page=Calendar">Calendar</a> | <a href="../TimeExpense/TimeAndExpense.aspx?Page=Time">Time &amp; Expense</a> |
@@ -65,12 +111,15 @@
   <asp:Label ID="lblTotalEventsDisplay" runat="server" />
   <span id="Label3" runat="server"></span>
   <iframe id="frameInv" runat="server" src="Invoicing.aspx"></iframe>
+  <a href="#" onclick="return OpenChartFilters('DE8315BC-5331-4B88-BAF3-D5A51A4C8D3D', 'hdnFilters_Invoicing');">Filters</a>
   <span id="Label6" runat="server"></span>
   <iframe id="frameAR" runat="server" src="AR_Chart.aspx"></iframe>
+  <a href="#" onclick="return OpenChartFilters('3B3B98B5-875A-40C0-8699-CFB5E29BA0A7', 'hdnFilters_AR');">Filters</a>
   <span id="Label11" runat="server"></span>
   <iframe id="frameHR" runat="server"></iframe>
   <span id="Label12" runat="server"></span>
   <iframe id="frameTE" runat="server" src="cht_time_expense.aspx"></iframe>
+  <a href="#" onclick="return OpenChartFilters('281CD783-2A42-4F31-ADAB-7F29CC6C61CA', 'hdnFilters_TE');">Filters</a>
   <asp:TextBox ID="txt_TEDate" runat="server" AutoPostBack="true" />
   <span id="lblcurrentform" runat="server"></span>
   <asp:LinkButton ID="lnk_NewTE" runat="server" Text="lnk_NewTE" OnClientClick="location.href='../TimeExpense/TimeAndExpense.aspx?Page=Time'; return false;" />
@@ -122,8 +171,10 @@
   <asp:Label ID="lblTotalsToDoDisplay" runat="server" />
   <span id="Label4" runat="server"></span>
   <iframe id="frameProfitability" runat="server" src="Profitability.aspx"></iframe>
+  <a href="#" onclick="return OpenChartFilters('969EA518-5D3C-4FC1-AAF7-629D435A1206', 'hdnFilters_Profitability');">Filters</a>
   <span id="Label9" runat="server"></span>
   <iframe id="frameRealization" runat="server" src="Realisation.aspx"></iframe>
+  <a href="#" onclick="return OpenChartFilters('1987C174-A270-481B-851C-950A984BC779', 'hdnFilters_Realization');">Filters</a>
   <span id="Label10" runat="server"></span>
   <asp:GridView ID="grid_project_performance" runat="server" AutoGenerateColumns="false" AllowSorting="true" CssClass="grid">
     <Columns>
@@ -135,6 +186,7 @@
       <asp:BoundField DataField="iPctProfitCash" HeaderText="Profit %" SortExpression="iPctProfitCash" />
     </Columns>
   </asp:GridView>
+  <a href="#" onclick="return OpenChartFilters('00000000-0000-0000-0000-000000000000', 'hdnFilters_ProjPerformance');">Filters</a>
   <div id="div5" runat="server"></div>
   <asp:GridView ID="grdConnectedUsers" runat="server" AutoGenerateColumns="false" AllowSorting="true" CssClass="grid">
     <Columns>
@@ -146,6 +198,8 @@
   </asp:GridView>
   <span id="Label15" runat="server"></span>
   <iframe id="frmPayments" runat="server" src="Payments.aspx"></iframe>
+  <a href="#" onclick="return OpenChartFilters('C369D719-AC6D-4004-96A3-5DE1B76E67B6', 'hdnFilters_Payments');">Filters</a>
+  <div id="pnlChartFilters" style="display: none">
   <asp:Label ID="lblDateRange" runat="server" />
   <uc:DateTimeRangeSelector ID="ChartsDateRange" runat="server" />
   <asp:CheckBox ID="chkExcludeCM" runat="server" />
@@ -165,6 +219,7 @@
   <asp:Label ID="Label14" runat="server" />
   <asp:RadioButtonList ID="rdlReimbursable" runat="server" />
   <asp:Button ID="btnSaveFilters" runat="server" Text="Save" />
+  </div>
   <asp:HiddenField ID="hdnDashboardState" runat="server" />
   <asp:HiddenField ID="hdnFilters_Invoicing" runat="server" />
   <asp:HiddenField ID="hdnFilters_Profitability" runat="server" />

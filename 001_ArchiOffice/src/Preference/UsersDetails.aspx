@@ -19,6 +19,35 @@
   }
   function fpSetRowChangedState(el) { var r = el; while (r && r.tagName != 'TR') r = r.parentNode; if (!r) return; var h = r.querySelectorAll('input[type=hidden][id$=hdnRowChanged]'); if (h.length) h[0].value = 'RowChanged'; document.getElementById('hdngridUserUpdated').value = 'True'; }
 </script>
+<script type="text/javascript">
+  // An online user's entries as gf_MakeOnlineUser takes them: e-mail^first name^last name^user type.
+  function fpSetOnlineUser() {
+    var v = function (id) { return document.getElementById(id).value; };
+    document.getElementById('hdnUserDetailsOnline').value = [v('txtEmail'), v('txtFirstName'), v('txtLastName'), v('ddUserType')].join('^');
+    __doPostBack('MakeOnlineUser', '');
+    return false;
+  }
+</script>
+<script type="text/javascript">
+  // Assign project: a project's id ("Project"), or a project type's name for all projects of that type.
+  function fpSetAssignProject() {
+    var byProject = document.getElementById('radProject').checked, types = document.getElementById('ddListProjectTypes');
+    document.getElementById('hdnType').value = byProject ? 'Project' : 'ProjectType';
+    document.getElementById('hdnProjectSelected').value = byProject ? document.getElementById('ddListProject').value : types.options[types.selectedIndex].text;
+  }
+  // The users grid is drawn again by a partial postback: its rows light up under the mouse again.
+  function RebindOnHover() {
+    var rows = document.getElementById('gridUser').rows;
+    for (var i = 1; i < rows.length; i++) {
+      rows[i].onmouseover = function () { this.style.backgroundColor = '#e8eef7'; };
+      rows[i].onmouseout = function () { this.style.backgroundColor = ''; };
+    }
+  }
+  window.addEventListener('load', function () {
+    RebindOnHover();
+    if (document.getElementById('hdnSecChk').value == 'True') alert('No workgroup is set as the default. Make one the default in Workgroups Security: new users are given the default workgroup.');
+  });
+</script>
 </head>
 <body>
 <form id="form1" runat="server">
@@ -136,13 +165,13 @@
   <asp:RegularExpressionValidator ID="rexpvEmail" runat="server" ControlToValidate="txtEmail" ValidationExpression="\w+([-+.']\w+)*@\w+([-.]\w+)*\.\w+([-.]\w+)*" ValidationGroup="email" />
   <asp:DropDownList ID="ddUserType" runat="server" />
   <asp:Button ID="btnEmailCancel" runat="server" Text="btnEmailCancel" />
-  <asp:Button ID="btnEmailSave" runat="server" Text="btnEmailSave" />
+  <asp:Button ID="btnEmailSave" runat="server" Text="btnEmailSave" OnClientClick="return fpSetOnlineUser();" />
   <asp:Panel ID="pnlAssignProject" runat="server" />
   <asp:Panel ID="Panel2" runat="server" />
   <asp:RadioButton ID="radProjectType" runat="server" />
   <asp:RadioButton ID="radProject" runat="server" />
   <asp:Label ID="lblCaption" runat="server" />
-  <asp:Button ID="btnAPOK" runat="server" Text="btnAPOK" />
+  <asp:Button ID="btnAPOK" runat="server" Text="Assign" OnClientClick="fpSetAssignProject();" />
   <asp:Button ID="btnAPCancel" runat="server" Text="btnAPCancel" />
   <asp:Panel ID="pnlListProject" runat="server" />
   <asp:DropDownList ID="ddListProject" runat="server" />

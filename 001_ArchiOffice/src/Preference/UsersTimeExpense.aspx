@@ -19,6 +19,15 @@
   }
   function fpSetRowChangedState(el) { var r = el; while (r && r.tagName != 'TR') r = r.parentNode; if (!r) return; var h = r.querySelectorAll('input[type=hidden][id$=hdnRowChanged]'); if (h.length) h[0].value = 'RowChanged'; document.getElementById('hdngridUserUpdated').value = 'True'; }
 </script>
+<script type="text/javascript">
+  // An online user's entries as gf_MakeOnlineUser takes them: e-mail^first name^last name^user type.
+  function fpSetOnlineUser() {
+    var v = function (id) { return document.getElementById(id).value; };
+    document.getElementById('hdnUserDetailsOnline').value = [v('txtEmail'), v('txtFirstName'), v('txtLastName'), v('ddUserType')].join('^');
+    __doPostBack('MakeOnlineUser', '');
+    return false;
+  }
+</script>
 </head>
 <body>
 <form id="form1" runat="server">
@@ -128,7 +137,7 @@
   <asp:RegularExpressionValidator ID="rexpvEmail" runat="server" ControlToValidate="txtEmail" ValidationExpression="\w+([-+.']\w+)*@\w+([-.]\w+)*\.\w+([-.]\w+)*" ValidationGroup="email" />
   <asp:DropDownList ID="ddUserType" runat="server" />
   <asp:Button ID="btnEmailCancel" runat="server" Text="btnEmailCancel" />
-  <asp:Button ID="btnEmailSave" runat="server" Text="btnEmailSave" />
+  <asp:Button ID="btnEmailSave" runat="server" Text="btnEmailSave" OnClientClick="return fpSetOnlineUser();" />
   <asp:HiddenField ID="hdnSecChk" runat="server" />
   <asp:HiddenField ID="hdnUserDetails" runat="server" />
   <asp:HiddenField ID="hdnSelRowId" runat="server" />

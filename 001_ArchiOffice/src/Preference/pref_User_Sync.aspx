@@ -2,7 +2,14 @@
 <%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
 <!DOCTYPE html>
 <html>
-<head runat="server"><title>User Sync</title><style>.hide { display: none; }</style></head>
+<head runat="server"><title>User Sync</title><style>.hide { display: none; }</style><script type="text/javascript">
+  // The new user's entries as the code reads them: name^initials^login^password.
+  function fpSetNewUser() {
+    var v = function (id) { return document.getElementById(id).value; };
+    document.getElementById('hdnUserDetails').value = [v('txtUserName'), v('txtInital'), v('txtLoginName'), v('txtPassword')].join('^');
+  }
+</script>
+</head>
 <body>
 <form id="form1" runat="server">
   <asp:ScriptManager ID="ScriptManager1" runat="server" />
@@ -92,7 +99,7 @@
   <asp:Label ID="Label5" runat="server" />
   <asp:TextBox ID="txtPassword" runat="server" />
   <asp:Button ID="btnCancel" runat="server" Text="btnCancel" />
-  <asp:Button ID="btnDone" runat="server" Text="btnDone" />
+  <asp:Button ID="btnDone" runat="server" Text="btnDone" OnClientClick="fpSetNewUser();" />
   <asp:HiddenField ID="hdnSecChk" runat="server" />
   <asp:HiddenField ID="hdnUserDetails" runat="server" />
   <asp:HiddenField ID="hdnSelRowId" runat="server" />
