@@ -2,6 +2,7 @@
 <!DOCTYPE html>
 <html>
 <head runat="server"><title>Contact_Miscellaneous</title>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script>
 <style>.hide { display: none; }</style>
 <script type="text/javascript">
   // A line's picture: the file picked is uploaded for that row (ChangePic), or the row's picture is removed (DeletePic).
