@@ -56,6 +56,7 @@
   <asp:Label ID="lblDate" runat="server" />
   <asp:TextBox ID="txtDate" runat="server" />
   <asp:CheckBox ID="chkstatus" runat="server" />
+  <span id="lnkStatus" style="display: none"></span>
   <asp:LinkButton ID="lnkViewSubmittal" runat="server" Text="lnkViewSubmittal" />
   <asp:LinkButton ID="LnkRepeatEvent" runat="server" Text="LnkRepeatEvent" />
   <asp:CheckBox ID="chkOutlook" runat="server" AutoPostBack="true" />

@@ -4,7 +4,7 @@
 <html>
 <head runat="server"><title>Dashboard</title>
 <script type="text/javascript" src="../Scripts/aocommon.js"></script>
-<style>.hide { display: none; }</style>
+<style>.hide { display: none; } .dashtitle { cursor: pointer; font-weight: bold; } .collapsed > :not(.dashtitle) { display: none; }</style>
 <script type="text/javascript">
   function aoAjax(query, done) {
     var x = new XMLHttpRequest();
@@ -18,11 +18,29 @@
     PageMethods.fp_CompleteTask([eventId, projectNumber, projectName, projectId].join(","), function () { location.href = location.pathname; });
     return true;
   }
-  // A panel's box on the Dashboard is kept in the user's home rows.
+  // A panel's box shows or hides the panel and is kept in the user's home rows.
+  var dashPanels = ["TE", "AandM", "ToDo", "News", "Contacts", "Projects", "ProjectsPerformance", "ConnectedUsers", "Invoicing", "Profitability", "AR", "Realization", "TEChart", "Hours", "Payments"];
+  function ShowPanel(name) {
+    var box = document.getElementById("chk" + name);
+    document.getElementById("panel_" + name).style.display = !box || box.checked ? "" : "none";
+  }
   document.addEventListener("change", function (e) {
-    var t = e.target;
-    if (t.type == "checkbox" && t.parentNode.parentNode == document.forms[0] && /^chk/.test(t.id) && t.id != "chkExcludeCM" && t.id != "chkActiveProjects")
-      aoAjax("SaveDashboardSettings&chk_id=" + t.id + "&flag_checked=" + (t.checked ? 1 : 0));
+    var name = e.target.id.replace(/^chk/, "");
+    if (dashPanels.indexOf(name) < 0) return;
+    ShowPanel(name);
+    aoAjax("SaveDashboardSettings&chk_id=" + e.target.id + "&flag_checked=" + (e.target.checked ? 1 : 0));
+  });
+  // A panel's title folds it; the Dashboard's state is the list of folded panels.
+  function TogglePanel(title) {
+    title.parentNode.classList.toggle("collapsed");
+    var folded = Array.prototype.map.call(document.querySelectorAll(".dashpanel.collapsed"), function (p) { return p.id; });
+    document.getElementById("hdnDashboardState").value = folded.join(",");
+    aoAjax("SaveDashboardState&paramValue=" + encodeURIComponent(folded.join(",")));
+  }
+  window.addEventListener("load", function () {
+    for (var i = 0; i < dashPanels.length; i++) ShowPanel(dashPanels[i]);
+    var folded = document.getElementById("hdnDashboardState").value.split(",");
+    for (var i = 0; i < folded.length; i++) if (document.getElementById(folded[i])) document.getElementById(folded[i]).classList.add("collapsed");
   });
   // A chart's Filters link: the chart's saved filters fill the filter boxes; Save posts them for that chart.
   function OpenChartFilters(chartId, flagField) {
@@ -80,7 +98,10 @@
   <asp:CheckBox ID="chkTEChart" runat="server" />
   <asp:CheckBox ID="chkHours" runat="server" />
   <asp:CheckBox ID="chkPayments" runat="server" />
+  <div class="dashpanel" id="panel_News"><div class="dashtitle" onclick="TogglePanel(this);">News</div>
   <asp:DataList ID="DL_NewsAndUpdates" runat="server"><ItemTemplate><%# Eval("NewsText") %></ItemTemplate></asp:DataList>
+  </div>
+  <div class="dashpanel" id="panel_Contacts"><div class="dashtitle" onclick="TogglePanel(this);">Contacts</div>
   <span id="Label7" runat="server"></span>
   <asp:LinkButton ID="LinkButton1" runat="server" Text="LinkButton1" />
   <asp:LinkButton ID="LinkButton3" runat="server" Text="LinkButton3" />
@@ -93,6 +114,8 @@
     </Columns>
   </asp:GridView>
   <div id="divInfoContacts" runat="server"></div>
+  </div>
+  <div class="dashpanel" id="panel_AandM"><div class="dashtitle" onclick="TogglePanel(this);">Appointments</div>
   <asp:TextBox ID="txt_AandM" runat="server" AutoPostBack="true" />
   <span id="Label2" runat="server"></span>
   <asp:LinkButton ID="lnk_NewAppointment" runat="server" Text="lnk_NewAppointment" OnClientClick="location.href='../Cal/EventDetails.aspx'; return false;" />
@@ -110,17 +133,27 @@
   <div id="divInfoAppointments" runat="server"></div>
   <asp:Label ID="lblTotalEvents" runat="server" />
   <asp:Label ID="lblTotalEventsDisplay" runat="server" />
+  </div>
+  <div class="dashpanel" id="panel_Invoicing"><div class="dashtitle" onclick="TogglePanel(this);">Invoicing</div>
   <span id="Label3" runat="server"></span>
   <iframe id="frameInv" runat="server" src="Invoicing.aspx"></iframe>
   <a href="#" onclick="return OpenChartFilters('DE8315BC-5331-4B88-BAF3-D5A51A4C8D3D', 'hdnFilters_Invoicing');">Filters</a>
+  </div>
+  <div class="dashpanel" id="panel_AR"><div class="dashtitle" onclick="TogglePanel(this);">Accounts receivable</div>
   <span id="Label6" runat="server"></span>
   <iframe id="frameAR" runat="server" src="AR_Chart.aspx"></iframe>
   <a href="#" onclick="return OpenChartFilters('3B3B98B5-875A-40C0-8699-CFB5E29BA0A7', 'hdnFilters_AR');">Filters</a>
+  </div>
+  <div class="dashpanel" id="panel_Hours"><div class="dashtitle" onclick="TogglePanel(this);">Hours</div>
   <span id="Label11" runat="server"></span>
   <iframe id="frameHR" runat="server"></iframe>
+  </div>
+  <div class="dashpanel" id="panel_TEChart"><div class="dashtitle" onclick="TogglePanel(this);">Time &amp; expense chart</div>
   <span id="Label12" runat="server"></span>
   <iframe id="frameTE" runat="server" src="cht_time_expense.aspx"></iframe>
   <a href="#" onclick="return OpenChartFilters('281CD783-2A42-4F31-ADAB-7F29CC6C61CA', 'hdnFilters_TE');">Filters</a>
+  </div>
+  <div class="dashpanel" id="panel_TE"><div class="dashtitle" onclick="TogglePanel(this);">Time &amp; expense</div>
   <asp:TextBox ID="txt_TEDate" runat="server" AutoPostBack="true" />
   <span id="lblcurrentform" runat="server"></span>
   <asp:LinkButton ID="lnk_NewTE" runat="server" Text="lnk_NewTE" OnClientClick="location.href='../TimeExpense/TimeAndExpense.aspx?Page=Time'; return false;" />
@@ -139,6 +172,8 @@
   <asp:Label ID="lblTotalsTE" runat="server" />
   <asp:Label ID="lblTotalHrs" runat="server" />
   <asp:Label ID="lblTotalExp" runat="server" />
+  </div>
+  <div class="dashpanel" id="panel_Projects"><div class="dashtitle" onclick="TogglePanel(this);">Projects</div>
   <span id="Label8" runat="server"></span>
   <asp:LinkButton ID="LinkButton4" runat="server" Text="LinkButton4" />
   <asp:LinkButton ID="LinkButton6" runat="server" Text="LinkButton6" />
@@ -152,6 +187,8 @@
     </Columns>
   </asp:GridView>
   <div id="divInfoProjects" runat="server"></div>
+  </div>
+  <div class="dashpanel" id="panel_ToDo"><div class="dashtitle" onclick="TogglePanel(this);">To do</div>
   <asp:TextBox ID="txt_TodoDate" runat="server" AutoPostBack="true" />
   <span id="Label1" runat="server"></span>
   <asp:LinkButton ID="lnk_NewToDo" runat="server" Text="lnk_NewToDo" />
@@ -170,12 +207,18 @@
   <div id="divInfoToDo" runat="server"></div>
   <asp:Label ID="lblTotalsToDo" runat="server" />
   <asp:Label ID="lblTotalsToDoDisplay" runat="server" />
+  </div>
+  <div class="dashpanel" id="panel_Profitability"><div class="dashtitle" onclick="TogglePanel(this);">Profitability</div>
   <span id="Label4" runat="server"></span>
   <iframe id="frameProfitability" runat="server" src="Profitability.aspx"></iframe>
   <a href="#" onclick="return OpenChartFilters('969EA518-5D3C-4FC1-AAF7-629D435A1206', 'hdnFilters_Profitability');">Filters</a>
+  </div>
+  <div class="dashpanel" id="panel_Realization"><div class="dashtitle" onclick="TogglePanel(this);">Realization</div>
   <span id="Label9" runat="server"></span>
   <iframe id="frameRealization" runat="server" src="Realisation.aspx"></iframe>
   <a href="#" onclick="return OpenChartFilters('1987C174-A270-481B-851C-950A984BC779', 'hdnFilters_Realization');">Filters</a>
+  </div>
+  <div class="dashpanel" id="panel_ProjectsPerformance"><div class="dashtitle" onclick="TogglePanel(this);">Project performance</div>
   <span id="Label10" runat="server"></span>
   <asp:GridView ID="grid_project_performance" runat="server" AutoGenerateColumns="false" AllowSorting="true" CssClass="grid">
     <Columns>
@@ -189,6 +232,8 @@
   </asp:GridView>
   <a href="#" onclick="return OpenChartFilters('00000000-0000-0000-0000-000000000000', 'hdnFilters_ProjPerformance');">Filters</a>
   <div id="div5" runat="server"></div>
+  </div>
+  <div class="dashpanel" id="panel_ConnectedUsers"><div class="dashtitle" onclick="TogglePanel(this);">Connected users</div>
   <asp:GridView ID="grdConnectedUsers" runat="server" AutoGenerateColumns="false" AllowSorting="true" CssClass="grid">
     <Columns>
       <asp:BoundField DataField="clc_user_name" HeaderText="User" SortExpression="clc_user_name" />
@@ -197,9 +242,12 @@
       <asp:BoundField DataField="logintime" HeaderText="Login Time" SortExpression="logintime" />
     </Columns>
   </asp:GridView>
+  </div>
+  <div class="dashpanel" id="panel_Payments"><div class="dashtitle" onclick="TogglePanel(this);">Payments</div>
   <span id="Label15" runat="server"></span>
   <iframe id="frmPayments" runat="server" src="Payments.aspx"></iframe>
   <a href="#" onclick="return OpenChartFilters('C369D719-AC6D-4004-96A3-5DE1B76E67B6', 'hdnFilters_Payments');">Filters</a>
+  </div>
   <div id="pnlChartFilters" style="display: none">
   <asp:Label ID="lblDateRange" runat="server" />
   <uc:DateTimeRangeSelector ID="ChartsDateRange" runat="server" />
