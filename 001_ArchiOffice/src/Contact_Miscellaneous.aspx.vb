@@ -359,7 +359,7 @@ Public Partial Class Contact_Miscellaneous
         Try
             Dim cont As New Contact(Guid.Parse(Session("ContactId")))
             Dim imgLoc = LogoPic.ImageUrl
-            Dim imgFileInfo As New FileInfo(Server.MapPath(imgLoc))
+            Dim imgFileInfo As New FileInfo(Server.MapPath(imgLoc.Replace("\", "/")))
             If imgFileInfo.Exists Then
                 imgFileInfo.Delete()
                 cont.misc_image = DBNull.Value.ToString
@@ -375,7 +375,7 @@ Public Partial Class Contact_Miscellaneous
         Try
             Dim cmd As New ContactMiscellaneousDetails(Guid.Parse(contact_misc_id))
             Dim imgLoc = DirectCast(gridContactMiscellaneous.Rows(rowIndex).FindControl("LogoPicLineItem"), System.Web.UI.WebControls.Image).ImageUrl
-            Dim imgFileInfo As New FileInfo(Server.MapPath(imgLoc))
+            Dim imgFileInfo As New FileInfo(Server.MapPath(imgLoc.Replace("\", "/")))
             If imgFileInfo.Exists Then
                 imgFileInfo.Delete()
                 cmd.image = DBNull.Value.ToString
