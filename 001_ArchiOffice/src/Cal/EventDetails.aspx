@@ -19,6 +19,16 @@
     var w = window.open("../Cal/RepeatEvent.aspx?" + q, "RepeatEvent", "status=0,top=120,left=70,toolbar=0,width=520,height=320,scrollbars=0,resizable=0");
     w.focus();
   }
+  // A saved event shown again saves itself: a later change to its name, date, times, hours, notes or status boxes saves the event.
+  function Save() {
+    var boxes = ["txtEventID", "txtDate", "txtStartTime", "txtEndTime", "txtHrs", "txtDescription", "chkstatus", "ChkAllDay"];
+    document.getElementById("hdnBufferState").value = "0";
+    document.forms[0].addEventListener("change", function (e) {
+      if (boxes.indexOf(e.target.id) < 0) return;
+      document.getElementById("hdnBufferState").value = "1";
+      __doPostBack("lnkSave", "");
+    });
+  }
   // The project number list and the project name list show the same project.
   function OnChangeProjectID(pFrom) {
     document.getElementById("ddProjectName").value = document.getElementById("DDProjectID").value;
