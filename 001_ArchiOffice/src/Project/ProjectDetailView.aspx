@@ -11,7 +11,7 @@
   <asp:CheckBox ID="chkActive" runat="server" />
   <asp:LinkButton ID="lnkPrint" runat="server" Text="lnkPrint" />
   <asp:LinkButton ID="lnknew" runat="server" Text="lnknew" />
-  <asp:LinkButton ID="lnkDuplicate" runat="server" Text="lnkDuplicate" />
+  <asp:LinkButton ID="lnkDuplicate" runat="server" Text="lnkDuplicate" OnClientClick="return fpDuplicateProject();" />
   <asp:LinkButton ID="lnk_deleteProject" runat="server" Text="Delete project" />
   <asp:LinkButton ID="lnkcmd_mylist" runat="server" Text="lnkcmd_mylist" />
   <asp:LinkButton ID="lnklist" runat="server" Text="lnklist" />
@@ -51,6 +51,14 @@
   <script>
     // Opens a tab's page in the frame and keeps the tab's name (the tabs post back nothing).
     function show_Page(url, tab) { document.getElementById('hdnTabName').value = tab; document.getElementById('tabFrame').src = url; }
+    // Duplicate: the copy's number box gets the next project number (none for an internal project).
+    function fpDuplicateProject() {
+      var x = new XMLHttpRequest();
+      x.open('GET', '../AOAjax.ashx?CustomCall=GetNewProjectNumber&ProjectNumber=' + encodeURIComponent(document.getElementById('hdnProjectNumber').value), true);
+      x.onload = function () { var box = document.getElementById('txtNewProjectNumber'); box.value = x.responseText; box.focus(); };
+      x.send();
+      return false;
+    }
     function AlertProjectNotDelete() { alert('This project has time slips, transactions or invoices and cannot be deleted.'); }
   </script>
 </form>

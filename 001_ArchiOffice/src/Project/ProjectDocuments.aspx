@@ -44,8 +44,8 @@
   <asp:ImageButton ID="btnSetProjectFolder" runat="server" AlternateText="btnSetProjectFolder" />
   <asp:Label ID="lblPathTip" runat="server" />
   <asp:Button ID="btnProjectFolderCancel" runat="server" Text="btnProjectFolderCancel" />
-  <asp:Button ID="btnProjectFolderOk" runat="server" Text="btnProjectFolderOk" />
-  <asp:Button ID="btnMove" runat="server" Text="Move" OnClientClick="__doPostBack(document.getElementById('hdnIsrowSelected').value == 'true' ? 'MoveDoc' : 'MoveFolder','');return false;" />
+  <asp:Button ID="btnProjectFolderOk" runat="server" Text="btnProjectFolderOk" OnClientClick="document.getElementById('hdnProjectFolderPath').value = document.getElementById('txtProjectFolder').value;" />
+  <asp:Button ID="btnMove" runat="server" Text="Move" OnClientClick="return fpMove();" />
   <asp:Button ID="btnCancel" runat="server" Text="btnCancel" />
   <textarea id="taSelecedRowsinfo" runat="server"></textarea>
   <asp:Image ID="Image3" runat="server" />
@@ -81,7 +81,7 @@
       <asp:BoundColumn DataField="clc_user_name" HeaderText="By" SortExpression="clc_user_name" />
       <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="lnkEditDoc" runat="server" AlternateText="Info" /></ItemTemplate></asp:TemplateColumn>
       <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="cmd_deleteDoc" runat="server" AlternateText="Delete" /></ItemTemplate></asp:TemplateColumn>
-      <asp:TemplateColumn><ItemTemplate><input type="checkbox" id="chkSelect" runat="server" /></ItemTemplate></asp:TemplateColumn>
+      <asp:TemplateColumn><ItemTemplate><input type="checkbox" id="chkSelect" runat="server" onclick="fpSetSelectedRows();" /></ItemTemplate></asp:TemplateColumn>
     </Columns>
   </ao:MonoDataGrid>
   <asp:HiddenField ID="hdnParentID" runat="server" />
@@ -92,6 +92,48 @@
     // A folder picked in the tree shows its documents (the page reloads its grid for that node).
     function BtnCallType(id) { document.getElementById('hdnDocumentId').value = id; }
     function deleteReddocsAlert(path) { document.getElementById('hdnStoreDocPath').value = path; }
+    // The documents ticked in the grid, as the move reads them: path*document id, joined by ^.
+    function fpSetSelectedRows() {
+      var rows = document.getElementById('grid').rows, picked = [];
+      for (var i = 1; i < rows.length; i++) {
+        var box = rows[i].querySelector('input[type=checkbox][id*=chkSelect]');
+        if (box && box.checked) picked.push(rows[i].cells[1].textContent.trim() + '*' + rows[i].cells[0].textContent.trim());
+      }
+      document.getElementById('taSelecedRowsinfo').value = picked.join('^');
+      document.getElementById('hdnIsrowSelected').value = picked.length ? 'true' : 'false';
+    }
+    // Move: with documents ticked, the next folder clicked in the tree is where they go.
+    var fpMoving = false;
+    function fpMove() {
+      if (document.getElementById('hdnIsrowSelected').value != 'true') { __doPostBack('MoveFolder', ''); return false; }
+      fpMoving = true;
+      alert('Click the folder to move the ticked documents to.');
+      return false;
+    }
+    // A tree node's folder names below the root, from its id (tvDocuments_0_1_2_txt).
+    function fpNodeNames(link) {
+      var ids = link.id.replace(/^tvDocuments_|_txt$/g, '').split('_'), names = [];
+      for (var i = 2; i <= ids.length; i++) names.push(document.getElementById('tvDocuments_' + ids.slice(0, i).join('_') + '_txt').textContent);
+      return names;
+    }
+    // The folder clicked while moving: its path (the project's folder, then the tree's folder names; the code
+    // splits its parts at *|*) goes in hdnNodePath and the move is posted.
+    document.addEventListener('click', function (e) {
+      var link = e.target.closest('#tvDocuments a[id$=_txt]');
+      if (!fpMoving || !link) return;
+      e.preventDefault();
+      fpMoving = false;
+      // The project's folder: a ticked document's folder less the tree folders it sits in.
+      var parts = document.getElementById('taSelecedRowsinfo').value.split('^')[0].split('*')[0].split('\\'), root = parts.length - 1;
+      var folders = document.querySelectorAll('#tvDocuments a[id$=_txt]');
+      for (var i = 0; i < folders.length; i++) {
+        var names = fpNodeNames(folders[i]);
+        if (names.length && parts.slice(parts.length - 1 - names.length, parts.length - 1).join('\\') == names.join('\\'))
+          root = Math.min(root, parts.length - 1 - names.length);
+      }
+      document.getElementById('hdnNodePath').value = parts.slice(0, root).concat(fpNodeNames(link)).join('*|*');
+      __doPostBack('MoveDoc', '');
+    }, true);
   </script>
 </form>
 </body>
