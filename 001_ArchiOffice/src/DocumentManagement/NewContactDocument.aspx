@@ -19,7 +19,7 @@
   <asp:Panel ID="Pnl_selectsource" runat="server"></asp:Panel>
   <asp:Button ID="btn_view" runat="server" Text="btn_view" />
   <asp:Button ID="btnLanchDoc" runat="server" Text="btnLanchDoc" />
-  <asp:TextBox ID="txt_pathdesc" runat="server" />
+  <asp:TextBox ID="txt_pathdesc" runat="server" onchange="document.getElementById('hdnAttachmentDocPath').value = this.value;" />
   <asp:Panel ID="pnl_document_date_time" runat="server"></asp:Panel>
   <asp:RadioButtonList ID="rd_Dateoption" runat="server" onclick="document.getElementById('hdnDateoption').value = this.querySelector('input:checked').value;"><asp:ListItem Value="0">Today</asp:ListItem><asp:ListItem Value="1">File date</asp:ListItem></asp:RadioButtonList>
   <div id="projectdet" runat="server"></div>
@@ -93,10 +93,25 @@
     // a folder picked in the project's folder tree is where it goes (separators sent as *|*).
     function fp_SetDocType(kind) { document.getElementById('hdnDocType').value = kind; }
     function fp_SetNodePath(path) { document.getElementById('hdnNodePath').value = encodeURIComponent(path).split('%5C').join('*|*'); }
-    function reOpenDocStructureDialog() { }
+    // The project's folder tree stays open after a postback while a folder is picked in it (and is shown again when Create
+    // finds the root picked).
+    function reOpenDocStructureDialog() {
+      var tree = document.getElementById('tvProjectStructure');
+      tree.style.display = '';
+      tree.scrollIntoView();
+    }
     function fp_showAlertIfNodocExists(kind) { alert(kind == 'NotPhysical' ? 'The template file does not exist.' : 'The template is not in the database.'); }
     function SelectOnlyOneCheckboxInGrid(id) { return true; }
-    function gf_LaunchDoc(path) { }
+    // The document just made is opened.
+    function gf_LaunchDoc(path) { fp_LaunchDoc(path); }
+    // A template picked in the quick documents or in all templates; a folder picked in the project's tree (its path is the node's tip).
+    document.addEventListener('click', function (e) {
+      var link = e.target.closest('a');
+      if (!link) return;
+      if (link.closest('#tv_quickdocs')) fp_SetDocType('QuickDocks');
+      else if (link.closest('#tv')) fp_SetDocType('AllDocks');
+      else if (link.closest('#tvProjectStructure')) fp_SetNodePath(link.title || '');
+    }, true);
     // Attach: the picked file goes up to the project's _Temp folder first.
     function fp_AttachDocument() { fp_SetDocType('AttachTab'); __doPostBack('Attach_Document', ''); }
   </script>

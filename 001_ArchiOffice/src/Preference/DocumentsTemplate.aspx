@@ -8,6 +8,15 @@
   // The file picker uploads a template into the selected folder, or (Attach File) replaces the selected template's file.
   var fpUploadTarget = 'Attach_Document';
   function fpAttachFile() { fpUploadTarget = 'AttachFile'; document.getElementById('dlgFileUpload').click(); return false; }
+  // The template picked in the tree is kept (hdnSelnode: its link's id) and shown picked again after a save.
+  document.addEventListener('click', function (e) {
+    var link = e.target.closest('#tvTemplate a[id$=_txt]');
+    if (link) document.getElementById('hdnSelnode').value = link.id;
+  }, true);
+  function ApplyCssSelectNode(id) {
+    var link = document.getElementById(id);
+    if (link) link.style.backgroundColor = '#c8d8f0';
+  }
   function fpNewFolder() { var n = document.getElementById('txtFolder').value; if (n == '') { alert('Enter a folder name'); return false; } document.getElementById('hdnNewFolder').value = n; return true; }
 </script></head>
 <body>

@@ -31,7 +31,7 @@
     </Columns>
   </ao:MonoDataGrid>
   <asp:Button ID="btnUpdate" runat="server" Text="btnUpdate" />
-  <asp:ImageButton ID="imageAddDocTypesRow" runat="server" AlternateText="imageAddDocTypesRow" />
+  <asp:ImageButton ID="imageAddDocTypesRow" runat="server" AlternateText="imageAddDocTypesRow" OnClientClick="document.getElementById('hdnNewDocumentType').value = document.getElementById('txtDocumentType').value;" />
   <asp:TextBox ID="txtFolderPrefix" runat="server" />
   <asp:Label ID="lblProjectFolderPrefix" runat="server" />
   <asp:TextBox ID="txtSampleFolder" runat="server" />

@@ -13,6 +13,7 @@
   <asp:LinkButton ID="lnkbtnDeleteDocTemplate" runat="server" Text="lnkbtnDeleteDocTemplate" />
   <asp:LinkButton ID="cmdAddRoot" runat="server" Text="New folder" OnClientClick="var n = prompt('Folder name'); if (!n) return false; document.getElementById('hdnNewFolder').value = n;" />
   <asp:LinkButton ID="cmdAddChild" runat="server" Text="New subfolder" OnClientClick="var n = prompt('Folder name'); if (!n) return false; document.getElementById('hdnNewFolder').value = n;" />
+  <a href="#" onclick="window.open('../DocumentManagement/NewContactDocument.aspx?Page=Project', 'NewDocument', 'height=700,width=900,scrollbars=1,resizable=1'); return false;">New document</a>
   <asp:LinkButton ID="lnkProjectFolder" runat="server" Text="lnkProjectFolder" />
   <asp:LinkButton ID="lnkOpenProjectFolder" runat="server" Text="lnkOpenProjectFolder" />
   <asp:LinkButton ID="lnkViewAll" runat="server" Text="lnkViewAll" />
