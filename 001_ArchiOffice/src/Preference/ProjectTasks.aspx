@@ -3,7 +3,25 @@
 <!DOCTYPE html>
 <html>
 <head runat="server"><title>ProjectTasks</title>
-<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style></head>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style>
+<script type="text/javascript">
+  // Deleting a task type: one that slips use stays; once the delete is confirmed, the projects' tasks of that type go with it.
+  function fpTaskTypeAjax(call) {
+    var x = new XMLHttpRequest();
+    x.open('GET', '../AOAjax.ashx?CustomCall=' + call + '&TaskTypeId=' + encodeURIComponent(document.getElementById('ddTaskType').value), false);
+    x.send();
+    return x.responseText;
+  }
+  document.addEventListener('click', function (e) {
+    if (e.target.id == 'cmdDeleteTaskType' && fpTaskTypeAjax('TaskInUse') == 'True') {
+      alert('Time slips use tasks of this type: it cannot be deleted.');
+      e.preventDefault(); e.stopPropagation();
+    }
+  }, true);
+  document.addEventListener('click', function (e) {
+    if (e.target.id == 'cmdDeleteTaskType' && !e.defaultPrevented) fpTaskTypeAjax('DeleteTasksOfType');
+  });
+</script></head>
 <body>
 <form id="form1" runat="server">
   <div id="divMessage"></div>

@@ -2,7 +2,26 @@
 <%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
 <!DOCTYPE html>
 <html>
-<head runat="server"><title>SyncOptions</title></head>
+<head runat="server"><title>SyncOptions</title>
+<script type="text/javascript">
+  // The sync helper runs on the user's machine by Java Web Start: the server writes the user's launch file
+  // (GenerateJnlp: the "~"-joined arguments, the mode, the program's address), then the browser opens it.
+  function fpLaunchSyncHelper(magic, mode) {
+    var base = location.href.replace(/\/(Sync|Billing)\/[^\/]*$/, '/');
+    var x = new XMLHttpRequest();
+    x.open('GET', '../AOAjax.ashx?CustomCall=GenerateJnlp&MagicString=' + encodeURIComponent(magic) + '&Mode=' + mode + '&BaseURL=' + encodeURIComponent(base), true);
+    x.onload = function () { location.href = '../Sync/JavaWebStart/Temp/SyncHelperApp_' + document.getElementById(document.getElementById('hdnUserId') ? 'hdnUserId' : 'hdnLoggedUser').value + '.jnlp'; };
+    x.send();
+    return false;
+  }
+  function fpValue(id) { return decodeURIComponent(document.getElementById(id).value.replace(/\+/g, ' ')); }
+  // Sync now: the connection, the user, what to do and what to sync.
+  function fpSyncNow() {
+    var on = function (id) { return document.getElementById(id) && document.getElementById(id).checked ? '1' : '0'; };
+    return fpLaunchSyncHelper([fpValue('hdnhdnArchiOfficeConnection'), fpValue('hdnUserId'), fpValue('hdnaction'), fpValue('hdnactionID'), fpValue('hdncontext'),
+      fpValue('hdnistwoway'), on('chkcontacts'), on('chkemails'), on('chkevents')].join('~'), 'Sync');
+  }
+</script></head>
 <body>
 <form id="syncoptions" runat="server">
   <asp:Panel ID="pnlsyncchkoptions" runat="server"></asp:Panel>
@@ -12,6 +31,7 @@
   <asp:CheckBox ID="chkemails" runat="server" />
   <asp:Label ID="Label2" runat="server" />
   <asp:CheckBox ID="chkevents" runat="server" />
+  <a href="#" onclick="return fpSyncNow();">Sync now</a>
   <asp:Panel ID="pnlsyncmsg" runat="server"></asp:Panel>
   <asp:HiddenField ID="hdnissyncenable" runat="server" />
   <asp:HiddenField ID="hdnhdnArchiOfficeConnection" runat="server" />
