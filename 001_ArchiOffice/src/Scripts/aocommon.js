@@ -7,8 +7,13 @@ function ShowSecurityMessage(action, module) {
   alert('You do not have the permission to ' + action + ' ' + module + '.');
 }
 
-// A save's message in the page's #divMessage (pos: where the page shows it, e.g. 'MID').
+// A save's message in the page's #divMessage (pos: where the page shows it, e.g. 'MID'); a
+// message registered before the page's body is shown once the page is there.
 function gf_DisplayUpdateAddMessage(msg, pos) {
+  if (document.readyState == 'loading') {
+    document.addEventListener('DOMContentLoaded', function () { gf_DisplayUpdateAddMessage(msg, pos); });
+    return;
+  }
   var div = document.getElementById('divMessage');
   if (div) div.innerHTML = msg; else alert(msg);
 }
@@ -61,16 +66,19 @@ function showformat(box, isFooter) {
   box.value = format.value.replace(/#/g, function () { return digits.charAt(i++); });
 }
 
-// The contact's address tabs after a post-back: the tab in hdnSelectedTab ('#tN') is shown, with
-// isNew the page is ready for a new address.
+// The contact's address tabs (hdnTabName: name#name#...) in addressTabsDiv, the one in
+// hdnSelectedTab ('#tN') marked; a tab opens with selectAddressTab('#tN'). isNew: after a new tab.
 function InitialSetup(isNew) {
-  var selected = document.getElementById('hdnSelectedTab'), tabs = document.getElementById('ddtabs');
-  if (selected && tabs && selected.value) {
-    for (var i = 0; i < tabs.options.length; i++)
-      if (tabs.options[i].value == selected.value) tabs.selectedIndex = i;
+  var div = document.getElementById('addressTabsDiv'), names = document.getElementById('hdnTabName');
+  if (!div || !names) return;
+  var selected = document.getElementById('hdnSelectedTab').value || '#t1', html = '';
+  var list = names.value ? names.value.split('#') : [];
+  for (var i = 0; i < list.length; i++) {
+    var tab = '#t' + (i + 1);
+    html += '<a href="#" id="tab' + (i + 1) + '" onclick="selectAddressTab(\'' + tab + '\'); return false;"' +
+      (tab == selected ? ' style="font-weight:bold"' : '') + '>' + list[i] + '</a> ';
   }
-  var previous = document.getElementById('hdnPreviousTab');
-  if (previous && selected) previous.value = selected.value;
+  div.innerHTML = html;
 }
 
 // A page of the settings in its own window.
@@ -85,9 +93,13 @@ function fp_LaunchDoc(path) {
 
 // Type-ahead: a text box offers the rows AOAjax.ashx answers (the employee's projects, the
 // project's phases and job codes, ...) and keeps the chosen row's id in the hidden field the
-// page's code reads.
+// page's code reads (hiddenId: the field's id, or a function given the id).
 function teTypeAhead(textId, hiddenId, table, keyOf) {
-  var box = document.getElementById(textId), hidden = document.getElementById(hiddenId);
+  var box = document.getElementById(textId);
+  var pick = typeof hiddenId == 'function' ? hiddenId : function (id) {
+    var hidden = document.getElementById(hiddenId);
+    if (hidden) hidden.value = id;
+  };
   if (!box) return;
   var list = document.createElement('datalist'), ids = {};
   list.id = textId + '_list';
@@ -95,11 +107,14 @@ function teTypeAhead(textId, hiddenId, table, keyOf) {
   box.setAttribute('list', list.id);
   box.setAttribute('autocomplete', 'off');
   box.aoLoad = function () {
+    // A list that belongs to another field's choice (the project's phases) waits for that choice.
+    var key = keyOf ? keyOf() : '';
+    list.innerHTML = ''; ids = {};
+    if (keyOf && !key) return;
     var xhr = new XMLHttpRequest();
-    xhr.open('GET', aoRoot + 'AOAjax.ashx?CustomCall=typeAhead&tableName=' + table + '&ID=' + encodeURIComponent(keyOf ? keyOf() : ''));
+    xhr.open('GET', aoRoot + 'AOAjax.ashx?CustomCall=typeAhead&tableName=' + table + '&ID=' + encodeURIComponent(key));
     xhr.onload = function () {
-      list.innerHTML = ''; ids = {};
-      var rows = xhr.responseText ? JSON.parse(xhr.responseText).Value : [];
+      var rows = xhr.status == 200 && xhr.responseText ? JSON.parse(xhr.responseText).Value : [];
       for (var i = 0; i < rows.length; i++) {
         // Rows are {text, value: "id |. ..."} or {ID: "name |. id"}.
         var label, id;
@@ -112,7 +127,7 @@ function teTypeAhead(textId, hiddenId, table, keyOf) {
     xhr.send();
   };
   box.addEventListener('focus', box.aoLoad);
-  if (hidden) box.addEventListener('change', function () { hidden.value = ids[box.value.trim()] || ''; });
+  box.addEventListener('change', function () { pick(ids[box.value.trim()] || ''); });
 }
 // The same for a list the page already holds (a hidden drop-down list of employees).
 function teLocalList(textId, hiddenId, selectId) {
@@ -126,12 +141,22 @@ function teLocalList(textId, hiddenId, selectId) {
 }
 function teValueOf(id) { return function () { var f = document.getElementById(id); return f ? f.value.split('|.')[0].trim() : ''; }; }
 
+// The lists that AOAjax.ashx's typeAhead knows by no name of its own: it builds them from a table
+// and its text and value columns (buildQuery).
+var aoLists = {
+  ProjectTeams_Members: { tableName: 'user_table', textFld: 'clc_user_name', valueFld: 'user_id' },
+  ProjectTeams_Role: { tableName: 'value_lists_values WHERE vl_id = 4', textFld: 'description', valueFld: 'vl_values_id' }
+};
+
 // The type-ahead the code-behind attaches (onfocus/onkeyup): the list of tableName for the box,
-// the chosen id in the box's hidden field (txt_project -> Hidden_project); keyId names the field
-// whose value the list is for (the employee, the project, the phase).
+// the chosen id in the box's hidden field (txt_project -> Hidden_project, a grid row's
+// ..._txtMember_0 -> ..._HiddenMember_0); keyId names the field whose value the list is for (the
+// employee, the project, the phase).
 function GetItems(box, e, tableName, showAll, keyId) {
   if (box.aoLoad) return;
-  teTypeAhead(box.id, box.id.replace(/^txt/, 'Hidden'), tableName, keyId ? teValueOf(keyId) : null);
+  var list = aoLists[tableName], table = tableName;
+  if (list) table = encodeURIComponent(list.tableName) + '&buildQuery=true&textFld=' + list.textFld + '&valueFld=' + list.valueFld;
+  teTypeAhead(box.id, box.id.replace(/txt(?!.*txt)/, 'Hidden'), table, keyId ? teValueOf(keyId) : null);
   box.aoLoad();
 }
 
