@@ -180,7 +180,7 @@ Public Class ProjectRFIDetail
         txtDueDate.Enabled = True
         txtDateReturned.Enabled = True
         lnkbtnAssignDocs.Enabled = True
-        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "RestoreNew", "javascript:fp_RestoreNewState(); return false;", True)
+        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "RestoreNew", "fp_RestoreNewState();", True)
     End Sub
 
     Private Sub fp_Create_New_Record()

@@ -1425,7 +1425,7 @@ Public Class ProjectSubmittalDetailview
         ddlResponsibleuser.Enabled = True
         txtReferredto.Enabled = True
         txtComments.Enabled = True
-        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "RestoreLinks", "javascript:fp_restorelinks(); return false;", True)
+        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "RestoreLinks", "fp_restorelinks();", True)
 
 
     End Sub

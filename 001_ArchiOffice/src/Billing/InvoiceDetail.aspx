@@ -1,7 +1,18 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="ArchiOffice.InvoiceDetail" %>
 <!DOCTYPE html>
 <html>
-<head id="Head1" runat="server"><title>InvoiceDetail</title><style>.hide { display: none; }</style></head>
+<head id="Head1" runat="server"><title>InvoiceDetail</title><style>.hide { display: none; }</style>
+<script type="text/javascript">
+  // Why the invoice's slips or transactions can't be shown: the user lacks a Time & Expense right, or there are none.
+  function fp_IntializePrompt(kind, right) {
+    if (kind == 'TESec') alert('You do not have the permission to ' + right + ' in Time & Expense.');
+    else if (kind == 'notransaction') alert('There are no transactions for this invoice.');
+    else if (kind == 'noslips') alert('There are no slips for this invoice.');
+    return false;
+  }
+  // Done: the invoice's window closes.
+  function closeMe() { window.close(); }
+</script></head>
 <body>
 <form id="form1" runat="server">
   <%-- The code registers scripts through ScriptManager, which under Mono needs one on the page. --%>

@@ -1,7 +1,14 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="ArchiOffice.projectInvoicesList" %>
 <!DOCTYPE html>
 <html>
-<head id="Head1" runat="server"><title>projectInvoicesList</title><style>.hide { display: none; }</style></head>
+<head id="Head1" runat="server"><title>projectInvoicesList</title><style>.hide { display: none; }</style>
+<script type="text/javascript">
+  // The invoice row picked is shown picked while its selection posts.
+  function SelectRow() {
+    var row = window.event.target.closest('tr');
+    if (row) row.style.backgroundColor = '#c8d8f0';
+  }
+</script></head>
 <body>
 <form id="form1" runat="server">
   <asp:GridView ID="projectinvoicesGrd" runat="server" AutoGenerateColumns="false" DataKeyNames="invoice_id" ShowFooter="true" AllowPaging="true">

@@ -2,7 +2,17 @@
 <!DOCTYPE html>
 <html>
 <head runat="server"><title>Company</title>
-<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style></head>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style>
+<script type="text/javascript">
+  // A phone or fax number in the preferences' phone format (phone_format, '#' a digit) unless the format is turned off.
+  function fp_phoneformat(box, hidden) {
+    var format = document.getElementById('phone_format').value, off = document.getElementById('phone_format_flag').value.toLowerCase();
+    var digits = box.value.replace(/\D/g, '');
+    if (!format || off == '1' || off == 'true' || digits.length != format.split('#').length - 1) return;
+    var i = 0;
+    box.value = format.replace(/#/g, function () { return digits.charAt(i++); });
+  }
+</script></head>
 <body>
 <form id="form1" runat="server">
   <div id="divMessage"></div>

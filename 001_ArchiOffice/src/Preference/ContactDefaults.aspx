@@ -3,7 +3,23 @@
 <!DOCTYPE html>
 <html>
 <head runat="server"><title>ContactDefaults</title>
-<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style></head>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style>
+<script type="text/javascript">
+  // Numbers only (the list of numeric values).
+  function NumericOnly(e) { return e.key.length > 1 || /[0-9.]/.test(e.key); }
+  // Move a communication or address type: the first row's Move picks it (sort order^id), the second row's Move swaps the two.
+  document.addEventListener('click', function (e) {
+    var link = e.target.closest('#gridCommunication a, #gridAddress a');
+    if (!link || link.textContent != 'Move') return;
+    var comm = link.closest('table').id == 'gridCommunication', row = link.closest('tr');
+    if (document.getElementById(comm ? 'hdnCommTypesSortOrderFirst' : 'hdnAddressTypesSortOrderFirst').value != '') return;
+    var pick = row.cells[comm ? 11 : 2].textContent.trim() + '^' + row.cells[0].textContent.trim();
+    if (comm) document.getElementById('hdnCommTypesSortOrderFirst').value = pick;
+    else document.getElementById('hdnAddressTypesSortOrderFirst').value = pick;
+    e.preventDefault();
+    alert('Now click Move on the row to swap with.');
+  }, true);
+</script></head>
 <body>
 <form id="form1" runat="server">
   <asp:ScriptManager ID="ScriptManagerStartup" runat="server" />
@@ -40,9 +56,10 @@
     <Columns>
       <asp:BoundColumn DataField="vl_values_id"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundColumn>
       <asp:TemplateColumn HeaderText="Description"><ItemTemplate><asp:TextBox ID="txtDescription" runat="server" Text='<%# Eval("description") %>' /><asp:HiddenField ID="hdnRowChanged" runat="server" /></ItemTemplate></asp:TemplateColumn>
-      <asp:BoundColumn DataField="addflag"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundColumn>
-      <asp:ButtonColumn CommandName="Delete" Text="Delete" />
       <asp:BoundColumn DataField="sort_order"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundColumn>
+      <asp:ButtonColumn CommandName="Delete" Text="Delete" />
+      <asp:BoundColumn DataField="addflag"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundColumn>
+      <asp:ButtonColumn CommandName="Moveupdown" Text="Move" />
     </Columns>
   </ao:MonoDataGrid>
   <asp:LinkButton ID="lnkSave" runat="server" Text="lnkSave" />

@@ -2,7 +2,14 @@
 <%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
 <!DOCTYPE html>
 <html>
-<head id="Head1" runat="server"><title>ProjectCheckLists</title></head>
+<head id="Head1" runat="server"><title>ProjectCheckLists</title>
+<script type="text/javascript">
+  // Opened for a phase (PhaseId): that phase's tasks are shown in the task frame.
+  function fp_GridFirstLoad() {
+    var link = document.querySelector('#gridCheckListTop a[href*="pid=' + document.getElementById('hdnSelectedPhaseId').value + '"]');
+    if (link) document.getElementById('frameTasks').src = link.href;
+  }
+</script></head>
 <body>
 <form id="form1" runat="server">
   <asp:ScriptManager ID="ScriptManager1" runat="server" />

@@ -4,6 +4,42 @@
 <html>
 <head id="Head1" runat="server"><title>Project details</title>
 <script type="text/javascript" src="../Scripts/aocommon.js"></script>
+<script type="text/javascript">
+  // A job code's box ticked or cleared in its tree posts the change.
+  function _TreeCheckBoxPostBack() {
+    var t = window.event ? window.event.target : null;
+    if (t && t.type == 'checkbox') __doPostBack('treeviewJobCodes_TreeNodeCheckChanged', '');
+  }
+  // The department picked from its list is kept without the list's id part ("name |. id").
+  function _hids() {
+    var box = document.getElementById('txtDepartment');
+    if (box.value.indexOf('|.') >= 0) box.value = box.value.split('|.')[0].trim();
+  }
+  function checkIfNodehasInvoice(msg) { alert(msg); }
+  // A sub-phase of a phase in use: confirmed, the sub-phase is added and takes the phase's tasks and budget.
+  function checkAddSub(msg) { if (confirm(msg)) __doPostBack('fp_addSubPhase', ''); }
+  function AlertProjectTeamMemberDelete() {
+    alert('This team member has already contributed information to the project and cannot be deleted.\nYou can make the team member inactive on the project instead.');
+  }
+  // Move a team member: the first row's Move picks it (sort order^member id), the second row's Move swaps the two.
+  function fpPickMove(link) {
+    var row = link.closest('tr');
+    if (document.getElementById('hdnSortOrderFirst').value != '') return true;
+    document.getElementById('hdnSortOrderFirst').value = row.cells[4].textContent.trim() + '^' + row.cells[0].textContent.trim();
+    alert('Now click Move on the team member to swap with.');
+    return false;
+  }
+  // Active/Inactive: the members clicked in the list (their ids, joined by ^).
+  document.addEventListener('click', function (e) {
+    var row = e.target.closest('#grid_active tr');
+    if (!row || row.rowIndex == 0) return;
+    row.classList.toggle('picked');
+    row.style.backgroundColor = row.classList.contains('picked') ? '#c8d8f0' : '';
+    var picked = document.querySelectorAll('#grid_active tr.picked'), ids = [];
+    for (var i = 0; i < picked.length; i++) ids.push(picked[i].cells[0].textContent.trim());
+    document.getElementById('hdnActiveInactive').value = ids.join('^');
+  });
+</script>
 </head>
 <body>
 <form id="form1" runat="server">
@@ -70,7 +106,7 @@
       <asp:TemplateColumn HeaderText="Bill rate"><ItemTemplate><asp:TextBox ID="txtBillRate" runat="server" Text='<%# Eval("bill_rate") %>' /></ItemTemplate></asp:TemplateColumn>
       <asp:TemplateColumn HeaderText="Active"><ItemTemplate><asp:CheckBox ID="chkFlagActive" runat="server" Checked='<%# Convert.ToString(Eval("flag_active")) == "1" %>' /></ItemTemplate></asp:TemplateColumn>
       <asp:TemplateColumn HeaderText="Approves slips"><ItemTemplate><asp:CheckBox ID="chkFlagApproveslips" runat="server" Checked='<%# Convert.ToString(Eval("flag_approve_slips")) == "1" %>' /></ItemTemplate></asp:TemplateColumn>
-      <asp:TemplateColumn><ItemTemplate><asp:LinkButton ID="lnkUpdate" runat="server" CommandName="Update" Text="Save" /> <asp:ImageButton ID="lnkDelete" runat="server" CommandName="Delete" AlternateText="Delete" /></ItemTemplate></asp:TemplateColumn>
+      <asp:TemplateColumn><ItemTemplate><asp:LinkButton ID="lnkUpdate" runat="server" CommandName="Update" Text="Save" /> <asp:ImageButton ID="lnkDelete" runat="server" CommandName="Delete" AlternateText="Delete" /> <asp:LinkButton ID="lnkMove" runat="server" CommandName="Moveupdown" Text="Move" OnClientClick="return fpPickMove(this);" /></ItemTemplate></asp:TemplateColumn>
     </Columns>
   </ao:MonoDataGrid>
   <asp:LinkButton ID="lnkbtnSavePhases" runat="server" Text="lnkbtnSavePhases" />
@@ -160,7 +196,7 @@
   <asp:Label ID="Label21" runat="server" />
   <asp:Label ID="Label22" runat="server" />
   <asp:DropDownList ID="ddlEmployees" runat="server" />
-  <asp:Button ID="btnOk" runat="server" Text="btnOk" />
+  <asp:Button ID="btnOk" runat="server" Text="btnOk" OnClientClick="document.getElementById('hdn_EmpId').value = document.getElementById('ddlEmployees').value;" />
   <asp:Button ID="btnCancel" runat="server" Text="btnCancel" />
   <asp:DropDownList ID="ddlTeam" runat="server" onchange="document.getElementById('hdn_TeamId').value = this.value" />
   <asp:Button ID="btnTeamOk" runat="server" Text="Add team" OnClientClick="document.getElementById('hdn_TeamId').value = document.getElementById('ddlTeam').value" />

@@ -6,6 +6,35 @@
 <script type="text/javascript" src="../Scripts/aocommon.js"></script>
   <script>
     function refreshPage(what) { __doPostBack(what, ''); }
+    // A milestone's status box: Pending and Achieved in turn (typing is blocked).
+    function Eventstatus(id) {
+      var box = document.getElementById(id);
+      box.value = box.value == 'Achieved' ? 'Pending' : 'Achieved';
+      return false;
+    }
+    function PhotoExists(msg) { alert(msg); }
+    // A photo's delete: the photo (id^path) is removed from the list, and its file too when asked.
+    function BtnCallType(doc) {
+      if (!confirm('Delete this photo?')) return;
+      document.getElementById('hdnDocumentId').value = doc;
+      __doPostBack(confirm('Delete the photo file from the project folder as well?\n(Cancel: remove it from the list only.)') ? 'Both' : 'Link', '');
+    }
+    // One default contact: the box ticked clears the others.
+    function SelectOnlyOneCheckboxInGrid(id) {
+      var boxes = document.querySelectorAll('input[type=checkbox][id*=chkisdefault]');
+      for (var i = 0; i < boxes.length; i++) if (boxes[i].id != id) boxes[i].checked = false;
+      return true;
+    }
+    // Active/Inactive: the members clicked in the list (their ids, joined by ^).
+    document.addEventListener('click', function (e) {
+      var row = e.target.closest('#grid_active tr');
+      if (!row || row.rowIndex == 0) return;
+      row.classList.toggle('picked');
+      row.style.backgroundColor = row.classList.contains('picked') ? '#c8d8f0' : '';
+      var picked = document.querySelectorAll('#grid_active tr.picked'), ids = [];
+      for (var i = 0; i < picked.length; i++) ids.push(picked[i].cells[0].textContent.trim());
+      document.getElementById('hdnActiveInactive').value = ids.join('^');
+    });
   </script>
 </head>
 <body>

@@ -3,7 +3,12 @@
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server"><title>Projects</title>
-<script type="text/javascript" src="../Scripts/aocommon.js"></script></head>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script>
+<script type="text/javascript">
+  function AlertProjectNotDelete() { alert('This project has time slips, transactions or invoices and cannot be deleted.'); }
+  // The item picked a project for is shown again, now under that project.
+  function _openAssignedWindowsURL(url) { location.href = url.trim(); }
+</script></head>
 <body>
 <form id="form1" runat="server">
   <asp:ScriptManager ID="ScriptManager1" runat="server" />

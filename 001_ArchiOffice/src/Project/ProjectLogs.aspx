@@ -136,6 +136,14 @@
   <a href="#" onclick="window.open('ProjectRFIDetailview.aspx?Page=Project&LogPage=Project&Project_ID=' + document.getElementById('hdnProjectIDForSBMTL').value,'newwin','height=660,width=1108');return false;">New RFI</a>
   <script>
     function refreshPage(what) { __doPostBack('btndopostback', ''); }
+    // The time box is empty or a time of day (9:30, 9:30 AM, 21:30).
+    function IsValidTime(id) {
+      var box = document.getElementById(id), v = box.value.trim();
+      if (v == '' || /^([01]?\d|2[0-3]):[0-5]\d(\s*[AaPp][Mm])?$/.test(v)) return true;
+      alert('Please enter a valid time, for example 9:30 AM.');
+      box.focus();
+      return false;
+    }
   </script>
 </form>
 </body>

@@ -3,7 +3,14 @@
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server"><title>ProjectRFIDetail</title>
-<script type="text/javascript" src="../Scripts/aocommon.js"></script></head>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script>
+<script type="text/javascript">
+  // The form's links work again once the server has enabled its fields (a new RFI).
+  function fp_RestoreNewState() {
+    var links = document.querySelectorAll('a[disabled], a.aspNetDisabled');
+    for (var i = 0; i < links.length; i++) { links[i].removeAttribute('disabled'); links[i].classList.remove('aspNetDisabled'); }
+  }
+</script></head>
 <body>
 <form id="form1" runat="server">
   <asp:ScriptManager ID="ScriptManager1" runat="server" />

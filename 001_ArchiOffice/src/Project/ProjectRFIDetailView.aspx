@@ -2,7 +2,14 @@
 <%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
 <!DOCTYPE html>
 <html>
-<head id="Head1" runat="server"><title>ProjectRFIDetailView</title></head>
+<head id="Head1" runat="server"><title>ProjectRFIDetailView</title>
+<script type="text/javascript">
+  // The RFI just saved or picked is the one the detail frame shows.
+  function RefreshbottomGrid(projectId, rfiId) {
+    document.getElementById('hdn_RFIID').value = rfiId;
+    document.getElementById('frameDetail').src = 'ProjectRFIDetail.aspx?Page=Project&Project_ID=' + encodeURIComponent(projectId) + '&RFI_ID=' + encodeURIComponent(rfiId);
+  }
+</script></head>
 <body>
 <form id="TransactionDetailFrm" runat="server">
   <asp:ScriptManager ID="ScriptManager1" runat="server" />

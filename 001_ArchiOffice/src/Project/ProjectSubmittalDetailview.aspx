@@ -3,7 +3,26 @@
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server"><title>ProjectSubmittalDetailview</title>
-<script type="text/javascript" src="../Scripts/aocommon.js"></script></head>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script>
+<script type="text/javascript">
+  function SecurityStatus() { ShowSecurityMessage('Change the status of', 'Submittals'); }
+  // The submittal deleted: the list that opened it shows the change, and this window closes.
+  function _RefreshParent() {
+    try { window.opener.location.href = window.opener.location.href; } catch (e) { }
+    window.close();
+  }
+  // The form's links work again once the server has enabled its fields.
+  function fp_restorelinks() {
+    var links = document.querySelectorAll('a[disabled], a.aspNetDisabled');
+    for (var i = 0; i < links.length; i++) { links[i].removeAttribute('disabled'); links[i].classList.remove('aspNetDisabled'); }
+  }
+  // A status the system recorded stays in the history; another one is deleted once confirmed.
+  function check_issystemStatus() {
+    var e = window.event, row = e.target.closest('tr'), sys = row && row.cells.length > 2 ? row.cells[2].textContent.trim() : '';
+    if (sys == '1' || sys.toLowerCase() == 'true') { alert('This status was recorded by the system and cannot be deleted.'); e.preventDefault(); }
+    else if (!confirm('Delete this status?')) e.preventDefault();
+  }
+</script></head>
 <body>
 <form id="TransactionDetailFrm" runat="server">
   <asp:ScriptManager ID="ScriptManager1" runat="server" />
