@@ -1,7 +1,15 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="ArchiOffice.OptionsFrm" %>
 <!DOCTYPE html>
 <html>
-<head id="Head1" runat="server"><title>OptionsFrm</title><style>.hide { display: none; }</style></head>
+<head id="Head1" runat="server"><title>OptionsFrm</title><style>.hide { display: none; }</style>
+<script type="text/javascript">
+  // Continue: the cutoff dates and the invoice date as typed.
+  function fpSetInvoiceDates() {
+    document.getElementById('hdncutofstartdate').value = document.getElementById('cutofstartdateTxt').value;
+    document.getElementById('hdncutofenddate').value = document.getElementById('cutofenddateTxt').value;
+    document.getElementById('hdninvoicedate').value = document.getElementById('invoicedateTxt').value;
+  }
+</script></head>
 <body>
 <form id="form1" runat="server">
   <asp:DropDownList ID="InvoiceMethodLst" runat="server"><asp:ListItem Value="HourlyRate">Hourly Rate</asp:ListItem><asp:ListItem Value="ss">Stipulated Sum</asp:ListItem><asp:ListItem Value="mod/DPE">Multiple of DSE/DPE</asp:ListItem><asp:ListItem Value="poc">Percent of Construction</asp:ListItem><asp:ListItem Value="UnitCost">Unit Cost</asp:ListItem></asp:DropDownList>
@@ -80,7 +88,7 @@
   <asp:Label ID="Label13" runat="server" />
   <asp:TextBox ID="invoicedateTxt" runat="server" />
   <asp:Button ID="invoicecancelBtn" runat="server" Text="invoicecancelBtn" />
-  <asp:Button ID="ContinueBtn" runat="server" Text="ContinueBtn" />
+  <asp:Button ID="ContinueBtn" runat="server" Text="ContinueBtn" OnClientClick="fpSetInvoiceDates();" />
   <asp:HiddenField ID="hdncutofstartdate" runat="server" />
   <asp:HiddenField ID="hdncutofenddate" runat="server" />
   <asp:HiddenField ID="hdninvoicedate" runat="server" />

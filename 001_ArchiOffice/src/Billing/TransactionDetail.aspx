@@ -1,7 +1,11 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="ArchiOffice.TransactionDetail" %>
 <!DOCTYPE html>
 <html>
-<head id="Head1" runat="server"><title>TransactionDetail</title><style>.hide { display: none; }</style><script>function closeMe(){ if (window.opener) { try { window.opener.location.reload(); } catch (e) {} } window.close(); }</script></head>
+<head id="Head1" runat="server"><title>TransactionDetail</title><style>.hide { display: none; }</style><script>function closeMe(){ if (window.opener) { try { window.opener.location.reload(); } catch (e) {} } window.close(); }
+  // The box a message is about (by its #id) and the message shown for it.
+  function $(selector) { return document.querySelector(selector); }
+  function lf_showDialog(box, msg) { alert(msg); if (box) box.focus(); }
+</script></head>
 <body>
 <form id="TransactionDetailFrm" runat="server">
   <%-- The code registers scripts through ScriptManager, which under Mono needs one on the page. --%>

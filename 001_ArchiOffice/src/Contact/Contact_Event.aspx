@@ -4,6 +4,10 @@
 <head runat="server"><title>Contact_Event</title>
 <script type="text/javascript" src="../Scripts/aocommon.js"></script>
 <style>.hide { display: none; }</style>
+<script type="text/javascript">
+  // Save without the log's date, start time, hours or type.
+  function validation() { alert('Please enter the date, the start time, the hours and the type.'); }
+</script>
 </head>
 <body>
 <%-- The form is not "form": under Mono that name matches Page.Form as well (case-insensitive) and fails. --%>

@@ -2,7 +2,14 @@
 <%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
 <!DOCTYPE html>
 <html>
-<head runat="server"><title>EmailInfo</title></head>
+<head runat="server"><title>EmailInfo</title>
+<script type="text/javascript">
+  // Who opened the document: a contact's documents (Page=Contact) or a project's; a removed link is taken from that one.
+  window.addEventListener('load', function () {
+    var page = /[?&]Page=([^&]*)/i.exec(location.search);
+    document.getElementById('hdnopner').value = page ? decodeURIComponent(page[1]).toUpperCase() : '';
+  });
+</script></head>
 <body>
 <form id="form1" runat="server">
   <asp:ScriptManager ID="ScriptManager1" runat="server" />

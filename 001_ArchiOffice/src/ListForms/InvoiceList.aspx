@@ -2,7 +2,14 @@
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server"><title>InvoiceList</title>
-<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style></head>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style>
+<script type="text/javascript">
+  // An invoice deleted in its window leaves the list (InvDel: the list is shown again without that invoice).
+  function gf_ReloadMe(invoiceId) {
+    document.getElementById('hdnInvId').value = invoiceId;
+    __doPostBack('grdInvoices', 'InvDel');
+  }
+</script></head>
 <body>
 <form id="form1" runat="server">
   <%-- The code registers scripts through ScriptManager, which under Mono needs one on the page. --%>

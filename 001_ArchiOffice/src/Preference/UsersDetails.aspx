@@ -35,6 +35,12 @@
     document.getElementById('hdnType').value = byProject ? 'Project' : 'ProjectType';
     document.getElementById('hdnProjectSelected').value = byProject ? document.getElementById('ddListProject').value : types.options[types.selectedIndex].text;
   }
+  // The address shown again by a partial postback: its title box offers the project roles again (UserDetails_Role).
+  function ReassignAjaxList() {
+    var box = document.getElementById('txt_title');
+    box.setAttribute('autocomplete', 'off');
+    box.onfocus = box.onkeyup = function (e) { GetItems(this, e, 'UserDetails_Role', false); };
+  }
   // The users grid is drawn again by a partial postback: its rows light up under the mouse again.
   function RebindOnHover() {
     var rows = document.getElementById('gridUser').rows;

@@ -2,7 +2,15 @@
 <%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
 <!DOCTYPE html>
 <html>
-<head id="Head1" runat="server"><title>ProjectCheckListTaskView</title></head>
+<head id="Head1" runat="server"><title>ProjectCheckListTaskView</title>
+<script type="text/javascript">
+  // The task's status, clicked: Completed and Pending in turn; the save writes the changed status.
+  function fpToggleStatus(label) {
+    label.textContent = label.textContent == 'Completed' ? 'Pending' : 'Completed';
+    document.getElementById('hdnStatus').value = label.textContent;
+    document.getElementById('hdnlabelChgd').value = 'true';
+  }
+</script></head>
 <body>
 <form id="Checklisttaskview" runat="server">
   <asp:ScriptManager ID="ScriptManager1" runat="server" />
@@ -17,7 +25,7 @@
   <asp:Label ID="Label10" runat="server" />
   <asp:Label ID="Label11" runat="server" />
   <asp:TextBox ID="txtProject" runat="server" />
-  <asp:Label ID="lblStatus" runat="server" />
+  <asp:Label ID="lblStatus" runat="server" onclick="fpToggleStatus(this);" style="cursor: pointer" />
   <asp:LinkButton ID="lnkViewToDo" runat="server" Text="lnkViewToDo" />
   <asp:TextBox ID="txttype" runat="server" />
   <asp:Panel ID="pnlbudget" runat="server" />

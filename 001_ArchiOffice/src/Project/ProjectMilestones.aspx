@@ -4,6 +4,16 @@
 <html>
 <head id="Head1" runat="server"><title>ProjectMilestones</title>
 <script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style>
+<script type="text/javascript">
+  // Move a milestone: the first row's Move picks it (order^id), the second row's Move swaps the two.
+  function fpPickMove(link) {
+    var row = link.closest('tr');
+    if (document.getElementById('hdnSortOrderFirst').value != '') return true;
+    document.getElementById('hdnSortOrderFirst').value = row.cells[1].textContent.trim() + '^' + row.cells[0].textContent.trim();
+    alert('Now click Move on the milestone to swap with.');
+    return false;
+  }
+</script>
 </head>
 <body>
 <form id="form1" runat="server">
@@ -20,7 +30,7 @@
       <asp:BoundColumn DataField="sort_order" HeaderText="Order" SortExpression="sort_order" />
       <asp:TemplateColumn HeaderText="Milestone" SortExpression="description"><ItemTemplate><asp:TextBox ID="txtDescription" runat="server" Text='<%# Eval("description") %>' /><asp:HiddenField ID="hdnRowChanged" runat="server" /></ItemTemplate></asp:TemplateColumn>
       <asp:TemplateColumn HeaderText="Add to new projects"><ItemTemplate><asp:CheckBox ID="chkAddFlag" runat="server" Checked='<%# Convert.ToString(Eval("add_flag")) != "0" %>' /></ItemTemplate></asp:TemplateColumn>
-      <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="cmd_delete" runat="server" CommandName="Delete" AlternateText="Delete" /></ItemTemplate></asp:TemplateColumn>
+      <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="cmd_delete" runat="server" CommandName="Delete" AlternateText="Delete" /> <asp:LinkButton ID="lnkMove" runat="server" CommandName="Moveupdown" Text="Move" OnClientClick="return fpPickMove(this);" /></ItemTemplate></asp:TemplateColumn>
     </Columns>
   </ao:MonoDataGrid>
   <asp:ImageButton ID="btnAddRecord" runat="server" AlternateText="btnAddRecord" />

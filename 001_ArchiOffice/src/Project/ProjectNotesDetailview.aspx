@@ -41,7 +41,7 @@
   <asp:DropDownList ID="ddlprojectContact" runat="server" />
   <asp:Button ID="btnContactSearch" runat="server" Text="btnContactSearch" />
   <asp:Button ID="btnAddAllContact" runat="server" Text="btnAddAllContact" />
-  <asp:Button ID="btnAddContact" runat="server" Text="btnAddContact" />
+  <asp:Button ID="btnAddContact" runat="server" Text="btnAddContact" OnClientClick="document.getElementById('hdn_contact').value = document.getElementById('ddlprojectContact').value; var dd = document.getElementById('ddlprojectContact'); document.getElementById('hdnContactName').value = dd.selectedIndex >= 0 ? dd.options[dd.selectedIndex].text : '';" />
   <asp:HiddenField ID="hdn_contact" runat="server" />
   <asp:HiddenField ID="hdnAssignNotesContact" runat="server" />
   <asp:HiddenField ID="hdnAssignNotesDocument" runat="server" />

@@ -5,6 +5,13 @@
 <head id="Head1" runat="server"><title>ProjectSubmittalDetailview</title>
 <script type="text/javascript" src="../Scripts/aocommon.js"></script>
 <script type="text/javascript">
+  // A submittal clicked in the list is shown (its id, first column, then the page's bind button).
+  document.addEventListener('click', function (e) {
+    var row = e.target.closest('#gridSubmittals tr');
+    if (!row || row.rowIndex == 0) return;
+    document.getElementById('hdn_selected_subID').value = row.cells[0].textContent.trim();
+    document.getElementById('btnBindData').click();
+  });
   function SecurityStatus() { ShowSecurityMessage('Change the status of', 'Submittals'); }
   // The submittal deleted: the list that opened it shows the change, and this window closes.
   function _RefreshParent() {
@@ -89,7 +96,7 @@
   <asp:DropDownList ID="ddlprojectContact" runat="server" />
   <asp:Button ID="btnContactSearch" runat="server" Text="btnContactSearch" />
   <asp:Button ID="btnAddAllContact" runat="server" Text="btnAddAllContact" />
-  <asp:Button ID="btnAddContact" runat="server" Text="btnAddContact" />
+  <asp:Button ID="btnAddContact" runat="server" Text="btnAddContact" OnClientClick="document.getElementById('hdn_contact').value = document.getElementById('ddlprojectContact').value;" />
   <asp:HiddenField ID="HiddenCSICode" runat="server" />
   <asp:HiddenField ID="HiddenCSIName" runat="server" />
   <asp:HiddenField ID="hdn_contact" runat="server" />

@@ -4,7 +4,18 @@
 <%@ Register TagPrefix="uc" TagName="DateTimeRangeSelector" Src="~/DateTimeRangeSelector.ascx" %>
 <!DOCTYPE html>
 <html>
-<head id="Head1" runat="server"><title>ChartDetail</title></head>
+<head id="Head1" runat="server"><title>ChartDetail</title>
+<script type="text/javascript">
+  // Save: the filter boxes as the code reads them (dates as typed, the charge and reimbursable choices, exclude this month).
+  function fpSetChartFilters() {
+    var picked = function (list) { var r = document.querySelector('#' + list + ' input:checked'); return r ? r.value : ''; };
+    document.getElementById('hdnDateFrom').value = document.getElementById('dateRange_txtfromdate').value;
+    document.getElementById('hdnDateTo').value = document.getElementById('dateRange_txttodate').value;
+    document.getElementById('hdnChargeStatus').value = picked('rdlCharge');
+    document.getElementById('hdnReimbStatus').value = picked('rdlReimbursable');
+    document.getElementById('hdnExclude').value = document.getElementById('chkExcludeThisMonth').checked ? 'True' : 'False';
+  }
+</script></head>
 <body>
 <form id="form1" runat="server">
   <asp:ScriptManager ID="ScriptManager1" runat="server" />
@@ -25,7 +36,7 @@
   <asp:CheckBox ID="chkExcludeThisMonth" runat="server" />
   <asp:RadioButtonList ID="rdlCharge" runat="server"><asp:ListItem Value="0" Text="Charge" /><asp:ListItem Value="1" Text="No charge" /><asp:ListItem Value="2" Text="Both" /></asp:RadioButtonList>
   <asp:RadioButtonList ID="rdlReimbursable" runat="server"><asp:ListItem Value="0" Text="Reimbursable" /><asp:ListItem Value="1" Text="Not reimbursable" /><asp:ListItem Value="2" Text="Both" /></asp:RadioButtonList>
-  <asp:Button ID="btnSaveFilters" runat="server" Text="btnSaveFilters" />
+  <asp:Button ID="btnSaveFilters" runat="server" Text="btnSaveFilters" OnClientClick="fpSetChartFilters();" />
 </form>
 </body>
 </html>

@@ -4,6 +4,13 @@
 <html>
 <head runat="server"><title>ContactSearch</title>
 <script type="text/javascript" src="../Scripts/aocommon.js"></script>
+<script type="text/javascript">
+  // Communication type: the box offers the types by name; the search is made on the picked type's id.
+  window.addEventListener('load', function () {
+    teTypeAhead('txtcommunication_type_id_ft', 'hndcomtype', 'pref_communication_types&buildQuery=true&textFld=description&valueFld=communication_type_id');
+    document.getElementById('txtcommunication_type_id_ft').addEventListener('change', function () { if (this.value == '') document.getElementById('hndcomtype').value = ''; });
+  });
+</script>
 </head>
 <body>
 <form id="form1" runat="server">

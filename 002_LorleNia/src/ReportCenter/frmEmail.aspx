@@ -5,7 +5,12 @@
 <script type="text/javascript">
   function CheckBeforeSend() { document.getElementById('divProgress').style.display = 'block'; }
   function CheckAfterSend(win) { win.close(); }
-  function StoreState(id) { var h = document.getElementById('DynamicCheckBoxState'); h.value = h.value + (h.value == '' ? '' : '*') + id; }
+  // The attachments unticked (their ids, joined by *): a box ticked again leaves the list.
+  function StoreState(id) {
+    var ids = document.getElementById('DynamicCheckBoxState').value.split('*').filter(function (x) { return x != '' && x != id; });
+    if (!document.getElementById(id).checked) ids.push(id);
+    document.getElementById('DynamicCheckBoxState').value = ids.join('*');
+  }
 </script>
 </head>
 <body>
@@ -28,7 +33,7 @@
   <asp:Panel ID="pnlUserAttachments" runat="server" Height="20px" />
   <asp:HiddenField ID="AttachmentTempName" runat="server" />
   <asp:HiddenField ID="DynamicCheckBoxState" runat="server" />
-  <asp:TextBox ID="txtMessage" runat="server" TextMode="MultiLine" style="position:relative; top:0px; height:200px; width:600px" />
+  <asp:TextBox ID="txtMessage" runat="server" TextMode="MultiLine" style="position:relative; top:0px; height:200px; width:600px" onchange="document.getElementById('hdnChangeInMailMsg').value = 'true';" />
   <asp:HiddenField ID="hdnChangeInMailMsg" runat="server" Value="false" />
   <asp:FileUpload ID="fuFile" runat="server" />
   <asp:Button ID="cmdAddFile" runat="server" Text="Add File" />
