@@ -1,7 +1,14 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="ElriTec.ProjectInvoiceBase" %>
 <!DOCTYPE html>
 <html>
-<head id="Head1" runat="server"><title>ProjectInvoiceBase</title><style>.hide { display: none; }</style></head>
+<head id="Head1" runat="server"><title>ProjectInvoiceBase</title><style>.hide { display: none; }</style>
+<script type="text/javascript">
+  // The invoice ticked last is the one Preview shows.
+  document.addEventListener('click', function (e) {
+    var box = e.target.closest('#projectinvoicesGrd input[type=checkbox][id*=chkSelect]');
+    if (box && box.checked) document.getElementById('hdnSelInvId').value = box.parentNode.querySelector('input[id*=invoiceid]').value;
+  });
+</script></head>
 <body>
 <form id="form1" runat="server">
   <%-- The code registers scripts through ScriptManager, which under Mono needs one on the page. --%>
