@@ -235,7 +235,88 @@
   <asp:HiddenField ID="Hidden_flag_billing" runat="server" />
   <asp:HiddenField ID="Hidden_flag_mailing" runat="server" />
   <asp:HiddenField ID="Hidden_flag_directory" runat="server" />
+  <a href="#" id="lnkDeleteTab" onclick="fpDeleteAddressTab(); return false;">Delete tab</a>
 </form>
+<script type="text/javascript">
+  // ContactAjax's operations, posted as its handler reads them.
+  function fpContactAjax(operation, fields, done) {
+    var x = new XMLHttpRequest(), body = [];
+    for (var k in fields) body.push(k + "=" + encodeURIComponent(fields[k]));
+    x.open("POST", "../ElriTec/ContactAjax.ashx?operation=" + operation, true);
+    x.setRequestHeader("Content-Type", "application/x-www-form-urlencoded");
+    x.onload = function () { if (done) done(x.responseText); };
+    x.send(body.join("&"));
+  }
+  function fpContactId() { return document.getElementById("hdncurrentID").value; }
+  function fpTabNumber() { return parseInt(document.getElementById("hdnSelectedTab").value.replace("#t", ""), 10) || 1; }
+  // The name link fills the name dialog with the stored parts; a part changed there is saved with the display name.
+  document.getElementById("lnkName").addEventListener("click", function (e) {
+    e.preventDefault();
+    fpContactAjax("SaveNewContactName", { hiddenContactId: fpContactId(), IsSave: "false" }, function (text) {
+      var parts = text.split("|");
+      if (parts[0] != "FillDialog") return;
+      document.getElementById("txtFirstName").value = parts[1] || "";
+      document.getElementById("txtMiddleName").value = parts[2] || "";
+      document.getElementById("txtLastName").value = parts[3] || "";
+    });
+  });
+  ["txtFirstName", "txtMiddleName", "txtLastName"].forEach(function (id) {
+    document.getElementById(id).addEventListener("change", function () {
+      var v = function (x) { return document.getElementById(x).value.trim(); };
+      document.getElementById("txt_firstname").value = v("txtFirstName");
+      document.getElementById("txt_middleintial").value = v("txtMiddleName");
+      document.getElementById("txt_lastname").value = v("txtLastName");
+      fpSetContactName();
+      fpContactAjax("SaveNewContactName", { hiddenContactId: fpContactId(), IsSave: "true", CFN: v("txtFirstName"), CMI: v("txtMiddleName"), CLN: v("txtLastName"),
+        Clc_Name: document.getElementById("hdnFormatedName").value }, function () { document.getElementById("txt_name").value = document.getElementById("hdnFormatedName").value; });
+    });
+  });
+  // The tab name picker offers the default names not yet used; a name picked or typed renames the shown tab.
+  document.addEventListener("focusin", function (e) {
+    if (e.target.id != "ddtabs") return;
+    fpContactAjax("CheckForDefaultTabNames", { ContactId: fpContactId() }, function (text) {
+      var left = text ? JSON.parse(text) : { valuesLeft: "false" }, dd = e.target;
+      if (left.valuesLeft != "true") return;
+      dd.options.length = 0;
+      for (var i = 0; left[i] !== undefined; i++) dd.options.add(new Option(left[i], left[i]));
+    });
+  });
+  document.addEventListener("change", function (e) {
+    if (e.target.id == "ddtabs" || e.target.id == "txtTabname") {
+      fpContactAjax("RenameAddressTab", { ContactId: fpContactId(), adressid: document.getElementById("hdnCurrentAddressID").value, tab_name: e.target.value }, function () {
+        selectAddressTab(document.getElementById("hdnSelectedTab").value || "#t1");
+      });
+    } else if (/ddCommunication(Footer)?_/.test(e.target.id)) {
+      // A communication's type: the row's icon and system type follow it.
+      var row = e.target.closest("tr");
+      fpContactAjax("GetNewCommunicationType", { Communication_type: e.target.value }, function (text) {
+        if (!text) return;
+        var type = JSON.parse(text), image = row.querySelector("input[type=image]"), system = row.querySelector("input[id*=hdnSystemId]");
+        if (image) image.src = type.URL;
+        if (system) system.value = type.System_ID;
+      });
+    }
+  });
+  // Address tabs dragged onto one another swap places (the tabs' name#address id pairs in their new order).
+  document.addEventListener("dragstart", function (e) { if (/^tab\d+$/.test(e.target.id)) e.dataTransfer.setData("text", e.target.id); });
+  document.addEventListener("dragover", function (e) { if (/^tab\d+$/.test(e.target.id)) e.preventDefault(); });
+  document.addEventListener("drop", function (e) {
+    var from = parseInt((e.dataTransfer.getData("text") || "").replace("tab", ""), 10), to = parseInt(e.target.id.replace("tab", ""), 10);
+    if (!from || !to || from == to) return;
+    e.preventDefault();
+    var pairs = document.getElementById("hdnTabAddressIds").value.split("#"), tabs = [];
+    for (var i = 0; i + 1 < pairs.length; i += 2) tabs.push(pairs[i] + "#" + pairs[i + 1]);
+    var moved = tabs[from - 1]; tabs[from - 1] = tabs[to - 1]; tabs[to - 1] = moved;
+    fpContactAjax("SwapAddressTabs", { ContactId: fpContactId(), Tabs: tabs.join("#") }, function () { selectAddressTab("#t" + to); });
+  });
+  // Delete tab: a billing address of a client with invoices or payments stays.
+  function fpDeleteAddressTab() {
+    fpContactAjax("CanDeleteTab", { ContactId: fpContactId(), AddressId: document.getElementById("hdnCurrentAddressID").value }, function (text) {
+      if (text && JSON.parse(text).canDelete == "no") { alert("This billing address has invoices or payments and cannot be deleted."); return; }
+      if (confirm("Delete this address tab?")) selectAddressTab("#c" + fpTabNumber());
+    });
+  }
+</script>
 <script type="text/javascript">
   document.getElementById("contact_detail").addEventListener("input", fpAddressEdited);
   InitialSetup();
