@@ -131,4 +131,20 @@ Public Class PageScriptJobsTests
         b.Post(url, "__EVENTTARGET=LnkOk", "ddTeamMembers=" & user.ToString())
         Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM time_expense WHERE project_id = @p0 AND user_id = @p1", project, user)))
     End Sub
+    <Fact>
+    Public Sub ContactEdit_NameDialogAndTabRename_AreSavedThroughContactAjax()
+        Dim b = LoggedIn().Get("Contact/ContactEdit.aspx?Page=Contact")
+        b.Post("Contact/ContactEdit.aspx?Page=Contact", "__EVENTTARGET=lnk_save", "txt_name=Nora Name", "chkActive=on",
+               "txt_firstname=Nora", "txt_lastname=Name", "hdnClc_Name_Display=Nora||Name", "hdnFormatedName=Nora Name", "hdnSelectedTab=#t1")
+        Dim contact = _f.Scalar("SELECT contact_id FROM contact WHERE contact_name = 'Nora Name'").ToString()
+        Dim address = _f.Scalar("SELECT address_id FROM address WHERE contact_id = @p0 AND tab_number = 1", New Guid(contact)).ToString()
+        ' The page's script posts only its fields (the shared script file loaded last holds no form).
+        b.Get("Scripts/aocommon.js")
+        ' The name link fills the dialog; a part changed there saves the parts and the display name.
+        Assert.Equal("FillDialog|Nora||Name", b.Post("ElriTec/ContactAjax.ashx?operation=SaveNewContactName", "hiddenContactId=" & contact, "IsSave=false").Html)
+        b.Post("ElriTec/ContactAjax.ashx?operation=SaveNewContactName", "hiddenContactId=" & contact, "IsSave=true", "CFN=Nora", "CMI=J", "CLN=Name", "Clc_Name=Nora Name")
+        Assert.Equal("J|Nora Name", _f.Scalar("SELECT middle_initial + '|' + clc_contact_name_display FROM contact WHERE contact_id = @p0", New Guid(contact)))
+        ' A name picked for the shown address tab renames it.
+        Assert.Equal("Site", b.Post("ElriTec/ContactAjax.ashx?operation=RenameAddressTab", "ContactId=" & contact, "adressid=" & address, "tab_name=Site").Html)
+    End Sub
 End Class
