@@ -37,9 +37,20 @@
   }
   // The address shown again by a partial postback: its title box offers the project roles again (UserDetails_Role).
   function ReassignAjaxList() {
-    var box = document.getElementById('txt_title');
+    var box = document.getElementById('txt_title'), list = document.getElementById('txt_title_roles');
+    if (!list) { list = document.createElement('datalist'); list.id = 'txt_title_roles'; document.body.appendChild(list); }
+    box.setAttribute('list', list.id);
     box.setAttribute('autocomplete', 'off');
-    box.onfocus = box.onkeyup = function (e) { GetItems(this, e, 'UserDetails_Role', false); };
+    box.oninput = function () {
+      var x = new XMLHttpRequest();
+      x.open('GET', '../AOAjax.ashx?SnName=UserDetails_Role&ids=' + encodeURIComponent(box.value), true);
+      x.onload = function () {
+        list.innerHTML = '';
+        var rows = x.responseText ? JSON.parse(x.responseText) : [];
+        for (var i = 0; i < rows.length; i++) { var o = document.createElement('option'); o.value = String(rows[i].ID).split('|.')[0].trim(); list.appendChild(o); }
+      };
+      x.send();
+    };
   }
   // The users grid is drawn again by a partial postback: its rows light up under the mouse again.
   function RebindOnHover() {
