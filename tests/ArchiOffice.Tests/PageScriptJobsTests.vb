@@ -147,4 +147,12 @@ Public Class PageScriptJobsTests
         ' A name picked for the shown address tab renames it.
         Assert.Equal("Site", b.Post("ElriTec/ContactAjax.ashx?operation=RenameAddressTab", "ContactId=" & contact, "adressid=" & address, "tab_name=Site").Html)
     End Sub
+    <Fact>
+    Public Sub NewProject_NumberTyped_IsReportedWhenUsed()
+        NewProject("PS-206", "Mill Race")
+        Dim b = LoggedIn().Get("Scripts/aocommon.js")
+        ' What the new project page's script posts when the number box changes.
+        Assert.Equal("This Project Number already exists", b.Post("ProjectAjax.ashx?LaungFunction=CheckProjectDuplicate", "pnum=PS-206").Html)
+        Assert.Equal("", b.Post("ProjectAjax.ashx?LaungFunction=CheckProjectDuplicate", "pnum=PS-999").Html)
+    End Sub
 End Class

@@ -13,6 +13,15 @@
     var link = e.target.closest('#tvTemplate a[id$=_txt]');
     if (link) document.getElementById('hdnSelnode').value = link.id;
   }, true);
+  // The kind of document a template creates: its type's icon is shown.
+  document.addEventListener('change', function (e) {
+    if (e.target.id != 'ddCreate') return;
+    var x = new XMLHttpRequest();
+    x.open('POST', '../ProjectAjax.ashx?PrefTypeFunction=ChangePrefTypeImage', true);
+    x.setRequestHeader('Content-Type', 'application/x-www-form-urlencoded');
+    x.onload = function () { document.getElementById('ImgType').src = x.responseText; };
+    x.send('prefTypeId=' + encodeURIComponent(e.target.value));
+  });
   function ApplyCssSelectNode(id) {
     var link = document.getElementById(id);
     if (link) link.style.backgroundColor = '#c8d8f0';

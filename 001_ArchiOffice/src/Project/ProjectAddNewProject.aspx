@@ -2,7 +2,18 @@
 <%@ Register TagPrefix="ao" Namespace="ArchiOffice" Assembly="ArchiOffice" %>
 <!DOCTYPE html>
 <html>
-<head id="pagetitle" runat="server"><title>ProjectAddNewProject</title></head>
+<head id="pagetitle" runat="server"><title>ProjectAddNewProject</title>
+<script type="text/javascript">
+  // A project number or name typed: one already used (or with a restricted character) is reported at once.
+  document.addEventListener('change', function (e) {
+    if (e.target.id != 'txtprjNo' && e.target.id != 'txtprjName') return;
+    var x = new XMLHttpRequest();
+    x.open('POST', '../ProjectAjax.ashx?LaungFunction=CheckProjectDuplicate', true);
+    x.setRequestHeader('Content-Type', 'application/x-www-form-urlencoded');
+    x.onload = function () { if (x.responseText) alert(x.responseText.replace(/\\n/g, '\n')); };
+    x.send((e.target.id == 'txtprjNo' ? 'pnum=' : 'pname=') + encodeURIComponent(e.target.value));
+  });
+</script></head>
 <body>
 <form id="form1" runat="server">
   <asp:ScriptManager ID="ScriptManager1" runat="server" />
