@@ -66,11 +66,16 @@ Public Class PageScriptJobsTests
         Dim chart = "DE8315BC-5331-4B88-BAF3-D5A51A4C8D3D"
         _f.Scalar("DELETE FROM ChartFilters WHERE chart_id = @p0 AND user_id = @p1", New Guid(chart), _f.AdminID)
         _f.Scalar("INSERT INTO ChartFilters (chart_filter_id, chart_id, user_id, form_name, userfilter, flagExcludeCurMonth, flagActiveProjects, filter_range, ol_client_id) VALUES (NEWID(), @p0, @p1, 'Dashboard', @p2, 1, 0, 'Custom', 1)", New Guid(chart), _f.AdminID, _f.AdminID.ToString())
-        Dim b = LoggedIn().Get("AOAjax.ashx?CustomCall=GetDashboardFilters&chart_id=" & chart & "&form_name=Dashboard")
-        ' What OpenChartFilters reads to tick the boxes.
-        Assert.StartsWith("{""DashboardChartFilters"":[{", b.Html)
-        Assert.Contains("""userfilter"":""" & _f.AdminID.ToString() & """", b.Html)
-        Assert.Contains("""flagExcludeCurMonth"":1", b.Html)
+        Try
+            Dim b = LoggedIn().Get("AOAjax.ashx?CustomCall=GetDashboardFilters&chart_id=" & chart & "&form_name=Dashboard")
+            ' What OpenChartFilters reads to tick the boxes.
+            Assert.StartsWith("{""DashboardChartFilters"":[{", b.Html)
+            Assert.Contains("""userfilter"":""" & _f.AdminID.ToString() & """", b.Html)
+            Assert.Contains("""flagExcludeCurMonth"":1", b.Html)
+        Finally
+            ' The Invoicing chart of the other tests draws without this filter.
+            _f.Scalar("DELETE FROM ChartFilters WHERE chart_id = @p0 AND user_id = @p1", New Guid(chart), _f.AdminID)
+        End Try
     End Sub
 
     <Fact>
