@@ -19,6 +19,28 @@
     var w = window.open("../Cal/RepeatEvent.aspx?" + q, "RepeatEvent", "status=0,top=120,left=70,toolbar=0,width=520,height=320,scrollbars=0,resizable=0");
     w.focus();
   }
+  // A saved event shown again saves itself: a later change to its name, date, times, hours, notes or status boxes saves the event.
+  function Save() {
+    var boxes = ["txtEventID", "txtDate", "txtStartTime", "txtEndTime", "txtHrs", "txtDescription", "chkstatus", "ChkAllDay"];
+    document.getElementById("hdnBufferState").value = "0";
+    document.forms[0].addEventListener("change", function (e) {
+      if (boxes.indexOf(e.target.id) < 0) return;
+      document.getElementById("hdnBufferState").value = "1";
+      __doPostBack("lnkSave", "");
+    });
+  }
+  // The project number list and the project name list show the same project.
+  function OnChangeProjectID(pFrom) {
+    document.getElementById("ddProjectName").value = document.getElementById("DDProjectID").value;
+  }
+  // Create slip when several attendees are on the project's team: the slip is for one of them, picked in the dialog
+  // (the dialog's third argument), or for the user.
+  function ShowConfirmationDialog(link) {
+    var pick = confirm("Several team members attend this event. Choose the team member the slip is for?\n(Cancel: the slip is yours.)");
+    var w = window.open("../Cal/CalendarSlips.aspx?arguments=" + document.getElementById("DDProjectID").value + "," + document.getElementById("hdnEventId").value + "," + (pick ? "True" : "False"),
+      "calenderslipDailogue", "status=0,top=120,left=70,toolbar=0,width=630,height=350,scrollbars=0,resizable=0");
+    w.focus();
+  }
 </script>
 </head>
 <body>
@@ -44,6 +66,7 @@
   <asp:Label ID="lblDate" runat="server" />
   <asp:TextBox ID="txtDate" runat="server" />
   <asp:CheckBox ID="chkstatus" runat="server" />
+  <span id="lnkStatus" style="display: none"></span>
   <asp:LinkButton ID="lnkViewSubmittal" runat="server" Text="lnkViewSubmittal" />
   <asp:LinkButton ID="LnkRepeatEvent" runat="server" Text="LnkRepeatEvent" />
   <asp:CheckBox ID="chkOutlook" runat="server" AutoPostBack="true" />

@@ -4,6 +4,22 @@
 <head runat="server"><title>Contact_Miscellaneous</title>
 <script type="text/javascript" src="../Scripts/aocommon.js"></script>
 <style>.hide { display: none; }</style>
+<script type="text/javascript">
+  // A line's picture: the file picked is uploaded for that row (ChangePic), or the row's picture is removed (DeletePic).
+  function ChangePhoto(rowIndex) {
+    var file = document.getElementById('fileUploaddocument');
+    file.onchange = function () { __doPostBack('ChangePic', rowIndex); };
+    file.click();
+  }
+  function DeletePhoto(rowIndex) {
+    if (confirm('Delete this picture?')) __doPostBack('DeletePic', rowIndex);
+  }
+  // Assigned to: a user picked from the users' list (its id kept for the save); an emptied box assigns no one.
+  window.addEventListener('load', function () {
+    teTypeAhead('txt_AssignedTo', 'hdnAssignedToID', 'user_table&buildQuery=true&textFld=clc_user_name&valueFld=user_id');
+    document.getElementById('txt_AssignedTo').addEventListener('change', function () { if (this.value == '') document.getElementById('hdnAssignedToID').value = ''; });
+  });
+</script>
 </head>
 <body>
 <form id="form1" runat="server">

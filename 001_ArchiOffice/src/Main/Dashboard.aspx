@@ -4,10 +4,74 @@
 <html>
 <head runat="server"><title>Dashboard</title>
 <script type="text/javascript" src="../Scripts/aocommon.js"></script>
-<style>.hide { display: none; }</style>
+<style>.hide { display: none; } .dashtitle { cursor: pointer; font-weight: bold; } .collapsed > :not(.dashtitle) { display: none; }</style>
+<script type="text/javascript">
+  function aoAjax(query, done) {
+    var x = new XMLHttpRequest();
+    x.open("GET", "../AOAjax.ashx?CustomCall=" + query, true);
+    x.onload = function () { if (done) done(x.responseText); };
+    x.send();
+  }
+  // A to-do's Done box: marks the event done (fp_CompleteTask splits "id,number,name,project id") and shows the list again.
+  function CompleteToDo(chk, eventId, projectNumber, projectName, projectId) {
+    if (!chk.checked) return false;
+    PageMethods.fp_CompleteTask([eventId, projectNumber, projectName, projectId].join(","), function () { location.href = location.pathname; });
+    return true;
+  }
+  // A panel's box shows or hides the panel and is kept in the user's home rows.
+  var dashPanels = ["TE", "AandM", "ToDo", "News", "Contacts", "Projects", "ProjectsPerformance", "ConnectedUsers", "Invoicing", "Profitability", "AR", "Realization", "TEChart", "Hours", "Payments"];
+  function ShowPanel(name) {
+    var box = document.getElementById("chk" + name);
+    document.getElementById("panel_" + name).style.display = !box || box.checked ? "" : "none";
+  }
+  document.addEventListener("change", function (e) {
+    var name = e.target.id.replace(/^chk/, "");
+    if (dashPanels.indexOf(name) < 0) return;
+    ShowPanel(name);
+    aoAjax("SaveDashboardSettings&chk_id=" + e.target.id + "&flag_checked=" + (e.target.checked ? 1 : 0));
+  });
+  // A panel's title folds it; the Dashboard's state is the list of folded panels.
+  function TogglePanel(title) {
+    title.parentNode.classList.toggle("collapsed");
+    var folded = Array.prototype.map.call(document.querySelectorAll(".dashpanel.collapsed"), function (p) { return p.id; });
+    document.getElementById("hdnDashboardState").value = folded.join(",");
+    aoAjax("SaveDashboardState&paramValue=" + encodeURIComponent(folded.join(",")));
+  }
+  window.addEventListener("load", function () {
+    for (var i = 0; i < dashPanels.length; i++) ShowPanel(dashPanels[i]);
+    var folded = document.getElementById("hdnDashboardState").value.split(",");
+    for (var i = 0; i < folded.length; i++) if (document.getElementById(folded[i])) document.getElementById(folded[i]).classList.add("collapsed");
+  });
+  // A chart's Filters link: the chart's saved filters fill the filter boxes; Save posts them for that chart.
+  function OpenChartFilters(chartId, flagField) {
+    document.getElementById("hdnFilters_Invoicing").value = flagField == "hdnFilters_Invoicing" ? "True" : "";
+    document.getElementById("hdnFilters_Profitability").value = flagField == "hdnFilters_Profitability" ? "True" : "";
+    document.getElementById("hdnFilters_AR").value = flagField == "hdnFilters_AR" ? "True" : "";
+    document.getElementById("hdnFilters_TE").value = flagField == "hdnFilters_TE" ? "True" : "";
+    document.getElementById("hdnFilters_Hrs").value = flagField == "hdnFilters_Hrs" ? "True" : "";
+    document.getElementById("hdnFilters_Realization").value = flagField == "hdnFilters_Realization" ? "True" : "";
+    document.getElementById("hdnFilters_Payments").value = flagField == "hdnFilters_Payments" ? "True" : "";
+    document.getElementById("hdnFilters_ProjPerformance").value = flagField == "hdnFilters_ProjPerformance" ? "True" : "";
+    document.getElementById("hdn_charId").value = chartId;
+    aoAjax("GetDashboardFilters&chart_id=" + chartId + "&form_name=Dashboard", function (text) {
+      var row = text == "0" ? {} : JSON.parse(text).DashboardChartFilters[0];
+      var tick = function (listId, values) {
+        var list = (values || "").toLowerCase().split(","), boxes = document.querySelectorAll("#" + listId + " input");
+        for (var i = 0; i < boxes.length; i++) boxes[i].checked = list.indexOf(boxes[i].parentNode.getAttribute("ID").toLowerCase()) >= 0;
+      };
+      tick("chkPrincipal", row.userfilter); tick("chkPrincipalPP", row.userfilter);
+      tick("chkDepartment", row.departmentfilter); tick("chkLeader", row.leaderFilter);
+      document.getElementById("chkExcludeCM").checked = row.flagExcludeCurMonth == 1;
+      document.getElementById("chkActiveProjects").checked = row.flagActiveProjects == 1;
+      document.getElementById("pnlChartFilters").style.display = "";
+    });
+    return false;
+  }
+</script>
 </head>
 <body>
 <form id="form1" runat="server">
+<asp:ScriptManager ID="ScriptManager1" runat="server" EnablePageMethods="true" />
   <div id="nav">
     <a href="../Contact/ContactList.aspx">Contacts</a> | <a href="../Project/ProjectList.aspx">Projects</a> |
     <a href="../Cal/CalendarDetailView.aspx?Page=Calendar">Calendar</a> | <a href="../TimeExpense/TimeAndExpense.aspx?Page=Time">Time &amp; Expense</a> |
@@ -34,7 +98,10 @@
   <asp:CheckBox ID="chkTEChart" runat="server" />
   <asp:CheckBox ID="chkHours" runat="server" />
   <asp:CheckBox ID="chkPayments" runat="server" />
+  <div class="dashpanel" id="panel_News"><div class="dashtitle" onclick="TogglePanel(this);">News</div>
   <asp:DataList ID="DL_NewsAndUpdates" runat="server"><ItemTemplate><%# Eval("NewsText") %></ItemTemplate></asp:DataList>
+  </div>
+  <div class="dashpanel" id="panel_Contacts"><div class="dashtitle" onclick="TogglePanel(this);">Contacts</div>
   <span id="Label7" runat="server"></span>
   <asp:LinkButton ID="LinkButton1" runat="server" Text="LinkButton1" />
   <asp:LinkButton ID="LinkButton3" runat="server" Text="LinkButton3" />
@@ -47,6 +114,8 @@
     </Columns>
   </asp:GridView>
   <div id="divInfoContacts" runat="server"></div>
+  </div>
+  <div class="dashpanel" id="panel_AandM"><div class="dashtitle" onclick="TogglePanel(this);">Appointments</div>
   <asp:TextBox ID="txt_AandM" runat="server" AutoPostBack="true" />
   <span id="Label2" runat="server"></span>
   <asp:LinkButton ID="lnk_NewAppointment" runat="server" Text="lnk_NewAppointment" OnClientClick="location.href='../Cal/EventDetails.aspx'; return false;" />
@@ -64,14 +133,27 @@
   <div id="divInfoAppointments" runat="server"></div>
   <asp:Label ID="lblTotalEvents" runat="server" />
   <asp:Label ID="lblTotalEventsDisplay" runat="server" />
+  </div>
+  <div class="dashpanel" id="panel_Invoicing"><div class="dashtitle" onclick="TogglePanel(this);">Invoicing</div>
   <span id="Label3" runat="server"></span>
   <iframe id="frameInv" runat="server" src="Invoicing.aspx"></iframe>
+  <a href="#" onclick="return OpenChartFilters('DE8315BC-5331-4B88-BAF3-D5A51A4C8D3D', 'hdnFilters_Invoicing');">Filters</a>
+  </div>
+  <div class="dashpanel" id="panel_AR"><div class="dashtitle" onclick="TogglePanel(this);">Accounts receivable</div>
   <span id="Label6" runat="server"></span>
   <iframe id="frameAR" runat="server" src="AR_Chart.aspx"></iframe>
+  <a href="#" onclick="return OpenChartFilters('3B3B98B5-875A-40C0-8699-CFB5E29BA0A7', 'hdnFilters_AR');">Filters</a>
+  </div>
+  <div class="dashpanel" id="panel_Hours"><div class="dashtitle" onclick="TogglePanel(this);">Hours</div>
   <span id="Label11" runat="server"></span>
   <iframe id="frameHR" runat="server"></iframe>
+  </div>
+  <div class="dashpanel" id="panel_TEChart"><div class="dashtitle" onclick="TogglePanel(this);">Time &amp; expense chart</div>
   <span id="Label12" runat="server"></span>
   <iframe id="frameTE" runat="server" src="cht_time_expense.aspx"></iframe>
+  <a href="#" onclick="return OpenChartFilters('281CD783-2A42-4F31-ADAB-7F29CC6C61CA', 'hdnFilters_TE');">Filters</a>
+  </div>
+  <div class="dashpanel" id="panel_TE"><div class="dashtitle" onclick="TogglePanel(this);">Time &amp; expense</div>
   <asp:TextBox ID="txt_TEDate" runat="server" AutoPostBack="true" />
   <span id="lblcurrentform" runat="server"></span>
   <asp:LinkButton ID="lnk_NewTE" runat="server" Text="lnk_NewTE" OnClientClick="location.href='../TimeExpense/TimeAndExpense.aspx?Page=Time'; return false;" />
@@ -90,6 +172,8 @@
   <asp:Label ID="lblTotalsTE" runat="server" />
   <asp:Label ID="lblTotalHrs" runat="server" />
   <asp:Label ID="lblTotalExp" runat="server" />
+  </div>
+  <div class="dashpanel" id="panel_Projects"><div class="dashtitle" onclick="TogglePanel(this);">Projects</div>
   <span id="Label8" runat="server"></span>
   <asp:LinkButton ID="LinkButton4" runat="server" Text="LinkButton4" />
   <asp:LinkButton ID="LinkButton6" runat="server" Text="LinkButton6" />
@@ -103,6 +187,8 @@
     </Columns>
   </asp:GridView>
   <div id="divInfoProjects" runat="server"></div>
+  </div>
+  <div class="dashpanel" id="panel_ToDo"><div class="dashtitle" onclick="TogglePanel(this);">To do</div>
   <asp:TextBox ID="txt_TodoDate" runat="server" AutoPostBack="true" />
   <span id="Label1" runat="server"></span>
   <asp:LinkButton ID="lnk_NewToDo" runat="server" Text="lnk_NewToDo" />
@@ -121,10 +207,18 @@
   <div id="divInfoToDo" runat="server"></div>
   <asp:Label ID="lblTotalsToDo" runat="server" />
   <asp:Label ID="lblTotalsToDoDisplay" runat="server" />
+  </div>
+  <div class="dashpanel" id="panel_Profitability"><div class="dashtitle" onclick="TogglePanel(this);">Profitability</div>
   <span id="Label4" runat="server"></span>
   <iframe id="frameProfitability" runat="server" src="Profitability.aspx"></iframe>
+  <a href="#" onclick="return OpenChartFilters('969EA518-5D3C-4FC1-AAF7-629D435A1206', 'hdnFilters_Profitability');">Filters</a>
+  </div>
+  <div class="dashpanel" id="panel_Realization"><div class="dashtitle" onclick="TogglePanel(this);">Realization</div>
   <span id="Label9" runat="server"></span>
   <iframe id="frameRealization" runat="server" src="Realisation.aspx"></iframe>
+  <a href="#" onclick="return OpenChartFilters('1987C174-A270-481B-851C-950A984BC779', 'hdnFilters_Realization');">Filters</a>
+  </div>
+  <div class="dashpanel" id="panel_ProjectsPerformance"><div class="dashtitle" onclick="TogglePanel(this);">Project performance</div>
   <span id="Label10" runat="server"></span>
   <asp:GridView ID="grid_project_performance" runat="server" AutoGenerateColumns="false" AllowSorting="true" CssClass="grid">
     <Columns>
@@ -136,7 +230,10 @@
       <asp:BoundField DataField="iPctProfitCash" HeaderText="Profit %" SortExpression="iPctProfitCash" />
     </Columns>
   </asp:GridView>
+  <a href="#" onclick="return OpenChartFilters('00000000-0000-0000-0000-000000000000', 'hdnFilters_ProjPerformance');">Filters</a>
   <div id="div5" runat="server"></div>
+  </div>
+  <div class="dashpanel" id="panel_ConnectedUsers"><div class="dashtitle" onclick="TogglePanel(this);">Connected users</div>
   <asp:GridView ID="grdConnectedUsers" runat="server" AutoGenerateColumns="false" AllowSorting="true" CssClass="grid">
     <Columns>
       <asp:BoundField DataField="clc_user_name" HeaderText="User" SortExpression="clc_user_name" />
@@ -145,8 +242,13 @@
       <asp:BoundField DataField="logintime" HeaderText="Login Time" SortExpression="logintime" />
     </Columns>
   </asp:GridView>
+  </div>
+  <div class="dashpanel" id="panel_Payments"><div class="dashtitle" onclick="TogglePanel(this);">Payments</div>
   <span id="Label15" runat="server"></span>
   <iframe id="frmPayments" runat="server" src="Payments.aspx"></iframe>
+  <a href="#" onclick="return OpenChartFilters('C369D719-AC6D-4004-96A3-5DE1B76E67B6', 'hdnFilters_Payments');">Filters</a>
+  </div>
+  <div id="pnlChartFilters" style="display: none">
   <asp:Label ID="lblDateRange" runat="server" />
   <uc:DateTimeRangeSelector ID="ChartsDateRange" runat="server" />
   <asp:CheckBox ID="chkExcludeCM" runat="server" />
@@ -166,6 +268,7 @@
   <asp:Label ID="Label14" runat="server" />
   <asp:RadioButtonList ID="rdlReimbursable" runat="server" />
   <asp:Button ID="btnSaveFilters" runat="server" Text="Save" />
+  </div>
   <asp:HiddenField ID="hdnDashboardState" runat="server" />
   <asp:HiddenField ID="hdnFilters_Invoicing" runat="server" />
   <asp:HiddenField ID="hdnFilters_Profitability" runat="server" />

@@ -3,7 +3,14 @@
 <!DOCTYPE html>
 <html>
 <head runat="server"><title>User Sync</title>
-<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style></head>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style><script type="text/javascript">
+  // The new user's entries as the code reads them: name^initials^login^password.
+  function fpSetNewUser() {
+    var v = function (id) { return document.getElementById(id).value; };
+    document.getElementById('hdnUserDetails').value = [v('txtUserName'), v('txtInital'), v('txtLoginName'), v('txtPassword')].join('^');
+  }
+</script>
+</head>
 <body>
 <form id="form1" runat="server">
   <div id="divMessage"></div>
@@ -94,7 +101,7 @@
   <asp:Label ID="Label5" runat="server" />
   <asp:TextBox ID="txtPassword" runat="server" />
   <asp:Button ID="btnCancel" runat="server" Text="btnCancel" />
-  <asp:Button ID="btnDone" runat="server" Text="btnDone" />
+  <asp:Button ID="btnDone" runat="server" Text="btnDone" OnClientClick="fpSetNewUser();" />
   <asp:HiddenField ID="hdnSecChk" runat="server" />
   <asp:HiddenField ID="hdnUserDetails" runat="server" />
   <asp:HiddenField ID="hdnSelRowId" runat="server" />

@@ -3,7 +3,33 @@
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server"><title>ProjectSubmittalDetailview</title>
-<script type="text/javascript" src="../Scripts/aocommon.js"></script></head>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script>
+<script type="text/javascript">
+  // A submittal clicked in the list is shown (its id, first column, then the page's bind button).
+  document.addEventListener('click', function (e) {
+    var row = e.target.closest('#gridSubmittals tr');
+    if (!row || row.rowIndex == 0) return;
+    document.getElementById('hdn_selected_subID').value = row.cells[0].textContent.trim();
+    document.getElementById('btnBindData').click();
+  });
+  function SecurityStatus() { ShowSecurityMessage('Change the status of', 'Submittals'); }
+  // The submittal deleted: the list that opened it shows the change, and this window closes.
+  function _RefreshParent() {
+    try { window.opener.location.href = window.opener.location.href; } catch (e) { }
+    window.close();
+  }
+  // The form's links work again once the server has enabled its fields.
+  function fp_restorelinks() {
+    var links = document.querySelectorAll('a[disabled], a.aspNetDisabled');
+    for (var i = 0; i < links.length; i++) { links[i].removeAttribute('disabled'); links[i].classList.remove('aspNetDisabled'); }
+  }
+  // A status the system recorded stays in the history; another one is deleted once confirmed.
+  function check_issystemStatus() {
+    var e = window.event, row = e.target.closest('tr'), sys = row && row.cells.length > 2 ? row.cells[2].textContent.trim() : '';
+    if (sys == '1' || sys.toLowerCase() == 'true') { alert('This status was recorded by the system and cannot be deleted.'); e.preventDefault(); }
+    else if (!confirm('Delete this status?')) e.preventDefault();
+  }
+</script></head>
 <body>
 <form id="TransactionDetailFrm" runat="server">
   <asp:ScriptManager ID="ScriptManager1" runat="server" />
@@ -70,7 +96,7 @@
   <asp:DropDownList ID="ddlprojectContact" runat="server" />
   <asp:Button ID="btnContactSearch" runat="server" Text="btnContactSearch" />
   <asp:Button ID="btnAddAllContact" runat="server" Text="btnAddAllContact" />
-  <asp:Button ID="btnAddContact" runat="server" Text="btnAddContact" />
+  <asp:Button ID="btnAddContact" runat="server" Text="btnAddContact" OnClientClick="document.getElementById('hdn_contact').value = document.getElementById('ddlprojectContact').value;" />
   <asp:HiddenField ID="HiddenCSICode" runat="server" />
   <asp:HiddenField ID="HiddenCSIName" runat="server" />
   <asp:HiddenField ID="hdn_contact" runat="server" />
