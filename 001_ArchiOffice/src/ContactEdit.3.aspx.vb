@@ -184,7 +184,10 @@ Partial Public Class ContactEdit
     Private Sub btnNew_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles btnNew.Click
         'Reset state of the update button
         ViewState("flag_DeleteMessage") = False
+        ' Saving rebinds the grid, which resets the footer's type list: the type picked is put back.
+        Dim commType As String = DirectCast(gridContactCommunication.FooterRow.FindControl("ddCommunicationFooter"), DropDownList).SelectedValue
         lnk_save_Click(Nothing, Nothing)
+        DirectCast(gridContactCommunication.FooterRow.FindControl("ddCommunicationFooter"), DropDownList).SelectedValue = commType
         fp_InsertComm()
     End Sub
 
