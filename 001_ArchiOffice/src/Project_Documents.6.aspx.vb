@@ -157,7 +157,7 @@ Partial Public Class Project_Documents
         Dim folder As New DirectoryInfo(pPath)
         Dim childfolder As DirectoryInfo
         For Each childfolder In folder.GetDirectories
-            fp_SaveAllDocuments(childfolder.Name, childfolder.CreationTime, childfolder.FullName.Replace("/", "\"), childfolder.FullName.Replace("\" & childfolder.Name, ""), "Folder")
+            fp_SaveAllDocuments(childfolder.Name, childfolder.CreationTime, childfolder.FullName.Replace("/", "\"), childfolder.FullName.Replace("/", "\").Replace("\" & childfolder.Name, ""), "Folder")
 
             fp_GetPhysicalSubFolders(childfolder.FullName.Replace("/", "\"))
             fp_GetFiles(childfolder.FullName.Replace("/", "\"))
@@ -169,7 +169,7 @@ Partial Public Class Project_Documents
         Dim folder As New DirectoryInfo(pPath)
         Dim childfolder As DirectoryInfo
         For Each childfolder In folder.GetDirectories
-            fp_SaveAllDocuments(childfolder.Name, childfolder.CreationTime, childfolder.FullName.Replace("/", "\"), childfolder.FullName.Replace("\" & childfolder.Name, ""), "Folder")
+            fp_SaveAllDocuments(childfolder.Name, childfolder.CreationTime, childfolder.FullName.Replace("/", "\"), childfolder.FullName.Replace("/", "\").Replace("\" & childfolder.Name, ""), "Folder")
             fp_GetFiles(childfolder.FullName.Replace("/", "\"))
             fp_GetPhysicalSubFolders(childfolder.FullName.Replace("/", "\"))
         Next
@@ -183,7 +183,7 @@ Partial Public Class Project_Documents
             For Each fo In folder.GetFiles
 
                 folderNode = New TreeNode(fo.Name)
-                fp_SaveAllDocuments(fo.Name, fo.CreationTime, fo.FullName.Replace("/", "\"), fo.FullName.Replace("\" & fo.Name, ""), "File")
+                fp_SaveAllDocuments(fo.Name, fo.CreationTime, fo.FullName.Replace("/", "\"), fo.FullName.Replace("/", "\").Replace("\" & fo.Name, ""), "File")
             Next
         Catch ex As Exception
 

@@ -97,28 +97,30 @@ Public Class Document
     End Function
 
     ''' <summary>
-    ''' pType 0: the project's folder (project.project_folder_path when set, else
-    ''' doc_link_path_win/Storage/Project Docs/project.folder/); 1: the templates folder; 2: the
-    ''' contact documents folder. Each ends with a separator; "" when it can't be found.
+    ''' pType 0: the project's folder as 003's GlobalProc.get_DocumentPath gives it: project.project_folder_path
+    ''' when it is set (and only while that folder exists), else doc_link_path_win\Storage\Project Docs\project.folder\;
+    ''' 1: the templates folder the Admin app saved (doc_storage_path_win); 2: doc_link_path_win\Storage\Contact Docs\.
+    ''' Each with \ separators and a closing \; "" when it can't be found.
     ''' </summary>
     Public Shared Function get_DocumentPath(ByVal pProjectID As String, ByVal pType As Integer) As String
-        If pType = 0 Then
-            Dim lFolderPath As String = gf_ExecuteQueryScalar("SELECT ISNULL(project_folder_path,'') FROM project WHERE project_id = '" & Replace(pProjectID & "", "'", "''") & "';", Connection) & ""
-            If lFolderPath <> "" Then Return lFolderPath.TrimEnd("\"c, "/"c) & "\"
-        End If
-        Dim lRoot As String = gf_ExecuteQueryScalar("SELECT doc_link_path_win FROM [preferences] WHERE ol_client_id = 1;", Connection) & ""
-        If lRoot = "" Then Return ""
-        lRoot = lRoot.TrimEnd("\"c, "/"c) & "/Storage/"
+        Dim lPath As String
         Select Case pType
             Case 0
+                Dim lFolderPath As String = gf_ExecuteQueryScalar("SELECT ISNULL(project_folder_path,'') FROM project WHERE project_id = '" & Replace(pProjectID & "", "'", "''") & "';", Connection) & ""
+                If lFolderPath <> "" Then Return If(Directory.Exists(lFolderPath), lFolderPath.Replace("/", "\").TrimEnd("\"c) & "\", "")
                 Dim lFolder As String = gf_ExecuteQueryScalar("SELECT folder FROM [project] WHERE project_id = '" & Replace(pProjectID & "", "'", "''") & "';", Connection) & ""
                 If lFolder = "" Then Return ""
-                Return lRoot & "Project Docs/" & lFolder & "/"
+                lPath = "Storage/Project Docs/" & lFolder & "/"
             Case 1
-                Return lRoot & "Templates/"
+                lPath = gf_ExecuteQueryScalar("SELECT doc_storage_path_win FROM [preferences] WHERE ol_client_id = 1;", Connection) & ""
+                If lPath = "" Then Return ""
+                Return lPath.Replace("/", "\").TrimEnd("\"c) & "\"
             Case Else
-                Return lRoot & "Contact Docs/"
+                lPath = "Storage/Contact Docs/"
         End Select
+        Dim lRoot As String = gf_ExecuteQueryScalar("SELECT doc_link_path_win FROM [preferences] WHERE ol_client_id = 1;", Connection) & ""
+        If lRoot = "" Then Return ""
+        Return (lRoot.TrimEnd("\"c, "/"c) & "/" & lPath).Replace("/", "\")
     End Function
 
     Public Shared Function DocumentPath(ByVal pProjectID As String, ByVal pType As Integer) As String
