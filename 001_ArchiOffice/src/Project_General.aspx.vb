@@ -116,7 +116,7 @@ Partial Public Class ProjectGeneral
         gridProjectPhoto.DataBind()
     End Sub
 
-    ''' <summary>The project's document folders, for picking the photo folder (node value: the folder path).</summary>
+    ''' <summary>The project's document folders, for picking the photo folder (node value: the folder path with \ separators, as the Documents tab stores folders).</summary>
     Private Sub fp_project_docs()
         tvProjectStructure.Nodes.Clear()
         Dim projectPath As String = Document.get_DocumentPath(Session("pid").ToString, 0)
@@ -129,18 +129,23 @@ Partial Public Class ProjectGeneral
 
     Private Sub fp_AddFolderNodes(ByVal pNode As TreeNode)
         For Each folder As String In IO.Directory.GetDirectories(pNode.Value)
-            Dim child As New TreeNode(IO.Path.GetFileName(folder), folder)
+            Dim child As New TreeNode(IO.Path.GetFileName(folder), folder.Replace("/", "\"))
             pNode.ChildNodes.Add(child)
             fp_AddFolderNodes(child)
         Next
     End Sub
 
-    ''' <summary>The folder picked in tvProjectStructure becomes the project's photo folder (project_misc.photo_folder_id).</summary>
+    ''' <summary>The folder picked in tvProjectStructure becomes the project's photo folder (project_misc.photo_folder_id: the folder's document_id, whose files the photo grid lists).</summary>
     Protected Sub btnOk_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnOk.Click
         Try
             If tvProjectStructure.SelectedNode Is Nothing Then Exit Sub
-            Dim folderId As String = Document.gf_GetIdFromPath(tvProjectStructure.SelectedNode.Value, Session("pid").ToString)
-            If folderId = "" Then Exit Sub
+            Dim folderPath As String = tvProjectStructure.SelectedNode.Value
+            Dim folderId As String = Document.gf_GetIdFromPath(folderPath, Session("pid").ToString)
+            If folderId = "" Then
+                ' A folder the Documents tab has not saved yet is recorded as the project's folder document first.
+                Document.gf_SaveDocument(Me, IO.Path.GetFileName(folderPath), folderPath, folderPath.Substring(0, Math.Max(0, folderPath.LastIndexOf("\"c))), "Folder")
+                folderId = Document.gf_GetIdFromPath(folderPath, Session("pid").ToString)
+            End If
             Dim obj As project_misc
             If ViewState("projectmiscid") <> Nothing Then
                 obj = New project_misc(ViewState("projectmiscid").ToString)

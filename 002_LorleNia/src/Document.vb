@@ -193,8 +193,8 @@ Public Class Document
     End Sub
 
     ''' <summary>
-    ''' Records a file saved in the open project's folder (Session pid) as a document of that project:
-    ''' titled by its file name, under the folder document stored at pFolderPath when there is one.
+    ''' Records a file (pRecordType "File") or folder ("Folder") in the open project's folder (Session pid) as a
+    ''' document of that project: titled by its name, under the folder document stored at pFolderPath when there is one.
     ''' </summary>
     Public Shared Sub gf_SaveDocument(ByVal pPage As Page, ByVal pFileName As String, ByVal pFilePath As String, ByVal pFolderPath As String, ByVal pRecordType As String)
         Dim lProject As Guid = Guid.Parse(CStr(pPage.Session("pid")))
@@ -202,7 +202,7 @@ Public Class Document
         Dim lParent As Guid
         Guid.TryParse(gf_GetIdFromPath(pFolderPath, lProject.ToString()), lParent)
         Dim lDoc As New Document With {.document_id = Guid.NewGuid(), .title = pFileName, .file_name = pFileName,
-            .file_unc_path = pFilePath, .parent_id = lParent, .record_type = pRecordType, .clc_project_id = lProject,
+            .file_unc_path = pFilePath, .parent_id = lParent, .record_type = pRecordType, .is_folder = If(pRecordType = "Folder", 1, 0), .clc_project_id = lProject,
             .clc_file_ext = Path.GetExtension(pFileName).TrimStart("."c), .document_status = "Active", .ol_client_id = 1,
             .create_date = Now, .modify_date = Now, .document_date = Now, .created_by_id = lUser, .modified_by_id = lUser}
         lDoc.Insert_document()
