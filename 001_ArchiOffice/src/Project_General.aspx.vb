@@ -195,19 +195,22 @@ Partial Public Class ProjectGeneral
         fp_bindPublications()
     End Sub
 
-    ''' <summary>"Update" saves the row's name, year and use flag, as ProjectPublicationDetailView does.</summary>
+    ''' <summary>"Update" saves the row's name, year and use flag, as ProjectPublicationDetailView does (a year that is no number saves nothing).</summary>
     Private Sub gridPublications_ItemCommand(ByVal source As Object, ByVal e As DataGridCommandEventArgs) Handles gridPublications.ItemCommand
-        If e.CommandName = "Update" Then
-            Dim obj As New project_publication
-            obj.publication_name = CType(e.Item.FindControl("txtPublicationName"), TextBox).Text
-            If Not String.IsNullOrEmpty(CType(e.Item.FindControl("txtPublicationYear"), TextBox).Text) Then
-                obj.publication_year = CShort(CType(e.Item.FindControl("txtPublicationYear"), TextBox).Text)
+        Try
+            If e.CommandName = "Update" Then
+                Dim obj As New project_publication
+                obj.publication_name = CType(e.Item.FindControl("txtPublicationName"), TextBox).Text
+                If Not String.IsNullOrEmpty(CType(e.Item.FindControl("txtPublicationYear"), TextBox).Text) Then
+                    obj.publication_year = CShort(CType(e.Item.FindControl("txtPublicationYear"), TextBox).Text)
+                End If
+                obj.sort_order = 0
+                obj.flag_use = If(CType(e.Item.FindControl("chkFlagUse"), CheckBox).Checked, 1, 0)
+                obj.Update_project_publication(Guid.Parse(e.Item.Cells(0).Text))
+                fp_bindPublications()
             End If
-            obj.sort_order = 0
-            obj.flag_use = If(CType(e.Item.FindControl("chkFlagUse"), CheckBox).Checked, 1, 0)
-            obj.Update_project_publication(Guid.Parse(e.Item.Cells(0).Text))
-            fp_bindPublications()
-        End If
+        Catch ex As Exception
+        End Try
     End Sub
 
     ''' <summary>The edit image opens the publication in ProjectPublicationDetailView, which posts "Publication" back here when saved.</summary>
@@ -223,20 +226,23 @@ Partial Public Class ProjectGeneral
         fp_bindAwards()
     End Sub
 
-    ''' <summary>"Update" saves the row's name, year and use flag, as ProjectAwardDetailView does.</summary>
+    ''' <summary>"Update" saves the row's name, year and use flag, as ProjectAwardDetailView does (a year that is no number saves nothing).</summary>
     Private Sub gridAward_ItemCommand(ByVal source As Object, ByVal e As DataGridCommandEventArgs) Handles gridAward.ItemCommand
-        If e.CommandName = "Update" Then
-            Dim obj As New project_award
-            obj.project_award_id = Guid.Parse(e.Item.Cells(0).Text)
-            obj.name = CType(e.Item.FindControl("txtAwardName"), TextBox).Text
-            If Not String.IsNullOrEmpty(CType(e.Item.FindControl("txtAwardYear"), TextBox).Text) Then
-                obj.award_year = CType(e.Item.FindControl("txtAwardYear"), TextBox).Text
+        Try
+            If e.CommandName = "Update" Then
+                Dim obj As New project_award
+                obj.project_award_id = Guid.Parse(e.Item.Cells(0).Text)
+                obj.name = CType(e.Item.FindControl("txtAwardName"), TextBox).Text
+                If Not String.IsNullOrEmpty(CType(e.Item.FindControl("txtAwardYear"), TextBox).Text) Then
+                    obj.award_year = CType(e.Item.FindControl("txtAwardYear"), TextBox).Text
+                End If
+                obj.sort_order = CType(0, Short?)
+                obj.flag_use = If(CType(e.Item.FindControl("chkFlagUse"), CheckBox).Checked, CType(1, Short?), CType(0, Short?))
+                obj.Update_project_award(obj.project_award_id)
+                fp_bindAwards()
             End If
-            obj.sort_order = CType(0, Short?)
-            obj.flag_use = If(CType(e.Item.FindControl("chkFlagUse"), CheckBox).Checked, CType(1, Short?), CType(0, Short?))
-            obj.Update_project_award(obj.project_award_id)
-            fp_bindAwards()
-        End If
+        Catch ex As Exception
+        End Try
     End Sub
 
     ''' <summary>The edit image opens the award in ProjectAwardDetailView, which posts "Award" back here when saved.</summary>
