@@ -103,8 +103,9 @@ Partial Public Class ProjectAddress
             End If
             Dim cn As SqlConnection = CType(HttpContext.Current.Session("cnGlobal"), SqlConnection)
             Dim dtPref As New DataTable
-            Using cmd As New SqlCommand("SELECT * FROM pref_phases WHERE pref_project_types_id=@type AND pref_phase_id NOT IN (SELECT pref_phase_id FROM project_phase WHERE project_id=@pid AND pref_phase_id IS NOT NULL) ORDER BY sort_order ASC", cn)
-                cmd.Parameters.Add("@type", SqlDbType.NVarChar).Value = hdnProjectTypeId.Value
+            ' All template phases not on the project yet: the picker lists this type's phases, and their
+            ' children (added in Preferences under a parent) carry no project type.
+            Using cmd As New SqlCommand("SELECT * FROM pref_phases WHERE pref_phase_id NOT IN (SELECT pref_phase_id FROM project_phase WHERE project_id=@pid AND pref_phase_id IS NOT NULL) ORDER BY sort_order ASC", cn)
                 cmd.Parameters.Add("@pid", SqlDbType.UniqueIdentifier).Value = Guid.Parse(Session("pid"))
                 Using da As New SqlDataAdapter(cmd)
                     da.Fill(dtPref)
@@ -113,7 +114,7 @@ Partial Public Class ProjectAddress
             Dim lsChildren As String = ""
             Dim drPicked As DataRow()
             If hdn_phase.Value = Guid.Empty.ToString() Then
-                drPicked = dtPref.Select("parent_id IS NULL OR parent_id='" & Guid.Empty.ToString() & "'")
+                drPicked = dtPref.Select("(parent_id IS NULL OR parent_id='" & Guid.Empty.ToString() & "') AND pref_project_types_id='" & hdnProjectTypeId.Value.Replace("'", "''") & "'")
             Else
                 drPicked = dtPref.Select("pref_phase_id='" & Guid.Parse(hdn_phase.Value).ToString() & "'")
             End If
