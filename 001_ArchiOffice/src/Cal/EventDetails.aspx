@@ -18,6 +18,8 @@
     var w = window.open("../Cal/RepeatEvent.aspx?" + q, "RepeatEvent", "status=0,top=120,left=70,toolbar=0,width=520,height=320,scrollbars=0,resizable=0");
     w.focus();
   }
+  // The assign links (documents, others): the search page opens in the whole window, out of the calendar's tab frame.
+  function fpRedirect(url) { window.top.location.href = url; }
 </script>
 </head>
 <body>
