@@ -138,6 +138,12 @@ Public Class DocumentsReportsSyncTests
         Return CStr(_f.Scalar("SELECT TOP 1 doc_link_path_win FROM preferences"))
     End Function
 
+    ''' <summary>The templates folder (preferences.doc_storage_path_win, as the Admin app saves it), set to a temp folder when none is set.</summary>
+    Private Function TemplateRoot() As String
+        _f.Scalar("UPDATE preferences SET doc_storage_path_win = @p0 WHERE ISNULL(doc_storage_path_win, '') = ''", Path.Combine(Path.GetTempPath(), "aotemplates_" & Guid.NewGuid().ToString("N")))
+        Return CStr(_f.Scalar("SELECT TOP 1 doc_storage_path_win FROM preferences"))
+    End Function
+
     ''' <summary>A project of Admin's with its own folder name; returns its id.</summary>
     Private Function NewProject(ByVal number As String, ByVal name As String) As Guid
         Dim id As Guid = Guid.NewGuid()
@@ -416,7 +422,7 @@ Public Class DocumentsReportsSyncTests
         Dim root = DocRoot()
         Dim notes = Path.Combine(root, "Storage", "Project Docs", "DOC-121", "Notes")
         Directory.CreateDirectory(notes)
-        Dim template = Path.Combine(root, "Storage", "Templates", "Memo.txt")
+        Dim template = Path.Combine(TemplateRoot(), "Memo.txt")
         Directory.CreateDirectory(Path.GetDirectoryName(template))
         IO.File.WriteAllText(template, "Memo body")
         Dim type As Guid = Guid.NewGuid()

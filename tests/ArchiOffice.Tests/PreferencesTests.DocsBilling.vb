@@ -217,12 +217,12 @@ Partial Public Class PreferencesTests
     <Fact>
     Public Sub DocumentsTemplate_ATemplateMarkedQuickDoc_IsOfferedForANewProjectDocumentUntilItsFileIsCleared()
         Dim root As String = Path.Combine(Path.GetTempPath(), "aotemplates_" & Guid.NewGuid().ToString("N"))
-        Dim letters As String = Path.Combine(root, "Storage", "Templates", "Letters")
+        Dim letters As String = Path.Combine(root, "Letters") ' root: the template location the Admin app saves
         Directory.CreateDirectory(letters)
         File.WriteAllText(Path.Combine(letters, "Welcome.txt"), "Dear client")
-        Dim before = _f.Scalar("SELECT doc_link_path_win FROM preferences")
+        Dim before = _f.Scalar("SELECT doc_storage_path_win FROM preferences")
         _f.Scalar("INSERT INTO pref_document_type (pref_document_type_id, ext_type, ext_pc, ol_client_id) SELECT NEWID(), 'Text', 'txt', 1 WHERE NOT EXISTS (SELECT 1 FROM pref_document_type WHERE ext_pc = 'txt')")
-        _f.Scalar("UPDATE preferences SET doc_link_path_win = @p0", root)
+        _f.Scalar("UPDATE preferences SET doc_storage_path_win = @p0", root)
         Try
             Dim b = OpenAs("Admin", "Admin", "Preference/DocumentsTemplate.aspx")
             Assert.Contains("Letters", b.Html)
@@ -246,21 +246,21 @@ Partial Public Class PreferencesTests
             b.Get("DocumentManagement/NewContactDocument.aspx?Page=Project")
             Assert.DoesNotMatch("__doPostBack\(&#39;tv_quickdocs&#39;,&#39;[^&]*&#39;\)"">(?:<[^>]*>)?Welcome\.txt<", Ok(b).Html)
         Finally
-            _f.Scalar("UPDATE preferences SET doc_link_path_win = @p0", If(before, DBNull.Value))
+            _f.Scalar("UPDATE preferences SET doc_storage_path_win = @p0", If(before, DBNull.Value))
         End Try
     End Sub
 
     <Fact>
     Public Sub DocumentsTemplate_FoldersAndAnUploadedTemplate_AreMadeAndTheTemplateReplacedAndDeleted()
         Dim root As String = Path.Combine(Path.GetTempPath(), "aotemplates_" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(Path.Combine(root, "Storage", "Templates"))
-        Dim before = _f.Scalar("SELECT doc_link_path_win FROM preferences")
+        Directory.CreateDirectory(root) ' the template location the Admin app saves
+        Dim before = _f.Scalar("SELECT doc_storage_path_win FROM preferences")
         _f.Scalar("INSERT INTO pref_document_type (pref_document_type_id, ext_type, ext_pc, ol_client_id) SELECT NEWID(), 'Text', 'txt', 1 WHERE NOT EXISTS (SELECT 1 FROM pref_document_type WHERE ext_pc = 'txt')")
-        _f.Scalar("UPDATE preferences SET doc_link_path_win = @p0", root)
+        _f.Scalar("UPDATE preferences SET doc_storage_path_win = @p0", root)
         Try
             Dim b = OpenAs("Admin", "Admin", "Preference/DocumentsTemplate.aspx")
             Ok(b.Submit("Preference/DocumentsTemplate.aspx", "hdnNewFolder=Contracts", "cmdAddRoot.x=1", "cmdAddRoot.y=1"))
-            Dim folder As String = Path.Combine(root, "Storage", "Templates", "Contracts")
+            Dim folder As String = Path.Combine(root, "Contracts")
             Assert.True(Directory.Exists(folder))
             Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM pref_document_template WHERE file_title = 'Contracts' AND pref_document_type_id = '00000016-0000-0000-0000-000000000000'")))
 
@@ -291,7 +291,7 @@ Partial Public Class PreferencesTests
             Assert.False(File.Exists(Path.Combine(folder, "Agreement-2.txt")))
             Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM pref_document_template WHERE file_name = 'Agreement-2.txt'")))
         Finally
-            _f.Scalar("UPDATE preferences SET doc_link_path_win = @p0", If(before, DBNull.Value))
+            _f.Scalar("UPDATE preferences SET doc_storage_path_win = @p0", If(before, DBNull.Value))
         End Try
     End Sub
 End Class

@@ -382,9 +382,9 @@ Public Class ProjectPagesTests
         Dim project As Guid = NewProject("PH-2001", "Harbor Gate")
         _f.Scalar("UPDATE project SET project_folder_path = @p1 WHERE project_id = @p0", project, folder)
         Dim photos As Guid = Guid.NewGuid()
-        _f.Scalar("INSERT INTO document (document_id, file_unc_path, is_folder, clc_project_id, file_name, ol_client_id) VALUES (@p0, @p1, 1, @p2, 'Photos', 1)", photos, Path.Combine(folder, "Photos"), project)
+        _f.Scalar("INSERT INTO document (document_id, file_unc_path, is_folder, clc_project_id, file_name, ol_client_id) VALUES (@p0, @p1, 1, @p2, 'Photos', 1)", photos, Path.Combine(folder, "Photos").Replace("/", "\"), project) ' with \ as the Documents tab stores paths
         _f.Scalar("INSERT INTO document_project (document_project_id, document_id, project_id, ol_client_id) VALUES (NEWID(), @p0, @p1, 1)", photos, project)
-        _f.Scalar("INSERT INTO document (document_id, file_unc_path, is_folder, parent_id, clc_project_id, file_name, ol_client_id) VALUES (NEWID(), @p0, 0, @p1, @p2, 'front.jpg', 1)", Path.Combine(folder, "Photos", "front.jpg"), photos, project)
+        _f.Scalar("INSERT INTO document (document_id, file_unc_path, is_folder, parent_id, clc_project_id, file_name, ol_client_id) VALUES (NEWID(), @p0, 0, @p1, @p2, 'front.jpg', 1)", Path.Combine(folder, "Photos", "front.jpg").Replace("/", "\"), photos, project)
         Dim b = Open(project)
         Const page As String = "Project/ProjectGeneral.aspx"
         b.Get(page)
@@ -612,9 +612,10 @@ Public Class ProjectPagesTests
         Dim client As Guid = Guid.NewGuid(), phase As Guid = Guid.NewGuid(), taskType As Guid = Guid.NewGuid(), parentCode As Guid = Guid.NewGuid(), childCode As Guid = Guid.NewGuid()
         Dim field As Guid = Guid.NewGuid(), folder As Guid = Guid.NewGuid()
         Dim root As String = IO.Path.Combine(IO.Path.GetTempPath(), "aoprj_" & Guid.NewGuid().ToString("N"))
-        IO.Directory.CreateDirectory(IO.Path.Combine(root, "Storage", "Templates", "Drawings"))
-        Dim docRoot As Object = _f.Scalar("SELECT doc_link_path_win FROM preferences")
-        _f.Scalar("UPDATE preferences SET doc_link_path_win = @p0", root)
+        Dim templates As String = IO.Path.Combine(root, "Templates2015") ' the template location the Admin app saves
+        IO.Directory.CreateDirectory(IO.Path.Combine(templates, "Drawings"))
+        Dim docRoot As Object = _f.Scalar("SELECT doc_link_path_win FROM preferences"), templateRoot As Object = _f.Scalar("SELECT doc_storage_path_win FROM preferences")
+        _f.Scalar("UPDATE preferences SET doc_link_path_win = @p0, doc_storage_path_win = @p1", root, templates)
         _f.Scalar("INSERT INTO contact (contact_id, contact_name, company_name) VALUES (@p0, 'Tess Template', 'Template Co')", client)
         _f.Scalar("INSERT INTO address (address_id, contact_id, billing_flag, tab_number, ol_client_id) VALUES (NEWID(), @p0, 1, 1, 1)", client)
         _f.Scalar("INSERT INTO pref_phases (pref_phase_id, description, pref_project_types_id, add_flag, active_flag, hourly_flag, sort_order, ol_client_id) VALUES (@p0, 'Permitting', @p1, 1, 1, 0, 1, 1)", phase, Guid.Parse(Billable))
@@ -625,7 +626,7 @@ Public Class ProjectPagesTests
         _f.Scalar("INSERT INTO pref_phases_job_codes (pref_phase_job_code_id, pref_phase_id, pref_job_code_id, ol_client_id) VALUES (NEWID(), @p0, @p1, 1)", phase, childCode)
         _f.Scalar("INSERT INTO pref_project_custom_field (pref_project_custom_field_id, field_name, flag_use, sort_order, ol_client_id) VALUES (@p0, 'Zoning district', 1, 1, 1)", field)
         _f.Scalar("INSERT INTO pref_document_template (pref_document_template_id, file_title, file_name, add_to_projects, file_unc_path, file_path_pc, clc_file_type_id, is_system_folder, create_date, modify_date, sort_order, ol_client_id) VALUES (@p0, 'Drawings', 'Drawings', 1, @p1, @p1, '00000016-0000-0000-0000-000000000000', 0, @p2, @p2, 1, 1)",
-                  folder, IO.Path.Combine(root, "Storage", "Templates", "Drawings").Replace("/", "\"), Date.Today)
+                  folder, IO.Path.Combine(templates, "Drawings").Replace("/", "\"), Date.Today)
         Try
             Dim b = New Browser(_f).Login("Admin", "Admin")
             Const page As String = "Project/ProjectAddNewProject.aspx?p_name=Project"
@@ -645,7 +646,7 @@ Public Class ProjectPagesTests
             Dim made As String = CStr(_f.Scalar("SELECT d.file_unc_path FROM document d INNER JOIN document_project dp ON dp.document_id = d.document_id WHERE dp.project_id = @p0 AND d.pref_document_template_id = @p1 AND d.is_folder = 1", project, folder))
             Assert.True(IO.Directory.Exists(made.Replace("\", "/")), made)
         Finally
-            _f.Scalar("UPDATE preferences SET doc_link_path_win = @p0", docRoot)
+            _f.Scalar("UPDATE preferences SET doc_link_path_win = @p0, doc_storage_path_win = @p1", docRoot, templateRoot)
             _f.Scalar("DELETE FROM project_task_type WHERE pref_task_type_id = @p0", taskType)
             _f.Scalar("DELETE FROM project_task WHERE project_id IN (SELECT project_id FROM project WHERE project_number = 'TP-301')")
             _f.Scalar("DELETE FROM project_phase_job_code WHERE project_job_code_id IN (SELECT project_job_code_id FROM project_job_code WHERE pref_job_code_id = @p0)", childCode)

@@ -274,6 +274,7 @@ Public Class TimeExpenseTests
     <Fact>
     Public Sub SlipDetail_SavesAnExpenseWithItsReceiptInTheProjectFolder()
         Dim folder As String = Path.Combine(Path.GetTempPath(), "pier_" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder) ' a project's own folder is used while it exists
         _f.Scalar("UPDATE project SET project_folder_path = @p1 WHERE project_id = @p0", Pier, folder)
         Dim taxi As Guid = Guid.NewGuid()
         _f.Scalar("INSERT INTO account_code (account_code_id, name, account_type, mark_up, cost_rate, ol_client_id) VALUES (@p0, 'Taxi', 'Expense', 0, 0, 1)", taxi)
