@@ -116,7 +116,7 @@ Partial Public Class ProjectGeneral
         gridProjectPhoto.DataBind()
     End Sub
 
-    ''' <summary>The project's document folders, for picking the photo folder (node value: the folder path).</summary>
+    ''' <summary>The project's document folders, for picking the photo folder (node value: the folder path with \ separators, as the Documents tab stores folders).</summary>
     Private Sub fp_project_docs()
         tvProjectStructure.Nodes.Clear()
         Dim projectPath As String = Document.get_DocumentPath(Session("pid").ToString, 0)
@@ -129,18 +129,23 @@ Partial Public Class ProjectGeneral
 
     Private Sub fp_AddFolderNodes(ByVal pNode As TreeNode)
         For Each folder As String In IO.Directory.GetDirectories(pNode.Value)
-            Dim child As New TreeNode(IO.Path.GetFileName(folder), folder)
+            Dim child As New TreeNode(IO.Path.GetFileName(folder), folder.Replace("/", "\"))
             pNode.ChildNodes.Add(child)
             fp_AddFolderNodes(child)
         Next
     End Sub
 
-    ''' <summary>The folder picked in tvProjectStructure becomes the project's photo folder (project_misc.photo_folder_id).</summary>
+    ''' <summary>The folder picked in tvProjectStructure becomes the project's photo folder (project_misc.photo_folder_id: the folder's document_id, whose files the photo grid lists).</summary>
     Protected Sub btnOk_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnOk.Click
         Try
             If tvProjectStructure.SelectedNode Is Nothing Then Exit Sub
-            Dim folderId As String = Document.gf_GetIdFromPath(tvProjectStructure.SelectedNode.Value, Session("pid").ToString)
-            If folderId = "" Then Exit Sub
+            Dim folderPath As String = tvProjectStructure.SelectedNode.Value
+            Dim folderId As String = Document.gf_GetIdFromPath(folderPath, Session("pid").ToString)
+            If folderId = "" Then
+                ' A folder the Documents tab has not saved yet is recorded as the project's folder document first.
+                Document.gf_SaveDocument(Me, IO.Path.GetFileName(folderPath), folderPath, folderPath.Substring(0, Math.Max(0, folderPath.LastIndexOf("\"c))), "Folder")
+                folderId = Document.gf_GetIdFromPath(folderPath, Session("pid").ToString)
+            End If
             Dim obj As project_misc
             If ViewState("projectmiscid") <> Nothing Then
                 obj = New project_misc(ViewState("projectmiscid").ToString)
@@ -190,19 +195,22 @@ Partial Public Class ProjectGeneral
         fp_bindPublications()
     End Sub
 
-    ''' <summary>"Update" saves the row's name, year and use flag, as ProjectPublicationDetailView does.</summary>
+    ''' <summary>"Update" saves the row's name, year and use flag, as ProjectPublicationDetailView does (a year that is no number saves nothing).</summary>
     Private Sub gridPublications_ItemCommand(ByVal source As Object, ByVal e As DataGridCommandEventArgs) Handles gridPublications.ItemCommand
-        If e.CommandName = "Update" Then
-            Dim obj As New project_publication
-            obj.publication_name = CType(e.Item.FindControl("txtPublicationName"), TextBox).Text
-            If Not String.IsNullOrEmpty(CType(e.Item.FindControl("txtPublicationYear"), TextBox).Text) Then
-                obj.publication_year = CShort(CType(e.Item.FindControl("txtPublicationYear"), TextBox).Text)
+        Try
+            If e.CommandName = "Update" Then
+                Dim obj As New project_publication
+                obj.publication_name = CType(e.Item.FindControl("txtPublicationName"), TextBox).Text
+                If Not String.IsNullOrEmpty(CType(e.Item.FindControl("txtPublicationYear"), TextBox).Text) Then
+                    obj.publication_year = CShort(CType(e.Item.FindControl("txtPublicationYear"), TextBox).Text)
+                End If
+                obj.sort_order = 0
+                obj.flag_use = If(CType(e.Item.FindControl("chkFlagUse"), CheckBox).Checked, 1, 0)
+                obj.Update_project_publication(Guid.Parse(e.Item.Cells(0).Text))
+                fp_bindPublications()
             End If
-            obj.sort_order = 0
-            obj.flag_use = If(CType(e.Item.FindControl("chkFlagUse"), CheckBox).Checked, 1, 0)
-            obj.Update_project_publication(Guid.Parse(e.Item.Cells(0).Text))
-            fp_bindPublications()
-        End If
+        Catch ex As Exception
+        End Try
     End Sub
 
     ''' <summary>The edit image opens the publication in ProjectPublicationDetailView, which posts "Publication" back here when saved.</summary>
@@ -218,20 +226,23 @@ Partial Public Class ProjectGeneral
         fp_bindAwards()
     End Sub
 
-    ''' <summary>"Update" saves the row's name, year and use flag, as ProjectAwardDetailView does.</summary>
+    ''' <summary>"Update" saves the row's name, year and use flag, as ProjectAwardDetailView does (a year that is no number saves nothing).</summary>
     Private Sub gridAward_ItemCommand(ByVal source As Object, ByVal e As DataGridCommandEventArgs) Handles gridAward.ItemCommand
-        If e.CommandName = "Update" Then
-            Dim obj As New project_award
-            obj.project_award_id = Guid.Parse(e.Item.Cells(0).Text)
-            obj.name = CType(e.Item.FindControl("txtAwardName"), TextBox).Text
-            If Not String.IsNullOrEmpty(CType(e.Item.FindControl("txtAwardYear"), TextBox).Text) Then
-                obj.award_year = CType(e.Item.FindControl("txtAwardYear"), TextBox).Text
+        Try
+            If e.CommandName = "Update" Then
+                Dim obj As New project_award
+                obj.project_award_id = Guid.Parse(e.Item.Cells(0).Text)
+                obj.name = CType(e.Item.FindControl("txtAwardName"), TextBox).Text
+                If Not String.IsNullOrEmpty(CType(e.Item.FindControl("txtAwardYear"), TextBox).Text) Then
+                    obj.award_year = CType(e.Item.FindControl("txtAwardYear"), TextBox).Text
+                End If
+                obj.sort_order = CType(0, Short?)
+                obj.flag_use = If(CType(e.Item.FindControl("chkFlagUse"), CheckBox).Checked, CType(1, Short?), CType(0, Short?))
+                obj.Update_project_award(obj.project_award_id)
+                fp_bindAwards()
             End If
-            obj.sort_order = CType(0, Short?)
-            obj.flag_use = If(CType(e.Item.FindControl("chkFlagUse"), CheckBox).Checked, CType(1, Short?), CType(0, Short?))
-            obj.Update_project_award(obj.project_award_id)
-            fp_bindAwards()
-        End If
+        Catch ex As Exception
+        End Try
     End Sub
 
     ''' <summary>The edit image opens the award in ProjectAwardDetailView, which posts "Award" back here when saved.</summary>

@@ -97,28 +97,30 @@ Public Class Document
     End Function
 
     ''' <summary>
-    ''' pType 0: the project's folder (project.project_folder_path when set, else
-    ''' doc_link_path_win/Storage/Project Docs/project.folder/); 1: the templates folder; 2: the
-    ''' contact documents folder. Each ends with a separator; "" when it can't be found.
+    ''' pType 0: the project's folder as 003's GlobalProc.get_DocumentPath gives it: project.project_folder_path
+    ''' when it is set (and only while that folder exists), else doc_link_path_win\Storage\Project Docs\project.folder\;
+    ''' 1: the templates folder the Admin app saved (doc_storage_path_win); 2: doc_link_path_win\Storage\Contact Docs\.
+    ''' Each with \ separators and a closing \; "" when it can't be found.
     ''' </summary>
     Public Shared Function get_DocumentPath(ByVal pProjectID As String, ByVal pType As Integer) As String
-        If pType = 0 Then
-            Dim lFolderPath As String = gf_ExecuteQueryScalar("SELECT ISNULL(project_folder_path,'') FROM project WHERE project_id = '" & Replace(pProjectID & "", "'", "''") & "';", Connection) & ""
-            If lFolderPath <> "" Then Return lFolderPath.TrimEnd("\"c, "/"c) & "\"
-        End If
-        Dim lRoot As String = gf_ExecuteQueryScalar("SELECT doc_link_path_win FROM [preferences] WHERE ol_client_id = 1;", Connection) & ""
-        If lRoot = "" Then Return ""
-        lRoot = lRoot.TrimEnd("\"c, "/"c) & "/Storage/"
+        Dim lPath As String
         Select Case pType
             Case 0
+                Dim lFolderPath As String = gf_ExecuteQueryScalar("SELECT ISNULL(project_folder_path,'') FROM project WHERE project_id = '" & Replace(pProjectID & "", "'", "''") & "';", Connection) & ""
+                If lFolderPath <> "" Then Return If(Directory.Exists(lFolderPath), lFolderPath.Replace("/", "\").TrimEnd("\"c) & "\", "")
                 Dim lFolder As String = gf_ExecuteQueryScalar("SELECT folder FROM [project] WHERE project_id = '" & Replace(pProjectID & "", "'", "''") & "';", Connection) & ""
                 If lFolder = "" Then Return ""
-                Return lRoot & "Project Docs/" & lFolder & "/"
+                lPath = "Storage/Project Docs/" & lFolder & "/"
             Case 1
-                Return lRoot & "Templates/"
+                lPath = gf_ExecuteQueryScalar("SELECT doc_storage_path_win FROM [preferences] WHERE ol_client_id = 1;", Connection) & ""
+                If lPath = "" Then Return ""
+                Return lPath.Replace("/", "\").TrimEnd("\"c) & "\"
             Case Else
-                Return lRoot & "Contact Docs/"
+                lPath = "Storage/Contact Docs/"
         End Select
+        Dim lRoot As String = gf_ExecuteQueryScalar("SELECT doc_link_path_win FROM [preferences] WHERE ol_client_id = 1;", Connection) & ""
+        If lRoot = "" Then Return ""
+        Return (lRoot.TrimEnd("\"c, "/"c) & "/" & lPath).Replace("/", "\")
     End Function
 
     Public Shared Function DocumentPath(ByVal pProjectID As String, ByVal pType As Integer) As String
@@ -191,8 +193,8 @@ Public Class Document
     End Sub
 
     ''' <summary>
-    ''' Records a file saved in the open project's folder (Session pid) as a document of that project:
-    ''' titled by its file name, under the folder document stored at pFolderPath when there is one.
+    ''' Records a file (pRecordType "File") or folder ("Folder") in the open project's folder (Session pid) as a
+    ''' document of that project: titled by its name, under the folder document stored at pFolderPath when there is one.
     ''' </summary>
     Public Shared Sub gf_SaveDocument(ByVal pPage As Page, ByVal pFileName As String, ByVal pFilePath As String, ByVal pFolderPath As String, ByVal pRecordType As String)
         Dim lProject As Guid = Guid.Parse(CStr(pPage.Session("pid")))
@@ -200,7 +202,7 @@ Public Class Document
         Dim lParent As Guid
         Guid.TryParse(gf_GetIdFromPath(pFolderPath, lProject.ToString()), lParent)
         Dim lDoc As New Document With {.document_id = Guid.NewGuid(), .title = pFileName, .file_name = pFileName,
-            .file_unc_path = pFilePath, .parent_id = lParent, .record_type = pRecordType, .clc_project_id = lProject,
+            .file_unc_path = pFilePath, .parent_id = lParent, .record_type = pRecordType, .is_folder = If(pRecordType = "Folder", 1, 0), .clc_project_id = lProject,
             .clc_file_ext = Path.GetExtension(pFileName).TrimStart("."c), .document_status = "Active", .ol_client_id = 1,
             .create_date = Now, .modify_date = Now, .document_date = Now, .created_by_id = lUser, .modified_by_id = lUser}
         lDoc.Insert_document()

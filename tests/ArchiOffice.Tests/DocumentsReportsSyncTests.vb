@@ -138,6 +138,12 @@ Public Class DocumentsReportsSyncTests
         Return CStr(_f.Scalar("SELECT TOP 1 doc_link_path_win FROM preferences"))
     End Function
 
+    ''' <summary>The templates folder (preferences.doc_storage_path_win, as the Admin app saves it), set to a temp folder when none is set.</summary>
+    Private Function TemplateRoot() As String
+        _f.Scalar("UPDATE preferences SET doc_storage_path_win = @p0 WHERE ISNULL(doc_storage_path_win, '') = ''", Path.Combine(Path.GetTempPath(), "aotemplates_" & Guid.NewGuid().ToString("N")))
+        Return CStr(_f.Scalar("SELECT TOP 1 doc_storage_path_win FROM preferences"))
+    End Function
+
     ''' <summary>A project of Admin's with its own folder name; returns its id.</summary>
     Private Function NewProject(ByVal number As String, ByVal name As String) As Guid
         Dim id As Guid = Guid.NewGuid()
@@ -416,7 +422,7 @@ Public Class DocumentsReportsSyncTests
         Dim root = DocRoot()
         Dim notes = Path.Combine(root, "Storage", "Project Docs", "DOC-121", "Notes")
         Directory.CreateDirectory(notes)
-        Dim template = Path.Combine(root, "Storage", "Templates", "Memo.txt")
+        Dim template = Path.Combine(TemplateRoot(), "Memo.txt")
         Directory.CreateDirectory(Path.GetDirectoryName(template))
         IO.File.WriteAllText(template, "Memo body")
         Dim type As Guid = Guid.NewGuid()
@@ -594,8 +600,8 @@ Public Class DocumentsReportsSyncTests
             _f.Scalar("INSERT INTO document (document_id, title, file_unc_path, clc_file_type, document_status, created_by_id, document_date, ol_client_id) VALUES (NEWID(), @p0, '/tmp/x.pdf', 'PDF', 'Active', @p1, GETDATE(), 1)", title, _f.AdminID)
         Next
         Dim b = LoggedIn()
-        b.Get("Search/DocumentSearch.aspx")
-        b.Post("Search/DocumentSearch.aspx", "txttitle=Quarry", "btnsearch=Search")
+        b.Get("Search/DocumentsSearch.aspx")
+        b.Post("Search/DocumentsSearch.aspx", "txttitle=Quarry", "btnsearch=Search")
         Assert.True(b.Status = 200, b.Html)
         Assert.Contains("Quarry permit", b.Html)
         Assert.DoesNotContain("Harbor permit", b.Html)
@@ -607,11 +613,11 @@ Public Class DocumentsReportsSyncTests
             _f.Scalar("INSERT INTO document (document_id, title, file_unc_path, clc_file_type, document_status, created_by_id, document_date, ol_client_id) VALUES (NEWID(), @p0, '/tmp/y.pdf', 'PDF', 'Active', @p1, GETDATE(), 1)", title, _f.AdminID)
         Next
         Dim b = LoggedIn()
-        b.Get("Search/DocumentSearch.aspx")
-        b.Post("Search/DocumentSearch.aspx", "txttitle=Mill", "btnsearch=Search")
+        b.Get("Search/DocumentsSearch.aspx")
+        b.Post("Search/DocumentsSearch.aspx", "txttitle=Mill", "btnsearch=Search")
         Assert.Contains("Mill survey", b.Html)
-        b.Get("Search/DocumentSearch.aspx")
-        b.Post("Search/DocumentSearch.aspx", "txttitle=permit", "btnreduce=Reduce")
+        b.Get("Search/DocumentsSearch.aspx")
+        b.Post("Search/DocumentsSearch.aspx", "txttitle=permit", "btnreduce=Reduce")
         Assert.Contains("Mill survey", b.Html)
         Assert.DoesNotContain("Mill permit", b.Html)
         Assert.DoesNotContain("Dock permit", b.Html)
