@@ -424,7 +424,7 @@ Public Class ContactList
             End If
         End If
         If Not (e.Item.ItemType = ListItemType.Footer Or e.Item.ItemType = ListItemType.Header) Then
-            CType(e.Item.FindControl("cmd_editContact"), ImageButton).Attributes.Add("onclick", "window.location='../Contact/ContactEdit.aspx?Page=Contact&ContactId=" + e.Item.Cells(3).Text + "&ContactStatus=" + CType(e.Item.FindControl("chkStatus"), CheckBox).Checked.ToString() + "';")
+            CType(e.Item.FindControl("cmd_editContact"), ImageButton).Attributes.Add("onclick", "window.location='../Contact/ContactEdit.aspx?Page=Contact&ContactId=" + e.Item.Cells(3).Text + "&ContactStatus=" + CType(e.Item.FindControl("chkStatus"), CheckBox).Checked.ToString() + "'; return false;")
             If (Session("SecContact")(2).ToString = "1" And Session("gs_user_id") = CType(e.Item.FindControl("hdnContactuserid"), HiddenField).Value) Or (Session("SecContact")(3).ToString = "1" And Not (Session("gs_user_id") = CType(e.Item.FindControl("hdnContactuserid"), HiddenField).Value)) Then
                 CType(e.Item.FindControl("cmd_deleteContact"), ImageButton).Attributes.Add("onclick", "javascript: return confirm('Are you sure you want to delete the current Contact record?');")
             Else

@@ -521,6 +521,17 @@ Public Class Dashboard
         myEvent.ProjectName = myCheckListKey(2)
         myEvent.ProjectID = Guid.Parse(myCheckListKey(3))
         myEvent.Event_Type_ID = Guid.Parse("00000002-0000-0000-0000-000000000000")
+        ' The save writes every column it holds: the to-do keeps its own name, description, type and date.
+        Dim sql As New SQLNative()
+        sql.AddParameter("@event_id", SqlDbType.BigInt, CLng(myCheckListKey(0).Trim))
+        Dim dtEvent As Data.DataTable = sql.ExecuteSqlDatatable("SELECT name, description, event_type, event_date FROM event WHERE event_id = @event_id")
+        If dtEvent.Rows.Count > 0 Then
+            Dim row As Data.DataRow = dtEvent.Rows(0)
+            If Not IsDBNull(row("name")) Then myEvent.Event_Title = row("name")
+            If Not IsDBNull(row("description")) Then myEvent.EventDescription = row("description")
+            If Not IsDBNull(row("event_type")) Then myEvent.EventType = row("event_type")
+            If Not IsDBNull(row("event_date")) Then myEvent.EventDate = row("event_date")
+        End If
         Dim ls_Check As Boolean = myEvent.SaveRecord(myCheckListKey(0).Trim, "")
     End Sub
     Public Sub ApplyChartStyle(ByRef sender As Chart)

@@ -25,6 +25,15 @@ Partial Public Class _Default
             ''Clear Session if  loginaction = "Destroy"
             If Not Me.Page.Request.QueryString("loginaction") Is Nothing AndAlso _
                 Me.Page.Request.QueryString("loginaction").ToLower() = "destroy" Then
+                ' The user leaves the connected users that the login recorded (AOUsers).
+                If Session("gs_user_id") & "" <> "" AndAlso Session("cnGlobal") IsNot Nothing Then
+                    cnGlobal = CType(Session("cnGlobal"), SqlConnection)
+                    If cnGlobal.State = ConnectionState.Closed Then cnGlobal.Open()
+                    Using cmd As New SqlCommand("DELETE FROM AOUsers WHERE user_id = @user_id", cnGlobal)
+                        cmd.Parameters.Add("@user_id", SqlDbType.UniqueIdentifier).Value = Guid.Parse(Session("gs_user_id"))
+                        cmd.ExecuteNonQuery()
+                    End Using
+                End If
                 System.Web.HttpContext.Current.Session.Clear()
             End If
 

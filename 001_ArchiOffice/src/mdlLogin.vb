@@ -14,7 +14,8 @@ Public Module mdlLogin
     ''' with Session("gs_UserID"), the user's user_id. Sets gs_user_id and gs_UserID (the user_id,
     ''' as the host start and the Report Center keep it), gs_UserPassword, user_logon, UserName (the user's
     ''' display name, as the Report Center sets it), UserPwd and
-    ''' ID (the session mark every page checks). pValidationInfo gets subscription messages (none
+    ''' ID (the session mark every page checks), and records the user among the connected users
+    ''' (AOUsers). pValidationInfo gets subscription messages (none
     ''' here); pErrMsg says why a login was refused.
     ''' </summary>
     Public Function gf_LoginValidateCode(ByVal pUser As String, ByVal pPassword As String, ByRef pValidationInfo As String, ByRef pErrMsg As String) As Boolean
@@ -52,6 +53,14 @@ Public Module mdlLogin
         session("UserPwd") = pPassword
         session("UserTEPref") = Nothing
         session("ID") = session.SessionID
+        ' The connected users (Dashboard, Archive/Restore, the login timestamp) read one AOUsers row
+        ' a user: its login time, computer (misc1) and address (misc2). The log-out removes it.
+        Using cmd As New SqlCommand("DELETE FROM AOUsers WHERE user_id = @user_id; INSERT INTO AOUsers (aouser_id, user_id, logintime, misc1, misc2) VALUES (NEWID(), @user_id, GETDATE(), @misc1, @misc2)", cn)
+            cmd.Parameters.Add("@user_id", SqlDbType.UniqueIdentifier).Value = dt.Rows(0)("user_id")
+            cmd.Parameters.Add("@misc1", SqlDbType.NVarChar, 255).Value = If(HttpContext.Current.Request.UserHostName, "")
+            cmd.Parameters.Add("@misc2", SqlDbType.NVarChar, 255).Value = If(HttpContext.Current.Request.UserHostAddress, "")
+            cmd.ExecuteNonQuery()
+        End Using
         gp_SetCultureSessions()
         gs_InitializeGlobilization()
         Return True

@@ -94,6 +94,7 @@ Partial Public Class frmStartupOptions
                 If Not Request.QueryString("OpenAs") Is Nothing Then
                     Dim ls_string As String = Me.Request.QueryString("OpenAs").ToString
                     Session("OpenAs") = ls_string.ToString.ToUpper
+                    radCompanyFileOptions.ClearSelection()
                     Select Case Session("OpenAs").ToString.ToUpper
                         Case "NEW"
                             radCompanyFileOptions.Items(1).Selected = True

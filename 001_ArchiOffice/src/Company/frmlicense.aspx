@@ -7,10 +7,10 @@
   <asp:ScriptManager ID="ScriptManagerStartup" runat="server" />
   <asp:ImageButton ID="cmdHelp" runat="server" AlternateText="cmdHelp" />
   <asp:LinkButton ID="lnkHelp" runat="server" Text="lnkHelp" />
-  <asp:ImageButton ID="cmdValidate" runat="server" AlternateText="cmdValidate" />
-  <asp:LinkButton ID="lnkValidate" runat="server" Text="lnkValidate" />
-  <asp:ImageButton ID="cmdSave" runat="server" AlternateText="cmdSave" />
-  <asp:LinkButton ID="lnkSave" runat="server" Text="lnkSave" />
+  <asp:ImageButton ID="cmdValidate" runat="server" AlternateText="cmdValidate" OnClientClick="document.getElementById('btnValidate').click(); return false;" />
+  <asp:LinkButton ID="lnkValidate" runat="server" Text="lnkValidate" OnClientClick="document.getElementById('btnValidate').click(); return false;" />
+  <asp:ImageButton ID="cmdSave" runat="server" AlternateText="cmdSave" OnClientClick="document.getElementById('btnSave').click(); return false;" />
+  <asp:LinkButton ID="lnkSave" runat="server" Text="lnkSave" OnClientClick="document.getElementById('btnSave').click(); return false;" />
   <asp:ImageButton ID="cmdClose" runat="server" AlternateText="cmdClose" />
   <asp:LinkButton ID="lnkClose" runat="server" Text="lnkClose" />
   <asp:Panel ID="Panel1" runat="server" />

@@ -11,8 +11,9 @@
     <a href="../Contact/ContactList.aspx">Contacts</a> | <a href="../Project/ProjectList.aspx">Projects</a> |
     <a href="../Cal/CalendarDetailView.aspx?Page=Calendar">Calendar</a> | <a href="../TimeExpense/TimeAndExpense.aspx?Page=Time">Time &amp; Expense</a> |
     <a href="../Billing/Billing.aspx">Billing</a> | <a href="../ListForms/DocumentList.aspx">Documents</a> |
-    <a href="ReportCenter.aspx">Report Center</a> | <a href="../Preference/Preference.aspx?Page=Preference">Preferences</a> |
-    <a href="../Search/BillingSearch.aspx">Find invoices</a> | <a href="../Search/TransactionSearch.aspx">Find payments</a>
+    <a href="ReportCenter.aspx?LoadApp=REPORTCENTER">Report Center</a> | <a href="../Preference/Preference.aspx?Page=Preference">Preferences</a> |
+    <a href="../Search/BillingSearch.aspx">Find invoices</a> | <a href="../Search/TransactionSearch.aspx">Find payments</a> |
+    <a href="../Default.aspx?loginaction=destroy">Log out</a>
   </div>
   <div id="info" runat="server"></div>
   <asp:Label ID="lblMainMessage" runat="server" />
@@ -35,9 +36,9 @@
   <asp:CheckBox ID="chkPayments" runat="server" />
   <asp:DataList ID="DL_NewsAndUpdates" runat="server"><ItemTemplate><%# Eval("NewsText") %></ItemTemplate></asp:DataList>
   <span id="Label7" runat="server"></span>
-  <asp:LinkButton ID="LinkButton1" runat="server" Text="LinkButton1" />
-  <asp:LinkButton ID="LinkButton3" runat="server" Text="LinkButton3" />
-  <asp:LinkButton ID="LinkButton2" runat="server" Text="LinkButton2" />
+  <asp:LinkButton ID="LinkButton1" runat="server" Text="New contact" OnClientClick="location.href='../Contact/ContactEdit.aspx?Page=Contact'; return false;" />
+  <asp:LinkButton ID="LinkButton3" runat="server" Text="Contact list" OnClientClick="location.href='../Contact/ContactList.aspx?Page=Contact'; return false;" />
+  <asp:LinkButton ID="LinkButton2" runat="server" Text="Find contacts" OnClientClick="location.href='../Search/ContactSearch.aspx?Page=Contact'; return false;" />
   <asp:GridView ID="grid_Contacts" runat="server" AutoGenerateColumns="false" AllowSorting="true" CssClass="grid">
     <Columns>
       <asp:BoundField DataField="contact_id" HeaderText="ID" SortExpression="contact_id"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundField>
@@ -48,7 +49,7 @@
   <div id="divInfoContacts" runat="server"></div>
   <asp:TextBox ID="txt_AandM" runat="server" AutoPostBack="true" />
   <span id="Label2" runat="server"></span>
-  <asp:LinkButton ID="lnk_NewAppointment" runat="server" Text="lnk_NewAppointment" OnClientClick="location.href='../Cal/EventDetails.aspx'; return false;" />
+  <asp:LinkButton ID="lnk_NewAppointment" runat="server" Text="lnk_NewAppointment" OnClientClick="location.href='../Cal/CalendarDetailView.aspx?Page=Calendar&amp;SelectedTab=EventDetails&amp;pEventType=Appointment'; return false;" />
   <asp:LinkButton ID="lnk_ListAppointment" runat="server" Text="lnk_ListAppointment" OnClientClick="location.href='../Cal/EventList.aspx'; return false;" />
   <asp:LinkButton ID="lnk_FindAppointment" runat="server" Text="lnk_FindAppointment" OnClientClick="location.href='../Search/CalendarEventSearch.aspx'; return false;" />
   <asp:GridView ID="grid_Appointments_Dashboard" runat="server" AutoGenerateColumns="false" AllowSorting="true" CssClass="grid">
@@ -90,9 +91,9 @@
   <asp:Label ID="lblTotalHrs" runat="server" />
   <asp:Label ID="lblTotalExp" runat="server" />
   <span id="Label8" runat="server"></span>
-  <asp:LinkButton ID="LinkButton4" runat="server" Text="LinkButton4" />
-  <asp:LinkButton ID="LinkButton6" runat="server" Text="LinkButton6" />
-  <asp:LinkButton ID="LinkButton5" runat="server" Text="LinkButton5" />
+  <asp:LinkButton ID="LinkButton4" runat="server" Text="New project" OnClientClick="window.open('../Project/ProjectAddNewProject.aspx?p_name=Project','newproj','height=600,width=800'); return false;" />
+  <asp:LinkButton ID="LinkButton6" runat="server" Text="Project list" OnClientClick="location.href='../Project/ProjectList.aspx'; return false;" />
+  <asp:LinkButton ID="LinkButton5" runat="server" Text="Find projects" OnClientClick="location.href='../Search/ProjectSearch.aspx'; return false;" />
   <asp:GridView ID="grid_Projects" runat="server" AutoGenerateColumns="false" AllowSorting="true" CssClass="grid">
     <Columns>
       <asp:BoundField DataField="project_id" HeaderText="ID" SortExpression="project_id"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundField>
@@ -104,7 +105,7 @@
   <div id="divInfoProjects" runat="server"></div>
   <asp:TextBox ID="txt_TodoDate" runat="server" AutoPostBack="true" />
   <span id="Label1" runat="server"></span>
-  <asp:LinkButton ID="lnk_NewToDo" runat="server" Text="lnk_NewToDo" />
+  <asp:LinkButton ID="lnk_NewToDo" runat="server" Text="lnk_NewToDo" OnClientClick="location.href='../Cal/CalendarDetailView.aspx?Page=Calendar&amp;SelectedTab=EventDetails&amp;pEventType=To%20Do'; return false;" />
   <asp:LinkButton ID="lnk_ListToDo" runat="server" Text="lnk_ListToDo" OnClientClick="location.href='../ListForms/TaskList.aspx'; return false;" />
   <asp:LinkButton ID="lnk_FindToDo" runat="server" Text="lnk_FindToDo" OnClientClick="location.href='../Search/ChecklistTaskSearch.aspx'; return false;" />
   <asp:GridView ID="grid_ToDo_Dashboard" runat="server" AutoGenerateColumns="false" AllowSorting="true" CssClass="grid">
@@ -161,9 +162,9 @@
   <asp:Label ID="lblLeader" runat="server" />
   <asp:TextBox ID="txtLeader" runat="server" />
   <asp:Label ID="Label13" runat="server" />
-  <asp:RadioButtonList ID="rdlCharge" runat="server" />
+  <asp:RadioButtonList ID="rdlCharge" runat="server"><asp:ListItem Value="0" Text="Charge" /><asp:ListItem Value="1" Text="No charge" /><asp:ListItem Value="2" Text="Both" Selected="True" /></asp:RadioButtonList>
   <asp:Label ID="Label14" runat="server" />
-  <asp:RadioButtonList ID="rdlReimbursable" runat="server" />
+  <asp:RadioButtonList ID="rdlReimbursable" runat="server"><asp:ListItem Value="0" Text="Reimbursable" /><asp:ListItem Value="1" Text="Not reimbursable" /><asp:ListItem Value="2" Text="Both" Selected="True" /></asp:RadioButtonList>
   <asp:Button ID="btnSaveFilters" runat="server" Text="Save" />
   <asp:HiddenField ID="hdnDashboardState" runat="server" />
   <asp:HiddenField ID="hdnFilters_Invoicing" runat="server" />
