@@ -9,6 +9,7 @@
   <asp:Panel ID="pnlMain" runat="server" />
   <asp:LinkButton ID="lnkPrint" runat="server" Text="lnkPrint" />
   <asp:LinkButton ID="lnkcmd_mylist" runat="server" Text="lnkcmd_mylist" />
+  <a href="frmQBSync.aspx">QuickBooks sync</a>
   <asp:Panel ID="pnlTabBox" runat="server" />
   <asp:Panel ID="projectsTab" runat="server"><iframe src="Billing_Projects.aspx" id="frmProjects"></iframe></asp:Panel>
   <asp:Panel ID="outstandingTab" runat="server"><iframe src="Billing_Outstanding.aspx" id="frmOutstanding"></iframe></asp:Panel>

@@ -11,6 +11,9 @@
   <iframe id="frmTransactions" src="ProjectTransaction.aspx"></iframe>
   <iframe id="frmOptions" src="ProjectOptions.aspx"></iframe>
   <iframe id="frmInvoiceSetting" src="ProjectBillingInvoicesetting.aspx"></iframe>
+  <iframe id="frmInvoiceOptions" src="OptionsFrm.aspx"></iframe>
+  <a href="projectinvoicesList.aspx" target="_blank">Invoice list</a>
+  <a href="dlgInvoiceTax.aspx" target="_blank">Invoice tax</a>
 </form>
 </body>
 </html>

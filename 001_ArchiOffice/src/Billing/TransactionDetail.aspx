@@ -56,6 +56,8 @@
   <asp:HiddenField ID="hdnTransactionAmount" runat="server" />
   <asp:HiddenField ID="hdnRequestFrom" runat="server" />
   <iframe id="frmInvoiceList" name="frmInvoiceList" src="TransactionDetailInvoiceList.aspx"></iframe>
+  <iframe id="frmProjectList" name="frmProjectList" src="TransactionDetailPojectList.aspx"></iframe>
+  <iframe id="frmItemLine" name="frmItemLine" src="TransactionItemLine.aspx"></iframe>
 </form>
 </body>
 </html>

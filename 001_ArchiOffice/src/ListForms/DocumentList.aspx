@@ -12,6 +12,9 @@
   <asp:LinkButton ID="lnkbtnFindAll" runat="server" Text="Find All" />
   <asp:LinkButton ID="updateAllThumbnails" runat="server" Text="Update thumbnails" />
   <asp:LinkButton ID="lnkPrintDocumentlist" runat="server" Text="Print list" />
+  <a href="../DocumentManagement/NewContactDocument.aspx">New document</a>
+  <a href="../Search/DocumentSearch.aspx">Find</a>
+  <a href="../DocumentManagement/Finddocuments.aspx">Find documents</a>
   <asp:GridView ID="grdDocus" runat="server" AutoGenerateColumns="false" AllowPaging="true" PageSize="15" AllowSorting="true">
     <Columns>
       <asp:TemplateField><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /><ItemTemplate><asp:Label ID="lblDocId" runat="server" Text='<%# Eval("document_id") %>' /><asp:Label ID="lblFileUncPath" runat="server" Text='<%# Eval("file_unc_path") %>' /></ItemTemplate></asp:TemplateField>

@@ -13,7 +13,7 @@
     <a href="../Billing/Billing.aspx">Billing</a> | <a href="../ListForms/DocumentList.aspx">Documents</a> |
     <a href="ReportCenter.aspx?LoadApp=REPORTCENTER">Report Center</a> | <a href="../Preference/Preference.aspx?Page=Preference">Preferences</a> |
     <a href="../Search/BillingSearch.aspx">Find invoices</a> | <a href="../Search/TransactionSearch.aspx">Find payments</a> |
-    <a href="../Default.aspx?loginaction=destroy">Log out</a>
+    <a href="../Sync/SyncOptions.aspx">Sync</a> | <a href="../Default.aspx?loginaction=destroy">Log out</a>
   </div>
   <div id="info" runat="server"></div>
   <asp:Label ID="lblMainMessage" runat="server" />

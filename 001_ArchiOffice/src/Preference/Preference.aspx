@@ -37,6 +37,7 @@
             <a href="UsersDashboards.aspx" target="ifPreference">Dashboards</a>
             <a href="UsersDashBoardsDefault.aspx" target="ifPreference">Dashboard Defaults</a>
             <a href="UsersQuickView.aspx" target="ifPreference">Quick View</a>
+            <a href="pref_User_Sync.aspx" target="ifPreference">Sync</a>
           </p>
           <div id="userDefaults" runat="server"><a href="UsersDefaults.aspx" target="ifPreference">Defaults</a></div>
           <div id="userFormat" runat="server"><a href="UsersFormats.aspx" target="ifPreference">Formats</a></div>
@@ -53,12 +54,16 @@
         <a href="ProjectRoles.aspx" target="ifPreference">Roles</a>
         <a href="ProjectSF330.aspx" target="ifPreference">SF330</a>
         <a href="ProjectSubmittals.aspx" target="ifPreference">Submittals</a>
-        <a href="ProjectTasks.aspx" target="ifPreference">Tasks</a>
+        <a href="ProjectTasks.aspx?ID=1" target="ifPreference">Tasks</a>
         <a href="ProjectTeams.aspx" target="ifPreference">Teams</a>
-        <a href="ProjectPhasesJobCodes.aspx" target="ifPreference">Phases &amp; Job Codes</a>
+        <a href="ProjectPhasesJobCodes.aspx?ID=1" target="ifPreference">Phases &amp; Job Codes</a>
         <a href="ProjectMiscellaneous.aspx" target="ifPreference">Miscellaneous</a>
       </div>
-      <div id="prefRFP" runat="server"><a href="RFPDefaults.aspx" target="ifPreference">RFP Defaults</a></div>
+      <div id="prefRFP" runat="server">RFP:
+        <a href="RFPDefaults.aspx" target="ifPreference">RFP Defaults</a>
+        <a href="ProjectPhasesJobCodes.aspx?ID=2" target="ifPreference">Phases &amp; Job Codes</a>
+        <a href="ProjectTasks.aspx?ID=2" target="ifPreference">Tasks</a>
+      </div>
       <div id="prefDocuments" runat="server">Documents:
         <a href="DocumentsTemplate.aspx" target="ifPreference">Templates</a>
         <a href="DocumentsTypes.aspx" target="ifPreference">Types</a>
@@ -71,9 +76,15 @@
         <a href="BillingLabels.aspx" target="ifPreference">Labels</a>
         <a href="BillingTax.aspx" target="ifPreference">Tax</a>
       </div>
-      <div id="prefReports" runat="server"></div>
+      <div id="prefReports" runat="server">Reports:
+        <a href="../Main/ReportCenter.aspx?LoadApp=CUSTOMINVOICE" target="ifPreference">Custom Invoices</a>
+        <a href="../Main/ReportCenter.aspx?LoadApp=CUSTOMREPORT" target="ifPreference">Custom Reports</a>
+      </div>
       <div id="prefWebAccess" runat="server"><a href="WebAccessURLs.aspx" target="ifPreference">Web Access URLs</a></div>
-      <div id="prefUtility" runat="server"><a href="Maintenance.aspx" target="ifPreference">Maintenance</a></div>
+      <div id="prefUtility" runat="server">Utility:
+        <a href="Maintenance.aspx" target="ifPreference">Maintenance</a>
+        <a href="ArchiveRestore.aspx" target="ifPreference">Archive/Restore</a>
+      </div>
     </asp:Panel>
     <asp:Panel ID="pnlContainer" runat="server">
       <iframe id="ifPreference" name="ifPreference" runat="server" src="UsersDetails.aspx"></iframe>

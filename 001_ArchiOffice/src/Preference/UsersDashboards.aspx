@@ -10,13 +10,7 @@
   }
 </script>
 <script type="text/javascript">
-  // A click on a user's row selects it: the row's user id and its place go back as SELECTROW.
-  function fp_SelRow(i) {
-    var rows = document.getElementById('gridUser').rows;
-    document.getElementById('hdnSelRowId').value = rows[i + 1].cells[0].innerHTML + '^^' + (i + 1);
-    __doPostBack('SELECTROW', '');
-    return false;
-  }
+  // A user is selected by the row's Select (the grid's SelectedIndexChanged); no row posts SELECTROW here.
   function fpSetRowChangedState(el) { var r = el; while (r && r.tagName != 'TR') r = r.parentNode; if (!r) return; var h = r.querySelectorAll('input[type=hidden][id$=hdnRowChanged]'); if (h.length) h[0].value = 'RowChanged'; document.getElementById('hdngridUserUpdated').value = 'True'; }
 </script>
 </head>

@@ -25,7 +25,7 @@
   <asp:Label ID="Label1" runat="server" />
   <a id="btnAddOnlineUser" runat="server">btnAddOnlineUser</a>
   <asp:ImageButton ID="btnGoToContact" runat="server" AlternateText="btnGoToContact" />
-  <asp:Image ID="btnNew" runat="server" />
+  <asp:Image ID="btnNew" runat="server" AlternateText="New user" style="cursor:pointer" onclick="document.getElementById('pnlAddUser').style.display='';" />
   <ao:MonoDataGrid ID="gridUser" runat="server" AutoGenerateColumns="false">
     <Columns>
       <asp:BoundColumn DataField="user_id"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundColumn>
@@ -104,7 +104,7 @@
   <asp:Label ID="lblCommunications" runat="server" />
   <asp:ImageButton ID="btnNewComm" runat="server" AlternateText="btnNewComm" />
   <asp:Label ID="Label2" runat="server" />
-  <asp:Image ID="btnAssignProject" runat="server" />
+  <asp:Image ID="btnAssignProject" runat="server" AlternateText="Assign project" style="cursor:pointer" onclick="document.getElementById('pnlAssignProject').style.display='';" />
   <asp:UpdatePanel ID="UpdatePanelProjectGrid" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
   <div id="divProjectsUsers" runat="server"></div>
   <ao:MonoDataGrid ID="gridProject" runat="server" AutoGenerateColumns="false">
@@ -118,7 +118,7 @@
     </Columns>
   </ao:MonoDataGrid>
   <div id="divUserAdd" runat="server"></div>
-  <asp:Panel ID="pnlAddUser" runat="server" />
+  <asp:Panel ID="pnlAddUser" runat="server" style="display:none">
   <asp:Label ID="Label3" runat="server" />
   <asp:TextBox ID="txtUserName" runat="server" />
   <asp:Label ID="Label4" runat="server" />
@@ -129,6 +129,7 @@
   <asp:TextBox ID="txtPassword" runat="server" />
   <asp:Button ID="btnCancel" runat="server" Text="btnCancel" />
   <asp:Button ID="btnDone" runat="server" Text="Done" OnClientClick="fpSetNewUser();" />
+  </asp:Panel>
   <div id="divEmail" runat="server"></div>
   <asp:TextBox ID="txtFirstName" runat="server" />
   <asp:TextBox ID="txtLastName" runat="server" />
@@ -137,7 +138,7 @@
   <asp:DropDownList ID="ddUserType" runat="server" />
   <asp:Button ID="btnEmailCancel" runat="server" Text="btnEmailCancel" />
   <asp:Button ID="btnEmailSave" runat="server" Text="btnEmailSave" />
-  <asp:Panel ID="pnlAssignProject" runat="server" />
+  <asp:Panel ID="pnlAssignProject" runat="server" style="display:none">
   <asp:Panel ID="Panel2" runat="server" />
   <asp:RadioButton ID="radProjectType" runat="server" />
   <asp:RadioButton ID="radProject" runat="server" />
@@ -148,6 +149,7 @@
   <asp:DropDownList ID="ddListProject" runat="server" />
   <asp:Panel ID="pnlListProjectTypes" runat="server" />
   <asp:DropDownList ID="ddListProjectTypes" runat="server" />
+  </asp:Panel>
   <asp:HiddenField ID="hdnSecChk" runat="server" />
   <asp:HiddenField ID="hdnUserDetails" runat="server" />
   <asp:HiddenField ID="hdnType" runat="server" />

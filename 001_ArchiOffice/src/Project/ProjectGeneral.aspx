@@ -244,6 +244,11 @@
   <asp:HiddenField ID="hdnContactSortOrderSecond" runat="server" />
   <asp:HiddenField ID="hdnAOMode" runat="server" />
   <asp:FileUpload ID="uploadPhoto" runat="server" />
+  <div id="projectPages">
+    <a href="ProjectBugdets.aspx">Budgets</a> <a href="ProjectBugdetPhase.aspx">Phase budgets</a> <a href="ProjectPhaseTable.aspx">Phase table</a>
+    <a href="ProjectPerformance.aspx">Performance</a> <a href="Project_Charts.aspx">Charts</a>
+    <a href="ProjectMilestones.aspx">Milestones</a> <a href="ProjectPhotoDetailView.aspx">Photos</a>
+  </div>
 </form>
 </body>
 </html>

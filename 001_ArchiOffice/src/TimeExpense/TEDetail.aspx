@@ -10,8 +10,9 @@
 </script>
 </head>
 <body>
+<%-- Before the form: the code's message scripts run at the form's start. --%>
+<div id="divMessage"></div>
 <form id="TeDeailForm" runat="server" enctype="multipart/form-data">
-  <div id="divMessage"></div>
   <asp:RadioButton ID="optTime" runat="server" GroupName="SlipType" Text="Time" Checked="true" />
   <asp:RadioButton ID="optExpense" runat="server" GroupName="SlipType" Text="Expense" />
   <asp:FileUpload ID="floadreceipt" runat="server" />

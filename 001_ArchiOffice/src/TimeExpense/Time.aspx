@@ -10,8 +10,9 @@
 </script>
 </head>
 <body>
+<%-- Before the form: the code's message scripts run at the form's start. --%>
+<div id="divMessage"></div>
 <form id="TimeCard" runat="server">
-  <div id="divMessage"></div>
   <asp:DropDownList ID="ddEmployee" runat="server" AutoPostBack="true" />
   <asp:Button ID="cmdMe" runat="server" Text="Me" />
   <asp:TextBox ID="txtTEWeek" runat="server" AutoPostBack="true" />
