@@ -1,7 +1,7 @@
 Imports ArchiOfficeAdmin
 
 ''' <summary>The jobs of the setup app (006) over HTTP, against the SQL Server stand-in.</summary>
-Public Class AdminTests
+Partial Public Class AdminTests
     Implements IClassFixture(Of Servers)
 
     Private ReadOnly S As Servers

@@ -63,13 +63,13 @@
   <asp:HiddenField ID="phone_format_flag" runat="server" />
   <asp:HiddenField ID="phone_ext" runat="server" />
   <asp:Panel ID="Tabs" runat="server" />
-  <asp:LinkButton ID="documenttab" runat="server" Text="documenttab" />
-  <asp:LinkButton ID="logsTab" runat="server" Text="logsTab" />
-  <asp:LinkButton ID="eventsTab" runat="server" Text="eventsTab" />
-  <asp:LinkButton ID="projectTab" runat="server" Text="projectTab" />
-  <asp:LinkButton ID="miscTab" runat="server" Text="miscTab" />
-  <asp:LinkButton ID="invoicesTab" runat="server" Text="invoicesTab" />
-  <asp:LinkButton ID="transactiontab" runat="server" Text="transactiontab" />
+  <asp:LinkButton ID="documenttab" runat="server" Text="documenttab" OnClientClick="openContactDetils('Contact_Documents.aspx'); return false;" />
+  <asp:LinkButton ID="logsTab" runat="server" Text="logsTab" OnClientClick="openContactDetils('Contact_Log.aspx'); return false;" />
+  <asp:LinkButton ID="eventsTab" runat="server" Text="eventsTab" OnClientClick="openContactDetils('Contact_Event.aspx'); return false;" />
+  <asp:LinkButton ID="projectTab" runat="server" Text="projectTab" OnClientClick="openContactDetils('Contact_Projects.aspx'); return false;" />
+  <asp:LinkButton ID="miscTab" runat="server" Text="miscTab" OnClientClick="openContactDetils('Contact_Miscellaneous.aspx'); return false;" />
+  <asp:LinkButton ID="invoicesTab" runat="server" Text="invoicesTab" OnClientClick="openContactDetils('Contact_Invoice.aspx'); return false;" />
+  <asp:LinkButton ID="transactiontab" runat="server" Text="transactiontab" OnClientClick="openContactDetils('Contact_Transaction.aspx'); return false;" />
   <asp:Panel ID="pnlContainer" runat="server" />
   <iframe id="ifContact" runat="server" width="100%" height="400"></iframe>
   <asp:Label ID="lblcurrent" runat="server" />
