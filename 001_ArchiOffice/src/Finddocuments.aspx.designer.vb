@@ -137,4 +137,9 @@ Partial Public Class Finddocuments
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
     Protected WithEvents lbl_to As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''btnFind control.
+    '''</summary>
+    Protected WithEvents btnFind As Global.System.Web.UI.WebControls.Button
 End Class

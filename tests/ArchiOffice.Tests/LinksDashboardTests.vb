@@ -126,6 +126,17 @@ Public Class LinksDashboardTests
         Assert.Matches("onclick=""window.location='../Contact/ContactEdit.aspx\?[^""]*'; return false;""", Tag(b.Html, "cmd_editContact"))
     End Sub
 
+    <Fact>
+    Public Sub FindDocuments_FindHandsTheCriteriaToTheDocumentsSearch()
+        Dim b = LoggedIn()
+        b.Get("DocumentManagement/Finddocuments.aspx")
+        b.Submit("DocumentManagement/Finddocuments.aspx", "txt_prjno=P-1001", "txt_contactname=Dana", "btnFind=Find")
+        Assert.Equal(302, b.Status)
+        b.Get(New Uri(New Uri(_f.BaseUrl & "DocumentManagement/"), b.Location).PathAndQuery.TrimStart("/"c))
+        Assert.Contains("value=""P-1001""", Tag(b.Html, "txtproject_number_ft"))
+        Assert.Contains("value=""Dana""", Tag(b.Html, "txtcontact_name_ft"))
+    End Sub
+
     ''' <summary>
     ''' Follows every address the pages offer (links, frames, the quoted .aspx addresses of their
     ''' scripts, the tabs of the tab hosts) from the Dashboard, as a user clicks through them, and lists each page of 001 that

@@ -19,7 +19,7 @@
   <asp:Label ID="lblcontact" runat="server" />
   <asp:TextBox ID="txt_prjname" runat="server" />
   <asp:Label ID="lbl_to" runat="server" />
-  <a href="../Search/DocumentSearch.aspx">Search documents</a>
+  <asp:Button ID="btnFind" runat="server" Text="Find" />
 </form>
 </body>
 </html>
