@@ -556,7 +556,7 @@ Public Class ContactsCalendarTests
     <Fact>
     Public Sub ContactList_MyListAndFindAll_ShowTheUsersContactsOrEveryContact()
         Dim b = LoggedIn()
-        NewContact(b, "Lou", "Listed", "Listed Partners", "Skowhegan")
+        NewContact(b, "Aaron", "Aalisted", "Listed Partners", "Skowhegan")
         b.Get("Contact/ContactList.aspx?List=MyList")
         Assert.Contains("Listed Partners", b.Html)
         Assert.DoesNotContain("Other Corp", b.Html)
@@ -878,7 +878,7 @@ Public Class ContactsCalendarTests
         Dim b = LoggedIn()
         Dim id = NewEvent(b, "Team huddle", New Date(2031, 8, 12), "08:00 AM", "08:30 AM", "0.5")
         b.Get("Cal/EventDetails.aspx?Page=Calendar&pEventID=" & id)
-        Dim box = Text.RegularExpressions.Regex.Match(b.Html, "name=""(gridteam_projects\$ctl\d+\$chkAssignTeam)""").Groups(1).Value
+        Dim box = Text.RegularExpressions.Regex.Match(b.Html, "(?i)" & _f.AdminID.ToString() & "</td>.*?name=""(gridteam_projects\$ctl\d+\$chkAssignTeam)""", Text.RegularExpressions.RegexOptions.Singleline).Groups(1).Value
         Assert.True(box <> "", b.Html)
         b.Post("Cal/EventDetails.aspx?Page=Calendar&pEventID=" & id, "__EVENTTARGET=LnkAssignTeam")
         Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM event_attendee WHERE event_id = @p0 AND user_id = @p1", id, _f.AdminID)))

@@ -19,6 +19,7 @@
   <asp:Label ID="lblcontact" runat="server" />
   <asp:TextBox ID="txt_prjname" runat="server" />
   <asp:Label ID="lbl_to" runat="server" />
+  <asp:Button ID="btnFind" runat="server" Text="Find" />
 </form>
 </body>
 </html>

@@ -10,15 +10,6 @@
     document.getElementById('hdnUserDetails').value = [v('txtUserName'), v('txtInital'), v('txtLoginName'), v('txtPassword')].join('^');
   }
 </script>
-<script type="text/javascript">
-  // A click on a user's row selects it: the row's user id and its place go back as SELECTROW.
-  function fp_SelRow(i) {
-    var rows = document.getElementById('gridUser').rows;
-    document.getElementById('hdnSelRowId').value = rows[i + 1].cells[0].innerHTML + '^^' + (i + 1);
-    __doPostBack('SELECTROW', '');
-    return false;
-  }
-</script>
 </head>
 <body>
 <form id="form1" runat="server">
