@@ -29,7 +29,7 @@ Partial Class Finddocuments
             If pair.Field.Text.Trim <> "" Then criteria.Add(pair.Search, pair.Field.Text.Trim)
         Next
         Session("DocumentSearchControl") = criteria
-        Response.Redirect("../Search/DocumentSearch.aspx?Refined=true")
+        Response.Redirect("../Search/DocumentsSearch.aspx?Refined=true")
     End Sub
 
 End Class

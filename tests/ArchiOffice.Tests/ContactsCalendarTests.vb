@@ -878,11 +878,12 @@ Public Class ContactsCalendarTests
         Dim b = LoggedIn()
         Dim id = NewEvent(b, "Team huddle", New Date(2031, 8, 12), "08:00 AM", "08:30 AM", "0.5")
         b.Get("Cal/EventDetails.aspx?Page=Calendar&pEventID=" & id)
-        Dim box = Text.RegularExpressions.Regex.Match(b.Html, "(?i)" & _f.AdminID.ToString() & "</td>.*?name=""(gridteam_projects\$ctl\d+\$chkAssignTeam)""", Text.RegularExpressions.RegexOptions.Singleline).Groups(1).Value
-        Assert.True(box <> "", b.Html)
+        ' Every row of the user (a user can stand on the team twice): the boxes to tick.
+        Dim boxes = Text.RegularExpressions.Regex.Matches(b.Html, "(?i)" & _f.AdminID.ToString() & "</td><td><input id=""\w+"" type=""checkbox"" name=""(gridteam_projects\$ctl\d+\$chkAssignTeam)""").Cast(Of Text.RegularExpressions.Match)().Select(Function(m) m.Groups(1).Value & "=on").ToArray()
+        Assert.True(boxes.Length > 0, b.Html)
         b.Post("Cal/EventDetails.aspx?Page=Calendar&pEventID=" & id, "__EVENTTARGET=LnkAssignTeam")
         Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM event_attendee WHERE event_id = @p0 AND user_id = @p1", id, _f.AdminID)))
-        b.Post("Cal/EventDetails.aspx?Page=Calendar&pEventID=" & id, "__EVENTTARGET=LnkAssignTeam", box & "=on")
+        b.Post("Cal/EventDetails.aspx?Page=Calendar&pEventID=" & id, {"__EVENTTARGET=LnkAssignTeam"}.Concat(boxes).ToArray())
         Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM event_attendee WHERE event_id = @p0 AND user_id = @p1", id, _f.AdminID)))
     End Sub
 

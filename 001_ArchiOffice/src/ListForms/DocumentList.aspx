@@ -14,7 +14,7 @@
   <asp:LinkButton ID="updateAllThumbnails" runat="server" Text="Update thumbnails" />
   <asp:LinkButton ID="lnkPrintDocumentlist" runat="server" Text="Print list" />
   <a href="../DocumentManagement/NewContactDocument.aspx">New document</a>
-  <a href="../Search/DocumentSearch.aspx">Find</a>
+  <a href="../Search/DocumentsSearch.aspx">Find</a>
   <a href="../DocumentManagement/Finddocuments.aspx">Find documents</a>
   <asp:GridView ID="grdDocus" runat="server" AutoGenerateColumns="false" AllowPaging="true" PageSize="15" AllowSorting="true">
     <Columns>
