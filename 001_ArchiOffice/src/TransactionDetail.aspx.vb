@@ -769,7 +769,7 @@ Public Class TransactionDetail
             End If
         End If
         If item.project_id.HasValue AndAlso _table IsNot Nothing Then
-            updateTransactionProjectTbl(_transaction, _table, "project_id", item.project_id.Value, amt, Transaction.gf_GetTransactionType(_transaction.clc_transaction_type))
+            updateTransactionProjectTbl(_transaction, _table, "project_id", item.project_id.Value, If(item.invoice_id.HasValue AndAlso _transaction.flag_credit = 1, -amt, amt), Transaction.gf_GetTransactionType(_transaction.clc_transaction_type))
         End If
         _transaction.clc_amount_remaining = If(_transaction.clc_amount_remaining, 0) + amt
     End Sub

@@ -341,7 +341,8 @@ Public Class TransactionDetailInvoiceList
         If Not tran.AfecttedInvoices.Contains(inv) Then tran.AfecttedInvoices.Add(inv)
 
         If tran.HelperTable IsNot Nothing AndAlso inv.project_id.HasValue Then
-            TransactionDetail.updateTransactionProjectTbl(tran, tran.HelperTable, "project_id", inv.project_id.Value, -amt, Transaction.gf_GetTransactionType(tran.clc_transaction_type))
+            ' updateTransactionProjectTbl negates a credit's amount itself: what is paid on the invoice lowers the balance.
+            TransactionDetail.updateTransactionProjectTbl(tran, tran.HelperTable, "project_id", inv.project_id.Value, If(tran.flag_credit = 1, amt, -amt), Transaction.gf_GetTransactionType(tran.clc_transaction_type))
         End If
         tran.amounttoapply = amt
         If pTransaction Is Nothing Then
