@@ -28,6 +28,8 @@
   <asp:ImageButton ID="cmdcleartodate" runat="server" AlternateText="cmdcleartodate" />
   <asp:DropDownList ID="ddlrowsno" runat="server" AutoPostBack="true"><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
   <asp:LinkButton ID="lnkList" runat="server" Text="lnkList" />
+  <%-- E-mails the ticked invoices to their clients (the code handles the postback "sendEmails"). --%>
+  <a id="lnkEmail" href="javascript:__doPostBack('sendEmails','false')">E-mail</a>
   <asp:LinkButton ID="lnkPrint" runat="server" Text="lnkPrint" />
   <asp:GridView ID="historyGrd" runat="server" AutoGenerateColumns="false" AllowSorting="true" AllowPaging="true" PageSize="25">
     <Columns>
