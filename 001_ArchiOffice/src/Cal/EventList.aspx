@@ -6,7 +6,7 @@
 <script type="text/javascript">
   // The delete image of a row: a repeating event asks whether to delete this event only or its whole series.
   function ShowConfirmationDialog(img) {
-    var cell = img.parentNode, hid = function (name) { var e = cell.querySelector("input[id$='" + name + "']"); return e ? e.value : ""; };
+    var cell = img.parentNode, hid = function (name) { var e = cell.querySelector("input[id*='" + name + "']"); return e ? e.value : ""; };
     document.getElementById("hiddenEventID").value = hid("hdnEventId");
     document.getElementById("hiddenEventRecurrenceID").value = hid("hdnFlagRptId");
     if (hid("hdnFlagRptId")) document.getElementById("pnlDelete").style.display = "";
