@@ -81,8 +81,10 @@ function InitialSetup(isNew) {
   div.innerHTML = html;
 }
 
-// A page of the settings in its own window.
+// A page of the settings in its own window. Called from an image button's click, which would
+// also post the page back: that page, reloaded when the window saves, would post its old values again.
 function OpenCustomizedPage(url, name, features) {
+  if (window.event) window.event.preventDefault();
   window.open(url, name, features);
 }
 
