@@ -1,0 +1,93 @@
+Imports System.Text.RegularExpressions
+
+''' <summary>
+''' A finalized invoice after Billing: a credit applied to it from its Outstanding row, the invoice
+''' e-mailed from Billing > Outstanding; and what the pages beside the flow offer: the event list's
+''' delete of one event, the invoices path window opened from Billing Defaults.
+''' </summary>
+<Collection("WebApp")>
+Public Class BillingFlowTests
+    Private ReadOnly _f As WebAppFixture
+
+    Public Sub New(f As WebAppFixture)
+        _f = f
+    End Sub
+
+    ''' <summary>A project of a new client (billing address with its e-mail) with a finalized invoice of 500.</summary>
+    Private Function Invoiced(ByVal number As String) As Guid
+        Dim project As Guid = Guid.NewGuid(), client As Guid = Guid.NewGuid(), address As Guid = Guid.NewGuid()
+        _f.Scalar("INSERT INTO contact (contact_id, contact_name) VALUES (@p0, @p1)", client, "Client of " & number)
+        _f.Scalar("INSERT INTO address (address_id, contact_id, billing_flag, tab_name, ol_client_id) VALUES (@p0, @p1, 1, 'Business', 1)", address, client)
+        _f.Scalar("INSERT INTO communications (communication_id, address_id, contact_id, description, communication_type_id, ol_Client_ID) VALUES (NEWID(), @p0, @p1, @p2, '00000002-0000-0000-0000-000000000000', 1)",
+                  address, client, number.ToLower() & "@client.test")
+        _f.Scalar("INSERT INTO project (project_id, project_number, project_name, status, contact_id, project_type_display, ol_client_id) VALUES (@p0, @p1, @p2, 'Active', @p3, 'Billable', 1)",
+                  project, number, "Project " & number, client)
+        _f.Scalar("INSERT INTO invoice (invoice_id, invoice_number, project_id, contact_id, invoice_date, invoice_method, invoice_amount, invoice_paid, invoice_remaining, flag_finalized, ol_client_id) " &
+                  "VALUES (NEWID(), @p0, @p1, @p2, @p3, 'Hourly Rate', 500, 0, 500, 1, 1)", "INV-" & number, project, client, Date.Today)
+        Return project
+    End Function
+
+    Private Function Outstanding(ByVal project As Guid) As Browser
+        Dim b = New Browser(_f).Login("Admin", "Admin", NameOf(BillingFlowTests)).Get("Main/Dashboard.aspx").Get("Billing/Billing.aspx").Get("Billing/Billing_Outstanding.aspx")
+        Return b.Post("Billing/Billing_Outstanding.aspx", "ddlprojects=" & project.ToString(), "__EVENTTARGET=ddlprojects")
+    End Function
+
+    <Fact>
+    Public Sub Credit_AppliedToTheInvoice_LowersTheProjectsBalanceAsItsDue()
+        Dim project = Invoiced("F-4001")
+        Dim b = Outstanding(project)
+        Dim link As Match = Regex.Match(Web.HttpUtility.HtmlDecode(b.Html), "window\.open\('(TransactionDetail\.aspx\?ProjectID=" & project.ToString() & "[^']*)'", RegexOptions.IgnoreCase)
+        Assert.True(link.Success, b.Html)
+        b.Get("Billing/" & link.Groups(1).Value).Get("Billing/TransactionDetailInvoiceList.aspx")
+        ' The invoice row's Apply (applyRow) posts the window's fields: a credit of 50.
+        b.Post("Billing/TransactionDetailInvoiceList.aspx", "_transAmount=50", "_transAmountApply=50", "_transDate=" & Date.Today.ToString("MM/dd/yyyy"), "_transNotes=",
+               "_transType=creditRdo", "_paymentToRetainer=", "rowid=0", "gridname=projectinvoiceGrd", "btnapplyamount=Apply")
+        Assert.Matches(">INV-F-4001<(?:(?!</tr>).)*>50\.00<(?:(?!</tr>).)*>450\.00<", b.Html.Replace(vbLf, ""))
+        Assert.Matches(">F-4001<(?:(?!</tr>).)*>450\.00<", b.Html.Replace(vbLf, ""))
+    End Sub
+
+    <Fact>
+    Public Sub Outstanding_EmailLink_OpensTheTickedInvoicesMailToItsClient()
+        Dim project = Invoiced("F-4002")
+        Dim b = Outstanding(project)
+        Dim link As Match = Regex.Match(b.Html, "href=""javascript:__doPostBack\('(\w+)','(\w*)'\)"">E-mail<")
+        Assert.True(link.Success, b.Html)
+        Dim box As Match = Regex.Match(b.Html, project.ToString() & "(?:(?!</tr>).)*?name=""(outstandingGrd\$ctl\d+\$chkSelect)""", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+        Assert.True(box.Success, b.Html)
+        b.Post("Billing/Billing_Outstanding.aspx", "ddlprojects=" & project.ToString(), box.Groups(1).Value & "=on",
+               "__EVENTTARGET=" & link.Groups(1).Value, "__EVENTARGUMENT=" & link.Groups(2).Value)
+        Assert.Contains("ReportCenter.aspx?LoadApp=INVOICE&InvoiceNo=INV-F-4002,&IsEmail=True&EmailString=f-4002%40client.test", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub EventList_DeleteImage_FindsItsRowsEventAndDeletesIt()
+        _f.Scalar("INSERT INTO event (name, event_date, start_datetime, created_by_id, ol_client_id) VALUES ('Pour concrete', @p0, @p0, @p1, 1)", Date.Today, _f.AdminID)
+        Dim id As Integer = CInt(_f.Scalar("SELECT MAX(event_id) FROM event WHERE name = 'Pour concrete'"))
+        _f.Scalar("INSERT INTO event_attendee (event_attendee_id, event_id, user_id) VALUES (NEWID(), @p0, @p1)", id, _f.AdminID)
+        Dim b = New Browser(_f).Login("Admin", "Admin", NameOf(BillingFlowTests)).Get("Main/Dashboard.aspx").Get("Cal/EventList.aspx")
+        ' The script reads the hidden fields beside the row's delete image by this id test.
+        Dim test As Match = Regex.Match(b.Html, "querySelector\(""input\[id(\W?)='"" \+ name \+ ""'\]""\)")
+        Assert.True(test.Success, b.Html)
+        Dim cell As String = Regex.Match(b.Html, "<td>(?:(?!</td>).)*imgDeleteButton(?:(?!</td>).)*value=""" & id & """(?:(?!</td>).)*</td>", RegexOptions.Singleline).Value
+        Dim field = Function(name As String) Regex.Matches(cell, "<input type=""hidden"" id=""([^""]+)""(?:[^>]*value=""([^""]*)"")?").Cast(Of Match)().
+            Where(Function(m) If(test.Groups(1).Value = "$", m.Groups(1).Value.EndsWith(name), m.Groups(1).Value.Contains(name))).Select(Function(m) m.Groups(2).Value).FirstOrDefault()
+        Assert.Equal(id.ToString(), field("hdnEventId"))
+        ' Not a series (no recurrence id): the script confirms and clicks "This event only".
+        Assert.Equal("", field("hdnFlagRptId"))
+        b.Post("Cal/EventList.aspx", "hiddenEventID=" & field("hdnEventId"), "hiddenEventRecurrenceID=", "cmdPnlDeleteCurrentEvent=This event only")
+        Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM event WHERE event_id = @p0", id)))
+    End Sub
+
+    <Fact>
+    Public Sub BillingDefaults_InvoicesPathButton_OpensItsWindowWithoutPostingThePage()
+        Dim b = New Browser(_f).Login("Admin", "Admin", NameOf(BillingFlowTests)).Get("Main/Dashboard.aspx").Get("Preference/BillingDefaults.aspx")
+        ' The image button's click opens the window; the page, posted too, would be reloaded with its
+        ' old values when the window saves.
+        Assert.Matches("id=""ImgPC"" onclick=""javascript:OpenCustomizedPage\(", b.Html)
+        Dim script As String = New Browser(_f).Get("Scripts/aocommon.js").Html
+        Assert.Matches("function OpenCustomizedPage\(url, name, features\) \{\s*if \(window\.event\) window\.event\.preventDefault\(\);", script)
+        ' The window's save writes the path; the page, reloaded, reads it.
+        _f.Scalar("UPDATE invoice_defaults SET invoices_path_pc = '/srv/f-4004/invoices'")
+        Assert.Contains("value=""/srv/f-4004/invoices""", b.Get("Preference/BillingDefaults.aspx").Html)
+    End Sub
+End Class
