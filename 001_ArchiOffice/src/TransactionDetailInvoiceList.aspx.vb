@@ -307,7 +307,7 @@ Public Class TransactionDetailInvoiceList
 
     ''' <summary>
     ''' Applies the transaction's amount to apply (the posted transaction fields) to an invoice, at
-    ''' most pRemaining: a new transaction item on the invoice, and the invoice's paid and remaining
+    ''' most what the transaction has left and pRemaining: a new transaction item on the invoice, and the invoice's paid and remaining
     ''' amounts and the project balance follow. pTransaction Nothing means the session's transaction.
     ''' </summary>
     Public Sub applyToInvoice(ByVal pInvoiceID As Guid, ByVal pRemaining As Decimal, ByVal pTransaction As Transaction)
@@ -322,7 +322,10 @@ Public Class TransactionDetailInvoiceList
         Dim inv As Invoice = tran.InvoiceCollection.FirstOrDefault(Function(i) i.invoice_id = pInvoiceID)
         If inv Is Nothing Then Return
         Dim amt As Decimal = Math.Abs(tran.amounttoapply)
-        If amt = 0 OrElse amt > pRemaining Then amt = pRemaining
+        ' At most what the transaction has not applied yet (all of it when no amount to apply is given).
+        Dim unapplied As Decimal = Math.Abs(If(tran.amount, 0)) - tran.TransactionItems.Where(Function(t) t.State <> BoState.Deleted).Sum(Function(t) If(t.amount, 0))
+        If amt = 0 OrElse amt > unapplied Then amt = unapplied
+        If amt > pRemaining Then amt = pRemaining
         If amt <= 0 Then Return
 
         Dim item As TransactionItem = TransactionDetail.gf_NewTransactionItem(tran, amt, tran.clc_transaction_type)
