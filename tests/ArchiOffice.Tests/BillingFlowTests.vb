@@ -47,6 +47,18 @@ Public Class BillingFlowTests
     End Sub
 
     <Fact>
+    Public Sub Payment_WithNoAmountToApply_PaysTheInvoiceWhatWasPaid()
+        Dim project = Invoiced("F-4003")
+        Dim b = Outstanding(project)
+        Dim link As Match = Regex.Match(Web.HttpUtility.HtmlDecode(b.Html), "window\.open\('(TransactionDetail\.aspx\?ProjectID=" & project.ToString() & "[^']*)'", RegexOptions.IgnoreCase)
+        b.Get("Billing/" & link.Groups(1).Value).Get("Billing/TransactionDetailInvoiceList.aspx")
+        ' A payment of 120 typed, its amount to apply left at 0: the invoice row's Apply.
+        b.Post("Billing/TransactionDetailInvoiceList.aspx", "_transAmount=120", "_transAmountApply=0", "_transDate=" & Date.Today.ToString("MM/dd/yyyy"), "_transNotes=",
+               "_transType=paymentRdo", "_paymentToRetainer=", "rowid=0", "gridname=projectinvoiceGrd", "btnapplyamount=Apply")
+        Assert.Matches(">INV-F-4003<(?:(?!</tr>).)*>120\.00<(?:(?!</tr>).)*>380\.00<", b.Html.Replace(vbLf, ""))
+    End Sub
+
+    <Fact>
     Public Sub Outstanding_EmailLink_OpensTheTickedInvoicesMailToItsClient()
         Dim project = Invoiced("F-4002")
         Dim b = Outstanding(project)
