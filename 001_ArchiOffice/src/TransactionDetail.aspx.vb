@@ -867,6 +867,7 @@ Public Class TransactionDetail
         item.flag_payment = pTransaction.flag_payment
         item.flag_credit = pTransaction.flag_credit
         item.flag_retainer = pTransaction.flag_retainer
+        item.flag_refund = pTransaction.flag_refund
         item.trans_type = pTransType
         item.tran_item_date = pTransaction.transaction_date
         item.created_by_id = New Guid(HttpContext.Current.Session("gs_user_id").ToString())
