@@ -59,6 +59,44 @@ Public Class BillingFlowTests
     End Sub
 
     <Fact>
+    Public Sub Refund_OfAnOverpayment_IsOnTheNextInvoice()
+        Dim project = Invoiced("F-4005")
+        Dim client As Guid = CType(_f.Scalar("SELECT contact_id FROM project WHERE project_id = @p0", project), Guid)
+        ' The project's billing options and a completed slip of 200, as the slip pages and a new project leave them.
+        _f.Scalar("INSERT INTO project_bill (project_bill_id, project_id, ol_client_id, invoice_method, flag_invoice_time, flag_invoice_exp, invoice_report, invoice_balance_due, flag_show_retainer, tax_method, " &
+                  "expense_markup_by, expense_markup_amount, adjustment_type, adjustment_by, adjustment_apply_to, adjustment_amount, flag_cap, hourly_cap_amount) " &
+                  "VALUES (NEWID(), @p0, 1, 'Hourly Rate', 1, 1, 'c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a03', 1, 0, 'no_tax', 1, 0, 0, 0, 0, 0, 0, 0)", project)
+        _f.Scalar("INSERT INTO time_expense (time_expense_id, project_id, user_id, slip_date, slip_type_id, hours, bill_rate, total, invoiced_amount, charge_status_id, completion_image, ol_client_id) " &
+                  "VALUES (NEWID(), @p0, @p1, @p2, 1, 2, 100, 200, 200, 1, '../AO_Images/slip_complete.png', 1)", project, _f.AdminID, Date.Today)
+        Dim b = Outstanding(project)
+        Dim today As String = "transDate=" & Date.Today.ToString("MM/dd/yyyy")
+        ' A payment of 600 from the invoice's row: 500 on the invoice, 100 kept on the project (Allocate).
+        Dim page As String = "Billing/TransactionDetail.aspx?ProjectID=" & project.ToString() & "&TransID=New"
+        Dim detail As String = b.Get(page).Html
+        b.Get("Billing/TransactionDetailInvoiceList.aspx")
+        b.Post("Billing/TransactionDetailInvoiceList.aspx", "_transAmount=600", "_transAmountApply=600", "_" & today, "_transNotes=", "_transType=paymentRdo", "_paymentToRetainer=",
+               "rowid=0", "gridname=projectinvoiceGrd", "btnapplyamount=Apply")
+        b.Html = detail
+        Dim fields = {"selectedtranstype=paymentRdo", "transtype=paymentRdo", "amountTxt=600", today, "ddlproject=" & project.ToString(), "ddlprojectname=" & project.ToString()}
+        b.Post(page, fields.Concat({"amounttoapplyTxt=100", "btnallocatfund=Allocate"}).ToArray())
+        b.Post(page, fields.Concat({"amounttoapplyTxt=0", "donBtn=Done"}).ToArray())
+        Assert.Equal(0.0, CDbl(_f.Scalar("SELECT invoice_remaining FROM invoice WHERE project_id = @p0", project)))
+        ' The client's refund window (Contact > Transactions): 100 given back, allocated to the project.
+        page = "Billing/TransactionDetail.aspx?ContactID=" & client.ToString() & "&TransID=New&Refund=-100&RQF=CONTACT"
+        b.Get(page)
+        fields = {"selectedtranstype=refundRdo", "transtype=refundRdo", "amountTxt=100", today, "ddlproject=" & project.ToString(), "ddlprojectname=" & project.ToString()}
+        b.Post(page, fields.Concat({"amounttoapplyTxt=100", "btnallocatfund=Allocate"}).ToArray())
+        b.Post(page, fields.Concat({"amounttoapplyTxt=0", "donBtn=Done"}).ToArray())
+        Assert.Contains("closeMe();", b.Html)
+        ' Billing > Projects: the slip invoiced; the draft states the refund.
+        b.Get("Billing/Billing_Projects.aspx").Post("Billing/Billing_Projects.aspx", "ddlclients=" & client.ToString(), "__EVENTTARGET=ddlclients")
+        Dim row As String = Regex.Match(b.Html, "id=""projectsGrd_(ctl\d+)_hdnpid[^""]*""[^>]*>" & project.ToString(), RegexOptions.IgnoreCase).Groups(1).Value
+        b.Post("Billing/Billing_Projects.aspx", "ddlclients=" & client.ToString(), "projectsGrd$" & row & "$hdnSltd=true", "projectsGrd$" & row & "$chkSelect=on",
+               "txtInvoiceDate=" & Date.Today.ToString("MM/dd/yyyy"), "btnGenerateInvoice=Generate Invoices")
+        Assert.Equal(-100.0, CDbl(_f.Scalar("SELECT refund_amount FROM invoice WHERE project_id = @p0 AND flag_draft = 1", project)))
+    End Sub
+
+    <Fact>
     Public Sub Outstanding_EmailLink_OpensTheTickedInvoicesMailToItsClient()
         Dim project = Invoiced("F-4002")
         Dim b = Outstanding(project)
