@@ -82,6 +82,8 @@ Public Class TransactionDetailInvoiceList
 
     Public Sub ff_FillTransactionDetailGrd()
         Try
+            ' The footer's total of the items applied.
+            _transaitemtotla = If(_transaction.TransactionItems, New List(Of TransactionItem)).Where(Function(t) t.State <> BoState.Deleted).Sum(Function(t) If(t.amount, 0))
 
             If (_transaction.TransactionItems.Count = 0) Then
                 Dim t1 As DataTable = TypeHelper.gf_GetDataTable("select * ,case when (invoice_id_on IS not null and flag_retainer_payment_to=1) then null else invoice_id_on end as tInvoice_id_on from transaction_items where 1>2")

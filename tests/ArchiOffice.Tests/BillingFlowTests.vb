@@ -44,6 +44,8 @@ Public Class BillingFlowTests
                "_transType=creditRdo", "_paymentToRetainer=", "rowid=0", "gridname=projectinvoiceGrd", "btnapplyamount=Apply")
         Assert.Matches(">INV-F-4001<(?:(?!</tr>).)*>50\.00<(?:(?!</tr>).)*>450\.00<", b.Html.Replace(vbLf, ""))
         Assert.Matches(">F-4001<(?:(?!</tr>).)*>450\.00<", b.Html.Replace(vbLf, ""))
+        ' The items applied, with their total.
+        Assert.Matches(">CR<(?:(?!</table>).)*>\$50\.00<", b.Html.Replace(vbLf, ""))
     End Sub
 
     <Fact>
