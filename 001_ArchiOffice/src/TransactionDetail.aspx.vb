@@ -769,7 +769,7 @@ Public Class TransactionDetail
             End If
         End If
         If item.project_id.HasValue AndAlso _table IsNot Nothing Then
-            updateTransactionProjectTbl(_transaction, _table, "project_id", item.project_id.Value, amt, Transaction.gf_GetTransactionType(_transaction.clc_transaction_type))
+            updateTransactionProjectTbl(_transaction, _table, "project_id", item.project_id.Value, If(item.invoice_id.HasValue AndAlso _transaction.flag_credit = 1, -amt, amt), Transaction.gf_GetTransactionType(_transaction.clc_transaction_type))
         End If
         _transaction.clc_amount_remaining = If(_transaction.clc_amount_remaining, 0) + amt
     End Sub
@@ -867,6 +867,7 @@ Public Class TransactionDetail
         item.flag_payment = pTransaction.flag_payment
         item.flag_credit = pTransaction.flag_credit
         item.flag_retainer = pTransaction.flag_retainer
+        item.flag_refund = pTransaction.flag_refund
         item.trans_type = pTransType
         item.tran_item_date = pTransaction.transaction_date
         item.created_by_id = New Guid(HttpContext.Current.Session("gs_user_id").ToString())

@@ -82,6 +82,8 @@ Public Class TransactionDetailInvoiceList
 
     Public Sub ff_FillTransactionDetailGrd()
         Try
+            ' The footer's total of the items applied.
+            _transaitemtotla = If(_transaction.TransactionItems, New List(Of TransactionItem)).Where(Function(t) t.State <> BoState.Deleted).Sum(Function(t) If(t.amount, 0))
 
             If (_transaction.TransactionItems.Count = 0) Then
                 Dim t1 As DataTable = TypeHelper.gf_GetDataTable("select * ,case when (invoice_id_on IS not null and flag_retainer_payment_to=1) then null else invoice_id_on end as tInvoice_id_on from transaction_items where 1>2")
@@ -307,7 +309,7 @@ Public Class TransactionDetailInvoiceList
 
     ''' <summary>
     ''' Applies the transaction's amount to apply (the posted transaction fields) to an invoice, at
-    ''' most pRemaining: a new transaction item on the invoice, and the invoice's paid and remaining
+    ''' most what the transaction has left and pRemaining: a new transaction item on the invoice, and the invoice's paid and remaining
     ''' amounts and the project balance follow. pTransaction Nothing means the session's transaction.
     ''' </summary>
     Public Sub applyToInvoice(ByVal pInvoiceID As Guid, ByVal pRemaining As Decimal, ByVal pTransaction As Transaction)
@@ -322,7 +324,10 @@ Public Class TransactionDetailInvoiceList
         Dim inv As Invoice = tran.InvoiceCollection.FirstOrDefault(Function(i) i.invoice_id = pInvoiceID)
         If inv Is Nothing Then Return
         Dim amt As Decimal = Math.Abs(tran.amounttoapply)
-        If amt = 0 OrElse amt > pRemaining Then amt = pRemaining
+        ' At most what the transaction has not applied yet (all of it when no amount to apply is given).
+        Dim unapplied As Decimal = Math.Abs(If(tran.amount, 0)) - tran.TransactionItems.Where(Function(t) t.State <> BoState.Deleted).Sum(Function(t) If(t.amount, 0))
+        If amt = 0 OrElse amt > unapplied Then amt = unapplied
+        If amt > pRemaining Then amt = pRemaining
         If amt <= 0 Then Return
 
         Dim item As TransactionItem = TransactionDetail.gf_NewTransactionItem(tran, amt, tran.clc_transaction_type)
@@ -341,7 +346,8 @@ Public Class TransactionDetailInvoiceList
         If Not tran.AfecttedInvoices.Contains(inv) Then tran.AfecttedInvoices.Add(inv)
 
         If tran.HelperTable IsNot Nothing AndAlso inv.project_id.HasValue Then
-            TransactionDetail.updateTransactionProjectTbl(tran, tran.HelperTable, "project_id", inv.project_id.Value, -amt, Transaction.gf_GetTransactionType(tran.clc_transaction_type))
+            ' updateTransactionProjectTbl negates a credit's amount itself: what is paid on the invoice lowers the balance.
+            TransactionDetail.updateTransactionProjectTbl(tran, tran.HelperTable, "project_id", inv.project_id.Value, If(tran.flag_credit = 1, amt, -amt), Transaction.gf_GetTransactionType(tran.clc_transaction_type))
         End If
         tran.amounttoapply = amt
         If pTransaction Is Nothing Then
