@@ -91,6 +91,10 @@ Partial Public Class AOAjax
                                 End If
                             End If
                         End If
+                        ' A list the page put in the session under this name ("name |. id" rows) when no key is given.
+                        If queryID & "" = "" AndAlso TypeOf System.Web.HttpContext.Current.Session(tblName) Is DataTable Then
+                            dt = System.Web.HttpContext.Current.Session(tblName)
+                        Else
                         Select Case tblName.ToUpper.Trim
                             Case "PROJECT_AJAX"
                                 Dim CTLParm As TimeAndExpense.UserTESetting
@@ -112,6 +116,7 @@ Partial Public Class AOAjax
                             Case "CSITBL".ToUpper
                                 dt = TypeHelper.gf_GetDataTable("SELECT distinct code as text,vl_values_id as value From value_lists_values where vl_id='26';")
                         End Select
+                        End If
 
                     End If
 

@@ -52,5 +52,10 @@
     </Columns>
   </asp:GridView>
 </form>
+<script type="text/javascript">
+  // The project and the type picked from the lists the page keeps: their ids for the save.
+  teTypeAhead('txt_project', function (id) { document.getElementById('Hidden_project').value = id; }, 'Project_ajax');
+  teTypeAhead('txt_Type', function (id) { document.getElementById('Hidden_Type').value = id; }, 'dt_eventtype');
+</script>
 </body>
 </html>

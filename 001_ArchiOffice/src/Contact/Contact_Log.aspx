@@ -137,5 +137,10 @@
   <asp:HiddenField ID="hdnCanCreateDra" runat="server" />
   <asp:HiddenField ID="hdnCanCreateRFi" runat="server" />
 </form>
+<script type="text/javascript">
+  // The note's type and project picked from the lists the page keeps: their ids for the save.
+  teTypeAhead('txt_type_notes', function (id) { document.getElementById('Hidden_type_notes').value = id; }, 'Type_ajax_notes');
+  teTypeAhead('txt_Proj_Name_notes', function (id) { document.getElementById('Hidden_Proj_Name_notes').value = id; }, 'Projectname_ajax_notes');
+</script>
 </body>
 </html>

@@ -16,6 +16,7 @@
   }
   // Assigned to: a user picked from the users' list (its id kept for the save); an emptied box assigns no one.
   window.addEventListener('load', function () {
+    teTypeAhead('txt_Terms', function (id) { document.getElementById('Hidden_Terms').value = id; }, 'Contact_Terms');
     teTypeAhead('txt_AssignedTo', 'hdnAssignedToID', 'user_table&buildQuery=true&textFld=clc_user_name&valueFld=user_id');
     document.getElementById('txt_AssignedTo').addEventListener('change', function () { if (this.value == '') document.getElementById('hdnAssignedToID').value = ''; });
   });

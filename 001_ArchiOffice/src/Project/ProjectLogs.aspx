@@ -146,5 +146,10 @@
     }
   </script>
 </form>
+<script type="text/javascript">
+  // A note's type and a drawing's status picked from the lists the page keeps: their ids for the save.
+  teTypeAhead('txtType', function (id) { document.getElementById('HiddenType').value = id; }, 'Note_Description_ajax');
+  teTypeAhead('txtstatus', function (id) { document.getElementById('Hiddenstatus').value = id; }, 'DrawingStatus_ajax');
+</script>
 </body>
 </html>
