@@ -12,6 +12,10 @@
     x.setRequestHeader("Content-Type", "application/x-www-form-urlencoded");
     x.send("hiddenContactId=" + encodeURIComponent(contactId) + "&clc_flag_active=" + document.getElementById(chkId).checked + "&selectedtab=");
   }
+  // A contact assigned to a note, drawing, RFI or document: its detail opens again in the detail window, at the size given.
+  function _openAssignedWindows(url, width, height) {
+    window.open(url, 'newwin', 'toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=' + height + ',width=' + width + ',left=80,top=10');
+  }
   // A row's Edit image opens the contact (its onclick sets the location); the image does not post the list back.
   document.addEventListener("click", function (e) {
     if (e.target.id && e.target.id.indexOf("cmd_editContact") >= 0) e.preventDefault();
