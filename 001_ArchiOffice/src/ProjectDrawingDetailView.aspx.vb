@@ -123,6 +123,8 @@ Partial Public Class ProjectDrawingDetail
                 Dim param As Object = Request.Form(postEventSourceID).Trim
                 If param = "fp_AssignProject()" Or param = "fp_AssignContacts()" Or param = "fp_AssignDocuments()" Then
                     Call fp_Update_Existing_Record(param)
+                ElseIf param = "OpenDoc" Then
+                    downLoadFile()
                 Else
                     param = ""
                 End If

@@ -127,6 +127,8 @@ Public Class ProjectRFIDetail
                 sFunction = Request.Form(postEventSourceID).Trim
                 If sFunction = "fp_AssignProject()" Or sFunction = "fp_AssignContacts()" Or sFunction = "fp_AssignDocuments()" Then
                     fp_Update_Existing_Record(sFunction)
+                ElseIf sFunction = "OpenDoc" Then
+                    downLoadFile()
                 Else
                     sFunction = ""
                 End If

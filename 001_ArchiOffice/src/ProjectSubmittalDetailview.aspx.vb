@@ -162,6 +162,8 @@ Public Class ProjectSubmittalDetailview
                 Dim Event_Procedures As Object = Request.Form(postEventSourceID).Trim
                 If Event_Procedures = "fp_AssignProject()" Or Event_Procedures = "fp_AssignContacts()" Or Event_Procedures = "fp_AssignDocuments()" Then
                     fp_Update_Existing_Record(Event_Procedures)
+                ElseIf Event_Procedures = "OpenDoc" Then
+                    downLoadFile()
                 Else
                     Event_Procedures = ""
                 End If

@@ -52,6 +52,9 @@ Partial Public Class contact_documents : Inherits System.Web.UI.Page
             If Request.Form(Me.postEventSourceID).Trim = "ReBindGrid" Then
                 fp_GetContactDocuments()
             End If
+            If Request.Form(Me.postEventSourceID).Trim = "OpenDoc" Then
+                downLoadFile()
+            End If
         End If
 
 

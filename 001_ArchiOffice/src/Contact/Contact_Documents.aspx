@@ -7,6 +7,11 @@
 <script type="text/javascript">
   // The delete image of a row: keeps the document id for the Remove link / Remove link and file buttons.
   function BtnCallType(id) { document.getElementById('hdnDocumentId').value = id; }
+  // A row's file icon: the document's file (the row's path) is downloaded.
+  function OpenDoc(icon) {
+    document.getElementById('hdnStoreDocPath').value = icon.closest('tr').cells[1].textContent.trim();
+    __doPostBack('OpenDoc', '');
+  }
 </script>
 </head>
 <body>
@@ -22,7 +27,7 @@
     <Columns>
       <asp:BoundColumn DataField="document_id" ItemStyle-CssClass="hide" HeaderStyle-CssClass="hide" />
       <asp:BoundColumn DataField="file_unc_path" ItemStyle-CssClass="hide" HeaderStyle-CssClass="hide" />
-      <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="lnkimg" runat="server" AlternateText="Open" ImageUrl='<%# Eval("clc_file_type_icon") %>' /><asp:ImageButton ID="lnkEditDoc" runat="server" AlternateText="Edit" /><asp:ImageButton ID="cmd_deleteDoc" runat="server" AlternateText="Delete" /><asp:HiddenField ID="doctype" runat="server" Value='<%# Eval("clc_file_type") %>' /></ItemTemplate></asp:TemplateColumn>
+      <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="lnkimg" runat="server" AlternateText="Open" ImageUrl='<%# Eval("clc_file_type_icon") %>' OnClientClick="OpenDoc(this); return false;" /><asp:ImageButton ID="lnkEditDoc" runat="server" AlternateText="Edit" /><asp:ImageButton ID="cmd_deleteDoc" runat="server" AlternateText="Delete" /><asp:HiddenField ID="doctype" runat="server" Value='<%# Eval("clc_file_type") %>' /></ItemTemplate></asp:TemplateColumn>
       <asp:BoundColumn DataField="title" HeaderText="Title" SortExpression="title" />
       <asp:BoundColumn DataField="description" HeaderText="Description" SortExpression="description" />
       <asp:BoundColumn DataField="c_date" HeaderText="Date" SortExpression="c_date" />

@@ -3,7 +3,7 @@
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server"><title>ProjectSubmittalDetailview</title>
-<script type="text/javascript" src="../Scripts/aocommon.js"></script>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style>
 <script type="text/javascript">
   // A submittal clicked in the list is shown (its id, first column, then the page's bind button).
   document.addEventListener('click', function (e) {
@@ -47,7 +47,19 @@
   <ao:MonoDataGrid ID="gridSubmittals" runat="server" AutoGenerateColumns="true" />
   <asp:Label ID="Label4" runat="server" />
   <asp:LinkButton ID="lnkbtnAssignDoc" runat="server" Text="lnkbtnAssignDoc" />
-  <ao:MonoDataGrid ID="gridDocs" runat="server" AutoGenerateColumns="true" />
+  <ao:MonoDataGrid ID="gridDocs" runat="server" AutoGenerateColumns="false">
+    <Columns>
+      <asp:BoundColumn DataField="document_id" ItemStyle-CssClass="hide" HeaderStyle-CssClass="hide" />
+      <asp:BoundColumn DataField="event_document_id" ItemStyle-CssClass="hide" HeaderStyle-CssClass="hide" />
+      <asp:BoundColumn DataField="file_unc_path" ItemStyle-CssClass="hide" HeaderStyle-CssClass="hide" />
+      <asp:TemplateColumn><ItemTemplate><asp:Image ID="lnkimg" runat="server" AlternateText="Open" ImageUrl='<%# Eval("clc_file_type_icon") %>' onclick="OpenDoc(this)" /><asp:Image ID="lnkEditDoc" runat="server" AlternateText="Edit" /><asp:ImageButton ID="cmd_deleteDoc" runat="server" AlternateText="Delete" CommandName="Delete" /></ItemTemplate></asp:TemplateColumn>
+      <asp:BoundColumn DataField="Title" HeaderText="Title" />
+      <asp:BoundColumn DataField="Description" HeaderText="Description" />
+      <asp:BoundColumn DataField="Date" HeaderText="Date" />
+      <asp:BoundColumn DataField="clc_file_type" HeaderText="Type" />
+      <asp:BoundColumn DataField="clc_user_name" HeaderText="By" />
+    </Columns>
+  </ao:MonoDataGrid>
   <asp:Label ID="Label5" runat="server" />
   <asp:TextBox ID="txtCreatedDate" runat="server" />
   <asp:Label ID="Label6" runat="server" />
@@ -110,5 +122,12 @@
   <asp:HiddenField ID="hdnDelSubmittalall" runat="server" />
   <asp:HiddenField ID="hdnAOMode" runat="server" />
 </form>
+<script type="text/javascript">
+  // A document's file icon: its file (the row's path) is downloaded.
+  function OpenDoc(icon) {
+    document.getElementById('hdnStoreDocPath').value = icon.closest('tr').cells[2].textContent.trim();
+    __doPostBack('OpenDoc', '');
+  }
+</script>
 </body>
 </html>
