@@ -642,6 +642,7 @@ Public Class ProjectBugdets
         Me.hdncutofenddate.Value = scutofenddate
         Me.hdninvoicedate.Value = sInvDate
         Me.invoicedateTxt.Text = sInvDate
+        Me.txtInvNum.Text = Invoice.invoiceNumber_increment(False)
         Me.cutofenddateTxt.Text = scutofenddate
         Me.hdncutofstartdate.Value = scutofstartdate
         Me.cutofstartdateTxt.Text = scutofstartdate

@@ -336,6 +336,7 @@ Partial Public Class ProjectOptions
         hdncutofenddate.Value = cutOffEndDate
         hdninvoicedate.Value = invDate
         invoicedateTxt.Text = invDate
+        txtInvNum.Text = Invoice.invoiceNumber_increment(False)
         cutofenddateTxt.Text = cutOffEndDate
         hdncutofstartdate.Value = cutOffStartDate
         cutofstartdateTxt.Text = cutOffStartDate

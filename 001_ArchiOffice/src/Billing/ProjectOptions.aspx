@@ -211,5 +211,15 @@
   <asp:HiddenField ID="hdnDetectChanges" runat="server" />
   <asp:HiddenField ID="hdnPrintFinalizeInvoice" runat="server" />
 </form>
+<script type="text/javascript">
+  // The invoice's number, offered in the box: a number typed over it is the invoice's own (custom) number.
+  if (document.getElementById('btnContinue')) document.getElementById('btnContinue').addEventListener('click', function () {
+    var box = document.getElementById('txtInvNum');
+    if (box.value != box.defaultValue) {
+      document.getElementById('hdnInvNo').value = box.defaultValue;
+      document.getElementById('hdnCustInvNo').value = box.value;
+    }
+  });
+</script>
 </body>
 </html>

@@ -97,5 +97,15 @@
   <asp:HiddenField ID="hdncutofstartdate" runat="server" />
   <asp:HiddenField ID="hdncutofenddate" runat="server" />
 </form>
+<script type="text/javascript">
+  // The invoice's number, offered in the box: a number typed over it is the invoice's own (custom) number.
+  if (document.getElementById('btnContinue')) document.getElementById('btnContinue').addEventListener('click', function () {
+    var box = document.getElementById('txtInvNum');
+    if (box.value != box.defaultValue) {
+      document.getElementById('hdnInvNo').value = box.defaultValue;
+      document.getElementById('hdnCustInvNo').value = box.value;
+    }
+  });
+</script>
 </body>
 </html>

@@ -599,6 +599,7 @@ Public Class ProjectSummary
         hdncutofenddate.Value = sEndDate
         hdninvoicedate.Value = sInvoiceDate
         invoicedateTxt.Text = sInvoiceDate
+        txtInvNum.Text = Invoice.invoiceNumber_increment(False)
         cutofenddateTxt.Text = sEndDate
         hdncutofstartdate.Value = sStartDate
         cutofstartdateTxt.Text = sStartDate

@@ -589,6 +589,7 @@ Public Class ProjectTransaction
         hdncutofenddate.Value = _cutoffdate
         hdninvoicedate.Value = _invoicedate
         invoicedateTxt.Text = _invoicedate
+        txtInvNum.Text = Invoice.invoiceNumber_increment(False)
         cutofenddateTxt.Text = _cutoffdate
         hdncutofstartdate.Value = startdate
         cutofstartdateTxt.Text = startdate

@@ -765,6 +765,7 @@ Partial Public Class ProjectInvoiceBase
         hdncutofenddate.Value = strETDate
         hdninvoicedate.Value = strFdate
         invoicedateTxt.Text = strFdate
+        txtInvNum.Text = Invoice.invoiceNumber_increment(False)
         cutofenddateTxt.Text = strETDate
         hdncutofstartdate.Value = strSTDate
         cutofstartdateTxt.Text = strSTDate
