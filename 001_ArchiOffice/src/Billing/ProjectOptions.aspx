@@ -214,11 +214,9 @@
 <script type="text/javascript">
   // The invoice's number, offered in the box: a number typed over it is the invoice's own (custom) number.
   if (document.getElementById('btnContinue')) document.getElementById('btnContinue').addEventListener('click', function () {
-    var box = document.getElementById('txtInvNum');
-    if (box.value != box.defaultValue) {
-      document.getElementById('hdnInvNo').value = box.defaultValue;
-      document.getElementById('hdnCustInvNo').value = box.value;
-    }
+    var box = document.getElementById('txtInvNum'), custom = box.value != box.defaultValue;
+    document.getElementById('hdnInvNo').value = custom ? box.defaultValue : '';
+    document.getElementById('hdnCustInvNo').value = custom ? box.value : '';
   });
 </script>
 </body>

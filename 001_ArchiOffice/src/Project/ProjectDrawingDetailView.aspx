@@ -30,8 +30,10 @@
   <asp:HiddenField ID="hdnAOMode" runat="server" />
   <iframe id="frameDetail" name="frameDetail"></iframe>
   <script>
-    // The record itself is edited in the detail page, with this page's query string.
-    document.getElementById('frameDetail').src = 'ProjectDrawingDetail.aspx' + location.search;
+    // The record itself is edited in the detail page, with this page's query string; the page's code
+    // asks for it again (RefreshbottomGrid) after a load, a filter or a delete.
+    function RefreshbottomGrid(projectId) { document.getElementById('frameDetail').src = 'ProjectDrawingDetail.aspx' + location.search; }
+    RefreshbottomGrid();
   </script>
 </form>
 </body>
