@@ -3,6 +3,8 @@
 <!DOCTYPE html>
 <html>
 <head runat="server"><title>ContactSearch</title>
+<%-- The main application's type-ahead (its lists come from its AOAjax.ashx, at the site's root). --%>
+<script type="text/javascript" src="../../Scripts/aocommon.js"></script>
 <script type="text/javascript" src="../Scripts/aocommon.js"></script>
 </head>
 <body>
@@ -96,5 +98,9 @@
   </asp:Panel>
   <asp:HiddenField ID="hndcomtype" runat="server" />
 </form>
+<script type="text/javascript">
+  // Communication type: the box offers the types by name; the search is made on the picked type's id.
+  teTypeAhead('txtcommunication_type_id_ft', function (id) { document.getElementById('hndcomtype').value = id; }, 'pref_communication_types&buildQuery=true&textFld=description&valueFld=communication_type_id');
+</script>
 </body>
 </html>
