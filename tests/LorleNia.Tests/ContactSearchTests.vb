@@ -1,0 +1,45 @@
+Imports System.Data.SqlClient
+Imports System.Text.RegularExpressions
+
+''' <summary>The Report Center's contact search, as its page's script posts it.</summary>
+<Collection("ReportCenter")>
+Public Class ContactSearchTests
+    Private ReadOnly _f As ReportCenterFixture
+
+    Public Sub New(f As ReportCenterFixture)
+        _f = f
+    End Sub
+
+    Private Function Scalar(sql As String, ParamArray parameters As Object()) As Object
+        Using cn As New SqlConnection(_f.ConnectionString), cmd As New SqlCommand(sql, cn)
+            For i = 0 To parameters.Length - 1
+                cmd.Parameters.AddWithValue("@p" & i, parameters(i))
+            Next
+            cn.Open()
+            Return cmd.ExecuteScalar()
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub ContactSearch_CommunicationTypePicked_FindsTheContactsWithOne()
+        Dim contact As Guid = Guid.NewGuid(), address As Guid = Guid.NewGuid()
+        Dim email = Scalar("SELECT communication_type_id FROM pref_communication_types WHERE description = 'Email'")
+        Scalar("INSERT INTO contact (contact_id, contact_name, ol_client_id) VALUES (@p0, 'Vera Quill', 1)", contact)
+        Scalar("INSERT INTO address (address_id, contact_id, tab_number, ol_client_id) VALUES (@p0, @p1, 1, 1)", address, contact)
+        Scalar("INSERT INTO communications (communication_id, contact_id, address_id, communication_type_id, description, sort_order, ol_Client_ID) VALUES (NEWID(), @p0, @p1, @p2, 'vera@quill.example', 1, 1)", contact, address, email)
+        Dim expected = CInt(Scalar("SELECT COUNT(DISTINCT contact_id) FROM communications WHERE communication_type_id = @p0", email))
+        ' The user may run the standard Contact List.
+        Scalar("INSERT INTO user_security_report (users_security_report_id, report_id, user_id, is_allowed, ol_client_id) SELECT NEWID(), report_id, @p0, 1, 1 FROM report R WHERE name = 'Contact List' " &
+               "AND NOT EXISTS (SELECT 1 FROM user_security_report S WHERE S.report_id = R.report_id AND S.user_id = @p0)", _f.UserID)
+        Dim b = _f.Launch("ReportCenter")
+        Dim node = Regex.Match(b.Body, "__doPostBack\(&#39;tvStandardReports&#39;,&#39;(sel\|[0-9_]+)&#39;\)"">Contact List</a>")
+        Assert.True(node.Success, b.Body)
+        b.PostBack("tvStandardReports", values:=New Dictionary(Of String, String) From {{"__EVENTARGUMENT", node.Groups(1).Value}})
+        b.PostBack(button:="btnSearch")
+        Dim search = b.OpenWindow()
+        ' The type picked: its name in the box, its id in hndcomtype (the type-ahead's pick).
+        search.PostBack(button:="btnsearch", values:=New Dictionary(Of String, String) From {{"txtcommunication_type_id_ft", "Email"}, {"hndcomtype", email.ToString()}})
+        Assert.Contains("fp_SetRecordCount(" & expected & ");", search.Body)
+    End Sub
+
+End Class
