@@ -70,7 +70,7 @@ Public Class PageFillersTests
         Dim file As String = Path.Combine(Path.GetTempPath(), "pf_" & Guid.NewGuid().ToString("N") & ".txt")
         IO.File.WriteAllText(file, "ground floor notes")
         Dim b = LoggedIn()
-        Dim document As Guid = Guid.NewGuid(), contact = NewContact(b, "Ines", "Wald")
+        Dim document As Guid = Guid.NewGuid(), contact = NewContact(b, "Piet", "Wald")
         _f.Scalar("INSERT INTO document (document_id, file_unc_path, title, clc_file_type, document_status, is_folder, ol_client_id) VALUES (@p0, @p1, 'Floor notes', 'Text', 'active', 0, 1)", document, file)
         _f.Scalar("INSERT INTO document_contact (document_contact_id, document_id, contact_id, ol_client_id) VALUES (NEWID(), @p0, @p1, 1)", document, contact)
         b.Get("Contact/Contact_Documents.aspx")
@@ -100,7 +100,7 @@ Public Class PageFillersTests
     <Fact>
     Public Sub InvoiceOptions_NumberTypedOverTheOffer_IsTheInvoicesCustomNumber()
         Dim b = LoggedIn()
-        Dim project As Guid = Guid.NewGuid(), client = NewContact(b, "Client", "Millyard"), jobCode As Guid = Guid.NewGuid()
+        Dim project As Guid = Guid.NewGuid(), client = NewContact(b, "Roy", "Millyard"), jobCode As Guid = Guid.NewGuid()
         _f.Scalar("INSERT INTO project (project_id, project_number, project_name, status, contact_id, project_type_display, ol_client_id) VALUES (@p0, 'PF-302', 'Mill Yard', 'Active', @p1, 'Billable', 1)", project, client)
         _f.Scalar("INSERT INTO project_job_code (project_job_code_id, project_id, job_code_name, ol_client_id, flag_cap) VALUES (@p0, @p1, 'Design', 1, 0)", jobCode, project)
         _f.Scalar("INSERT INTO project_bill (project_bill_id, project_id, ol_client_id, invoice_method, flag_invoice_time, flag_invoice_exp, invoice_report, invoice_balance_due, flag_show_retainer, tax_method, " &
