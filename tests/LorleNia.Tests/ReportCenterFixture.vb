@@ -15,7 +15,7 @@ Public Class ReportCenterFixture
     Public ReadOnly UserID As Guid = Guid.NewGuid()
     ' The master rows' report category, its "Project List" report and the "Invoice Type A" template.
     Public Shared ReadOnly CategoryID As New Guid("c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a01")
-    Public Shared ReadOnly ProjectListID As New Guid("c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a02")
+    Public Shared ReadOnly ProjectListID As New Guid("00000002-0000-0000-0000-000000000000")
     Public Shared ReadOnly TemplateID As New Guid("c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a03")
     Public ReadOnly BaseUrl As String
     Public ReadOnly ConnectionString As String

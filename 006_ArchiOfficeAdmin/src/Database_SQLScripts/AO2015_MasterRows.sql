@@ -314,10 +314,14 @@ GO
 -- report, report_category: the Report Center's "Project List" (the report 001 ProjectList prints by
 -- name, filtering PROJID; its sort choices in Reports.4/.5 are the columns below) under one heading,
 -- in the category the report rights pages (WorkGroupReports, UsersReports) list it by.
+-- Reports of a kind the Report Center (Reports.6, Reports.8) reads filters for by report id carry that
+-- id: Project List 00000002 (project STATUS), Print Summary 00000008 (the project billing summary's
+-- show-outstanding box), Invoice Statement 00000115 and Invoice List 0000001D (INVDATE range), Time
+-- Expense List 00000078 (slip date range).
 INSERT INTO [dbo].[report_category] ([report_category_id], [name]) VALUES (N'c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a04', N'Project Reports')
 INSERT INTO [dbo].[report] ([report_id], [name], [sort_order], [flag_system], [IsCustom], [ol_client_id]) VALUES ('c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a01', N'Project Reports', 1, 1, 0, 1)
 INSERT INTO [dbo].[report] ([report_id], [parent_id], [name], [title], [sort_order], [flag_system], [IsCustom], [base_table_name], [ol_client_id], [report_category_id], [sql_query])
-    VALUES ('c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a02', 'c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a01', N'Project List', N'Project List', 1, 1, 0, N'project', 1, N'c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a04',
+    VALUES ('00000002-0000-0000-0000-000000000000', 'c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a01', N'Project List', N'Project List', 1, 1, 0, N'project', 1, N'c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a04',
     N'SELECT LOWER(CAST(P.project_id AS nvarchar(36))) AS PROJID, P.project_number AS PROJNO, P.project_name AS PROJNAME, P.project_type_display AS PROJTYPE, P.status AS STATUS, PC.first_name AS PRINCFIRST, PC.last_name AS PRINCLAST, LC.first_name AS LEADERFIRST, LC.last_name AS LEADERLAST, C.first_name AS CONFIRST, C.last_name AS CONLAST FROM project P LEFT JOIN user_table PU ON P.principle_id = PU.user_id LEFT JOIN contact PC ON PU.contact_id = PC.contact_id LEFT JOIN user_table LU ON P.project_leader_id = LU.user_id LEFT JOIN contact LC ON LU.contact_id = LC.contact_id LEFT JOIN contact C ON P.contact_id = C.contact_id')
 -- report: "Invoice Statement by Client", the client statement 001 Contact_Invoice and Project_Invoices
 -- print by name, filtering CONID (the client's contact id) over the finalized invoices.
@@ -338,10 +342,10 @@ INSERT INTO [dbo].[report] ([report_id], [parent_id], [name], [title], [sort_ord
 -- report: "Invoice Statement" and "Print Summary", the project statement and billing summary 001
 -- Project_Invoices (the project's Invoices tab) prints by name, filtering PROJNO.
 INSERT INTO [dbo].[report] ([report_id], [parent_id], [name], [title], [sort_order], [flag_system], [IsCustom], [base_table_name], [ol_client_id], [report_category_id], [sql_query])
-    VALUES ('e1f0a3c4-2b6d-4c8e-9a71-5d3f2b1c0a01', 'c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a01', N'Invoice Statement', N'Invoice Statement', 3, 1, 0, N'invoice', 1, N'c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a04',
+    VALUES ('00000115-0000-0000-0000-000000000000', 'c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a01', N'Invoice Statement', N'Invoice Statement', 3, 1, 0, N'invoice', 1, N'c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a04',
     N'SELECT P.project_number AS PROJNO, P.project_name AS PROJNAME, I.invoice_number AS INVNO, I.invoice_date AS INVDATE, I.invoice_amount AS INVAMOUNT, ISNULL(I.invoice_paid, 0) AS INVPAID, ISNULL(I.invoice_amount, 0) - ISNULL(I.invoice_paid, 0) AS BALANCE FROM invoice I INNER JOIN project P ON I.project_id = P.project_id WHERE I.flag_finalized = 1')
 INSERT INTO [dbo].[report] ([report_id], [parent_id], [name], [title], [sort_order], [flag_system], [IsCustom], [base_table_name], [ol_client_id], [report_category_id], [sql_query])
-    VALUES ('e1f0a3c4-2b6d-4c8e-9a71-5d3f2b1c0a02', 'c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a01', N'Print Summary', N'Print Summary', 4, 1, 0, N'invoice', 1, N'c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a04',
+    VALUES ('00000008-0000-0000-0000-000000000000', 'c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a01', N'Print Summary', N'Print Summary', 4, 1, 0, N'invoice', 1, N'c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a04',
     N'SELECT P.project_number AS PROJNO, P.project_name AS PROJNAME, COUNT(I.invoice_id) AS INVCOUNT, SUM(ISNULL(I.invoice_amount, 0)) AS INVAMOUNT, SUM(ISNULL(I.invoice_paid, 0)) AS INVPAID, SUM(ISNULL(I.invoice_amount, 0) - ISNULL(I.invoice_paid, 0)) AS BALANCE FROM invoice I INNER JOIN project P ON I.project_id = P.project_id WHERE I.flag_finalized = 1 GROUP BY P.project_number, P.project_name')
 -- report: "Project Summary", the billing summary 001 ProjectSummary prints for its project (the
 -- report whose SPExeCommand query takes the project as @PROJID); the Report Center runs its sql_query,
@@ -376,10 +380,10 @@ INSERT INTO [dbo].[report] ([report_id], [parent_id], [name], [title], [sort_ord
 -- InvoiceList (Billing > Invoice List) print by name, filtering TEID and INVID to the listed slips and
 -- invoices.
 INSERT INTO [dbo].[report] ([report_id], [parent_id], [name], [title], [sort_order], [flag_system], [IsCustom], [base_table_name], [ol_client_id], [report_category_id], [sql_query])
-    VALUES ('b3d9e4f1-6a2c-4e7b-9f05-1c8a2d7e3b01', 'c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a01', N'Time Expense List', N'Time Expense List', 8, 1, 0, N'time_expense', 1, N'c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a04',
+    VALUES ('00000078-0000-0000-0000-000000000000', 'c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a01', N'Time Expense List', N'Time Expense List', 8, 1, 0, N'time_expense', 1, N'c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a04',
     N'SELECT LOWER(CAST(TE.time_expense_id AS nvarchar(36))) AS TEID, TE.slip_date AS SLIPDATE, CASE WHEN TE.slip_type_id = 1 THEN ''Time'' ELSE ''Expense'' END AS SLIPTYPE, U.clc_user_name AS EMPLOYEE, P.project_number AS PROJNO, P.project_name AS PROJNAME, TE.clc_display_phasename AS PHASE, TE.clc_display_jobcodename AS JOBCODE, TE.description AS DESCRIPTION, TE.hours AS HOURS, TE.bill_rate AS RATE, TE.total AS TOTAL FROM time_expense TE LEFT JOIN project P ON TE.project_id = P.project_id LEFT JOIN user_table U ON TE.user_id = U.user_id')
 INSERT INTO [dbo].[report] ([report_id], [parent_id], [name], [title], [sort_order], [flag_system], [IsCustom], [base_table_name], [ol_client_id], [report_category_id], [sql_query])
-    VALUES ('b3d9e4f1-6a2c-4e7b-9f05-1c8a2d7e3b02', 'c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a01', N'Invoice List', N'Invoice List', 9, 1, 0, N'invoice', 1, N'c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a04',
+    VALUES ('0000001D-0000-0000-0000-000000000000', 'c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a01', N'Invoice List', N'Invoice List', 9, 1, 0, N'invoice', 1, N'c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a04',
     N'SELECT LOWER(CAST(I.invoice_id AS nvarchar(36))) AS INVID, I.invoice_number AS INVNO, I.invoice_date AS INVDATE, P.project_number AS PROJNO, P.project_name AS PROJNAME, C.contact_name AS CONNAME, CASE WHEN I.flag_draft = 1 THEN ''Draft'' ELSE ''Final'' END AS STATUS, I.invoice_amount AS INVAMOUNT, ISNULL(I.invoice_paid, 0) AS INVPAID, ISNULL(I.invoice_amount, 0) - ISNULL(I.invoice_paid, 0) AS BALANCE FROM invoice I LEFT JOIN project P ON I.project_id = P.project_id LEFT JOIN contact C ON I.contact_id = C.contact_id')
 INSERT INTO [dbo].[security_group_report] ([security_group_report_id], [report_id], [security_group_id], [is_allowed], [ol_client_id])
     SELECT NEWID(), [report_id], '00000001-0000-0000-0000-000000000000', 1, 1 FROM [dbo].[report]
