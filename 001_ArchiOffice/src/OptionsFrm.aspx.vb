@@ -542,7 +542,11 @@ Public Class OptionsFrm
     End Sub
     Protected Sub ViewDraftBtn_Click(sender As Object, e As EventArgs) Handles ViewDraftBtn.Click
         Session.Item("CalledFrom") = "Billing/InvReview.aspx"
-        gp_OpenReport("IR", Session, Me.Page, True, False)
+        ' The draft is shown in the Report Center's viewer, handed over by its number as the other invoice prints do.
+        Using cmd As New SqlCommand("SELECT invoice_number FROM invoice WHERE project_id = @pid AND flag_draft = 1", Session("cnGlobal"))
+            cmd.Parameters.AddWithValue("@pid", Guid.Parse(CStr(Session("pid"))))
+            Invoice.gf_BulkPreviewInvoice({CStr(cmd.ExecuteScalar())})
+        End Using
     End Sub
 
     ''' <summary>
