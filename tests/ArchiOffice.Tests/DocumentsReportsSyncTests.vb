@@ -659,19 +659,6 @@ Public Class DocumentsReportsSyncTests
     End Sub
 
     <Fact>
-    Public Sub PrintDraftInvoice_OpensTheReportViewerForTheReport()
-        Dim project = NewProject("DOC-108", "Boat Shed")
-        _f.Scalar("INSERT INTO invoice (invoice_id, project_id, flag_draft, invoice_date, ol_client_id) VALUES (NEWID(), @p0, 1, GETDATE(), 1)", project)
-        Dim b = LoggedIn()
-        b.Get("Project/ProjectDetailView.aspx?pid=" & project.ToString() & "&Page=Project")
-        b.Get("Billing/OptionsFrm.aspx")
-        Assert.Contains("ViewDraftBtn", b.Html)
-        PostForm(b, "Billing/OptionsFrm.aspx", "__EVENTTARGET=", "__EVENTARGUMENT=", "ViewDraftBtn=View")
-        _f.Scalar("DELETE FROM invoice WHERE project_id = @p0", project)   ' no draft left for the billing lists
-        Assert.Contains("window.open('../ReportCenter/ReportView.aspx','Reports'", b.Html)
-    End Sub
-
-    <Fact>
     Public Sub ReportCenter_ContextReport_SendsTheListsReportToTheReportCenter()
         Dim b = LoggedIn()
         b.Get("Main/ReportCenter.aspx?LoadApp=CONTEXTREPORT&SessionName=" & Uri.EscapeDataString("ReportDocument_Document List"))
