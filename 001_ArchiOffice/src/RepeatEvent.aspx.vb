@@ -66,7 +66,7 @@ Partial Public Class RepeatEvent
             End If
             events.GenerateEventOcurrences2(eventID, newSeries, occurrences - 1, stepDays, rangeType, start.ToString(), finish.ToString())
             data.AddParameter("@series", SqlDbType.UniqueIdentifier, New Guid(newSeries))
-            data.ExecuteSql("UPDATE event SET flag_repeating_event = 1 WHERE event_recurrence_id = @series")
+            data.ExecuteSql("UPDATE event SET flag_repeating_event = 1, event_date = start_datetime WHERE event_recurrence_id = @series")
         ElseIf changed = "Ask" Then
             lblMessage.Text = "Events of this series are synchronized with Outlook: their pattern cannot be changed here."
             Exit Sub
