@@ -196,15 +196,27 @@
   teTypeAhead('txtProjectName', 'HiddenProjectName', 'PROJECT_AJAX', teValueOf('HiddenEmpName'));
   teTypeAhead('txtPhaseName', 'HiddenPhaseName', 'Project_Phase_ajax', teValueOf('HiddenProjectName'));
   teTypeAhead('txtJobCodeName', 'HiddenJobCodeName', 'ProjectJob_Code_ajax', teValueOf('HiddenPhaseName'));
-  // The job code's bill rate in the rate box (AOAjax's getRateTax).
+  // The job code's bill rate in the rate box (AOAjax's getRateTax); an expense slip takes its expense type's.
   document.getElementById('txtJobCodeName').addEventListener('change', function () {
     var jobCode = teValueOf('HiddenJobCodeName')(), user = teValueOf('HiddenEmpName')();
-    if (!jobCode || !user) return;
+    if (!jobCode || !user || document.getElementById('optExpense').checked) return;
     var xhr = new XMLHttpRequest();
     xhr.open('GET', '../AOAjax.ashx?CustomCall=getRateTax&RateType=JobCode&userID=' + encodeURIComponent(user) + '&job_code_id=' + encodeURIComponent(jobCode));
     xhr.onload = function () {
       var rate = xhr.responseText ? JSON.parse(xhr.responseText).billRate : null;
       if (rate != null) document.getElementById('txtRate').value = rate;
+    };
+    xhr.send();
+  });
+  // The expense type's amount in the rate box and its quantity in an empty hours box (as the expense log's entry line).
+  document.getElementById('ddExpenseType').addEventListener('change', function () {
+    if (!this.value) return;
+    var xhr = new XMLHttpRequest();
+    xhr.open('GET', '../AOAjax.ashx?CustomCall=getRateTax&RateType=Accountcode&userID=' + encodeURIComponent(teValueOf('HiddenEmpName')()) + '&account_id=' + encodeURIComponent(this.value));
+    xhr.onload = function () {
+      var rate = xhr.responseText ? JSON.parse(xhr.responseText) : {};
+      if (rate.billRate != null) document.getElementById('txtRate').value = rate.billRate;
+      if (rate.quantity != null && !document.getElementById('txtHours').value) document.getElementById('txtHours').value = rate.quantity;
     };
     xhr.send();
   });
