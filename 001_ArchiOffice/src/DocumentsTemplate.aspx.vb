@@ -803,7 +803,7 @@ Partial Class DocumentsTemplate
                 If tvTemplate.SelectedNode.Value.Split(New Char() {"^"c})(0).ToUpper = "FILE" Then
                     Exit Function
                 Else
-                    ExiFilePath = (tvTemplate.SelectedNode.Value.Split(New Char() {"^"c})(2) & "/" & System.IO.Path.GetFileName(dlgFileUpload.FileName))
+                    ExiFilePath = (tvTemplate.SelectedNode.Value.Split(New Char() {"^"c})(2).TrimEnd("\"c, "/"c) & "/" & System.IO.Path.GetFileName(dlgFileUpload.FileName)).Replace("/", "\")
                 End If
             Else
                 ExiFilePath = ViewState("StoragePathWin") & System.IO.Path.GetFileName(dlgFileUpload.FileName)
