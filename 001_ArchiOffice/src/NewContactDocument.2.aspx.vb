@@ -129,8 +129,8 @@ Partial Public Class NewContactDocument
                         GoTo a
                     End If
                     treenode.Value = "folder^^" + x.FullName + "^" + x.Name + "^" + x.CreationTime + "^0"
-                    ' Mono's TreeView writes no node value into the page: the folder's path goes in its tip, which the page's script sends as hdnNodePath.
-                    treenode.ToolTip = x.FullName
+                    ' Mono's TreeView writes no node value into the page: the folder's path (with \) goes in its tip, which the page's script sends as hdnNodePath.
+                    treenode.ToolTip = x.FullName.Replace("/", "\")
                     node.ChildNodes.Add(treenode)
                     FillChildNodes(pPath & "\" & x.Name, treenode, TreeViewName)
                     If TreeViewName = "" Then
