@@ -217,6 +217,7 @@ Public Class FolderList
             ElseIf Session("pSelMode") = "Folder" Then
                 phyDirectoryToRead = e.Node.ValuePath
                 phyDirectoryToRead = phyDirectoryToRead.Replace("/", "\")
+                phyDirectoryToRead = phyDirectoryToRead.Replace("\\", "\")
                 If System.IO.Directory.Exists(phyDirectoryToRead) Then
                     Dim arysubFolder As String() = Directory.GetDirectories(phyDirectoryToRead)
                     For Each strFolderName As String In arysubFolder
