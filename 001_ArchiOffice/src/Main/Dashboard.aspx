@@ -53,6 +53,9 @@
     document.getElementById("hdnFilters_Payments").value = flagField == "hdnFilters_Payments" ? "True" : "";
     document.getElementById("hdnFilters_ProjPerformance").value = flagField == "hdnFilters_ProjPerformance" ? "True" : "";
     document.getElementById("hdn_charId").value = chartId;
+    // The performance, invoicing, profitability and receivables charts filter by principals (chkPrincipalPP), the others by any user.
+    var byPrincipal = /^(00000000-0000-0000-0000-000000000000|DE8315BC-5331-4B88-BAF3-D5A51A4C8D3D|969EA518-5D3C-4FC1-AAF7-629D435A1206|3B3B98B5-875A-40C0-8699-CFB5E29BA0A7)$/i.test(chartId);
+    [["chkPrincipalPP", byPrincipal], ["chkPrincipal", !byPrincipal]].forEach(function (l) { var e = document.getElementById(l[0]); if (e) e.style.display = l[1] ? "" : "none"; });
     aoAjax("GetDashboardFilters&chart_id=" + chartId + "&form_name=Dashboard", function (text) {
       var row = text == "0" ? {} : JSON.parse(text).DashboardChartFilters[0];
       var tick = function (listId, values) {
