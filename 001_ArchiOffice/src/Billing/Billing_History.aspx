@@ -29,6 +29,8 @@
   <asp:DropDownList ID="ddlrowsno" runat="server" AutoPostBack="true"><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
   <asp:LinkButton ID="lnkList" runat="server" Text="lnkList" />
   <asp:LinkButton ID="lnkPrint" runat="server" Text="lnkPrint" />
+  <%-- E-mails the selected invoices to their clients: the page reads the postback "sendEmails" (its argument: a window for each). --%>
+  <a id="lnkEmail" href="#" onclick="__doPostBack('sendEmails', 'false'); return false;">E-mail</a>
   <asp:GridView ID="historyGrd" runat="server" AutoGenerateColumns="false" AllowSorting="true" AllowPaging="true" PageSize="25">
     <Columns>
       <asp:BoundField DataField="invoice_number" HeaderText="Invoice #" SortExpression="invoice_number" />
