@@ -42,18 +42,19 @@ Public Class MergedJobsTests
         Assert.DoesNotContain(chartOf("hdnFilters_TE"), principalCharts)
     End Sub
 
-    ''' <summary>Billing History's E-mail link mails the ticked invoice: the invoice opens to be mailed (then frmEmail).</summary>
-    <Fact>
-    Public Sub BillingHistory_EmailLink_OpensTheMailWindowOnTheTickedInvoice()
+    ''' <summary>The E-mail link of Billing History and Outstanding mails the ticked invoice: the invoice opens to be mailed (then frmEmail).</summary>
+    <Theory>
+    <InlineData("Billing/Billing_History.aspx", "historyGrd")>
+    <InlineData("Billing/Billing_Outstanding.aspx", "outstandingGrd")>
+    Public Sub BillingLists_EmailLink_OpensTheTickedInvoiceToBeMailed(ByVal page As String, ByVal grid As String)
         Dim project As Guid = Guid.NewGuid(), client As Guid = Guid.NewGuid()
         _f.Scalar("INSERT INTO contact (contact_id, contact_name) VALUES (@p0, 'Mailed Client')", client)
         _f.Scalar("INSERT INTO project (project_id, project_number, project_name, status, contact_id, project_type_display, ol_client_id) VALUES (@p0, 'ML-1', 'Mailed Hall', 'Active', @p1, 'Billable', 1)", project, client)
         _f.Scalar("INSERT INTO project_bill (project_bill_id, project_id, ol_client_id, invoice_method, invoice_report) VALUES (NEWID(), @p0, 1, 'Hourly Rate', @p1)", project, New Guid("c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a03"))
         _f.Scalar("INSERT INTO invoice (invoice_id, invoice_number, contact_id, project_id, flag_finalized, invoice_amount, invoice_date, ol_client_id) VALUES (@p0, 'ML-INV-1', @p1, @p2, 1, 500, @p3, 1)", Guid.NewGuid(), client, project, Date.Today)
-        Const page As String = "Billing/Billing_History.aspx"
         Dim b = New Browser(_f).Login("Admin", "Admin", NameOf(MergedJobsTests)).Get("Billing/Billing.aspx").Get(page)
         b.Submit(page, "ddlprojects=" & project.ToString(), "__EVENTTARGET=ddlprojects")
-        Dim row = Regex.Match(b.Html, "name=""(historyGrd\$ctl\d+\$chkSelect)""").Groups(1).Value
+        Dim row = Regex.Match(b.Html, "name=""(" & grid & "\$ctl\d+\$chkSelect)""").Groups(1).Value
         Dim link = Regex.Match(b.Html, "id=""lnkEmail""[^>]*__doPostBack\('(\w+)', '(\w+)'\)")
         Assert.True(link.Success AndAlso row <> "", b.Html)
         b.Submit(page, row & "=on", "__EVENTTARGET=" & link.Groups(1).Value, "__EVENTARGUMENT=" & link.Groups(2).Value)

@@ -23,6 +23,8 @@
   <asp:ImageButton ID="cmdcleartodate" runat="server" AlternateText="cmdcleartodate" />
   <asp:DropDownList ID="ddlrowsno" runat="server" AutoPostBack="true"><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
   <asp:LinkButton ID="lnkList" runat="server" Text="lnkList" />
+  <%-- E-mails the selected invoices to their clients: the page reads the postback "sendEmails" (its argument: a window for each). --%>
+  <a id="lnkEmail" href="#" onclick="__doPostBack('sendEmails', 'false'); return false;">E-mail</a>
   <asp:GridView ID="outstandingGrd" runat="server" AutoGenerateColumns="false" AllowSorting="true" AllowPaging="true" PageSize="25">
     <Columns>
       <asp:BoundField DataField="PID" HeaderText="Project ID" SortExpression="PID"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundField>

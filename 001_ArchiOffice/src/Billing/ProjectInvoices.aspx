@@ -26,7 +26,7 @@
   <a id="lnkDeleteDraft" runat="server" href="#">lnkDeleteDraft</a>
   <a id="lnkFinDraft" runat="server" href="#">lnkFinDraft</a>
   <asp:LinkButton ID="lnkList" runat="server" Text="lnkList" />
-  <a id="lnkEmail" runat="server" href="#">lnkEmail</a>
+  <a id="lnkEmail" runat="server" href="#" onclick="__doPostBack('sendEmails', ''); return false;">lnkEmail</a>
   <asp:GridView ID="projectinvoicesGrd" runat="server" AutoGenerateColumns="false" DataKeyNames="invoice_id" ShowFooter="true" AllowPaging="true" AllowSorting="true">
     <Columns>
       <asp:TemplateField><ItemTemplate><input type="checkbox" id="chkSelect" runat="server" /><asp:HiddenField ID="invoiceid" runat="server" Value='<%# Eval("invoice_id") %>' /></ItemTemplate></asp:TemplateField>

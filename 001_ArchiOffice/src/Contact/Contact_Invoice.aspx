@@ -23,6 +23,7 @@
   <asp:LinkButton ID="lnkList" runat="server" Text="lnkList" />
   <asp:LinkButton ID="lnkFind" runat="server" Text="lnkFind" />
   <asp:LinkButton ID="lnkPrintClientStatement" runat="server" Text="lnkPrintClientStatement" />
+  <a id="lnkEmail" href="#" onclick="sendEmails(); return false;">E-mail</a>
   <asp:DataGrid ID="grid_invoice" runat="server" AutoGenerateColumns="false" AllowPaging="true" AllowSorting="true" ShowFooter="true">
     <Columns>
       <asp:BoundColumn DataField="invoice_id" ItemStyle-CssClass="hide" HeaderStyle-CssClass="hide" FooterStyle-CssClass="hide" />
