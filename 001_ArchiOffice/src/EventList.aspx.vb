@@ -275,7 +275,7 @@ Partial Public Class EventList
                 CType(e.Item.FindControl("cmd_copyitem"), ImageButton).Attributes.Add("onclick", "javascript: ShowSecurityMessage('View Event Details (personal)','Calendar'); return false;")
             Else
                 CType(e.Item.FindControl("cmd_copyitem"), ImageButton).Attributes.Add("onclick", "window.location='../Cal/CalendarDetailView.aspx?SelectedTab=EventDetails&pEventID=" & CType(e.Item.FindControl("hdnEventId"), HiddenField).Value &
-                                                                                                "&Page=Calendar';")
+                                                                                                "&Page=Calendar'; return false;")
             End If
             CType(e.Item.FindControl("imgDuplicateButton"), Image).Attributes.Add("onclick", "javascript: ShowDuplicateMessage(" & CType(e.Item.FindControl("hdnEventId"), HiddenField).Value & "); return false;")
 

@@ -294,7 +294,7 @@ Partial Public Class ProjectList
             DirectCast(e.Item.FindControl("cmd_copyitem"), ImageButton).Attributes.Add("onclick", _
                                     "window.location='../Project/ProjectDetailView.aspx?pid=" & Convert.ToString(pguid) & _
                                     " &pnum= " & System.Web.HttpUtility.JavaScriptStringEncode(Convert.ToString(pnum)) & _
-                                    " &pname= " & System.Web.HttpUtility.JavaScriptStringEncode(pname) & "&Page=Project';")
+                                    " &pname= " & System.Web.HttpUtility.JavaScriptStringEncode(pname) & "&Page=Project'; return false;")
 
             If Session("ProjectSec")(12) = "1" Then
             Else
