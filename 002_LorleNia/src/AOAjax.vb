@@ -111,6 +111,9 @@ Partial Public Class AOAjax
                                 dt = project_task.gf_getProjectTaskForAjaxList(Guid.Parse(queryID), hasParentKey, parentKey, hasTask)
                             Case "CSITBL".ToUpper
                                 dt = TypeHelper.gf_GetDataTable("SELECT distinct code as text,vl_values_id as value From value_lists_values where vl_id='26';")
+                            Case Else
+                                ' A list the page keeps in the session under the name it asks for.
+                                dt = TryCast(context.Session(tblName), DataTable)
                         End Select
 
                     End If

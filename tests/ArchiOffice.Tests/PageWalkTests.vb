@@ -37,4 +37,36 @@ Public Class PageWalkTests
         Dim click As String = OnClick(b.Html, "cmd_copyitem")
         Assert.Matches("^window\.location='\.\./Cal/CalendarDetailView\.aspx\?[^']*pEventID=\d+[^']*'; return false;$", click)
     End Sub
+
+    <Fact>
+    Public Sub ProjectLogs_DrawingStatusTypeAheadAnswersTheListThePageKeeps()
+        Dim project As Guid = CType(_f.Scalar("SELECT project_id FROM project WHERE project_number = 'P-1001'"), Guid)
+        Dim b = New Browser(_f).Login("Admin", "Admin", NameOf(PageWalkTests))
+        b.Get("Project/ProjectDetailView.aspx?pid=" & project.ToString() & "&Page=Project")
+        b.Get("Project/ProjectLogs.aspx")
+        Assert.Contains("GetItems(this,event,'DrawingStatus_ajax',false)", Web.HttpUtility.HtmlDecode(b.Html))
+        ' What the status box's type-ahead asks for: the statuses with their ids, for Hiddenstatus.
+        b.Get("AOAjax.ashx?CustomCall=typeAhead&tableName=DrawingStatus_ajax&ID=")
+        Dim id As String = _f.Scalar("SELECT vl_values_id FROM value_lists_values WHERE vl_id = 14 AND description = 'Preliminary'").ToString()
+        Assert.Matches(New Regex("""ID"":""Preliminary \|\. " & id & """", RegexOptions.IgnoreCase), b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub LogsDetailsAndLists_ListAndFindLinksOpenTheirPages()
+        Dim b = New Browser(_f).Login("Admin", "Admin", NameOf(PageWalkTests))
+        For Each pair In {"Project/ProjectDrawingDetailView.aspx|lnkcmd_mylist|../ListForms/DrawingList.aspx", "Project/ProjectDrawingDetailView.aspx|lnkfind|../Search/DrawingSearch.aspx",
+                          "Project/ProjectRFIDetailView.aspx|lnkcmd_mylist|../ListForms/RFIList.aspx", "Project/ProjectRFIDetailView.aspx|lnkfind|../Search/RFISearch.aspx",
+                          "Project/ProjectNotesDetailview.aspx|lnkfind|../Search/NotesSearch.aspx", "Project/ProjectNotesDetailview.aspx|lnkrefind|../ListForms/NotesList.aspx",
+                          "ListForms/DrawingList.aspx|drawingListFindLink|../Search/DrawingSearch.aspx", "ListForms/RFIList.aspx|rfiListFindLink|../Search/RFISearch.aspx",
+                          "ListForms/NotesList.aspx|notesListFindLink|../Search/NotesSearch.aspx", "ListForms/SubmittalsList.aspx|submittalsListFindLink|../Search/SubmittalsSearch.aspx"}
+            Dim p = pair.Split("|"c)
+            b.Get(p(0) & "?Page=Project&LogPage=Project")
+            Assert.True(b.Status = 200, p(0) & ": " & b.Html)
+            Dim tag As Match = Regex.Match(Web.HttpUtility.HtmlDecode(b.Html), "<a[^>]*\sid=""" & p(1) & """[^>]*>")
+            Assert.True(tag.Success, pair)
+            Assert.Matches("(href=""|location.href=')" & Regex.Escape(p(2)), tag.Value)
+            b.Get(New Uri(New Uri(_f.BaseUrl & p(0)), p(2)).PathAndQuery.TrimStart("/"c))
+            Assert.True(b.Status = 200, p(2) & ": " & b.Html)
+        Next
+    End Sub
 End Class

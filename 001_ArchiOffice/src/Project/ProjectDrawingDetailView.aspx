@@ -7,8 +7,8 @@
 <form id="Form1" runat="server">
   <asp:ScriptManager ID="ScriptManager1" runat="server" />
   <asp:LinkButton ID="LnkDel" runat="server" Text="LnkDel" />
-  <asp:LinkButton ID="lnkcmd_mylist" runat="server" Text="lnkcmd_mylist" />
-  <asp:LinkButton ID="lnkfind" runat="server" Text="lnkfind" />
+  <asp:LinkButton ID="lnkcmd_mylist" runat="server" Text="lnkcmd_mylist" OnClientClick="location.href='../ListForms/DrawingList.aspx'; return false;" />
+  <asp:LinkButton ID="lnkfind" runat="server" Text="lnkfind" OnClientClick="location.href='../Search/DrawingSearch.aspx'; return false;" />
   <asp:Label ID="Label7" runat="server" />
   <asp:TextBox ID="txtFilterFrom" runat="server" />
   <asp:Label ID="Label9" runat="server" />

@@ -7,8 +7,8 @@
 <body>
 <form id="NotesDetailFrm" runat="server">
   <asp:ScriptManager ID="ScriptManager1" runat="server" />
-  <a id="lnkfind" runat="server">lnkfind</a>
-  <a id="lnkrefind" runat="server">lnkrefind</a>
+  <a id="lnkfind" runat="server" href="../Search/NotesSearch.aspx">lnkfind</a>
+  <a id="lnkrefind" runat="server" href="../ListForms/NotesList.aspx">lnkrefind</a>
   <asp:LinkButton ID="LnkDel" runat="server" Text="LnkDel" />
   <asp:LinkButton ID="lnkPrintNote" runat="server" Text="lnkPrintNote" />
   <asp:Label ID="Label7" runat="server" />
