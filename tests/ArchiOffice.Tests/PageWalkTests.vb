@@ -16,7 +16,8 @@ Public Class PageWalkTests
                           "Project/ProjectRFIDetailView.aspx|lnkcmd_mylist|../ListForms/RFIList.aspx", "Project/ProjectRFIDetailView.aspx|lnkfind|../Search/RFISearch.aspx",
                           "Project/ProjectNotesDetailview.aspx|lnkfind|../Search/NotesSearch.aspx", "Project/ProjectNotesDetailview.aspx|lnkrefind|../ListForms/NotesList.aspx",
                           "ListForms/DrawingList.aspx|drawingListFindLink|../Search/DrawingSearch.aspx", "ListForms/RFIList.aspx|rfiListFindLink|../Search/RFISearch.aspx",
-                          "ListForms/NotesList.aspx|notesListFindLink|../Search/NotesSearch.aspx", "ListForms/SubmittalsList.aspx|submittalsListFindLink|../Search/SubmittalsSearch.aspx"}
+                          "ListForms/NotesList.aspx|notesListFindLink|../Search/NotesSearch.aspx", "ListForms/SubmittalsList.aspx|submittalsListFindLink|../Search/SubmittalsSearch.aspx",
+                          "Project/ProjectSubmittalDetailview.aspx|submittalListLink|../ListForms/SubmittalsList.aspx", "Project/ProjectSubmittalDetailview.aspx|submittalFindLink|../Search/SubmittalsSearch.aspx"}
             Dim p = pair.Split("|"c)
             b.Get(p(0) & "?Page=Project&LogPage=Project")
             Assert.True(b.Status = 200, p(0) & ": " & b.Html)

@@ -35,6 +35,8 @@
   <asp:ScriptManager ID="ScriptManager1" runat="server" />
   <asp:LinkButton ID="lnkNew" runat="server" Text="lnkNew" />
   <asp:LinkButton ID="LnkDel" runat="server" Text="LnkDel" />
+  <a id="submittalListLink" href="../ListForms/SubmittalsList.aspx">Submittal list</a>
+  <a id="submittalFindLink" href="../Search/SubmittalsSearch.aspx">Find submittals</a>
   <asp:LinkButton ID="lnkbtnassignproject" runat="server" Text="lnkbtnassignproject" />
   <asp:LinkButton ID="lnkbtnviewproject" runat="server" Text="lnkbtnviewproject" />
   <asp:TextBox ID="txtclcprojectnamefull" runat="server" />
