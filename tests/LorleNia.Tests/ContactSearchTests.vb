@@ -1,24 +1,7 @@
-Imports System.Data.SqlClient
 Imports System.Text.RegularExpressions
 
 ''' <summary>The Report Center's contact search, as its page's script posts it.</summary>
-<Collection("ReportCenter")>
-Public Class ContactSearchTests
-    Private ReadOnly _f As ReportCenterFixture
-
-    Public Sub New(f As ReportCenterFixture)
-        _f = f
-    End Sub
-
-    Private Function Scalar(sql As String, ParamArray parameters As Object()) As Object
-        Using cn As New SqlConnection(_f.ConnectionString), cmd As New SqlCommand(sql, cn)
-            For i = 0 To parameters.Length - 1
-                cmd.Parameters.AddWithValue("@p" & i, parameters(i))
-            Next
-            cn.Open()
-            Return cmd.ExecuteScalar()
-        End Using
-    End Function
+Partial Public Class ReportCenterTests
 
     <Fact>
     Public Sub ContactSearch_CommunicationTypePicked_FindsTheContactsWithOne()
