@@ -20,15 +20,6 @@
   }
 </script>
 <script type="text/javascript">
-  // An online user's entries as gf_MakeOnlineUser takes them: e-mail^first name^last name^user type.
-  function fpSetOnlineUser() {
-    var v = function (id) { return document.getElementById(id).value; };
-    document.getElementById('hdnUserDetailsOnline').value = [v('txtEmail'), v('txtFirstName'), v('txtLastName'), v('ddUserType')].join('^');
-    __doPostBack('MakeOnlineUser', '');
-    return false;
-  }
-</script>
-<script type="text/javascript">
   // Assign project: a project's id ("Project"), or a project type's name for all projects of that type.
   function fpSetAssignProject() {
     var byProject = document.getElementById('radProject').checked, types = document.getElementById('ddListProjectTypes');

@@ -19,15 +19,6 @@
     return false;
   }
 </script>
-<script type="text/javascript">
-  // An online user's entries as gf_MakeOnlineUser takes them: e-mail^first name^last name^user type.
-  function fpSetOnlineUser() {
-    var v = function (id) { return document.getElementById(id).value; };
-    document.getElementById('hdnUserDetailsOnline').value = [v('txtEmail'), v('txtFirstName'), v('txtLastName'), v('ddUserType')].join('^');
-    __doPostBack('MakeOnlineUser', '');
-    return false;
-  }
-</script>
 </head>
 <body>
 <form id="form1" runat="server">

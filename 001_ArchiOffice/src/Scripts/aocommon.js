@@ -172,3 +172,11 @@ function fpSetRowChangedState(el) {
   var u = document.getElementById('hdngridUserUpdated');
   if (u) u.value = 'True';
 }
+
+// The users pages' online user: its entries as gf_MakeOnlineUser takes them (e-mail^first name^last name^user type).
+function fpSetOnlineUser() {
+  var v = function (id) { return document.getElementById(id).value; };
+  document.getElementById('hdnUserDetailsOnline').value = [v('txtEmail'), v('txtFirstName'), v('txtLastName'), v('ddUserType')].join('^');
+  __doPostBack('MakeOnlineUser', '');
+  return false;
+}
