@@ -196,6 +196,8 @@ Partial Public Class ProjectCheckLists
         Dim dt As New DataTable
         Dim cmdCheck As New SqlCommand, str, ProjectType As String
 
+        ' The task frame shows the picked phase's tasks again once the page is back.
+        ClientScript.RegisterStartupScript(Me.Page.GetType(), "load", "<script>fp_GridFirstLoad();</script>")
         Dim selectedPhaseId As Guid
         ' The hidden phase id must be a GUID, since it is parsed for every insert below; with no
         ' phase picked there is nothing to look up.

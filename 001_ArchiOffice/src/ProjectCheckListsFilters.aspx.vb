@@ -222,7 +222,7 @@ Partial Public Class ProjectCheckListsFilters
         fp_bindGridCheckListsBottom()
     End Sub
 
-    Private Sub gridCheckListBottom_RowCommand(sender As Object, e As System.Web.UI.WebControls.GridViewCommandEventArgs) Handles gridCheckListBottom.RowCommand
+    Protected Sub gridCheckListBottom_RowCommand(sender As Object, e As System.Web.UI.WebControls.GridViewCommandEventArgs) Handles gridCheckListBottom.RowCommand
         '--- Purpose: delete linked contacts first and then delete the task ---
 
         If e.CommandName = "deleterow" And e.CommandArgument <> "" Then

@@ -9,6 +9,11 @@
     var link = document.querySelector('#gridCheckListTop a[href*="pid=' + document.getElementById('hdnSelectedPhaseId').value + '"]');
     if (link) document.getElementById('frameTasks').src = link.href;
   }
+  // A phase picked in the grid is the one Load tasks loads into.
+  document.addEventListener('click', function (e) {
+    var link = e.target.closest('#gridCheckListTop a[target=frameTasks]');
+    if (link) document.getElementById('hdnSelectedPhaseId').value = new URLSearchParams(link.search).get('pid');
+  });
 </script></head>
 <body>
 <form id="form1" runat="server">
