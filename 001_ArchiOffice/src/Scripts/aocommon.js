@@ -143,6 +143,16 @@ function teLocalList(textId, hiddenId, selectId) {
 }
 function teValueOf(id) { return function () { var f = document.getElementById(id); return f ? f.value.split('|.')[0].trim() : ''; }; }
 
+// The slip lists' dialog (divChangePhJb) for the listed slips' new phase (1), job code (2) or both
+// (0), picked from the selected slip's project; btnUpdatePhJb reads the choice in hdnoptionChose.
+function lf_changePhaseJobCode(option) {
+  document.getElementById('hdnoptionChose').value = option;
+  document.getElementById('txtPhase').style.display = option == '2' ? 'none' : '';
+  document.getElementById('txtjobCode').style.display = option == '1' ? 'none' : '';
+  document.getElementById('divChangePhJb').style.display = 'block';
+  return false;
+}
+
 // The lists that AOAjax.ashx's typeAhead knows by no name of its own: it builds them from a table
 // and its text and value columns (buildQuery).
 var aoLists = {

@@ -13,14 +13,6 @@
     document.getElementById('hdnProjectID').value = project;
   }
   function lf_showDialog(id) { document.getElementById(id).style.display = 'block'; }
-  // The slips' new phase (1), job code (2) or both (0), picked from the selected slip's project.
-  function lf_changePhaseJobCode(option) {
-    document.getElementById('hdnoptionChose').value = option;
-    document.getElementById('txtPhase').style.display = option == '2' ? 'none' : '';
-    document.getElementById('txtjobCode').style.display = option == '1' ? 'none' : '';
-    lf_showDialog('divChangePhJb');
-    return false;
-  }
 </script>
 </head>
 <body>

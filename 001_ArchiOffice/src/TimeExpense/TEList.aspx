@@ -3,15 +3,17 @@
 <%-- The list of slips (the Dashboard's list, a search's result or an invoice's slips) and the
      actions on the listed slips: bill to a finalized invoice, unbill, approve, unapprove, rates,
      charge status, reimbursement, markup, project, phase and job code. A row's radio button picks
-     the slip (teselectedid) and its project (hdnProjectID) for duplicate, delete and bill. --%>
+     the slip (teselectedid), its project (hdnProjectID) for duplicate, delete and bill, and its
+     phase (hdnPhaseID), whose job codes a new job code is picked from. --%>
 <html>
 <head id="Head1" runat="server"><title>Time and Expense List</title>
 <script type="text/javascript" src="../Scripts/aocommon.js"></script>
 <style>.dialog { display: none; }</style>
 <script type="text/javascript">
-  function lf_pickSlip(id, project) {
+  function lf_pickSlip(id, project, phase) {
     document.getElementById('teselectedid').value = id;
     document.getElementById('hdnProjectID').value = project;
+    document.getElementById('hdnPhaseID').value = phase;
   }
   function lf_showDialog(id) { document.getElementById(id).style.display = 'block'; }
 </script>
@@ -27,7 +29,7 @@
   <asp:GridView ID="gridTE" runat="server" AutoGenerateColumns="false" AllowSorting="true" AllowPaging="true" PageSize="25" DataKeyNames="time_expense_id">
     <Columns>
       <asp:TemplateField>
-        <ItemTemplate><input type="radio" name="pickSlip" onclick="lf_pickSlip('<%# Eval("time_expense_id") %>', '<%# Eval("project_id") %>')" /></ItemTemplate>
+        <ItemTemplate><input type="radio" name="pickSlip" onclick="lf_pickSlip('<%# Eval("time_expense_id") %>', '<%# Eval("project_id") %>', '<%# Eval("phase_id") %>')" /></ItemTemplate>
       </asp:TemplateField>
       <asp:TemplateField HeaderText="Status">
         <ItemTemplate><a href='<%# Eval("postbackURL") %>' target="_parent"><img src='<%# Eval("clc_completion_image") %>' alt='<%# Eval("clc_completion_image") %>' /></a></ItemTemplate>
@@ -76,9 +78,9 @@
   <asp:LinkButton ID="btnfindall" runat="server" Text="Find all" />
   <asp:LinkButton ID="lnkPrintTElist" runat="server" Text="Print list" />
   <asp:LinkButton ID="lnkProject" runat="server" Text="Change project" />
-  <asp:LinkButton ID="lnkPahse" runat="server" Text="Change phase" />
-  <asp:LinkButton ID="lnkJobCode" runat="server" Text="Change job code" />
-  <asp:LinkButton ID="lnkBoth" runat="server" Text="Change phase and job code" />
+  <asp:LinkButton ID="lnkPahse" runat="server" Text="Change phase" OnClientClick="return lf_changePhaseJobCode('1');" />
+  <asp:LinkButton ID="lnkJobCode" runat="server" Text="Change job code" OnClientClick="return lf_changePhaseJobCode('2');" />
+  <asp:LinkButton ID="lnkBoth" runat="server" Text="Change phase and job code" OnClientClick="return lf_changePhaseJobCode('0');" />
   <asp:LinkButton ID="lnkBillRate" runat="server" Text="Update bill rate" />
   <asp:LinkButton ID="lnkCostRate" runat="server" Text="Update cost rate" />
   <asp:LinkButton ID="lnkChrgStatus" runat="server" Text="Update charge status" />
@@ -99,20 +101,24 @@
   <asp:HiddenField ID="newProjectID" runat="server" />
   <asp:HiddenField ID="hndslipCount" runat="server" />
   <asp:HiddenField ID="hdnAOMode" runat="server" />
-  <asp:Label ID="lblMsg" runat="server" />
-  <asp:DropDownList ID="ddlProject" runat="server" />
-  <asp:Button ID="btnUpdateProject" runat="server" Text="Update" />
-  <asp:Button ID="Button4" runat="server" Text="Cancel" />
-  <asp:Label ID="lblphjbMsg" runat="server" />
-  <asp:Label ID="lbltxt" runat="server" />
-  <asp:TextBox ID="txtPhase" runat="server" />
-  <asp:HiddenField ID="newPhaseID" runat="server" />
-  <asp:Label ID="Label1" runat="server" />
-  <asp:TextBox ID="txtjobCode" runat="server" />
-  <asp:HiddenField ID="newJobCode" runat="server" />
-  <asp:HiddenField ID="hdnoptionChose" runat="server" />
-  <asp:Button ID="btnUpdatePhJb" runat="server" Text="Update" />
-  <asp:Button ID="Button3" runat="server" Text="Cancel" />
+  <div id="divChangeProject" class="dialog">
+    <asp:Label ID="lblMsg" runat="server" />
+    <asp:DropDownList ID="ddlProject" runat="server" />
+    <asp:Button ID="btnUpdateProject" runat="server" Text="Update" />
+    <asp:Button ID="Button4" runat="server" Text="Cancel" OnClientClick="document.getElementById('divChangeProject').style.display='none'; return false;" />
+  </div>
+  <div id="divChangePhJb" class="dialog">
+    <asp:Label ID="lblphjbMsg" runat="server" />
+    <asp:Label ID="lbltxt" runat="server" Text="Phase" />
+    <asp:TextBox ID="txtPhase" runat="server" />
+    <asp:HiddenField ID="newPhaseID" runat="server" />
+    <asp:Label ID="Label1" runat="server" Text="Job code" />
+    <asp:TextBox ID="txtjobCode" runat="server" />
+    <asp:HiddenField ID="newJobCode" runat="server" />
+    <asp:HiddenField ID="hdnoptionChose" runat="server" />
+    <asp:Button ID="btnUpdatePhJb" runat="server" Text="Update" />
+    <asp:Button ID="Button3" runat="server" Text="Cancel" OnClientClick="document.getElementById('divChangePhJb').style.display='none'; return false;" />
+  </div>
   <asp:Label ID="lbleditcostrate" runat="server" />
   <asp:TextBox ID="txtCostRate" runat="server" />
   <asp:HiddenField ID="HiddenField1" runat="server" />
@@ -123,5 +129,10 @@
   <asp:Button ID="btnUpdateUpdateChrgStatus" runat="server" Text="Update" />
   <asp:Button ID="Button9" runat="server" Text="Cancel" />
 </form>
+<script type="text/javascript">
+  teTypeAhead('txtPhase', function (id) { document.getElementById('newPhaseID').value = id; }, 'Project_Phase_ajax', teValueOf('hdnProjectID'));
+  // Job codes of the new phase, or of the picked slip's phase when only the job code changes.
+  teTypeAhead('txtjobCode', function (id) { document.getElementById('newJobCode').value = id; }, 'ProjectJob_Code_ajax', function () { return teValueOf('newPhaseID')() || teValueOf('hdnPhaseID')(); });
+</script>
 </body>
 </html>
