@@ -429,6 +429,7 @@ Partial Public Class ProjectPhasesJobCodes
             p.active_flag = 0
             p.hourly_flag = 0
             p.parent_id = System.Guid.Parse(_sPhaseId)
+            p.pref_project_types_id = CType(ViewState("ID"), Guid)
             p.Insert_pref_phases()
 
             treeviewPhases.Nodes.Clear()

@@ -748,6 +748,9 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
         var refs = FromRefs(fromToks);
         var hit = refs.FirstOrDefault(r => string.Equals(r.Alias, tgt, StringComparison.OrdinalIgnoreCase))
                ?? refs.FirstOrDefault(r => r.Alias == null && string.Equals(r.Name, tgt, StringComparison.OrdinalIgnoreCase));
+        // a table named once in FROM is the target even under an alias, as in SQL Server
+        var named = refs.Where(r => string.Equals(r.Name, tgt, StringComparison.OrdinalIgnoreCase)).ToList();
+        if (hit == null && named.Count == 1) hit = named[0];
         string f = Tr.Emit(fromToks), w = whereToks != null ? "(" + Tr.Emit(whereToks) + ")" : "1";
         string list = "(" + string.Join(", ", cols.Select(Q)) + ")";
         string vals = string.Join(", ", exprs.Select(e => Tr.Emit(e)));

@@ -340,7 +340,8 @@ public partial class Engine
     }
 
     /// <summary>SQL Server converts the text it compares with a column to the column's type: '' (or blanks)
-    /// with a numeric column is 0 ("col = ''" matches 0), and a text variable with a date column is a date.</summary>
+    /// with a numeric column is 0 ("col = ''" matches 0), a text variable with a date column is a date, and a text
+    /// column with a uniqueidentifier column is a uniqueidentifier (trailing blanks dropped).</summary>
     List<Tok> FixBlankVsNumber(List<Tok> t)
     {
         Scope sc = null;
@@ -371,6 +372,24 @@ public partial class Engine
             sc ??= ScopeOf(t);
             var ct = Resolve(sc, qual, col);
             if (ConvertFor(ct, text) is Tok nt) t[i] = nt;
+        }
+        // a text column compared with a uniqueidentifier column (CONVERT(CHAR(40), id) of a derived table) is converted to uniqueidentifier
+        for (int i = 1; i + 1 < t.Count; i++)
+        {
+            if (!t[i].IsOp("=") && !t[i].IsOp("<>") && !t[i].IsOp("!=")) continue;
+            int ls = i >= 3 && t[i - 2].IsOp(".") ? i - 3 : i - 1, re = i + 3 < t.Count && t[i + 2].IsOp(".") ? i + 3 : i + 1;
+            bool Col(int a, int b) => t[a].IsName && !Tr.IsKeyword(t[a]) && t[b].IsName && !Tr.IsKeyword(t[b]);
+            if (!Col(ls, i - 1) || !Col(i + 1, re) || ls > 0 && (t[ls - 1].IsOp(".") || t[ls - 1].Kind == K.Op && ArithOps.Contains(t[ls - 1].Text))
+                || re + 1 < t.Count && (t[re + 1].IsOp("(") || t[re + 1].IsOp(".") || t[re + 1].Kind == K.Op && ArithOps.Contains(t[re + 1].Text))) continue;
+            sc ??= ScopeOf(t);
+            ColType lt = Resolve(sc, ls < i - 1 ? t[ls].Text : null, t[i - 1].Text), rt = Resolve(sc, re > i + 1 ? t[i + 1].Text : null, t[re].Text);
+            int ws, we;
+            if (lt?.T == TT.Guid && rt?.IsText == true) { ws = i + 1; we = re; }
+            else if (rt?.T == TT.Guid && lt?.IsText == true) { ws = ls; we = i - 1; }
+            else continue;
+            t.Insert(we + 1, new Tok(K.Op, ")"));
+            t.InsertRange(ws, new[] { new Tok(K.Word, "tsql_try_convert"), new Tok(K.Op, "("), new Tok(K.Str, "uniqueidentifier"), new Tok(K.Op, ",") });
+            i = re + 5;
         }
         return t;
     }

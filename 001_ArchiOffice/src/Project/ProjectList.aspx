@@ -4,6 +4,7 @@
 <html>
 <head id="Head1" runat="server"><title>Projects</title>
 <script type="text/javascript" src="../Scripts/aocommon.js"></script>
+<style>.hide { display: none; }</style>
 <script type="text/javascript">
   function AlertProjectNotDelete() { alert('This project has time slips, transactions or invoices and cannot be deleted.'); }
   // The item picked a project for is shown again, now under that project.
