@@ -504,6 +504,14 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
             var its = ItemTypes(rw);
             if (its != null && its.Count == cols.Count)
                 for (int i = 0; i < cols.Count; i++) if (cols[i].Type == null && its[i] != null) { cols[i].Type = its[i]; inferred[i] = true; }
+            // SELECT * over a recursive CTE joined to a derived table: a computed column takes the type of
+            // the derived table's item of its name (an all-NULL MAX(float) stays float, not text)
+            if (its == null)
+            {
+                var sc = ScopeOf(rw);
+                for (int i = 0; i < cols.Count; i++)
+                    if (cols[i].Type == null && sc.Derived.Values.Select(dq => DerivedColType(dq, cols[i].Name)).FirstOrDefault(ct => ct != null) is ColType dt) { cols[i].Type = dt; inferred[i] = true; }
+            }
         }
         var rows = new List<object[]>();
         if (!FmtOnly)
