@@ -463,32 +463,32 @@ Public Class ProjectBugdets
             For Each odataitem In pGrid.Rows
                 oJobcode = New project_job_code()
                 oJobcode.project_job_code_id = New Guid(odataitem.FindControl("pjcid").Value.ToString())
-                oJobcode.flag_cap = IIf(odataitem.FindControl("chkflagcap").Checked = False, 0, 1)
-                oJobcode.flag_active = IIf(odataitem.FindControl("chkflag_active").Checked = False, 0, 1)
+                oJobcode.flag_cap = CShort(IIf(odataitem.FindControl("chkflagcap").Checked = False, 0, 1))
+                oJobcode.flag_active = CShort(IIf(odataitem.FindControl("chkflag_active").Checked = False, 0, 1))
 
                 If (IsNumeric(odataitem.FindControl("hiddenbudgethours").Value)) Then
-                    oJobcode.budget_hours = odataitem.FindControl("hiddenbudgethours").Value
+                    oJobcode.budget_hours = CDbl(odataitem.FindControl("hiddenbudgethours").Value)
                 Else
                     oJobcode.budget_hours = 0.0
                 End If
                 oJobcode.clc_budget_hours = oJobcode.budget_hours
 
                 If (IsNumeric(odataitem.FindControl("hiddenbudgetrate").Value)) Then
-                    oJobcode.budget_rate = odataitem.FindControl("hiddenbudgetrate").Value
+                    oJobcode.budget_rate = CDbl(odataitem.FindControl("hiddenbudgetrate").Value)
                 Else
                     oJobcode.budget_rate = 0.0
                 End If
                 oJobcode.clc_budget_rate = oJobcode.budget_rate
 
                 If (IsNumeric(odataitem.FindControl("hiddenbudgetfees").Value)) Then
-                    oJobcode.budget_fees = odataitem.FindControl("hiddenbudgetfees").Value
+                    oJobcode.budget_fees = CDbl(odataitem.FindControl("hiddenbudgetfees").Value)
                 Else
                     oJobcode.budget_fees = 0.0
                 End If
                 oJobcode.clc_budget_fees = oJobcode.budget_fees
 
                 If (IsNumeric(odataitem.FindControl("hiddenbudgetfeesrate").Value)) Then
-                    oJobcode.bill_rate = odataitem.FindControl("hiddenbudgetfeesrate").Value
+                    oJobcode.bill_rate = CDbl(odataitem.FindControl("hiddenbudgetfeesrate").Value)
                 Else
                     oJobcode.bill_rate = 0.0
                 End If
@@ -496,7 +496,7 @@ Public Class ProjectBugdets
 
                 oJobcode.modify_date = System.DateTime.Now
                 If (IsNumeric(odataitem.FindControl("hdnExpanded").Value)) Then
-                    oJobcode.node_expanded = odataitem.FindControl("hdnExpanded").Value
+                    oJobcode.node_expanded = CShort(odataitem.FindControl("hdnExpanded").Value)
                 End If
                 oUpdateRes = oJobcode.Update_project_job_code(oJobcode.project_job_code_id)
                 sChildGridName = pGrid.ID
