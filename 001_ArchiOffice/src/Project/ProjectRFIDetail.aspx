@@ -50,7 +50,7 @@
   <asp:DropDownList ID="ddlprojectContact" runat="server" />
   <asp:Button ID="btnContactSearch" runat="server" Text="btnContactSearch" />
   <asp:Button ID="btnAddAllContact" runat="server" Text="btnAddAllContact" />
-  <asp:Button ID="btnAddContact" runat="server" Text="btnAddContact" />
+  <asp:Button ID="btnAddContact" runat="server" Text="btnAddContact" OnClientClick="document.getElementById('hdn_contact').value = document.getElementById('ddlprojectContact').value;" />
   <asp:HiddenField ID="hdn_contact" runat="server" />
   <asp:HiddenField ID="hdnAssignRFIContact" runat="server" />
   <asp:HiddenField ID="hdnAssignRFIDocuments" runat="server" />

@@ -29,10 +29,6 @@
   <asp:HiddenField ID="hdnModule" runat="server" />
   <asp:HiddenField ID="hdnAOMode" runat="server" />
   <iframe id="frameDetail" name="frameDetail"></iframe>
-  <script>
-    // The record itself is edited in the detail page, with this page's query string.
-    document.getElementById('frameDetail').src = 'ProjectRFIDetail.aspx' + location.search;
-  </script>
 </form>
 </body>
 </html>
