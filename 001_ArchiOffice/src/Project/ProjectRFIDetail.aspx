@@ -25,7 +25,15 @@
   <asp:TextBox ID="txtDescription" runat="server" />
   <asp:Button ID="donBtn" runat="server" Text="donBtn" />
   <asp:Label ID="Label1" runat="server" />
-  <ao:MonoDataGrid ID="gridContact" runat="server" AutoGenerateColumns="true" />
+  <ao:MonoDataGrid ID="gridContact" runat="server" AutoGenerateColumns="false">
+    <Columns>
+      <asp:BoundColumn DataField="rfi_contact_id" ItemStyle-CssClass="hide" HeaderStyle-CssClass="hide" />
+      <asp:BoundColumn DataField="contact_id" ItemStyle-CssClass="hide" HeaderStyle-CssClass="hide" />
+      <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="lnkDelete" runat="server" AlternateText="Delete" CommandName="Delete" /></ItemTemplate></asp:TemplateColumn>
+      <asp:BoundColumn DataField="contact_name" HeaderText="Contact" />
+      <asp:BoundColumn DataField="company_name" HeaderText="Company" />
+    </Columns>
+  </ao:MonoDataGrid>
   <asp:Label ID="Label2" runat="server" />
   <asp:TextBox ID="txtDateReceived" runat="server" />
   <asp:LinkButton ID="lnkDueDate" runat="server" Text="lnkDueDate" />
