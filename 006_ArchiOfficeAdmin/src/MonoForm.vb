@@ -10,6 +10,14 @@
 Public Class MonoForm
     Inherits HtmlForm
 
+    ' Mono 6.8 does not always raise a caught ThreadAbortException again when the Catch ends, so a page
+    ' whose Try/Catch holds Server.Transfer (the search pages) went on to render itself after the page it
+    ' handed on to: two documents, MS AJAX loaded twice (Sys.ArgumentTypeException). It ends here instead.
+    Protected Overrides Sub OnPreRender(ByVal e As EventArgs)
+        If (Threading.Thread.CurrentThread.ThreadState And Threading.ThreadState.AbortRequested) <> 0 Then Page.Response.End()
+        MyBase.OnPreRender(e)
+    End Sub
+
     Protected Overrides Sub RenderChildren(ByVal writer As HtmlTextWriter)
         For Each listName As String In New String() {"clientScriptBlocks", "startupScriptBlocks"}
             Dim list As Reflection.FieldInfo = GetType(ClientScriptManager).GetField(listName, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
