@@ -133,7 +133,7 @@
   <asp:HiddenField ID="hdnProjectIDForSBMTL" runat="server" />
   <a href="#" onclick="window.open('ProjectNotesDetailview.aspx?Page=Project&LogPage=Project','newwin','height=660,width=1108');return false;">New note</a>
   <a href="#" onclick="window.open('ProjectSubmittalDetailview.aspx?Page=Project&LogPage=Project&Project_ID=' + document.getElementById('hdnProjectIDForSBMTL').value,'newwin','height=666,width=1108');return false;">New submittal</a>
-  <a href="#" onclick="window.open('ProjectRFIDetailview.aspx?Page=Project&LogPage=Project&Project_ID=' + document.getElementById('hdnProjectIDForSBMTL').value,'newwin','height=660,width=1108');return false;">New RFI</a>
+  <a href="#" onclick="window.open('ProjectRFIDetailView.aspx?Page=Project&LogPage=Project&Project_ID=' + document.getElementById('hdnProjectIDForSBMTL').value,'newwin','height=660,width=1108');return false;">New RFI</a>
   <script>
     function refreshPage(what) { __doPostBack('btndopostback', ''); }
     // The time box is empty or a time of day (9:30, 9:30 AM, 21:30).
