@@ -363,7 +363,7 @@ Public Class ProjectPagesTests
         Dim b = Open(project)
         Dim view As String = "Project/ProjectRFIDetailview.aspx?Page=Project&LogPage=Project&Project_ID=" & project.ToString()
         b.Get(view)
-        Assert.Contains("ProjectRFIDetail.aspx' + location.search", b.Html)   ' the record's frame
+        Assert.Contains("RefreshbottomGrid('" & project.ToString(), b.Html)   ' the record's frame
         Dim page As String = view.Replace("ProjectRFIDetailview.aspx", "ProjectRFIDetail.aspx")
         b.Get(page)
         b.Post(page, "txtDescription=Which handrail finish?", "txtDateReceived=12/10/2026", "txtDueDate=12/20/2026", "donBtn=Done")
