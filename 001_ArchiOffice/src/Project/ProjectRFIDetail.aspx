@@ -25,7 +25,15 @@
   <asp:TextBox ID="txtDescription" runat="server" />
   <asp:Button ID="donBtn" runat="server" Text="donBtn" />
   <asp:Label ID="Label1" runat="server" />
-  <ao:MonoDataGrid ID="gridContact" runat="server" AutoGenerateColumns="true" />
+  <ao:MonoDataGrid ID="gridContact" runat="server" AutoGenerateColumns="false">
+    <Columns>
+      <asp:BoundColumn DataField="rfi_contact_id" ItemStyle-CssClass="hide" HeaderStyle-CssClass="hide" />
+      <asp:BoundColumn DataField="contact_id" ItemStyle-CssClass="hide" HeaderStyle-CssClass="hide" />
+      <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="lnkDelete" runat="server" AlternateText="Delete" CommandName="Delete" /></ItemTemplate></asp:TemplateColumn>
+      <asp:BoundColumn DataField="contact_name" HeaderText="Contact" />
+      <asp:BoundColumn DataField="company_name" HeaderText="Company" />
+    </Columns>
+  </ao:MonoDataGrid>
   <asp:Label ID="Label2" runat="server" />
   <asp:TextBox ID="txtDateReceived" runat="server" />
   <asp:LinkButton ID="lnkDueDate" runat="server" Text="lnkDueDate" />
@@ -50,7 +58,7 @@
   <asp:DropDownList ID="ddlprojectContact" runat="server" />
   <asp:Button ID="btnContactSearch" runat="server" Text="btnContactSearch" />
   <asp:Button ID="btnAddAllContact" runat="server" Text="btnAddAllContact" />
-  <asp:Button ID="btnAddContact" runat="server" Text="btnAddContact" />
+  <asp:Button ID="btnAddContact" runat="server" Text="btnAddContact" OnClientClick="document.getElementById('hdn_contact').value = document.getElementById('ddlprojectContact').value;" />
   <asp:HiddenField ID="hdn_contact" runat="server" />
   <asp:HiddenField ID="hdnAssignRFIContact" runat="server" />
   <asp:HiddenField ID="hdnAssignRFIDocuments" runat="server" />
