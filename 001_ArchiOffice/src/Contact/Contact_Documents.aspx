@@ -12,11 +12,14 @@
     document.getElementById('hdnStoreDocPath').value = icon.closest('tr').cells[1].textContent.trim();
     __doPostBack('OpenDoc', '');
   }
+  // The new document window, once it has made the document, has the list read again.
+  function refreshWindowFromChild() { __doPostBack('ReBindGrid', ''); }
 </script>
 </head>
 <body>
 <form id="form1" runat="server">
   <asp:Panel ID="pnlactionstrip" runat="server" />
+  <a href="#" onclick="window.open('../DocumentManagement/NewContactDocument.aspx', 'NewDocument', 'height=700,width=900,scrollbars=1,resizable=1'); return false;">New document</a>
   <asp:Label ID="lblNamedocumenttype0" runat="server" />
   <asp:DropDownList ID="DDType" runat="server" AutoPostBack="true" />
   <asp:Label ID="lblNameproj" runat="server" />

@@ -52,7 +52,7 @@
   <asp:DropDownList ID="ddlTypeFilter" runat="server" />
   <asp:ImageButton ID="cmdFind" runat="server" AlternateText="cmdFind" />
   <asp:TextBox ID="txt_filter" runat="server" />
-  <asp:Button ID="btn_create" runat="server" Text="Create" />
+  <asp:Button ID="btn_create" runat="server" Text="Create" OnClientClick="return fp_CreateDoc();" />
   <asp:Button ID="btn_cancel" runat="server" Text="btn_cancel" />
   <asp:TreeView ID="tvProjectStructure" runat="server" />
   <asp:Button ID="btnOk" runat="server" Text="btnOk" />
@@ -112,6 +112,13 @@
       else if (link.closest('#tv')) fp_SetDocType('AllDocks');
       else if (link.closest('#tvProjectStructure')) fp_SetNodePath(link.title || '');
     }, true);
+    // Create, for a contact (the page opened from the contact's Documents tab): the document is made in the contact's folder.
+    function fp_CreateDoc() {
+      if (!document.getElementById('hdn_contact').value) return true;
+      document.getElementById('hdnCallFrom').value = 'Contact Document';
+      __doPostBack('CreateContactDoc', '');
+      return false;
+    }
     // Attach: the picked file goes up to the project's _Temp folder first.
     function fp_AttachDocument() { fp_SetDocType('AttachTab'); __doPostBack('Attach_Document', ''); }
   </script>
