@@ -819,7 +819,8 @@ Public Class clsEvents
 
             If strDate = "" Then strDate = dr_row("start_datetime")
             dr_row("start_datetime") = CDate(strDate).AddDays(pDaillyDayFrequency)
-            dr_row("end_datetime") = CDate(strDate).AddDays(pDaillyDayFrequency)
+            ' The copy keeps the base event's duration (its end less its start).
+            dr_row("end_datetime") = CDate(strDate).AddDays(pDaillyDayFrequency) + (CDate(pEvent_EndDateTime) - CDate(pEvent_StarDateTime))
 
             dr_row("event_recurrence_id") = Guid.Parse(ls_Recurrence_Id)
 
