@@ -767,7 +767,7 @@ Partial Public Class AOOService
                 .CommandType = CommandType.Text
             End With
 
-            Dim objTimeExpense As EvvaNex.Time_Expense = New EvvaNex.Time_Expense(sConnect, True)
+            Dim objTimeExpense As EvvaNex.Time_Expense
             Dim sMessageString As String = String.Empty
             Dim sFolder As String
             Dim sDatabaseName As String = String.Empty
@@ -777,6 +777,8 @@ Partial Public Class AOOService
             sDatabaseName = connBuilder.InitialCatalog
 
             For iRecords = 0 To pExpenseEntryList.Count - 1
+                ' A fresh slip per entry: only the values that parse are assigned below.
+                objTimeExpense = New EvvaNex.Time_Expense(sConnect, True)
                 If pExpenseEntryList(iRecords).ToBeDeleted Then
                     Dim projectID As String
                     Cmd.CommandText = "SELECT project_id FROM time_expense WHERE time_expense_ID='" & pExpenseEntryList(iRecords).ELID.ToString() & "';"
