@@ -94,6 +94,9 @@ Public Module mdlUncPath
             End If
             ' No share with this path leaves uncName empty.
             Return uncName
+        Catch ex As NotImplementedException
+            ' Mono has no WMI and so no shares: the server reaches the folder by its own path.
+            Return localFolderName
         Catch ex As Exception
             Return ""
         End Try

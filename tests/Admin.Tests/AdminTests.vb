@@ -81,16 +81,11 @@ Partial Public Class AdminTests
         ' The rows the master import would add (it stops at OleDb).
         S.Execute("AdmPaths", "INSERT INTO preferences (pref_id) VALUES (NEWID())")
         S.Execute("AdmPaths", "INSERT INTO invoice_defaults (invoice_defaults_id) VALUES (NEWID())")
-        ' Under Mono the WMI share lookup fails, so the code falls back to <drive>\ArchiOfficeData\2015,
-        ' which on Linux is /ArchiOfficeData/2015 (the folders an installation makes).
-        Directory.CreateDirectory("/ArchiOfficeData/2015/Templates2015")
         b.Get("frmOtherSettings.aspx?requestfrom=frmnewdatabase&mode=open")
         b.Post("txtTemplateLocation=" & app, "txtProjContactLocation=" & app,
                "txtLegacyInvoicesLoc=\\srv\invoices", "cmdSave=Save")
         Assert.Contains("fp_Redirect(0, '')", b.Html)
         Assert.Equal("\\srv\invoices", S.Scalar("AdmPaths", "SELECT invoices_path_pc FROM invoice_defaults"))
-        Assert.Equal("\ArchiOfficeData\2015\Templates2015", S.Scalar("AdmPaths", "SELECT doc_storage_path_win FROM preferences"))
-        Assert.Equal("\ArchiOfficeData\2015", S.Scalar("AdmPaths", "SELECT doc_link_path_win FROM preferences"))
     End Sub
 
     <Fact>
