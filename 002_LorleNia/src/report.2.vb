@@ -490,7 +490,7 @@ Partial Public Class report
                 If pIsInvoice Then
                     Dim lInvNum As String = (HttpContext.Current.Session("IR_InvNum") & "").Replace("<", "").Replace(">", "")
                     Dim lData As New SQLNative
-                    lData.AddParameter("@invoice_number", SqlDbType.NVarChar, lInvNum)
+                    lData.AddParameter("@invoice_number", SqlDbType.NVarChar, HttpContext.Current.Session("IR_InvNum") & "")
                     Dim lProjectNumber As String = lData.ExecuteScalar("SELECT project_number FROM project WHERE project_id = (SELECT TOP 1 project_id FROM invoice WHERE invoice_number = @invoice_number)") & ""
                     lFile = If(lProjectNumber <> "", lProjectNumber & "_Inv", "") & lInvNum & "." & lExt
                 Else
