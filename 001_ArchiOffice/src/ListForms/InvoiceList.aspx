@@ -24,7 +24,7 @@
   <asp:LinkButton ID="lnkPrintInvoicelist" runat="server" Text="lnkPrintInvoicelist" />
   <asp:GridView ID="grdInvoices" runat="server" AutoGenerateColumns="true">
     <Columns>
-      <asp:TemplateField><ItemTemplate><asp:HiddenField ID="invoiceid" runat="server" /><asp:HiddenField ID="hdnuserid" runat="server" /><asp:ImageButton ID="cmd_copyitem" runat="server" /><asp:HiddenField ID="hdnDraft" runat="server" /></ItemTemplate></asp:TemplateField>
+      <asp:TemplateField><ItemTemplate><asp:HiddenField ID="invoiceid" runat="server" Value='<%# Eval("invoice_id") %>' /><asp:HiddenField ID="hdnuserid" runat="server" Value='<%# Eval("created_by_id") %>' /><asp:ImageButton ID="cmd_copyitem" runat="server" /><asp:HiddenField ID="hdnDraft" runat="server" Value='<%# Convert.ToInt32(Eval("flag_draft")) %>' /></ItemTemplate></asp:TemplateField>
     </Columns>
   </asp:GridView>
   <asp:Label ID="lblInvoiceTot" runat="server" />
