@@ -237,7 +237,7 @@ Public Class OptionsFrm
         Dim strError As String = ""
         Dim gProjectId As String = Guid.Parse(CStr(Session("pid"))).ToString
         If (Invoice.finalizeInvoice(gProjectId, strError) = True) Then
-            Contact.gf_BillingColor(Session.Item("clientid"))
+            Contact.gf_BillingColor(Session.Item("clientid").ToString())
             ViewDraftBtn.Visible = False
             DeleteDraftBtn.Visible = False
             FinalizeBtn.Visible = False
