@@ -670,6 +670,7 @@ Public Class BillingTests
         Dim project = NewProject("B-3045", True, 110D)
         Dim b = OptionsForm(Generate(Start(), project), project)
         b.Post("Billing/OptionsFrm.aspx", "FinalizeBtn=FinalizeBtn")
+        Assert.True(b.Status = 200, b.Html)
         Assert.Equal(1, CInt(_f.Scalar("SELECT flag_finalized FROM invoice WHERE project_id = @p0", project)))
         Assert.DoesNotContain("id=""FinalizeBtn""", b.Html)
     End Sub
