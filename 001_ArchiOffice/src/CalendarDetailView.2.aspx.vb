@@ -576,7 +576,7 @@ endof:
 
                 lnkViewSubmittal.ToolTip = "View the RFI for this event"
 
-                lnkViewSubmittal.Attributes("onclick") = "window.open('../Project/ProjectRFIDetailview.aspx?LogPage=Calendar&requestFrom=../cal/CalendarDetailView.aspx&headerPage=SelectedTab=EventDetails&pEventID=" + Request.Params("pEventID") + "&EventID=" + Request.Params("pEventID") + "&RFI_ID=" + ldt_Details.Rows(0)("rfi_id").ToString + "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=705,width=1120,left=80,top=109.5');"
+                lnkViewSubmittal.Attributes("onclick") = "window.open('../Project/ProjectRFIDetailView.aspx?LogPage=Calendar&requestFrom=../cal/CalendarDetailView.aspx&headerPage=SelectedTab=EventDetails&pEventID=" + Request.Params("pEventID") + "&EventID=" + Request.Params("pEventID") + "&RFI_ID=" + ldt_Details.Rows(0)("rfi_id").ToString + "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=705,width=1120,left=80,top=109.5');"
 
             Else
                 If (ldt_Details.Rows(0)("submittal_id") IsNot System.DBNull.Value AndAlso _
@@ -2012,7 +2012,7 @@ endof:
                 CType(e.Item.FindControl("lnkEditDoc"), Image).Attributes("onclick") = "window.open('../DocumentManagement/EmailInfo.aspx?Id=" & p_DocumentID & "&Page=Calendar&requestFrom=../cal/CalendarDetailView.aspx&headerPage=SelectedTab=EventDetails&pEventID=" + Request.Params("pEventID").ToString + "~Page=Calendar&EventID=" & Request.Params("pEventID").ToString & "&cancel=EventDetails','EmailInfo','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=640,width=920,left=80,top=109.5');"
 
             Else
-                CType(e.Item.FindControl("lnkEditDoc"), ImageButton).Attributes("onclick") = "window.open('../project/ProjectDocumentInfoView.aspx?docId=" & p_DocumentID & "&docPath=" & p_docPath.Replace("\", "/") & "&requestFrom=../cal/CalendarDetailView.aspx&headerPage=SelectedTab=EventDetails&pEventID=" & Request.Params("pEventID").ToString & "~Page=Calendar&EventID=" & Request.Params("pEventID").ToString & "&cancel=EventDetails','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=600,width=1080,left=80,top=109.5');"
+                CType(e.Item.FindControl("lnkEditDoc"), ImageButton).Attributes("onclick") = "window.open('../Project/ProjectDocumentInfoView.aspx?docId=" & p_DocumentID & "&docPath=" & p_docPath.Replace("\", "/") & "&requestFrom=../cal/CalendarDetailView.aspx&headerPage=SelectedTab=EventDetails&pEventID=" & Request.Params("pEventID").ToString & "~Page=Calendar&EventID=" & Request.Params("pEventID").ToString & "&cancel=EventDetails','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=600,width=1080,left=80,top=109.5');"
 
             End If
 

@@ -263,7 +263,7 @@ Public Class ContactList
                     Nwecontact.note_id() = Guid.Parse(LogID)
                     Nwecontact.Insert_note_contact()
                 End If
-                ls_NoteDetail = " ../Project/ProjectNotesDetailView.aspx?noteID=" & LogID & ""
+                ls_NoteDetail = " ../Project/ProjectNotesDetailview.aspx?noteID=" & LogID & ""
             ElseIf PName.Trim = "ProjectSubmittalDetailView.aspx" Then
                 StrSql = "SELECT 	COUNT(S.submittal_id) FROM  submittal_contact S WHERE S.ol_client_id = 1 AND s.submittal_id = @p0 AND S.contact_id = @p1"
                 Dim iSLogCount As String = ""
@@ -276,7 +276,7 @@ Public Class ContactList
                     Client.submittal_id() = Guid.Parse(LogID)
                     Client.Insert_submittal_contact()
                 End If
-                ls_NoteDetail = " ../Project/ProjectSubmittalDetailView.aspx?submittalID=" & LogID & ""
+                ls_NoteDetail = " ../Project/ProjectSubmittalDetailview.aspx?submittalID=" & LogID & ""
             ElseIf PName.Trim = "ProjectDrawingDetailView.aspx" Then
                 StrSql = "SELECT 	COUNT(d.drawing_id) FROM  drawing_contact d WHERE d.ol_client_id = 1 AND d.drawing_id = @p0 AND d.contact_id = @p1"
                 Dim iDLogCount As String = ""

@@ -209,7 +209,7 @@ Public Class ContactSearch
             ' Server.Transfer ends the request, so only the first matching branch below takes
             ' effect.
             If Request.QueryString("_setTab") = "UserDetails" Then
-                Server.Transfer("../Contact/Contactlist.aspx?Page=UserDetails&_setTab=UserDetails&requestFromSearch=true&AssignContact=y&UserId=" & Request.QueryString("UserId"))
+                Server.Transfer("../Contact/ContactList.aspx?Page=UserDetails&_setTab=UserDetails&requestFromSearch=true&AssignContact=y&UserId=" & Request.QueryString("UserId"))
             End If
             If Not Request.QueryString("pEventID") Is Nothing Then
                 ' Only the first of a comma-separated list of event IDs is passed on.

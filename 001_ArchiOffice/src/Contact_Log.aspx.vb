@@ -721,7 +721,7 @@ Public Class Contact_Log
                 End If
             Else
                 CType(e.Row.FindControl("cmd_EditDrawing"), System.Web.UI.WebControls.ImageButton).Attributes.Add("onclick", _
-                                                                                   "window.open('../Project/ProjectDrawingDetailview.aspx?LogPage=Contact&cancel=Contact_Log.aspx^^Drawing&drawingID=" & HttpUtility.UrlEncode(ls_drawingID) & _
+                                                                                   "window.open('../Project/ProjectDrawingDetailView.aspx?LogPage=Contact&cancel=Contact_Log.aspx^^Drawing&drawingID=" & HttpUtility.UrlEncode(ls_drawingID) & _
                                                                                    "&Project_ID=" & HttpUtility.UrlEncode(e.Row.Cells(9).Text) & _
                                                                                     "&createUserID=" & HttpUtility.UrlEncode(ls_drawingUserId) & "','Drawingdetails','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=660,width=1108,left=80,top=10');")
             End If
@@ -875,7 +875,7 @@ Public Class Contact_Log
                 End If
             Else
                 CType(e.Row.FindControl("cmd_EditRFI"), System.Web.UI.WebControls.ImageButton).Attributes.Add("onclick", _
-                                            "window.open('../Project/ProjectRFIDetailview.aspx?LogPage=Contact&cancel=Contact_Log.aspx^^RFI&RFI_ID=" & ls_RFIID & "&createUserID=" & (ls_RFIusesID) & "&Project_ID=" & HttpUtility.UrlEncode(e.Row.Cells(7).Text) & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=660,width=1108,left=80,top=10');")
+                                            "window.open('../Project/ProjectRFIDetailView.aspx?LogPage=Contact&cancel=Contact_Log.aspx^^RFI&RFI_ID=" & ls_RFIID & "&createUserID=" & (ls_RFIusesID) & "&Project_ID=" & HttpUtility.UrlEncode(e.Row.Cells(7).Text) & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=660,width=1108,left=80,top=10');")
             End If
             If CType(HttpContext.Current.Session("SecContact")(26), Object) = "0" And Session("gs_user_id") = (ls_RFIusesID) _
                 Or (CType(HttpContext.Current.Session("SecContact")(27), Object) = "0" And Not HttpContext.Current.Session("gs_user_id") = (ls_RFIusesID)) Then

@@ -196,7 +196,7 @@ Public Class DocumentList
                     dc.note_id = Guid.Parse(LogID)
                     dc.Insert_note_document()
                 End If
-                openUrl = " ../Project/ProjectNotesDetailView.aspx?noteID=" & LogID & ""
+                openUrl = " ../Project/ProjectNotesDetailview.aspx?noteID=" & LogID & ""
 
             End If
 
@@ -211,7 +211,7 @@ Public Class DocumentList
                     ed.event_id = eventid
                     ed.Insert_event_document()
                 End If
-                openUrl = " ../Project/ProjectSubmittalDetailView.aspx?submittalID=" & LogID & "&pEventID=" & eventid & ""
+                openUrl = " ../Project/ProjectSubmittalDetailview.aspx?submittalID=" & LogID & "&pEventID=" & eventid & ""
             End If
 
             If PName.Trim = "ProjectDrawingDetailView.aspx" Then
@@ -293,7 +293,7 @@ Public Class DocumentList
                 End If
 
             Else
-                CType(e.Row.FindControl("lnkEditDoc"), Image).Attributes.Add("onclick", "window.open('../project/ProjectDocumentInfoView.aspx?docId=" & DocId & "&Page=" & Request.QueryString("Page") & "&requestFrom=../ListForms/DocumentList.aspx&docPath=" & fileUncPath.Replace("\", "/") & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=600,width=1080,left=80,top=50');")
+                CType(e.Row.FindControl("lnkEditDoc"), Image).Attributes.Add("onclick", "window.open('../Project/ProjectDocumentInfoView.aspx?docId=" & DocId & "&Page=" & Request.QueryString("Page") & "&requestFrom=../ListForms/DocumentList.aspx&docPath=" & fileUncPath.Replace("\", "/") & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=600,width=1080,left=80,top=50');")
                 hdnDocumentId.Value = CType(e.Row.FindControl("lblDocId"), Label).Text & "^" & CType(e.Row.FindControl("lblFileUncPath"), Label).Text
 
                 If Session("DocSec")(0) = "0" Then

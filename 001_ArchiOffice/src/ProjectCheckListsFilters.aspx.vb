@@ -315,7 +315,7 @@ Partial Public Class ProjectCheckListsFilters
         Else
             If e.Row.DataItem("node_has_children") & "" <> "1" Then
                 '**** Open an External Browser Window to show the task, not a window on top of the current one
-                DirectCast(oRow.FindControl("cmd_copyitem"), ImageButton).Attributes.Add("onclick", "window.open('ProjectCheckListTaskview.aspx?Task_Id=" & e.Row.DataItem("project_task_id").ToString & "&PhaseId=" & hdnPhaseId.Value & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=705,width=1120,left=80,top=109.5');")
+                DirectCast(oRow.FindControl("cmd_copyitem"), ImageButton).Attributes.Add("onclick", "window.open('ProjectCheckListTaskView.aspx?Task_Id=" & e.Row.DataItem("project_task_id").ToString & "&PhaseId=" & hdnPhaseId.Value & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=705,width=1120,left=80,top=109.5');")
             End If
         End If
     End Sub
@@ -432,7 +432,7 @@ Partial Public Class ProjectCheckListsFilters
         Else
             If e.Row.DataItem("node_has_children") & "" <> "1" Then
                 '** Open an External Browser Window to show the task, not a window on top of the current one
-                DirectCast(oRow.FindControl("cmd_copyitem"), ImageButton).Attributes.Add("onclick", "window.open('ProjectCheckListTaskview.aspx?Task_Id=" & e.Row.DataItem("project_task_id").ToString & "&PhaseId=" & hdnPhaseId.Value & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=705,width=1120,left=80,top=109.5');")
+                DirectCast(oRow.FindControl("cmd_copyitem"), ImageButton).Attributes.Add("onclick", "window.open('ProjectCheckListTaskView.aspx?Task_Id=" & e.Row.DataItem("project_task_id").ToString & "&PhaseId=" & hdnPhaseId.Value & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=705,width=1120,left=80,top=109.5');")
             End If
         End If
 

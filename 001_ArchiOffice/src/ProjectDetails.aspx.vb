@@ -188,7 +188,7 @@ Public Class ProjectDetails
 
 
     Protected Sub lnkcmd_mylist_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lnkcmd_mylist.Click
-        Server.Transfer("projectList.aspx?ListType=MyList&Page=Project")
+        Server.Transfer("ProjectList.aspx?ListType=MyList&Page=Project")
     End Sub
 
 
@@ -235,7 +235,7 @@ Public Class ProjectDetails
 #End Region
 
     Protected Sub lnklist_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lnklist.Click
-        Server.Transfer("projectList.aspx?ListType=List&Page=Project")
+        Server.Transfer("ProjectList.aspx?ListType=List&Page=Project")
     End Sub
 
     Private Sub lnkCreateDuplicateProject_Click(sender As Object, e As EventArgs) Handles lnkCreateDuplicateProject.Click

@@ -417,7 +417,7 @@ Partial Public Class ProjectList
                         .Update_note_project(Guid.Parse(Request.QueryString("LogID").ToString()), Request.QueryString("LogID").ToString())
                     End With
                     location = "Notes"
-                    backbutton = " ../Project/ProjectNotesDetailView.aspx?noteID=" & assignid.ToString() & _
+                    backbutton = " ../Project/ProjectNotesDetailview.aspx?noteID=" & assignid.ToString() & _
                                 "&oldProjectId=" & oldProjectId & "&newProjectId=" & oNOTE.project_id.ToString & "&Project_ID=" + oNOTE.project_id.ToString + " "
                 Case "Submittals"
                     With oSubmittal
@@ -425,7 +425,7 @@ Partial Public Class ProjectList
                         .Update_submittal_project(Guid.Parse(Request.QueryString("LogID").ToString()), Request.QueryString("LogID").ToString())
                     End With
                     location = "Submittals"
-                    backbutton = " ../Project/ProjectSubmittalDetailView.aspx?submittalID=" & assignid.ToString() & _
+                    backbutton = " ../Project/ProjectSubmittalDetailview.aspx?submittalID=" & assignid.ToString() & _
                                 "&oldProjectId=" & oldProjectId & "&newProjectId=" & oSubmittal.project_id.ToString + " "
                 Case "Drawings"
                     With oDWG

@@ -972,7 +972,7 @@ Partial Class ProjectLogs
             Or (Session("ProjectSec")(58) = "0" And Session("gs_user_id") <> CType(e.Item.FindControl("hdnRFIuserid"), HiddenField).Value) Then
                 CType(e.Item.FindControl("cmd_EditRfi"), Image).Attributes.Add("onclick", "javascript: ShowSecurityMessage('Edit RFI (Personal)','RFI');return false;")
             Else
-                CType(e.Item.FindControl("cmd_EditRfi"), Image).Attributes.Add("onclick", "window.open('ProjectRFIDetailview.aspx?Page=Project&LogPage=Project&cancel=logsTab^^RFI&RFI_ID=" & strRFIID & "&createUserID=" & CType(e.Item.FindControl("hdnRFIuserid"), HiddenField).Value & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=660,width=1108,left=80,top=10');")
+                CType(e.Item.FindControl("cmd_EditRfi"), Image).Attributes.Add("onclick", "window.open('ProjectRFIDetailView.aspx?Page=Project&LogPage=Project&cancel=logsTab^^RFI&RFI_ID=" & strRFIID & "&createUserID=" & CType(e.Item.FindControl("hdnRFIuserid"), HiddenField).Value & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=660,width=1108,left=80,top=10');")
             End If
 
             If Session("ProjectSec")(54) = "0" And Session("gs_user_id") = CType(e.Item.FindControl("hdnRFIuserid"), HiddenField).Value _

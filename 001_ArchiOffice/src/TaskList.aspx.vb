@@ -117,7 +117,7 @@ Public Class TaskList
             Exit Sub
         End If
 
-        DirectCast(row.FindControl("cmd_copyitem"), ImageButton).Attributes.Add("onclick", "window.open('../Project/ProjectCheckListTaskview.aspx?Task_Id=" & e.Row.DataItem("project_task_id").ToString() & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=705,width=1120,left=80,top=109.5');")
+        DirectCast(row.FindControl("cmd_copyitem"), ImageButton).Attributes.Add("onclick", "window.open('../Project/ProjectCheckListTaskView.aspx?Task_Id=" & e.Row.DataItem("project_task_id").ToString() & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=705,width=1120,left=80,top=109.5');")
 
     End Sub
 

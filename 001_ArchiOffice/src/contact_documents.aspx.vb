@@ -339,9 +339,9 @@ Partial Public Class contact_documents : Inherits System.Web.UI.Page
             doc_path = System.Web.HttpUtility.UrlEncode(doc_path)
             ' e-mail tied to this contact
             If e.Item.FindControl("doctype") IsNot Nothing AndAlso CType(e.Item.FindControl("doctype"), HiddenField).Value.ToUpper = "EMAIL" Then
-                CType(e.Item.FindControl("lnkEditDoc"), ImageButton).Attributes.Add("onclick", "window.open('../DocumentManagement/EmailInfo.aspx?Id=" & doc_id & "&Page=Contact" & "&cancel=contact_documents.aspx&requestFrom=../Contact/ContactEdit.aspx?ContactId=" & Session("ContactId") & "','EmailInfo','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=640,width=920,left=80,top=109.5');")
+                CType(e.Item.FindControl("lnkEditDoc"), ImageButton).Attributes.Add("onclick", "window.open('../DocumentManagement/EmailInfo.aspx?Id=" & doc_id & "&Page=Contact" & "&cancel=Contact_Documents.aspx&requestFrom=../Contact/ContactEdit.aspx?ContactId=" & Session("ContactId") & "','EmailInfo','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=640,width=920,left=80,top=109.5');")
             Else
-                CType(e.Item.FindControl("lnkEditDoc"), Image).Attributes.Add("onclick", "window.open('../Project/ProjectDocumentInfoView.aspx?docId=" & doc_id & "&Page=Contact" & "&cancel=contact_documents.aspx&requestFrom=../Contact/ContactEdit.aspx?ContactId=" & Session("ContactId") & "&docPath=" & doc_path.Replace("\", "/") & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=600,width=1080,left=80,top=50');")
+                CType(e.Item.FindControl("lnkEditDoc"), Image).Attributes.Add("onclick", "window.open('../Project/ProjectDocumentInfoView.aspx?docId=" & doc_id & "&Page=Contact" & "&cancel=Contact_Documents.aspx&requestFrom=../Contact/ContactEdit.aspx?ContactId=" & Session("ContactId") & "&docPath=" & doc_path.Replace("\", "/") & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=600,width=1080,left=80,top=50');")
             End If
 
             If e.Item.Cells(0).Text = "00000000-0000-0000-0000-000000000000" Then

@@ -20,7 +20,7 @@ Public Class Search
     Public PageControlsWithHiddenFields As Dictionary(Of String, String) _
                 = New Dictionary(Of String, String)
     Public Shared gb_RequestFromReportCenter As Boolean = False
-    Public Shared ReportCenterURL As String = "../reportCenter/reports.aspx"
+    Public Shared ReportCenterURL As String = "../ReportCenter/Reports.aspx"
 
 
 #End Region

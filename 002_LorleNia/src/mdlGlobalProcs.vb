@@ -292,7 +292,7 @@ Public Module mdlGlobalProcs
                     lstrHostSubscriptionModeURL = System.Web.Configuration.WebConfigurationManager.AppSettings("HostAppURL").ToString
 
                 Catch ex As Exception
-                    lstrHostSubscriptionModeURL = "../../default.aspx"
+                    lstrHostSubscriptionModeURL = "../../Default.aspx"
                 End Try
                 mdlGlobalDeclarations.gs_SessionExpireMessage = "<div style='font-family:""Trebuchet MS"", Arial, Helvetica, sans-serif; font-size: 13px; border: 1px solid;margin: 10px 0px;padding: 25px 25px 20px 60px;background-repeat: no-repeat;background-position: 10px center;position:absolute;top:80px;width:400px;left:250px;color: #00529B;background-color: #BDE5F8;background-image: url(""../imagescss/AlertIcons/info.png"");'>" &
                  "<center>Your login session has expired.<br/>Please log in again " &
@@ -305,9 +305,9 @@ Public Module mdlGlobalProcs
             Else
                 mdlGlobalDeclarations.gs_SessionExpireMessage = "<div style='font-family:""Trebuchet MS"", Arial, Helvetica, sans-serif; font-size: 13px; border: 1px solid;margin: 10px 0px;padding: 25px 25px 20px 60px;background-repeat: no-repeat;background-position: 10px center;position:absolute;top:80px;width:400px;left:250px;color: #00529B;background-color: #BDE5F8;background-image: url(""../imagescss/AlertIcons/info.png"");'>" &
                 "<center>Your login session has expired.<br>Please log in again " &
-                "<a href='javascript: parent.parent.location.href=""../default.aspx""'>here.</a></center></div>"
+                "<a href='javascript: parent.parent.location.href=""../Default.aspx""'>here.</a></center></div>"
 
-                mdlGlobalDeclarations.gs_SessionExpireMessageRoot = "<script language='javascript'> { parent.parent.location.href='../default.aspx'}</script>"
+                mdlGlobalDeclarations.gs_SessionExpireMessageRoot = "<script language='javascript'> { parent.parent.location.href='../Default.aspx'}</script>"
 
                 mdlGlobalDeclarations.gb_SessionTimeOutFlag = True
             End If
@@ -315,9 +315,9 @@ Public Module mdlGlobalProcs
         Else
             mdlGlobalDeclarations.gs_SessionExpireMessage = "<div style='font-family:""Trebuchet MS"", Arial, Helvetica, sans-serif; font-size: 13px; border: 1px solid;margin: 10px 0px;padding: 25px 25px 20px 60px;background-repeat: no-repeat;background-position: 10px center;position:absolute;top:80px;width:400px;left:250px;color: #00529B;background-color: #BDE5F8;background-image: url(""../imagescss/AlertIcons/info.png"");'>" &
                 "<center>Your login session has expired.<br>Please log in again " &
-                "<a href='javascript: parent.parent.location.href=""../default.aspx""'>here.</a></center></div>"
+                "<a href='javascript: parent.parent.location.href=""../Default.aspx""'>here.</a></center></div>"
 
-            mdlGlobalDeclarations.gs_SessionExpireMessageRoot = "<script language='javascript'> { parent.parent.location.href='../default.aspx'}</script>"
+            mdlGlobalDeclarations.gs_SessionExpireMessageRoot = "<script language='javascript'> { parent.parent.location.href='../Default.aspx'}</script>"
 
             mdlGlobalDeclarations.gb_SessionTimeOutFlag = True
         End If

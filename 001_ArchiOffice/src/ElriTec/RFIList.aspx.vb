@@ -123,7 +123,7 @@ Public Class RFIList
             Else
 
                 CType(e.Row.FindControl("selectedrfi"), Image).Attributes.Add(
-            "onclick", "window.open('../Project/ProjectRFIDetailview.aspx?LogPage=Project&FromList=true&Project_ID=" & e.Row.Cells(0).Text &
+            "onclick", "window.open('../Project/ProjectRFIDetailView.aspx?LogPage=Project&FromList=true&Project_ID=" & e.Row.Cells(0).Text &
                 "&RFI_ID=" & invoiceID & "&createUserID=" & CType(e.Row.FindControl("hdnRFIuserid"), HiddenField).Value &
        "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=660,width=1108,left=80,top=10');")
             End If
