@@ -12,7 +12,14 @@
   <asp:LinkButton ID="lnkbtnviewproject" runat="server" Text="lnkbtnviewproject" />
   <asp:TextBox ID="txtclcprojectnamefull" runat="server" />
   <asp:Label ID="Label1" runat="server" />
-  <ao:MonoDataGrid ID="gridContact" runat="server" AutoGenerateColumns="true" />
+  <ao:MonoDataGrid ID="gridContact" runat="server" AutoGenerateColumns="false">
+    <Columns>
+      <asp:BoundColumn DataField="drawing_contact_id" ItemStyle-CssClass="hide" HeaderStyle-CssClass="hide" />
+      <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="lnkDelete" runat="server" AlternateText="Delete" CommandName="Delete" /></ItemTemplate></asp:TemplateColumn>
+      <asp:BoundColumn DataField="contact_name" HeaderText="Contact" />
+      <asp:BoundColumn DataField="company_name" HeaderText="Company" />
+    </Columns>
+  </ao:MonoDataGrid>
   <asp:Label ID="Label5" runat="server" />
   <asp:TextBox ID="txtCreatedDate" runat="server" />
   <asp:Label ID="Label6" runat="server" />

@@ -3,7 +3,7 @@
 <!DOCTYPE html>
 <html>
 <head id="Head1" runat="server"><title>ProjectNotesDetailview_aspx</title>
-<script type="text/javascript" src="../Scripts/aocommon.js"></script></head>
+<script type="text/javascript" src="../Scripts/aocommon.js"></script><style>.hide { display: none; }</style></head>
 <body>
 <form id="NotesDetailFrm" runat="server">
   <asp:ScriptManager ID="ScriptManager1" runat="server" />
@@ -34,7 +34,14 @@
   <asp:Label ID="Label20" runat="server" />
   <asp:TextBox ID="txtComments" runat="server" />
   <asp:Label ID="Label1" runat="server" />
-  <ao:MonoDataGrid ID="gridContact" runat="server" AutoGenerateColumns="true" />
+  <ao:MonoDataGrid ID="gridContact" runat="server" AutoGenerateColumns="false">
+    <Columns>
+      <asp:BoundColumn DataField="note_contact_id" ItemStyle-CssClass="hide" HeaderStyle-CssClass="hide" />
+      <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="lnkDelete" runat="server" AlternateText="Delete" CommandName="Delete" /></ItemTemplate></asp:TemplateColumn>
+      <asp:BoundColumn DataField="contact_name" HeaderText="Contact" />
+      <asp:BoundColumn DataField="company_name" HeaderText="Company" />
+    </Columns>
+  </ao:MonoDataGrid>
   <asp:Label ID="Label4" runat="server" />
   <ao:MonoDataGrid ID="gridDocs" runat="server" AutoGenerateColumns="true" />
   <asp:Button ID="donBtn" runat="server" Text="donBtn" />

@@ -42,7 +42,14 @@
   <asp:TextBox ID="txtclcprojectnamefull" runat="server" />
   <asp:Label ID="Label1" runat="server" />
   <asp:LinkButton ID="lnkbtAssignContact" runat="server" Text="lnkbtAssignContact" />
-  <ao:MonoDataGrid ID="gridContact" runat="server" AutoGenerateColumns="true" />
+  <ao:MonoDataGrid ID="gridContact" runat="server" AutoGenerateColumns="false">
+    <Columns>
+      <asp:BoundColumn DataField="submittal_contact_id" ItemStyle-CssClass="hide" HeaderStyle-CssClass="hide" />
+      <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="lnkDelete" runat="server" AlternateText="Delete" CommandName="Delete" /></ItemTemplate></asp:TemplateColumn>
+      <asp:BoundColumn DataField="contact_name" HeaderText="Contact" />
+      <asp:BoundColumn DataField="company_name" HeaderText="Company" />
+    </Columns>
+  </ao:MonoDataGrid>
   <asp:Label ID="Label2" runat="server" />
   <ao:MonoDataGrid ID="Gridhistory" runat="server" AutoGenerateColumns="true" />
   <asp:Label ID="Label3" runat="server" />
