@@ -630,7 +630,7 @@ Public Class DocumentsReportsSyncTests
         Assert.True(b.Status = 200, b.Html)
         Assert.Contains("name=""hdnFlavor""", b.Html)
         Dim stranger = New Browser(_f).Get("DocumentManagement/Finddocuments.aspx")
-        Assert.Contains("parent.parent.location.href='../default.aspx'", stranger.Html)
+        Assert.Contains("parent.parent.location.href='../Default.aspx'", stranger.Html)
         Assert.DoesNotContain("hdnFlavor", stranger.Html)
     End Sub
 

@@ -230,7 +230,7 @@ Public Class ProjectPagesTests
         b.Get(page)
         b.Post(page, "__EVENTTARGET=lnkMain", "cmbType=" & taskType.ToString(), "hdnPhaseId=" & phase.ToString())
         Dim task As Guid = CType(_f.Scalar("SELECT project_task_id FROM project_task WHERE phase_id = @p0 AND status = 'Pending'", phase), Guid)
-        Dim view As String = "Project/" & Regex.Match(Web.HttpUtility.HtmlDecode(b.Html), "window\.open\('(ProjectCheckListTaskview\.aspx\?Task_Id=[^']+)'").Groups(1).Value.Replace(" ", "%20")
+        Dim view As String = "Project/" & Regex.Match(Web.HttpUtility.HtmlDecode(b.Html), "window\.open\('(ProjectCheckListTaskView\.aspx\?Task_Id=[^']+)'").Groups(1).Value.Replace(" ", "%20")
         b.Get(view)
         Dim member As String = Regex.Match(b.Html, "name=""(gridprojectteam\$[^""]+\$chkprjAssign)""").Groups(1).Value
         b.Post(view, "txtTask=Draw the boardwalk rails", "txthrs=6", "txtestimated=50%", "hdnlabelChgd=false", member & "=on", "btdone=Done")

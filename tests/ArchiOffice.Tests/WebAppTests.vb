@@ -64,8 +64,8 @@ Public Class WebAppTests
         Dim b = New Browser(_f).Login("Admin", "Admin")
         b.Get("Default.aspx?loginaction=destroy")
         b.Get("Main/Dashboard.aspx")
-        Assert.Contains("location.href='../default.aspx'", b.Html)
-        b.Get("default.aspx")
+        Assert.Contains("location.href='../Default.aspx'", b.Html)
+        b.Get("Default.aspx")
         Assert.Contains("Your login session has expired.", b.Html)
     End Sub
 End Class
