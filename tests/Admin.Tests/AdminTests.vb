@@ -86,6 +86,9 @@ Partial Public Class AdminTests
                "txtLegacyInvoicesLoc=\\srv\invoices", "cmdSave=Save")
         Assert.Contains("fp_Redirect(0, '')", b.Html)
         Assert.Equal("\\srv\invoices", S.Scalar("AdmPaths", "SELECT invoices_path_pc FROM invoice_defaults"))
+        ' The folders typed are saved by their own path (no share on Mono).
+        Assert.Equal(app.Replace("/", "\"), S.Scalar("AdmPaths", "SELECT doc_storage_path_win FROM preferences"))
+        Assert.Equal(app.Replace("/", "\"), S.Scalar("AdmPaths", "SELECT doc_link_path_win FROM preferences"))
     End Sub
 
     <Fact>
