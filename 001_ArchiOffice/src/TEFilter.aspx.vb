@@ -638,7 +638,7 @@ Public Class TEFilter
             Dim fromDate As String = CType(drSlipsDate.FindControl("txtfromdate"), TextBox).Text.Trim
             Dim toDate As String = CType(drSlipsDate.FindControl("txttodate"), TextBox).Text.Trim
             Dim cmd As SqlClient.SqlCommand = CType(Session("cnGlobal"), SqlClient.SqlConnection).CreateCommand()
-            Dim sSQL As String = "SELECT t.time_expense_id, t.clc_display_receipt_attached, t.slip_date, p.project_number, p.project_name, pp.phase_name, pjc.job_code_name, t.description, u.clc_user_name AS user_name, t.hours, t.bill_rate, t.total, t.completion_image, t.slip_type_id, t.project_id " &
+            Dim sSQL As String = "SELECT t.time_expense_id, t.clc_display_receipt_attached, t.slip_date, p.project_number, p.project_name, pp.phase_name, pjc.job_code_name, t.description, u.clc_user_name AS user_name, t.hours, t.bill_rate, t.total, t.completion_image, t.slip_type_id, t.project_id, t.phase_id " &
                 "FROM time_expense t LEFT JOIN project p ON p.project_id = t.project_id LEFT JOIN project_phase pp ON pp.project_phase_id = t.phase_id " &
                 "LEFT JOIN project_job_code pjc ON pjc.project_job_code_id = t.job_code_id LEFT JOIN user_table u ON u.user_id = t.user_id WHERE 1 = 1"
             Dim addCriterion = Sub(condition As String, name As String, value As Object)

@@ -8,9 +8,10 @@
 <script type="text/javascript" src="../Scripts/aocommon.js"></script>
 <style>.dialog { display: none; }</style>
 <script type="text/javascript">
-  function lf_pickSlip(id, project) {
+  function lf_pickSlip(id, project, phase) {
     document.getElementById('teselectedid').value = id;
     document.getElementById('hdnProjectID').value = project;
+    document.getElementById('hdnPhaseID').value = phase;
   }
   function lf_showDialog(id) { document.getElementById(id).style.display = 'block'; }
 </script>
@@ -39,7 +40,7 @@
       <asp:TemplateField>
         <ItemTemplate>
           <asp:Image ID="ImgAttach" runat="server" />
-          <input type="radio" name="pickSlip" onclick="lf_pickSlip('<%# Eval("time_expense_id") %>', '<%# Eval("project_id") %>')" />
+          <input type="radio" name="pickSlip" onclick="lf_pickSlip('<%# Eval("time_expense_id") %>', '<%# Eval("project_id") %>', '<%# Eval("phase_id") %>')" />
           <img src='<%# Eval("completion_image") %>' alt='<%# Eval("completion_image") %>' />
         </ItemTemplate>
       </asp:TemplateField>
@@ -126,7 +127,8 @@
 </form>
 <script type="text/javascript">
   teTypeAhead('txtPhase', function (id) { document.getElementById('newPhaseID').value = id; }, 'Project_Phase_ajax', teValueOf('hdnProjectID'));
-  teTypeAhead('txtjobCode', function (id) { document.getElementById('newJobCode').value = id; }, 'ProjectJob_Code_ajax', teValueOf('newPhaseID'));
+  // Job codes of the new phase, or of the picked slip's phase when only the job code changes.
+  teTypeAhead('txtjobCode', function (id) { document.getElementById('newJobCode').value = id; }, 'ProjectJob_Code_ajax', function () { return teValueOf('newPhaseID')() || teValueOf('hdnPhaseID')(); });
 </script>
 </body>
 </html>
