@@ -293,6 +293,8 @@ Public Class ProjectAddNewProject
             Session("pid") = obj.project_id.ToString
             Session("pnum") = obj.project_number
             Session("pname") = obj.project_name
+            Session("clientid") = obj.contact_id.ToString
+            Session("clientname") = obj.clc_contact_name
             Session("pagename") = "add_new"
             ' In HOST mode no document folders are created.
             If Session("Mode") <> "HOST" Then
