@@ -21,9 +21,10 @@ Public Class BillingTabFilterTests
         Dim b = New Browser(_f).Login("Admin", "Admin", NameOf(NewProject_BillingTabFrames_OpenInTheSessionThatMadeIt))
         Const add As String = "Project/ProjectAddNewProject.aspx?p_name=Project"
         b.Get(add)
+        b.Post(add, "__EVENTTARGET=txtsearch", "txtsearch=Bea Billing", "ptype=radBillable") ' the client list is paged: the client found by name
         b.Post(add, "__EVENTTARGET=" & Regex.Match(b.Html, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)"">Bea Billing<").Groups(1).Value, "ptype=radBillable")
-        b.Post(add, "ptype=radBillable", "Hidden_Contact_Id=" & client.ToString(), "txtprjNo=BT-5001", "txtprjName=Tide Mill", "btnContClient=Continue")
-        Assert.NotNull(_f.Scalar("SELECT project_id FROM project WHERE project_number = 'BT-5001'"))
+        b.Post(add, "ptype=radBillable", "Hidden_Contact_Id=" & client.ToString(), "txtprjNo=BT-5001", "txtprjName=Quillon Yard", "btnContClient=Continue")
+        Assert.NotNull(_f.Scalar("SELECT project_id FROM project WHERE project_name = 'Quillon Yard'"))
 
         b.Get("Project/ProjectDetailView.aspx?page=Project")
         b.Get("Billing/ProjectBilling.aspx")
