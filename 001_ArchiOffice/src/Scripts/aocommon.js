@@ -143,13 +143,22 @@ function teLocalList(textId, hiddenId, selectId) {
 }
 function teValueOf(id) { return function () { var f = document.getElementById(id); return f ? f.value.split('|.')[0].trim() : ''; }; }
 
+// The slip lists (TEList, TEFilter): a row's radio picks the slip, its project and its phase, whose
+// job codes a new job code is picked from; lf_showDialog shows one of the lists' dialogs.
+function lf_pickSlip(id, project, phase) {
+  document.getElementById('teselectedid').value = id;
+  document.getElementById('hdnProjectID').value = project;
+  document.getElementById('hdnPhaseID').value = phase;
+}
+function lf_showDialog(id) { document.getElementById(id).style.display = 'block'; }
+
 // The slip lists' dialog (divChangePhJb) for the listed slips' new phase (1), job code (2) or both
 // (0), picked from the selected slip's project; btnUpdatePhJb reads the choice in hdnoptionChose.
 function lf_changePhaseJobCode(option) {
   document.getElementById('hdnoptionChose').value = option;
   document.getElementById('txtPhase').style.display = option == '2' ? 'none' : '';
   document.getElementById('txtjobCode').style.display = option == '1' ? 'none' : '';
-  document.getElementById('divChangePhJb').style.display = 'block';
+  lf_showDialog('divChangePhJb');
   return false;
 }
 

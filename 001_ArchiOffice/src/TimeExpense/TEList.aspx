@@ -9,14 +9,6 @@
 <head id="Head1" runat="server"><title>Time and Expense List</title>
 <script type="text/javascript" src="../Scripts/aocommon.js"></script>
 <style>.dialog { display: none; }</style>
-<script type="text/javascript">
-  function lf_pickSlip(id, project, phase) {
-    document.getElementById('teselectedid').value = id;
-    document.getElementById('hdnProjectID').value = project;
-    document.getElementById('hdnPhaseID').value = phase;
-  }
-  function lf_showDialog(id) { document.getElementById(id).style.display = 'block'; }
-</script>
 </head>
 <body>
 <form id="form1" runat="server">
