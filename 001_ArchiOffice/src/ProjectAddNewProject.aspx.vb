@@ -298,7 +298,7 @@ Public Class ProjectAddNewProject
             Session("pagename") = "add_new"
             ' In HOST mode no document folders are created.
             If Session("Mode") <> "HOST" Then
-                ' On failure hdnDocErr is "true" and the popup stays open.
+                ' On failure hdnDocErr is "true": the popup stays open and its script says why.
                 If Add_Project_Documents(obj.project_id, obj.project_number) = False Then
                     Exit Sub
                 End If

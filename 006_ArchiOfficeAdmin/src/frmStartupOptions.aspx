@@ -1,4 +1,4 @@
-<%@ Page Language="C#" AutoEventWireup="false" Inherits="ArchiOfficeAdmin.frmStartupOptions" %>
+<%@ Page Language="C#" AutoEventWireup="false" EnableEventValidation="false" Inherits="ArchiOfficeAdmin.frmStartupOptions" %>
 <!DOCTYPE html>
 <html>
 <head runat="server">

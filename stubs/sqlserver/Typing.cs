@@ -340,22 +340,25 @@ public partial class Engine
     }
 
     /// <summary>SQL Server converts the text it compares with a column to the column's type: '' (or blanks)
-    /// with a numeric column is 0 ("col = ''" matches 0), a text variable with a date column is a date, and a text
+    /// with a numeric column is 0 ("col = ''" matches 0), a date string (literal or variable) with a date column is a
+    /// date (also in "col BETWEEN '2026/12/1' AND '2026/12/20'"), and a text
     /// column with a uniqueidentifier column is a uniqueidentifier (trailing blanks dropped).</summary>
     List<Tok> FixBlankVsNumber(List<Tok> t)
     {
         Scope sc = null;
         for (int i = 0; i < t.Count; i++)
         {
-            // a literal '' or blank, or a variable holding text: blank (-> 0 for numbers) or a date (-> the stored date form)
+            // a literal or a variable holding text: blank (-> 0 for numbers) or a date (-> the stored date form)
             string text = t[i].Kind == K.Str ? t[i].Text : t[i].Kind == K.Var && vars.TryGetValue(t[i].Text, out var v) && v.V is string vs ? vs : null;
-            if (text == null || t[i].Kind == K.Str && text.Trim().Length > 0) continue;
+            if (text == null) continue;
             string qual = null, col = null;
-            // col op ''
-            if (i >= 2 && t[i - 1].Kind == K.Op && CmpOps.Contains(t[i - 1].Text) && t[i - 2].IsName && !Tr.IsKeyword(t[i - 2]))
+            // col op '', col BETWEEN '' AND ''
+            int o = i - 1;
+            if (o >= 3 && t[o].Is("AND") && (t[o - 1].Kind == K.Str || t[o - 1].Kind == K.Var) && t[o - 2].Is("BETWEEN")) o -= 2;
+            if (o >= 1 && (t[o].Kind == K.Op && CmpOps.Contains(t[o].Text) || t[o].Is("BETWEEN")) && t[o - 1].IsName && !Tr.IsKeyword(t[o - 1]))
             {
-                col = t[i - 2].Text;
-                if (i >= 4 && t[i - 3].IsOp(".") && t[i - 4].IsName) qual = t[i - 4].Text;
+                col = t[o - 1].Text;
+                if (o >= 3 && t[o - 2].IsOp(".") && t[o - 3].IsName) qual = t[o - 3].Text;
             }
             else
             {

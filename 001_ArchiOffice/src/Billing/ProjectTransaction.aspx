@@ -8,10 +8,10 @@
   <asp:ScriptManager ID="ScriptManagerStartup" runat="server" />
   <asp:TextBox ID="billingclientTxt" runat="server" />
   <asp:Label ID="lbl" runat="server" />
-  <asp:TextBox ID="transactionfromdateTxt" runat="server" />
+  <asp:TextBox ID="transactionfromdateTxt" runat="server" AutoPostBack="true" />
   <asp:ImageButton ID="cmdclearfromdate" runat="server" AlternateText="cmdclearfromdate" />
   <asp:Label ID="Label1" runat="server" />
-  <asp:TextBox ID="transactiontodateTxt" runat="server" />
+  <asp:TextBox ID="transactiontodateTxt" runat="server" AutoPostBack="true" />
   <asp:ImageButton ID="cmdcleartodate" runat="server" AlternateText="cmdcleartodate" />
   <a id="lnkCreateInv" runat="server" href="#">lnkCreateInv</a>
   <a id="lnkDeleteDraft" runat="server" href="#">lnkDeleteDraft</a>

@@ -10,9 +10,9 @@
   <div id="div_grid_notes" runat="server"></div>
   <div id="Div_Notes_filter" runat="server"></div>
   <asp:Label ID="Label1" runat="server" />
-  <asp:TextBox ID="datefrom_notesflter" runat="server" />
+  <asp:TextBox ID="datefrom_notesflter" runat="server" AutoPostBack="true" />
   <asp:Label ID="Label2" runat="server" />
-  <asp:TextBox ID="dateTo_Notesfilter" runat="server" />
+  <asp:TextBox ID="dateTo_Notesfilter" runat="server" AutoPostBack="true" />
   <asp:ImageButton ID="clr_filter" runat="server" AlternateText="clr_filter" />
   <asp:Label ID="Label3" runat="server" />
   <asp:DropDownList ID="dd_byfilter_notes" runat="server" AutoPostBack="true" />
@@ -48,9 +48,9 @@
   <div id="div_grid_submittals" runat="server"></div>
   <div id="Div_submittals_filter" runat="server"></div>
   <asp:Label ID="Label13" runat="server" />
-  <asp:TextBox ID="dateFrom_filter_sub" runat="server" />
+  <asp:TextBox ID="dateFrom_filter_sub" runat="server" AutoPostBack="true" />
   <asp:Label ID="Label14" runat="server" />
-  <asp:TextBox ID="dateto_filter_sub" runat="server" />
+  <asp:TextBox ID="dateto_filter_sub" runat="server" AutoPostBack="true" />
   <asp:ImageButton ID="clr_filter_submittals" runat="server" AlternateText="clr_filter_submittals" />
   <asp:Label ID="Label15" runat="server" />
   <asp:DropDownList ID="dd_project_filter_sub" runat="server" AutoPostBack="true" />
@@ -76,9 +76,9 @@
   <div id="div_grid_drawings" runat="server"></div>
   <div id="Div_drawing_filter" runat="server"></div>
   <asp:Label ID="Label18" runat="server" />
-  <asp:TextBox ID="datefrom_filter_drawing" runat="server" />
+  <asp:TextBox ID="datefrom_filter_drawing" runat="server" AutoPostBack="true" />
   <asp:Label ID="Label19" runat="server" />
-  <asp:TextBox ID="dateto_filter_drawing" runat="server" />
+  <asp:TextBox ID="dateto_filter_drawing" runat="server" AutoPostBack="true" />
   <asp:ImageButton ID="clr_filter_drawing" runat="server" AlternateText="clr_filter_drawing" />
   <asp:Label ID="Label20" runat="server" />
   <asp:DropDownList ID="dd_by_filter_drawing" runat="server" AutoPostBack="true" />
@@ -103,9 +103,9 @@
   <div id="div_grid_RFI" runat="server"></div>
   <div id="Div_RFI_filter" runat="server"></div>
   <asp:Label ID="Label23" runat="server" />
-  <asp:TextBox ID="datefrom_filter_RFI" runat="server" />
+  <asp:TextBox ID="datefrom_filter_RFI" runat="server" AutoPostBack="true" />
   <asp:Label ID="Label24" runat="server" />
-  <asp:TextBox ID="dateto_filter_RFI" runat="server" />
+  <asp:TextBox ID="dateto_filter_RFI" runat="server" AutoPostBack="true" />
   <asp:ImageButton ID="clr_filter_RFI" runat="server" AlternateText="clr_filter_RFI" />
   <asp:Label ID="Label25" runat="server" />
   <asp:DropDownList ID="dd_project_filter_RFI" runat="server" AutoPostBack="true" />

@@ -24,8 +24,8 @@
   <asp:RadioButtonList ID="rd_Dateoption" runat="server" onclick="document.getElementById('hdnDateoption').value = this.querySelector('input:checked').value;"><asp:ListItem Value="0">Today</asp:ListItem><asp:ListItem Value="1">File date</asp:ListItem></asp:RadioButtonList>
   <div id="projectdet" runat="server"></div>
   <asp:Panel ID="pnl_Assigned_Project" runat="server"></asp:Panel>
-  <asp:TextBox ID="txt_Project_Number" runat="server" />
-  <asp:TextBox ID="txt_Project_Name" runat="server" />
+  <asp:TextBox ID="txt_Project_Number" runat="server" AutoPostBack="true" />
+  <asp:TextBox ID="txt_Project_Name" runat="server" AutoPostBack="true" />
   <asp:Panel ID="Pnl_Assigned_Contacts" runat="server"></asp:Panel>
   <asp:LinkButton ID="lnkAddContact" runat="server" Text="lnkAddContact" />
   <ao:MonoDataGrid ID="grd_Contacts" runat="server" AutoGenerateColumns="false">
@@ -45,7 +45,7 @@
   <asp:Label ID="lblSequenceNo" runat="server" />
   <asp:TextBox ID="txtSequenceNo" runat="server" />
   <asp:TextBox ID="txt_Description" runat="server" TextMode="MultiLine" />
-  <asp:CheckBox ID="chk_Filter" runat="server" />
+  <asp:CheckBox ID="chk_Filter" runat="server" AutoPostBack="true" />
   <asp:TextBox ID="txt_filter_title" runat="server" />
   <asp:DropDownList ID="ddlOperator" runat="server"><asp:ListItem>AND</asp:ListItem><asp:ListItem>OR</asp:ListItem></asp:DropDownList>
   <asp:TextBox ID="txtContains" runat="server" />

@@ -34,7 +34,7 @@
     </Columns>
   </ao:MonoDataGrid>
   <div id="divSyncFilterUsers" runat="server"></div>
-  <asp:CheckBox ID="chkFilter" runat="server" />
+  <asp:CheckBox ID="chkFilter" runat="server" AutoPostBack="true" />
   <asp:Label ID="Label10" runat="server" />
   <asp:TextBox ID="txtStart" runat="server" />
   <asp:TextBox ID="txtContains" runat="server" />

@@ -61,6 +61,14 @@
   <asp:HiddenField ID="hdnPname" runat="server" />
   <asp:HiddenField ID="hdnDocErr" runat="server" />
   <asp:HiddenField ID="hdnProjectProcess" runat="server" />
+  <script type="text/javascript">
+    // A project saved whose document folder could not be made (hdnDocErr) says so once.
+    var docErr = document.getElementById('hdnDocErr');
+    if (docErr.value == 'true') {
+      docErr.value = '';
+      alert('The project was saved, but its document folder could not be made. Set the document paths under Preferences > Documents > Paths.');
+    }
+  </script>
 </form>
 </body>
 </html>

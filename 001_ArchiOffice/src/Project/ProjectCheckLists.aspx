@@ -19,7 +19,7 @@
 <form id="form1" runat="server">
   <asp:ScriptManager ID="ScriptManager1" runat="server" />
   <asp:CheckBox ID="chkUseTFT" runat="server" />
-  <asp:CheckBox ID="chkUseCompProg" runat="server" />
+  <asp:CheckBox ID="chkUseCompProg" runat="server" AutoPostBack="true" />
   <asp:LinkButton ID="lnkSave" runat="server" Text="lnkSave" />
   <asp:LinkButton ID="lnkRefresh" runat="server" Text="lnkRefresh" />
   <asp:LinkButton ID="lnkLoad" runat="server" Text="lnkLoad" />

@@ -10,12 +10,12 @@
   <asp:LinkButton ID="lnkcmd_mylist" runat="server" Text="lnkcmd_mylist" OnClientClick="location.href='../ListForms/DrawingList.aspx'; return false;" />
   <asp:LinkButton ID="lnkfind" runat="server" Text="lnkfind" OnClientClick="location.href='../Search/DrawingSearch.aspx'; return false;" />
   <asp:Label ID="Label7" runat="server" />
-  <asp:TextBox ID="txtFilterFrom" runat="server" />
+  <asp:TextBox ID="txtFilterFrom" runat="server" AutoPostBack="true" />
   <asp:Label ID="Label9" runat="server" />
-  <asp:TextBox ID="txtFilterTo" runat="server" />
+  <asp:TextBox ID="txtFilterTo" runat="server" AutoPostBack="true" />
   <asp:Label ID="Label10" runat="server" />
-  <asp:DropDownList ID="ddlfilterCreatedBy" runat="server" />
-  <asp:DropDownList ID="ddlfilterStatus" runat="server" />
+  <asp:DropDownList ID="ddlfilterCreatedBy" runat="server" AutoPostBack="true" />
+  <asp:DropDownList ID="ddlfilterStatus" runat="server" AutoPostBack="true" />
   <ao:MonoDataGrid ID="gridDrawing" runat="server" AutoGenerateColumns="true" />
   <asp:Label ID="Label11" runat="server" />
   <asp:Button ID="donBtn" runat="server" Text="donBtn" />

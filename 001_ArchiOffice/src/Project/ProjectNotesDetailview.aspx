@@ -17,7 +17,7 @@
   <asp:TextBox ID="txtfilterNoteTo" runat="server" />
   <asp:ImageButton ID="clr_filter" runat="server" AlternateText="clr_filter" />
   <asp:Label ID="Label10" runat="server" />
-  <asp:DropDownList ID="ddlfilterCreatedBy" runat="server" />
+  <asp:DropDownList ID="ddlfilterCreatedBy" runat="server" AutoPostBack="true" />
   <asp:Label ID="Label11" runat="server" />
   <asp:DropDownList ID="ddlfilterType" runat="server" />
   <ao:MonoDataGrid ID="gridNotes" runat="server" AutoGenerateColumns="true" />

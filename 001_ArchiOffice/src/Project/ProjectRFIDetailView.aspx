@@ -17,9 +17,9 @@
   <asp:LinkButton ID="lnkcmd_mylist" runat="server" Text="lnkcmd_mylist" OnClientClick="location.href='../ListForms/RFIList.aspx'; return false;" />
   <asp:LinkButton ID="lnkfind" runat="server" Text="lnkfind" OnClientClick="location.href='../Search/RFISearch.aspx'; return false;" />
   <asp:Label ID="Label7" runat="server" />
-  <asp:TextBox ID="txtfilterRFITo" runat="server" />
+  <asp:TextBox ID="txtfilterRFITo" runat="server" AutoPostBack="true" />
   <asp:Label ID="Label9" runat="server" />
-  <asp:TextBox ID="txtfilterRFIFrom" runat="server" />
+  <asp:TextBox ID="txtfilterRFIFrom" runat="server" AutoPostBack="true" />
   <ao:MonoDataGrid ID="gridRFI" runat="server" AutoGenerateColumns="true" />
   <asp:RadioButtonList ID="creditaccountlst" runat="server" />
   <asp:HiddenField ID="hidden1" runat="server" />

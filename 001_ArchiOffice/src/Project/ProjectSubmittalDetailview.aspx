@@ -78,7 +78,7 @@
   <asp:Label ID="Label8" runat="server" />
   <asp:DropDownList ID="ddlType" runat="server" />
   <asp:Label ID="Label9" runat="server" />
-  <asp:DropDownList ID="ddlStatus" runat="server" />
+  <asp:DropDownList ID="ddlStatus" runat="server" AutoPostBack="true" />
   <asp:Label ID="Label10" runat="server" />
   <asp:TextBox ID="txtdescription" runat="server" />
   <asp:Label ID="Label11" runat="server" />
