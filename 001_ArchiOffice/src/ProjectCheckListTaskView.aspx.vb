@@ -304,8 +304,8 @@ Public Class ProjectCheckListTaskView
             ControlEvents.EventDate = AOCulture.gf_ConvertToSystemDate(txtstart.Text)
             ControlEvents.StartDate = Nothing
             ControlEvents.EndDate = Nothing
-            ControlEvents.EventStartTime = Nothing
-            ControlEvents.EventEndTime = Nothing
+            ControlEvents.EventStartTime = "12:00 AM"
+            ControlEvents.EventEndTime = "12:00 AM"
             ControlEvents.create_date = CDate(txtstart.Text)
             ControlEvents.IsEventRepeating = True
             ControlEvents.clc_flag_outlook = 1

@@ -36,7 +36,7 @@ Partial Public Class UsersDashboards
                   txtStart.Text = Session("gridUser_Filter_txtStartText")
 
             If (Session("gridUser_Filter_ddOrAnd") & "") <> "" Then _
-                  ddOrAnd.SelectedItem.Value = Session("gridUser_Filter_ddOrAnd")
+                  ddOrAnd.SelectedValue = Session("gridUser_Filter_ddOrAnd")
 
             If (Session("gridUser_Filter_txtContains") & "") <> "" Then _
                   txtContains.Text = Session("gridUser_Filter_txtContains")

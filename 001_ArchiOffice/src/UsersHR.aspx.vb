@@ -52,7 +52,7 @@ Public Class UsersHR
             End If
 
             If Session("gridUser_Filter_ddOrAnd") & "" <> "" Then
-                ddOrAnd.SelectedItem.Value = Session("gridUser_Filter_ddOrAnd")
+                ddOrAnd.SelectedValue = Session("gridUser_Filter_ddOrAnd")
             End If
 
             If Session("gridUser_Filter_txtContains") & "" <> "" Then

@@ -21,7 +21,7 @@ Partial Class UsersOtherOptions
                 txtStart.Text = Session("gridUser_Filter_txtStartText")
             End If
             If Session("gridUser_Filter_ddOrAnd") & "" <> "" Then
-                ddOrAnd.SelectedItem.Value = Session("gridUser_Filter_ddOrAnd")
+                ddOrAnd.SelectedValue = Session("gridUser_Filter_ddOrAnd")
             End If
             If Session("gridUser_Filter_txtContains") & "" <> "" Then
                 txtContains.Text = Session("gridUser_Filter_txtContains")

@@ -25,7 +25,7 @@ Partial Public Class UsersReports
         If Not IsPostBack Then
             '// Initialize Filter Values
             If ("" & Session("gridUser_Filter_txtStartText")) <> "" Then txtStart.Text = CStr(Session("gridUser_Filter_txtStartText"))
-            If ("" & Session("gridUser_Filter_ddOrAnd")) <> "" Then ddOrAnd.SelectedItem.Value = CStr(Session("gridUser_Filter_ddOrAnd"))
+            If ("" & Session("gridUser_Filter_ddOrAnd")) <> "" Then ddOrAnd.SelectedValue = CStr(Session("gridUser_Filter_ddOrAnd"))
             If ("" & Session("gridUser_Filter_txtContains")) <> "" Then txtContains.Text = CStr(Session("gridUser_Filter_txtContains"))
 
             If ("" & Session("gridUser_Filter_chkActive")) <> "" Then chkActive.Checked = CBool(Session("gridUser_Filter_chkActive"))

@@ -30,7 +30,7 @@ Public Class UsersSecurity
         JS.RegisterHiddenField("hdnMode", gs_ProductMode)
         If Not IsPostBack Then
             If Session("gridUser_Filter_txtStartText") & "" <> "" Then txtStart.Text = Session("gridUser_Filter_txtStartText")
-            If Session("gridUser_Filter_ddOrAnd") & "" <> "" Then ddOrAnd.SelectedItem.Value = Session("gridUser_Filter_ddOrAnd")
+            If Session("gridUser_Filter_ddOrAnd") & "" <> "" Then ddOrAnd.SelectedValue = Session("gridUser_Filter_ddOrAnd")
             If Session("gridUser_Filter_txtContains") & "" <> "" Then txtContains.Text = Session("gridUser_Filter_txtContains")
             If Session("gridUser_Filter_chkActive") & "" <> "" Then chkActive.Checked = Session("gridUser_Filter_chkActive")
             If Session("gridUser_Filter_chkOnLeave") & "" <> "" Then chkOnLeave.Checked = Session("gridUser_Filter_chkOnLeave")

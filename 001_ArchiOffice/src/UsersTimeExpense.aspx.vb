@@ -26,7 +26,7 @@ Partial Public Class UsersTimeExpense
             End If
 
             If Session("gridUser_Filter_ddOrAnd") & "" <> "" Then
-                ddOrAnd.SelectedItem.Value = CStr(Session("gridUser_Filter_ddOrAnd"))
+                ddOrAnd.SelectedValue = CStr(Session("gridUser_Filter_ddOrAnd"))
             End If
 
             If Session("gridUser_Filter_txtContains") & "" <> "" Then

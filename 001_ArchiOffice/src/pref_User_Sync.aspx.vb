@@ -33,7 +33,7 @@ Public Class UsersSync
             If Session("gridUser_Filter_txtStartText") & "" <> "" Then txtStart.Text = Session("gridUser_Filter_txtStartText")
 
             'Add Filter Vallue to the OR AND option 
-            If Session("gridUser_Filter_ddOrAnd") & "" <> "" Then ddOrAnd.SelectedItem.Value = Session("gridUser_Filter_ddOrAnd")
+            If Session("gridUser_Filter_ddOrAnd") & "" <> "" Then ddOrAnd.SelectedValue = Session("gridUser_Filter_ddOrAnd")
 
             'Add Filter Vallue to the Contains text box
             If Session("gridUser_Filter_txtContains") & "" <> "" Then txtContains.Text = Session("gridUser_Filter_txtContains")

@@ -352,13 +352,21 @@ public partial class Engine
             string text = t[i].Kind == K.Str ? t[i].Text : t[i].Kind == K.Var && vars.TryGetValue(t[i].Text, out var v) && v.V is string vs ? vs : null;
             if (text == null) continue;
             string qual = null, col = null;
-            // col op '', col BETWEEN '' AND ''
+            List<Tok> expr = null;
+            // col op '', col BETWEEN '' AND '' (or a function's value: DATEADD(...) BETWEEN '' AND '')
             int o = i - 1;
             if (o >= 3 && t[o].Is("AND") && (t[o - 1].Kind == K.Str || t[o - 1].Kind == K.Var) && t[o - 2].Is("BETWEEN")) o -= 2;
-            if (o >= 1 && (t[o].Kind == K.Op && CmpOps.Contains(t[o].Text) || t[o].Is("BETWEEN")) && t[o - 1].IsName && !Tr.IsKeyword(t[o - 1]))
+            bool cmp = o >= 1 && (t[o].Kind == K.Op && CmpOps.Contains(t[o].Text) || t[o].Is("BETWEEN"));
+            if (cmp && t[o - 1].IsName && !Tr.IsKeyword(t[o - 1]))
             {
                 col = t[o - 1].Text;
                 if (o >= 3 && t[o - 2].IsOp(".") && t[o - 3].IsName) qual = t[o - 3].Text;
+            }
+            else if (cmp && t[o - 1].IsOp(")"))
+            {
+                int k = o - 1, depth = 0;
+                for (; k >= 0; k--) { if (t[k].IsOp(")")) depth++; else if (t[k].IsOp("(") && --depth == 0) break; }
+                if (k >= 1 && t[k - 1].IsName) { expr = t.GetRange(k - 1, o - k + 1); col = ""; }
             }
             else
             {
@@ -373,7 +381,9 @@ public partial class Engine
             }
             if (col == null) continue;
             sc ??= ScopeOf(t);
-            var ct = Resolve(sc, qual, col);
+            ColType ct = null;
+            try { ct = expr != null ? ExprType(expr, sc) : Resolve(sc, qual, col); } catch (TSqlException) { }
+            if (expr != null && ct?.IsDate != true) continue;
             if (ConvertFor(ct, text) is Tok nt) t[i] = nt;
         }
         // a text column compared with a uniqueidentifier column (CONVERT(CHAR(40), id) of a derived table) is converted to uniqueidentifier

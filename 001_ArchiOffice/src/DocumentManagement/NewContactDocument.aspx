@@ -121,6 +121,14 @@
     }
     // Attach: the picked file goes up to the project's _Temp folder first.
     function fp_AttachDocument() { fp_SetDocType('AttachTab'); __doPostBack('Attach_Document', ''); }
+    // The project picked by number or by name: both hidden fields hold its id (as the code sets them for a
+    // project page), since the folder tree, the project's contacts and the save read one or the other.
+    function fp_PickProject(id) {
+      document.getElementById('Hidden_Project_Number').value = id;
+      document.getElementById('Hidden_Project_Name').value = id;
+    }
+    teTypeAhead('txt_Project_Number', fp_PickProject, 'ProjectNumber_ajax');
+    teTypeAhead('txt_Project_Name', fp_PickProject, 'ProjectName_ajax');
   </script>
 </form>
 </body>

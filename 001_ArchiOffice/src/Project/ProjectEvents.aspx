@@ -17,7 +17,7 @@
   <asp:DropDownList ID="dd_Statusfilter" runat="server" AutoPostBack="true" />
   <asp:TextBox ID="EventFilter_FromDate" runat="server" AutoPostBack="true" />
   <asp:TextBox ID="EventFilter_ToDate" runat="server" AutoPostBack="true" />
-  <asp:ImageButton ID="cmdclearDates" runat="server" AlternateText="cmdclearDates" />
+  <asp:ImageButton ID="cmdclearDates" runat="server" AlternateText="cmdclearDates" OnClientClick="document.getElementById('EventFilter_FromDate').value='';document.getElementById('EventFilter_ToDate').value='';" />
   <asp:DropDownList ID="ddlrowsno" runat="server" AutoPostBack="true"><asp:ListItem>10</asp:ListItem><asp:ListItem Selected="True">25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
   <asp:LinkButton ID="lnknew" runat="server" Text="lnknew" />
   <a id="lnkcmdlist" runat="server">lnkcmdlist</a>

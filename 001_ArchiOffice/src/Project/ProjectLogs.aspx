@@ -135,7 +135,8 @@
   <a href="#" onclick="window.open('ProjectSubmittalDetailview.aspx?Page=Project&LogPage=Project&Project_ID=' + document.getElementById('hdnProjectIDForSBMTL').value,'newwin','height=666,width=1108');return false;">New submittal</a>
   <a href="#" onclick="window.open('ProjectRFIDetailView.aspx?Page=Project&LogPage=Project&Project_ID=' + document.getElementById('hdnProjectIDForSBMTL').value,'newwin','height=660,width=1108');return false;">New RFI</a>
   <script>
-    function refreshPage(what) { __doPostBack('btndopostback', ''); }
+    // A detail window that closes names its log (Notes, Submittal, Drawing, RFI): the page's load rebinds that grid.
+    function refreshPage(what) { __doPostBack(what || 'btndopostback', ''); }
     // The time box is empty or a time of day (9:30, 9:30 AM, 21:30).
     function IsValidTime(id) {
       var box = document.getElementById(id), v = box.value.trim();

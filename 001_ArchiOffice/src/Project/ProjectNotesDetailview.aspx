@@ -12,14 +12,14 @@
   <asp:LinkButton ID="LnkDel" runat="server" Text="LnkDel" />
   <asp:LinkButton ID="lnkPrintNote" runat="server" Text="lnkPrintNote" />
   <asp:Label ID="Label7" runat="server" />
-  <asp:TextBox ID="txtfilterNoteFrom" runat="server" />
+  <asp:TextBox ID="txtfilterNoteFrom" runat="server" AutoPostBack="true" />
   <asp:Label ID="Label9" runat="server" />
-  <asp:TextBox ID="txtfilterNoteTo" runat="server" />
+  <asp:TextBox ID="txtfilterNoteTo" runat="server" AutoPostBack="true" />
   <asp:ImageButton ID="clr_filter" runat="server" AlternateText="clr_filter" />
   <asp:Label ID="Label10" runat="server" />
   <asp:DropDownList ID="ddlfilterCreatedBy" runat="server" AutoPostBack="true" />
   <asp:Label ID="Label11" runat="server" />
-  <asp:DropDownList ID="ddlfilterType" runat="server" />
+  <asp:DropDownList ID="ddlfilterType" runat="server" AutoPostBack="true" />
   <ao:MonoDataGrid ID="gridNotes" runat="server" AutoGenerateColumns="true" />
   <asp:TextBox ID="txtfilterNoteComment" runat="server" />
   <asp:Label ID="Label5" runat="server" />

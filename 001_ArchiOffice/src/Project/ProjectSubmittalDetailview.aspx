@@ -51,7 +51,17 @@
     </Columns>
   </ao:MonoDataGrid>
   <asp:Label ID="Label2" runat="server" />
-  <ao:MonoDataGrid ID="Gridhistory" runat="server" AutoGenerateColumns="true" />
+  <ao:MonoDataGrid ID="Gridhistory" runat="server" AutoGenerateColumns="false">
+    <Columns>
+      <asp:BoundColumn DataField="submittal_status_history_id" ItemStyle-CssClass="hide" HeaderStyle-CssClass="hide" />
+      <asp:BoundColumn DataField="status_id" ItemStyle-CssClass="hide" HeaderStyle-CssClass="hide" />
+      <asp:BoundColumn DataField="is_system" ItemStyle-CssClass="hide" HeaderStyle-CssClass="hide" />
+      <asp:BoundColumn DataField="status" HeaderText="Status" />
+      <asp:BoundColumn DataField="status_date" HeaderText="Date" />
+      <asp:BoundColumn DataField="clc_user_name" HeaderText="By" />
+      <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="btnDelHistory" runat="server" AlternateText="Delete" CommandName="Delete" /></ItemTemplate></asp:TemplateColumn>
+    </Columns>
+  </ao:MonoDataGrid>
   <asp:Label ID="Label3" runat="server" />
   <ao:MonoDataGrid ID="gridSubmittals" runat="server" AutoGenerateColumns="true" />
   <asp:Label ID="Label4" runat="server" />
