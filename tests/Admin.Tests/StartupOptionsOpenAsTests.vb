@@ -14,4 +14,17 @@ Partial Public Class AdminTests
             Assert.Equal({pair.Split(":"c)(1)}, checkedValues.ToArray())
         Next
     End Sub
+
+    <Fact>
+    Public Sub StartupOptions_SampleChoice_OkGoesOnToOpenTheSample()
+        Dim b = StartSession(S.NewAppFolder())
+        ' Picking the sample posts the list back, which disables the SQL Server choices (SQL Server stays checked).
+        b.Post("__EVENTTARGET=radCompanyFileOptions$2", "radCompanyFileOptions=2", "DBType=radSQL")
+        Dim sql = Regex.Match(b.Html, "<input[^>]*id=""radSQL""[^>]*>").Value
+        Assert.Contains("disabled=""disabled""", sql)
+        Assert.Contains("checked=""checked""", sql)
+        ' A browser posts no value for the disabled radio button.
+        b.Post("radCompanyFileOptions=2", "cmdOK.x=5", "cmdOK.y=5")
+        Assert.Equal("/Admin/frmNewdatabase.aspx?Mode=OpenSample&DataProviderType=SQL", b.Location)
+    End Sub
 End Class

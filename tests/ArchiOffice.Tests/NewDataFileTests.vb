@@ -56,9 +56,19 @@ Public Class NewDataFileTests
         _f.Scalar("INSERT INTO address (address_id, contact_id, billing_flag, tab_number, ol_client_id) VALUES (NEWID(), @p0, 1, 1, 1)", client)
         Const page As String = "Project/ProjectAddNewProject.aspx?p_name=Project"
         Dim b = Open(page)
-        b.Post(page, "__EVENTTARGET=" & Regex.Match(b.Html, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)"">Fern Firstrun<").Groups(1).Value, "ptype=radBillable")
-        b.Post(page, "ptype=radBillable", "Hidden_Contact_Id=" & client.ToString(), "txtprjNo=FR-101", "txtprjName=Firstrun Hall", "btnContClient=Continue")
+        ' No document paths yet, as the first run leaves them.
+        Dim paths = _f.Scalar("SELECT doc_storage_path_win FROM preferences")
+        _f.Scalar("UPDATE preferences SET doc_storage_path_win = NULL")
+        Try
+            b.Post(page, "__EVENTTARGET=" & Regex.Match(b.Html, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)"">Fern Firstrun<").Groups(1).Value, "ptype=radBillable")
+            b.Post(page, "ptype=radBillable", "Hidden_Contact_Id=" & client.ToString(), "txtprjNo=FR-101", "txtprjName=Firstrun Hall", "btnContClient=Continue")
+        Finally
+            _f.Scalar("UPDATE preferences SET doc_storage_path_win = @p0", If(paths, DBNull.Value))
+        End Try
         Assert.Equal("Hourly Rate", _f.Scalar("SELECT B.invoice_method FROM project_bill B INNER JOIN project P ON P.project_id = B.project_id WHERE P.project_number = 'FR-101'"))
+        ' The project has no folder, and the window says why.
+        Assert.Contains("id=""hdnDocErr"" name=""hdnDocErr"" value=""true""", b.Html)
+        Assert.Matches("if \(docErr.value == 'true'\) \{\s*docErr.value = '';\s*alert\('The project was saved, but its document folder could not be made\.", b.Html)
     End Sub
 
     <Fact>

@@ -100,6 +100,40 @@ Public Class ProjectTasksTabTests
     End Sub
 
     <Fact>
+    Public Sub ResponsibleList_Picked_FiltersTheTasksAtOnce()
+        _f.Scalar("INSERT INTO project_task_user (project_task_user_id, task_id, user_id, ol_client_id) VALUES (NEWID(), @p0, @p1, 1)", _other, _f.AdminID)
+        Dim b = List()
+        For Each box In {"cmbType", "cmbResp", "cmbStatus"}
+            Assert.True(ChangeHandlersTests.PostsBackOnChange(b.Html, box), box)
+        Next
+        Dim admin = Regex.Match(b.Html, "<select name=""cmbResp"".*?<option value=""([^""]+)"">Admin</option>", RegexOptions.Singleline).Groups(1).Value
+        Try
+            b.Submit(ListUrl, "__EVENTTARGET=cmbResp", "cmbResp=" & admin)
+            Assert.NotEqual("", RowOf(b.Html, _other))
+            Assert.Equal("", RowOf(b.Html, _parent))
+        Finally
+            ' The pick is kept for the session's next lists.
+            b.Submit(ListUrl, "__EVENTTARGET=cmbResp", "cmbResp=")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ToDoBox_Ticked_MakesTheTasksToDoOrSaysWhoIsMissing()
+        Dim b = List()
+        Dim popupUrl = "Project/ProjectCheckListTaskView.aspx?Task_Id=" & _other.ToString() & "&PhaseId=" & _phase.ToString()
+        b.Get(popupUrl)
+        Assert.True(ChangeHandlersTests.PostsBackOnChange(b.Html, "chkbox"))
+        b.Submit(popupUrl, "__EVENTTARGET=chkbox", "chkbox=on")
+        Assert.Contains("You need to make someone responsible for this task before a To Do can be created.", b.Html)
+        ' Admin on the project's team, ticked in the task's team list: the To Do is an all-day event of the task.
+        _f.Scalar("INSERT INTO project_member (project_member_id, project_id, user_id, flag_active, ol_client_id) VALUES (NEWID(), @p0, @p1, 1, 1)", _project, _f.AdminID)
+        b.Get(popupUrl)
+        Dim team = Regex.Match(b.Html, "name=""(gridprojectteam\$[^""]+\$chkprjAssign)""").Groups(1).Value
+        b.Submit(popupUrl, "__EVENTTARGET=chkbox", "chkbox=on", team & "=on")
+        Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM event WHERE task_id = @p0 AND event_type = 'To Do' AND all_day_event = 1", _other)))
+    End Sub
+
+    <Fact>
     Public Sub ListSave_WritesTheTypedDatesAndHours()
         Dim b = List()
         Dim row As String = RowOf(b.Html, _other)
