@@ -569,7 +569,8 @@ Public Class ChartDetail
 
                 Me.ViewState("Gross") = (dtSeries.Select("series_label='Gross'")(0).ItemArray(2).ToString).Replace("WHERE", "WHERE P.project_id = '" & Session("pid").ToString & "' AND ")
                 Me.ViewState("Cost") = (dtSeries.Select("series_label='Cost'")(0).ItemArray(2).ToString).Replace("WHERE", "WHERE P.project_id = '" & Session("pid").ToString & "' AND ")
-                Me.ViewState("UnionQuery") = (dtSeries.Select("series_label='UnionQuery'")(0).ItemArray(2).ToString).Replace("WHERE", "WHERE P.project_id = '" & Session("pid").ToString & "' AND  ")
+                ' The project is added after the date filters, whose matches it would break.
+                Me.ViewState("UnionQuery") = dtSeries.Select("series_label='UnionQuery'")(0).ItemArray(2).ToString
 
                 If ((Request(postEventSourceID) IsNot Nothing) AndAlso Request(postEventSourceID).Equals("btnSaveFilters")) OrElse (Me.ViewState("fb_HasSavedFilters") = True) Then
                     If dateRange.FromDate IsNot Nothing AndAlso dateRange.ToDate IsNot Nothing Then
@@ -593,6 +594,7 @@ Public Class ChartDetail
                     preview_chart.Series.Clear()
                 End If
 
+                Me.ViewState("UnionQuery") = (Me.ViewState("UnionQuery").ToString).Replace("WHERE", "WHERE P.project_id = '" & Session("pid").ToString & "' AND  ")
                 Dim dt As DataTable
                 dt = gf_GetDataTable2(Session("cnGlobal"), Me.ViewState("UnionQuery"))
 

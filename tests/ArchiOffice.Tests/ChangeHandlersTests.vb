@@ -103,11 +103,12 @@ Public Class ChangeHandlersTests
             b.Submit(page, "__EVENTTARGET=ddlStatus", "ddlStatus=" & status)
             Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM submittal_status_history WHERE submittal_id = @p0 AND status_id = @p1", submittal, Guid.Parse(status))))
         Next
-        ' Each status given is listed, with its delete button.
+        ' The new submittal's Pending and each status given are listed, with their delete buttons.
         Dim history = Regex.Match(b.Html, "<table[^>]*id=""Gridhistory"".*?</table>", RegexOptions.Singleline).Value
+        Assert.Contains(">Pending<", history)
         Assert.Contains(">Approved<", history)
         Assert.Contains(">Rejected<", history)
-        Assert.Equal(2, Regex.Matches(history, "btnDelHistory").Count \ 2)
+        Assert.Equal(3, Regex.Matches(history, "btnDelHistory").Count \ 2)
     End Sub
 
     <Fact>

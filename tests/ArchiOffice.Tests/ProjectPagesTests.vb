@@ -539,6 +539,16 @@ Public Class ProjectPagesTests
             _f.Scalar("INSERT INTO transaction_table (trans_id, project_id, amount, transaction_date, flag_payment, ol_client_id) VALUES (NEWID(), @p0, 700, @p1, 1, 1)", project, Date.Today)
             b.Post(page, "__EVENTTARGET=ddCategory", "ddCategory=c369d719-ac6d-4004-96a3-5de1b76e67b6")   ' Payments
             Assert.Contains("<td>Payments</td><td>" & Date.Today.Month & "/" & Date.Today.Year & "</td><td>700</td>", b.Html)
+            ' Profitability with a saved range of last month: slips of last month and this one, only last month listed.
+            Dim month As New Date(Date.Today.Year, Date.Today.Month, 1)
+            For Each slipDay As Date In {month.AddMonths(-1), Date.Today}
+                _f.Scalar("INSERT INTO time_expense (time_expense_id, project_id, slip_date, slip_type_id, hours, total, ol_client_id) VALUES (NEWID(), @p0, @p1, 2, 0, 40, 1)", project, slipDay)
+            Next
+            _f.Scalar("INSERT INTO ChartFilters (chart_filter_id, chart_id, user_id, form_name, dateFrom, dateTo, filter_range, ol_client_id) VALUES (NEWID(), @p0, @p1, 'Project Charts', @p2, @p3, 'Custom', 1)",
+                      New Guid("969EA518-5D3C-4FC1-AAF7-629D435A1206"), _f.AdminID, month.AddMonths(-1), month.AddDays(-1))
+            b.Post(page, "__EVENTTARGET=ddCategory", "ddCategory=969ea518-5d3c-4fc1-aaf7-629d435a1206")
+            Assert.Contains("<td>Cost</td><td>" & month.AddMonths(-1).Month & "/" & month.AddMonths(-1).Year & "</td><td>40</td>", b.Html)
+            Assert.DoesNotContain("<td>Cost</td><td>" & month.Month & "/" & month.Year & "</td>", b.Html)
         Finally
             _f.Scalar("DELETE FROM chartfilters WHERE user_id = @p0 AND form_name = 'Project Charts'", _f.AdminID)
         End Try
