@@ -532,7 +532,10 @@ Public Class ProjectPagesTests
         b.Get(page)                                                   ' Accounts Receivable comes first
         Assert.Contains("<td>31-60</td><td>31-60</td><td>1500</td>", b.Html)   ' 2000 invoiced less 500 paid, 45 days old
         Try
-            b.Post(page, "btnSaveFilters=Save", "hdnExclude=true", "hdnChargeStatus=1", "chkPrincipal$0=" & _f.AdminID.ToString(), "dateRange$ddlrange=-None-")
+            ' Save posts back by its name, and the chart is drawn again at once.
+            Assert.Contains("fpSetChartFilters();__doPostBack(&#39;btnSaveFilters&#39;", b.Html)
+            b.Post(page, "__EVENTTARGET=btnSaveFilters", "hdnExclude=true", "hdnChargeStatus=1", "chkPrincipal$0=" & _f.AdminID.ToString(), "dateRange$ddlrange=-None-")
+            Assert.Contains("<td>31-60</td><td>31-60</td><td>1500</td>", b.Html)
             Assert.Equal(1, CInt(_f.Scalar("SELECT chargeStatus FROM chartfilters WHERE user_id = @p0 AND form_name = 'Project Charts' AND flagExcludeCurMonth = 1 AND userfilter = @p1", _f.AdminID, _f.AdminID.ToString())))
             b.Get(page)
             Assert.Matches("id=""rdlCharge_1"" type=""radio"" name=""rdlCharge"" value=""1"" checked=""checked""", b.Html)

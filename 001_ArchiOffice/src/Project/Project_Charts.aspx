@@ -36,7 +36,7 @@
   <asp:CheckBox ID="chkExcludeThisMonth" runat="server" />
   <asp:RadioButtonList ID="rdlCharge" runat="server"><asp:ListItem Value="0" Text="Charge" /><asp:ListItem Value="1" Text="No charge" /><asp:ListItem Value="2" Text="Both" /></asp:RadioButtonList>
   <asp:RadioButtonList ID="rdlReimbursable" runat="server"><asp:ListItem Value="0" Text="Reimbursable" /><asp:ListItem Value="1" Text="Not reimbursable" /><asp:ListItem Value="2" Text="Both" /></asp:RadioButtonList>
-  <asp:Button ID="btnSaveFilters" runat="server" Text="btnSaveFilters" OnClientClick="fpSetChartFilters();" />
+  <asp:Button ID="btnSaveFilters" runat="server" Text="btnSaveFilters" OnClientClick="fpSetChartFilters();" UseSubmitBehavior="false" />
 </form>
 </body>
 </html>
