@@ -559,13 +559,13 @@ Public Class BillingTests
         Assert.Equal(invoiced + 330D, ChartValue(b, "Invoicing", "Invoices", Date.Today))
         Assert.Equal(gross + 330D, ChartValue(b, "Profitability", "Gross", Date.Today))
         ' A saved date filter (the month before the slip's) leaves the slip's month off the chart.
-        Dim slip As Date = Date.Today.AddDays(-1), month As New Date(slip.Year, slip.Month, 1)
+        Dim slip As Date = Date.Today.AddDays(-1), month As New Date(slip.Year, slip.Month, 1), chart As New Guid("969EA518-5D3C-4FC1-AAF7-629D435A1206")
         _f.Scalar("INSERT INTO ChartFilters (chart_filter_id, chart_id, user_id, form_name, dateFrom, dateTo, filter_range, ol_client_id) VALUES (NEWID(), @p0, @p1, 'Dashboard', @p2, @p3, 'Custom', 1)",
-                  New Guid("969EA518-5D3C-4FC1-AAF7-629D435A1206"), _f.AdminID, month.AddMonths(-1), month.AddDays(-1))
+                  chart, _f.AdminID, month.AddMonths(-1), month.AddDays(-1))
         Try
             Assert.DoesNotContain("<td>Cost</td><td>" & slip.Month & "/" & slip.Year & "</td>", b.Get("Main/Profitability.aspx").Html)
         Finally
-            _f.Scalar("DELETE FROM ChartFilters WHERE user_id = @p0", _f.AdminID)
+            _f.Scalar("DELETE FROM ChartFilters WHERE chart_id = @p0 AND user_id = @p1", chart, _f.AdminID)
         End Try
     End Sub
 
