@@ -105,6 +105,11 @@ Partial Public Class DateTimeRangeSelector
         End Set
     End Property
 
+    ' The page loads before its controls: a named range's dates are there for the page's own Load too.
+    Private Sub DateTimeRangeSelector_Init(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Init
+        AddHandler Page.PreLoad, AddressOf Page_Load
+    End Sub
+
     ''' <summary>
     ''' Only dates that were set are written, in the current culture's short date format.
     ''' </summary>

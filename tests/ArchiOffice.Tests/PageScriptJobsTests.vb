@@ -72,6 +72,10 @@ Public Class PageScriptJobsTests
             Assert.StartsWith("{""DashboardChartFilters"":[{", b.Html)
             Assert.Contains("""userfilter"":""" & _f.AdminID.ToString() & """", b.Html)
             Assert.Contains("""flagExcludeCurMonth"":1", b.Html)
+            ' The window shows the saved range, its dates and the charge and reimbursable choices too.
+            Dim script As String = b.Get("Main/Dashboard.aspx").Html
+            Assert.All({"ddlrange"").value = row.filter_range", "txtfromdate"").value = day(row.dateFrom)", "txttodate"").value = day(row.dateTo)", "rdlCharge_"" + (row.ChargeStatus", "rdlReimbursable_"" + (row.reimbStatus"},
+                       Sub(shown) Assert.Contains(shown, script))
         Finally
             ' The Invoicing chart of the other tests draws without this filter.
             _f.Scalar("DELETE FROM ChartFilters WHERE chart_id = @p0 AND user_id = @p1", New Guid(chart), _f.AdminID)

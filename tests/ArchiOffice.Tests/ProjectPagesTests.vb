@@ -552,6 +552,9 @@ Public Class ProjectPagesTests
             b.Post(page, "__EVENTTARGET=ddCategory", "ddCategory=969ea518-5d3c-4fc1-aaf7-629d435a1206")
             Assert.Contains("<td>Cost</td><td>" & month.AddMonths(-1).Month & "/" & month.AddMonths(-1).Year & "</td><td>40</td>", b.Html)
             Assert.DoesNotContain("<td>Cost</td><td>" & month.Month & "/" & month.Year & "</td>", b.Html)
+            ' Saved with a named range and no dates typed, the chart drawn at once is narrowed to that range.
+            b.Post(page, "__EVENTTARGET=btnSaveFilters", "dateRange$ddlrange=Last Month", "dateRange$txtfromdate=", "dateRange$txttodate=")
+            Assert.Equal(1, Regex.Matches(b.Html, "<td>Cost</td>").Count)   ' last month's
         Finally
             _f.Scalar("DELETE FROM chartfilters WHERE user_id = @p0 AND form_name = 'Project Charts'", _f.AdminID)
         End Try

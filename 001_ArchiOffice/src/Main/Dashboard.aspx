@@ -66,6 +66,17 @@
       tick("chkDepartment", row.departmentfilter); tick("chkLeader", row.leaderFilter);
       document.getElementById("chkExcludeCM").checked = row.flagExcludeCurMonth == 1;
       document.getElementById("chkActiveProjects").checked = row.flagActiveProjects == 1;
+      // The saved range and its dates (a JSON date, shown in the AODateFormat), and the charge and reimbursable choices.
+      var day = function (v) {
+        if (!v) return "";
+        var d = new Date(parseInt(v.match(/-?\d+/)[0], 10)), two = function (n) { return (n < 10 ? "0" : "") + n; };
+        return (document.getElementById("ChartsDateRange_AODateFormat").value || "MM/DD/YYYY").replace("DD", two(d.getDate())).replace("MM", two(d.getMonth() + 1)).replace("YYYY", d.getFullYear());
+      };
+      document.getElementById("ChartsDateRange_ddlrange").value = row.filter_range || "-None-";
+      document.getElementById("ChartsDateRange_txtfromdate").value = day(row.dateFrom);
+      document.getElementById("ChartsDateRange_txttodate").value = day(row.dateTo);
+      document.getElementById("rdlCharge_" + (row.ChargeStatus == null ? 2 : row.ChargeStatus)).checked = true;
+      document.getElementById("rdlReimbursable_" + (row.reimbStatus == null ? 2 : row.reimbStatus)).checked = true;
       document.getElementById("pnlChartFilters").style.display = "";
     });
     return false;
