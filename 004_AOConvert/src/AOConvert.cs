@@ -105,8 +105,8 @@ namespace AOConvert
                                  ";Integrated Security=SSPI;" +
                                 "Connect Timeout=500;" +  
                                 "Persist Security Info=False;" +
-                                "Data Source=" + gs_ServerName  + ";" +
-                                "Initial Catalog=" + gs_SQLDB + ";" ;
+                                "Data Source=" + gs_NetServerName  + ";" +
+                                "Initial Catalog=" + gs_NetSQLDB + ";" ;
                 }
                 if (!gs_isWinAuth)
                 {
@@ -394,7 +394,7 @@ namespace AOConvert
                         return false;
                     }
                 }
-                else if (g_ConvertFrom <= 3)
+                else if (g_ConvertFrom >= 3)
                 {
                     for (int i = 0; i <= lstTables.Count - 1; i++)
 
@@ -1598,7 +1598,7 @@ namespace AOConvert
                     
                     for (i = 0; i < UserSecu.Count; i++)
                     {
-                        for (j = 0; j < FileData.Count; j++)
+                        for (j = 0; FileData != null && j < FileData.Count; j++)
                         {
                             if (FileData != null && FileData.Count > 0)
                             {
@@ -1639,7 +1639,7 @@ namespace AOConvert
                             strAdminUserId = g_AdminUser;
                         }
 
-                        for (j = 0; j < FileData.Count; j++) 
+                        for (j = 0; FileData != null && j < FileData.Count; j++) 
                         {
                             if (FileData != null && FileData.Count > 0)
                             {
@@ -3391,6 +3391,7 @@ namespace AOConvert
                 {
                     primaryKeyName = reader[3].ToString();
                 }
+                reader.Close();
 
             }
             finally
