@@ -476,7 +476,6 @@ Public Class ProjectAddNewProject
         obj.folder = mdlData.gf_ExecuteQueryScalar(qry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection)) & obj.project_number
 
 
-        'Fix Issue 1746 - project_name doesnt concatenate with number
         qry = ""
         ' Example: number "2023-046" and name "Library" give "2023-046:Library".
         obj.clc_project_name_full = txtprjNo.Text.Trim & ":" & txtprjName.Text.Trim

@@ -233,7 +233,6 @@ Partial Class SubmittalsList
 
     Private Sub lnk_return_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnk_return.Click
 
-        ' Issue# 360 :  Added PanelToShow query string in link with pnlSubmitals as the value
         'back button from submittals list/search to consultants list
         If Not Request.QueryString("Contact_id") Is Nothing Then
             Response.Redirect("../Contact/ContactEdit.aspx?ContactId=" & Server.UrlEncode(Request.QueryString("Contact_id")) & "&Page=Contact&PanelToShow=Contact_Log.aspx&InnerLink=pnlSubmitals")

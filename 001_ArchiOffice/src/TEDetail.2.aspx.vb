@@ -252,7 +252,7 @@ Partial Public Class TEDetail
 
                 Dim proj_id As Guid
                 If Guid.TryParse(Me.HiddenProjectName.Value, proj_id) Then
-                    'bug#2936:Hide tax controls for those cases in which no tax can be applied
+                    'Hide tax controls for those cases in which no tax can be applied
                     lf_setTaxRelatedDetail(proj_id)
                     Dim dt_member As DataTable = Project_member.gf_GetMemberDetail(selectedEmployee, proj_id)
 

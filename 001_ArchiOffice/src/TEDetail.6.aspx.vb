@@ -45,7 +45,6 @@ Partial Public Class TEDetail
         txtDescription.Text = _timeexpenseObj.description
         txtNotes.Text = _timeexpenseObj.notes
 
-        'Bug # 6344 .
         'changed the bill rate from slip to actual time_auth rate bill
         '====================================================
         txtRate.Text = AOCulture.gf_ApplyCurrencyFormat(_timeexpenseObj.bill_rate, 3)

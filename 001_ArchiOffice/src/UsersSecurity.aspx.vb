@@ -247,7 +247,7 @@ Public Class UsersSecurity
             CType(e.Item.Cells(6).FindControl("ddGroup"), DropDownList).Attributes.Add("onchange", "fpSetRowChangedState(this)")
             If e.Item.Cells(0).Text = sOwner Then
                 CType(e.Item.Cells(6).FindControl("ddGroup"), DropDownList).Attributes.Add("disabled", "disabled")
-                CType(e.Item.Cells(6).FindControl("ddGroup"), DropDownList).Attributes.Add("title", "Option disabled for owner account.") ' Bug #2129
+                CType(e.Item.Cells(6).FindControl("ddGroup"), DropDownList).Attributes.Add("title", "Option disabled for owner account.")
             End If
 
         End If
@@ -300,7 +300,7 @@ Public Class UsersSecurity
             If Not hdnSelRowId.Value Is Nothing Then
                 strSplit = hdnSelRowId.Value.Split("^")
                 Session("gridUser_SelectedUserID") = CType(strSplit(0), String)
-                gridUser.SelectedIndex = Convert.ToInt32(CType(strSplit(2), String)) - 1 'bug 1283
+                gridUser.SelectedIndex = Convert.ToInt32(CType(strSplit(2), String)) - 1
                 Session("gridUser_SelectedIndex") = gridUser.SelectedIndex
             End If
         Else
@@ -397,7 +397,7 @@ Public Class UsersSecurity
             Exit Sub
         End If
         obj = New users
-        'Nullable values are properties of table object  ' Bug #1229
+        'Nullable values are properties of table object
         obj.user_logon = txtNewUsername.Text
         obj.Update_users(System.Guid.Parse(gridUser.SelectedItem.Cells(0).Text))
     End Sub

@@ -253,7 +253,6 @@ Partial Class Reports
 
                         End If
 
-                        ' 07012015 issue # 1178 number of daatrecord are not filter in GUI Grid the specific serach recrds are selected bases
                         If sCurrentFoundSetType = "event" Then
                             Dim iColumnindex As Integer
                             iColumnindex = dt_CurrentSearchtable.Columns.IndexOf("event_id")

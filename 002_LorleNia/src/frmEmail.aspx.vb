@@ -57,7 +57,6 @@ Partial Public Class frmEmail
             End If
 
             lnkSend.Attributes.Add("onclick", "JavaScript:CheckBeforeSend();if (document.getElementById('txtTo').value=='' && document.getElementById('txtCC').value=='') return false")
-            ' Ticket #3252
             lnkCancel.Attributes.Add("onclick", "javascript:window.close();")
 
             '''Dynamic Control Id will be unique for each Invoice/Statement and Specific to particular Session
@@ -216,7 +215,6 @@ Partial Public Class frmEmail
 
             l_xlsfile = txtAttachment.Text
             ' delete the existing file from the report exports folder.
-            ' Ticket #83
             Try
                 If File.Exists(ReportExportsFolderPath + "\" + l_xlsfile) = True Then
                     File.Delete(ReportExportsFolderPath + "\" + l_xlsfile)
@@ -349,7 +347,7 @@ Partial Public Class frmEmail
                     Next
 
                 End If
-                'Ticket #150 : from email address should be as per logged in user
+                'from email address should be as per logged in user
                 Dim strSQL As String = " SELECT TOP 1 CC.description FROM" & _
                                         " user_table UT INNER JOIN contact C ON UT.contact_id = C.contact_id INNER JOIN" & _
                                         " communications CC ON C.contact_id = CC.contact_id WHERE UT.user_id = '" & CStr(Session("gs_UserID") & "").Replace("'", "''") & "'" & _
@@ -526,7 +524,7 @@ Partial Public Class frmEmail
                     End If
 
                     Kill(exportFilePathName)
-                    Session.Item("DynamicControls") = Nothing  '' Ticket #138
+                    Session.Item("DynamicControls") = Nothing
 
                     Session.Item("DynamicControls" & ViewState.Item("UniqueKeyInvoice")) = Nothing
 
@@ -654,7 +652,6 @@ Partial Public Class frmEmail
         End If
 
         If Session("gbAttachInvtoSingleEmail") = True Then
-            ''' Ticket #16
             arrMailElements = gf_BuildEmailElements(l_sType, l_sTypeID, "")
 
             '''  For single email
@@ -810,7 +807,6 @@ Partial Public Class frmEmail
                         l_fileSavePath = l_LogoFilePath + l_fileNameExt
                     End While
 
-                    'Ticket #178
                     Try
                         gp_ApplyFolderFilePermission(l_fileSavePath)
                         postedFile.SaveAs(l_fileSavePath)

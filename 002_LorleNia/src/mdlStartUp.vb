@@ -332,8 +332,6 @@ Public Module mdlStartUp
             gp_cnGlobal(False)
         End If
 
-        'Changes for Issue No.#14266, on 20121025
-        'Changed to work with issue 23841
         Current.Session("ProductMode") = ff_GetSettings("APPSETTINGS", "ProductMode", Current.Session("gs_SettingPath"))
         ' An empty value, or the default mode name in any letter case, keeps the default mode. Any
         ' other non-empty value selects the engineering mode. gs_ProductMode set here chooses the
@@ -350,7 +348,6 @@ Public Module mdlStartUp
             Current.Session("ProductMode") = "ArchiOffice"
             gs_ProductMode = "ArchiOffice"
         End If
-        'End of changes for Issue No.#14266, on 20121025
         If gs_ProductMode.ToUpper = "ENGINEEROFFICE" Then
             gs_PatchUpdateURL = "http://updates.example/UserService/EO2015Updates.txt"
         Else

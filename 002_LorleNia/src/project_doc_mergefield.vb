@@ -501,7 +501,7 @@ Public Class project_doc_mergefield
                 Case "field_name"
                     If strSql(10) <> "" Then Exit Select
                     strSql(10) = "SELECT (SELECT pref_project_custom_field.field_name FROM pref_project_custom_field WHERE pref_project_custom_field.pref_project_custom_field_id = project_custom_field.pref_project_custom_field_id ), project_custom_field.field_value FROM " & _
-                    "project_custom_field WHERE project_custom_field.project_id = @ProjID ORDER BY project_custom_field.sort_order ASC, project_custom_field.pref_project_custom_field_id ASC" '20090619 Bug 1184
+                    "project_custom_field WHERE project_custom_field.project_id = @ProjID ORDER BY project_custom_field.sort_order ASC, project_custom_field.pref_project_custom_field_id ASC"
 
                 Case "ProjectComletedYear", "DateCompleted", "ProjectCompletedDate", "ConstructionCost", "ProjectConstructionCost", "ConstructionGross", "ProjectBuildingArea", "ConstructionGrossUnits", _
                     "DescriptionLong", "DescriptionShort", "ProjectSiteArea", "SiteworkGross", "ProjectSizeArea", "ProjectStartDate", "ProjectMisc", "SiteWorkUnits", _

@@ -1039,7 +1039,6 @@ Public Class project_task
     ''' </summary>
     Public Sub UpdateTaskStatus(ByVal pTaskId As String)
 
-        ' Ticket 1606
         ' Update the status of the parent to reflect the status of the children
         ' If one is pending the parent is pending
         Dim pRS As SqlDataReader = Nothing

@@ -134,7 +134,7 @@ Public Class Contact_Invoice
                 toDate = gf_GetMeDate(DateAdd(DateInterval.Day, 1, System.DateTime.Today).ToString())
             End If
 
-            ls_sql &= " AND I.invoice_date BETWEEN '" & Replace(fromDate, "'", "''") & "' AND '" & Replace(toDate, "'", "''") & "'" 'bug 114.Bug 1849.show invoices with invoice datein between selected dates
+            ls_sql &= " AND I.invoice_date BETWEEN '" & Replace(fromDate, "'", "''") & "' AND '" & Replace(toDate, "'", "''") & "'" 'show invoices with invoice datein between selected dates
 
             If dd_Invoice_projectfilter.SelectedItem IsNot Nothing AndAlso dd_Invoice_projectfilter.SelectedValue <> "" Then
                 ls_sql &= " AND I.project_id = '" & Replace(dd_Invoice_projectfilter.SelectedValue, "'", "''") & "'"
