@@ -1,238 +1,130 @@
-Partial Public Class ProjectDrawingDetail
+Partial Public Class ProjectDrawingDetailView
 
     '''<summary>
-    '''form1 control.
+    '''Head1 control.
     '''</summary>
     '''<remarks>
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents form1 As Global.System.Web.UI.HtmlControls.HtmlForm
+    Protected WithEvents Head1 As Global.System.Web.UI.HtmlControls.HtmlHead
 
     '''<summary>
-    '''divright control.
+    '''Form1 control.
     '''</summary>
     '''<remarks>
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents divright As Global.System.Web.UI.HtmlControls.HtmlGenericControl
+    Protected WithEvents Form1 As Global.System.Web.UI.HtmlControls.HtmlForm
 
     '''<summary>
-    '''lnlkAssingProject control.
+    '''LnkDel control.
     '''</summary>
     '''<remarks>
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents lnlkAssingProject As Global.System.Web.UI.WebControls.LinkButton
+    Protected WithEvents LnkDel As Global.System.Web.UI.WebControls.LinkButton
 
     '''<summary>
-    '''lnkbtnviewproject control.
+    '''lnkcmd_mylist control.
     '''</summary>
     '''<remarks>
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents lnkbtnviewproject As Global.System.Web.UI.WebControls.LinkButton
+    Protected WithEvents lnkcmd_mylist As Global.System.Web.UI.WebControls.LinkButton
 
     '''<summary>
-    '''txtclcprojectnamefull control.
+    '''lnkfind control.
     '''</summary>
     '''<remarks>
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents txtclcprojectnamefull As Global.System.Web.UI.WebControls.TextBox
+    Protected WithEvents lnkfind As Global.System.Web.UI.WebControls.LinkButton
 
     '''<summary>
-    '''Label1 control.
+    '''Label7 control.
     '''</summary>
     '''<remarks>
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents Label1 As Global.System.Web.UI.WebControls.Label
+    Protected WithEvents Label7 As Global.System.Web.UI.WebControls.Label
 
     '''<summary>
-    '''gridContact control.
+    '''txtFilterFrom control.
     '''</summary>
     '''<remarks>
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents gridContact As Global.System.Web.UI.WebControls.DataGrid
+    Protected WithEvents txtFilterFrom As Global.System.Web.UI.WebControls.TextBox
 
     '''<summary>
-    '''Label5 control.
+    '''Label9 control.
     '''</summary>
     '''<remarks>
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents Label5 As Global.System.Web.UI.WebControls.Label
+    Protected WithEvents Label9 As Global.System.Web.UI.WebControls.Label
 
     '''<summary>
-    '''txtCreatedDate control.
+    '''txtFilterTo control.
     '''</summary>
     '''<remarks>
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents txtCreatedDate As Global.System.Web.UI.WebControls.TextBox
+    Protected WithEvents txtFilterTo As Global.System.Web.UI.WebControls.TextBox
 
     '''<summary>
-    '''Label6 control.
+    '''Label10 control.
     '''</summary>
     '''<remarks>
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents Label6 As Global.System.Web.UI.WebControls.Label
+    Protected WithEvents Label10 As Global.System.Web.UI.WebControls.Label
 
     '''<summary>
-    '''txtCreateTime control.
+    '''ddlfilterCreatedBy control.
     '''</summary>
     '''<remarks>
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents txtCreateTime As Global.System.Web.UI.WebControls.TextBox
+    Protected WithEvents ddlfilterCreatedBy As Global.System.Web.UI.WebControls.DropDownList
 
     '''<summary>
-    '''Label2 control.
+    '''ddlfilterStatus control.
     '''</summary>
     '''<remarks>
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents Label2 As Global.System.Web.UI.WebControls.Label
+    Protected WithEvents ddlfilterStatus As Global.System.Web.UI.WebControls.DropDownList
 
     '''<summary>
-    '''txtDateIssued control.
+    '''gridDrawing control.
     '''</summary>
     '''<remarks>
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents txtDateIssued As Global.System.Web.UI.WebControls.TextBox
+    Protected WithEvents gridDrawing As Global.System.Web.UI.WebControls.DataGrid
 
     '''<summary>
-    '''Label8 control.
+    '''Label11 control.
     '''</summary>
     '''<remarks>
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents Label8 As Global.System.Web.UI.WebControls.Label
-
-    '''<summary>
-    '''ddlStatus control.
-    '''</summary>
-    '''<remarks>
-    '''Auto-generated field.
-    '''To modify move field declaration from designer file to code-behind file.
-    '''</remarks>
-    Protected WithEvents ddlStatus As Global.System.Web.UI.WebControls.DropDownList
-
-    '''<summary>
-    '''Label3 control.
-    '''</summary>
-    '''<remarks>
-    '''Auto-generated field.
-    '''To modify move field declaration from designer file to code-behind file.
-    '''</remarks>
-    Protected WithEvents Label3 As Global.System.Web.UI.WebControls.Label
-
-    '''<summary>
-    '''txtDrawingNo control.
-    '''</summary>
-    '''<remarks>
-    '''Auto-generated field.
-    '''To modify move field declaration from designer file to code-behind file.
-    '''</remarks>
-    Protected WithEvents txtDrawingNo As Global.System.Web.UI.WebControls.TextBox
-
-    '''<summary>
-    '''Label12 control.
-    '''</summary>
-    '''<remarks>
-    '''Auto-generated field.
-    '''To modify move field declaration from designer file to code-behind file.
-    '''</remarks>
-    Protected WithEvents Label12 As Global.System.Web.UI.WebControls.Label
-
-    '''<summary>
-    '''txtLatestRevision control.
-    '''</summary>
-    '''<remarks>
-    '''Auto-generated field.
-    '''To modify move field declaration from designer file to code-behind file.
-    '''</remarks>
-    Protected WithEvents txtLatestRevision As Global.System.Web.UI.WebControls.TextBox
-
-    '''<summary>
-    '''Label13 control.
-    '''</summary>
-    '''<remarks>
-    '''Auto-generated field.
-    '''To modify move field declaration from designer file to code-behind file.
-    '''</remarks>
-    Protected WithEvents Label13 As Global.System.Web.UI.WebControls.Label
-
-    '''<summary>
-    '''txtDrawingTitle control.
-    '''</summary>
-    '''<remarks>
-    '''Auto-generated field.
-    '''To modify move field declaration from designer file to code-behind file.
-    '''</remarks>
-    Protected WithEvents txtDrawingTitle As Global.System.Web.UI.WebControls.TextBox
-
-    '''<summary>
-    '''Label20 control.
-    '''</summary>
-    '''<remarks>
-    '''Auto-generated field.
-    '''To modify move field declaration from designer file to code-behind file.
-    '''</remarks>
-    Protected WithEvents Label20 As Global.System.Web.UI.WebControls.Label
-
-    '''<summary>
-    '''txtComments control.
-    '''</summary>
-    '''<remarks>
-    '''Auto-generated field.
-    '''To modify move field declaration from designer file to code-behind file.
-    '''</remarks>
-    Protected WithEvents txtComments As Global.System.Web.UI.WebControls.TextBox
-
-    '''<summary>
-    '''Label4 control.
-    '''</summary>
-    '''<remarks>
-    '''Auto-generated field.
-    '''To modify move field declaration from designer file to code-behind file.
-    '''</remarks>
-    Protected WithEvents Label4 As Global.System.Web.UI.WebControls.Label
-
-    '''<summary>
-    '''lnkbtnAssignDocs control.
-    '''</summary>
-    '''<remarks>
-    '''Auto-generated field.
-    '''To modify move field declaration from designer file to code-behind file.
-    '''</remarks>
-    Protected WithEvents lnkbtnAssignDocs As Global.System.Web.UI.WebControls.LinkButton
-
-    '''<summary>
-    '''gridDocs control.
-    '''</summary>
-    '''<remarks>
-    '''Auto-generated field.
-    '''To modify move field declaration from designer file to code-behind file.
-    '''</remarks>
-    Protected WithEvents gridDocs As Global.System.Web.UI.WebControls.DataGrid
+    Protected WithEvents Label11 As Global.System.Web.UI.WebControls.Label
 
     '''<summary>
     '''donBtn control.
@@ -280,58 +172,40 @@ Partial Public Class ProjectDrawingDetail
     Protected WithEvents btnAddContact As Global.System.Web.UI.WebControls.Button
 
     '''<summary>
-    '''hdndrawingID control.
+    '''hdn_drawingID control.
     '''</summary>
     '''<remarks>
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents hdndrawingID As Global.System.Web.UI.WebControls.HiddenField
+    Protected WithEvents hdn_drawingID As Global.System.Web.UI.WebControls.HiddenField
 
     '''<summary>
-    '''hdn_contact control.
+    '''hdndel control.
     '''</summary>
     '''<remarks>
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents hdn_contact As Global.System.Web.UI.WebControls.HiddenField
+    Protected WithEvents hdndel As Global.System.Web.UI.WebControls.HiddenField
 
     '''<summary>
-    '''hdnAssignDrawingContact control.
+    '''hdndelall control.
     '''</summary>
     '''<remarks>
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents hdnAssignDrawingContact As Global.System.Web.UI.WebControls.HiddenField
+    Protected WithEvents hdndelall As Global.System.Web.UI.WebControls.HiddenField
 
     '''<summary>
-    '''hdnAssignDrawingDocuments control.
+    '''hdnModule control.
     '''</summary>
     '''<remarks>
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents hdnAssignDrawingDocuments As Global.System.Web.UI.WebControls.HiddenField
-
-    '''<summary>
-    '''hdnStoreDocPath control.
-    '''</summary>
-    '''<remarks>
-    '''Auto-generated field.
-    '''To modify move field declaration from designer file to code-behind file.
-    '''</remarks>
-    Protected WithEvents hdnStoreDocPath As Global.System.Web.UI.WebControls.HiddenField
-
-    '''<summary>
-    '''hdnEditSecurity control.
-    '''</summary>
-    '''<remarks>
-    '''Auto-generated field.
-    '''To modify move field declaration from designer file to code-behind file.
-    '''</remarks>
-    Protected WithEvents hdnEditSecurity As Global.System.Web.UI.WebControls.HiddenField
+    Protected WithEvents hdnModule As Global.System.Web.UI.WebControls.HiddenField
 
     '''<summary>
     '''hdnAOMode control.
