@@ -1,6 +1,10 @@
+Imports Microsoft.VisualBasic
 Imports System
 Imports System.Data
 Imports System.Data.SqlClient
+''' <summary>
+''' Inserts email_attachment rows on the caller's connection and transaction.
+''' </summary>
 Partial Public Class EmailAttachmentDAL
     ''' <summary>
     ''' Inserts the attachment through the stored procedure within the caller's connection and

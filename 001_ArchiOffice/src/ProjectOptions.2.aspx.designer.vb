@@ -1,8 +1,0 @@
-Option Strict On
-Option Explicit On
-
-
-Partial Public Class ProjectOptions
-    Inherits Global.System.Web.UI.Page
-
-End Class

@@ -1,4 +1,0 @@
-Partial Public Class ProjectOptions
-    Inherits System.Web.UI.Page
-
-End Class
