@@ -44,8 +44,7 @@ public partial class Engine
         }
         for (int i = 0; i < ps.Count; i++)
         {
-            var pname = string.IsNullOrEmpty(ps[i].Name) ? (i < def.Params.Count ? def.Params[i].Name : "@p" + i) : ps[i].Name;
-            ps[i].Name = pname;
+            ps[i].Name = string.IsNullOrEmpty(ps[i].Name) ? (i < def.Params.Count ? def.Params[i].Name : "@p" + i) : ps[i].Name;
         }
         procDepth++;
         try { RunBatch(BindProc(def, ps.Select(p => (p.Name, (object)p.Value)).ToList(), call), call, true, ps); }
@@ -54,8 +53,7 @@ public partial class Engine
 
     static string ProcName(string s)
     {
-        var parts = s.Split('.'); var n = parts[^1].Trim().Trim('[', ']');
-        return n;
+        return s.Split('.')[^1].Trim().Trim('[', ']');
     }
 
     static bool IsNoOpProc(string n) => n.StartsWith("sp_addrolemember", StringComparison.OrdinalIgnoreCase) || n.StartsWith("sp_droprolemember", StringComparison.OrdinalIgnoreCase)
@@ -97,11 +95,9 @@ public partial class Engine
             var type = string.Join("", (eq >= 0 ? rest.Take(eq) : rest).Select(x => x.Text));
             def.Params.Add((p[0].Text, type, eq >= 0 ? rest.Skip(eq + 1).ToList() : null, output));
         }
-        // the body: source text after AS
-        int pos = 0, found = 0;
-        // find the character offset of the AS token: re-lex positions are not kept, so search text
-        var src = text; int idx = IndexOfTopAs(src);
-        def.Body = idx >= 0 ? src.Substring(idx + 2) : "";
+        // the body: source text after the top-level AS
+        int idx = IndexOfTopAs(text);
+        def.Body = idx >= 0 ? text.Substring(idx + 2) : "";
         return def;
     }
 
@@ -301,7 +297,6 @@ public partial class Engine
         return n;
     }
 
-    string ProcSource;
     void CreateProc(List<Tok> t, bool alter)
     {
         string name = NameBefore(t, 2, -1);
@@ -486,7 +481,6 @@ public partial class Engine
         string name = t[ix + 1].Text;
         int on = t.FindIndex(ix, x => x.Is("ON"));
         string table = NameBefore(t, on + 1, -1);
-        var cols = ColList(t, on);
         var colSql = new List<string>();
         int o = t.FindIndex(on, x => x.IsOp("("));
         for (int j = o + 1; j < t.Count && !t[j].IsOp(")"); j++)
@@ -529,7 +523,7 @@ public partial class Engine
                 if (e[0].Is("CONSTRAINT") || e[0].Is("PRIMARY") || e[0].Is("FOREIGN") || e[0].Is("UNIQUE") || e[0].Is("CHECK") || e[0].Is("DEFAULT")) continue;
                 bool notNull = e.Where((x, k) => x.Is("NOT") && k + 1 < e.Count && e[k + 1].Is("NULL")).Any();
                 bool withValues = e.Any(x => x.Is("VALUES"));
-                var def = ColumnDef(e.TakeWhile(x => !x.Is("WITH") || true).ToList(), table, null, true, out var trig, out var dexpr);
+                var def = ColumnDef(e.ToList(), table, null, true, out var trig, out var dexpr);
                 Exec("ALTER TABLE " + Q(table) + " ADD COLUMN " + def);
                 if (trig != null) Exec(trig);
                 if (dexpr != null && ConstantOf(dexpr) == null && (notNull || withValues))

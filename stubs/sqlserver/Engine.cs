@@ -345,7 +345,7 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
             case "GRANT": case "DENY": case "REVOKE": case "DBCC": case "CHECKPOINT": case "WAITFOR": return;
             case "RAISERROR":
                 {
-                    var args = Tr.SplitTop(t.Skip(2).Take(Tr.FirstTopLevel(t, ")", 2) >= 0 ? t.Count : t.Count).ToList(), ",");
+                    var args = Tr.SplitTop(t.Skip(2).ToList(), ",");
                     string msg = Convert.ToString(Scalar("SELECT " + Tr.Emit(Tr.Rewrite(args[0]))));
                     int sev = args.Count > 1 ? Convert.ToInt32(Scalar("SELECT " + Tr.Emit(Tr.Rewrite(args[1].Where(x => !x.IsOp(")")).ToList())))) : 16;
                     if (sev >= 11) throw new TSqlException(msg, 50000);
@@ -456,8 +456,7 @@ CREATE TEMP VIEW IF NOT EXISTS information_schema_columns AS
     {
         if (t.Count > 1 && t[1].Kind == K.Var)
         {
-            int eq = 2;
-            string op = t[eq].Text; List<Tok> expr = t.Skip(3).ToList();
+            string op = t[2].Text; List<Tok> expr = t.Skip(3).ToList();
             if ((op == "+" || op == "-" || op == "*" || op == "/") && t[3].IsOp("="))
             { expr = new List<Tok> { t[1], new Tok(K.Op, op), new Tok(K.Op, "(") }.Concat(t.Skip(4)).Append(new Tok(K.Op, ")")).ToList(); }
             SetVar(t[1].Text, Scalar("SELECT " + Tr.Emit(Tr.Rewrite(expr))));

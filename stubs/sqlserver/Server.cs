@@ -121,7 +121,6 @@ public class Session
         }
         string user = Field(36 + 4);
         string db = Field(36 + 32);
-        string lang = Field(36 + 28);
         if (string.IsNullOrEmpty(db)) db = "master";
         var w = new TdsWriter();
         eng = new Engine(w) { Spid = spid, User = user };

@@ -204,7 +204,7 @@ public class TdsWriter
         TypeInfo(t, null); Value(t, v);
     }
 
-    static readonly DateTime Base1900 = new DateTime(1900, 1, 1);
+    internal static readonly DateTime Base1900 = new DateTime(1900, 1, 1);
     public void Value(ColType c, object v)
     {
         bool isNull = v == null || v is DBNull;
@@ -393,8 +393,8 @@ public class TdsReader
                 }
             case TT.DateTime: case TT.SmallDateTime:
                 len = c.MaxLen == -2 ? 8 : B(); if (len == 0) return null;
-                if (len == 4) { int dd = U16(); int mm = U16(); return new DateTime(1900, 1, 1).AddDays(dd).AddMinutes(mm); }
-                { int days = I32(); uint t = (uint)I32(); return new DateTime(1900, 1, 1).AddDays(days).AddMilliseconds(Math.Round(t * 10 / 3.0)); }
+                if (len == 4) { int dd = U16(); int mm = U16(); return TdsWriter.Base1900.AddDays(dd).AddMinutes(mm); }
+                { int days = I32(); uint t = (uint)I32(); return TdsWriter.Base1900.AddDays(days).AddMilliseconds(Math.Round(t * 10 / 3.0)); }
             case TT.Date:
                 { len = B(); if (len == 0) return null; int days = Buf[Pos] | Buf[Pos + 1] << 8 | Buf[Pos + 2] << 16; Pos += 3; return DateTime.MinValue.AddDays(days); }
             case TT.DateTime2:
@@ -427,11 +427,9 @@ public class TdsReader
                 {
                     len = I32(); if (len == 0) return null;
                     int end = Pos + len;
-                    var bt = B(); int props = B();
-                    var inner = new TdsReader(Buf) { Pos = Pos - 2 + 0 };
+                    var bt = B(); B(); // the property byte count, not read
                     // rebuild a type info from the base type and its properties
                     object r;
-                    Pos -= 0;
                     var sub = new TdsReader(Buf) { Pos = Pos };
                     switch (bt)
                     {
