@@ -144,12 +144,12 @@ Public Class GlobalProc
         Return ReturnString
     End Function
     Public Shared Function getDefaultSecuritySettings(ByVal moduleID As Integer) As String
-        ' Modules 8 and 10 allow all 29 privileges. Any other moduleID falls through and returns
+        ' Modules Expense and TimeSlips allow all 29 privileges. Any other moduleID falls through and returns
         ' Nothing.
         Select Case moduleID
-            Case 8 'Expense
+            Case SecurityType.Expense
                 Return "1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|"
-            Case 10
+            Case SecurityType.TimeSlips
                 Return "1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|"
         End Select
     End Function

@@ -593,8 +593,7 @@ Public Class Time_Expense
                 ' A Nothing TECharge on update keeps the stored charge status, with a null status
                 ' read as 1.
                 If Not TECharge.HasValue Then
-                    Dim varChargeStatusResult As Object = gf_ExecuteQueryScalar("SELECT ISNULL(charge_status_id, 1) FROM time_expense WHERE time_expense_id = '" & TEID.ToString() & "'", conn2)
-                    TECharge = Integer.Parse(CStr(varChargeStatusResult))
+                    TECharge = Integer.Parse(gf_ExecuteQueryScalar("SELECT ISNULL(charge_status_id, 1) FROM time_expense WHERE time_expense_id = '" & TEID.ToString() & "'", conn2))
                 End If
             End If
 

@@ -1098,9 +1098,7 @@ namespace AOConvert
             {
                 DeleteShare("AO2012_Docs");        // make sure no stray share is open
                 ff_ShareFolder(sharedFolderpath, "AO2012_Docs", ""); // opens the new Share
-                string From_LocalFolder_to_IPBased_UNCPath = ConvertLocalFolderPathToIPBasedUNCPath(sharedFolderpath);
-                string fileshare = (From_LocalFolder_to_IPBased_UNCPath);
-                return fileshare;
+                return ConvertLocalFolderPathToIPBasedUNCPath(sharedFolderpath);
             }
             catch (Exception)
             {
@@ -1322,7 +1320,7 @@ namespace AOConvert
         Application.DoEvents();
 
 
-        // Task 27556 modify event identity column
+        // Modify the event identity column
         try
         {
  
@@ -1897,7 +1895,7 @@ namespace AOConvert
         strSQL = strSQL + " WHERE id = ?;";
 
         cmdLocal.CommandText = strSQL;
-        fp_ExecuteWithValues(cmdLocal, pUpdateBuild, sId.ToString());
+        fp_ExecuteWithValues(cmdLocal, pUpdateBuild, sId);
     }
     private string gf_ReadTextStreams(string pFilePath)
     {
@@ -2222,7 +2220,7 @@ namespace AOConvert
         objProgress.progRecords.Value = 1;
         Application.DoEvents();
 
-        // Task 27556 modify event identity column
+        // Modify the event identity column
         try
         { 
             cmdLocal.Connection = cnDestination;
@@ -2390,7 +2388,7 @@ namespace AOConvert
         objProgress.progRecords.Value = 1;
         Application.DoEvents();
 
-        // Task 27556 modify event identity column
+        // Modify the event identity column
         try
         {
             cmdLocal.Connection = cnDestination;
@@ -3247,8 +3245,7 @@ namespace AOConvert
 
 
                     this.objProgress.progRecords.Maximum = (int)rows;
-                    (from dr in (data.AsEnumerable().Select(_dr => _dr))
-                     select dr).ToList().ForEach(r => r.SetAdded());
+                    data.AsEnumerable().ToList().ForEach(r => r.SetAdded());
 
                     try
                     {

@@ -797,7 +797,7 @@ Partial Public Class AOOService
                         sFolder = My.MySettings.Default.UploadPath
                         sFolder = Path.Combine(sFolder, sDatabaseName)
                     Else
-                        sFolder = get_DocumentPath(projectID.ToString(), cnGlobal)
+                        sFolder = get_DocumentPath(projectID, cnGlobal)
                         If sFolder <> "" Then sFolder = sFolder & "Expense_Receipts"
                     End If
                     objTimeExpense.ReceiptUploadPath = sFolder

@@ -31,9 +31,9 @@ Public Class WebHttpQueryBehavior
             _inner = inner
             _operation = operation
             _converter = converter
-            Dim get_ = operation.Behaviors.Find(Of WebGetAttribute)()
-            Dim invoke = operation.Behaviors.Find(Of WebInvokeAttribute)()
-            Dim template As String = If(get_ IsNot Nothing, get_.UriTemplate, If(invoke IsNot Nothing, invoke.UriTemplate, Nothing))
+            Dim webGet = operation.Behaviors.Find(Of WebGetAttribute)()
+            Dim webInvoke = operation.Behaviors.Find(Of WebInvokeAttribute)()
+            Dim template As String = If(webGet IsNot Nothing, webGet.UriTemplate, If(webInvoke IsNot Nothing, webInvoke.UriTemplate, Nothing))
             If template Is Nothing OrElse Not template.Contains("?") Then Return
             For Each pair As String In template.Substring(template.IndexOf("?"c) + 1).Split("&"c)
                 Dim kv() As String = pair.Split("="c)

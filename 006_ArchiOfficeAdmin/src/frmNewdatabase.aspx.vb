@@ -189,7 +189,7 @@ Partial Public Class frmNewdatabase
         ls_UserID = txtSQLUserID.Text
         ls_Password = txtSQLPassword.Text
 
-        Select Case CStr(Session("DBMode") & "".ToString.ToUpper)
+        Select Case Session("DBMode") & ""
             Case "NEW"      'create new DB
 
                 If txtCompanyName.Text.Trim = "" Then

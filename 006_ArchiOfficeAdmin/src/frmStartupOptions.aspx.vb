@@ -92,8 +92,7 @@ Partial Public Class frmStartupOptions
                 End If
                 Session("gs_MyProductName") = Current.Session("ProductMode") & "" & " 2015"
                 If Not Request.QueryString("OpenAs") Is Nothing Then
-                    Dim ls_string As String = Me.Request.QueryString("OpenAs").ToString
-                    Session("OpenAs") = ls_string.ToString.ToUpper
+                    Session("OpenAs") = Request.QueryString("OpenAs").ToUpper
                     radCompanyFileOptions.ClearSelection()
                     Select Case Session("OpenAs").ToString.ToUpper
                         Case "NEW"

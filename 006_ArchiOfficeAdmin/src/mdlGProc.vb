@@ -976,15 +976,15 @@ Public Module mdlGProc
         Dim ls_connstring As String = ""
         If pAuthMode = 1 Then
             ls_connstring = "Persist Security Info=False;" _
-            & "Data Source=" + CStr(pServerName) _
+            & "Data Source=" + pServerName _
             & ";Initial Catalog=" _
             & ";Integrated Security = SSPI;"
         Else
             ls_connstring = "Persist Security Info=True;" _
-            & "Data Source=" + CStr(pServerName) _
+            & "Data Source=" + pServerName _
             & ";Initial Catalog=" _
-            & ";User ID=" + CStr(pUserid) _
-            & ";Password=" + CStr(pPassword)
+            & ";User ID=" + pUserid _
+            & ";Password=" + pPassword
         End If
 
         Dim pcn As SqlClient.SqlConnection = New SqlClient.SqlConnection(ls_connstring)
@@ -1007,15 +1007,15 @@ Public Module mdlGProc
         Dim ls_connstring As String = ""
         If pAuthMode = 1 Then
             ls_connstring = "Persist Security Info=False;" _
-        & "Data Source=" + CStr(pServerName) _
+        & "Data Source=" + pServerName _
         & ";Initial Catalog=" _
         & ";Integrated Security = SSPI;"
         Else
             ls_connstring = "Persist Security Info=True;" _
-            & "Data Source=" + CStr(pServerName) _
+            & "Data Source=" + pServerName _
             & ";Initial Catalog=" _
-            & ";User ID=" + CStr(pUserid) _
-            & ";Password=" + CStr(pPassword)
+            & ";User ID=" + pUserid _
+            & ";Password=" + pPassword
         End If
 
         Dim pcn As SqlClient.SqlConnection = New SqlClient.SqlConnection(ls_connstring)

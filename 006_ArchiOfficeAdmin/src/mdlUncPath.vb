@@ -131,8 +131,7 @@ Public Module mdlUncPath
     ''' remote name of the mapping.
     ''' </summary>
     Public Function ConvertMappedDriveLetterToSharedUNCPath(pMappedDriveLetter As String) As String
-        Dim pUncPath As String = GetRemoteName(pMappedDriveLetter)
-        Return pUncPath
+        Return GetRemoteName(pMappedDriveLetter)
     End Function
 
     Public Sub MakeSharedFolder(FolderPath As String, ShareName As String, Description As String)
