@@ -7,7 +7,7 @@ Public Class AOOServiceTests
         _f = f
     End Sub
 
-    Private Function Q() As String
+    Private Function TokenQuery() As String
         Return $"tokenid={_f.Token}&empid={_f.UserID}"
     End Function
 
@@ -40,19 +40,19 @@ Public Class AOOServiceTests
         Dim phases = _f.GetJson($"GetProjectPhasesList?tokenid={_f.Token}&projid={_f.ProjectID}&lastupdated=&pwhereclause=")
         Assert.Equal("Design", Find(phases, "PhaseID", _f.PhaseID)("PhaseName"))
 
-        Dim tasks = _f.GetJson($"GetProjectTasksList?{Q()}&lastupdated=&pwhereclause=&ProjectID={_f.ProjectID}&phaseid={_f.PhaseID}")
+        Dim tasks = _f.GetJson($"GetProjectTasksList?{TokenQuery()}&lastupdated=&pwhereclause=&ProjectID={_f.ProjectID}&phaseid={_f.PhaseID}")
         Assert.Equal("Drawings", Find(tasks, "TaskID", _f.TaskID)("TaskName"))
 
-        Dim codes = _f.GetJson($"GetProjectJobCodeList?{Q()}&lastupdated=&pwhereclause=&ProjectID={_f.ProjectID}&phaseid={_f.PhaseID}")
+        Dim codes = _f.GetJson($"GetProjectJobCodeList?{TokenQuery()}&lastupdated=&pwhereclause=&ProjectID={_f.ProjectID}&phaseid={_f.PhaseID}")
         Assert.Equal("Architect", Find(codes, "ProjectJobCodeID", _f.JobCodeID)("ProjectJobCodeName"))
     End Sub
 
     <Fact>
     Public Sub ExpenseAndEmployeeLists_ReturnExpenseCodesAndActiveEmployees()
-        Dim expenses = _f.GetJson($"GetExpenseList?{Q()}&lastupdated=&pwhereclause=&ProjectID=")
+        Dim expenses = _f.GetJson($"GetExpenseList?{TokenQuery()}&lastupdated=&pwhereclause=&ProjectID=")
         Assert.Equal("Mileage", Find(expenses, "Exp_ID", _f.AccountCodeID)("ExpDesc"))
 
-        Dim employees = _f.GetJson($"GetEmployeeList?{Q()}&lastupdated=&pwhereclause=")
+        Dim employees = _f.GetJson($"GetEmployeeList?{TokenQuery()}&lastupdated=&pwhereclause=")
         Dim tess = Find(employees, "EmpID", _f.UserID)
         Assert.Equal("Tester", tess("EmpLName"))
         Assert.Equal(100D, CDec(tess("EmpBillRate")))
@@ -65,19 +65,19 @@ Public Class AOOServiceTests
             {"TEID", teid.ToString()}, {"Project_ID", _f.ProjectID.ToString()}, {"phase_id", _f.PhaseID.ToString()},
             {"job_code_id", _f.JobCodeID.ToString()}, {"TEHours", 2.5}, {"TEDescription", "Site visit"},
             {"TEDate", New DateTime(2024, 6, 15, 10, 0, 0, DateTimeKind.Utc)}, {"ToBeDeleted", False}}
-        Dim getTime = $"GetTimeEntry?{Q()}&lastupdated=&pwhereclause="
+        Dim getTime = $"GetTimeEntry?{TokenQuery()}&lastupdated=&pwhereclause="
 
-        Assert.StartsWith("Inserted Successfully", _f.PostJson($"SaveTimeEntryData?{Q()}", {entry})(0)("Message"))
+        Assert.StartsWith("Inserted Successfully", _f.PostJson($"SaveTimeEntryData?{TokenQuery()}", {entry})(0)("Message"))
         Dim saved = Find(_f.GetJson(getTime), "TEID", teid)
         Assert.Equal("Site visit", saved("TEDescription"))
         Assert.Equal("COMPLETE", saved("TEBillStatus"))
 
         entry("TEDescription") = "Site visit and survey"
-        Assert.StartsWith("Updated Successfully", _f.PostJson($"SaveTimeEntryData?{Q()}", {entry})(0)("Message"))
+        Assert.StartsWith("Updated Successfully", _f.PostJson($"SaveTimeEntryData?{TokenQuery()}", {entry})(0)("Message"))
         Assert.Equal("Site visit and survey", Find(_f.GetJson(getTime), "TEID", teid)("TEDescription"))
 
         entry("ToBeDeleted") = True
-        Assert.StartsWith("Data deleted successfully", _f.PostJson($"SaveTimeEntryData?{Q()}", {entry})(0)("Message"))
+        Assert.StartsWith("Data deleted successfully", _f.PostJson($"SaveTimeEntryData?{TokenQuery()}", {entry})(0)("Message"))
         Assert.Null(Find(_f.GetJson(getTime), "TEID", teid))
     End Sub
 
@@ -89,8 +89,8 @@ Public Class AOOServiceTests
             {"job_code_id", _f.JobCodeID.ToString()}, {"Exp_ID", _f.AccountCodeID.ToString()}, {"Quantity", 40},
             {"ELDescription", "Drive to site"}, {"ELDate", New DateTime(2024, 6, 15, 10, 0, 0, DateTimeKind.Utc)},
             {"EmployeeReimbursable", True}, {"ClientNonReimbursable", False}, {"ToBeDeleted", False}}
-        Dim save = $"SaveExpenseEntryData?{Q()}&baseurl="
-        Dim getLog = $"GetExpenseLog?{Q()}&lastupdated=&pwhereclause="
+        Dim save = $"SaveExpenseEntryData?{TokenQuery()}&baseurl="
+        Dim getLog = $"GetExpenseLog?{TokenQuery()}&lastupdated=&pwhereclause="
 
         Assert.StartsWith("Inserted Successfully", _f.PostJson(save, {entry})(0)("Message"))
         Dim saved = Find(_f.GetJson(getLog), "ELID", elid)
@@ -113,20 +113,20 @@ Public Class AOOServiceTests
         Dim entry As New Dictionary(Of String, Object) From {
             {"ELID", elid.ToString()}, {"Project_ID", _f.ProjectID.ToString()}, {"Exp_ID", _f.AccountCodeID.ToString()},
             {"Quantity", 1}, {"ELDate", New DateTime(2024, 6, 15, 0, 0, 0, DateTimeKind.Utc)}, {"ToBeDeleted", False}}
-        _f.PostJson($"SaveExpenseEntryData?{Q()}&baseurl=", {entry})
+        _f.PostJson($"SaveExpenseEntryData?{TokenQuery()}&baseurl=", {entry})
         Dim receipt As Byte() = {1, 2, 3, 4, 5}
 
-        Dim uploaded = _f.PostBytes($"UploadFile?{Q()}&fileName=receipt.jpg&linkedRecordID={elid}&entryType=2&baseurl=", receipt)
+        Dim uploaded = _f.PostBytes($"UploadFile?{TokenQuery()}&fileName=receipt.jpg&linkedRecordID={elid}&entryType=2&baseurl=", receipt)
         Assert.Equal("File Uploaded Successfully", uploaded("Message"))
         Assert.True(File.Exists(Path.Combine(_f.ProjectFolder, "Expense_Receipts", "receipt.jpg")))
 
-        Dim files = _f.GetJson($"GetLinkedFiles?{Q()}&linkedRecordID={elid}")
+        Dim files = _f.GetJson($"GetLinkedFiles?{TokenQuery()}&linkedRecordID={elid}")
         Assert.Equal("receipt.jpg", files(0)("Description"))
-        Assert.Equal(receipt, _f.GetBytes($"DownloadFile?{Q()}&linkedID={elid}&baseurl="))
+        Assert.Equal(receipt, _f.GetBytes($"DownloadFile?{TokenQuery()}&linkedID={elid}&baseurl="))
 
-        Assert.Equal("File Deleted Successfully", _f.GetJson($"SaveLinkedFiles?{Q()}&linkedID={elid}&operation=1")(0)("Message"))
+        Assert.Equal("File Deleted Successfully", _f.GetJson($"SaveLinkedFiles?{TokenQuery()}&linkedID={elid}&operation=1")(0)("Message"))
         Assert.False(File.Exists(Path.Combine(_f.ProjectFolder, "Expense_Receipts", "receipt.jpg")))
-        Assert.Equal("No Files Found", _f.GetJson($"GetLinkedFiles?{Q()}&linkedRecordID={elid}")(0)("Message"))
+        Assert.Equal("No Files Found", _f.GetJson($"GetLinkedFiles?{TokenQuery()}&linkedRecordID={elid}")(0)("Message"))
     End Sub
 
     <Fact>
@@ -135,21 +135,21 @@ Public Class AOOServiceTests
         Dim entry As New Dictionary(Of String, Object) From {
             {"TEID", teid.ToString()}, {"Project_ID", _f.ProjectID.ToString()}, {"TEHours", 1}, {"TEDescription", "Meeting"},
             {"TEDate", New DateTime(2024, 6, 16, 0, 0, 0, DateTimeKind.Utc)}, {"ToBeDeleted", False}}
-        _f.PostJson($"SaveTimeEntryData?{Q()}", {entry})
-        Dim getTime = $"GetTimeEntry?{Q()}&lastupdated=&pwhereclause="
+        _f.PostJson($"SaveTimeEntryData?{TokenQuery()}", {entry})
+        Dim getTime = $"GetTimeEntry?{TokenQuery()}&lastupdated=&pwhereclause="
 
         Dim submit As New Dictionary(Of String, Object) From {
             {"LinkedRecordID", teid.ToString()}, {"EntryType", 1}, {"WorkFlowAction", "1"}, {"SentTo", "[[Project Manager]]"}, {"WorkFlowType", "TE"}}
-        Assert.Equal("Success", _f.PostJson($"SaveSubmitalInfo?{Q()}", {submit})(0)("Message"))
+        Assert.Equal("Success", _f.PostJson($"SaveSubmitalInfo?{TokenQuery()}", {submit})(0)("Message"))
         Assert.Equal(_f.ManagerID.ToString(), Find(_f.GetJson(getTime), "TEID", teid)("TEApprovedBy").ToString().ToLowerInvariant())
 
         submit("WorkFlowAction") = "2"
         submit("SentTo") = _f.ManagerID.ToString()
-        Assert.Equal("Success", _f.PostJson($"SaveSubmitalInfo?{Q()}", {submit})(0)("Message"))
+        Assert.Equal("Success", _f.PostJson($"SaveSubmitalInfo?{TokenQuery()}", {submit})(0)("Message"))
         Assert.Equal(1, Find(_f.GetJson(getTime), "TEID", teid)("IsApproved"))
 
         entry("ToBeDeleted") = True
-        Assert.StartsWith("Cannot delete an approved slip", _f.PostJson($"SaveTimeEntryData?{Q()}", {entry})(0)("Message"))
+        Assert.StartsWith("Cannot delete an approved slip", _f.PostJson($"SaveTimeEntryData?{TokenQuery()}", {entry})(0)("Message"))
     End Sub
 
     <Fact>

@@ -1,8 +1,8 @@
 Imports System.Text.RegularExpressions
 
-''' <summary>Jobs of the merged program tried again in a browser, whose faults showed only there.</summary>
+''' <summary>The folder list, the Dashboard chart filters and Billing History's E-mail link, as a browser runs them.</summary>
 <Collection("WebApp")>
-Public Class MergedJobsTests
+Public Class FolderListChartFilterEmailTests
     Private ReadOnly _f As WebAppFixture
 
     Public Sub New(f As WebAppFixture)
@@ -22,7 +22,7 @@ Public Class MergedJobsTests
         Directory.CreateDirectory(Path.Combine("/tmp", folder, "Scratch"))
         Try
             Const page As String = "FolderList/folderlist.aspx?frm=UsersSync&txtBox=txtScratchFolder&RootFolder=&FileType=*&SelMode=Folder&IsAbsolutePath=True"
-            Dim b = New Browser(_f).Login("Admin", "Admin", NameOf(MergedJobsTests))
+            Dim b = New Browser(_f).Login("Admin", "Admin", NameOf(FolderListChartFilterEmailTests))
             Dim html = b.Get(page).Html
             Dim tmp = Expand(b, page, html, "tmp")
             b.Html = html
@@ -35,7 +35,7 @@ Public Class MergedJobsTests
     ''' <summary>A chart's Filters link shows the user list its Save reads: principals for the invoicing chart, any user for time and expense.</summary>
     <Fact>
     Public Sub Dashboard_ChartFilters_ShowTheUserListTheSaveReads()
-        Dim html = New Browser(_f).Login("Admin", "Admin", NameOf(MergedJobsTests)).Get("Main/Dashboard.aspx").Html
+        Dim html = New Browser(_f).Login("Admin", "Admin", NameOf(FolderListChartFilterEmailTests)).Get("Main/Dashboard.aspx").Html
         Dim principalCharts = Regex.Match(html, "byPrincipal = /\^\(([^)]*)\)").Groups(1).Value.Split("|"c)
         Dim chartOf = Function(flag As String) Regex.Match(html, "OpenChartFilters\('([0-9A-F-]+)', '" & flag & "'\)").Groups(1).Value
         Assert.Contains(chartOf("hdnFilters_Invoicing"), principalCharts)
@@ -52,7 +52,7 @@ Public Class MergedJobsTests
         _f.Scalar("INSERT INTO project (project_id, project_number, project_name, status, contact_id, project_type_display, ol_client_id) VALUES (@p0, 'ML-1', 'Mailed Hall', 'Active', @p1, 'Billable', 1)", project, client)
         _f.Scalar("INSERT INTO project_bill (project_bill_id, project_id, ol_client_id, invoice_method, invoice_report) VALUES (NEWID(), @p0, 1, 'Hourly Rate', @p1)", project, New Guid("c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a03"))
         _f.Scalar("INSERT INTO invoice (invoice_id, invoice_number, contact_id, project_id, flag_finalized, invoice_amount, invoice_date, ol_client_id) VALUES (@p0, 'ML-INV-1', @p1, @p2, 1, 500, @p3, 1)", Guid.NewGuid(), client, project, Date.Today)
-        Dim b = New Browser(_f).Login("Admin", "Admin", NameOf(MergedJobsTests)).Get("Billing/Billing.aspx").Get(page)
+        Dim b = New Browser(_f).Login("Admin", "Admin", NameOf(FolderListChartFilterEmailTests)).Get("Billing/Billing.aspx").Get(page)
         b.Submit(page, "ddlprojects=" & project.ToString(), "__EVENTTARGET=ddlprojects")
         Dim row = Regex.Match(b.Html, "name=""(" & grid & "\$ctl\d+\$chkSelect)""").Groups(1).Value
         Dim link = Regex.Match(b.Html, "id=""lnkEmail""[^>]*__doPostBack\('(\w+)',\s*'(\w+)'\)")

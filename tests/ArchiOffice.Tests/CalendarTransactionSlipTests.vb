@@ -5,7 +5,7 @@ Imports System.Text.RegularExpressions
 ''' window's amounts after an Apply, and an expense slip's rate from its expense type.
 ''' </summary>
 <Collection("WebApp")>
-Public Class CalendarSlipFixesTests
+Public Class CalendarTransactionSlipTests
     Private ReadOnly _f As WebAppFixture
 
     Public Sub New(f As WebAppFixture)
@@ -13,7 +13,7 @@ Public Class CalendarSlipFixesTests
     End Sub
 
     Private Function Admin() As Browser
-        Return New Browser(_f).Login("Admin", "Admin", NameOf(CalendarSlipFixesTests)).Get("Main/Dashboard.aspx")
+        Return New Browser(_f).Login("Admin", "Admin", NameOf(CalendarTransactionSlipTests)).Get("Main/Dashboard.aspx")
     End Function
 
     ''' <summary>An event saved on Event Details (its id).</summary>

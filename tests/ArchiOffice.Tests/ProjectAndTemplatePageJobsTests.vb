@@ -1,12 +1,12 @@
 Imports System.Text.RegularExpressions
 
 ''' <summary>
-''' Jobs tried again on the merged program: opening a project from the list, a new project picked
+''' Opening a project from the list, a new project picked
 ''' from a template, a template uploaded in Preferences > Documents > Templates and a new document's
 ''' folder tree. Each posts only what the page's own script or a click posts.
 ''' </summary>
 <Collection("WebApp")>
-Public Class MergedPageJobsTests
+Public Class ProjectAndTemplatePageJobsTests
     Private ReadOnly _f As WebAppFixture
 
     Public Sub New(f As WebAppFixture)
@@ -14,7 +14,7 @@ Public Class MergedPageJobsTests
     End Sub
 
     Private Function LoggedIn() As Browser
-        Dim b = New Browser(_f).Login("Admin", "Admin", NameOf(MergedPageJobsTests))
+        Dim b = New Browser(_f).Login("Admin", "Admin", NameOf(ProjectAndTemplatePageJobsTests))
         Assert.Equal(302, b.Status)
         Return b
     End Function
