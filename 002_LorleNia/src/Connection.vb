@@ -16,8 +16,7 @@ Public Class Connection
         Get
             ' Each read creates a new SQLNative and returns its connection string; nothing is
             ' cached.
-            Dim pNativeConnectionString As String = New SQLNative().ConnectionString
-            Return pNativeConnectionString
+            Return New SQLNative().ConnectionString
         End Get
     End Property
 

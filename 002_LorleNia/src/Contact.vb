@@ -1064,7 +1064,6 @@ Public Class Contact
 #End Region
 
     Public Shared Function gf_ContactTotalPaid(ByVal contact_id As Guid, ByVal olclientID As Int16) As Decimal
-        'Below changes done for cr_426 and mantis item 684-Invoicing Decimal Issues Mantis 684 on 30th Mar 2012
         'Now we are getting Total Ampount Paid based on Payment, Overpayment ,Retainer, Credit, Refund
         Dim ls_Piad As String
         Using conn As New SqlConnection((New SQLNative).ConnectionString)

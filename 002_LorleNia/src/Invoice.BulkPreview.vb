@@ -30,7 +30,7 @@ Partial Public Class Invoice
         Dim StrInvoiceNumber As String
 
         ' Called from 001, whose viewer would run in the Report Center's application with another
-        ' session: hand the numbers over as 001 does (its Invoice.13), and the Report Center's
+        ' session: hand the numbers over as 001 does (its Invoice.BulkPreview.vb), and the Report Center's
         ' landing page runs this again.
         If Not TypeOf HttpContext.Current.Handler Is ContextReportLanding Then Return fp_LaunchBulkPreview(pInvNo)
 

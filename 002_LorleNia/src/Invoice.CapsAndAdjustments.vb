@@ -338,7 +338,6 @@ Partial Public Class Invoice
     '
     'Revision History
     '   Date  Revised
-    '    4/10/12  Revised due to CR fp_Invoice_Setup25 (New Invoice Setup)
     '    6/21/12  Changed Budget Amount from cur_Budget_Amt field to clc_budget_fees_fixed field
     '    11/5/2015  switch over to use new display field
     '    10/24/2018 -- Include invoice_bill_fees 
@@ -427,7 +426,7 @@ Partial Public Class Invoice
     'Outputs: True/False
     '
     'Revision History
-    '    4/5/12  Added function for new ShowDraft button on Invoice Setup25
+    '    4/5/12  Added for the ShowDraft button
     '*******************************************************************************************
     Public Shared Function setDraftStatus_time_expense(ByRef objInv As Invoice, Type As String, pQType As String) As Boolean
         Try

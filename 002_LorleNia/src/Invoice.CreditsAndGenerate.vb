@@ -116,7 +116,7 @@ Partial Public Class Invoice
                             End If
 
                             tmpInvobj.invoice_id = Guid.Parse(pInvID)
-                            tmpInvobj.invoice_paid = CType(tmpAmount, Decimal)
+                            tmpInvobj.invoice_paid = tmpAmount
                             ' The remaining amount is taken from the stored invoice amount, not
                             ' from the running remainder. With 1000 invoiced and a 300 credit,
                             ' invoice_paid is 300 and invoice_remaining is 700.
@@ -148,7 +148,7 @@ Partial Public Class Invoice
                             tmpTransactionItemCredit.transaction_item_id = Guid.NewGuid
                             tmpTransactionItemCredit.invoice_id = Guid.Parse(dtInvoices.Rows(0).Item("invoice_id").ToString)
                             tmpTransactionItemCredit.invoice_id_on = Guid.Parse(dtInvoices.Rows(0).Item("invoice_id").ToString)
-                            tmpTransactionItemCredit.amount = CType(tmpInvoiceRemaining, Decimal)
+                            tmpTransactionItemCredit.amount = tmpInvoiceRemaining
                             tmpTransactionItemCredit.trans_type = "Credit"
 
                             tmpTransactionItemCredit.gf_Save()

@@ -100,7 +100,7 @@ Partial Public Class Invoice
                 End If
 
                 ' The tax2 part is added only when tax_method is "two_rates".
-                If ((dt.Rows(x)("flag_tax2") & "") = "" OrElse Not ((dt.Rows(x)("flag_tax2") & "") = CStr("True") And IsNumeric(dt.Rows(x)("tax2") & "") And (dt.Rows(x)("tax_method") & "") = "two_rates")) Then
+                If ((dt.Rows(x)("flag_tax2") & "") = "" OrElse Not ((dt.Rows(x)("flag_tax2") & "") = "True" And IsNumeric(dt.Rows(x)("tax2") & "") And (dt.Rows(x)("tax_method") & "") = "two_rates")) Then
 
                 Else
                     myTE.total_with_tax += dt.Rows(x)("tax2") * myTE.total
@@ -262,9 +262,9 @@ Partial Public Class Invoice
 
             fp_UpdatePhaseCals(pProjID, lstrInvID, Invoice.Action.Finalized)
 
-            checkOverPayments(pProjID, lstrInvID.ToString)
+            checkOverPayments(pProjID, lstrInvID)
 
-            checkCredits(pProjID, lstrInvID.ToString)
+            checkCredits(pProjID, lstrInvID)
 
         End If
 

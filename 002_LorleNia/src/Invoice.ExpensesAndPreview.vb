@@ -125,7 +125,7 @@ Partial Public Class Invoice
 
                 decTotalExpMarkup += decMarkup
 
-                strsql = "UPDATE time_expense SET markup = " & CDec(decMarkup) & " WHERE time_expense_id = '" & dtExpense.Rows(s)("time_expense_id").ToString & "'"
+                strsql = "UPDATE time_expense SET markup = " & decMarkup & " WHERE time_expense_id = '" & dtExpense.Rows(s)("time_expense_id").ToString & "'"
                 nsql.ExecuteSql(strsql, False)
 
 

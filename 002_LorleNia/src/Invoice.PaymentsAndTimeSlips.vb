@@ -25,7 +25,7 @@ Partial Public Class Invoice
         objinv.retainerFromForInvoice = 0
 
         'Note: invoice_id is NULL when transaction item is not yet invoiced 
-        ' AO-490 Added column transaction_item_id to the select
+        ' The select includes transaction_item_id
         Dim SQL As String = "SELECT TI.transaction_item_id, invoice_id, TI.amount FROM [transaction_items] TI " & _
                             "INNER JOIN [transaction_table] T ON T.trans_id = TI.trans_id " & _
                             "WHERE T.ol_client_id = " & objinv.ol_client_id & " AND T.project_id = '{" & objinv.project_id.ToString & "}' " & _
@@ -308,7 +308,7 @@ Partial Public Class Invoice
                 "WHERE PP.project_id = '{" & pProjectID & "}' AND PP.ol_client_id = " & ol_client_id & " AND PP.flag_hourly_fee = 1) "
         End If
 
-        If pSlipsReqApproval Then 'AO-531
+        If pSlipsReqApproval Then
             SQL &= " AND TE.flag_approved = 1 "
         End If
 

@@ -24,7 +24,7 @@ Partial Public Class Reports
 
         ' OrderBy must end with a trailing comma, which is dropped here. An empty string makes
         ' Remove throw.
-        OrderBy = OrderBy.Remove(OrderBy.Length - 1, 1).ToString
+        OrderBy = OrderBy.Remove(OrderBy.Length - 1, 1)
         SortBy = Split(OrderBy, ",")
 
         For ActualCounter = 0 To SortBy.Count - 1
@@ -115,7 +115,7 @@ Partial Public Class Reports
         Next
         ' Split always yields at least one element, so the loop adds at least one comma for this
         ' Remove to take off. For example, "City,Zip," becomes "CONCITY,CONZIP".
-        ActualOrderBy = ActualOrderBy.Remove(ActualOrderBy.Length - 1, 1).ToString
+        ActualOrderBy = ActualOrderBy.Remove(ActualOrderBy.Length - 1, 1)
         Return fp_ActualOrderBy(ActualOrderBy)
 
     End Function
@@ -127,7 +127,7 @@ Partial Public Class Reports
 
         ' AddressToUse must end with a trailing comma, which is dropped here. An empty string
         ' makes Remove throw.
-        AddressToUse = AddressToUse.Remove(AddressToUse.Length - 1, 1).ToString
+        AddressToUse = AddressToUse.Remove(AddressToUse.Length - 1, 1)
         ToSortAddressToUse = AddressToUse.Split(","c)
 
         For ActualCounter = 0 To ToSortAddressToUse.Count - 1
@@ -148,7 +148,7 @@ Partial Public Class Reports
 
         ' This removes the last " OR " (four characters). For example, "Billing,Mailing," becomes
         ' "BILLING =1 OR MAILING =1".
-        RealAddressToUse = RealAddressToUse.Remove(RealAddressToUse.Length - 4, 4).ToString
+        RealAddressToUse = RealAddressToUse.Remove(RealAddressToUse.Length - 4, 4)
 
         Return RealAddressToUse
     End Function

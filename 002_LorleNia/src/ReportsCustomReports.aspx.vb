@@ -19,7 +19,7 @@ Public Class ReportsCustomReports
 #Region "    Form   "
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        If Session("ID") <> CStr(Session.SessionID) Then
+        If Session("ID") <> Session.SessionID Then
             Me.MaintainScrollPositionOnPostBack = False
             gp_DisplaySessionTimeOutMessage()
             Response.Write(gs_SessionExpireMessageRoot)

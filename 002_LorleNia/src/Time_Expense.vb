@@ -898,11 +898,11 @@ Public Class Time_Expense
                     Dim costrate As String = String.Empty
                     Dim jobcodelist As New List(Of Guid)
                     Dim newTaskID As Guid = Guid.Empty
-                    Dim codeUpPath As String = "SELECT isnull(project_member.bill_rate,0) as bill_rate " & _
+                    Dim sqlMemberBillRate As String = "SELECT isnull(project_member.bill_rate,0) as bill_rate " & _
                                                " FROM project_member WHERE project_member.user_id = '[USERID]'" & _
                                                "AND project_member.project_id = '[PROJECTID]'"
 
-                    Dim expeUpPath As String = "SELECT isnull( default_amount,0) as default_amount " & _
+                    Dim sqlAccountCodeAmount As String = "SELECT isnull( default_amount,0) as default_amount " & _
                                                "FROM account_code WHERE account_code_id ='[ACCOUNTCODE]'"
 
                     ' users without edit_all may only change their own slips
@@ -1165,18 +1165,18 @@ Public Class Time_Expense
                         If tDataRow("slip_type_id").ToString = "1" Then
                             If Not bFlagUserCanEditTimeRate Then Continue For
 
-                            codeUpPath = codeUpPath.Replace("[USERID]", tDataRow("user_id").ToString)
-                            codeUpPath = codeUpPath.Replace("[PROJECTID]", tDataRow("Project_id").ToString)
-                            tDataRow("bill_rate") = gf_ExecuteQueryScalar(codeUpPath, CType(sender.Session("cnGlobal"), System.Data.SqlClient.SqlConnection))
+                            sqlMemberBillRate = sqlMemberBillRate.Replace("[USERID]", tDataRow("user_id").ToString)
+                            sqlMemberBillRate = sqlMemberBillRate.Replace("[PROJECTID]", tDataRow("Project_id").ToString)
+                            tDataRow("bill_rate") = gf_ExecuteQueryScalar(sqlMemberBillRate, CType(sender.Session("cnGlobal"), System.Data.SqlClient.SqlConnection))
                             SetTotals(tDataRow)
                         ElseIf tDataRow("slip_type_id").ToString = "2" Then
                             If Not bFlagUserCanEditExpRate Then Continue For
                             If tDataRow("account_code_id").ToString() = "" Then Continue For
 
-                            expeUpPath = expeUpPath.Replace("[ACCOUNTCODE]", tDataRow("account_code_id").ToString)
+                            sqlAccountCodeAmount = sqlAccountCodeAmount.Replace("[ACCOUNTCODE]", tDataRow("account_code_id").ToString)
 
                             ' use the default amount of the account code
-                            oTE = gf_ExecuteQueryScalar(expeUpPath, CType(sender.Session("cnGlobal"), System.Data.SqlClient.SqlConnection))
+                            oTE = gf_ExecuteQueryScalar(sqlAccountCodeAmount, CType(sender.Session("cnGlobal"), System.Data.SqlClient.SqlConnection))
                             If Not (String.IsNullOrEmpty(oTE.ToString()) OrElse Not IsNumeric(oTE)) Then
                                 tDataRow("bill_rate") = Decimal.Parse(oTE)
                                 SetTotals(tDataRow)
@@ -1406,13 +1406,13 @@ Public Class Time_Expense
 
                         ' still no rate: use the cost rate of the user
                         If Decimal.Parse(oTimeExpense("bill_rate")) = 0 Then
-                            Dim userUpPath As String = " SELECT user_hr.cost_rate, preferences_user_defaults.cost_rate as default_cost_rate " &
+                            Dim sqlUserCostRate As String = " SELECT user_hr.cost_rate, preferences_user_defaults.cost_rate as default_cost_rate " &
                            "  FROM user_table as usertable, user_hr, preferences_user_defaults " &
                            "  WHERE usertable.user_id = '" & oTimeExpense("user_id").ToString & "' " & _
                            "  AND user_hr.user_hr_id = usertable.user_hr_id  " & _
                            "  AND preferences_user_defaults.ol_client_id = 1"
 
-                            dtProjectMember = TypeHelper.gf_GetDataTable(userUpPath)
+                            dtProjectMember = TypeHelper.gf_GetDataTable(sqlUserCostRate)
                             If Not (dtProjectMember Is Nothing OrElse dtProjectMember.Rows.Count <= 0) Then
                                 If Decimal.TryParse(dtProjectMember(0)("cost_rate"), decContractFees) Then
                                     oTimeExpense("bill_rate") = dtProjectMember(0)("cost_rate")
@@ -2026,8 +2026,7 @@ Public Class Time_Expense
         Try
             Dim sqlSelectString As String = "SELECT DISTINCT(project_id) as project_id, project_number + ': ' + project_name as project_name FROM project WHERE " & _
                        "ol_client_id = 1 AND upper(status) = 'ACTIVE' ORDER BY project_name ASC"
-            Dim dt As DataTable = TypeHelper.gf_GetDataTable(sqlSelectString)
-            Return dt
+            Return TypeHelper.gf_GetDataTable(sqlSelectString)
         Catch ex As Exception
             Return Nothing
         End Try
@@ -2302,8 +2301,7 @@ Public Class Time_Expense
                         TypeHelper.gf_InitilizeUpdateCommand(cmd, "time_expense", pListParams, "time_expense_id", Me)
                     ElseIf createduplicate Then
                         Dim sType As Type = Me.[GetType]()
-                        Dim prms As String = pListParams
-                        Dim sPList As String() = prms.Split(","c)
+                        Dim sPList As String() = pListParams.Split(","c)
                         Dim sDbType As System.Data.SqlDbType = Data.SqlDbType.Variant
                         Dim objvalue As Object = DBNull.Value
                         cmd.Parameters.Clear()

@@ -72,39 +72,39 @@ Public Class TransactionSearch
             ' No stored query means there is nothing to extend or reduce, so a new search runs.
             If Session("PreviousSearchQueryTransaction") = Nothing Then pSearchType = "NEW" 'If count search amount for EXTEND then the session is lost then we need to reopen the list from search again.
             If pSearchType = "EXTEND" Then
-                Dim dt12 As DataTable = Nothing
+                Dim dtPrevious As DataTable = Nothing
                 ' The cached result table is preferred; otherwise the stored query is run again.
                 If Session("dtPreviousSearchTableTransaction") Is Nothing Then
-                    dt12 = TypeHelper.gf_GetDataTable(Session("PreviousSearchQueryTransaction").ToString)
+                    dtPrevious = TypeHelper.gf_GetDataTable(Session("PreviousSearchQueryTransaction").ToString)
                 Else
-                    dt12 = Session("dtPreviousSearchTableTransaction")
+                    dtPrevious = Session("dtPreviousSearchTableTransaction")
                 End If
                 dt = oSearch.SearchResultSet(Me, GlobalSQL.GetMainSQL(GlobalSQL.enModule.Transaction, False, False), "transaction_table", GlobalSQL.GetMainSQL(GlobalSQL.enModule.Transaction, True, False), String.Empty, sSearchQuery, "EXTEND", "")
 
                 If Not dt Is Nothing Then
                     Session("PreviousSearchQueryTransaction") = sSearchQuery
-                    dt.Merge(dt12)
+                    dt.Merge(dtPrevious)
                     ' ToTable(True) drops rows equal in every column; previous 3 rows plus new 4,
                     ' 2 shared, gives 5.
                     Session("dtPreviousSearchTableTransaction") = dt.DefaultView.ToTable(True)
                     Search.SearchedDataTable = Session("dtPreviousSearchTableTransaction")
                 Else
                     ' If the new search returns Nothing, the previous result stays.
-                    Search.SearchedDataTable = dt12
+                    Search.SearchedDataTable = dtPrevious
                 End If
             ElseIf pSearchType = "REDUCE" Then
-                Dim dt121 As DataTable = Nothing
+                Dim dtPrevious As DataTable = Nothing
                 If Session("dtPreviousSearchTableTransaction") Is Nothing Then
-                    dt121 = TypeHelper.gf_GetDataTable(Session("PreviousSearchQueryTransaction").ToString)
+                    dtPrevious = TypeHelper.gf_GetDataTable(Session("PreviousSearchQueryTransaction").ToString)
                 Else
-                    dt121 = Session("dtPreviousSearchTableTransaction")
+                    dtPrevious = Session("dtPreviousSearchTableTransaction")
                 End If
                 dt = oSearch.SearchResultSet(Me, GlobalSQL.GetMainSQL(GlobalSQL.enModule.Transaction, False, False), "transaction_table", GlobalSQL.GetMainSQL(GlobalSQL.enModule.Transaction, True, False), String.Empty, sSearchQuery, "", "")
                 If Not dt Is Nothing Then
                     Session("PreviousSearchQueryTransaction") = sSearchQuery
                     Dim dtsearched As DataTable = Nothing
                     Dim result = _
-                        dt121.AsEnumerable().Except(dt.AsEnumerable(), DataRowComparer.Default)
+                        dtPrevious.AsEnumerable().Except(dt.AsEnumerable(), DataRowComparer.Default)
                     If Not result Is Nothing AndAlso result.Count > 0 Then
                         dtsearched = result.CopyToDataTable
                     End If
@@ -114,7 +114,7 @@ Public Class TransactionSearch
                     Else
                         ' An empty difference clears the cache but still shows the previous full
                         ' result.
-                        Search.SearchedDataTable = dt121
+                        Search.SearchedDataTable = dtPrevious
                     End If
                     Call SearchedResultSet.FillSearchedResultSet(Me, "transaction_table", Search.SearchedDataTable)
                 End If

@@ -445,7 +445,7 @@ Partial Public Class frmEmail
 
                             sPass = ""
                             sUser = ""
-                            'A : CR947 WindowsIntegrated uses the default credentials
+                            'A: WindowsIntegrated uses the default credentials
                             msgClient.UseDefaultCredentials = True
 
                             'B: Set User Name if any for the grid utility

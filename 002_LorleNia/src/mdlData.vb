@@ -647,8 +647,7 @@ Public Module mdlData
 
         Dim lsPagePath As String = HttpContext.Current.Request.Url.AbsolutePath
         Dim lFileInfo As New System.IO.FileInfo(lsPagePath)
-        Dim lPAGENAME As String = lFileInfo.Name.Replace(".aspx", "")
-        Dim ls_PageName As String = lPAGENAME
+        Dim ls_PageName As String = lFileInfo.Name.Replace(".aspx", "")
 
         Dim i As Integer
         Dim dr As DataRow

@@ -77,18 +77,18 @@ Public Module mdlGlobalProcs
         'Initialize the local values for date, time and culture (from Culture.aspx.vb)
         gs_InitializeGlobilization()
 
-        Dim sXPath As StringBuilder = New StringBuilder
+        Dim sbScript As StringBuilder = New StringBuilder
         'Starting of the tag.
-        sXPath.Append("<script type='text/javascript'> " & vbCrLf)
+        sbScript.Append("<script type='text/javascript'> " & vbCrLf)
 
-        sXPath.AppendFormat("var decChar = '{0}';" & vbCrLf, gs_decChar)
-        sXPath.AppendFormat("var decGroupSep = '{0}';" & vbCrLf, gs_decGroupSep)
-        sXPath.AppendFormat("var decCurrSym = '{0}';" & vbCrLf, gs_decCurrSym)
-        sXPath.AppendFormat("var currentDateFormat = '{0}';" & vbCrLf, gs_dateFormat.ToLower.Replace("yyyy", "yy"))
+        sbScript.AppendFormat("var decChar = '{0}';" & vbCrLf, gs_decChar)
+        sbScript.AppendFormat("var decGroupSep = '{0}';" & vbCrLf, gs_decGroupSep)
+        sbScript.AppendFormat("var decCurrSym = '{0}';" & vbCrLf, gs_decCurrSym)
+        sbScript.AppendFormat("var currentDateFormat = '{0}';" & vbCrLf, gs_dateFormat.ToLower.Replace("yyyy", "yy"))
         'End of the ending tag of the script.
-        sXPath.Append("</script>" & vbCrLf)
+        sbScript.Append("</script>" & vbCrLf)
         'Register the global variable for the decimal separator.
-        objPage.ClientScript.RegisterClientScriptBlock(objPage.GetType(), "gf_ConvertNumToUSDecimal", sXPath.ToString())
+        objPage.ClientScript.RegisterClientScriptBlock(objPage.GetType(), "gf_ConvertNumToUSDecimal", sbScript.ToString())
     End Sub
 
     ''' <summary>
@@ -356,7 +356,6 @@ Public Module mdlGlobalProcs
             Dim AspNetRule As System.Security.AccessControl.FileSystemAccessRule
             fileSec = File.GetAccessControl(pstrFilePathAndName)
 
-            Environment.MachineName.ToString()
 
             AspNetRule = New System.Security.AccessControl.FileSystemAccessRule(Environment.MachineName.ToString & "\ASPNET", _
             System.Security.AccessControl.FileSystemRights.FullControl, _
@@ -374,7 +373,6 @@ Public Module mdlGlobalProcs
             Dim AspNetRule As System.Security.AccessControl.FileSystemAccessRule
             fileSec = File.GetAccessControl(pstrFilePathAndName)
 
-            Environment.MachineName.ToString()
 
             AspNetRule = New System.Security.AccessControl.FileSystemAccessRule(Environment.MachineName.ToString & "\IUSR", _
             System.Security.AccessControl.FileSystemRights.FullControl, _
@@ -393,7 +391,6 @@ Public Module mdlGlobalProcs
             Dim AspNetRule As System.Security.AccessControl.FileSystemAccessRule
             fileSec = File.GetAccessControl(pstrFilePathAndName)
 
-            Environment.MachineName.ToString()
 
             AspNetRule = New System.Security.AccessControl.FileSystemAccessRule(Environment.MachineName.ToString & "\IIS_IUSRS", _
             System.Security.AccessControl.FileSystemRights.FullControl, _
@@ -505,7 +502,7 @@ Public Module mdlGlobalProcs
     Public Sub gp_selStaticDate(ByVal Ps_Freq As String, ByRef ld_StaticStartDate As DateTime, ByRef ld_StaticEndDate As DateTime)
 
 
-        Dim lang As String
+        Dim lYear As String
         '========================================================
         'DayOfWeek Calculator
         '1=Sun
@@ -611,10 +608,10 @@ Public Module mdlGlobalProcs
             Case "LAST YEAR"
                 ld_StaticStartDate = DateAdd(DateInterval.Year, -1, Today) 'let's get last year
 
-                lang = ld_StaticStartDate.Year
-                ld_StaticStartDate = "1/1/" & lang
+                lYear = ld_StaticStartDate.Year
+                ld_StaticStartDate = "1/1/" & lYear
                 ld_StaticStartDate = FormatDateTime(ld_StaticStartDate, DateFormat.ShortDate)
-                ld_StaticEndDate = "December 31 " & lang
+                ld_StaticEndDate = "December 31 " & lYear
                 ld_StaticEndDate = FormatDateTime(ld_StaticEndDate, DateFormat.ShortDate)
                 ' '-----------------------------------------------------------------------------------------------------------------------------------
             Case "TODAY DATE"
@@ -634,8 +631,8 @@ Public Module mdlGlobalProcs
             Case "AS OF LAST YEAR"
                 ld_StaticStartDate = CDate(HttpContext.Current.Session("gd_FromDate"))
                 ld_StaticEndDate = DateAdd(DateInterval.Year, -1, Today) 'let's get last year
-                lang = ld_StaticEndDate.Year
-                ld_StaticEndDate = "December 31 " & lang
+                lYear = ld_StaticEndDate.Year
+                ld_StaticEndDate = "December 31 " & lYear
                 ld_StaticEndDate = FormatDateTime(ld_StaticEndDate, DateFormat.ShortDate)
             Case "LAST FISCAL YEAR" 'company fiscal year
                 Dim ldCoFYBeginDate As Date = CDate(HttpContext.Current.Session("gs_CoFYBeginDate"))
@@ -884,8 +881,7 @@ Public Module mdlGlobalProcs
             strUser_Host_Address = HttpContext.Current.Request.ServerVariables("HTTP_X_FORWARDED_FOR")
             If Not String.IsNullOrEmpty(strUser_Host_Address) Then
                 Dim arrProxyAddress As String() = strUser_Host_Address.Split(",")
-                Dim strProxy_Address As String = arrProxyAddress(arrProxyAddress.Length - 1)
-                strUser_Host_Address = strProxy_Address
+                strUser_Host_Address = arrProxyAddress(arrProxyAddress.Length - 1)
             Else
                 strUser_Host_Address = HttpContext.Current.Request.ServerVariables("REMOTE_ADDR")
             End If

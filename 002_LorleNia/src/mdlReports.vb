@@ -224,12 +224,12 @@ Public Module mdlReports
 
                     Dim txtResultLine As CrystalDecisions.ReportAppServer.ReportDefModel.Paragraphs = txtResult.Paragraphs
 
-                    For Each fjey As CrystalDecisions.ReportAppServer.ReportDefModel.Paragraph In txtResultLine
-                        For Each objZHF As CrystalDecisions.ReportAppServer.ReportDefModel.ParagraphElement In fjey.ParagraphElements
+                    For Each paragraph As CrystalDecisions.ReportAppServer.ReportDefModel.Paragraph In txtResultLine
+                        For Each paragraphElement As CrystalDecisions.ReportAppServer.ReportDefModel.ParagraphElement In paragraph.ParagraphElements
                             ' Every field embedded in a text object gets both the date and the
                             ' currency settings, whatever its value type.
-                            If objZHF.Kind = CrystalDecisions.ReportAppServer.ReportDefModel.CrParagraphElementKindEnum.crParagraphElementKindField Then
-                                Dim Frm2 As CrystalDecisions.ReportAppServer.ReportDefModel.ParagraphFieldElement = CType(objZHF, CrystalDecisions.ReportAppServer.ReportDefModel.ParagraphFieldElement)
+                            If paragraphElement.Kind = CrystalDecisions.ReportAppServer.ReportDefModel.CrParagraphElementKindEnum.crParagraphElementKindField Then
+                                Dim Frm2 As CrystalDecisions.ReportAppServer.ReportDefModel.ParagraphFieldElement = CType(paragraphElement, CrystalDecisions.ReportAppServer.ReportDefModel.ParagraphFieldElement)
                                 Frm2.FieldFormat.DateFormat.DateFirstSeparator = "."
                                 Frm2.FieldFormat.DateFormat.DateSecondSeparator = "."
                                 Frm2.FieldFormat.DateFormat.DayFormat = CrystalDecisions.ReportAppServer.ReportDefModel.CrDayFormatEnum.crDayFormatLeadingZeroNumericDay
@@ -288,10 +288,10 @@ Public Module mdlReports
 
                             Dim txtResultLine As CrystalDecisions.ReportAppServer.ReportDefModel.Paragraphs = txtResult.Paragraphs
 
-                            For Each fjey As CrystalDecisions.ReportAppServer.ReportDefModel.Paragraph In txtResultLine
-                                For Each objZHF As CrystalDecisions.ReportAppServer.ReportDefModel.ParagraphElement In fjey.ParagraphElements
-                                    If objZHF.Kind = CrystalDecisions.ReportAppServer.ReportDefModel.CrParagraphElementKindEnum.crParagraphElementKindField Then
-                                        Dim Frm2 As CrystalDecisions.ReportAppServer.ReportDefModel.ParagraphFieldElement = CType(objZHF, CrystalDecisions.ReportAppServer.ReportDefModel.ParagraphFieldElement)
+                            For Each paragraph As CrystalDecisions.ReportAppServer.ReportDefModel.Paragraph In txtResultLine
+                                For Each paragraphElement As CrystalDecisions.ReportAppServer.ReportDefModel.ParagraphElement In paragraph.ParagraphElements
+                                    If paragraphElement.Kind = CrystalDecisions.ReportAppServer.ReportDefModel.CrParagraphElementKindEnum.crParagraphElementKindField Then
+                                        Dim Frm2 As CrystalDecisions.ReportAppServer.ReportDefModel.ParagraphFieldElement = CType(paragraphElement, CrystalDecisions.ReportAppServer.ReportDefModel.ParagraphFieldElement)
                                         Frm2.FieldFormat.DateFormat.DateFirstSeparator = "."
                                         Frm2.FieldFormat.DateFormat.DateSecondSeparator = "."
                                         Frm2.FieldFormat.DateFormat.DayFormat = CrystalDecisions.ReportAppServer.ReportDefModel.CrDayFormatEnum.crDayFormatLeadingZeroNumericDay

@@ -116,9 +116,7 @@ Public Module mdlUncPath
             End If
 
 
-            Dim sSharedUNCPath As String = mdlUncPath.ConvertLocalFolderPathToIPBasedUNCPath(sharedFolderpath)
-
-            Return sSharedUNCPath
+            Return mdlUncPath.ConvertLocalFolderPathToIPBasedUNCPath(sharedFolderpath)
         Catch ex As Exception
             ' Any failure yields "", which GetUNCPath leaves without a trailing backslash.
             Return ""

@@ -97,7 +97,6 @@ Public Class note_contact
     Public Function Delete_note_contact(ByVal note_id As Guid, ByVal contact_id As Guid) As Boolean
         Dim strSQl As String = "DELETE FROM note_contact WHERE note_id = '" & note_id.ToString & "' AND contact_id='" & contact_id.ToString & "';"
         Dim data As New SQLNative
-        Dim retval As Integer = data.ExecuteSql(strSQl, False)
-        Return retval
+        Return data.ExecuteSql(strSQl, False)
     End Function
 End Class

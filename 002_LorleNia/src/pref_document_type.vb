@@ -124,8 +124,7 @@ Public Class pref_document_type
             ' NULL when none do.
             pSqlStmnt = "SELECT Max(CAST(pref_document_type_id AS VARCHAR(100))) FROM pref_document_type WHERE LOWER(ext_pc) LIKE '%" & pExtSafe & "%' OR LOWER(ext_mac) LIKE '%" & pExtSafe & "%'"
         End If
-        Dim pDocTypeId = mdlData.gf_ExecuteQueryScalar(pSqlStmnt, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
-        Return pDocTypeId
+        Return mdlData.gf_ExecuteQueryScalar(pSqlStmnt, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
     End Function
 
     Public Function Insert_pref_document_type() As Boolean

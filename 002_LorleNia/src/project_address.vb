@@ -107,7 +107,7 @@ Public Class project_address
     ''' Deletes the project_address row whose project_address_id is p_id. The result is True when
     ''' ExecuteSql returns a nonzero value.
     ''' </summary>
-    Public Function Delete_project_member(ByVal p_id As Guid) As Boolean
+    Public Function Delete_project_address(ByVal p_id As Guid) As Boolean
         Dim strSQL As String = "DELETE FROM project_address WHERE project_address_id = '" & p_id.ToString() & "';"
         Dim oSQLNative As New SQLNative
         Return oSQLNative.ExecuteSql(strSQL, False) <> 0

@@ -40,7 +40,7 @@ Public Class project_phase_job_code
         Return insert_project_phase_job_code
     End Function
 
-    Public Function Update_pref_phases_job_codes(ByVal p_id As Guid) As Boolean
+    Public Function Update_project_phase_job_code(ByVal p_id As Guid) As Boolean
         ' Guid.ToString gives the hyphenated form with no quote characters, so it cannot end the
         ' SQL literal early.
         _da_project_phase_job_code = New SqlClient.SqlDataAdapter("SELECT * FROM project_phase_job_code WHERE project_phase_job_code_id = '" + p_id.ToString + "';", CType(Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
@@ -63,8 +63,8 @@ Public Class project_phase_job_code
             ' the database after Fill, Update throws DBConcurrencyException.
             _da_project_phase_job_code.Update(_ds_project_phase_job_code)
 
-            Update_pref_phases_job_codes = True
-            Return Update_pref_phases_job_codes
+            Update_project_phase_job_code = True
+            Return Update_project_phase_job_code
         End If
     End Function
 

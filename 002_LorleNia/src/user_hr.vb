@@ -749,7 +749,7 @@ Public Class user_hr
     ''' <summary>
     ''' Removes every user_hr row whose user_id matches p_id, which may be more than one row.
     ''' </summary>
-    Function Delete_user_security_report_by_user_id(ByVal p_id As Guid) As Boolean
+    Function Delete_user_hr_by_user_id(ByVal p_id As Guid) As Boolean
         Dim cmd As String = "DELETE FROM user_hr WHERE user_id = '" & p_id.ToString & "';"
         Dim bc As New SQLNative
         Return bc.ExecuteSql(cmd, False)
