@@ -45,7 +45,7 @@ Partial Public Class AOAjax
         Try
             sQry = "SELECT COUNT(project_task_id) FROM project_task PT INNER JOIN time_expense TE ON PT.project_task_id = TE.task_id "
             sQry += "WHERE PT.project_task_type_id = '" & Replace(pTaskTypeId, "'", "''") & "'"
-            sCount = mdlData.gf_ExecuteQueryScalar(sQry, System.Web.HttpContext.Current.Session("cnGlobal")).ToString
+            sCount = mdlData.gf_ExecuteQueryScalar(sQry, System.Web.HttpContext.Current.Session("cnGlobal"))
             ' Both an empty and a zero count mean no time or expense entry uses the type.
             If sCount = "" Or sCount = "0" Then
                 Return False

@@ -84,8 +84,7 @@ Partial Public Class AOAjax
             iSQLSelect = iSQLSelect.Replace("%APath%", Replace(pAttachments_Path, "'", "''"))
             oDtResults = TypeHelper.gf_GetDataTable(iSQLSelect)
             If oDtResults Is Nothing OrElse oDtResults.Rows.Count = 0 Then
-                Dim iResultForNoRecord As String = fp_MakeMERFileString(oDtResults)
-                Return iResultForNoRecord
+                Return fp_MakeMERFileString(oDtResults)
             End If
             '*********************************************************************************************
             'Finding attachment for email

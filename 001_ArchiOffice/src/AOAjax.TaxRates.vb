@@ -58,16 +58,15 @@ Partial Public Class AOAjax
                 Dim lo_Ts As New Time_Expense()
                 Try
                     If context.Request.QueryString("ProjetID") IsNot Nothing AndAlso Not String.IsNullOrEmpty(context.Request.QueryString("ProjetID")) Then
-                        Dim ll_project_id As Guid = New Guid(context.Request.QueryString("ProjetID"))
-                        lo_Ts.project_id = ll_project_id
+                        lo_Ts.project_id = New Guid(context.Request.QueryString("ProjetID"))
                     Else
                         If context.Request.QueryString("job_code_id") IsNot Nothing AndAlso Not String.IsNullOrEmpty(context.Request.QueryString("job_code_id")) Then
-                            Dim ll_project_id As Guid = New Guid(context.Request.QueryString("job_code_id"))
-                            Dim dtP As DataTable = TypeHelper.gf_GetDataTable("select top(1) project_id from project_job_code where project_job_code_id='" & ll_project_id.ToString & "'")
+                            Dim ll_job_code_id As Guid = New Guid(context.Request.QueryString("job_code_id"))
+                            Dim dtP As DataTable = TypeHelper.gf_GetDataTable("select top(1) project_id from project_job_code where project_job_code_id='" & ll_job_code_id.ToString & "'")
                             If dtP IsNot Nothing AndAlso dtP.Rows.Count > 0 Then
                                 Guid.TryParse(dtP(0)("project_id").ToString(), lo_Ts.project_id)
                             End If
-                            lo_Ts.job_code_id = ll_project_id
+                            lo_Ts.job_code_id = ll_job_code_id
                         End If
                     End If
                     If context.Request.QueryString("isTime") = "true" Then

@@ -33,7 +33,7 @@ Partial Public Class AOAjax
                     For _A As Integer = 1 To _MERList.Count - 1
                         _MERItem = _MERList(_A).ToString.Split(_Delim, StringSplitOptions.None)
                         If _MERItem(0).ToString = "0" OrElse _MERItem(0).Trim = "" Then
-                            _MERItem(0) = CStr(mdlData.gf_ExecuteQueryScalar("SELECT Contact_ID  FROM user_sync_contact  WHERE sync_id_apple='" & _MERItem(1).Replace("'", "''") & "' OR sync_id_entourage='" & _MERItem(1).Replace("'", "''") & "'", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection)))
+                            _MERItem(0) = mdlData.gf_ExecuteQueryScalar("SELECT Contact_ID  FROM user_sync_contact  WHERE sync_id_apple='" & _MERItem(1).Replace("'", "''") & "' OR sync_id_entourage='" & _MERItem(1).Replace("'", "''") & "'", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
                         End If
                         'This If is for New Contact
                         If _MERItem(0).ToString = "0" OrElse _MERItem(0).ToString.Trim = "" Then
@@ -144,7 +144,7 @@ Partial Public Class AOAjax
                             End If
                         Else
                             Dim _Sync_Status As String = ""
-                            _Sync_Status = CStr(mdlData.gf_ExecuteQueryScalar("SELECT flag_for_search  FROM user_sync_contact  WHERE sync_id_apple='" & _MERItem(1).Replace("'", "''") & "' OR sync_id_entourage='" & _MERItem(1).Replace("'", "''") & "'", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection)))
+                            _Sync_Status = mdlData.gf_ExecuteQueryScalar("SELECT flag_for_search  FROM user_sync_contact  WHERE sync_id_apple='" & _MERItem(1).Replace("'", "''") & "' OR sync_id_entourage='" & _MERItem(1).Replace("'", "''") & "'", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
                             If _Sync_Status = "0" Then
                                 Continue For
                             End If
@@ -154,7 +154,7 @@ Partial Public Class AOAjax
                             _Contact.modify_date = Date.Now
                             _Contact.Update()
 
-                            Dim _Address_ID As Guid = Guid.Parse(CStr(mdlData.gf_ExecuteQueryScalar("SELECT address_id From Address WHERE ol_Client_ID=" & CInt(System.Web.HttpContext.Current.Session("gs_ol_client")) & " AND Contact_ID='" & Guid.Parse(_MERItem(0)).ToString & "'  AND sync_flag=1;", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))))
+                            Dim _Address_ID As Guid = Guid.Parse(mdlData.gf_ExecuteQueryScalar("SELECT address_id From Address WHERE ol_Client_ID=" & CInt(System.Web.HttpContext.Current.Session("gs_ol_client")) & " AND Contact_ID='" & Guid.Parse(_MERItem(0)).ToString & "'  AND sync_flag=1;", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection)))
                             Dim _Address As New ContactAddressdetails(_Address_ID)
                             _Address.address_id = _Address_ID
 
@@ -272,7 +272,7 @@ Partial Public Class AOAjax
                             End If
 
                             Dim _SqlSyncStr As String = "SELECT TOP 1 user_sync_contact_id  FROM user_sync_Contact WHERE Contact_ID='" & Guid.Parse(_MERItem(0)).ToString & "'"
-                            Dim _USC_ID As String = CStr(mdlData.gf_ExecuteQueryScalar(_SqlSyncStr, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))) & ""
+                            Dim _USC_ID As String = mdlData.gf_ExecuteQueryScalar(_SqlSyncStr, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection)) & ""
                             If _USC_ID.Trim = "" Then
                                 If _Sync_OK Then
                                     _SqlSyncStr = "Insert INTO user_sync_Contact ([user_sync_contact_id] ,[user_id]  ,[contact_id] ,[ol_client_id] ,[sync_id_entourage],[flag_for_search]  ) "
@@ -305,7 +305,7 @@ Partial Public Class AOAjax
                         Dim _EventDoc_Detail As New event_document
                         _MERItem = _MERList(_A).ToString.Split(_Delim, StringSplitOptions.None)
                         If _MERItem(0).ToString = "0" OrElse _MERItem(0).Trim = "" Then
-                            _MERItem(0) = CStr(mdlData.gf_ExecuteQueryScalar("SELECT Event_ID  FROM user_sync_event  WHERE sync_id_apple='" & _MERItem(1).Replace("'", "''") & "' OR sync_id_entourage='" & _MERItem(1).Replace("'", "''") & "'", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection)))
+                            _MERItem(0) = mdlData.gf_ExecuteQueryScalar("SELECT Event_ID  FROM user_sync_event  WHERE sync_id_apple='" & _MERItem(1).Replace("'", "''") & "' OR sync_id_entourage='" & _MERItem(1).Replace("'", "''") & "'", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
                         End If
 
                         'Condition for new Event
@@ -403,7 +403,7 @@ Partial Public Class AOAjax
                             Dim _C_FILE_DES As String = Left(_MERItem(6), 500)
                             Dim _C_FOLDER As String = Left(_MERItem(5), 500)
                             If _C_FOLDER.Trim = "" Then
-                                _C_FOLDER = CStr(mdlData.gf_ExecuteQueryScalar("SELECT sync_folder  FROM user_sync_options  WHERE user_ID='" & Guid.Parse(CStr(System.Web.HttpContext.Current.Session("gs_user_id"))).ToString & "' AND ol_client_ID=" & CInt(System.Web.HttpContext.Current.Session("gs_ol_client")) & ";", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))) & "/Applescript/Attachments_Event/"
+                                _C_FOLDER = mdlData.gf_ExecuteQueryScalar("SELECT sync_folder  FROM user_sync_options  WHERE user_ID='" & Guid.Parse(CStr(System.Web.HttpContext.Current.Session("gs_user_id"))).ToString & "' AND ol_client_ID=" & CInt(System.Web.HttpContext.Current.Session("gs_ol_client")) & ";", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection)) & "/Applescript/Attachments_Event/"
                             End If
 
                             If _C_FILE_NAME.Trim <> "" Then
@@ -426,10 +426,10 @@ Partial Public Class AOAjax
                                     If _projstr.Trim <> "" Then
                                         _C_New_File_Path = _projstr & "/" & _C_File_Path
                                     Else
-                                        _ActualProjectFolderPath = CStr(mdlData.gf_ExecuteQueryScalar("SELECT Project_folder_path  FROM Project  WHERE project_id='" & _E_Project & "' AND ol_client_ID=" & CInt(System.Web.HttpContext.Current.Session("gs_ol_client")) & ";", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))) & ""
-                                        _ActualProjectFolderPath = CStr(mdlData.gf_ExecuteQueryScalar("SELECT folder  FROM Project  WHERE project_id='" & _E_Project & "' AND ol_client_ID=" & CInt(System.Web.HttpContext.Current.Session("gs_ol_client")) & ";", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))) & ""
+                                        _ActualProjectFolderPath = mdlData.gf_ExecuteQueryScalar("SELECT Project_folder_path  FROM Project  WHERE project_id='" & _E_Project & "' AND ol_client_ID=" & CInt(System.Web.HttpContext.Current.Session("gs_ol_client")) & ";", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection)) & ""
+                                        _ActualProjectFolderPath = mdlData.gf_ExecuteQueryScalar("SELECT folder  FROM Project  WHERE project_id='" & _E_Project & "' AND ol_client_ID=" & CInt(System.Web.HttpContext.Current.Session("gs_ol_client")) & ";", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection)) & ""
                                         _C_Store_File_Path = _ActualProjectFolderPath & "/" & _Proj_Fol_name & _C_File_Path
-                                        Dim _ProjectFolderName As String = CStr(mdlData.gf_ExecuteQueryScalar("SELECT project_folder_prefix  FROM preferences  WHERE  ol_client_ID=" & CInt(System.Web.HttpContext.Current.Session("gs_ol_client")) & ";", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))) & ""
+                                        Dim _ProjectFolderName As String = mdlData.gf_ExecuteQueryScalar("SELECT project_folder_prefix  FROM preferences  WHERE  ol_client_ID=" & CInt(System.Web.HttpContext.Current.Session("gs_ol_client")) & ";", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection)) & ""
                                         _C_New_File_Path = "Project Docs/" & _ProjectFolderName & _Event_Proj_ID & "/" & _C_File_Path
                                     End If
                                 Else
@@ -539,7 +539,7 @@ Partial Public Class AOAjax
                         Else
                             'This Is For Old Events
                             Dim _Sync_Status As String = ""
-                            _Sync_Status = CStr(mdlData.gf_ExecuteQueryScalar("SELECT flag_for_search  FROM user_sync_event  WHERE sync_id_apple='" & _MERItem(1).Replace("'", "''") & "' OR sync_id_entourage='" & _MERItem(1).Replace("'", "''") & "'", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection)))
+                            _Sync_Status = mdlData.gf_ExecuteQueryScalar("SELECT flag_for_search  FROM user_sync_event  WHERE sync_id_apple='" & _MERItem(1).Replace("'", "''") & "' OR sync_id_entourage='" & _MERItem(1).Replace("'", "''") & "'", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
                             If _Sync_Status = "0" Then
                                 Continue For
                             End If
@@ -595,7 +595,7 @@ Partial Public Class AOAjax
                             Else
                                 _Event.EventAllDay = False
                             End If
-                            _Event.Event_Type_ID = Guid.Parse(CStr(mdlData.gf_ExecuteQueryScalar("SELECT Event_Type_ID FROM Event WHERE Event_ID=" & _Event.Event_id & ";", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))))
+                            _Event.Event_Type_ID = Guid.Parse(mdlData.gf_ExecuteQueryScalar("SELECT Event_Type_ID FROM Event WHERE Event_ID=" & _Event.Event_id & ";", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection)))
                             _Event.SaveRecord(CInt(_MERItem(0)), "")
 
                             Dim _EventID As Int32 = CInt(_MERItem(0))
@@ -639,7 +639,7 @@ Partial Public Class AOAjax
                             Dim _C_FILE_DES As String = Left(_MERItem(6), 500)
                             Dim _C_FOLDER As String = Left(_MERItem(5), 500)
                             If _C_FOLDER.Trim = "" Then
-                                _C_FOLDER = CStr(mdlData.gf_ExecuteQueryScalar("SELECT sync_folder  FROM user_sync_options  WHERE user_ID='" & Guid.Parse(CStr(System.Web.HttpContext.Current.Session("gs_user_id"))).ToString & "' AND ol_client_ID=" & CInt(System.Web.HttpContext.Current.Session("gs_ol_client")) & ";", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))) & "/Applescript/Attachments_Event/"
+                                _C_FOLDER = mdlData.gf_ExecuteQueryScalar("SELECT sync_folder  FROM user_sync_options  WHERE user_ID='" & Guid.Parse(CStr(System.Web.HttpContext.Current.Session("gs_user_id"))).ToString & "' AND ol_client_ID=" & CInt(System.Web.HttpContext.Current.Session("gs_ol_client")) & ";", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection)) & "/Applescript/Attachments_Event/"
                             End If
 
                             'This is for Adding Attachment
@@ -663,10 +663,10 @@ Partial Public Class AOAjax
                                     If _projstr.Trim <> "" Then
                                         _C_New_File_Path = _projstr & "/" & _C_File_Path
                                     Else
-                                        _ActualProjectFolderPath = CStr(mdlData.gf_ExecuteQueryScalar("SELECT Project_folder_path  FROM Project  WHERE project_id='" & _E_Project & "' AND ol_client_ID=" & CInt(System.Web.HttpContext.Current.Session("gs_ol_client")) & ";", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))) & ""
-                                        _ActualProjectFolderPath = CStr(mdlData.gf_ExecuteQueryScalar("SELECT folder  FROM Project  WHERE project_id='" & _E_Project & "' AND ol_client_ID=" & CInt(System.Web.HttpContext.Current.Session("gs_ol_client")) & ";", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))) & ""
+                                        _ActualProjectFolderPath = mdlData.gf_ExecuteQueryScalar("SELECT Project_folder_path  FROM Project  WHERE project_id='" & _E_Project & "' AND ol_client_ID=" & CInt(System.Web.HttpContext.Current.Session("gs_ol_client")) & ";", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection)) & ""
+                                        _ActualProjectFolderPath = mdlData.gf_ExecuteQueryScalar("SELECT folder  FROM Project  WHERE project_id='" & _E_Project & "' AND ol_client_ID=" & CInt(System.Web.HttpContext.Current.Session("gs_ol_client")) & ";", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection)) & ""
                                         _C_Store_File_Path = _ActualProjectFolderPath & "/" & _Proj_Fol_name & _C_File_Path
-                                        Dim _ProjectFolderName As String = CStr(mdlData.gf_ExecuteQueryScalar("SELECT project_folder_prefix  FROM preferences  WHERE  ol_client_ID=" & CInt(System.Web.HttpContext.Current.Session("gs_ol_client")) & ";", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))) & ""
+                                        Dim _ProjectFolderName As String = mdlData.gf_ExecuteQueryScalar("SELECT project_folder_prefix  FROM preferences  WHERE  ol_client_ID=" & CInt(System.Web.HttpContext.Current.Session("gs_ol_client")) & ";", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection)) & ""
                                         _C_New_File_Path = "Project Docs/" & _ProjectFolderName & _ProjName & "/" & _C_File_Path
                                     End If
                                 Else
@@ -761,7 +761,7 @@ Partial Public Class AOAjax
                             'End of Attchment code
 
                             Dim _SqlSyncStr As String = "SELECT TOP 1 user_sync_event_id  FROM user_sync_event WHERE event_ID=" & _EventID
-                            Dim _USC_ID As String = CStr(mdlData.gf_ExecuteQueryScalar(_SqlSyncStr, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))) & ""
+                            Dim _USC_ID As String = mdlData.gf_ExecuteQueryScalar(_SqlSyncStr, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection)) & ""
                             If _USC_ID.Trim = "" Then
                                 If _Sync_OK Then
                                     _SqlSyncStr = "INSERT INTO user_sync_event ([user_sync_event_id],[user_id],[event_id],[ol_client_id],[sync_id_entourage],[flag_for_search] ) "
@@ -808,7 +808,7 @@ Partial Public Class AOAjax
                         End If
 
                         If _MERItem(0) = "0" OrElse _MERItem(0).Trim = "" Then
-                            _MERItem(0) = CStr(mdlData.gf_ExecuteQueryScalar("SELECT email_id  FROM user_sync_email  WHERE sync_id_apple='" & _MERItem(1).Replace("'", "''") & "' OR sync_id_entourage='" & _MERItem(1).Replace("'", "''") & "'", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection)))
+                            _MERItem(0) = mdlData.gf_ExecuteQueryScalar("SELECT email_id  FROM user_sync_email  WHERE sync_id_apple='" & _MERItem(1).Replace("'", "''") & "' OR sync_id_entourage='" & _MERItem(1).Replace("'", "''") & "'", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
                         End If
 
                         If Not _Sync_OK Then
@@ -890,7 +890,7 @@ Partial Public Class AOAjax
                                 Dim _TMP_name As String = _MERItem(4).Substring(_MERItem(4).LastIndexOf("\") + 1)
                                 Dim _Email_Sub_path As String = ""
                                 Dim _Proj_Code As String = _TMP_name.Substring(0, _TMP_name.LastIndexOf(":"))
-                                Dim _PID As String = CStr(mdlData.gf_ExecuteQueryScalar("SELECT Project_id FROM Project WHERE Project_Number='" & _Proj_Code.Replace("'", "''") & "'", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection)))
+                                Dim _PID As String = mdlData.gf_ExecuteQueryScalar("SELECT Project_id FROM Project WHERE Project_Number='" & _Proj_Code.Replace("'", "''") & "'", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
                                 If _PID = "" Then
                                     Continue For
                                 End If
@@ -1005,7 +1005,7 @@ Partial Public Class AOAjax
                         End If
 
                         Dim _SqlSyncStr As String = "SELECT TOP 1 user_sync_email_id  FROM user_sync_email WHERE email_id='" & _MERItem(0).Replace("'", "''") & "'"
-                        Dim _USE_ID As String = CStr(mdlData.gf_ExecuteQueryScalar(_SqlSyncStr, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))) & ""
+                        Dim _USE_ID As String = mdlData.gf_ExecuteQueryScalar(_SqlSyncStr, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection)) & ""
                         If _USE_ID.Trim = "" Then
                             If _Sync_OK Then
                                 _SqlSyncStr = "Insert INTO user_sync_email ([user_sync_email_id] ,[user_id]  ,[email_id] ,[ol_client_id] ,[sync_id_entourage] ) "

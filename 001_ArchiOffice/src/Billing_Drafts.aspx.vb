@@ -141,9 +141,9 @@ Public Class Billing_Drafts
 
             If chk.Checked = True Then
 
-                Invoice.deleteAnyInvoice(draftsGrd.Rows(i).Cells(9).Text.ToString, draftsGrd.Rows(i).Cells(10).Text.ToString, True, True)
+                Invoice.deleteAnyInvoice(draftsGrd.Rows(i).Cells(9).Text, draftsGrd.Rows(i).Cells(10).Text, True, True)
 
-                updatequery = "DELETE FROM AOSTABLE WHERE ParamName = '" + draftsGrd.Rows(i).Cells(9).Text.ToString.Replace("'", "''") + "_CustomInvNo'"
+                updatequery = "DELETE FROM AOSTABLE WHERE ParamName = '" + draftsGrd.Rows(i).Cells(9).Text.Replace("'", "''") + "_CustomInvNo'"
                 gf_ExecuteQuery(DirectCast(HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection), updatequery)
             End If
         Next
@@ -396,11 +396,11 @@ Public Class Billing_Drafts
 
     Private Sub draftsGrd_RowDeleting(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewDeleteEventArgs) Handles draftsGrd.RowDeleting
         Dim updatequery As String = ""
-        If Invoice.deleteAnyInvoice(draftsGrd.Rows(e.RowIndex).Cells(9).Text.ToString, draftsGrd.Rows(e.RowIndex).Cells(10).Text.ToString, Session("gs_ol_client").ToString, True) Then
+        If Invoice.deleteAnyInvoice(draftsGrd.Rows(e.RowIndex).Cells(9).Text, draftsGrd.Rows(e.RowIndex).Cells(10).Text, Session("gs_ol_client").ToString, True) Then
 
         End If
 
-        updatequery = "DELETE FROM AOSTABLE WHERE ParamName = '" + draftsGrd.Rows(e.RowIndex).Cells(9).Text.ToString.Replace("'", "''") + "_CustomInvNo'"
+        updatequery = "DELETE FROM AOSTABLE WHERE ParamName = '" + draftsGrd.Rows(e.RowIndex).Cells(9).Text.Replace("'", "''") + "_CustomInvNo'"
         gf_ExecuteQuery(DirectCast(HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection), updatequery)
 
         fillGrid()
@@ -453,7 +453,7 @@ Public Class Billing_Drafts
             Dim chk As CheckBox = CType(draftsGrd.Rows(i).Cells(7).FindControl("chkSelect"), CheckBox)
 
             If chk.Checked = True Then
-                Dim gs_InvoiceNo As String = draftsGrd.Rows(i).Cells(10).Text.ToString
+                Dim gs_InvoiceNo As String = draftsGrd.Rows(i).Cells(10).Text
                 Dim gs_ResultMsg As String = ""
 
                 Call Invoice.finalizeInvoice(gs_InvoiceNo, gs_ResultMsg)
@@ -500,7 +500,7 @@ Public Class Billing_Drafts
 
                 If chk.Checked = True Then
 
-                    Call Invoice.finalizeInvoice(draftsGrd.Rows(i).Cells(10).Text.ToString, InvoicesArray(i))
+                    Call Invoice.finalizeInvoice(draftsGrd.Rows(i).Cells(10).Text, InvoicesArray(i))
                     updated = True
                 End If
 

@@ -88,26 +88,18 @@ Public Class Billing_Outstanding
             Dim fromDate As Date
             If Not String.IsNullOrEmpty(startTxt.Text) Then
                 If Not Date.TryParse(AOCulture.gf_ConvertToSystemDate(startTxt.Text), fromDate) Then
-                    Dim tzDate As DateTime = DateTime.Now
-                    Dim tzMinDate As DateTime = tzDate.AddYears(-200)
-                    fromDate = tzMinDate.Date
+                    fromDate = DateTime.Now.AddYears(-200).Date
                 End If
             Else
-                Dim tzDate As DateTime = DateTime.Now
-                Dim tzMinDate As DateTime = tzDate.AddYears(-200)
-                fromDate = tzMinDate.Date
+                fromDate = DateTime.Now.AddYears(-200).Date
             End If
             Dim toDate As Date
             If Not String.IsNullOrEmpty(toTxt.Text) Then
                 If Not Date.TryParse(AOCulture.gf_ConvertToSystemDate(toTxt.Text), toDate) Then
-                    Dim tzDate As DateTime = DateTime.MaxValue
-                    Dim tzMinDate As DateTime = tzDate.AddYears(-500)
-                    toDate = tzMinDate.Date
+                    toDate = DateTime.MaxValue.AddYears(-500).Date
                 End If
             Else
-                Dim tzDate As DateTime = DateTime.Now
-                Dim tzMinDate As DateTime = tzDate.AddYears(100)
-                toDate = tzMinDate.Date
+                toDate = DateTime.Now.AddYears(100).Date
             End If
             Dim invmethod As String
             If Not String.IsNullOrEmpty(ddlinvmethod.SelectedValue) Then
@@ -425,7 +417,7 @@ Public Class Billing_Outstanding
         Dim strProject As String = ""
         Dim strInvoiceNum As String = ""
         Dim strInvoiceNumListPrinted As String = ""
-        Dim intProjectId As String = ""
+        Dim strProjectId As String = ""
         Dim _lngTotalInvoices = 0
         Dim _objList As Hashtable
 
@@ -498,7 +490,7 @@ Public Class Billing_Outstanding
                 If dbReader.Read Then
                     Try
                         strClient = dbReader("ClientID").ToString & ""
-                        intProjectId = dbReader("ProjectID").ToString & ""
+                        strProjectId = dbReader("ProjectID").ToString & ""
                         strInvoiceNum = dbReader("invoice_number").ToString & ""
                         strInvoiceNumListPrinted = strInvoiceNumListPrinted + dbReader("invoice_number").ToString & ","
                     Catch ex As Exception
@@ -518,11 +510,11 @@ Public Class Billing_Outstanding
                         cmd.CommandText = sql
                         cmd.Connection = CType(Session("cnGlobal"), Data.SqlClient.SqlConnection)
                         cmd.Parameters.Clear()
-                        cmd.Parameters.AddWithValue("@projectId", intProjectId)
+                        cmd.Parameters.AddWithValue("@projectId", strProjectId)
 
                         dbReader = cmd.ExecuteReader
                         If dbReader.Read Then
-                            strToEmail = CType(dbReader("ClientEmail") & "", String)
+                            strToEmail = dbReader("ClientEmail") & ""
                         End If
                     Catch ex As Exception
 
@@ -539,7 +531,7 @@ Public Class Billing_Outstanding
                 Dim defaultCompanyName As String = CType(Session("gs_CoName"), String)
 
                 strEmailList = strToEmail & "|."
-                sql = "SELECT Project_Name FROM Project WHERE Project_ID='" & intProjectId.Replace("'", "''") & "';"
+                sql = "SELECT Project_Name FROM Project WHERE Project_ID='" & strProjectId.Replace("'", "''") & "';"
 
                 strPrincipal = strEmailList + " Invoice No. " + strInvoiceNum + " from " + defaultCompanyName + " for " + mdlData.gf_ExecuteQueryScalar(sql, CType(Session("cnGlobal"), Data.SqlClient.SqlConnection))
                 gsAttachments = gsAttachments + strPrincipal + ".|"

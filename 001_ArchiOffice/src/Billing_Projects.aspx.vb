@@ -72,7 +72,7 @@ Public Class Billing_Projects
                 e.Row.Cells(9).Text = "DSE/DPE"
             End If
 
-            If e.Row.Cells(13).Text.ToString = "1" Then
+            If e.Row.Cells(13).Text = "1" Then
                 CType(e.Row.Cells(7).FindControl("chkSelect"), CheckBox).Enabled = False
             End If
 

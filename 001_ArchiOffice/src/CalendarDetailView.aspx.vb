@@ -136,7 +136,7 @@ Partial Public Class CalendarDetailView
                         hdnIDcollection.Value = ""
                     ElseIf Session("EventListIDs").ToString.EndsWith("#") Then
                         Session("EventListIDs") = Session("EventListIDs").ToString.Replace("#", "")
-                        hdnIDcollection.Value = hdnIDcollection.Value.ToString.Replace("#", "")
+                        hdnIDcollection.Value = hdnIDcollection.Value.Replace("#", "")
 
                         If Session("EventListIDs").ToString.Contains("|.") Then
                             myStringArray = Session("EventListIDs").ToString.Replace("|.", "|").Split("|")
@@ -154,7 +154,7 @@ Partial Public Class CalendarDetailView
                             result = origstring
                         End If
                         Session("EventListIDs") = Session("EventListIDs").ToString.Replace("#", "")
-                        hdnIDcollection.Value = hdnIDcollection.Value.ToString.Replace("#", "")
+                        hdnIDcollection.Value = hdnIDcollection.Value.Replace("#", "")
                     End If
                 End If
 

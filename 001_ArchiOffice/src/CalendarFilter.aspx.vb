@@ -103,42 +103,42 @@ Partial Public Class CalendarFilter
                         " LEFT JOIN project P ON E.project_id = P.project_id "
             fs_SQL = fs_SQL & " WHERE E.ol_client_id = '" & Session("gs_ol_client").ToString & "'"
 
-            If ddlProjectNo.SelectedValue <> "" AndAlso Guid.Parse(ddlProjectNo.SelectedValue.ToString) <> System.Guid.Empty Then
-                fs_SQL = fs_SQL & " AND E.project_id ='" & ddlProjectNo.SelectedValue.ToString() & "' "
-                Session("CalendarFilter_ddlProjectNo") = ddlProjectNo.SelectedValue.ToString()
-                fs_where = "AND E.project_id ='" & ddlProjectNo.SelectedValue.ToString() & "' "
+            If ddlProjectNo.SelectedValue <> "" AndAlso Guid.Parse(ddlProjectNo.SelectedValue) <> System.Guid.Empty Then
+                fs_SQL = fs_SQL & " AND E.project_id ='" & ddlProjectNo.SelectedValue & "' "
+                Session("CalendarFilter_ddlProjectNo") = ddlProjectNo.SelectedValue
+                fs_where = "AND E.project_id ='" & ddlProjectNo.SelectedValue & "' "
             ElseIf Not isLoad Then
                 Session("CalendarFilter_ddlProjectNo") = ""
             End If
 
-            If ddlType.SelectedValue <> "" AndAlso Guid.Parse(ddlType.SelectedValue.ToString) <> System.Guid.Empty Then
-                fs_SQL = fs_SQL & " AND	E.event_type_id = '" & ddlType.SelectedValue.ToString & "'"
-                Session("CalendarFilter_ddlType") = ddlType.SelectedValue.ToString()
-                fs_where += " AND	E.event_type_id = '" & ddlType.SelectedValue.ToString & "'"
+            If ddlType.SelectedValue <> "" AndAlso Guid.Parse(ddlType.SelectedValue) <> System.Guid.Empty Then
+                fs_SQL = fs_SQL & " AND	E.event_type_id = '" & ddlType.SelectedValue & "'"
+                Session("CalendarFilter_ddlType") = ddlType.SelectedValue
+                fs_where += " AND	E.event_type_id = '" & ddlType.SelectedValue & "'"
             Else
                 Session("CalendarFilter_ddlType") = ""
             End If
 
-            If ddlAssignedUser.SelectedValue <> "" AndAlso Guid.Parse(ddlAssignedUser.SelectedValue.ToString) <> System.Guid.Empty Then
-                fs_SQL = fs_SQL & " AND	EA.user_id = '" & ddlAssignedUser.SelectedValue.ToString & "'"
-                Session("CalendarFilter_ddlAssignedUser") = ddlAssignedUser.SelectedValue.ToString()
-                fs_where += " AND	EA.user_id = '" & ddlAssignedUser.SelectedValue.ToString & "'"
+            If ddlAssignedUser.SelectedValue <> "" AndAlso Guid.Parse(ddlAssignedUser.SelectedValue) <> System.Guid.Empty Then
+                fs_SQL = fs_SQL & " AND	EA.user_id = '" & ddlAssignedUser.SelectedValue & "'"
+                Session("CalendarFilter_ddlAssignedUser") = ddlAssignedUser.SelectedValue
+                fs_where += " AND	EA.user_id = '" & ddlAssignedUser.SelectedValue & "'"
             Else
                 Session("CalendarFilter_ddlAssignedUser") = ""
             End If
 
             If ddlStatus.SelectedValue <> "" AndAlso ddlStatus.SelectedValue <> "" Then
-                fs_SQL = fs_SQL & " AND	E.clc_eventstatus = '" & ddlStatus.SelectedValue.ToString.Replace("'", "''") & "'"
-                Session("CalendarFilter_ddlStatus") = ddlStatus.SelectedValue.ToString()
-                fs_where += " AND	E.clc_eventstatus = '" & ddlStatus.SelectedValue.ToString.Replace("'", "''") & "'"
+                fs_SQL = fs_SQL & " AND	E.clc_eventstatus = '" & ddlStatus.SelectedValue.Replace("'", "''") & "'"
+                Session("CalendarFilter_ddlStatus") = ddlStatus.SelectedValue
+                fs_where += " AND	E.clc_eventstatus = '" & ddlStatus.SelectedValue.Replace("'", "''") & "'"
             Else
                 Session("CalendarFilter_ddlStatus") = ""
             End If
 
-            If ddlAssignedContact.SelectedValue <> "" AndAlso Guid.Parse(ddlAssignedContact.SelectedValue.ToString) <> System.Guid.Empty Then
-                fs_SQL = fs_SQL & " AND	EA.contact_id = '" & ddlAssignedContact.SelectedValue.ToString & "'"
-                Session("CalendarFilter_ddlAssignedContact") = ddlAssignedContact.SelectedValue.ToString()
-                fs_where += " AND	EA.contact_id = '" & ddlAssignedContact.SelectedValue.ToString & "'"
+            If ddlAssignedContact.SelectedValue <> "" AndAlso Guid.Parse(ddlAssignedContact.SelectedValue) <> System.Guid.Empty Then
+                fs_SQL = fs_SQL & " AND	EA.contact_id = '" & ddlAssignedContact.SelectedValue & "'"
+                Session("CalendarFilter_ddlAssignedContact") = ddlAssignedContact.SelectedValue
+                fs_where += " AND	EA.contact_id = '" & ddlAssignedContact.SelectedValue & "'"
             Else
                 Session("CalendarFilter_ddlAssignedContact") = ""
             End If
@@ -161,9 +161,9 @@ Partial Public Class CalendarFilter
             End If
 
             If txtevent.Text.Trim <> "" Then
-                fs_SQL = fs_SQL & " AND	E.name LIKE '%" & txtevent.Text.ToString.Replace("'", "''") & "%'"
+                fs_SQL = fs_SQL & " AND	E.name LIKE '%" & txtevent.Text.Replace("'", "''") & "%'"
                 Session("CalendarFilter_txtevent") = txtevent.Text
-                fs_where += " AND	E.name LIKE '%" & txtevent.Text.ToString.Replace("'", "''") & "%'"
+                fs_where += " AND	E.name LIKE '%" & txtevent.Text.Replace("'", "''") & "%'"
             Else
                 Session("CalendarFilter_txtevent") = ""
 

@@ -33,8 +33,7 @@ Partial Public Class ContactEdit
     ''' <remarks></remarks>
     Private Sub fp_DuplicateContact()
 
-        Dim b_IsContactCreated As Boolean = If(Session("ContactId") IsNot Nothing AndAlso Session("ContactId") <> "", True, False)
-        If (b_IsContactCreated = True) Then
+        If Session("ContactId") IsNot Nothing AndAlso Session("ContactId") <> "" Then
             Dim cnt_id As Guid = Guid.NewGuid()
             'get all records with current contact id
 

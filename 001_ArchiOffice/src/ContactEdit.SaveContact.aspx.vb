@@ -451,7 +451,7 @@ Partial Public Class ContactEdit
         lobjContact.qblinkid = ""
         lobjContact.clc_primary_communication = ""
         lobjContact.clc_retainer_balance = 0
-        If hdnFormatedName.Value.ToString().Trim() = "" Then
+        If hdnFormatedName.Value.Trim() = "" Then
             lobjContact.clc_contact_name_display = txt_firstname.Text.Trim() + " " + txt_lastname.Text.Trim()
         Else
             lobjContact.clc_contact_name_display = hdnFormatedName.Value

@@ -235,7 +235,7 @@ Public Class ContactList
             End If
             ' assigning contact id to notes
             If Request.QueryString("LogID") <> Nothing Then
-                AssignContactToLogs(e.Item.Cells(3).Text.ToString, Request.QueryString("LogID"), Request.QueryString("PName"))
+                AssignContactToLogs(e.Item.Cells(3).Text, Request.QueryString("LogID"), Request.QueryString("PName"))
             Else
                 If (Session("pid") Is Nothing) Then
                     Session("pid") = Session("pidOnDemand")

@@ -166,7 +166,7 @@ Public Class Contact_Event
 
                 If txt_Type.Text.Trim() <> "Type" Then
                     .EventType = txt_Type.Text.Trim
-                    ' TTS #20178588. clc_Status field was added to the Event table to be only used for To Dos and Milestones.
+                    ' clc_Status field was added to the Event table to be only used for To Dos and Milestones.
                     If txt_Type.Text.Trim().ToUpper() = "TO DO" Or txt_Type.Text.Trim().ToUpper() = "MILESTONE" Then
                         .clc_eventstatus = "Pending"
                     End If

@@ -359,7 +359,7 @@ Public Class Contact_Log
                     Else
                         EndDate = "01/01/2200"
                     End If
-                    ls_sql = ls_sql & " AND N.create_date BETWEEN '" & CStr(StartDate) & "' AND '" & EndDate & "'"
+                    ls_sql = ls_sql & " AND N.create_date BETWEEN '" & StartDate & "' AND '" & EndDate & "'"
 
                     'Filter By Name
                     If Not dd_byfilter_notes.SelectedItem Is Nothing AndAlso Not dd_byfilter_notes.SelectedItem.Text = "" Then
@@ -431,7 +431,7 @@ Public Class Contact_Log
                         EndDate = "01/01/2200"
                     End If
                     If EndDate.ToString <> "" And StartDate <> "" Then
-                        ls_sql = ls_sql & "	AND	E.event_date BETWEEN" & " '" & CStr(StartDate) & "' AND '" & EndDate & "'"
+                        ls_sql = ls_sql & "	AND	E.event_date BETWEEN" & " '" & StartDate & "' AND '" & EndDate & "'"
                     End If
                     If Session("SecContact")(22).ToString <> "1" Then
                         ls_sql = ls_sql & " AND S.created_by_id = '" & Session("gs_user_id").ToString & "'"
@@ -478,7 +478,7 @@ Public Class Contact_Log
                     Else
                         EndDate = "01/01/2200"
                     End If
-                    ls_sql = ls_sql & " AND D.date_issued BETWEEN '" & CStr(StartDate) & "' AND '" & EndDate & "'"
+                    ls_sql = ls_sql & " AND D.date_issued BETWEEN '" & StartDate & "' AND '" & EndDate & "'"
                     If Session("SecContact")(16).ToString <> "1" Then
                         ls_sql = ls_sql & " AND D.created_by_id = '" & Session("gs_user_id").ToString & "'"
                     End If
@@ -510,7 +510,7 @@ Public Class Contact_Log
                     Else
                         EndDate = "01/01/2200"
                     End If
-                    ls_sql = ls_sql & " AND E.event_date BETWEEN '" & CStr(StartDate) & "' AND '" & EndDate & "'"
+                    ls_sql = ls_sql & " AND E.event_date BETWEEN '" & StartDate & "' AND '" & EndDate & "'"
 
 
                     If Session("SecContact")(28).ToString <> "1" Then
@@ -639,18 +639,18 @@ Public Class Contact_Log
         Dim ls_temp_NoteUserID As String
         Dim ls_temp_noteID As String
         If e.Row.RowType = DataControlRowType.Header Then
-            For i As Integer = 0 To CInt(grid_notes.Columns.Count - 1)
+            For i As Integer = 0 To grid_notes.Columns.Count - 1
                 e.Row.Cells(i).ToolTip = "Sort by " & grid_notes.Columns(i).HeaderText
             Next
         End If
         If Not (e.Row.RowType = DataControlRowType.Footer Or e.Row.RowType = DataControlRowType.Header Or e.Row.RowType = DataControlRowType.Pager) Then
 
-            ls_temp_noteID = (CType(e.Row.Cells(0).Text, String))
+            ls_temp_noteID = e.Row.Cells(0).Text
             ls_temp = e.Row.Cells(1).Text
             ls_temp = ls_temp.Replace("&nbsp;", " ")
-            ls_temp_NoteUserID = (CType(e.Row.Cells(5).Text, String))
-            If CType(HttpContext.Current.Session("SecContact")(11), Object) = "0" And Session("gs_user_id") = (ls_temp_NoteUserID) _
-                Or (CType(HttpContext.Current.Session("SecContact")(12), Object) = "0" And Not HttpContext.Current.Session("gs_user_id") = (ls_temp_NoteUserID)) Then
+            ls_temp_NoteUserID = e.Row.Cells(5).Text
+            If HttpContext.Current.Session("SecContact")(11) = "0" And Session("gs_user_id") = (ls_temp_NoteUserID) _
+                Or (HttpContext.Current.Session("SecContact")(12) = "0" And Not HttpContext.Current.Session("gs_user_id") = (ls_temp_NoteUserID)) Then
                 If HttpContext.Current.Session("SecContact")(11) = "0" Then
                     CType(e.Row.FindControl("cmd_EditNote"), System.Web.UI.WebControls.ImageButton).Attributes.Add("onclick", "javascript: ShowSecurityMessage('View Note (Personal)','Notes');return false;")
                 Else
@@ -660,8 +660,8 @@ Public Class Contact_Log
                 CType(e.Row.FindControl("cmd_EditNote"), System.Web.UI.WebControls.ImageButton).Attributes.Add("onclick", _
                                                                                                     "window.open('../Project/ProjectNotesDetailview.aspx?LogPage=Contact&cancel=Contact_Log.aspx^^Notes" & "&noteID=" & ls_temp_noteID & "&Project_ID=" & ls_temp & " &page=contact&createUserID=" & ls_temp_NoteUserID & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=660,width=1108,left=80,top=10');")
             End If
-            If CType(HttpContext.Current.Session("SecContact")(8), Object) = "0" And Session("gs_user_id") = (ls_temp_NoteUserID) _
-               Or (CType(HttpContext.Current.Session("SecContact")(9), Object) = "0" And Not HttpContext.Current.Session("gs_user_id") = (ls_temp_NoteUserID)) Then
+            If HttpContext.Current.Session("SecContact")(8) = "0" And Session("gs_user_id") = (ls_temp_NoteUserID) _
+               Or (HttpContext.Current.Session("SecContact")(9) = "0" And Not HttpContext.Current.Session("gs_user_id") = (ls_temp_NoteUserID)) Then
                 If HttpContext.Current.Session("SecContact")(8) = "0" Then
                     CType(e.Row.FindControl("cmd_delete"), System.Web.UI.WebControls.ImageButton).Attributes.Add("onclick", "javascript: ShowSecurityMessage('Delete','Notes');return false;")
                 Else
@@ -704,16 +704,16 @@ Public Class Contact_Log
         Dim ls_drawingUserId As String
 
         If e.Row.RowType = DataControlRowType.Header Then
-            For i As Integer = 0 To CInt(grid_Drawings.Columns.Count - 1)
+            For i As Integer = 0 To grid_Drawings.Columns.Count - 1
                 e.Row.Cells(i).ToolTip = "Sort by " & grid_Drawings.Columns(i).HeaderText 'Find the header cell and sets its ToolTip
             Next i
         End If
         If Not (e.Row.RowType = DataControlRowType.Footer Or e.Row.RowType = DataControlRowType.Header Or e.Row.RowType = DataControlRowType.Pager) Then
 
-            ls_drawingID = (CType(e.Row.Cells(0).Text, String))
-            ls_drawingUserId = (CType(CType(e.Row.FindControl("hdndrawinguserid"), Global.System.Web.UI.WebControls.HiddenField).Value, String))
-            If CType(HttpContext.Current.Session("SecContact")(17), Object) = "0" And Session("gs_user_id") = (ls_drawingUserId) _
-                Or (CType(HttpContext.Current.Session("SecContact")(18), Object) = "0" And Not HttpContext.Current.Session("gs_user_id") = (ls_drawingUserId)) Then
+            ls_drawingID = e.Row.Cells(0).Text
+            ls_drawingUserId = CType(e.Row.FindControl("hdndrawinguserid"), Global.System.Web.UI.WebControls.HiddenField).Value
+            If HttpContext.Current.Session("SecContact")(17) = "0" And Session("gs_user_id") = (ls_drawingUserId) _
+                Or (HttpContext.Current.Session("SecContact")(18) = "0" And Not HttpContext.Current.Session("gs_user_id") = (ls_drawingUserId)) Then
                 If HttpContext.Current.Session("SecContact")(17) = "0" Then
                     CType(e.Row.FindControl("cmd_EditDrawing"), System.Web.UI.WebControls.ImageButton).Attributes.Add("onclick", "javascript: ShowSecurityMessage('View Drawing (Personal)','Drawing');return false;")
                 Else
@@ -727,8 +727,8 @@ Public Class Contact_Log
             End If
 
 
-            If CType(HttpContext.Current.Session("SecContact")(14), Object) = "0" And Session("gs_user_id") = (ls_drawingUserId) _
-                            Or (CType(HttpContext.Current.Session("SecContact")(15), Object) = "0" And Not HttpContext.Current.Session("gs_user_id") = (ls_drawingUserId)) Then
+            If HttpContext.Current.Session("SecContact")(14) = "0" And Session("gs_user_id") = (ls_drawingUserId) _
+                            Or (HttpContext.Current.Session("SecContact")(15) = "0" And Not HttpContext.Current.Session("gs_user_id") = (ls_drawingUserId)) Then
                 If HttpContext.Current.Session("SecContact")(14) = "0" Then
                     CType(e.Row.FindControl("cmd_delete"), System.Web.UI.WebControls.ImageButton).Attributes.Add("onclick", "javascript: ShowSecurityMessage('Delete Drawing (Personal)','Drawing');return false;")
                 Else
@@ -775,7 +775,7 @@ Public Class Contact_Log
         Dim ls_SubmittalID As String
         Dim ls_submittalUserId As String
         If e.Row.RowType = DataControlRowType.Header Then
-            For i As Integer = 0 To CInt(grid_Submittals.Columns.Count - 1)
+            For i As Integer = 0 To grid_Submittals.Columns.Count - 1
                 e.Row.Cells(i).ToolTip = "Sort by " & grid_Submittals.Columns(i).HeaderText
             Next
         End If
@@ -793,10 +793,10 @@ Public Class Contact_Log
                 e.Row.Cells(8).ToolTip = e.Row.Cells(8).Text
                 e.Row.Cells(8).Text = TypeHelper.TruncateString(e.Row.Cells(8).Text, 12, True)
             End If
-            ls_SubmittalID = ((CType((e.Row.Cells(0).Text), String)))
-            ls_submittalUserId = (CType(CType(e.Row.FindControl("hdnsubmittaluserid"), Global.System.Web.UI.WebControls.HiddenField).Value, String))
-            If CType(HttpContext.Current.Session("SecContact")(23), Object) = "0" And Session("gs_user_id") = (ls_submittalUserId) _
-                Or (CType(HttpContext.Current.Session("SecContact")(24), Object) = "0" And Not HttpContext.Current.Session("gs_user_id") = (ls_submittalUserId)) Then
+            ls_SubmittalID = e.Row.Cells(0).Text
+            ls_submittalUserId = CType(e.Row.FindControl("hdnsubmittaluserid"), Global.System.Web.UI.WebControls.HiddenField).Value
+            If HttpContext.Current.Session("SecContact")(23) = "0" And Session("gs_user_id") = (ls_submittalUserId) _
+                Or (HttpContext.Current.Session("SecContact")(24) = "0" And Not HttpContext.Current.Session("gs_user_id") = (ls_submittalUserId)) Then
                 If HttpContext.Current.Session("SecContact")(23) = "0" Then
                     CType(e.Row.FindControl("cmd_EditSubmittal"), System.Web.UI.WebControls.ImageButton).Attributes.Add("onclick", "javascript: ShowSecurityMessage('View Submittals (Personal)','Submittals');return false;")
                 Else
@@ -811,8 +811,8 @@ Public Class Contact_Log
 
             End If
 
-            If CType(HttpContext.Current.Session("SecContact")(20), Object) = "0" And Session("gs_user_id") = (ls_submittalUserId) _
-                Or (CType(HttpContext.Current.Session("SecContact")(21), Object) = "0" And Not HttpContext.Current.Session("gs_user_id") = (ls_submittalUserId)) Then
+            If HttpContext.Current.Session("SecContact")(20) = "0" And Session("gs_user_id") = (ls_submittalUserId) _
+                Or (HttpContext.Current.Session("SecContact")(21) = "0" And Not HttpContext.Current.Session("gs_user_id") = (ls_submittalUserId)) Then
                 If HttpContext.Current.Session("SecContact")(20) = "0" Then
                     CType(e.Row.FindControl("cmd_delete"), System.Web.UI.WebControls.ImageButton).Attributes.Add("onclick", "javascript: ShowSecurityMessage('Delete Submittals (Personal)','Submittals');return false;")
                 Else
@@ -859,15 +859,15 @@ Public Class Contact_Log
         Dim ls_RFIID As String
 
         If e.Row.RowType = DataControlRowType.Header Then
-            For i As Integer = 0 To CInt(grid_RFI.Columns.Count - 1)
+            For i As Integer = 0 To grid_RFI.Columns.Count - 1
                 e.Row.Cells(i).ToolTip = "Sort by " & grid_RFI.Columns(i).HeaderText
             Next
         End If
         If Not (e.Row.RowType = DataControlRowType.Footer Or e.Row.RowType = DataControlRowType.Header Or e.Row.RowType = DataControlRowType.Pager) Then
-            ls_RFIID = (CType(e.Row.Cells(0).Text, String))
-            ls_RFIusesID = (CType(CType(e.Row.FindControl("hdnrfiuserid"), Global.System.Web.UI.WebControls.HiddenField).Value, String))
-            If CType(HttpContext.Current.Session("SecContact")(29), Object) = "0" And Session("gs_user_id") = (ls_RFIusesID) _
-                Or (CType(HttpContext.Current.Session("SecContact")(30), Object) = "0" And Not HttpContext.Current.Session("gs_user_id") = (ls_RFIusesID)) Then
+            ls_RFIID = e.Row.Cells(0).Text
+            ls_RFIusesID = CType(e.Row.FindControl("hdnrfiuserid"), Global.System.Web.UI.WebControls.HiddenField).Value
+            If HttpContext.Current.Session("SecContact")(29) = "0" And Session("gs_user_id") = (ls_RFIusesID) _
+                Or (HttpContext.Current.Session("SecContact")(30) = "0" And Not HttpContext.Current.Session("gs_user_id") = (ls_RFIusesID)) Then
                 If HttpContext.Current.Session("SecContact")(29) = "0" Then
                     CType(e.Row.FindControl("cmd_EditRFI"), System.Web.UI.WebControls.ImageButton).Attributes.Add("onclick", "javascript: ShowSecurityMessage('View RFIs (Personal)','RFIs');return false;")
                 Else
@@ -877,8 +877,8 @@ Public Class Contact_Log
                 CType(e.Row.FindControl("cmd_EditRFI"), System.Web.UI.WebControls.ImageButton).Attributes.Add("onclick", _
                                             "window.open('../Project/ProjectRFIDetailView.aspx?LogPage=Contact&cancel=Contact_Log.aspx^^RFI&RFI_ID=" & ls_RFIID & "&createUserID=" & (ls_RFIusesID) & "&Project_ID=" & HttpUtility.UrlEncode(e.Row.Cells(7).Text) & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=660,width=1108,left=80,top=10');")
             End If
-            If CType(HttpContext.Current.Session("SecContact")(26), Object) = "0" And Session("gs_user_id") = (ls_RFIusesID) _
-                Or (CType(HttpContext.Current.Session("SecContact")(27), Object) = "0" And Not HttpContext.Current.Session("gs_user_id") = (ls_RFIusesID)) Then
+            If HttpContext.Current.Session("SecContact")(26) = "0" And Session("gs_user_id") = (ls_RFIusesID) _
+                Or (HttpContext.Current.Session("SecContact")(27) = "0" And Not HttpContext.Current.Session("gs_user_id") = (ls_RFIusesID)) Then
                 If HttpContext.Current.Session("SecContact")(26) = "0" Then
                     CType(e.Row.FindControl("cmd_delete"), System.Web.UI.WebControls.ImageButton).Attributes.Add("onclick", "javascript: ShowSecurityMessage('Delete RFIs (Personal)','RFIs');return false;")
                 Else
@@ -917,7 +917,7 @@ Public Class Contact_Log
             Me.ViewState("fs_LastSortOrder") = "DESC"
         End If
 
-        For HeaderIndex = 1 To CInt(grid_Drawings.Columns.Count - 1)
+        For HeaderIndex = 1 To grid_Drawings.Columns.Count - 1
             If grid_Drawings.Columns(HeaderIndex).SortExpression = "" Then
                 Continue For
             End If
@@ -988,7 +988,7 @@ Public Class Contact_Log
             Me.ViewState("fs_LastSortOrder") = "DESC"
         End If
 
-        For HeaderIndex = 1 To CInt(grid_notes.Columns.Count - 1)
+        For HeaderIndex = 1 To grid_notes.Columns.Count - 1
             If grid_notes.Columns(HeaderIndex).SortExpression = "" Then 'Code added for check the header based on the sort expression
                 Continue For
             End If
@@ -1056,7 +1056,7 @@ Public Class Contact_Log
             Me.ViewState("fs_LastSortOrder") = "DESC"
         End If
 
-        For HeaderIndex = 1 To CInt(grid_RFI.Columns.Count - 1)
+        For HeaderIndex = 1 To grid_RFI.Columns.Count - 1
             If grid_RFI.Columns(HeaderIndex).SortExpression = "" Then 'Code added for check the header based on the sort expression
                 Continue For
             End If
@@ -1120,7 +1120,7 @@ Public Class Contact_Log
             Me.ViewState("fs_LastSortOrder") = "DESC"
         End If
 
-        For HeaderIndex = 1 To CInt(grid_Submittals.Columns.Count - 1)
+        For HeaderIndex = 1 To grid_Submittals.Columns.Count - 1
             If grid_Submittals.Columns(HeaderIndex).SortExpression = "" Then 'Code added for check the header based on the sort expression
                 Continue For
             End If

@@ -50,7 +50,7 @@ Public Partial Class Contact_Miscellaneous
                 hdnBufferState.Value = "0"
             ElseIf Request.Form(postEventSourceID) = "UploadDoc" Then
                 If IsNumeric(Request.Form(postEventArgumentID)) Then
-                    ViewState("contacts_misc_id") = gridContactMiscellaneous.Rows(0).Cells(0).Text.ToString
+                    ViewState("contacts_misc_id") = gridContactMiscellaneous.Rows(0).Cells(0).Text
                 End If
                 UploadImage(Request.Form(postEventSourceID), 0)
                 hdn_imgpath.Value = ""
@@ -59,7 +59,7 @@ Public Partial Class Contact_Miscellaneous
                 ViewState("contacts_misc_id") = String.Empty
             ElseIf Request.Form(postEventSourceID) = "ChangePic" Then
                 If IsNumeric(Request.Form(postEventArgumentID)) Then
-                    ViewState("contacts_misc_id") = gridContactMiscellaneous.Rows(0).Cells(0).Text.ToString
+                    ViewState("contacts_misc_id") = gridContactMiscellaneous.Rows(0).Cells(0).Text
                 End If
                 UploadImage(Request.Form(postEventSourceID), Request.Form(postEventArgumentID))
                 hdn_imgpath.Value = ""
@@ -73,10 +73,10 @@ Public Partial Class Contact_Miscellaneous
 
     End Sub
 
-    Private Sub UploadImage(ByVal isLineItem As String, Optional rowIndex As Integer = 0)
+    Private Sub UploadImage(ByVal pAction As String, Optional rowIndex As Integer = 0)
         Dim extension As String = Nothing
         Try
-            If isLineItem <> "DeletePic" Then
+            If pAction <> "DeletePic" Then
                 If Not fileUploaddocument.FileName.Contains(".") Then Return
                 Dim validExtensions() As String = {".png", ".jpg", ".jpeg", ".bmp", ".gif", ".tif", ".tiff", ".psd", ".PNG", ".JPG", ".JPEG", ".BMP", ".GIF", ".TIF", ".TIFF", ".PSD"}
                 Dim info As New FileInfo(fileUploaddocument.FileName)
@@ -89,7 +89,7 @@ Public Partial Class Contact_Miscellaneous
                     Directory.CreateDirectory(Server.MapPath("~/AOPhotos/ContactMisc"))
                 End If
             End If
-            If isLineItem = "UploadDoc" Then
+            If pAction = "UploadDoc" Then
                 Dim location As String = Server.MapPath("~/AOPhotos/ContactMisc/" & Session("ContactId") & extension)
                 fileUploaddocument.SaveAs(Server.MapPath("~/AOPhotos/ContactMisc/" & Session("ContactId") & extension))
                 LogoPic.ImageUrl = "..\AOPhotos\ContactMisc\" & Session("ContactId") & extension
@@ -97,7 +97,7 @@ Public Partial Class Contact_Miscellaneous
 
                 'call function to save the data which will update contactmisc img    
                 fp_SaveMiscellaneousDetails()
-            ElseIf isLineItem = "UploadLineItemPic" Then
+            ElseIf pAction = "UploadLineItemPic" Then
                 Dim location As String = Server.MapPath("~/AOPhotos/ContactMisc/" & ViewState("contacts_misc_id").ToString & extension)
                 fileUploaddocument.SaveAs(Server.MapPath("~/AOPhotos/ContactMisc/" & ViewState("contacts_misc_id").ToString & extension))
                 hdn_imgpath.Value = ViewState("contacts_misc_id").ToString & extension
@@ -105,14 +105,14 @@ Public Partial Class Contact_Miscellaneous
                 cmd.image = hdn_imgpath.Value
                 cmd.UpdateMiscellaneousDetails()
                 fp_GetContactMiscellaneousInfo()
-            ElseIf isLineItem = "ChangePic" Then
+            ElseIf pAction = "ChangePic" Then
                 Dim index As Integer = rowIndex
                 Dim row As GridViewRow = gridContactMiscellaneous.Rows(index)
 
-                Dim contact_misc_id As String = gridContactMiscellaneous.Rows(index).Cells(0).Text.ToString
+                Dim contact_misc_id As String = gridContactMiscellaneous.Rows(index).Cells(0).Text
                 Dim location As String = Server.MapPath("~/AOPhotos/ContactMisc/" + contact_misc_id + extension)
                 fileUploaddocument.SaveAs(Server.MapPath("~/AOPhotos/ContactMisc/" & contact_misc_id & extension))
-                hdn_imgpath.Value = contact_misc_id.ToString & extension
+                hdn_imgpath.Value = contact_misc_id & extension
 
                 Dim cmd As New ContactMiscellaneousDetails(Guid.Parse(contact_misc_id))
                 cmd.image = hdn_imgpath.Value
@@ -121,7 +121,7 @@ Public Partial Class Contact_Miscellaneous
             Else
                 Dim index As Integer = rowIndex
                 Dim row As GridViewRow = gridContactMiscellaneous.Rows(index)
-                Dim contact_misc_id As String = gridContactMiscellaneous.Rows(index).Cells(0).Text.ToString
+                Dim contact_misc_id As String = gridContactMiscellaneous.Rows(index).Cells(0).Text
 
                 Dim imgUrl As String = DirectCast(gridContactMiscellaneous.Rows(index).FindControl("LogoPicLineItem"), System.Web.UI.WebControls.Image).ImageUrl
 
@@ -233,7 +233,7 @@ Public Partial Class Contact_Miscellaneous
 
             Dim ctb As ContactMiscellaneousDetails = Nothing
             Try
-                ctb = New ContactMiscellaneousDetails(Guid.Parse(gridContactMiscellaneous.Rows(rowIndex).Cells(0).Text.ToString))
+                ctb = New ContactMiscellaneousDetails(Guid.Parse(gridContactMiscellaneous.Rows(rowIndex).Cells(0).Text))
             Catch ex As Exception
                 Return
             End Try
@@ -338,7 +338,7 @@ Public Partial Class Contact_Miscellaneous
             End If
         End If
 
-        If Not gridContactMiscellaneous.DataSource Is Nothing AndAlso gridContactMiscellaneous.Rows(0).Cells(0).Text.ToString = "No Miscellaneous details!" Then
+        If Not gridContactMiscellaneous.DataSource Is Nothing AndAlso gridContactMiscellaneous.Rows(0).Cells(0).Text = "No Miscellaneous details!" Then
             If Not Session("ContactId") Is Nothing OrElse Session("ContactId") & "" <> "" Then
                 ls_SQL = "select contacts_misc_id,field_name,field_value,contact_id,notes_secure,image FROM contact_misc where contact_id = '" & Session("ContactId").ToString().Replace("'", "''") & "' "
             End If

@@ -153,8 +153,7 @@ Public Class Dashboard
 
         If Request.Cookies("ClientDate") IsNot Nothing Then
             Try
-                Dim xx As String = Request.Cookies("ClientDate")("DATE")
-                arr = xx.Split(",")
+                arr = Request.Cookies("ClientDate")("DATE").Split(",")
                 If arr.Length > 0 Then
                     clientDate = New Date(CInt(arr(2)), CInt(arr(1)), CInt(arr(0)), CInt(arr(3)), CInt(arr(4)), 0)
                     Session("ClientDate") = clientDate
@@ -1071,7 +1070,7 @@ Public Class Dashboard
             Dim chartFilter As New ChartFilters
             chartFilter.chart_filter_id = System.Guid.NewGuid()
             chartFilter.user_id = System.Guid.Parse(Session("gs_user_id").ToString)
-            chartFilter.chart_id = System.Guid.Parse(hdn_charId.Value.ToString)
+            chartFilter.chart_id = System.Guid.Parse(hdn_charId.Value)
 
             If Not (ChartsDateRange.FromDate.ToString = "") AndAlso Not (ChartsDateRange.ddRange = "-None-") Then
                 chartFilter.datefrom = AOCulture.gf_ConvertToSystemDate(ChartsDateRange.FromDate)
@@ -1087,14 +1086,14 @@ Public Class Dashboard
 
             ' get the select principal values and save it in chart filters
             employeelist = ""
-            If hdn_charId.Value.ToString.ToUpper = "00000000-0000-0000-0000-000000000000" Or hdn_charId.Value.ToString.ToUpper = "DE8315BC-5331-4B88-BAF3-D5A51A4C8D3D" _
-            Or hdn_charId.Value.ToString.ToUpper = "969EA518-5D3C-4FC1-AAF7-629D435A1206" Or hdn_charId.Value.ToString.ToUpper = "3B3B98B5-875A-40C0-8699-CFB5E29BA0A7" Then ' for PP , chart-User Report and Chart User Defined 
+            If hdn_charId.Value.ToUpper = "00000000-0000-0000-0000-000000000000" Or hdn_charId.Value.ToUpper = "DE8315BC-5331-4B88-BAF3-D5A51A4C8D3D" _
+            Or hdn_charId.Value.ToUpper = "969EA518-5D3C-4FC1-AAF7-629D435A1206" Or hdn_charId.Value.ToUpper = "3B3B98B5-875A-40C0-8699-CFB5E29BA0A7" Then ' for PP , chart-User Report and Chart User Defined 
                 For iPrincipal = 0 To chkPrincipalPP.Items.Count - 1
                     If chkPrincipalPP.Items(iPrincipal).Selected Then
                         If employeelist = "" Then
-                            employeelist = chkPrincipalPP.Items(iPrincipal).Value.ToString
+                            employeelist = chkPrincipalPP.Items(iPrincipal).Value
                         Else
-                            employeelist = employeelist & "," & chkPrincipalPP.Items(iPrincipal).Value.ToString
+                            employeelist = employeelist & "," & chkPrincipalPP.Items(iPrincipal).Value
                         End If
                     End If
                 Next
@@ -1102,9 +1101,9 @@ Public Class Dashboard
                 For iPrincipal = 0 To chkPrincipal.Items.Count - 1
                     If chkPrincipal.Items(iPrincipal).Selected Then
                         If employeelist = "" Then
-                            employeelist = chkPrincipal.Items(iPrincipal).Value.ToString
+                            employeelist = chkPrincipal.Items(iPrincipal).Value
                         Else
-                            employeelist = employeelist & "," & chkPrincipal.Items(iPrincipal).Value.ToString
+                            employeelist = employeelist & "," & chkPrincipal.Items(iPrincipal).Value
                         End If
                     End If
                 Next
@@ -1120,9 +1119,9 @@ Public Class Dashboard
             For iDepartment = 0 To chkDepartment.Items.Count - 1
                 If chkDepartment.Items(iDepartment).Selected Then
                     If dept = "" Then
-                        dept = chkDepartment.Items(iDepartment).Value.ToString
+                        dept = chkDepartment.Items(iDepartment).Value
                     Else
-                        dept = dept & "," & chkDepartment.Items(iDepartment).Value.ToString
+                        dept = dept & "," & chkDepartment.Items(iDepartment).Value
                     End If
                 End If
             Next
@@ -1144,8 +1143,8 @@ Public Class Dashboard
             Else
                 chartFilter.flagActiveProjects = 0
             End If
-            chartFilter.reimbStatus = CInt(rdlReimbursable.SelectedItem.Value.ToString)
-            chartFilter.chargeStatus = CInt(rdlCharge.SelectedItem.Value.ToString)
+            chartFilter.reimbStatus = CInt(rdlReimbursable.SelectedItem.Value)
+            chartFilter.chargeStatus = CInt(rdlCharge.SelectedItem.Value)
             chartFilter.ol_client_id = Session("gs_ol_client")
 
             Dim leaders As String = ""
@@ -1153,9 +1152,9 @@ Public Class Dashboard
             For iProjectLeader = 0 To chkLeader.Items.Count - 1
                 If chkLeader.Items(iProjectLeader).Selected Then
                     If leaders = "" Then
-                        leaders = chkLeader.Items(iProjectLeader).Value.ToString
+                        leaders = chkLeader.Items(iProjectLeader).Value
                     Else
-                        leaders = leaders & "," & chkLeader.Items(iProjectLeader).Value.ToString
+                        leaders = leaders & "," & chkLeader.Items(iProjectLeader).Value
                     End If
                 End If
             Next
@@ -1166,7 +1165,7 @@ Public Class Dashboard
                 chartFilter.leaderFilter = ""
             End If
 
-            chartFilter.saveChartFilters(Session("gs_user_id").ToString, hdn_charId.Value.ToString)
+            chartFilter.saveChartFilters(Session("gs_user_id").ToString, hdn_charId.Value)
         Catch ex As Exception
 
         End Try

@@ -121,17 +121,15 @@ Partial Public Class DocumentsSearch
             ' For example, 5 March 2024 becomes 03/05/2024.
             If String.Concat(Request.QueryString("Refined"), "") <> "true" Then
                 If txtcreate_date.Text.Trim <> "" Then
-                    txtcreate_date.Text = gf_GetMeDate(CType(AOCulture.gf_ConvertToSystemDate(txtcreate_date.Text), String)).ToString()
+                    txtcreate_date.Text = gf_GetMeDate(CType(AOCulture.gf_ConvertToSystemDate(txtcreate_date.Text), String))
                     Dim dt As Date = CType(txtcreate_date.Text, Date)
-                    Dim xdate = dt.ToString("MM/dd/yyyy")
-                    txtcreate_date.Text = CType(xdate, String)
+                    txtcreate_date.Text = dt.ToString("MM/dd/yyyy")
                 End If
 
                 If txtmodify_date.Text.Trim <> "" Then
                     txtmodify_date.Text = gf_GetMeDate(CType(AOCulture.gf_ConvertToSystemDate(txtmodify_date.Text), String))
                     Dim dt As Date = CType(txtmodify_date.Text, Date)
-                    Dim xdate = dt.ToString("MM/dd/yyyy")
-                    txtmodify_date.Text = CType(xdate, String)
+                    txtmodify_date.Text = dt.ToString("MM/dd/yyyy")
                 End If
             End If
             Dim strJoinClaus As String = ""

@@ -225,7 +225,7 @@ Partial Class DocumentsTemplate
                         If lsDoc_Type_ID <> "" Then
 
                             ddCreate.SelectedValue = lsDoc_Type_ID
-                            Dim lssql As String = "SELECT  clc_image_scaled from pref_document_type where pref_document_type_id='" & ddCreate.SelectedValue.ToString & "';"
+                            Dim lssql As String = "SELECT  clc_image_scaled from pref_document_type where pref_document_type_id='" & ddCreate.SelectedValue & "';"
                             ImgType.ImageUrl = mdlData.gf_ExecuteQueryScalar(lssql, DirectCast(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
                         Else
                             ImgType.ImageUrl = vbNullString
@@ -299,7 +299,7 @@ Partial Class DocumentsTemplate
                 ElseIf divDetails.Style("display") = "block" Then
                     locobjPref_Doc_Template.file_title = txtTitle2.Text
                     locobjPref_Doc_Template.file_description = txtDescription.Text
-                    If Not ddCreate.SelectedValue Is Nothing AndAlso ddCreate.SelectedValue.ToString <> "" Then
+                    If Not ddCreate.SelectedValue Is Nothing AndAlso ddCreate.SelectedValue <> "" Then
                         locobjPref_Doc_Template.clc_file_type_id = Guid.Parse(ddCreate.SelectedItem.Value)
                         locobjPref_Doc_Template.pref_document_type_id = Guid.Parse(ddCreate.SelectedValue)
                     Else
@@ -464,7 +464,7 @@ Partial Class DocumentsTemplate
     Private Sub gridInvoices_ItemDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs) Handles gridInvoices.ItemDataBound
         Try
             If e.Item.ItemType <> ListItemType.Footer Or e.Item.ItemType <> ListItemType.Header Then
-                If e.Item.Cells(6).Text.ToString = "1" Then
+                If e.Item.Cells(6).Text = "1" Then
                     CType(e.Item.FindControl("chkIsCaller"), CheckBox).Attributes.Add("onclick", "javascript:  alert('You cannot change system file settings.'); return false;")
                 End If
             End If

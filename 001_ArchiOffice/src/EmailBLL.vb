@@ -197,13 +197,13 @@ Public Class EmailBLL
             ElseIf Me.state = BoState.Dirty Then
                 EmailDAL.gf_Update(Me, myConnection, Nothing)
             End If
-            Dim eof As String
+            Dim lsUploadOnServer As String
             ' Attachments of the earlier e-mail are copied only for replies and forwards, and
             ' only when the sender's sync option flag_upload_attachment_on_server is 1.
             If Me.type <> EmailType.New AndAlso Me.oldEmailId.HasValue AndAlso Me.oldEmailId.Value <> Guid.Empty Then
                 If Not Me.Email_From_id.HasValue Then Me.Email_From_id = Guid.Empty
-                eof = mdlData.gf_ExecuteQueryScalar("select top(1) isnull(flag_upload_attachment_on_server,0) from user_sync_options where user_id='" & Me.Email_From_id.Value.ToString & "'", CType(Current.Session("cnGlobal"), SqlConnection))
-                If eof.ToString.Trim = "1" Then
+                lsUploadOnServer = mdlData.gf_ExecuteQueryScalar("select top(1) isnull(flag_upload_attachment_on_server,0) from user_sync_options where user_id='" & Me.Email_From_id.Value.ToString & "'", CType(Current.Session("cnGlobal"), SqlConnection))
+                If lsUploadOnServer.Trim = "1" Then
                     lf_CreateEmailAttachment()
                 End If
             End If

@@ -294,14 +294,14 @@ Public Class EmailInfo
                     End If
                 Else
                     If File.Exists(originalPath) Then
-                        Dim lstFilesname As String = Nothing
+                        Dim lsFilePath As String = Nothing
                         For Each fls As String In files
-                            If fls.Contains(attachementName) Then lstFilesname = fls : Exit For
+                            If fls.Contains(attachementName) Then lsFilePath = fls : Exit For
                         Next
 
-                        If Not lstFilesname Is Nothing Then
-                            lstFilesname = lstFilesname.Replace("\", "/")
-                            Document.gf_DownloadFile(Me, lstFilesname, attachementName)
+                        If Not lsFilePath Is Nothing Then
+                            lsFilePath = lsFilePath.Replace("\", "/")
+                            Document.gf_DownloadFile(Me, lsFilePath, attachementName)
                         End If
                     End If
                 End If

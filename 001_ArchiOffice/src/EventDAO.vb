@@ -164,8 +164,8 @@ Public Class EventDAO
         sqlCmd.Parameters.AddWithValue("@start_dateTime", start)
         sqlCmd.Parameters.AddWithValue("@end_dateTime", [end])
         sqlCmd.Parameters.AddWithValue("@event_id", id)
-        sqlCmd.Parameters.AddWithValue("@st_time", Convert.ToString(st_time))
-        sqlCmd.Parameters.AddWithValue("@end_time", Convert.ToString(end_time))
+        sqlCmd.Parameters.AddWithValue("@st_time", st_time)
+        sqlCmd.Parameters.AddWithValue("@end_time", end_time)
         sqlCmd.Parameters.AddWithValue("@event_date", CDate(event_date))
         sqlCmd.Parameters.AddWithValue("@duration", duration)
 

@@ -663,7 +663,7 @@ endof:
 
             hdnSavedEvent_id.Value = pEventID.ToString
 
-            If CStr(ldt_Details.Rows(0)("event_type_id").ToString & "") <> "00000003-0000-0000-0000-000000000000" And DDType.SelectedItem.Text <> "Submittal" And DDType.SelectedItem.Text <> "RFI" Then
+            If ldt_Details.Rows(0)("event_type_id").ToString <> "00000003-0000-0000-0000-000000000000" And DDType.SelectedItem.Text <> "Submittal" And DDType.SelectedItem.Text <> "RFI" Then
                 chkstatus.Visible = True
 
                 restoreStatus(ldt_Details.Rows(0)("clc_eventstatus").ToString)

@@ -178,7 +178,7 @@ Public Class Expense
                 If Not Time_Expense.account_code_id.ToString = gridEL_HiddenExpenseTypeHeader.Value AndAlso Guid.TryParse(gridEL_HiddenExpenseTypeHeader.Value, Time_Expense.account_code_id) Then
                     Dim lsResult As String = gf_ExecuteQueryScalar("SELECT isnull( mark_up,0) as mark_up FROM account_code WHERE account_code_id ='" & Time_Expense.account_code_id.ToString & "'", Session("cnGlobal"))
                     If Not lsResult Is Nothing Then
-                        Time_Expense.flag_markup = If(lsResult.ToString = "0", 0, 1)
+                        Time_Expense.flag_markup = If(lsResult = "0", 0, 1)
                         ParamList.Add("flag_markup")  '29
                     End If
                 End If
@@ -561,7 +561,7 @@ Public Class Expense
                     drv = e.Row.DataItem
                     _Total = _Total + If(Not drv("Total") Is DBNull.Value, drv("Total"), 0)
 
-                    DirectCast(e.Row.FindControl("slipid"), HiddenField).Value = CStr(drv("time_expense_id").ToString)
+                    DirectCast(e.Row.FindControl("slipid"), HiddenField).Value = drv("time_expense_id").ToString
 
                     If drv("flag_receipt").ToString <> "1" Then
                         e.Row.FindControl("imgHasAtchmnt").Visible = False
@@ -771,7 +771,7 @@ Public Class Expense
             Dim ReportSessionName As String = "ReportDocument_" & ReportName
 
             If Not String.IsNullOrEmpty(ddEmployee.SelectedValue) And ddEmployee.SelectedValue <> "00000000-0000-0000-0000-000000000000" Then
-                RecFormula = " te.user_id='" & CStr(ddEmployee.SelectedValue) & "'  AND  "
+                RecFormula = " te.user_id='" & ddEmployee.SelectedValue & "'  AND  "
 
             End If
             RecFormula = RecFormula & " (te.slip_date >= '" & dteSelectedDate & "' AND te.slip_date <= '" & dteSelectedDate.AddDays(6.0#) & "') AND "

@@ -27,7 +27,7 @@ Partial Public Class ImportTemplates
             Me.fp_bindSourceGrid()
         End If
         If IsPostBack = False Then
-            AOCulture.gf_SaveUserPageView(CType(Me, Page), LorleNia.Security.SecModules.Preferances, "Templates:ImportTemplates", "")
+            AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Preferances, "Templates:ImportTemplates", "")
         End If
 
     End Sub

@@ -394,9 +394,6 @@ Partial Public Class Invoice
     ''' <summary>
     ''' This function is used to calculate the taxes of the hourly basic service slips
     ''' </summary>
-    ''' <remarks>
-    ''' BugTrack Id#489
-    ''' </remarks>
     Private Shared Function calculateHourlyBasicSvcTax(ByRef objinv As Invoice, ls_AdjustmentType As String, ls_AdjustmentBy As String, ld_AdjustmentValue As Double)
         Dim lDataNative As New SQLNative
         Dim lSql As String

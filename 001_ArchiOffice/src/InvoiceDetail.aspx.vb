@@ -174,8 +174,7 @@ Public Class InvoiceDetail
                 Session("pid") = Session("pidondemand")
                 Session("pnum") = Session("pnumber")
                 mystring = "SELECT project_name FROM project WHERE project_id='" & Session("pid") & "'"
-                Dim myConn As SqlConnection = Session("cnGlobal")
-                Session("pname") = mdlData.gf_ExecuteQueryScalar(mystring, myConn).ToString
+                Session("pname") = mdlData.gf_ExecuteQueryScalar(mystring, Session("cnGlobal"))
             End If
 
             If Not Session("pid") Is Nothing Then

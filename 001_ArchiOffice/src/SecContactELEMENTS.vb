@@ -7,9 +7,9 @@
 Public Enum SecContactELEMENTS
     SecCreateInvoice = 39
     ' "Edit Invoice"
-    SecViewInvoices = 44
+    SecEditInvoice = 44
     ' "Preview and Print Invoices"
-    SecEditInvoiceDetails = 46
+    SecPrintInvoice = 46
     ' "View Invoices"
-    SecEditViewInvoices = 48
+    SecViewInvoice = 48
 End Enum

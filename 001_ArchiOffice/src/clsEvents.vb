@@ -801,8 +801,8 @@ Public Class clsEvents
                 NoOccurrences = pNo_of_occurrences
                 Exit Select
             Case 3
-                Dim ddd As TimeSpan = CDate(pEvent_EndDateTime) - CDate(pEvent_StarDateTime)
-                NoOccurrences = Math.Round(ddd.Days / pDaillyDayFrequency)
+                Dim lEventSpan As TimeSpan = CDate(pEvent_EndDateTime) - CDate(pEvent_StarDateTime)
+                NoOccurrences = Math.Round(lEventSpan.Days / pDaillyDayFrequency)
                 Exit Select
         End Select
 

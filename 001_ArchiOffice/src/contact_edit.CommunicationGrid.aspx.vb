@@ -225,7 +225,7 @@ Partial Public Class ContactEdit
 
             CType(e.Row.FindControl("txtDescription"), TextBox).Attributes.Add("onfocus", "javascript: clear_default_text(this);")
             CType(e.Row.FindControl("txtDescription"), TextBox).Attributes.Add("onblur", "javascript: showformat(this);")
-            If Not CType(e.Row.FindControl("ddCommunication"), DropDownList).Text.ToString() = "" Then
+            If Not CType(e.Row.FindControl("ddCommunication"), DropDownList).Text = "" Then
                 CType(e.Row.FindControl("ddCommunication"), DropDownList).Attributes.Add("onchange", "ChangeImage(this);")
                 CType(e.Row.FindControl("ddCommunication"), DropDownList).SelectedValue = e.Row.Cells(0).Text
             End If
@@ -272,7 +272,7 @@ Partial Public Class ContactEdit
                     Continue For
                 End If
                 If String.Concat(row.Cells(1).Text, "") <> "0" Then
-                    objContactCom = New ContactCommunicationDetails(Guid.Parse(row.Cells(1).Text.ToString()))
+                    objContactCom = New ContactCommunicationDetails(Guid.Parse(row.Cells(1).Text))
                 Else
                     objContactCom = New ContactCommunicationDetails()
                     objContactCom.communication_id = Guid.NewGuid()

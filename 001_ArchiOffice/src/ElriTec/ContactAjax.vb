@@ -158,7 +158,7 @@ Public Class ContactAjax
             If (If(ls_ContactId Is Nothing AndAlso ls_ContactId & "" = "", 0, 1)) Then
                 ls_Sql = "Select billing_flag from address where contact_id='" & SqlEncode(ls_ContactId.ToString()) & "' and address_id='" & SqlEncode(ls_AddressId.ToString()) & "'"
             End If
-            ls_BillingFlag = Convert.ToString(gf_ExecuteQueryScalar(ls_Sql, DirectCast(HttpContext.Current.Session("cnGlobal"), SqlConnection)))
+            ls_BillingFlag = gf_ExecuteQueryScalar(ls_Sql, DirectCast(HttpContext.Current.Session("cnGlobal"), SqlConnection))
             If ls_BillingFlag <> "1" Then
                 ls_JSON = "{""canDelete"":""yes""}"
                 context.Response.Write(ls_JSON)
@@ -236,8 +236,7 @@ Public Class ContactAjax
             End If
             Dim ls_Query As String = ""
             If ls_FunctionName = "saveContactActiveInactive" Then
-                Dim bolUserId As Boolean = CBool(context.Request.Form("clc_flag_active"))
-                If bolUserId = True Then
+                If CBool(context.Request.Form("clc_flag_active")) Then
                     objContactdetails.clc_flag_active = 1
                     ls_Query = "INSERT INTO user_contact (user_contact_id,contact_id, user_id,ol_client_id) VALUES (NEWID(), '" & SqlEncode(ls_ContactId) & "', '" & HttpContext.Current.Session("gs_user_id") & "', '" & HttpContext.Current.Session("gs_ol_client") & "')"
                     gf_ExecuteQuery(DirectCast(HttpContext.Current.Session("cnGlobal"), SqlConnection), ls_Query)

@@ -156,14 +156,14 @@ Public Class Contact_Invoice
             Dim fs_ConAcctBalSql As String
             Dim fs_consql As String
             ' Throws if ContactId is not GUID text.
-            Dim fs_grdConId As Guid = New Guid(CStr(Session("ContactId").ToString))
+            Dim fs_grdConId As Guid = New Guid(Session("ContactId").ToString)
             ' The account balance ignores the date and project filters. It is every finalized
             ' invoice amount for the contact, each rounded to 2 places, minus the contact's total
             ' paid. Example: invoices of 150.00 and 250.50 with 300.00 paid give 100.50. Val turns
             ' a null scalar into 0.
-            fdc_ContactPaidVal = CDec(Val(CStr(Contact.gf_ContactTotalPaid(fs_grdConId, 1) & "")))
+            fdc_ContactPaidVal = CDec(Val(Contact.gf_ContactTotalPaid(fs_grdConId, 1) & ""))
             fs_ConAcctBalSql = "SELECT  SUM(ROUND(isnull( I.invoice_amount,0),2))   FROM 	invoice I  WHERE  I.contact_id ='" & Session("ContactId").ToString() & "' AND I.flag_finalized =1"
-            Dim fd_ConAcctBalSum As Double = Val(CStr(mdlData.gf_ExecuteQueryScalar(fs_ConAcctBalSql, DirectCast(Session("cnGlobal"), SqlConnection)) & ""))
+            Dim fd_ConAcctBalSum As Double = Val(mdlData.gf_ExecuteQueryScalar(fs_ConAcctBalSql, DirectCast(Session("cnGlobal"), SqlConnection)) & "")
             fd_acct_Balance = CDec(fd_ConAcctBalSum - fdc_ContactPaidVal)
 
             ' Sums Retainer items only. Amounts paid to the retainer (flag 1) add, amounts paid
@@ -174,7 +174,7 @@ Public Class Contact_Invoice
             fs_consql &= "T.amount * -1 WHEN T.trans_type = 'Retainer' AND T1.flag_payment_from_retainer = 2 THEN T.amount  "
             fs_consql &= " ELSE NULL END) AS 'Retainer' FROM [transaction_items] T INNER JOIN [transaction_table] t1 ON t.trans_id = t1.trans_id WHERE "
             fs_consql += "T.ol_client_id = '" & Session("gs_ol_client").ToString() & "' AND T1.Contact_id='" & Session("ContactId").ToString() & "';"
-            fd_Ret_Balance = CDec(Val(CStr(mdlData.gf_ExecuteQueryScalar(fs_consql, DirectCast(Session("cnGlobal"), SqlConnection)) & "")))
+            fd_Ret_Balance = CDec(Val(mdlData.gf_ExecuteQueryScalar(fs_consql, DirectCast(Session("cnGlobal"), SqlConnection)) & ""))
             grid_invoice.DataSource = ldt_filter_invoice
             grid_invoice.DataBind()
         End If
@@ -211,9 +211,9 @@ Public Class Contact_Invoice
                 ' All three permissions are needed to open the detail window. Each missing one
                 ' attaches its own security message and returns false, so the click neither posts
                 ' back nor navigates.
-                If Session("SecContact")(SecContactELEMENTS.SecViewInvoices).ToString() = "1" Then
-                    If Session("SecContact")(SecContactELEMENTS.SecEditInvoiceDetails).ToString() = "1" Then
-                        If Session("SecContact")(SecContactELEMENTS.SecEditViewInvoices).ToString() = "1" Then
+                If Session("SecContact")(SecContactELEMENTS.SecEditInvoice).ToString() = "1" Then
+                    If Session("SecContact")(SecContactELEMENTS.SecPrintInvoice).ToString() = "1" Then
+                        If Session("SecContact")(SecContactELEMENTS.SecViewInvoice).ToString() = "1" Then
                             ' Cell 0 must stay bound to invoice_id, because its text becomes the
                             ' InvoiceID in the URL.
                             ls_invoiceid = e.Item.Cells(0).Text

@@ -62,10 +62,10 @@ Public Class DocumentsPaths
         Dim objPref As New preferences
         Dim strE As String
 
-        objPref.doc_storage_path_mac = CStr(txtStoragePathMac.Text)
-        objPref.doc_storage_path_win = CStr(txtStoragePathWin.Text)
-        objPref.doc_link_path_mac = CStr(txtLinkPathMac.Text)
-        objPref.doc_link_path_win = CStr(txtLinkPathWin.Text)
+        objPref.doc_storage_path_mac = txtStoragePathMac.Text
+        objPref.doc_storage_path_win = txtStoragePathWin.Text
+        objPref.doc_link_path_mac = txtLinkPathMac.Text
+        objPref.doc_link_path_win = txtLinkPathWin.Text
 
         ' legacy invoice path (older way that had things in one path for entire filesystem, instead of per office/peo/client )
         strE = "UPDATE invoice_defaults SET invoices_path_pc = '" & Me.txtLegacyInvoices.Text.Replace("'", "''") & "'" &
