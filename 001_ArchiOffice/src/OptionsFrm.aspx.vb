@@ -44,7 +44,7 @@ Public Class OptionsFrm
         End If
     End Sub
     Private Sub fp_SetCtrlVals()
-        Dim oPackls As New SQLNative()
+        Dim oSqlNative As New SQLNative()
         Dim oReader As SqlDataReader
         Dim sSql As String
         Dim oDataTable As DataTable
@@ -53,7 +53,7 @@ Public Class OptionsFrm
         cutofenddateTxt.Text = Now.ToShortDateString.Replace("-", "/")
         invoicedateTxt.Text = Now.ToShortDateString.Replace("-", "/")
         sSql = "SELECT pb.* FROM project_bill pb WHERE pb.project_id = '" & Session("pid") & "'"
-        oReader = oPackls.ExecuteSqlReader(sSql)
+        oReader = oSqlNative.ExecuteSqlReader(sSql)
 
         ' If the project has no project_bill row, the controls keep their markup defaults and
         ' projBillId is not added to ViewState.
@@ -211,7 +211,7 @@ Public Class OptionsFrm
     Private Sub fp_FillDetailGrid()
         ' Fills the project Job Code 
         Try
-            Dim oPackls As New SQLNative()
+            Dim oSqlNative As New SQLNative()
             Dim oDataTable As New DataTable
             Dim sSql As String
             sSql = "SELECT p.project_job_code_id, job_code_name, ISNULL(tax_slipspecific_rate, 0) As tax_slipspecific_rate, ISNULL(tax_tworates_userate1, 0) As tax_tworates_userate1, ISNULL(tax_tworates_userate2, 0) As tax_tworates_userate2, " &
@@ -373,7 +373,7 @@ Public Class OptionsFrm
 
     End Sub
     Protected Sub btntaxdone_Click(sender As Object, e As EventArgs) Handles btntaxdone.Click
-        Dim oPackls As New SQLNative()
+        Dim oSqlNative As New SQLNative()
         Dim sngTotWithTax As Decimal
         Dim oTEItem As Time_Expense
         Dim sSql As String
@@ -388,7 +388,7 @@ Public Class OptionsFrm
         sSql = "SELECT tax_method, tax_rate1, tax_rate2, tax_rate_time, tax_rate_exp " &
                            "FROM project_bill WHERE project_id = '" & Session.Item("pid") & "'" &
                            " AND ol_client_id = " & Session.Item("gs_ol_client") & ""
-        dtTaxValues = oPackls.ExecuteSqlDatatable(sSql)
+        dtTaxValues = oSqlNative.ExecuteSqlDatatable(sSql)
         If Not dtTaxValues Is Nothing AndAlso dtTaxValues.Rows.Count > 0 Then
             ' The indexes follow the SELECT column order: 0 is tax_method, 1 is tax_rate1, 2 is
             ' tax_rate2, 3 is tax_rate_time and 4 is tax_rate_exp.
@@ -404,7 +404,7 @@ Public Class OptionsFrm
         sSql = "SELECT PJC.project_job_code_id, PJC.tax_tworates_userate1, PJC.tax_tworates_userate2, PJC.tax_slipspecific_rate " &
                "FROM project_job_code PJC WHERE project_id = '" & Session.Item("pid") & "' " &
                " AND ol_client_id = " & Session.Item("gs_ol_client") & " "
-        dtProjectJobCode = oPackls.ExecuteSqlDatatable(sSql)
+        dtProjectJobCode = oSqlNative.ExecuteSqlDatatable(sSql)
 
         ' Only slips whose completion_image names a complete, approved or incomplete image are
         ' recalculated.
@@ -414,7 +414,7 @@ Public Class OptionsFrm
                " AND ol_client_id = " & Session.Item("gs_ol_client") & " AND " &
                "(completion_image LIKE '%slip_complete%' OR completion_image LIKE '%slip_approved%' OR completion_image LIKE '%slip_incomplete.png%')"
 
-        dtTime_Expense = oPackls.ExecuteSqlDatatable(sSql)
+        dtTime_Expense = oSqlNative.ExecuteSqlDatatable(sSql)
         If Not dtTime_Expense Is Nothing AndAlso dtTime_Expense.Rows.Count > 0 Then
             For row As Integer = 0 To dtTime_Expense.Rows.Count - 1
                 Dim tmr As DataRow = dtTime_Expense.Rows(row)

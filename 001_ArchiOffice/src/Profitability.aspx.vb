@@ -52,26 +52,26 @@ Public Class Profitability
 
             If ViewState("dt_Profit") IsNot Nothing AndAlso CType(ViewState("dt_Profit"), DataTable).Rows.Count <> 0 Then
 
-                Dim millingseries As New Series()
-                Dim messingseries As New Series()
+                Dim grossSeries As New Series()
+                Dim costSeries As New Series()
 
-                Dim serieogseries As New Series()
+                Dim profitSeries As New Series()
 
-                millingseries.LegendText = "Gross"
-                millingseries.ChartType = SeriesChartType.Column
-                millingseries.Color = System.Drawing.ColorTranslator.FromHtml("#2F9143")
-                millingseries.BackSecondaryColor = System.Drawing.ColorTranslator.FromHtml("#96C440")
+                grossSeries.LegendText = "Gross"
+                grossSeries.ChartType = SeriesChartType.Column
+                grossSeries.Color = System.Drawing.ColorTranslator.FromHtml("#2F9143")
+                grossSeries.BackSecondaryColor = System.Drawing.ColorTranslator.FromHtml("#96C440")
 
-                millingseries.BackGradientStyle = GradientStyle.TopBottom
+                grossSeries.BackGradientStyle = GradientStyle.TopBottom
 
-                messingseries.LegendText = "Cost"
-                messingseries.Color = System.Drawing.Color.Red
-                messingseries.ChartType = SeriesChartType.Column
+                costSeries.LegendText = "Cost"
+                costSeries.Color = System.Drawing.Color.Red
+                costSeries.ChartType = SeriesChartType.Column
 
-                serieogseries.LegendText = "Profit"
-                serieogseries.Color = System.Drawing.ColorTranslator.FromHtml("#3D89C8")
-                serieogseries.ChartType = SeriesChartType.Line
-                serieogseries.BorderWidth = 5
+                profitSeries.LegendText = "Profit"
+                profitSeries.Color = System.Drawing.ColorTranslator.FromHtml("#3D89C8")
+                profitSeries.ChartType = SeriesChartType.Line
+                profitSeries.BorderWidth = 5
                 ' ItemArray(2) is series_sql_query. A missing 'Gross', 'Cost' or 'UnionQuery' row
                 ' makes Select(...)(0) throw. The three query keys are reset from the templates
                 ' each request, so filters never stack across postbacks.
@@ -136,9 +136,9 @@ Public Class Profitability
                     End If
 
 
-                    millingseries.Points.Clear()
-                    messingseries.Points.Clear()
-                    serieogseries.Points.Clear()
+                    grossSeries.Points.Clear()
+                    costSeries.Points.Clear()
+                    profitSeries.Points.Clear()
                     Profitability_Chart.Series.Clear()
                 Else
                     ' With no filters and no save, the window runs from one year before today up
@@ -152,9 +152,9 @@ Public Class Profitability
                 ' order, so point index equals row index.
                 Dim dt As DataTable = gf_GetDataTable2(CType(Session("cnGlobal"), SqlConnection), ViewState("Unionquery"))
                 For i As Integer = 0 To dt.Rows.Count - 1
-                    millingseries.Points.AddXY((dt.Rows(i)("MyMonthName")), 0)
-                    messingseries.Points.AddXY((dt.Rows(i)("MyMonthName")), 0)
-                    serieogseries.Points.AddXY((dt.Rows(i)("MyMonthName")), 0)
+                    grossSeries.Points.AddXY((dt.Rows(i)("MyMonthName")), 0)
+                    costSeries.Points.AddXY((dt.Rows(i)("MyMonthName")), 0)
+                    profitSeries.Points.AddXY((dt.Rows(i)("MyMonthName")), 0)
                 Next
 
                 rs = oSqlNative.ExecuteSqlReader(ViewState("FullQueryGross"))
@@ -166,8 +166,8 @@ Public Class Profitability
                     ' Every month the gross query returns must exist in the union result, or
                     ' Select(...)(0) throws.
                     ind = dt.Rows.IndexOf(dt.Select("MyMonthName='" & rs("MyMonthName") & "'")(0))
-                    millingseries.Points.Item(ind).SetValueY(rs("MyRevenue"))
-                    millingseries.Points.Item(ind).ToolTip = AOCulture.gf_ApplyCurrencyFormat(rs("MyRevenue"), 2)
+                    grossSeries.Points.Item(ind).SetValueY(rs("MyRevenue"))
+                    grossSeries.Points.Item(ind).ToolTip = AOCulture.gf_ApplyCurrencyFormat(rs("MyRevenue"), 2)
                 End While
 
                 rs.Close()
@@ -177,9 +177,9 @@ Public Class Profitability
                 While rscost.Read()
 
                     ind = dt.Rows.IndexOf(dt.Select("MyMonthName='" & rscost("MyMonthName") & "'")(0))
-                    messingseries.Points.Item(ind).SetValueY(rscost("TOTALCOST"))
+                    costSeries.Points.Item(ind).SetValueY(rscost("TOTALCOST"))
                     ' Appending "" turns a DBNull total into an empty string before formatting.
-                    messingseries.Points.Item(ind).ToolTip = AOCulture.gf_ApplyCurrencyFormat(rscost("TOTALCOST") & "", 2)
+                    costSeries.Points.Item(ind).ToolTip = AOCulture.gf_ApplyCurrencyFormat(rscost("TOTALCOST") & "", 2)
                 End While
                 rscost.Close()
 
@@ -188,21 +188,21 @@ Public Class Profitability
 
                     ' Profit is gross minus cost for the same month: 12000 gross and 9500 cost
                     ' give 2500. Months with no rows stay at 0.
-                    serieogseries.Points.Item(i).SetValueY(millingseries.Points.Item(i).YValues(0) - messingseries.Points.Item(i).YValues(0))
-                    serieogseries.Points.Item(i).ToolTip = AOCulture.gf_ApplyCurrencyFormat((millingseries.Points.Item(i).YValues(0) - messingseries.Points.Item(i).YValues(0)), 2)
+                    profitSeries.Points.Item(i).SetValueY(grossSeries.Points.Item(i).YValues(0) - costSeries.Points.Item(i).YValues(0))
+                    profitSeries.Points.Item(i).ToolTip = AOCulture.gf_ApplyCurrencyFormat((grossSeries.Points.Item(i).YValues(0) - costSeries.Points.Item(i).YValues(0)), 2)
                 Next
 
                 ' A line with a single point draws nothing visible, so one month is shown as a
                 ' column.
                 If (dt.Rows.Count = 1) Then
-                    serieogseries.ChartType = SeriesChartType.Column
-                    serieogseries.BorderWidth = 0
+                    profitSeries.ChartType = SeriesChartType.Column
+                    profitSeries.BorderWidth = 0
                 End If
 
 
-                Profitability_Chart.Series.Add(millingseries)
-                Profitability_Chart.Series.Add(messingseries)
-                Profitability_Chart.Series.Add(serieogseries)
+                Profitability_Chart.Series.Add(grossSeries)
+                Profitability_Chart.Series.Add(costSeries)
+                Profitability_Chart.Series.Add(profitSeries)
 
                 ' The markup must define a chart area named "chartArea".
                 Profitability_Chart.ChartAreas("chartArea").AxisX.Title = "Month/Year"

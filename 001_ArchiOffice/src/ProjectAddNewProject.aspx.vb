@@ -1344,7 +1344,7 @@ Public Class ProjectAddNewProject
     Private Sub Add_Project_Misc(ByVal prjid As Guid)
         Try
             Dim gId As Guid = Guid.NewGuid
-            Dim espm As New project_misc(CStr(gId.ToString))
+            Dim espm As New project_misc(gId.ToString)
             Dim qry As String
             qry = "SELECT default_area_unit_of_measure FROM preferences;"
             qry = mdlData.gf_ExecuteQueryScalar(qry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))

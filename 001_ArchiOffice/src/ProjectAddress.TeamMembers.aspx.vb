@@ -92,19 +92,19 @@ Partial Public Class ProjectAddress : Inherits System.Web.UI.Page
         txtStartDate.Text = If(CType(dt.Rows(0).Item("start_date") & "", String) <> "", AOCulture.gf_ApplyDateFormat(CType(AOCulture.gf_ConvertToSystemDate(dt.Rows(0).Item("start_date").ToString), String)), "")
         txtEndDate.Text = If(CType(dt.Rows(0).Item("end_date") & "", String) <> "", AOCulture.gf_ApplyDateFormat(CType(AOCulture.gf_ConvertToSystemDate(dt.Rows(0).Item("end_date").ToString), String)), "")
         ' Each flag box is checked only when the stored value is neither "0" nor empty.
-        If CType(dt.Rows(0).Item("flag_active") <> "0" And CType(dt.Rows(0).Item("flag_active").ToString, String) <> "", Boolean) Then
+        If CType(dt.Rows(0).Item("flag_active") <> "0" And dt.Rows(0).Item("flag_active").ToString <> "", Boolean) Then
           chkActive.Checked = True
         Else
           chkActive.Checked = False
         End If
 
 
-        If CType(dt.Rows(0).Item("flag_hourly_fee").ToString, String) <> "0" And CType(dt.Rows(0).Item("flag_hourly_fee").ToString, String) <> "" Then
+        If dt.Rows(0).Item("flag_hourly_fee").ToString <> "0" And dt.Rows(0).Item("flag_hourly_fee").ToString <> "" Then
           chkHourly.Checked = True
         Else
           chkHourly.Checked = False
         End If
-        If CType(dt.Rows(0).Item("flag_hourly_cap").ToString, String) <> "0" And CType(dt.Rows(0).Item("flag_hourly_cap").ToString, String) <> "" Then
+        If dt.Rows(0).Item("flag_hourly_cap").ToString <> "0" And dt.Rows(0).Item("flag_hourly_cap").ToString <> "" Then
           chkCap.Checked = True
         Else
           chkCap.Checked = False
@@ -142,7 +142,7 @@ Partial Public Class ProjectAddress : Inherits System.Web.UI.Page
       ' This runs after the child-count check, so the row's node_has_children flag decides the job
       ' code tree's final visibility. fp_fillCheckList has already run for any node without tree
       ' children.
-      If CType(dt.Rows(0).Item("node_has_children").ToString, String) = "1" Then
+      If dt.Rows(0).Item("node_has_children").ToString = "1" Then
         treeviewJobCodes.Visible = False
       Else
         treeviewJobCodes.Visible = True

@@ -206,16 +206,16 @@ Public Class ProjectAwardDetailView
                 End If
 
                 If txt_Award_Name.Text <> "" Then
-                    .name = CType(txt_Award_Name.Text, String)
+                    .name = txt_Award_Name.Text
                 End If
                 If txt_Des.Text <> "" Then
-                    .description = CType(txt_Des.Text, String)
+                    .description = txt_Des.Text
                 End If
                 If txt_Year.Text <> "" Then
                     .award_year = CType(txt_Year.Text, Short?)
                 End If
                 If hdn_imgpath.Value <> "" Then
-                    .award_image = CType(hdn_imgpath.Value, String)
+                    .award_image = hdn_imgpath.Value
                 End If
                 .sort_order = CType(1, Short?)
                 If hdn_ProjectAwardId.Value <> "" Then

@@ -23,7 +23,7 @@ Public Class ProjectCheckListTaskView
 
         If Not IsPostBack Then
             If Session("ProjectSec") Is Nothing Then Session("ProjectSec") = LorleNia.Security.gf_getSecurity(LorleNia.Security.SecModules.Projects)
-            If Session("ProjectSec")(15) = "0" Then
+            If Session("ProjectSec")(eProjectSec.Delete) = "0" Then
 
                 hdnDelTask.Value = "0"
             Else
@@ -269,7 +269,7 @@ Public Class ProjectCheckListTaskView
                 If blncheck Then
                     With objtaskuser
                         .project_task_user_id = Guid.NewGuid
-                        .user_id = Guid.Parse(CStr((DirectCast(gridrow.FindControl("lbluser_id"), Label)).Text))
+                        .user_id = Guid.Parse(DirectCast(gridrow.FindControl("lbluser_id"), Label).Text)
                         .task_id = Guid.Parse(CStr(Me.ViewState("Task_Id")))
                         .ol_client_id = 1
                         .Insert_project_task_user()

@@ -120,7 +120,7 @@ Partial Public Class ProjectCheckListsFilters
 
         numTask = "SELECT count(project_phase_id) FROM project_phase WHERE parent_id = '" & _
                         ff_SqlText(Request.QueryString("pid")) & "'"
-        numTask = mdlData.gf_ExecuteQueryScalar(numTask, HttpContext.Current.Session("cnGlobal")).ToString
+        numTask = mdlData.gf_ExecuteQueryScalar(numTask, HttpContext.Current.Session("cnGlobal"))
         If numTask = "" Or numTask = "0" Then
             hdnPhaseHasChild.Value = "False"
         Else
@@ -244,7 +244,7 @@ Partial Public Class ProjectCheckListsFilters
                     " OR parent_id IN (select project_task_id from project_task" &
                     " WHERE project_task_id = '" & id.ToString & "'  OR parent_id = '" & id.ToString & "'))))"
 
-            oResult = DirectCast(mdlData.gf_ExecuteQueryScalar(oSql, HttpContext.Current.Session("cnGlobal")), String)
+            oResult = mdlData.gf_ExecuteQueryScalar(oSql, HttpContext.Current.Session("cnGlobal"))
 
             If oResult <> "0" Then
                 hdnUsedinTE.Value = "1"

@@ -270,8 +270,8 @@ Partial Public Class ProjectDocumentInfoView
     End Sub
 
     Private Sub grd_Contacts_DeleteCommand(source As Object, e As System.Web.UI.WebControls.DataGridCommandEventArgs) Handles grd_Contacts.DeleteCommand
-        Dim outilreq As New document_contact
-        outilreq.Delete_document_contact(Guid.Parse(e.Item.Cells(0).Text), "")
+        Dim objDocumentContact As New document_contact
+        objDocumentContact.Delete_document_contact(Guid.Parse(e.Item.Cells(0).Text), "")
         fp_bind_grdcontacts()
     End Sub
 

@@ -34,7 +34,7 @@ Partial Public Class ProjectDrawingDetailView
                 End If
 
                 'Security when deleteing drawing in multiProject module
-                If Session("DrawingSec")(4) = 0 And (Not Session("gs_user_id") = CType(Request.QueryString("createUserID"), String)) Then
+                If Session("DrawingSec")(4) = 0 And (Not Session("gs_user_id") = Request.QueryString("createUserID")) Then
                     hdndelall.Value = "false"
                 Else
                     hdndelall.Value = "true"
@@ -42,7 +42,7 @@ Partial Public Class ProjectDrawingDetailView
 
                 ViewState("DrawingID") = Request.QueryString("drawingID")
                 Session("Drawing_ID") = Request.QueryString("drawingID")
-                hdn_drawingID.Value = CStr(Request.QueryString("drawingID")) & ""
+                hdn_drawingID.Value = Request.QueryString("drawingID") & ""
 
                 If Request.QueryString("Project_ID") <> Nothing Then
                     ViewState("Project_ID") = Request.QueryString("Project_ID")
@@ -90,36 +90,36 @@ Partial Public Class ProjectDrawingDetailView
                 q_project = ""
             End If
 
-            Dim caq As String = ""
+            Dim sSQL As String = ""
 
-            caq = "SELECT D.drawing_id, D.drawing_nr + ': ' + D.title as title, D.clc_project_number,D.clc_project_name,D.create_date,D.latest_revision, D.status_id, D.date_issued,D.comments,D.clc_project_name_full,D.status_id,ut.clc_user_name, Dp.project_id " & _
+            sSQL = "SELECT D.drawing_id, D.drawing_nr + ': ' + D.title as title, D.clc_project_number,D.clc_project_name,D.create_date,D.latest_revision, D.status_id, D.date_issued,D.comments,D.clc_project_name_full,D.status_id,ut.clc_user_name, Dp.project_id " & _
                         "FROM drawing D INNER JOIN drawing_project DP ON D.drawing_id = DP.drawing_id " & _
                         "LEFT OUTER JOIN [user_table] ut on D.created_by_id=ut.user_id " & _
                         "WHERE D.ol_client_id =1 "
             If Not q_project = "" Then
-                caq = caq & "AND DP.project_id = '" & Replace(q_project, "'", "''") & "' "
+                sSQL = sSQL & "AND DP.project_id = '" & Replace(q_project, "'", "''") & "' "
             End If
 
             If Not ddlfilterStatus.SelectedItem.Text = "" Then
-                caq = caq & "AND D.status_id = '" & Replace(ddlfilterStatus.SelectedItem.Value, "'", "''") & "' "
+                sSQL = sSQL & "AND D.status_id = '" & Replace(ddlfilterStatus.SelectedItem.Value, "'", "''") & "' "
             End If
 
             If Not ddlfilterCreatedBy.SelectedItem.Text = "" Then
-                caq = caq & "AND D.created_by_id = '" & Replace(ddlfilterCreatedBy.SelectedItem.Value, "'", "''") & "' "
+                sSQL = sSQL & "AND D.created_by_id = '" & Replace(ddlfilterCreatedBy.SelectedItem.Value, "'", "''") & "' "
             End If
 
             If Not txtFilterFrom.Text = "" Then
                 If Not txtFilterTo.Text = "" Then
-                    caq = caq & "AND	D.date_issued BETWEEN " & "'" & Replace(CType(txtFilterFrom.Text, String), "'", "''") & "' AND '" & Replace(txtFilterTo.Text, "'", "''") & "' "
+                    sSQL = sSQL & "AND	D.date_issued BETWEEN " & "'" & Replace(txtFilterFrom.Text, "'", "''") & "' AND '" & Replace(txtFilterTo.Text, "'", "''") & "' "
                 End If
             End If
 
 
-            caq &= " ORDER BY D.date_issued DESC;"
+            sSQL &= " ORDER BY D.date_issued DESC;"
 
             dt = New DataTable
             Dim cnn As SqlClient.SqlConnection = System.Web.HttpContext.Current.Session("cnGlobal")
-            dt = gf_GetDataTable2(cnn, caq)
+            dt = gf_GetDataTable2(cnn, sSQL)
 
             If dt IsNot Nothing Then
                 If dt.Rows.Count > 0 Then
@@ -141,7 +141,7 @@ Partial Public Class ProjectDrawingDetailView
             Dim dr As DataRow
             Dim dt As DataTable
             Dim q_project As String
-            Dim caq As String
+            Dim sSQL As String
 
             q_project = ViewState("Project_ID")
 
@@ -149,8 +149,8 @@ Partial Public Class ProjectDrawingDetailView
                 q_project = ""
             End If
 
-            caq = ""
-            caq = "SELECT DISTINCT U.clc_user_name , D.created_by_id " + _
+            sSQL = ""
+            sSQL = "SELECT DISTINCT U.clc_user_name , D.created_by_id " + _
                     "FROM drawing D " + _
                     "INNER JOIN [user_table] U ON D.created_by_id = U.user_id " + _
                     "INNER JOIN drawing_project DP ON D.drawing_id = DP.drawing_id " + _
@@ -158,15 +158,15 @@ Partial Public Class ProjectDrawingDetailView
                     "WHERE D.ol_client_id = 1 "
 
             If Not q_project = "" Then
-                caq = caq & "AND DP.project_id = '" & Replace(q_project, "'", "''") & "' "
+                sSQL = sSQL & "AND DP.project_id = '" & Replace(q_project, "'", "''") & "' "
             Else
-                caq = caq & "AND DP.project_id is NULL "
+                sSQL = sSQL & "AND DP.project_id is NULL "
             End If
-            caq = caq & "ORDER BY U.clc_user_name ASC;"
+            sSQL = sSQL & "ORDER BY U.clc_user_name ASC;"
 
             dt = New DataTable
             Dim cnn As SqlClient.SqlConnection = System.Web.HttpContext.Current.Session("cnGlobal")
-            dt = gf_GetDataTable2(cnn, caq)
+            dt = gf_GetDataTable2(cnn, sSQL)
 
             dr = dt.NewRow
             dr.Item(1) = Guid.Empty
@@ -180,19 +180,19 @@ Partial Public Class ProjectDrawingDetailView
             dt.Dispose()
 
             'status
-            caq = "SELECT DISTINCT VLV.description,VLV.vl_values_id " + _
+            sSQL = "SELECT DISTINCT VLV.description,VLV.vl_values_id " + _
                     "FROM drawing D " + _
                     "INNER JOIN drawing_project DP ON D.drawing_id = DP.drawing_id " + _
                     "INNER JOIN value_lists_values VLV ON D.status_id = VLV.vl_values_id " + _
                     "WHERE D.ol_client_id = 1 "
             If Not q_project = "" Then
-                caq = caq & "AND DP.project_id = '" & Replace(q_project, "'", "''") & "' "
+                sSQL = sSQL & "AND DP.project_id = '" & Replace(q_project, "'", "''") & "' "
             Else
-                caq = caq & "AND DP.project_id is NULL "
+                sSQL = sSQL & "AND DP.project_id is NULL "
             End If
-            caq = caq & "ORDER BY VLV.description ASC;"
+            sSQL = sSQL & "ORDER BY VLV.description ASC;"
             cnn = System.Web.HttpContext.Current.Session("cnGlobal")
-            dt = gf_GetDataTable2(cnn, caq)
+            dt = gf_GetDataTable2(cnn, sSQL)
 
             dr = dt.NewRow
             dr.Item(0) = ""

@@ -65,8 +65,8 @@ Partial Public Class ProjectGeneral
                 Exit Sub
             End If
             Dim mStrname As String = CType(sender, GridView).ID
-            Dim mEtqLevel As String = mStrname.Substring(mStrname.Length - 1, 1)
-            mStrname = mStrname.Replace(mEtqLevel, mEtqLevel + 1)
+            Dim lastChar As String = mStrname.Substring(mStrname.Length - 1, 1)
+            mStrname = mStrname.Replace(lastChar, lastChar + 1)
             If .DataItem("node_has_children") & "" = "1" Then
                 Dim mController2 As WebControls.GridView
                 mController2 = CType(e.Row.FindControl(mStrname), System.Web.UI.WebControls.GridView)
@@ -92,8 +92,8 @@ Partial Public Class ProjectGeneral
                 Exit Sub
             End If
             Dim mStrname As String = CType(sender, GridView).ID
-            Dim mEtqLevel As String = mStrname.Substring(mStrname.Length - 1, 1)
-            mStrname = mStrname.Replace(mEtqLevel, mEtqLevel + 1)
+            Dim lastChar As String = mStrname.Substring(mStrname.Length - 1, 1)
+            mStrname = mStrname.Replace(lastChar, lastChar + 1)
             If .DataItem("node_has_children") & "" = "1" Then
                 Dim mController2 As WebControls.GridView
                 mController2 = CType(e.Row.FindControl(mStrname), System.Web.UI.WebControls.GridView)

@@ -702,7 +702,7 @@ Partial Class ProjectLogs
 
         If Not (e.Item.ItemType = ListItemType.Footer Or e.Item.ItemType = ListItemType.Header) Then
             Dim strNoteID As String
-            strNoteID = CType(e.Item.Cells(0).Text, String)
+            strNoteID = e.Item.Cells(0).Text
 
 
             If Session("ProjectSec")(36) = "0" And Session("gs_user_id") = CType(e.Item.FindControl("hdnuserid"), HiddenField).Value _
@@ -780,8 +780,8 @@ Partial Class ProjectLogs
             Dim strSubmittalID As String
             Dim strCreatedUserID As String
 
-            strSubmittalID = CType(e.Item.Cells(0).Text, String)
-            strCreatedUserID = CType(e.Item.Cells(11).Text, String)
+            strSubmittalID = e.Item.Cells(0).Text
+            strCreatedUserID = e.Item.Cells(11).Text
 
             If Session("ProjectSec")(51) = "0" And (Session("gs_user_id").ToString = strCreatedUserID) Or _
             Session("ProjectSec")(52) = "0" And Session("gs_user_id").ToString <> strCreatedUserID Then
@@ -833,7 +833,7 @@ Partial Class ProjectLogs
         If Not (e.Item.ItemType = ListItemType.Footer Or e.Item.ItemType = ListItemType.Header) Then
             Dim strDrawingID As String
             Dim strMessage As String = ""
-            strDrawingID = CType(e.Item.Cells(0).Text, String)
+            strDrawingID = e.Item.Cells(0).Text
 
             If Session("ProjectSec")(45) = "0" And Session("gs_user_id") = CType(e.Item.FindControl("hdndrawinguserid"), HiddenField).Value _
             Or (Session("ProjectSec")(46) = "0" And Session("gs_user_id") <> CType(e.Item.FindControl("hdndrawinguserid"), HiddenField).Value) Then
@@ -966,7 +966,7 @@ Partial Class ProjectLogs
 
         If Not (e.Item.ItemType = ListItemType.Footer Or e.Item.ItemType = ListItemType.Header) Then
             Dim strRFIID As String
-            strRFIID = CType(e.Item.Cells(0).Text, String)
+            strRFIID = e.Item.Cells(0).Text
 
             If Session("ProjectSec")(57) = "0" And Session("gs_user_id") = CType(e.Item.FindControl("hdnRFIuserid"), HiddenField).Value _
             Or (Session("ProjectSec")(58) = "0" And Session("gs_user_id") <> CType(e.Item.FindControl("hdnRFIuserid"), HiddenField).Value) Then

@@ -55,9 +55,9 @@ Partial Public Class ProjectOptions
             ' The grid ID must end in a digit, or CDbl throws. Replace changes every occurrence of
             ' that digit, so the ID should hold it only once. For example, "ProjectPhaseGrd1"
             ' gives "ProjectPhaseGrd2".
-            Dim CurryStr2 As String = grdCUIID.Substring(CInt(grdCUIID.Length) - 1, 1)
+            Dim lastChar As String = grdCUIID.Substring(grdCUIID.Length - 1, 1)
 
-            grdCUIID = grdCUIID.Replace(CurryStr2, CStr(CDbl(CurryStr2) + 1))
+            grdCUIID = grdCUIID.Replace(lastChar, CStr(CDbl(lastChar) + 1))
             If e.Row.RowType = DataControlRowType.DataRow Then
                 Dim lbl As Label
                 lbl = TryCast(e.Row.FindControl("percentagelbl"), Label)
@@ -199,8 +199,8 @@ Partial Public Class ProjectOptions
             ' shown formatted.
             AOCulture.gf_ApplyFormat(AOCulture.Format.Currency, pocfeeTxb, hourlyAmountTxb, txtTotActFee, txtTotPastAmt, txtTotCurrAmt, txtTotRem, txtRetAvail, txtRetApply, txtInvAmt, txtInvBal)
             Dim numValue = txtannualrate.Text
-            Dim score As Decimal = 0
-            If Decimal.TryParse(numValue, score) Then
+            Dim annualRate As Decimal = 0
+            If Decimal.TryParse(numValue, annualRate) Then
                 ' The rate is stored as a plain percent. 12.5 becomes 0.125, which "P" shows as a
                 ' percentage with two decimals in the current culture's layout.
                 txtannualrate.Text = (Single.Parse(txtannualrate.Text) / 100).ToString("P")

@@ -7,7 +7,6 @@ Imports System.Web.UI
 Imports System.Web.UI.WebControls
 Imports System.Web.Security
 Imports System.Web.HttpServerUtility
-Imports AODevExpress
 
 
 Partial Public Class ProjectOptions

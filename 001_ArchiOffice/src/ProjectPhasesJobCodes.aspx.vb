@@ -1,5 +1,4 @@
 Imports System.Data.SqlClient
-Imports Garrotix.ImportExport.Common
 
 Partial Public Class ProjectPhasesJobCodes
     Inherits System.Web.UI.Page
@@ -540,9 +539,9 @@ Partial Public Class ProjectPhasesJobCodes
         Dim pjc As pref_phases_job_codes = New pref_phases_job_codes()
 
         For _row As Integer = 0 To gridCheckList.Items.Count() - 1
-            If (CStr(gridCheckList.Items(_row).Cells(0).Text & "") <> "&nbsp;" And CStr(gridCheckList.Items(_row).Cells(0).Text & "") <> "") AndAlso CInt(CType(gridCheckList.Items(_row).FindControl("chkAssignedFlag"), CheckBox).Checked) = 0 Then
-                pjc.Delete_pref_phases_job_codes(Guid.Parse(CStr(gridCheckList.Items(_row).Cells(0).Text & "")))
-            ElseIf (CStr(gridCheckList.Items(_row).Cells(0).Text & "") = "&nbsp;" Or CStr(gridCheckList.Items(_row).Cells(0).Text & "") = "") AndAlso CInt(CType(gridCheckList.Items(_row).FindControl("chkAssignedFlag"), CheckBox).Checked) <> 0 Then
+            If (gridCheckList.Items(_row).Cells(0).Text & "" <> "&nbsp;" And gridCheckList.Items(_row).Cells(0).Text & "" <> "") AndAlso CInt(CType(gridCheckList.Items(_row).FindControl("chkAssignedFlag"), CheckBox).Checked) = 0 Then
+                pjc.Delete_pref_phases_job_codes(Guid.Parse(gridCheckList.Items(_row).Cells(0).Text & ""))
+            ElseIf (gridCheckList.Items(_row).Cells(0).Text & "" = "&nbsp;" Or gridCheckList.Items(_row).Cells(0).Text & "" = "") AndAlso CInt(CType(gridCheckList.Items(_row).FindControl("chkAssignedFlag"), CheckBox).Checked) <> 0 Then
                 'ignore,, sababa they are duplicated or deleted, header is one
             End If
         Next
@@ -653,8 +652,8 @@ Partial Public Class ProjectPhasesJobCodes
             _sSql = "SELECT COUNT(pref_phase_id) FROM pref_phases WHERE parent_id='" + fp_SqlGuid(treeviewJobCodes.SelectedNode.Parent.Value) + "'"
             _sSql = mdlData.gf_ExecuteQueryScalar(_sSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
             If CInt(_sSql) = 0 Then
-                Dim _jcbool As New pref_job_codes
-                _jcbool.Update_pref_job_codes(System.Guid.Parse(treeviewJobCodes.SelectedNode.Parent.Value))
+                Dim parentJobCode As New pref_job_codes
+                parentJobCode.Update_pref_job_codes(System.Guid.Parse(treeviewJobCodes.SelectedNode.Parent.Value))
             End If
         End If
 

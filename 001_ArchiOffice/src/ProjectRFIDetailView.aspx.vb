@@ -77,10 +77,10 @@ Public Class ProjectRFIDetailView
 
         End Try
 
-        'Fix for AO-133: Set start date and end date controls' format as the Date pattern from hidden fields
+        ' Set the start and end date boxes' format from the Date pattern in the hidden fields
         AOCulture.gf_AddDateFormatInfo(Me)
         If Page.IsPostBack Then
-            'AO-4607: Left textboxes auto format date values only when focus out
+            ' The left date boxes format their values only on focus out
             AOCulture.gf_RemoveFormat(AOCulture.Format.Date, txtfilterRFIFrom, txtfilterRFITo)
         End If
 
@@ -161,7 +161,7 @@ Public Class ProjectRFIDetailView
 			hdnModule.Value = "?page=" & Request.QueryString("LogPage")
 		End If
 
-        'Fix for AO-133
+        ' Show the filter dates in the user's date format
         AOCulture.gf_ApplyFormat(AOCulture.Format.Date, txtfilterRFIFrom, txtfilterRFITo)
     End Sub
 

@@ -4,7 +4,6 @@ Imports System.Data.SqlClient
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
 Imports System.Web.HttpContext
-Imports adoHD
 Imports Jayrock.Json
 
 Partial Public Class ProjectRoles
@@ -79,7 +78,7 @@ Partial Public Class ProjectRoles
         lObj_RL.Insert_value_lists_values()
 
         'code for default focus on last (-1)entry after Add button
-        lsAddedRecord = CStr(lObj_RL.vl_values_id.ToString)
+        lsAddedRecord = lObj_RL.vl_values_id.ToString
 
         bindGrid()
         'code for default focus on last(-1) entry after Add button

@@ -161,7 +161,6 @@ Public Class ProjectSF330
             ViewState("fs_LastSortOrder") = "ASC"
         End If
 
-        ' OL-608 \ 20130924
         ' Sort uses Sql so the hdnBufferState value is going to contain no value change 
         ' record because it not been load from sql.
         bindGrid()
@@ -175,7 +174,7 @@ Public Class ProjectSF330
 
             ' Only rows whose hidden field holds "RowChanged" are written back; all other rows are
             ' skipped.
-            If CStr(CType(gridSF330.Items(lintGrowingID).FindControl("hdnRowChanged"), System.Web.UI.WebControls.HiddenField).Value & "") = "RowChanged" Then
+            If CType(gridSF330.Items(lintGrowingID).FindControl("hdnRowChanged"), System.Web.UI.WebControls.HiddenField).Value & "" = "RowChanged" Then
             Else
                 Continue For
             End If

@@ -75,9 +75,9 @@ Public Class ProjectSubmittals
     End Sub
 
     Private Sub gridSubmittals_DeleteCommand(source As Object, e As DataGridCommandEventArgs) Handles gridSubmittals.DeleteCommand
-        Dim cord As New value_lists_values
+        Dim vlValue As New value_lists_values
         ' The first cell holds the row's vl_values_id as GUID text.
-        cord.Delete_value_lists_values(Guid.Parse(e.Item.Cells(0).Text))
+        vlValue.Delete_value_lists_values(Guid.Parse(e.Item.Cells(0).Text))
         bindGrid()
     End Sub
 #End Region

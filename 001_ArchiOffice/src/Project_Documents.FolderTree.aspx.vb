@@ -348,11 +348,11 @@ Partial Public Class Project_Documents
     End Function
     Private Sub InsertDocument(uncpath As String, prefdoctypeid As String)
         Try
-            Dim d1co As Document = New Document
+            Dim oDoc As Document = New Document
             Dim oPrj As New document_project
             Dim sQuery As String
 
-            With d1co
+            With oDoc
                 .document_id = Guid.NewGuid
                 .create_date = Date.Now
                 .modify_date = AOCulture.gf_ConvertToSystemDate(File.GetLastWriteTime(uncpath))
@@ -390,9 +390,9 @@ Partial Public Class Project_Documents
 
             With oPrj
                 .document_project_id = Guid.NewGuid
-                .document_id = d1co.document_id
+                .document_id = oDoc.document_id
                 .ol_client_id = 1
-                .project_id = d1co.clc_project_id
+                .project_id = oDoc.clc_project_id
                 .Insert_document_project()
             End With
 
@@ -450,7 +450,7 @@ Partial Public Class Project_Documents
                     .clc_project_name = Session("pname")
                     .clc_project_id = Guid.Parse(Session("pid"))
                     sSql = "SELECT  document_id from document where file_unc_path='" & tvDocuments.SelectedNode.Value.Split(CChar("^"))(2).Replace("/", "\").Replace("'", "''") & "' AND clc_project_id='" & Session("pid") & "';"
-                    .parent_id = Guid.Parse(mdlData.gf_ExecuteQueryScalar(sSql, Session("cnGlobal")).ToString)
+                    .parent_id = Guid.Parse(mdlData.gf_ExecuteQueryScalar(sSql, Session("cnGlobal")))
 
                     .clc_project_name_full = .clc_project_number & ": " & .clc_project_name
                     .document_status = "Active"

@@ -39,7 +39,7 @@ Partial Public Class Project_Documents
             Dim parpid As String = getparent(d("parent_id").ToString())
             ' getparent returns "id^name". Rows whose parent template has an empty name are
             ' skipped.
-            If DirectCast(parpid.Split("^"c)(1), String) <> "" Then
+            If parpid.Split("^"c)(1) <> "" Then
                 Dim documentPath As String
                 ' When a template has no file_name, its file_title names the folder. getparent
                 ' applies the same rule.

@@ -136,8 +136,8 @@ Partial Class SubmittalsList
 
     Private Sub GridSubmittalsList_RowDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles GridSubmittalsList.RowDataBound
         If e.Row.RowType = DataControlRowType.DataRow Then
-            Dim SubmittalID As String = CType(DirectCast(e.Row.FindControl("hdnsubmittalid"), System.Web.UI.WebControls.HiddenField).Value, String)
-            Dim UserID As String = CType(DirectCast(e.Row.FindControl("hdnSubmuserid"), System.Web.UI.WebControls.HiddenField).Value, String)
+            Dim SubmittalID As String = DirectCast(e.Row.FindControl("hdnsubmittalid"), System.Web.UI.WebControls.HiddenField).Value
+            Dim UserID As String = DirectCast(e.Row.FindControl("hdnSubmuserid"), System.Web.UI.WebControls.HiddenField).Value
             ' Item 12 = "0" means no right to view one's own submittals, and item 13 = "0" means
             ' no right to view others'. The user IDs are compared as strings.
             If Session("Submittal")(12) = "0" And Session("gs_user_id") = UserID Then

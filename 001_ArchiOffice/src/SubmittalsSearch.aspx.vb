@@ -49,7 +49,7 @@ Public Class SubmittalsSearch
                 Search.gf_InitilizeControlsValues(Me, "SubmittalsSearchFindControl")
             End If
 
-            'RELEASE 3: CR FLX00111: Add report button to search screen
+            ' From the Report Center: report a count instead of listing
             If Search.gb_RequestFromReportCenter Then
                 ' This is kept in a field because the search runs later in the same request and
                 ' needs to know whether to report a count instead of transferring.
@@ -104,7 +104,6 @@ Public Class SubmittalsSearch
             ' The page query value is passed on to the list form.
             ls_SearchURL = "../ListForms/SubmittalsList.aspx?requestFromSearch=true&page=" & Request.QueryString("page")
 
-            'RELEASE 3: CR FLX00111: Add report button to search screen
             'Change the redirect URL' if it's from the report center
             If Search.gb_RequestFromReportCenter Then
                 ls_SearchURL = Search.ReportCenterURL

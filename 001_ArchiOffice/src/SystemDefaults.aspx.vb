@@ -114,7 +114,7 @@ Public Class SystemDefaults
             ' Before the rebind in btnAddRecord_Click this holds the new record's GUID. When the
             ' matching row binds, it is replaced by that row's index so the caller can select the
             ' row.
-            If CStr(lsAddedRecord & "") <> "" AndAlso lsAddedRecord = e.Item.Cells(0).Text Then
+            If lsAddedRecord & "" <> "" AndAlso lsAddedRecord = e.Item.Cells(0).Text Then
                 lsAddedRecord = CStr(e.Item.ItemIndex)
             End If
         End If
@@ -147,7 +147,7 @@ Public Class SystemDefaults
         For c = 0 To gridDefault.Items.Count - 1
 
             'Only save the caption IF THE ROW HAS CHANGED
-            If CStr(CType(gridDefault.Items(c).FindControl("hdnRowChanged"), HiddenField).Value & "") <> "RowChanged" Then
+            If CType(gridDefault.Items(c).FindControl("hdnRowChanged"), HiddenField).Value & "" <> "RowChanged" Then
                 Continue For
             Else
                 ' The flag is cleared so a later save in the same page life does not write the row

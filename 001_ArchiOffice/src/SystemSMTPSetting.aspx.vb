@@ -242,11 +242,9 @@ Public Class SystemSMTPSetting
                                        ByVal pSubject As String, _
                                        ByVal pMessage As String) As String
 
-        Dim _strReturn As String
-
         Dim _SmtpClient As New System.Net.Mail.SmtpClient()
         Dim _MailMsg As New System.Net.Mail.MailMessage()
-        Dim _strSmtpServer As String = ""
+        Dim _strSetting As String = ""
         Dim MailServer As String = ""
         Dim serverPort As String = ""
         Dim _intUserId As String = Session("gs_UserID")
@@ -256,10 +254,10 @@ Public Class SystemSMTPSetting
         Try
 
 
-            _strSmtpServer = gf_GetSettings("", "SMTPOUTGOINGMAILSERVER", "", False)
+            _strSetting = gf_GetSettings("", "SMTPOUTGOINGMAILSERVER", "", False)
 
-            If _strSmtpServer.Trim <> "" Then
-                _SmtpClient.Host = _strSmtpServer
+            If _strSetting.Trim <> "" Then
+                _SmtpClient.Host = _strSetting
             Else
                 ' This message is only shown if Send later fails, through the general branch of
                 ' the inner Catch.
@@ -282,12 +280,12 @@ Public Class SystemSMTPSetting
                 If _intNeedAuth Then
 
                     'Define SMTP credentials
-                    _strSmtpServer = gf_GetSettings("", "SMTPOUTGOINGMAILSERVER", "", False)
+                    _strSetting = gf_GetSettings("", "SMTPOUTGOINGMAILSERVER", "", False)
 
-                    If _strSmtpServer <> "" Then
-                        _SmtpClient.Host = _strSmtpServer
+                    If _strSetting <> "" Then
+                        _SmtpClient.Host = _strSetting
 
-                        MailServer = _strSmtpServer
+                        MailServer = _strSetting
 
                     End If
 
@@ -300,18 +298,18 @@ Public Class SystemSMTPSetting
                         _strErrMsg = "Please specify SMTP Server Port Number."
                     End If
 
-                    _strSmtpServer = gf_GetSettings("", "SMTPDELIVERYMETHOD", "", "String")
+                    _strSetting = gf_GetSettings("", "SMTPDELIVERYMETHOD", "", "String")
 
-                    If _strSmtpServer <> "" Then
-                        Dim _csSD As String = UCase(_strSmtpServer)
-                        If _csSD = "1" Then
+                    If _strSetting <> "" Then
+                        Dim settingCode As String = UCase(_strSetting)
+                        If settingCode = "1" Then
                             _SmtpClient.DeliveryMethod = System.Net.Mail.SmtpDeliveryMethod.Network
 
-                        ElseIf _csSD = "2" Then
+                        ElseIf settingCode = "2" Then
                             _SmtpClient.PickupDirectoryLocation = gf_GetSettings("", "SMTPPICKUPDIRNAME", "", "String")
                             _SmtpClient.DeliveryMethod = System.Net.Mail.SmtpDeliveryMethod.SpecifiedPickupDirectory
 
-                        ElseIf _csSD = "3" Then
+                        ElseIf settingCode = "3" Then
                             _SmtpClient.DeliveryMethod = System.Net.Mail.SmtpDeliveryMethod.PickupDirectoryFromIis
                         Else
 
@@ -326,28 +324,26 @@ Public Class SystemSMTPSetting
                     Dim creds As New NetworkCredential
 
 
-                    _strSmtpServer = gf_GetSettings("", "SMTPAUTHTYPE", "", "String")
+                    _strSetting = gf_GetSettings("", "SMTPAUTHTYPE", "", "String")
 
-                    If _strSmtpServer <> "" Then
-                        Dim _csSD As String = UCase(_strSmtpServer)
-                        If _csSD = "1" Then
+                    If _strSetting <> "" Then
+                        Dim settingCode As String = UCase(_strSetting)
+                        If settingCode = "1" Then
                             _SmtpClient.UseDefaultCredentials = False
 
-                        ElseIf _csSD = "3" Then
-                            Dim auText = ""
-                            Dim apText = ""
+                        ElseIf settingCode = "3" Then
                             _SmtpClient.UseDefaultCredentials = True
 
-                            _strSmtpServer = gf_GetSettings("", "smtpLoginID", "", "String")
+                            _strSetting = gf_GetSettings("", "smtpLoginID", "", "String")
 
-                            If _strSmtpServer <> "" Then
-                                creds.UserName = _strSmtpServer
+                            If _strSetting <> "" Then
+                                creds.UserName = _strSetting
                             End If
 
-                            _strSmtpServer = gf_GetSettings("", "smtpPassword", "", "String")
+                            _strSetting = gf_GetSettings("", "smtpPassword", "", "String")
 
-                            If _strSmtpServer <> "" Then
-                                creds.Password = ArchiOfficeAdmin.mdlGProc.DoDecrypt(_strSmtpServer)
+                            If _strSetting <> "" Then
+                                creds.Password = ArchiOfficeAdmin.mdlGProc.DoDecrypt(_strSetting)
                             End If
 
                             _SmtpClient.Credentials.GetCredential(MailServer, CInt(serverPort), "NTLM")
@@ -357,16 +353,16 @@ Public Class SystemSMTPSetting
 
                             _SmtpClient.UseDefaultCredentials = False
 
-                            _strSmtpServer = gf_GetSettings("", "smtpLoginID", "", "String")
+                            _strSetting = gf_GetSettings("", "smtpLoginID", "", "String")
 
-                            If _strSmtpServer <> "" Then
-                                creds.UserName = _strSmtpServer
+                            If _strSetting <> "" Then
+                                creds.UserName = _strSetting
                             End If
 
-                            _strSmtpServer = gf_GetSettings("", "smtpPassword", "", "String")
+                            _strSetting = gf_GetSettings("", "smtpPassword", "", "String")
 
-                            If _strSmtpServer <> "" Then
-                                creds.Password = ArchiOfficeAdmin.mdlGProc.DoDecrypt(_strSmtpServer)
+                            If _strSetting <> "" Then
+                                creds.Password = ArchiOfficeAdmin.mdlGProc.DoDecrypt(_strSetting)
                             End If
 
                             _SmtpClient.Credentials = creds
@@ -378,11 +374,11 @@ Public Class SystemSMTPSetting
             End If
             Try
 
-                _strSmtpServer = gf_GetSettings("", "SMTPUSESSL", "", "String")
-                If _strSmtpServer <> "" Then
+                _strSetting = gf_GetSettings("", "SMTPUSESSL", "", "String")
+                If _strSetting <> "" Then
                     ' The stored "-1" or "0" is converted to Boolean here. A value that cannot be
                     ' converted lands in the Catch below.
-                    _SmtpClient.EnableSsl = _strSmtpServer
+                    _SmtpClient.EnableSsl = _strSetting
                 End If
 
             Catch ex As Exception
@@ -390,8 +386,7 @@ Public Class SystemSMTPSetting
                 _strErrMsg = _strErrMsg & _
                             "Check SMTP Settings and Internet Connection."
 
-                _strReturn = _strErrMsg
-                Return _strReturn
+                Return _strErrMsg
             End Try
 
             ' With no To address, the message goes to the sender, so a test always has a
@@ -420,8 +415,7 @@ Public Class SystemSMTPSetting
 
                 _SmtpClient.Send(_MailMsg)
                 _strErrMsg = " Testing successful, Settings OK"
-                _strReturn = _strErrMsg
-                Return _strReturn
+                Return _strErrMsg
             Catch ex As Exception
                 'Failure sending mail.
                 If ex.Message = "Syntax error, command unrecognized. The server response was: Syntax error, command unrecognised." Then
@@ -446,16 +440,14 @@ Public Class SystemSMTPSetting
                     End If
                 End If
 
-                _strReturn = _strErrMsg
-                Return _strReturn
+                Return _strErrMsg
             End Try
            
         Catch ex As Exception
 
             ' Returns the raw exception message for failures outside the send itself, such as a
             ' bad port or bad address.
-            _strReturn = ex.Message
-            Return _strReturn
+            Return ex.Message
         End Try
 
 

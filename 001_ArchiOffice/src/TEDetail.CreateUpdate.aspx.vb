@@ -58,7 +58,6 @@ Partial Public Class TEDetail
             ' An Integer used as a condition is True for any nonzero value, so only 1 enables the
             ' block.
             If (_canEdit) Then
-                ' BQNX-176: Slip approved By not being saved with particular Employee Name
                 '' we are in a new 
                 If _timeexpObj.State = BoState.New Then
                     _timeexpObj.time_expense_id = Guid.NewGuid()
@@ -217,7 +216,7 @@ Partial Public Class TEDetail
                 _timeexpObj.flag_tax2 = If(hdnchkGST.Value.ToUpper <> "CHECKED", 0, 1)
                 _newParamList.Add("flag_tax2")
 
-                ''BQNX-20: to save PST 1\GST 2 along with flags
+                ' Saves tax1/tax2 (PST/GST) along with their flags
                 _timeexpObj.tax_method = hdntax_method.Value
                 ' tax_method comes from the hidden field as left by the branch above: "no_tax"
                 ' when the method was blank or no_tax, and empty when there is no job code.
@@ -292,7 +291,7 @@ Partial Public Class TEDetail
                         _timeexpObj.clc_slip_code = ddExpenseType.SelectedItem.Text
                         _newParamList.Add("clc_slip_code")
 
-                    End If ''BQNX-20: Fix Employee Role saving to null if it is empty.
+                    End If
                 ElseIf (ddRole.SelectedValue = "") Then
                     If _IsUpdate Then
 
@@ -457,7 +456,7 @@ Partial Public Class TEDetail
                         lblTEStatus.Text = "No Charge"
                     End If
                 End If
-                'BQNX-312: Support the feature of attaching Receipt with PRIDENIX time Expense
+                ' Support attaching a receipt with PRIDENIX time expense
                 Try
                     ' A receipt is uploaded only for expense slips with an employee set. On
                     ' update, flag_receipt 1 with an empty hdnreceiptName means the receipt was
@@ -496,7 +495,6 @@ Partial Public Class TEDetail
                 _timeexpObj.cost_rate = Math.Round(_timeexpObj.cost_rate, 3)
 
 
-                'BQNX-814  Time & Expense Approve/Approving Button Behaviour while editing not completed slip.
             End If
 
 
@@ -561,10 +559,8 @@ Partial Public Class TEDetail
             Hiddenstate.Value = "SAVED"
             datastate.Value = "NEW"
 
-            'BQNX-164 Set focus to the Label control on the page after save or cancel
+            ' Set focus to the Label control on the page after save or cancel
             Label1.Focus()
-
-            'BQNX-765 Non saved slips not remain after saving other slips
 
             fp_FillTEGrid("ALL")
 

@@ -89,7 +89,6 @@ Partial Public Class TEDetail
     ''' </summary>
     Public Shared Function gf_GetTEEmployees(ByVal loginuser As String) As DataTable
         Try
-            Dim dtEmployee As New DataTable
             Dim strSelect As String
 
             If LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_all") AndAlso LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_hours_all") AndAlso LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "edit_all") Then
@@ -98,9 +97,7 @@ Partial Public Class TEDetail
                 ' Single quotes are doubled so the user id stays inside the SQL string literal.
                 strSelect = "SELECT clc_user_name as User_Logon,User_ID,Initials FROM User_Table where (is_deleted is null or is_deleted =0) and rtrim(Ltrim(upper(status)))='ACTIVE' and user_id='" + loginuser.Replace("'", "''") + "' order by User_Logon ;"
             End If
-            dtEmployee = TypeHelper.gf_GetDataTable(strSelect)
-
-            Return dtEmployee
+            Return TypeHelper.gf_GetDataTable(strSelect)
         Catch ex As Exception
             Return Nothing
         End Try

@@ -1,4 +1,3 @@
-Imports PCDTB
 Imports System.Data
 Imports System.Data.SqlClient
 Imports System.Collections

@@ -55,7 +55,7 @@ Partial Public Class TransactionDetailPojectList
             transItemDetailGrd.DataBind()
 
 
-            setinvoiceFooter()
+            setProjectFooter()
 
         Catch ex As Exception
             Trace.TraceMode = TraceMode.SortByTime
@@ -171,7 +171,7 @@ Partial Public Class TransactionDetailPojectList
     End Sub
 
     ''' <summary>Footer totals: the client's project and retainer balances and the items' total.</summary>
-    Private Sub setinvoiceFooter()
+    Private Sub setProjectFooter()
         _projectbalance = 0 : _retainderbalance = 0 : _transaitemtotla = 0
         For Each row As DataRow In _transaction.HelperTable.Rows
             If Not IsDBNull(row("clc_t_project_balance")) Then _projectbalance += CDec(row("clc_t_project_balance"))

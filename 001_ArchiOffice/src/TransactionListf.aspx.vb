@@ -248,7 +248,7 @@ Public Class TransactionListf
             Dim _newSort As String = _tempNewSortExpression & "|" & Me.ViewState("sortBy")
             gf_WriteSettings("", _rowId, _newSort)
 
-            'ITS-609 Sorting of transactions list
+            ' Sort the transactions list
             Dim dataTableTransactionsList As DataTable = TryCast(projecttransactionGrd.DataSource, DataTable)
             Dim view As DataView = New DataView(dataTableTransactionsList)
             view.Sort = Me.ViewState("sortBy")

@@ -6,7 +6,6 @@ Imports System.Web.UI
 Imports System.Web.UI.WebControls
 Imports System.Management
 Imports System.Web.UI.WebControls.TreeNode
-Imports LMSLib
 Imports Microsoft.VisualBasic
 Imports BQTimeLock2015Netx64
 

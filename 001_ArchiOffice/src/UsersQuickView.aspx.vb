@@ -228,11 +228,11 @@ Public Class UsersQuickView
         Dim bResult As Boolean = False
         Try
             asParamNames(0) = "ControlHrs"
-            asParamValues(0) = """" & CStr(txtControlHours.Text) & """"
+            asParamValues(0) = """" & txtControlHours.Text & """"
             asParamNames(1) = "firmThreshold"
-            asParamValues(1) = """" & CStr(txtEfficiencyThreshold.Text) & """"
+            asParamValues(1) = """" & txtEfficiencyThreshold.Text & """"
             asParamNames(2) = "AverageEfficiency"
-            asParamValues(2) = """" & CStr(txtWeekEfficiency.Text) & """"
+            asParamValues(2) = """" & txtWeekEfficiency.Text & """"
             iReportType = 5
             Dim dtFromDate, dtToDate As Date
 

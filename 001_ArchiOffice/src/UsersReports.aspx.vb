@@ -230,7 +230,7 @@ Partial Public Class UsersReports
 
     Private Sub fp_gridRowSelect(Optional ByVal flag As String = "N")
         If flag = "Row" Then
-            If Not CType(hdnSelRowId.Value, String) Is Nothing Then
+            If hdnSelRowId.Value IsNot Nothing Then
                 Dim aIdeb() As String
                 ' The first part is the user ID and the third is a 1-based row number, so at least
                 ' three '^' parts are required.

@@ -333,7 +333,7 @@ Public Class UsersSecurity
             If "" & gridPrivilege.Items(i).Cells(4).Text <> "" & CInt(CType(gridPrivilege.Items(i).FindControl("chkAllowed"), CheckBox).Checked) Then
                 obj.is_allowed = CInt(CType(gridPrivilege.Items(i).FindControl("chkAllowed"), CheckBox).Checked) * -1
 
-                If "" & CType(gridPrivilege.Items(i).Cells(5).Text, String) <> "" & CType(obj.is_allowed, String) Then
+                If "" & gridPrivilege.Items(i).Cells(5).Text <> "" & CType(obj.is_allowed, String) Then
                     obj.is_custom = 1
                 Else
                     obj.is_custom = 0

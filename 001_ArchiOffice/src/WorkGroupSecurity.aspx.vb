@@ -279,7 +279,7 @@ Partial Public Class WorkGroupSecurity
         For j As Integer = 0 To gridGroup.Items.Count - 1
             ' Only rows the client script marked as "RowChanged" are written. Untouched rows keep
             ' their stored name and default flag.
-            If Not (CStr(DirectCast(gridGroup.Items(j).FindControl("hdnRowChanged"), HiddenField).Value & "") = "RowChanged") Then Continue For
+            If Not (DirectCast(gridGroup.Items(j).FindControl("hdnRowChanged"), HiddenField).Value & "" = "RowChanged") Then Continue For
 
             ' The flag is cleared so a later save does not write this row again unless it is
             ' edited again.

@@ -268,7 +268,7 @@ Public Class UsersSync
             & "FROM Contact" _
             & " WHERE Contact_ID" _
             & " ='" & Replace(gridUser.SelectedItem.Cells(9).Text, "'", "''") & "';"
-            '#512 - Changed to cell 9
+            ' The contact id is in cell 9
             sSqlQuery = gf_ExecuteQueryScalar(sSqlQuery, Current.Session("cnGlobal"))
 
             If sSqlQuery = "" Or sSqlQuery = "0" Then
@@ -414,7 +414,7 @@ Public Class UsersSync
         oSync.sync_emails_flag = -chkSyncEmails.Checked
         oSync.sync_events_flag = -chkSyncEvents.Checked
 
-        '#1330 set scratch folder
+        ' Scratch folder
         oSync.sync_folder = txtScratchFolder.Text
 
         If Not String.IsNullOrEmpty(hdncontactsync.Value) Then

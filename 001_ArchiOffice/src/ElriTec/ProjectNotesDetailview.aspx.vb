@@ -35,29 +35,29 @@ Partial Public Class ProjectNotesDetailview_aspx
                 End If
 
                 Session("NotesSec") = LorleNia.Security.gf_getSecurity(LorleNia.Security.SecModules.Notes)
-                If CType(Session("NotesSec"), Object)(0) = 0 Then
+                If Session("NotesSec")(0) = 0 Then
                     hdnAssignNotesContact.Value = "false"
                 Else
                     hdnAssignNotesContact.Value = "true"
                 End If
-                If CType(Session("NotesSec"), Object)(1) = 0 Then
+                If Session("NotesSec")(1) = 0 Then
                     hdnAssignNotesDocument.Value = "false"
                 Else
                     hdnAssignNotesDocument.Value = "true"
                 End If
-                If CType(Session("NotesSec"), Object)(3) = 0 And Session("gs_user_id") = Request.QueryString("createUserID") Then
+                If Session("NotesSec")(3) = 0 And Session("gs_user_id") = Request.QueryString("createUserID") Then
                     hdnDelNotes.Value = "false"
                 Else
                     hdnDelNotes.Value = "true"
                 End If
-                If CType(Session("NotesSec"), Object)(4) = 0 And Not Session("gs_user_id") = Request.QueryString("createUserID") Then
+                If Session("NotesSec")(4) = 0 And Not Session("gs_user_id") = Request.QueryString("createUserID") Then
                     hdnDelNotesall.Value = "false"
                 Else
                     hdnDelNotesall.Value = "true"
                 End If
 
                 'apply security only for edit
-                If CType(Session("NotesSec"), Object)(7) = 0 And Session("gs_user_id") = Request.QueryString("createUserID") Then
+                If Session("NotesSec")(AppEnum.NotesSecurity.Noteedit) = 0 And Session("gs_user_id") = Request.QueryString("createUserID") Then
                     hdnEditSecurity.Value = "true"
                     txtComments.Enabled = False
                     txtCreatedDate.Enabled = False
@@ -69,7 +69,7 @@ Partial Public Class ProjectNotesDetailview_aspx
 
                 'Create a session to mainind the project id (SO THERE IS NO NEED TO ADD FURTHER SYSTEMS OF DECLARATION
                 If Not Request.QueryString("Project_ID") Is Nothing AndAlso Not Request.QueryString("Project_ID").Trim = "" Then
-                    Me.ViewState("Project_ID") = CType(Request.QueryString("Project_ID"), String)
+                    Me.ViewState("Project_ID") = Request.QueryString("Project_ID")
                 Else
                     Me.ViewState("Project_ID") = Session("pid")
                 End If
@@ -798,7 +798,7 @@ Partial Public Class ProjectNotesDetailview_aspx
 
     Protected Sub lnkbtnviewproject_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lnkbtnviewproject.Click
 
-        If CType(Session("NotesSec"), Object)(1) = 0 Then
+        If Session("NotesSec")(1) = 0 Then
             hdnAssignNotesDocument.Value = "false"
         End If
 
@@ -819,7 +819,7 @@ Partial Public Class ProjectNotesDetailview_aspx
 
     Protected Sub gridContact_ItemDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs) Handles gridContact.ItemDataBound
         If e.Item.ItemType <> ListItemType.Footer And e.Item.ItemType <> ListItemType.Header Then
-            If CType(Session("NotesSec"), Object)(5) = 0 Then
+            If Session("NotesSec")(5) = 0 Then
                 CType(e.Item.FindControl("lnkDelete"), ImageButton).Attributes.Add("onclick", "javascript: ShowSecurityMessage('Delete Note Contacts','Notes');return false;")
             Else
                 CType(e.Item.FindControl("lnkDelete"), ImageButton).Attributes.Add("onclick", "return confirm('Are you sure you want to delete this link?');")
@@ -862,7 +862,7 @@ Partial Public Class ProjectNotesDetailview_aspx
                 CType(e.Item.FindControl("lnkEditDoc"), System.Web.UI.WebControls.Image).Attributes.Add("onclick", "window.location='../Project/ProjectDocumentInfoView.aspx?" & _
                                                     "docId=" & RowId & "&Page=" & HttpUtility.UrlEncode(Request.QueryString("LogPage")) & "&cancel=" & HttpUtility.UrlEncode(Request.QueryString("cancel")) & "&docPath=" & HttpUtility.UrlEncode(rowUNCPath) & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=600,width=1080,left=80,top=50';")
             End If
-            If CType(Session("NotesSec"), Object)(6) = 0 Then
+            If Session("NotesSec")(6) = 0 Then
                 CType(e.Item.FindControl("cmd_deleteDoc"), ImageButton).Attributes.Add("onclick", "javascript:ShowSecurityMessage('Delete Note Documents','Notes');return false;")
             Else
                 CType(e.Item.FindControl("cmd_deleteDoc"), ImageButton).Attributes.Add("onclick", "return confirm('Are you sure you want to delete this link?');")

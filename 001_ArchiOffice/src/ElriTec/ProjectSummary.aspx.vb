@@ -52,7 +52,7 @@ Public Class ProjectSummary
                 If Not Session("clientid").ToString() = String.Empty Then
                     hdnClientId.Value = (Session("clientid").ToString())
                 End If
-                billingclientTxt.Text = CType(Session("clientname").ToString(), String)
+                billingclientTxt.Text = Session("clientname").ToString()
                 lf_fillGrids()
                 AOCulture.gf_AddSystemCurrencyInfo(Me)
                 lblperhourtext.Text = AOCulture.gf_getCurrencySymbol() + "/Hours"
