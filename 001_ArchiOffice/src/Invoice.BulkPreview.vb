@@ -20,28 +20,28 @@ Partial Public Class Invoice
         If pInvNo.Length > 0 Then
             ' The user ID has its quotes doubled because it is built into the LIKE pattern. The
             ' newest entry by ParamValue, compared as text, comes first.
-            Dim lRptPath As String = "SELECT TOP 1 ParamName FROM AOSTable WHERE ParamName LIKE 'INV_LIST_" & Replace(CStr(HttpContext.Current.Session("gs_UserID")), "'", "''") & "_%' ORDER BY CAST(ParamValue AS NVARCHAR(MAX)) DESC"
-            lRptPath = mdlData.gf_ExecuteQueryScalar(lRptPath, HttpContext.Current.Session("cnGlobal"))
-            If lRptPath = String.Empty Then
-                lRptPath = 1
+            Dim lKey As String = "SELECT TOP 1 ParamName FROM AOSTable WHERE ParamName LIKE 'INV_LIST_" & Replace(CStr(HttpContext.Current.Session("gs_UserID")), "'", "''") & "_%' ORDER BY CAST(ParamValue AS NVARCHAR(MAX)) DESC"
+            lKey = mdlData.gf_ExecuteQueryScalar(lKey, HttpContext.Current.Session("cnGlobal"))
+            If lKey = String.Empty Then
+                lKey = 1
             Else
                 ' Only the last character is read as the counter, e.g. "_9" gives 10, and a later
                 ' "_0" gives 1.
-                lRptPath = lRptPath.Substring(lRptPath.Length - 1)
-                If IsNumeric(lRptPath) Then
-                    lRptPath = Val(lRptPath) + 1
+                lKey = lKey.Substring(lKey.Length - 1)
+                If IsNumeric(lKey) Then
+                    lKey = Val(lKey) + 1
                 Else
-                    lRptPath = 1
+                    lKey = 1
                 End If
             End If
 
 
-            lRptPath = "INV_NUMS_" & HttpContext.Current.Session("gs_UserID") & "_" & lRptPath
+            lKey = "INV_NUMS_" & HttpContext.Current.Session("gs_UserID") & "_" & lKey
 
-            mdlGlobalFunctions.gf_WriteSettings("", lRptPath, mdlGlobalFunctions.gf_CleanString(String.Join(",", pInvNo)))
+            mdlGlobalFunctions.gf_WriteSettings("", lKey, mdlGlobalFunctions.gf_CleanString(String.Join(",", pInvNo)))
 
             ' The query string carries the settings key, not the invoice numbers.
-            lpage.ClientScript.RegisterClientScriptBlock(lpage.GetType(), "MyWin", "<script language=Javascript>window.open('../Main/ReportCenter.aspx?LoadApp=BULKINVOICE" & "&InvoiceNos=" & lRptPath & "','_Blank','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');</script>")
+            lpage.ClientScript.RegisterClientScriptBlock(lpage.GetType(), "MyWin", "<script language=Javascript>window.open('../Main/ReportCenter.aspx?LoadApp=BULKINVOICE" & "&InvoiceNos=" & lKey & "','_Blank','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');</script>")
             Return True
         Else
             Return False

@@ -83,13 +83,13 @@ Public Module mdlReports
         lReportCenterAppURL = gf_GetReportCenterAppURL()
         ''''''''''''''''''''''''''''''''''''''''
 
-        Dim lConPath As String = ""
+        Dim lConString As String = ""
 
-        lConPath = System.Web.HttpUtility.UrlEncode(mdlEncryption.DoEncryptSafeMode(HttpContext.Current.Session("gs_ConnectString")))
+        lConString = System.Web.HttpUtility.UrlEncode(mdlEncryption.DoEncryptSafeMode(HttpContext.Current.Session("gs_ConnectString")))
 
         Dim lConfigurationInfo As String = ""
 
-        lConfigurationInfo = "&DBConString=" & lConPath & "&UserID=" & HttpContext.Current.Session("gs_user_id") & _
+        lConfigurationInfo = "&DBConString=" & lConString & "&UserID=" & HttpContext.Current.Session("gs_user_id") & _
                              "&PFFullName=" & HttpContext.Current.Session("ProdFlavorFullName") & _
                              "&DBEMsg=" & HttpContext.Current.Session("DashBoardEvalMessage") & _
                              "&PMode=" & HttpContext.Current.Session("ProductMode")
@@ -195,10 +195,10 @@ Public Module mdlReports
             HttpContext.Current.Session("ReportCenterURL") = gf_GetSettings("", "REPORTCENTER_URL", lReportCenterAppURL, "String")
 
             If HttpContext.Current.Session("ReportCenterURL") = "" Then
-                Dim lFxn As String = Nothing
-                lFxn = ff_GetSettings("APPSETTINGS", "ReportCenterAppURL", HttpContext.Current.Session("gs_SettingPath"))
-                If lFxn.Trim <> "" Then
-                    lReportCenterAppURL = lFxn
+                Dim lSettingURL As String = Nothing
+                lSettingURL = ff_GetSettings("APPSETTINGS", "ReportCenterAppURL", HttpContext.Current.Session("gs_SettingPath"))
+                If lSettingURL.Trim <> "" Then
+                    lReportCenterAppURL = lSettingURL
                 Else
                     Dim lCurrentRequest As HttpRequest
 

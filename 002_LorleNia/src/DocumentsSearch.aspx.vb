@@ -102,10 +102,10 @@ Public Class DocumentsSearch
                 End If
             End If
 
-            Dim JOINexq_contact As String = ""
+            Dim contactJoin As String = ""
             ' The contact join is added only to a new search; extend and reduce do not use it.
             If txtcontact_name_ft.Text <> "" Then
-                JOINexq_contact = " LEFT JOIN document_contact dc  ON dc.document_id=Document.document_id LEFT JOIN contact  ON dc.contact_id=contact.contact_id "
+                contactJoin = " LEFT JOIN document_contact dc  ON dc.document_id=Document.document_id LEFT JOIN contact  ON dc.contact_id=contact.contact_id "
             End If
 
 
@@ -194,7 +194,7 @@ Public Class DocumentsSearch
 
             ElseIf pSearchType = "NEW" Then
                 Session("PreviousSearchQueryDoc") = Nothing
-                oSearchedDataTable = oSearch.SearchResultSet(Me, GlobalSQL.GetMainSQL(GlobalSQL.enModule.Document, False, False), "Document", GlobalSQL.GetMainSQL(GlobalSQL.enModule.Document, True, False) & JOINexq_contact, GlobalSQL.GetMainSQL(GlobalSQL.enModule.Document, False, True), szPreviousSearchResult, "", "")
+                oSearchedDataTable = oSearch.SearchResultSet(Me, GlobalSQL.GetMainSQL(GlobalSQL.enModule.Document, False, False), "Document", GlobalSQL.GetMainSQL(GlobalSQL.enModule.Document, True, False) & contactJoin, GlobalSQL.GetMainSQL(GlobalSQL.enModule.Document, False, True), szPreviousSearchResult, "", "")
                 Session("PreviousSearchQueryDoc") = szPreviousSearchResult
                 Session("dtPreviousSearchTableDoc") = Nothing
                 Search.SearchedDataTable = oSearchedDataTable

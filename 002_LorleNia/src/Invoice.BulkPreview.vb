@@ -183,24 +183,24 @@ Partial Public Class Invoice
     Private Shared Function fp_LaunchBulkPreview(ByVal pInvNo As String()) As Boolean
         Dim lpage As System.Web.UI.Page = System.Web.HttpContext.Current.Handler
         If pInvNo.Length > 0 Then
-            Dim lRptPath As String = "SELECT TOP 1 ParamName FROM AOSTable WHERE ParamName LIKE 'INV_LIST_" & Replace(CStr(HttpContext.Current.Session("gs_UserID")), "'", "''") & "_%' ORDER BY CAST(ParamValue AS NVARCHAR(MAX)) DESC"
-            lRptPath = mdlData.gf_ExecuteQueryScalar(lRptPath, HttpContext.Current.Session("cnGlobal"))
-            If lRptPath = String.Empty Then
-                lRptPath = 1
+            Dim lKey As String = "SELECT TOP 1 ParamName FROM AOSTable WHERE ParamName LIKE 'INV_LIST_" & Replace(CStr(HttpContext.Current.Session("gs_UserID")), "'", "''") & "_%' ORDER BY CAST(ParamValue AS NVARCHAR(MAX)) DESC"
+            lKey = mdlData.gf_ExecuteQueryScalar(lKey, HttpContext.Current.Session("cnGlobal"))
+            If lKey = String.Empty Then
+                lKey = 1
             Else
-                lRptPath = lRptPath.Substring(lRptPath.Length - 1)
-                If IsNumeric(lRptPath) Then
-                    lRptPath = Val(lRptPath) + 1
+                lKey = lKey.Substring(lKey.Length - 1)
+                If IsNumeric(lKey) Then
+                    lKey = Val(lKey) + 1
                 Else
-                    lRptPath = 1
+                    lKey = 1
                 End If
             End If
 
-            lRptPath = "INV_NUMS_" & HttpContext.Current.Session("gs_UserID") & "_" & lRptPath
+            lKey = "INV_NUMS_" & HttpContext.Current.Session("gs_UserID") & "_" & lKey
 
-            gf_WriteSettings("", lRptPath, gf_CleanString(String.Join(",", pInvNo)))
+            gf_WriteSettings("", lKey, gf_CleanString(String.Join(",", pInvNo)))
 
-            lpage.ClientScript.RegisterClientScriptBlock(lpage.GetType(), "MyWin", "<script language=Javascript>window.open('../Main/ReportCenter.aspx?LoadApp=BULKINVOICE" & "&InvoiceNos=" & lRptPath & "','_Blank','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');</script>")
+            lpage.ClientScript.RegisterClientScriptBlock(lpage.GetType(), "MyWin", "<script language=Javascript>window.open('../Main/ReportCenter.aspx?LoadApp=BULKINVOICE" & "&InvoiceNos=" & lKey & "','_Blank','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');</script>")
             Return True
         Else
             Return False

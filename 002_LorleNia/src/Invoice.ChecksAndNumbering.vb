@@ -29,8 +29,7 @@ Partial Public Class Invoice
                 strSQL += " AND TE.slip_date <=  '" + Replace(ls_cutOffEnd, "'", "''") + "'"
             End If
 
-            Dim iCount As Integer = CInt(gf_ExecuteQueryScalar(strSQL, HttpContext.Current.Session("cnGlobal")))
-            Return iCount
+            Return CInt(gf_ExecuteQueryScalar(strSQL, HttpContext.Current.Session("cnGlobal")))
 
         Catch ex As Exception
             Return 0
@@ -49,8 +48,7 @@ Partial Public Class Invoice
             strSQL += " FROM PROJECT"
             strSQL += " WHERE project_id='" + Replace(ls_ProjectID, "'", "''") + "'"
 
-            Dim bFlag_slip_Approval As Boolean = CBool(gf_ExecuteQueryScalar(strSQL, HttpContext.Current.Session("cnGlobal")))
-            Return bFlag_slip_Approval
+            Return CBool(gf_ExecuteQueryScalar(strSQL, HttpContext.Current.Session("cnGlobal")))
 
         Catch ex As Exception
             Return 0
@@ -71,8 +69,7 @@ Partial Public Class Invoice
 
             Dim newSQLNative As SQLNative = New SQLNative
 
-            Dim iCount As Integer = gf_ExecuteQueryScalar(strSQL, HttpContext.Current.Session("cnGlobal"))
-            Return iCount
+            Return gf_ExecuteQueryScalar(strSQL, HttpContext.Current.Session("cnGlobal"))
 
         Catch ex As Exception
             Return 0
@@ -97,9 +94,8 @@ Partial Public Class Invoice
                 strSQL += " AND TE.slip_date <= '" + Replace(ls_cutOffEnd, "'", "''") + "'"
             End If
             Dim newSQLNative As SQLNative = New SQLNative
-            Dim iCount As Integer = gf_ExecuteQueryScalar(strSQL, HttpContext.Current.Session("cnGlobal"))
 
-            Return iCount
+            Return gf_ExecuteQueryScalar(strSQL, HttpContext.Current.Session("cnGlobal"))
 
         Catch ex As Exception
             Return 0
@@ -123,9 +119,8 @@ Partial Public Class Invoice
                 strSQL += " AND TE.slip_date <=  '" + Replace(ls_cutOffEnd, "'", "''") + "'"
             End If
             Dim newSQLNative As SQLNative = New SQLNative
-            Dim iCount As Integer = gf_ExecuteQueryScalar(strSQL, HttpContext.Current.Session("cnGlobal"))
 
-            Return iCount
+            Return gf_ExecuteQueryScalar(strSQL, HttpContext.Current.Session("cnGlobal"))
 
         Catch ex As Exception
             Return 0

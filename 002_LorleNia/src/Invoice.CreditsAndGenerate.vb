@@ -467,22 +467,22 @@ Partial Public Class Invoice
 
         Dim pPage As Web.UI.Page
         Dim lSql As String
-        Dim lApps, pIdentity, pValue As String
+        Dim lSuffix, pIdentity, pValue As String
 
         If pAttachIntoSingle Or pOpenMultiWindow Then
             ' The row picked is the one whose ParamValue sorts highest as text, not the key with
             ' the highest number.
             lSql = "SELECT TOP 1 ParamName FROM AOSTable WHERE ParamName LIKE 'MUL_INV_EMAIL_" & HttpContext.Current.Session("gs_UserID") & "_%' ORDER BY CAST(ParamValue AS NVARCHAR(MAX)) DESC"
-            lApps = gf_ExecuteQueryScalar(lSql, HttpContext.Current.Session("cnGlobal"))
-            If lApps = String.Empty Then
-                lApps = 1
+            lSuffix = gf_ExecuteQueryScalar(lSql, HttpContext.Current.Session("cnGlobal"))
+            If lSuffix = String.Empty Then
+                lSuffix = 1
             Else
                 ' Only the last character of the highest key is used, so a suffix of 9 gives 10,
                 ' but a suffix of 10 reads as 0 and gives 1.
-                lApps = lApps.Substring(lApps.Length - 1)
-                If IsNumeric(lApps) Then lApps = Val(lApps) + 1 Else lApps = 1
+                lSuffix = lSuffix.Substring(lSuffix.Length - 1)
+                If IsNumeric(lSuffix) Then lSuffix = Val(lSuffix) + 1 Else lSuffix = 1
             End If
-            pIdentity = "MUL_INV_EMAIL_" & HttpContext.Current.Session("gs_UserID") & "_" & lApps
+            pIdentity = "MUL_INV_EMAIL_" & HttpContext.Current.Session("gs_UserID") & "_" & lSuffix
             pValue = pInvNo & "||.." & gf_CleanString(pEmailString)
             gf_WriteSettings("", pIdentity, pValue)
         Else

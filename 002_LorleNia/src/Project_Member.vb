@@ -308,9 +308,9 @@ Public Class Project_member
         ' Guids and strings still at Nothing are skipped, and a Nullable goes in only when
         ' HasValue. So a 0 set on a number or flag is written, while a field never set is left
         ' out.
-        If _project_member_id <> Nothing Then rowProjectMember("project_member_id") = CType(_project_member_id, Guid)
-        If _project_team_id <> Nothing Then rowProjectMember("project_team_id") = CType(_project_team_id, Guid)
-        If _role_id <> Nothing Then rowProjectMember("role_id") = CType(_role_id, Guid)
+        If _project_member_id <> Nothing Then rowProjectMember("project_member_id") = _project_member_id
+        If _project_team_id <> Nothing Then rowProjectMember("project_team_id") = _project_team_id
+        If _role_id <> Nothing Then rowProjectMember("role_id") = _role_id
         If _ol_client_id.HasValue Then rowProjectMember("ol_client_id") = CType(_ol_client_id, Double)
         If _shuffle.HasValue Then rowProjectMember("shuffle") = CType(_shuffle, Double)
         If _sort_order.HasValue Then rowProjectMember("sort_order") = CType(_sort_order, Double)
@@ -318,10 +318,10 @@ Public Class Project_member
         If _flag_active.HasValue Then rowProjectMember("flag_active") = CType(_flag_active, Double)
         If _flag_approve_slips.HasValue Then rowProjectMember("flag_approve_slips") = CType(_flag_approve_slips, Double)
         If _flag_use_for_proposal.HasValue Then rowProjectMember("flag_use_for_proposal") = CType(_flag_use_for_proposal, Double)
-        If _user_bio IsNot Nothing Then rowProjectMember("user_bio") = CType(_user_bio, String)
-        If user_id <> Nothing Then rowProjectMember("user_id") = CType(_user_id, Guid)
-        If _project_id <> Nothing Then rowProjectMember("project_id") = CType(_project_id, Guid)
-        If _user_photo IsNot Nothing Then rowProjectMember("user_photo") = CType(_user_photo, String)
+        If _user_bio IsNot Nothing Then rowProjectMember("user_bio") = _user_bio
+        If user_id <> Nothing Then rowProjectMember("user_id") = _user_id
+        If _project_id <> Nothing Then rowProjectMember("project_id") = _project_id
+        If _user_photo IsNot Nothing Then rowProjectMember("user_photo") = _user_photo
         If _clc_total_amount_time.HasValue Then rowProjectMember("clc_total_amount_time") = CType(_clc_total_amount_time, Double)
         If _clc_total_hours_time.HasValue Then rowProjectMember("clc_total_hours_time") = CType(_clc_total_hours_time, Double)
         If _clc_total_amount_expense.HasValue Then rowProjectMember("clc_total_amount_expense") = CType(_clc_total_amount_expense, Double)
@@ -329,9 +329,9 @@ Public Class Project_member
         If _create_date.HasValue Then rowProjectMember("create_date") = CType(_create_date, DateTime)
         If _modify_date.HasValue Then rowProjectMember("modify_date") = CType(_modify_date, DateTime)
         If _created_by_id <> Nothing Then rowProjectMember("created_by_id") = created_by_id
-        If _modified_by_id <> Nothing Then rowProjectMember("modified_by_id") = CType(_modified_by_id, Guid)
-        If _member_role IsNot Nothing Then rowProjectMember("member_role") = CType(_member_role, String)
-        If _qblinkid IsNot Nothing Then rowProjectMember("qblinkid") = CType(_qblinkid, String)
+        If _modified_by_id <> Nothing Then rowProjectMember("modified_by_id") = _modified_by_id
+        If _member_role IsNot Nothing Then rowProjectMember("member_role") = _member_role
+        If _qblinkid IsNot Nothing Then rowProjectMember("qblinkid") = _qblinkid
         rowProjectMember.EndEdit()
         _ds_project_member.Tables(0).Rows.Add(rowProjectMember)
         ' Nothing in this method catches errors, so a failed insert raises to the caller. True is
@@ -361,9 +361,9 @@ Public Class Project_member
 
             ' Only fields that were set overwrite the stored row. This method can change a column
             ' but can never clear it back to NULL.
-            If _project_member_id <> Nothing Then rowProjectMember("project_member_id") = CType(_project_member_id, Guid)
-            If _project_team_id <> Nothing Then rowProjectMember("project_team_id") = CType(_project_team_id, Guid)
-            If _role_id <> Nothing Then rowProjectMember("role_id") = CType(_role_id, Guid)
+            If _project_member_id <> Nothing Then rowProjectMember("project_member_id") = _project_member_id
+            If _project_team_id <> Nothing Then rowProjectMember("project_team_id") = _project_team_id
+            If _role_id <> Nothing Then rowProjectMember("role_id") = _role_id
             If _ol_client_id.HasValue Then rowProjectMember("ol_client_id") = CType(_ol_client_id, Double)
             If _shuffle.HasValue Then rowProjectMember("shuffle") = CType(_shuffle, Double)
             If _sort_order.HasValue Then rowProjectMember("sort_order") = CType(_sort_order, Double)
@@ -371,20 +371,20 @@ Public Class Project_member
             If _flag_active.HasValue Then rowProjectMember("flag_active") = CType(_flag_active, Double)
             If _flag_approve_slips.HasValue Then rowProjectMember("flag_approve_slips") = CType(_flag_approve_slips, Double)
             If _flag_use_for_proposal.HasValue Then rowProjectMember("flag_use_for_proposal") = CType(_flag_use_for_proposal, Double)
-            If _user_bio IsNot Nothing Then rowProjectMember("user_bio") = CType(_user_bio, String)
-            If _user_id <> Nothing Then rowProjectMember("user_id") = CType(_user_id, Guid)
+            If _user_bio IsNot Nothing Then rowProjectMember("user_bio") = _user_bio
+            If _user_id <> Nothing Then rowProjectMember("user_id") = _user_id
             If _project_id <> Nothing Then rowProjectMember("project_id") = _project_id
-            If _user_photo IsNot Nothing Then rowProjectMember("user_photo") = CType(_user_photo, String)
+            If _user_photo IsNot Nothing Then rowProjectMember("user_photo") = _user_photo
             If _clc_total_amount_time.HasValue Then rowProjectMember("clc_total_amount_time") = CType(_clc_total_amount_time, Double)
             If _clc_total_hours_time.HasValue Then rowProjectMember("clc_total_hours_time") = CType(_clc_total_hours_time, Double)
             If _clc_total_amount_expense.HasValue Then rowProjectMember("clc_total_amount_expense") = CType(_clc_total_amount_expense, Double)
             If _clc_total_hours_expense.HasValue Then rowProjectMember("clc_total_hours_expense") = CType(_clc_total_hours_expense, Double)
             If _create_date.HasValue Then rowProjectMember("create_date") = CType(_create_date, Date)
             If _modify_date.HasValue Then rowProjectMember("modify_date") = CType(_modify_date, Date)
-            If _created_by_id <> Nothing Then rowProjectMember("created_by_id") = CType(_created_by_id, Guid)
-            If _modified_by_id <> Nothing Then rowProjectMember("modified_by_id") = CType(_modified_by_id, Guid)
-            If _member_role IsNot Nothing Then rowProjectMember("member_role") = CType(_member_role, String)
-            If _qblinkid IsNot Nothing Then rowProjectMember("qblinkid") = CType(_qblinkid, String)
+            If _created_by_id <> Nothing Then rowProjectMember("created_by_id") = _created_by_id
+            If _modified_by_id <> Nothing Then rowProjectMember("modified_by_id") = _modified_by_id
+            If _member_role IsNot Nothing Then rowProjectMember("member_role") = _member_role
+            If _qblinkid IsNot Nothing Then rowProjectMember("qblinkid") = _qblinkid
 
             rowProjectMember.EndEdit()
 
@@ -411,9 +411,9 @@ Public Class Project_member
 
             rowProjectMember.BeginEdit()
 
-            If _project_member_id <> Nothing Then rowProjectMember("project_member_id") = CType(_project_member_id, Guid)
-            If _project_team_id <> Nothing Then rowProjectMember("project_team_id") = CType(_project_team_id, Guid)
-            If _role_id <> Nothing Then rowProjectMember("role_id") = CType(_role_id, Guid)
+            If _project_member_id <> Nothing Then rowProjectMember("project_member_id") = _project_member_id
+            If _project_team_id <> Nothing Then rowProjectMember("project_team_id") = _project_team_id
+            If _role_id <> Nothing Then rowProjectMember("role_id") = _role_id
             If _ol_client_id.HasValue Then rowProjectMember("ol_client_id") = CType(_ol_client_id, Double)
             If _shuffle.HasValue Then rowProjectMember("shuffle") = CType(_shuffle, Double)
             If _sort_order.HasValue Then rowProjectMember("sort_order") = CType(_sort_order, Double)
@@ -421,20 +421,20 @@ Public Class Project_member
             If _flag_active.HasValue Then rowProjectMember("flag_active") = CType(_flag_active, Double)
             If _flag_approve_slips.HasValue Then rowProjectMember("flag_approve_slips") = CType(_flag_approve_slips, Double)
             If _flag_use_for_proposal.HasValue Then rowProjectMember("flag_use_for_proposal") = CType(_flag_use_for_proposal, Double)
-            If _user_bio IsNot Nothing Then rowProjectMember("user_bio") = CType(_user_bio, String)
-            If _user_id <> Nothing Then rowProjectMember("user_id") = CType(_user_id, Guid)
+            If _user_bio IsNot Nothing Then rowProjectMember("user_bio") = _user_bio
+            If _user_id <> Nothing Then rowProjectMember("user_id") = _user_id
             If _project_id <> Nothing Then rowProjectMember("project_id") = _project_id
-            If _user_photo IsNot Nothing Then rowProjectMember("user_photo") = CType(_user_photo, String)
+            If _user_photo IsNot Nothing Then rowProjectMember("user_photo") = _user_photo
             If _clc_total_amount_time.HasValue Then rowProjectMember("clc_total_amount_time") = CType(_clc_total_amount_time, Double)
             If _clc_total_hours_time.HasValue Then rowProjectMember("clc_total_hours_time") = CType(_clc_total_hours_time, Double)
             If _clc_total_amount_expense.HasValue Then rowProjectMember("clc_total_amount_expense") = CType(_clc_total_amount_expense, Double)
             If _clc_total_hours_expense.HasValue Then rowProjectMember("clc_total_hours_expense") = CType(_clc_total_hours_expense, Double)
             If _create_date.HasValue Then rowProjectMember("create_date") = CType(_create_date, Date)
             If _modify_date.HasValue Then rowProjectMember("modify_date") = CType(_modify_date, Date)
-            If _created_by_id <> Nothing Then rowProjectMember("created_by_id") = CType(_created_by_id, Guid)
-            If _modified_by_id <> Nothing Then rowProjectMember("modified_by_id") = CType(_modified_by_id, Guid)
-            If _member_role IsNot Nothing Then rowProjectMember("member_role") = CType(_member_role, String)
-            If _qblinkid IsNot Nothing Then rowProjectMember("qblinkid") = CType(_qblinkid, String)
+            If _created_by_id <> Nothing Then rowProjectMember("created_by_id") = _created_by_id
+            If _modified_by_id <> Nothing Then rowProjectMember("modified_by_id") = _modified_by_id
+            If _member_role IsNot Nothing Then rowProjectMember("member_role") = _member_role
+            If _qblinkid IsNot Nothing Then rowProjectMember("qblinkid") = _qblinkid
 
             rowProjectMember.EndEdit()
 

@@ -370,13 +370,13 @@ Partial Public Class frmEmail
 
                 Dim sGroup As String = ""
                 Dim sKey As String = ""
-                Dim l_smtpserver As String
-                l_smtpserver = ""
+                Dim l_SettingValue As String
+                l_SettingValue = ""
                 sGroup = ""
                 sKey = "SMTPOUTGOINGMAILSERVER"
-                l_smtpserver = gf_GetSettings(sGroup, sKey, "", "String")
-                If l_smtpserver.Trim <> "" Then
-                    msgClient.Host = l_smtpserver
+                l_SettingValue = gf_GetSettings(sGroup, sKey, "", "String")
+                If l_SettingValue.Trim <> "" Then
+                    msgClient.Host = l_SettingValue
                 Else
                     Page.ClientScript.RegisterClientScriptBlock(GetType(frmEmail), "Warning!", "<script language=Javascript> alert('Please specify SMTP Address in Mail Settings.'); </script>")
                     Exit Try
@@ -387,26 +387,26 @@ Partial Public Class frmEmail
 
                 sGroup = ""
                 sKey = "SMTPOUTGOINGMAILSERVER"
-                l_smtpserver = gf_GetSettings(sGroup, sKey, "", "String")
-                If l_smtpserver <> "" Then
-                    msgClient.Host = l_smtpserver
-                    pSMTPserver = l_smtpserver
+                l_SettingValue = gf_GetSettings(sGroup, sKey, "", "String")
+                If l_SettingValue <> "" Then
+                    msgClient.Host = l_SettingValue
+                    pSMTPserver = l_SettingValue
                 End If
 
                 sGroup = ""
                 sKey = "SMTPPORTNO"
-                l_smtpserver = gf_GetSettings(sGroup, sKey, "", "String")
-                If l_smtpserver <> "" Then
-                    msgClient.Port = CInt(l_smtpserver)
-                    pSMTPPortNo = l_smtpserver
+                l_SettingValue = gf_GetSettings(sGroup, sKey, "", "String")
+                If l_SettingValue <> "" Then
+                    msgClient.Port = CInt(l_SettingValue)
+                    pSMTPPortNo = l_SettingValue
                 End If
 
                 sGroup = ""
                 sKey = "SMTPDELIVERYMETHOD"
-                l_smtpserver = gf_GetSettings(sGroup, sKey, "", "String")
-                If l_smtpserver <> "" Then
+                l_SettingValue = gf_GetSettings(sGroup, sKey, "", "String")
+                If l_SettingValue <> "" Then
 
-                    Select Case UCase(l_smtpserver)
+                    Select Case UCase(l_SettingValue)
 
                         Case "1"
                             msgClient.DeliveryMethod = SmtpDeliveryMethod.Network
@@ -429,12 +429,12 @@ Partial Public Class frmEmail
 
                 sGroup = ""
                 sKey = "SMTPAUTHTYPE"
-                l_smtpserver = gf_GetSettings(sGroup, sKey, "", "String")
-                If l_smtpserver <> "" Then
+                l_SettingValue = gf_GetSettings(sGroup, sKey, "", "String")
+                If l_SettingValue <> "" Then
                     Dim cr As New NetworkCredential
                     Dim sUser As String
                     Dim sPass As String
-                    Select Case UCase(l_smtpserver)
+                    Select Case UCase(l_SettingValue)
 
                         Case "1"
                             'Disable Credentials for anonymous access
@@ -451,17 +451,17 @@ Partial Public Class frmEmail
                             'B: Set User Name if any for the grid utility
                             sGroup = ""
                             sKey = "smtpLoginID"
-                            l_smtpserver = gf_GetSettings(sGroup, sKey, "", "String")
-                            If l_smtpserver <> "" Then
-                                cr.UserName = l_smtpserver
+                            l_SettingValue = gf_GetSettings(sGroup, sKey, "", "String")
+                            If l_SettingValue <> "" Then
+                                cr.UserName = l_SettingValue
                             End If
 
                             'C: Set Password if any for the grid utility
                             sGroup = ""
                             sKey = "smtpPassword"
-                            l_smtpserver = gf_GetSettings(sGroup, sKey, "", "String")
-                            If l_smtpserver <> "" Then
-                                cr.Password = ArchiOfficeAdmin.mdlGProc.DoDecrypt(l_smtpserver)
+                            l_SettingValue = gf_GetSettings(sGroup, sKey, "", "String")
+                            If l_SettingValue <> "" Then
+                                cr.Password = ArchiOfficeAdmin.mdlGProc.DoDecrypt(l_SettingValue)
                             End If
 
                             msgClient.Credentials.GetCredential(pSMTPserver, CInt(pSMTPPortNo), "NTLM")
@@ -475,17 +475,17 @@ Partial Public Class frmEmail
                             'B: Set User Name if any for the grid utility
                             sGroup = ""
                             sKey = "smtpLoginID"
-                            l_smtpserver = gf_GetSettings(sGroup, sKey, "", "String")
-                            If l_smtpserver <> "" Then
-                                cr.UserName = l_smtpserver
+                            l_SettingValue = gf_GetSettings(sGroup, sKey, "", "String")
+                            If l_SettingValue <> "" Then
+                                cr.UserName = l_SettingValue
                             End If
 
                             'C: Set Password if any for the grid utility
                             sGroup = ""
                             sKey = "smtpPassword"
-                            l_smtpserver = gf_GetSettings(sGroup, sKey, "", "String")
-                            If l_smtpserver <> "" Then
-                                cr.Password = ArchiOfficeAdmin.mdlGProc.DoDecrypt(l_smtpserver)
+                            l_SettingValue = gf_GetSettings(sGroup, sKey, "", "String")
+                            If l_SettingValue <> "" Then
+                                cr.Password = ArchiOfficeAdmin.mdlGProc.DoDecrypt(l_SettingValue)
                             End If
 
                             msgClient.Credentials = CType(cr, ICredentialsByHost)
@@ -495,8 +495,8 @@ Partial Public Class frmEmail
                 '(1) : Changed to Use Secure Channel for Email Notifications i.e. SSL
                 sGroup = ""
                 sKey = "SMTPUSESSL"
-                l_smtpserver = gf_GetSettings(sGroup, sKey, "", "String")
-                msgClient.EnableSsl = CBool(l_smtpserver)
+                l_SettingValue = gf_GetSettings(sGroup, sKey, "", "String")
+                msgClient.EnableSsl = CBool(l_SettingValue)
 
 
                 Try

@@ -784,14 +784,14 @@ Public Module mdlGlobalProcs
                         HttpContext.Current.Session("cnGlobalHost") = cnTemp
                     Catch ex As Exception
                         Dim ls_Warning As String
-                        Dim ls_worksheet As String
+                        Dim ls_Instruction As String
                         ls_Warning = HttpContext.Current.Session("gs_MyProductName") + " encountered problem when trying to open your database.<BR><BR>"
                         ls_Warning += "Database Connection String : " & HttpContext.Current.Session("gs_HostConnectStringWithoutPassword") & "<BR>"
                         ls_Warning += "Error Message:-  " + ex.Message + "<BR>"
                         ls_Warning += "Error Stack Trace :-  " + ex.StackTrace + "<BR>"
                         ls_Warning += "Error Source :-  " + ex.Source + "<BR><BR><BR>"
-                        ls_worksheet = "Please contact BillQuick online administrator and refer to installation guide section - Security Permission.<BR>"
-                        HttpContext.Current.Response.Write(gf_BuildHTMLErrMsg(ls_Warning, ls_worksheet, ""))
+                        ls_Instruction = "Please contact BillQuick online administrator and refer to installation guide section - Security Permission.<BR>"
+                        HttpContext.Current.Response.Write(gf_BuildHTMLErrMsg(ls_Warning, ls_Instruction, ""))
                         HttpContext.Current.Response.End()
                     End Try
                 End If
@@ -801,14 +801,14 @@ Public Module mdlGlobalProcs
                     HttpContext.Current.Session("cnGlobalHost") = cnTemp
                 Catch ex As Exception
                     Dim ls_Warning As String
-                    Dim ls_worksheet As String
+                    Dim ls_Instruction As String
                     ls_Warning = HttpContext.Current.Session("gs_MyProductName") + " encountered problem when trying to open your database.<BR><BR>"
                     ls_Warning += "Database Connection String : " & HttpContext.Current.Session("gs_HostConnectStringWithoutPassword") & "<BR>"
                     ls_Warning += "Error Message:-  " + ex.Message + "<BR>"
                     ls_Warning += "Error Stack Trace :-  " + ex.StackTrace + "<BR>"
                     ls_Warning += "Error Source :-  " + ex.Source + "<BR><BR><BR>"
-                    ls_worksheet = "Please contact BillQuick online administrator and refer to installation guide section - Security Permission.<BR>"
-                    HttpContext.Current.Response.Write(gf_BuildHTMLErrMsg(ls_Warning, ls_worksheet, ""))
+                    ls_Instruction = "Please contact BillQuick online administrator and refer to installation guide section - Security Permission.<BR>"
+                    HttpContext.Current.Response.Write(gf_BuildHTMLErrMsg(ls_Warning, ls_Instruction, ""))
                     HttpContext.Current.Response.End()
                 End Try
             End If

@@ -44,19 +44,19 @@ Public Class project_address
             rowProjectAddress = _ds_project_address.Tables(0).NewRow
             rowProjectAddress.BeginEdit()
 
-            If project_address_id <> Nothing Then rowProjectAddress("project_address_id") = CType(project_address_id, Guid)
-            If project_id <> Nothing Then rowProjectAddress("project_id") = CType(project_id, Guid)
+            If project_address_id <> Nothing Then rowProjectAddress("project_address_id") = project_address_id
+            If project_id <> Nothing Then rowProjectAddress("project_id") = project_id
             ' ol_client_id is a plain Short, so the test against Nothing skips 0. A client id of 0
             ' is never written: on insert the column is left unset, and on update it keeps its
             ' stored value.
-            If ol_client_id <> Nothing Then rowProjectAddress("ol_client_id") = CType(ol_client_id, Short)
-            If project_address1 IsNot Nothing Then rowProjectAddress("project_address1") = CType(project_address1, String)
-            If project_address2 IsNot Nothing Then rowProjectAddress("project_address2") = CType(project_address2, String)
-            If project_city IsNot Nothing Then rowProjectAddress("project_city") = CType(project_city, String)
-            If project_status IsNot Nothing Then rowProjectAddress("project_status") = CType(project_status, String)
-            If project_zip IsNot Nothing Then rowProjectAddress("project_zip") = CType(project_zip, String)
-            If project_state IsNot Nothing Then rowProjectAddress("project_state") = CType(project_state, String)
-            If project_country IsNot Nothing Then rowProjectAddress("project_country") = CType(project_country, String)
+            If ol_client_id <> Nothing Then rowProjectAddress("ol_client_id") = ol_client_id
+            If project_address1 IsNot Nothing Then rowProjectAddress("project_address1") = project_address1
+            If project_address2 IsNot Nothing Then rowProjectAddress("project_address2") = project_address2
+            If project_city IsNot Nothing Then rowProjectAddress("project_city") = project_city
+            If project_status IsNot Nothing Then rowProjectAddress("project_status") = project_status
+            If project_zip IsNot Nothing Then rowProjectAddress("project_zip") = project_zip
+            If project_state IsNot Nothing Then rowProjectAddress("project_state") = project_state
+            If project_country IsNot Nothing Then rowProjectAddress("project_country") = project_country
 
             rowProjectAddress.EndEdit()
 
@@ -86,16 +86,16 @@ Public Class project_address
 
         rowProjectAddress.BeginEdit()
 
-        If project_address_id <> Nothing Then rowProjectAddress("project_address_id") = CType(project_address_id, Guid)
-        If project_id <> Nothing Then rowProjectAddress("project_id") = CType(project_id, Guid)
-        If ol_client_id <> Nothing Then rowProjectAddress("ol_client_id") = CType(ol_client_id, Short)
-        If project_address1 IsNot Nothing Then rowProjectAddress("project_address1") = CType(project_address1, String)
-        If project_address2 IsNot Nothing Then rowProjectAddress("project_address2") = CType(project_address2, String)
-        If project_city IsNot Nothing Then rowProjectAddress("project_city") = CType(project_city, String)
-        If project_status IsNot Nothing Then rowProjectAddress("project_status") = CType(project_status, String)
-        If project_zip IsNot Nothing Then rowProjectAddress("project_zip") = CType(project_zip, String)
-        If project_state IsNot Nothing Then rowProjectAddress("project_state") = CType(project_state, String)
-        If project_country IsNot Nothing Then rowProjectAddress("project_country") = CType(project_country, String)
+        If project_address_id <> Nothing Then rowProjectAddress("project_address_id") = project_address_id
+        If project_id <> Nothing Then rowProjectAddress("project_id") = project_id
+        If ol_client_id <> Nothing Then rowProjectAddress("ol_client_id") = ol_client_id
+        If project_address1 IsNot Nothing Then rowProjectAddress("project_address1") = project_address1
+        If project_address2 IsNot Nothing Then rowProjectAddress("project_address2") = project_address2
+        If project_city IsNot Nothing Then rowProjectAddress("project_city") = project_city
+        If project_status IsNot Nothing Then rowProjectAddress("project_status") = project_status
+        If project_zip IsNot Nothing Then rowProjectAddress("project_zip") = project_zip
+        If project_state IsNot Nothing Then rowProjectAddress("project_state") = project_state
+        If project_country IsNot Nothing Then rowProjectAddress("project_country") = project_country
 
         rowProjectAddress.EndEdit()
 

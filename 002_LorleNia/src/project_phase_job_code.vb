@@ -36,8 +36,7 @@ Public Class project_phase_job_code
         ' There is no Try here, so a failing insert throws. The function returns True only when
         ' Update succeeded.
         _da_project_phase_job_code.Update(_ds_project_phase_job_code)
-        insert_project_phase_job_code = True
-        Return insert_project_phase_job_code
+        Return True
     End Function
 
     Public Function Update_project_phase_job_code(ByVal p_id As Guid) As Boolean
@@ -63,8 +62,7 @@ Public Class project_phase_job_code
             ' the database after Fill, Update throws DBConcurrencyException.
             _da_project_phase_job_code.Update(_ds_project_phase_job_code)
 
-            Update_project_phase_job_code = True
-            Return Update_project_phase_job_code
+            Return True
         End If
     End Function
 
@@ -80,9 +78,8 @@ Public Class project_phase_job_code
             _sqlStr = "DELETE FROM project_phase_job_code WHERE project_job_code_id = '" & Replace(pJobCodeID, "'", "''") & "';"
         End If
         Dim sqlNTV As New SQLNative
-        Delete_project_phase_job_code = sqlNTV.ExecuteSql(_sqlStr)
 
-        Return Delete_project_phase_job_code
+        Return sqlNTV.ExecuteSql(_sqlStr)
     End Function
 
     Public Function Delete_project_phase_job_code_By_PhaseID(ByVal phaseId As Guid, ByVal pJobCodeID As Guid, Optional pJobCode As Boolean = True) As Boolean
@@ -93,8 +90,7 @@ Public Class project_phase_job_code
             _sqlStr &= " AND project_job_code_id = '" & pJobCodeID.ToString() & "';"
         End If
         Dim sqlNTV As New SQLNative
-        Delete_project_phase_job_code_By_PhaseID = sqlNTV.ExecuteSql(_sqlStr)
 
-        Return Delete_project_phase_job_code_By_PhaseID
+        Return sqlNTV.ExecuteSql(_sqlStr)
     End Function
 End Class

@@ -120,9 +120,8 @@ Public Class project_task_contact
     Public Function Delete_project_task_contact(ByVal p_id As Guid) As Boolean
         Dim _sqlStr As String = "DELETE FROM project_task_contact WHERE project_task_contact_id = '" + p_id.ToString & "';"
         Dim sqlNTV As New SQLNative
-        Delete_project_task_contact = sqlNTV.ExecuteSql(_sqlStr)
 
-        Return Delete_project_task_contact
+        Return sqlNTV.ExecuteSql(_sqlStr)
 
     End Function
 
@@ -133,9 +132,8 @@ Public Class project_task_contact
         Dim _sqlStr As String = "DELETE FROM project_task_contact WHERE project_task_contact_id = '" + p_id.ToString + "' AND task_id = '" + c_id.ToString + _
             "';"
         Dim sqlNTV As New SQLNative
-        Delete_project_task_contact = sqlNTV.ExecuteSql(_sqlStr)
 
-        Return Delete_project_task_contact
+        Return sqlNTV.ExecuteSql(_sqlStr)
     End Function
 
     ''' <summary>
@@ -145,8 +143,7 @@ Public Class project_task_contact
     Public Function DeletePTCUsingTask(pPTId As String)
         Dim _sqlStr As String = "DELETE FROM project_task_contact WHERE task_id = '" & Replace(pPTId, "'", "''") & "'"
         Dim sqlNTV As New SQLNative
-        DeletePTCUsingTask = sqlNTV.ExecuteSql(_sqlStr)
 
-        Return DeletePTCUsingTask
+        Return sqlNTV.ExecuteSql(_sqlStr)
     End Function
 End Class

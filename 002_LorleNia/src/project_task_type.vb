@@ -86,8 +86,7 @@ Public Class project_task_type
         _ds_project_task_type.Tables(0).Rows.Add(_newRow)
         ' There is no Try, so a failing insert throws instead of returning False.
         _da_project_task_type.Update(_ds_project_task_type)
-        insert_project_task_type = True
-        Return insert_project_task_type
+        Return True
     End Function
 
     Public Function Update_project_task_type(ByVal p_id As Guid) As Boolean
@@ -126,8 +125,6 @@ Public Class project_task_type
         _sqlStr = "DELETE FROM project_task WHERE project_task_type_id = '" + p_id.ToString + "';"
         ' The return value reflects only this second delete; the result of the first statement is
         ' not checked.
-        Delete_project_task_type = sqlNTV.ExecuteSql(_sqlStr)
-
-        Return Delete_project_task_type
+        Return sqlNTV.ExecuteSql(_sqlStr)
     End Function
 End Class

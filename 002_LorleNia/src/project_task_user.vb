@@ -125,9 +125,8 @@ Public Class project_task_user
     Public Function Delete_project_task_user(ByVal p_id As Guid) As Boolean
         Dim _sqlStr As String = "DELETE FROM project_task_user WHERE project_task_user_id = '" + p_id.ToString + "';"
         Dim sqlNTV As New SQLNative
-        Delete_project_task_user = sqlNTV.ExecuteSql(_sqlStr)
 
-        Return Delete_project_task_user
+        Return sqlNTV.ExecuteSql(_sqlStr)
     End Function
 
     ''' <summary>
@@ -137,9 +136,8 @@ Public Class project_task_user
         Dim _sqlStr As String = "DELETE FROM project_task_user WHERE project_task_user_id = '" + p_id.ToString + "' AND task_id = '" + t_id.ToString + _
            "';"
         Dim sqlNTV As New SQLNative
-        Delete_project_task_user = sqlNTV.ExecuteSql(_sqlStr)
 
-        Return Delete_project_task_user
+        Return sqlNTV.ExecuteSql(_sqlStr)
     End Function
 
     ''' <summary>
@@ -148,8 +146,7 @@ Public Class project_task_user
     Public Function DeletePTUUsingTask(pPTId As String)
         Dim _sqlStr As String = "DELETE FROM project_task_user WHERE task_id = '" & Replace(pPTId, "'", "''") & "'"
         Dim sqlNTV As New SQLNative
-        DeletePTUUsingTask = sqlNTV.ExecuteSql(_sqlStr)
 
-        Return DeletePTUUsingTask
+        Return sqlNTV.ExecuteSql(_sqlStr)
     End Function
 End Class
