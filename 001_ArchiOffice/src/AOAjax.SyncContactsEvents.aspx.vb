@@ -219,7 +219,7 @@ Partial Public Class AOAjax
 
                     ls_Sql = ls_Sql & "WHERE "
                     ls_Sql = ls_Sql & "E.event_id = " & ldt_Events.Rows(li_cnt).Item("ID") & " AND "
-                    ls_Sql = ls_Sql & "EA.user_id = '" & System.Web.HttpContext.Current.Session("gs_user_id").ToString.Trim() & "' "
+                    ls_Sql = ls_Sql & "EA.user_id IS NOT NULL "
 
                     ls_Sql = ls_Sql & "UNION "
 
