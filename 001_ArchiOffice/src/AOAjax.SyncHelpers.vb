@@ -97,7 +97,7 @@ Partial Public Class AOAjax
 
                 'Create the directory if it is not there already
                 pFileNamePath = pFileNamePath.Replace("/", "\")
-                Dim lsPath As String = ""
+                Dim lsPath As String = pFileNamePath.Split("\")(0)
                 For i As Integer = 0 To pFileNamePath.Split("\").Length - 2
                     If i <> 0 Then
                         lsPath = lsPath & "\" & pFileNamePath.Split("\")(i)
@@ -113,8 +113,11 @@ Partial Public Class AOAjax
 
                 'Write the file to the disk
                 fs = New System.IO.FileStream(pFileNamePath, IO.FileMode.Create)
-                fs.Write(InputByteArr, 0, InputByteArr.Length)
-                fs.Close()
+                Try
+                    fs.Write(InputByteArr, 0, InputByteArr.Length)
+                Finally
+                    fs.Close()
+                End Try
             End If
 
         Catch ex As Exception
@@ -163,7 +166,7 @@ Partial Public Class AOAjax
 
 
                 If lrSyncOptions(0)("use_sync_flag") & "" <> "1" Then
-                    Return "You have turned off Sync for the current User in Preferences." & Chr(34) & "Sync cannot continue."
+                    Return "You have turned off Sync for the current User in Preferences." & vbCrLf & "Sync cannot continue."
                 End If
 
                 If lrSyncOptions(0)("mac_contacts_client") & "" = "" Then
