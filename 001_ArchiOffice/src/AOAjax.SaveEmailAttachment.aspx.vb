@@ -194,6 +194,9 @@ Partial Public Class AOAjax
 
                     End If
                 End If
+                If isContact Then
+                    fullstoragePath = fullstoragePath.Replace("[DocTypeNO]", "C" & ds.Rows(0)("contact_id").ToString())
+                End If
                 ' This also covers records that have no filepath, in which case the file goes
                 ' straight into the storage folder.
                 Dim strPath As String = fullstoragePath
