@@ -22,7 +22,7 @@ Partial Public Class AOAjax
         Dim lds_Json = New billrate()
         Dim serializer As JavaScriptSerializer = New JavaScriptSerializer()
         Dim ls_Ret As String
-        If context.Request.QueryString("userID").ToString() = String.Empty Then
+        If String.IsNullOrEmpty(context.Request.QueryString("userID")) Then
             Return
         End If
         Dim ll_userid = New Guid(context.Request.QueryString("userID").ToString())
