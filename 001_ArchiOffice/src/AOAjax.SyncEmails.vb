@@ -204,7 +204,7 @@ Partial Public Class AOAjax
 
     Public Shared Function fp_AddToDownloadFolder(ByRef pEmailID As String, ByRef pDocID As String, ByRef pFileName As String, ByRef pAttachmentID As String, ByRef pFilePath As String, Optional ByVal isOutlookMail As Boolean = False)
         Try
-            If Not (pFilePath.StartsWith("\") AndAlso Not (pFilePath.StartsWith("\"))) Then
+            If Not pFilePath.StartsWith("\") Then
                 pFilePath = "\" & pFilePath
             End If
 
@@ -226,7 +226,7 @@ Partial Public Class AOAjax
                     iSearchedFilePath = iSearchedFilePath & "\Storage\Contact Docs\C" & contactId & pFilePath & "\" & pFileName
 
                 Catch ex As Exception
-
+                    Throw
                 End Try
             Else
 
