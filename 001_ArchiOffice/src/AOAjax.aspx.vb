@@ -174,7 +174,7 @@ Partial Public Class AOAjax
 
             Dim lsfieldValue() As String = pData.Split(",")
 
-            Dim ldRows() As DataRow = dsSync.Tables("Contact").Select("ContactID='" & pData & "'")
+            Dim ldRows() As DataRow = dsSync.Tables("Contact").Select("ContactID='" & lsfieldValue(0) & "'")
             If ldRows.Length > 0 Then
                 ' Only the first matching row is filled.
                 For iLoop As Integer = 0 To dsSync.Tables("Contact").Columns.Count - 1
