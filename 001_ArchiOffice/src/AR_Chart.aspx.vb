@@ -115,7 +115,7 @@ Public Class AccountsReceivable
                         ViewState("31-60") = ViewState("31-60").ToString.Replace("WHERE", "WHERE  P.department  IN(" & strDepartments & " ) AND ")
                         ViewState("61-90") = ViewState("61-90").ToString.Replace("WHERE", "WHERE  P.department  IN(" & strDepartments & " ) AND ")
                         ViewState(">90") = ViewState(">90").ToString.Replace("WHERE", "WHERE  P.department  IN(" & strDepartments & " ) AND ")
-                        If Not myFilters.listDepartment Is Nothing Then
+                        If Not myFilters.listPrincipal Is Nothing Then
                             sqlWhereOption = sqlWhereOption.Replace("WHERE", "WHERE  P.department  IN(" & strDepartments & " ) AND ")
                         Else
                             sqlWhereOption = sqlWhereOption.Replace("WHERE", " left join project p on p.project_id=i.project_id WHERE  P.department  IN(" & strDepartments & " ) AND ")
@@ -129,7 +129,11 @@ Public Class AccountsReceivable
                         ViewState("31-60") = ViewState("31-60").ToString.Replace("WHERE", "  INNER JOIN PROJECT_MEMBER PM ON PM.user_ID='" & Session("gs_user_id") & "' AND PM.Project_ID=P.Project_ID  WHERE P.Status = 'Active' AND ")
                         ViewState("61-90") = ViewState("61-90").ToString.Replace("WHERE", "  INNER JOIN PROJECT_MEMBER PM ON PM.user_ID='" & Session("gs_user_id") & "' AND PM.Project_ID=P.Project_ID  WHERE P.Status = 'Active' AND ")
                         ViewState(">90") = ViewState(">90").ToString.Replace("WHERE", "  INNER JOIN PROJECT_MEMBER PM ON PM.user_ID='" & Session("gs_user_id") & "' AND PM.Project_ID=P.Project_ID  WHERE P.Status = 'Active' AND ")
-                        sqlWhereOption = sqlWhereOption.Replace("WHERE", " left join project p on p.project_id=i.project_id  INNER JOIN PROJECT_MEMBER PM ON PM.user_ID='" & Session("gs_user_id") & "' AND PM.Project_ID=P.Project_ID  WHERE P.Status = 'Active' AND ")
+                        If Not myFilters.listPrincipal Is Nothing OrElse Not myFilters.listDepartment Is Nothing Then
+                            sqlWhereOption = sqlWhereOption.Replace("WHERE", "  INNER JOIN PROJECT_MEMBER PM ON PM.user_ID='" & Session("gs_user_id") & "' AND PM.Project_ID=P.Project_ID  WHERE P.Status = 'Active' AND ")
+                        Else
+                            sqlWhereOption = sqlWhereOption.Replace("WHERE", " left join project p on p.project_id=i.project_id  INNER JOIN PROJECT_MEMBER PM ON PM.user_ID='" & Session("gs_user_id") & "' AND PM.Project_ID=P.Project_ID  WHERE P.Status = 'Active' AND ")
+                        End If
                     End If
                     If Not myFilters.listLeader Is Nothing Then
                         Dim strLeaders As String = ""
@@ -144,7 +148,7 @@ Public Class AccountsReceivable
                         ViewState("31-60") = ViewState("31-60").ToString.Replace("WHERE", "WHERE  P.project_leader_id  IN(" & strLeaders & " ) AND ")
                         ViewState("61-90") = ViewState("61-90").ToString.Replace("WHERE", "WHERE  P.project_leader_id  IN(" & strLeaders & " ) AND ")
                         ViewState(">90") = ViewState(">90").ToString.Replace("WHERE", "WHERE  P.project_leader_id  IN(" & strLeaders & " ) AND ")
-                        If Not myFilters.listDepartment Is Nothing Then
+                        If Not myFilters.listPrincipal Is Nothing OrElse Not myFilters.listDepartment Is Nothing OrElse myFilters.activeProjects Then
                             sqlWhereOption = sqlWhereOption.Replace("WHERE", "WHERE  P.project_leader_id  IN(" & strLeaders & " ) AND ")
                         Else
                             sqlWhereOption = sqlWhereOption.Replace("WHERE", " left join project p on p.project_id=i.project_id WHERE  P.project_leader_id  IN(" & strLeaders & " ) AND ")
@@ -158,11 +162,11 @@ Public Class AccountsReceivable
                     AR_Chart.Series.Clear()
                 Else
                     'set default filter
-                    ViewState("Current") = ViewState("Current").ToString.Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today) & "' AND '" & Today & "' AND ")
-                    ViewState("31-60") = ViewState("31-60").ToString.Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today) & "' AND '" & Today & "' AND ")
-                    ViewState("61-90") = ViewState("61-90").ToString.Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today) & "' AND '" & Today & "' AND ")
-                    ViewState(">90") = ViewState(">90").ToString.Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today) & "' AND '" & Today & "' AND ")
-                    sqlWhereOption = sqlWhereOption.Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today) & "' AND '" & Today & "' AND ")
+                    ViewState("Current") = ViewState("Current").ToString.Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & Today.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
+                    ViewState("31-60") = ViewState("31-60").ToString.Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & Today.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
+                    ViewState("61-90") = ViewState("61-90").ToString.Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & Today.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
+                    ViewState(">90") = ViewState(">90").ToString.Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & Today.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
+                    sqlWhereOption = sqlWhereOption.Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & Today.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
                 End If
 
                 Dim dateList As New ArrayList
@@ -231,6 +235,7 @@ Public Class AccountsReceivable
 
         Catch ex As Exception
             'Never display actual error msg to user
+            System.Diagnostics.Trace.TraceError(ex.ToString())
         Finally
             f_dt = Nothing
 
