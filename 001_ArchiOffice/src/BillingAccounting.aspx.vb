@@ -168,7 +168,6 @@ Partial Public Class BillingAccounting
     Private lsAddedRecord As String
     Private Sub lnkSave_Click(ByVal sender As Object, ByVal e As System.EventArgs, Optional pFromCode As Boolean = False) Handles lnkSave.Click
         If gridExpense.Visible = True Then
-            Dim oAccountingCodes As New account_code()
             For i As Integer = 0 To gridExpense.Items.Count - 1
                 ' Only rows that client script marked through fpSetRowChangedState are written.
                 ' Appending "" turns a missing value into an empty string.
@@ -177,6 +176,7 @@ Partial Public Class BillingAccounting
                 Else
                     ' reset changed flag
                     CType(gridExpense.Items(i).FindControl("hdnRowChanged"), HiddenField).Value = ""
+                    Dim oAccountingCodes As New account_code()
                     oAccountingCodes.name = CType(gridExpense.Items(i).FindControl("txtName"), TextBox).Text
                     If Not String.IsNullOrEmpty(CType(gridExpense.Items(i).FindControl("txtPrice"), TextBox).Text) Then
                         oAccountingCodes.default_amount = Convert.ToDouble(AOCulture.gf_ConvertAOCurrencyFormatedValueToSystemDecimalValue(CType(gridExpense.Items(i).FindControl("txtPrice"), TextBox).Text))
