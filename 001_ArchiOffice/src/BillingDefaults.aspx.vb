@@ -66,7 +66,7 @@ Partial Public Class BillingDefaults
     Sub fp_fillControls()
         Dim sSql As String
         Dim dt_invoice_defaults As DataTable
-        sSql = "SELECT * FROM invoice_defaults WHERE ol_client_id = " & Session("gs_ol_client") & ";"
+        sSql = "SELECT * FROM invoice_defaults WHERE ol_client_id = '" & Session("gs_ol_client") & "';"
         dt_invoice_defaults = gf_GetDataTable2(CType(Web.HttpContext.Current.Session("cnGlobal"), SqlConnection), sSql)
         If Not dt_invoice_defaults Is Nothing AndAlso dt_invoice_defaults.Rows.Count > 0 Then
             txtInvNo.Text = dt_invoice_defaults.Rows(0).Item("invoice_number") & ""
@@ -102,6 +102,7 @@ Partial Public Class BillingDefaults
                 optViewer.Checked = True
             End If
             txtInvoicePathPC.Text = dt_invoice_defaults.Rows(0).Item("invoices_path_pc") & ""
+            txtInvoicePathMAC.Text = dt_invoice_defaults.Rows(0).Item("invoices_path_mac") & ""
         End If
     End Sub
 
