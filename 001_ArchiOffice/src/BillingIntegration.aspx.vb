@@ -100,7 +100,7 @@ Public Class BillingIntegration
                 radAE.Checked = False
             Else
                 radQB.Checked = False
-                radAE.Checked = False
+                radAE.Checked = True
             End If
 
             ddExportType.SelectedValue = ldt_table.Rows(0)("export_type")
