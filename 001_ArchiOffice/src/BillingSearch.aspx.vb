@@ -120,7 +120,7 @@ Partial Public Class BillingSearch
                 Session("PreviousSearchQueryBill") = sSearchQuery
                 If dtImportResult IsNot Nothing Then
                     Session("PreviousSearchQueryBill") = sSearchQuery
-                    Dim dtSearchResult As DataTable = Nothing
+                    Dim dtSearchResult As DataTable = dtSearchCriteria.Clone()
                     ' Rows the new query matches are removed from the previous result.
                     ' DataRowComparer compares rows by column values, so both tables need the same
                     ' columns.
@@ -128,8 +128,8 @@ Partial Public Class BillingSearch
                     If dtReduceSearchResult IsNot Nothing AndAlso dtReduceSearchResult.Count > 0 Then
                         dtSearchResult = dtReduceSearchResult.CopyToDataTable
                     End If
-                    ' If every row was removed, the stored table becomes Nothing, and the next
-                    ' extend or reduce rebuilds it from the stored query text.
+                    ' If every row was removed, the stored table is an empty table with the
+                    ' previous columns.
                     Session("dtPreviousSearchTableBill") = dtSearchResult
                     If dtSearchResult IsNot Nothing Then
                         Search.SearchedDataTable = dtSearchResult
@@ -164,7 +164,7 @@ Partial Public Class BillingSearch
                 Server.Transfer(sReturnPage)
             End If
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
