@@ -97,7 +97,8 @@ Public Class BillingTax
                 ' Grid rates are stored as whole percents ("7.5%" becomes 7.5), not divided by 100
                 ' like the header rates, because bindSlipGrid shows the stored value with '%'
                 ' appended.
-                objPrefJobCodes.tax_rate_percent = CDbl(CType(gridSlip.Items(lnIndex).FindControl("txtTaxRate"), TextBox).Text.Replace("%", ""))
+                Dim lsTemp As String = CType(gridSlip.Items(lnIndex).FindControl("txtTaxRate"), TextBox).Text.Replace("%", "")
+                objPrefJobCodes.tax_rate_percent = If(IsNumeric(lsTemp), CDbl(lsTemp), 0)
 
                 objPrefJobCodes.Update_pref_job_codes(Guid.Parse(gridSlip.Items(lnIndex).Cells(0).Text))
             Next
