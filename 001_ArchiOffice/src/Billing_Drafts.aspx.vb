@@ -129,7 +129,7 @@ Public Class Billing_Drafts
             lblTotals.Text = dt.Compute("Sum(invoice_amount)", "").ToString
 
         Catch ex As System.Exception
-
+            fp_ShowError("The draft invoices could not be loaded.")
         End Try
 
     End Sub
@@ -264,7 +264,7 @@ Public Class Billing_Drafts
         gf_WriteSettings("", gs_ParamName, gs_NewValue)
 
         'Get the Source of the Grid
-        Dim dv As System.Data.DataView = TryCast(draftsGrd.DataSource, DataView)
+        Dim dv As System.Data.DataView = If(TypeOf draftsGrd.DataSource Is DataTable, CType(draftsGrd.DataSource, DataTable).DefaultView, TryCast(draftsGrd.DataSource, DataView))
         If dv Is Nothing Then Exit Sub
 
         Dim dt As DataTable = dv.ToTable
@@ -436,7 +436,8 @@ Public Class Billing_Drafts
 
         Dim _itemSearchDT As DataTable = New DataTable
 
-        _searchedInvoiceList_Sql = InvoiceList.gs_SQL + " invoice " + InvoiceList.gs_JoinClaus + " WHERE invoice.flag_draft = 1"
+        _searchedInvoiceList_Sql = InvoiceList.gs_SQL + " invoice " + InvoiceList.gs_JoinClaus + " WHERE invoice.flag_draft = 1" & _
+                " AND invoice.ol_client_id = '" & Session("gs_ol_client").ToString.Replace("'", "''") & "'"
 
         _itemSearchDT = gf_GetDataTable2(DirectCast(Me.Context.Session.Item("cnGlobal"), SqlClient.SqlConnection), _searchedInvoiceList_Sql)
 
@@ -484,7 +485,7 @@ Public Class Billing_Drafts
             'Click Handler for Print Button
             Invoice.gf_BulkPreviewInvoice(InvoicesArray)
         Catch ex As System.Exception
-
+            fp_ShowError("The selected invoices could not be printed.")
         End Try
 
     End Sub
@@ -513,7 +514,7 @@ Public Class Billing_Drafts
             End If
 
         Catch ex As System.Exception
-
+            fp_ShowError("Finalizing or printing of the selected invoices did not complete.")
         End Try
 
     End Sub
@@ -542,6 +543,10 @@ Public Class Billing_Drafts
         Catch ex As Exception
 
         End Try
+    End Sub
+
+    Private Sub fp_ShowError(ByVal gs_Message As String)
+        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "errorMsg", "alert('" + HttpUtility.JavaScriptStringEncode(gs_Message) + "');", True)
     End Sub
 
 End Class
