@@ -140,6 +140,8 @@ Partial Public Class CalendarEventSearch
                     ' CopyToDataTable throws on an empty sequence, so the count is checked first.
                     If objectSql IsNot Nothing AndAlso objectSql.Count > 0 Then
                         popupdt = objectSql.CopyToDataTable()
+                    Else
+                        popupdt = dtOrig.Clone()
                     End If
 
                     Session("dtPreviousSearchTableCal") = popupdt
@@ -155,7 +157,7 @@ Partial Public Class CalendarEventSearch
             ElseIf (pSearchType = "NEW") Then
                 Session("PreviousSearchQueryCal") = Nothing
 
-                dt = objSearch.SearchResultSet(Me, gs_SQL, "event", String.Empty, String.Empty, "", "", "")
+                dt = objSearch.SearchResultSet(Me, gs_SQL, "event", String.Empty, String.Empty, NewQuery, "", "")
 
                 Session("PreviousSearchQueryCal") = NewQuery
                 Session("dtPreviousSearchTableCal") = Nothing
