@@ -137,9 +137,11 @@ Public Class ChecklistTaskSearch
                     Dim result = dtPreviousData.AsEnumerable().Except(dtSearchedData.AsEnumerable(), DataRowComparer.Default)
                     If result IsNot Nothing AndAlso result.Count > 0 Then
                         dt = result.CopyToDataTable()
+                    Else
+                        ' If nothing remains, an empty table with the previous columns is stored
+                        ' and shown.
+                        dt = dtPreviousData.Clone()
                     End If
-                    ' If nothing remains, the stored table becomes Nothing, so the next EXTEND or
-                    ' REDUCE re-queries the stored where clause.
                     Session("dtPreviousSearchTableTask") = dt
                     If dt IsNot Nothing Then
                         Search.SearchedDataTable = dt
@@ -172,6 +174,7 @@ Public Class ChecklistTaskSearch
             End If
 
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 #End Region
