@@ -71,6 +71,10 @@ Public Class Company
         ' This relies on ViewState("id"), which fp_FillControls sets only on the first load. A
         ' zero count means no row with that id exists yet, so it is inserted under that id rather
         ' than updated.
+        If ViewState("id") Is Nothing Then
+            ScriptManager.RegisterStartupScript(Page, GetType(Company), "Alert Message", "javascript: gf_DisplayUpdateAddMessage('Company details could not be loaded. Please reload the page.','MID');", True)
+            Exit Sub
+        End If
         Dim clientID As String = fp_CountClientById(ViewState("id").ToString)
         If clientID = "0" Or clientID & "" = "" Then
             Client.id = ViewState("id")
