@@ -323,7 +323,7 @@ Public Class ContactDefaults
             sSQL = "Delete from contact_checkbox where vl_values_id not in(SELECT vl_values_id FROM value_lists_values VLV WHERE  VLV.vl_id = 20 );"
             gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), sSQL)
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
@@ -360,7 +360,7 @@ Public Class ContactDefaults
                     ct.Update_pref_communication_types(Guid.Parse(gridCommunication.Items(i).Cells(0).Text))
                 Next
             Catch ex As Exception
-
+                Throw
             End Try
         Else
             Dim vlv As New value_lists_values
@@ -430,7 +430,7 @@ Public Class ContactDefaults
 
             Dim ls As String = "select max(isnull(sort_order,0)) from value_lists_values where vl_id=" & DDList.SelectedItem.Value
             ls = Val(mdlData.gf_ExecuteQueryScalar(ls, HttpContext.Current.Session("cnGlobal")) & "")
-            vlv.sort_order = CInt(ls)
+            vlv.sort_order = CInt(ls) + 1
             vlv.description = ""
             vlv.ol_client_id = Session("gs_ol_client")
             vlv.vl_id = DDList.SelectedItem.Value
