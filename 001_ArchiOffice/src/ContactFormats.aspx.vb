@@ -83,13 +83,13 @@ Public Class ContactFormats
         sb.Append("var st=new Array();" & vbNewLine)
         If Not ldt_current_user Is Nothing AndAlso ldt_current_user.Rows.Count() > 0 Then
             If ldt_current_user.Rows(0)("first_name").ToString().Trim() <> "" Then
-                sb.AppendFormat("st[1] = '{0}';" & vbNewLine, ldt_current_user.Rows(0)("first_name").ToString().Substring(0, 1))
+                sb.AppendFormat("st[1] = '{0}';" & vbNewLine, HttpUtility.JavaScriptStringEncode(ldt_current_user.Rows(0)("first_name").ToString().Substring(0, 1)))
             End If
-            sb.AppendFormat("st[2] = '{0}';" & vbNewLine, ldt_current_user.Rows(0)("first_name").ToString())
-            sb.AppendFormat("st[3] = '{0}';" & vbNewLine, ldt_current_user.Rows(0)("middle_initial").ToString())
-            sb.AppendFormat("st[4] = '{0}';" & vbNewLine, ldt_current_user.Rows(0)("last_name").ToString())
+            sb.AppendFormat("st[2] = '{0}';" & vbNewLine, HttpUtility.JavaScriptStringEncode(ldt_current_user.Rows(0)("first_name").ToString()))
+            sb.AppendFormat("st[3] = '{0}';" & vbNewLine, HttpUtility.JavaScriptStringEncode(ldt_current_user.Rows(0)("middle_initial").ToString()))
+            sb.AppendFormat("st[4] = '{0}';" & vbNewLine, HttpUtility.JavaScriptStringEncode(ldt_current_user.Rows(0)("last_name").ToString()))
             If ldt_current_user.Rows(0)("last_name").ToString().Trim() <> "" Then
-                sb.AppendFormat("st[5] = '{0}';" & vbNewLine, ldt_current_user.Rows(0)("last_name").ToString().Substring(0, 1))
+                sb.AppendFormat("st[5] = '{0}';" & vbNewLine, HttpUtility.JavaScriptStringEncode(ldt_current_user.Rows(0)("last_name").ToString().Substring(0, 1)))
             End If
         Else
             sb.AppendFormat("st[1] = '{0}';" & vbNewLine, "")
@@ -121,6 +121,7 @@ Public Class ContactFormats
         End If
         If str.Trim() = "" Then str = "{firstname}"
         select_command = "SELECT contact_id,contact_name, first_name, last_name,middle_initial, clc_contact_name_display FROM contact"
+        select_command += " WHERE ol_client_id = '" & Replace(CStr(Session("gs_ol_client")), "'", "''") & "'"
         Dim da As New SqlDataAdapter(select_command, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
         da.Fill(dscontact)
         Dim cb As New SqlCommandBuilder(da)
