@@ -163,9 +163,11 @@ Public Class ContactSearch
                     ' by column values; previous {A,B,C} with new {B} leaves {A,C}.
                     deletedRows = dtPreviousSearchData.AsEnumerable().Except(dtPreviousSearch.AsEnumerable(), DataRowComparer.Default)
                     ' CopyToDataTable throws on an empty sequence, so when every row matched,
-                    ' dtDeleted stays Nothing and the full previous table is shown.
+                    ' an empty table with the previous columns is used instead.
                     If Not deletedRows Is Nothing AndAlso deletedRows.Count > 0 Then
                         dtDeleted = deletedRows.CopyToDataTable
+                    Else
+                        dtDeleted = dtPreviousSearchData.Clone()
                     End If
                     Session("dtPreviousSearchTableContact") = dtDeleted
                     If Not dtDeleted Is Nothing Then
@@ -201,6 +203,7 @@ Public Class ContactSearch
                 If Not IsNothing(dtPreviousSearch) Then
                     recordCount = dtPreviousSearch.Rows.Count
                 End If
+                txtcommunication_type_id_ft.Text = CommTypeIDs
                 ClientScript.RegisterStartupScript(Me.Page.GetType(), "close", "<script>fp_SetRecordCount(" & recordCount & ");</script>")
                 ' Reset so later searches go on to the list again.
                 Search.gb_RequestFromReportCenter = False
@@ -219,15 +222,15 @@ Public Class ContactSearch
             If Request.QueryString("AssignContact") = "y" Then
                 ' gs_RedirectURl already carries a query string, so every added parameter starts
                 ' with "&".
-                Server.Transfer(gs_RedirectURl & "&LogPage=" & Request.QueryString("LogPage") & "&_id=" & Request.QueryString("_id") & "&AssignContact=y&LogID=" & Request.QueryString("LogID") & "&PName= " & Request.QueryString("PName") & "&_setTab=" & Request.QueryString("_setTab") & "&FromSearch=" & Request.QueryString("FromSearch") & "")
+                Server.Transfer(gs_RedirectURl & "&LogPage=" & Request.QueryString("LogPage") & "&_id=" & Request.QueryString("_id") & "&AssignContact=y&LogID=" & Request.QueryString("LogID") & "&PName=" & Request.QueryString("PName") & "&_setTab=" & Request.QueryString("_setTab") & "&FromSearch=" & Request.QueryString("FromSearch") & "")
             End If
             If Request.QueryString("AddContact") = "y" Then
-                Server.Transfer(gs_RedirectURl & "&LogPage=" & Request.QueryString("LogPage") & "&_id=" & Request.QueryString("_id") & "&AddContact=y&PName= " & Request.QueryString("PName") & "&_setTab=" & Request.QueryString("_setTab") & "")
+                Server.Transfer(gs_RedirectURl & "&LogPage=" & Request.QueryString("LogPage") & "&_id=" & Request.QueryString("_id") & "&AddContact=y&PName=" & Request.QueryString("PName") & "&_setTab=" & Request.QueryString("_setTab") & "")
             Else
                 Server.Transfer(gs_RedirectURl)
 			End If
 		Catch ex As Exception
-
+			Throw
 		End Try
 	End Sub
 
