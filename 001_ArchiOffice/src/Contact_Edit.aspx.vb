@@ -262,9 +262,13 @@ Partial Public Class ContactEdit
                 strStandardEnvelopeFile = dt_printer.Rows(0).Item("standard_label").ToString
                 If Not strStandardEnvelopeFile = "" Then
 
-                    ' This overwrites the display text of the item already selected (the first
-                    ' bound row). The item's value, the template path, stays as bound.
-                    ddLabel.SelectedItem.Text = strStandardEnvelopeFile
+                    ' Selects the bound item whose display text matches the preference, so its
+                    ' value, the template path, matches too.
+                    Dim liLabel As ListItem = ddLabel.Items.FindByText(strStandardEnvelopeFile)
+                    If Not liLabel Is Nothing Then
+                        ddLabel.ClearSelection()
+                        liLabel.Selected = True
+                    End If
 
                 End If
             End If
@@ -285,7 +289,11 @@ Partial Public Class ContactEdit
                 strStandardEnvelopeFile = dt_printer.Rows(0).Item("standard_envelope").ToString
                 If Not strStandardEnvelopeFile = "" Then
 
-                    ddEnvelope.SelectedItem.Text = strStandardEnvelopeFile
+                    Dim liEnvelope As ListItem = ddEnvelope.Items.FindByText(strStandardEnvelopeFile)
+                    If Not liEnvelope Is Nothing Then
+                        ddEnvelope.ClearSelection()
+                        liEnvelope.Selected = True
+                    End If
 
                 End If
             End If
@@ -335,7 +343,7 @@ Partial Public Class ContactEdit
         ' Quotes in the id are doubled so it stays inside the SQL string literal.
         Dim strSQL As String = "SELECT COUNT(contact_id) FROM project WHERE contact_id='" & Me.ViewState("ContactId").ToString.Replace("'", "''") & "'"
         strHasProject = mdlData.gf_ExecuteQueryScalar(strSQL, HttpContext.Current.Session("cnGlobal")) & ""
-        If strHasProject = "1" Then
+        If IsNumeric(strHasProject) AndAlso CInt(strHasProject) > 0 Then
             Hidden_chkbilling.Value = "hasProject"
             Exit Sub
         End If
