@@ -190,7 +190,7 @@ Public Class Contact_Event
                     If Session("dt_eventtype") IsNot Nothing Then
                         Dim dt As DataTable
                         dt = CType(Session("dt_eventtype"), DataTable)
-                        .Event_Type_ID = Guid.Parse((dt(0)(0)).ToString.Split(" ")(2))
+                        .Event_Type_ID = Guid.Parse((dt(0)(0)).ToString.Substring((dt(0)(0)).ToString.LastIndexOf(" ") + 1))
                     End If
                 Else
                     .Event_Type_ID = Guid.Parse(seventid)
@@ -217,6 +217,8 @@ Public Class Contact_Event
                 ls_sql = "select event_id from event where GUIDevent_id = '" & myEventsRecord.GUIDevent_id.ToString & "';"
                 eventid = CInt(mdlData.gf_ExecuteQueryScalar(ls_sql, HttpContext.Current.Session("cnGlobal")))
                 eventid = eventid
+            Else
+                Return
             End If
 
             With rec
@@ -291,7 +293,7 @@ Public Class Contact_Event
                 todate = DateTime.Now.AddYears(100).Date
             End If
 
-            ls_sql += " AND E.event_date BETWEEN '" & fromdate & "' AND '" & todate & "'"
+            ls_sql += " AND E.event_date BETWEEN '" & fromdate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & todate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "'"
 
             If dd_Assigned.SelectedItem Is Nothing OrElse dd_Assigned.SelectedItem.Value.Trim() = "" Then
 
