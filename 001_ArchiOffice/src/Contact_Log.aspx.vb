@@ -355,11 +355,11 @@ Public Class Contact_Log
                         EndDate = dateTo_Notesfilter.Text
                         Dim dtq As Date
                         dtq = DateAdd(DateInterval.Day, 1, EndDate)
-                        EndDate = gf_GetMeDate(dtq.ToString())
+                        EndDate = dtq
                     Else
                         EndDate = "01/01/2200"
                     End If
-                    ls_sql = ls_sql & " AND N.create_date BETWEEN '" & StartDate & "' AND '" & EndDate & "'"
+                    ls_sql = ls_sql & " AND N.create_date BETWEEN '" & StartDate & "' AND '" & EndDate.ToString("yyyy-MM-ddTHH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "'"
 
                     'Filter By Name
                     If Not dd_byfilter_notes.SelectedItem Is Nothing AndAlso Not dd_byfilter_notes.SelectedItem.Text = "" Then
@@ -426,12 +426,12 @@ Public Class Contact_Log
                         EndDate = dateto_filter_sub.Text
                         Dim dtq As Date
                         dtq = DateAdd(DateInterval.Day, 1, EndDate)
-                        EndDate = gf_GetMeDate(dtq.ToString())
+                        EndDate = dtq
                     Else
                         EndDate = "01/01/2200"
                     End If
                     If EndDate.ToString <> "" And StartDate <> "" Then
-                        ls_sql = ls_sql & "	AND	E.event_date BETWEEN" & " '" & StartDate & "' AND '" & EndDate & "'"
+                        ls_sql = ls_sql & "	AND	E.event_date BETWEEN" & " '" & StartDate & "' AND '" & EndDate.ToString("yyyy-MM-ddTHH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "'"
                     End If
                     If Session("SecContact")(22).ToString <> "1" Then
                         ls_sql = ls_sql & " AND S.created_by_id = '" & Session("gs_user_id").ToString & "'"
@@ -474,11 +474,11 @@ Public Class Contact_Log
                         EndDate = dateto_filter_drawing.Text
                         Dim dtq As Date
                         dtq = DateAdd(DateInterval.Day, 1, EndDate)
-                        EndDate = gf_GetMeDate(dtq.ToString())
+                        EndDate = dtq
                     Else
                         EndDate = "01/01/2200"
                     End If
-                    ls_sql = ls_sql & " AND D.date_issued BETWEEN '" & StartDate & "' AND '" & EndDate & "'"
+                    ls_sql = ls_sql & " AND D.date_issued BETWEEN '" & StartDate & "' AND '" & EndDate.ToString("yyyy-MM-ddTHH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "'"
                     If Session("SecContact")(16).ToString <> "1" Then
                         ls_sql = ls_sql & " AND D.created_by_id = '" & Session("gs_user_id").ToString & "'"
                     End If
@@ -507,10 +507,13 @@ Public Class Contact_Log
                     End If
                     If Not String.IsNullOrEmpty(dateto_filter_RFI.Text) Then
                         EndDate = dateto_filter_RFI.Text
+                        Dim dtq As Date
+                        dtq = DateAdd(DateInterval.Day, 1, EndDate)
+                        EndDate = dtq
                     Else
                         EndDate = "01/01/2200"
                     End If
-                    ls_sql = ls_sql & " AND E.event_date BETWEEN '" & StartDate & "' AND '" & EndDate & "'"
+                    ls_sql = ls_sql & " AND E.event_date BETWEEN '" & StartDate & "' AND '" & EndDate.ToString("yyyy-MM-ddTHH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "'"
 
 
                     If Session("SecContact")(28).ToString <> "1" Then
@@ -555,7 +558,7 @@ Public Class Contact_Log
             l_note = New note
             l_note.note_id = System.Guid.NewGuid
             If Not date_notes.Text.Trim = "" AndAlso Not Session("ClientDate") Is Nothing Then
-                l_note.create_date = CDate(Session("ClientDate"))
+                l_note.create_date = CDate(date_notes.Text).Date + CDate(Session("ClientDate")).TimeOfDay
             Else
                 l_note.create_date = Date.Now
             End If
@@ -631,6 +634,8 @@ Public Class Contact_Log
             fp_fillgrid(grid_notes)
             fp_FillNotesFilters()
         Catch ex As Exception
+            fp_fillgrid(grid_notes)
+            Me.ClientScript.RegisterStartupScript(Me.GetType(), "deleteError", "alert('The record could not be deleted.');", True)
         End Try
     End Sub
 
@@ -696,6 +701,8 @@ Public Class Contact_Log
                 fp_fillgrid(grid_Drawings)
             End If
         Catch ex As Exception
+            fp_fillgrid(grid_Drawings)
+            Me.ClientScript.RegisterStartupScript(Me.GetType(), "deleteError", "alert('The record could not be deleted.');", True)
         End Try
     End Sub
 
@@ -767,6 +774,8 @@ Public Class Contact_Log
             fp_fillgrid(grid_Submittals)
             fp_FillSubmittalFilters()
         Catch ex As Exception
+            fp_fillgrid(grid_Submittals)
+            Me.ClientScript.RegisterStartupScript(Me.GetType(), "deleteError", "alert('The record could not be deleted.');", True)
         End Try
     End Sub
 
@@ -851,6 +860,8 @@ Public Class Contact_Log
             fp_fillgrid(grid_RFI)
             fp_FillRFIFilters()
         Catch ex As Exception
+            fp_fillgrid(grid_RFI)
+            Me.ClientScript.RegisterStartupScript(Me.GetType(), "deleteError", "alert('The record could not be deleted.');", True)
         End Try
     End Sub
 
@@ -950,6 +961,7 @@ Public Class Contact_Log
 
 
         'This step is to keep the session alive till sort occur for the gridview 
+        Me.ViewState("sortDrawingsBy") = Me.ViewState("sortByDrawing")
         If grid_Drawings.DataSource Is Nothing Then
             fp_fillgrid(grid_Drawings)
         End If
@@ -1024,6 +1036,10 @@ Public Class Contact_Log
         gf_WriteSettings("", ls_GridSort, ls_GridSortValue)
 
         'This step is to keep the session alive till sort occur for the gridview 
+        Me.ViewState("sortNotesBy") = Me.ViewState("sortByNotes")
+        If grid_notes.DataSource Is Nothing Then
+            fp_fillgrid(grid_notes)
+        End If
         dt = TryCast(grid_notes.DataSource, DataTable)
         If Not dt Is Nothing Then
             'sort based on clicked column
@@ -1088,6 +1104,10 @@ Public Class Contact_Log
         gf_WriteSettings("", ls_GridSort, ls_GridSortValue)
 
         'This step is to keep the session alive till sort occur for the gridview 
+        Me.ViewState("sortRFIBy") = Me.ViewState("sortByRfi")
+        If grid_RFI.DataSource Is Nothing Then
+            fp_fillgrid(grid_RFI)
+        End If
         dt = TryCast(grid_RFI.DataSource, DataTable)
         If Not dt Is Nothing Then
             'sort based on clicked column
@@ -1152,6 +1172,10 @@ Public Class Contact_Log
         gf_WriteSettings("", ls_GridSort, ls_GridSortValue)
 
         'This step is to keep the session alive till sort occur for the gridview 
+        Me.ViewState("sortSubmittalsBy") = Me.ViewState("sortBySubmittal")
+        If grid_Submittals.DataSource Is Nothing Then
+            fp_fillgrid(grid_Submittals)
+        End If
         dt = TryCast(grid_Submittals.DataSource, DataTable)
         If Not dt Is Nothing Then
             'sort based on clicked column
