@@ -132,6 +132,7 @@ Public Partial Class Contact_Miscellaneous
                 End If
             End If
         Catch ex As Exception
+            ClientScript.RegisterStartupScript(Me.GetType(), "ImageUploadError", "alert('The image could not be saved. Please try again.');", True)
         End Try
     End Sub
 
@@ -367,7 +368,7 @@ Public Partial Class Contact_Miscellaneous
             End If
             LogoPic.ImageUrl = ""
         Catch ex As Exception
-
+            ClientScript.RegisterStartupScript(Me.GetType(), "ImageDeleteError", "alert('The image could not be deleted. Please try again.');", True)
         End Try
     End Sub
 
