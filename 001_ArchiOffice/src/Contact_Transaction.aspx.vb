@@ -102,7 +102,7 @@ Public Class Contact_Transaction
                      "COALESCE(CASE WHEN upper( TI.trans_type) = 'CREDIT' THEN TI.amount ELSE 0 end,0) AS CREDIT,  " & _
                      "COALESCE(CASE WHEN upper( TI.trans_type) = 'RETAINER' AND T.flag_payment_to_retainer = 1 " & _
                      "THEN TI.amount WHEN upper(TI.trans_type) = 'RETAINER' AND T.flag_payment_from_retainer = 1 THEN TI.amount * -1 " & _
-                     "WHEN upper(TI.trans_type) = 'RETAINER' AND T.flag_payment_from_retainer = 2 OR T.flag_payment_from_retainer = 3 THEN TI.amount  ELSE 0 " & _
+                     "WHEN upper(TI.trans_type) = 'RETAINER' AND (T.flag_payment_from_retainer = 2 OR T.flag_payment_from_retainer = 3) THEN TI.amount  ELSE 0 " & _
                      "END,0) AS 'Retainer'," & _
                      "COALESCE(CASE WHEN upper( TI.trans_type) = 'REFUND' THEN TI.amount ELSE 0 end,0,0) AS REFUND ,  " & _
                      "T.project_id  FROM [transaction_items] TI " & _
@@ -133,7 +133,7 @@ Public Class Contact_Transaction
             Else
                 l_To_date = System.DateTime.Now.AddYears(100).Date
             End If
-            ls_sql = ls_sql & " AND T.transaction_date BETWEEN '" & l_From_date & "' AND '" & l_To_date & "'"
+            ls_sql = ls_sql & " AND T.transaction_date BETWEEN '" & l_From_date.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & l_To_date.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "'"
 
             If dd_Transaction_projectfilter.SelectedIndex > 0 Then
                 ls_sql = ls_sql & " AND T.project_id = '" & dd_Transaction_projectfilter.SelectedValue.Replace("'", "''") & "'"
@@ -158,13 +158,13 @@ Public Class Contact_Transaction
             End If
 
             ' Page index rules: if all rows fit on one page, reset to 0. Otherwise keep the
-            ' current index while it is within CInt(rows / PageSize), and fall back to the first
-            ' page when it is not. For example, 45 rows at a page size of 10 gives 4.5, which CInt
-            ' rounds to 4, so indexes 0 to 4 are kept.
+            ' current index while it is within (rows - 1) \ PageSize, the last page index, and fall
+            ' back to the first page when it is not. For example, 45 rows at a page size of 10
+            ' gives 44 \ 10 = 4, so indexes 0 to 4 are kept.
             If ds_Transaction IsNot Nothing AndAlso ds_Transaction.Rows.Count <= Me.grid_Transaction.PageSize Then
                 'DataBind Current Page Index
                 Me.grid_Transaction.CurrentPageIndex = 0
-            ElseIf ds_Transaction IsNot Nothing AndAlso Me.grid_Transaction.CurrentPageIndex <= CInt(ds_Transaction.Rows.Count / Me.grid_Transaction.PageSize) Then
+            ElseIf ds_Transaction IsNot Nothing AndAlso Me.grid_Transaction.CurrentPageIndex <= (ds_Transaction.Rows.Count - 1) \ Me.grid_Transaction.PageSize Then
                 'DataBind Current Page Index
                 Me.grid_Transaction.CurrentPageIndex = Me.grid_Transaction.CurrentPageIndex
             Else
