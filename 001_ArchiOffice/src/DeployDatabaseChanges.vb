@@ -1,5 +1,6 @@
 Imports System.IO
 Imports System.Web
+Imports System.Text.RegularExpressions
 Public Class DeployDatabaseChanges
 
     ''' <summary>
@@ -211,10 +212,9 @@ Public Class DeployDatabaseChanges
                             Dim drCustomReports() As DataRow = dt.Select("name = '" & ls_reportName.Replace("'", "''") & "'")
 
                             If Not drCustomReports Is Nothing AndAlso drCustomReports.Length > 0 Then
-                                ' File.Copy without overwrite throws if the target already exists.
-                                ' The outer handler then returns False, and build 76 is not
-                                ' recorded.
-                                File.Copy(di(i), HttpContext.Current.Server.MapPath("ReportCenter/Reports/Custom/" & di(i).Substring(di(i).LastIndexOf("\") + 1)))
+                                ' A report already in the target folder is kept. A failed copy makes the
+                                ' outer handler return False, and build 76 is not recorded.
+                                If Not File.Exists(HttpContext.Current.Server.MapPath("ReportCenter/Reports/Custom/" & di(i).Substring(di(i).LastIndexOf("\") + 1))) Then File.Copy(di(i), HttpContext.Current.Server.MapPath("ReportCenter/Reports/Custom/" & di(i).Substring(di(i).LastIndexOf("\") + 1)))
                             End If
 
                         Next
@@ -244,7 +244,7 @@ Public Class DeployDatabaseChanges
                             Dim drCustomReports() As DataRow = dtTemp.Select("file_name = '" & ls_reportName.Replace("'", "''") & "'")
 
                             If Not drCustomReports Is Nothing AndAlso drCustomReports.Length > 0 Then
-                                File.Copy(dInv(i), HttpContext.Current.Server.MapPath("ReportCenter/Reports/Custom/" & dInv(i).Substring(dInv(i).LastIndexOf("\") + 1)))
+                                If Not File.Exists(HttpContext.Current.Server.MapPath("ReportCenter/Reports/Custom/" & dInv(i).Substring(dInv(i).LastIndexOf("\") + 1))) Then File.Copy(dInv(i), HttpContext.Current.Server.MapPath("ReportCenter/Reports/Custom/" & dInv(i).Substring(dInv(i).LastIndexOf("\") + 1)))
                             End If
                         Next
                         dtTemp.AcceptChanges()
@@ -254,7 +254,7 @@ Public Class DeployDatabaseChanges
                 fp_UpdateAppVersion(76)
             End If
             If iCurBuildNo < 86 Then
-                ls_SQL = "IF EXISTS (SELECT name from sys.indexes WHERE name = N'EV_ProjID') DROP INDEX EV_ProjID ON Event.project_id; CREATE NONCLUSTERED INDEX EV_ProjID ON Event(project_id);"
+                ls_SQL = "IF EXISTS (SELECT name from sys.indexes WHERE name = N'EV_ProjID') DROP INDEX EV_ProjID ON Event; CREATE NONCLUSTERED INDEX EV_ProjID ON Event(project_id);"
                 gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_SQL)
                 fp_UpdateAppVersion(86)
             End If
@@ -320,6 +320,8 @@ Public Class DeployDatabaseChanges
                 fp_UpdateAppVersion(131)
             End If
 
+            Return True
+
         Catch ex As Exception
             Return False
         End Try
@@ -371,9 +373,9 @@ Public Class DeployDatabaseChanges
             If drCheck.HasRows Then
                 drCheck.Read()
                 ls_sql = "INSERT INTO invoice_lineitems(invoice_lineitem_id, project_id, invoice_id, ol_client_id, project_phase_id, amount, clc_budget_percent, clc_budget_fees_fixed, clc_actual_percent, clc_invoiced_percent, clc_invoiced_fees_fixed, invoice_bill_percent, invoice_bill_fees, clc_invoiced_fees_remaining, node_expanded_for_billing, flag_show_on_invoice) VALUES ('" & Guid.NewGuid.ToString & "', '" & pProject_id & "', '" & pInvId & "', 1, '" & pPhaseId & "', " & "" & drCheck("amount") & "," & drCheck("clc_budget_percent") & ", " & drCheck("clc_budget_fees_fixed") & ", " & drCheck("clc_actual_percent") & ", " & "" & drCheck("clc_invoiced_percent") & "," & drCheck("clc_invoiced_fees_fixed") & ", " & drCheck("invoice_bill_percent") & ", " & drCheck("invoice_bill_fees") & ", " & "" & drCheck("clc_invoiced_fees_remaining") & ", 1, 1)"
-                gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_sql)
                 ' The reader has to be closed before cmdCheck is reused for the parent lookup.
                 drCheck.Close()
+                gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_sql)
                 ls_sql = "Select parent_id from project_phase PP WHERE project_phase_id = '" & pPhaseId & "'"
                 cmdCheck.CommandText = ls_sql
                 ls_sql = cmdCheck.ExecuteScalar.ToString()
@@ -517,7 +519,7 @@ Public Class DeployDatabaseChanges
         gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_sql)
 
         ls_sql = "IF NOT EXISTS (SELECT name FROM sysindexes WHERE name = 'pk_timeexpense_createdate')"
-        ls_sql = ls_sql & " CREATE INDEX pk_timeexpense_createdate ON Project(create_date);"
+        ls_sql = ls_sql & " CREATE INDEX pk_timeexpense_createdate ON time_expense(create_date);"
         gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_sql)
 
         ls_sql = "IF NOT EXISTS (SELECT name FROM sysindexes WHERE name = 'pk_timeExpense_starttime')"
@@ -662,12 +664,12 @@ Public Class DeployDatabaseChanges
 
             If Not aoDT Is Nothing AndAlso aoDT.Rows.Count > 0 Then
                 For i As Integer = 0 To aoDT.Rows.Count - 1
-                    'Execute Drop Statement 
-                    ls_sql = aoDT.Rows(i)("SPExeCommand").ToString.Split(New String() {"GO"}, StringSplitOptions.RemoveEmptyEntries)(0).ToString
-                    gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_sql)
-                    'Execute Create Statement 
-                    ls_sql = aoDT.Rows(i)("SPExeCommand").ToString.Split(New String() {"GO"}, StringSplitOptions.RemoveEmptyEntries)(1).ToString
-                    gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_sql)
+                    'Execute the Drop and Create Statements in order
+                    For Each ls_batch As String In Regex.Split(aoDT.Rows(i)("SPExeCommand").ToString, "\bGO\b")
+                        If ls_batch.Trim <> "" Then
+                            gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_batch)
+                        End If
+                    Next
                 Next
             End If
 
