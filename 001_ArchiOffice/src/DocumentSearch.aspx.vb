@@ -211,10 +211,12 @@ Partial Public Class DocumentsSearch
 
                     If (ReducedObj IsNot Nothing AndAlso ReducedObj.Count > 0) Then
                         dtReducedTable = ReducedObj.CopyToDataTable
+                    Else
+                        dtReducedTable = dtPreviousTable.Clone()
                     End If
 
-                    ' When every row is removed, Nothing is stored here. A later extend or reduce
-                    ' then rebuilds the previous table from the stored query string.
+                    ' When every row is removed, an empty table with the same columns is stored
+                    ' and shown.
                     Session("dtPreviousSearchTableDoc") = dtReducedTable
                     If (Not dtReducedTable Is Nothing) Then
                         Search.SearchedDataTable = dtReducedTable
@@ -249,7 +251,7 @@ Partial Public Class DocumentsSearch
             ElseIf Request.QueryString("AssignDocument") = "y" Then
                 ' The assignment parameters are forwarded so the list page can return to its
                 ' caller.
-                Server.Transfer(strTargetURL & "&LogPage=" & Request.QueryString("LogPage") & "&cancel=" & Request.QueryString("cancel") & "&_id=" & Request.QueryString("_id") & "&AssignDocument=" & "y" & "&LogID=" & Request.QueryString("LogID") & "&PName= " & Request.QueryString("PName") & "")
+                Server.Transfer(strTargetURL & "&LogPage=" & Server.UrlEncode(Request.QueryString("LogPage")) & "&cancel=" & Server.UrlEncode(Request.QueryString("cancel")) & "&_id=" & Server.UrlEncode(Request.QueryString("_id")) & "&AssignDocument=" & "y" & "&LogID=" & Server.UrlEncode(Request.QueryString("LogID")) & "&PName=" & Server.UrlEncode(Request.QueryString("PName")) & "")
             Else
                 Server.Transfer(strTargetURL)
             End If
