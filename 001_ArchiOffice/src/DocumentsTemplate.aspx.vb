@@ -252,7 +252,7 @@ Partial Class DocumentsTemplate
     Private Sub fp_checkTreehasNode()
         Try
             If tvTemplate.Nodes.Count > 0 Then
-                If Not tvTemplate.Nodes(0).ChildNodes.Count < 0 Then
+                If tvTemplate.Nodes(0).ChildNodes.Count > 0 Then
                     hdnhasNode.Value = "true"
                 Else
                     hdnhasNode.Value = "false"
@@ -327,7 +327,7 @@ Partial Class DocumentsTemplate
                     locobjPref_Doc_Template.is_system_folder = 0
                 ElseIf pnlInvoices.Style("display") = "block" Then
                     locobjPref_Doc_Template.file_title = txtTitle3.Text
-                    locobjPref_Doc_Template.file_description = txtDescription.Text
+                    locobjPref_Doc_Template.file_description = txtInvDescription.Text
                     locobjPref_Doc_Template.is_invoice = 1
                     locobjPref_Doc_Template.is_system_folder = 0
                     locobjPref_Doc_Template.file_unc_path = (tvTemplate.SelectedNode.Value.Split(New Char() {"^"c})(2))
@@ -353,7 +353,7 @@ Partial Class DocumentsTemplate
             cmdSaveAs_Click(Nothing, Nothing)
             If Not tvTemplate.SelectedNode Is Nothing Then SelectNode.Selected = True
 
-            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "SelNode", "ApplyCssSelectNode('" & hdnSelnode.Value & "');", True)
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "SelNode", "ApplyCssSelectNode('" & System.Web.HttpUtility.JavaScriptStringEncode(hdnSelnode.Value) & "');", True)
         Catch ex As Exception
         End Try
     End Sub
@@ -404,7 +404,7 @@ Partial Class DocumentsTemplate
 
                 Dim invoice_report_file_join_id As String = ""
                 If pnlInvoices.Style("display") = "block" Then
-                    invoice_report_file_join_id = "SELECT invoice_report_file_join_id FROM pref_document_template WHERE pref_document_template_id = '" & tvTemplate.SelectedNode.Value.Replace("'", "''") & "';"
+                    invoice_report_file_join_id = "SELECT invoice_report_file_join_id FROM pref_document_template WHERE pref_document_template_id = '" & hdnPrefDocID.Value.Replace("'", "''") & "';"
                     invoice_report_file_join_id = mdlData.gf_ExecuteQueryScalar(invoice_report_file_join_id, DirectCast(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
                 End If
 
@@ -555,7 +555,7 @@ Partial Class DocumentsTemplate
                 locobjPref_Doc_Template.is_system_folder = 0
             ElseIf pnlInvoices.Style("display") = "block" Then
                 locobjPref_Doc_Template.file_title = txtTitle3.Text
-                locobjPref_Doc_Template.file_description = txtDescription.Text
+                locobjPref_Doc_Template.file_description = txtInvDescription.Text
                 locobjPref_Doc_Template.is_invoice = 1
                 locobjPref_Doc_Template.is_system_folder = 0
                 locobjPref_Doc_Template.file_unc_path = (tvTemplate.SelectedNode.Value.Split(New Char() {"^"c})(2))
@@ -594,11 +594,12 @@ Partial Class DocumentsTemplate
 
     Private Sub imgAddInvoice_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles imgAddInvoice.Click
         Try
+            Dim lsTemplateID As String = hdnPrefDocID.Value
             Dim strSelectedFile As String = fp_SelectFile()
             strSelectedFile = strSelectedFile.Replace("/", "\")
-            Dim fileName As String = strSelectedFile.Substring(strSelectedFile.LastIndexOf("/") + 1, strSelectedFile.Length - strSelectedFile.LastIndexOf("/") - 1)
+            Dim fileName As String = strSelectedFile.Substring(strSelectedFile.LastIndexOf("\") + 1, strSelectedFile.Length - strSelectedFile.LastIndexOf("\") - 1)
 
-            Dim sql As String = "SELECT invoice_report_file_join_id FROM pref_document_template WHERE pref_document_template_id = '" & tvTemplate.SelectedNode.Value.Replace("'", "''") & "';"
+            Dim sql As String = "SELECT invoice_report_file_join_id FROM pref_document_template WHERE pref_document_template_id = '" & lsTemplateID.Replace("'", "''") & "';"
             Dim result As String = mdlData.gf_ExecuteQueryScalar(sql, DirectCast(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
 
             Dim locobjreport_file As New report_file
@@ -712,10 +713,10 @@ Partial Class DocumentsTemplate
                     Exit Sub
                 End If
                 If pnlTopControls.Style("display") = "block" Or (pnlInvoices.Style("display") = "block" And pnlInvoicesLower.Style("display") = "none") Then
-                    ParentID = tvTemplate.SelectedNode.Value
+                    ParentID = pref_document_template.gf_GetIdFromPath(tvTemplate.SelectedNode.Value.Split(New Char() {"^"c})(2).Replace("/", "\"))
                     ParentPath = tvTemplate.SelectedNode.ValuePath
                 ElseIf divDetails.Style("display") = "block" Or pnlInvoicesLower.Style("display") = "block" Then
-                    ParentID = tvTemplate.SelectedNode.Parent.Value
+                    ParentID = pref_document_template.gf_GetIdFromPath(tvTemplate.SelectedNode.Parent.Value.Split(New Char() {"^"c})(2).Replace("/", "\"))
                     ParentPath = tvTemplate.SelectedNode.Parent.ValuePath
                 End If
 
@@ -725,7 +726,8 @@ Partial Class DocumentsTemplate
                 While Not lcSelectedNode.Parent Is Nothing
                     lcSelectedNode = lcSelectedNode.Parent
                 End While
-                locobjPref_Doc_Template.root_level_id = Guid.Parse(lcSelectedNode.Value)
+                Dim lsRootID As String = pref_document_template.gf_GetIdFromPath(lcSelectedNode.Value.Split(New Char() {"^"c})(2).Replace("/", "\"))
+                If lsRootID <> "" Then locobjPref_Doc_Template.root_level_id = Guid.Parse(lsRootID)
             End If
             locobjPref_Doc_Template.pref_document_template_id = Guid.NewGuid()
             locobjPref_Doc_Template.ol_client_id = Session("gs_ol_client")
@@ -739,7 +741,7 @@ Partial Class DocumentsTemplate
             Dim lsSQL As String
             Dim lsNext As String
 
-            lsSQL = "SELECT max(sort_order) FROM pref_document_template WHERE ol_client_id = 1;"
+            lsSQL = "SELECT max(sort_order) FROM pref_document_template WHERE ol_client_id = '" & Session("gs_ol_client") & "';"
 
             lsNext = mdlData.gf_ExecuteQueryScalar(lsSQL, DirectCast(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
             If lsNext = "" Then
@@ -827,7 +829,7 @@ Partial Class DocumentsTemplate
             tvTemplate.Nodes.Clear()
             Call fp_PopulateRootLevel("D")
             lcTreeView.RestoreTreeView(Me.tvTemplate, Me.GetType.ToString())
-            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "SelNode", "ApplyCssSelectNode('" & hdnSelnode.Value & "');", True)
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "SelNode", "ApplyCssSelectNode('" & System.Web.HttpUtility.JavaScriptStringEncode(hdnSelnode.Value) & "');", True)
             fp_SelectFile = ExiFilePath
 
         Catch ex As Exception
@@ -923,7 +925,7 @@ NxtDir:
             If dirInfo.Exists Then
                 Dim fl As IO.FileInfo
                 For Each fl In dirInfo.GetFiles
-                    If fl.Attributes = (IO.FileAttributes.Hidden Or IO.FileAttributes.Archive) Or fl.Attributes = IO.FileAttributes.Hidden Then
+                    If (fl.Attributes And IO.FileAttributes.Hidden) = IO.FileAttributes.Hidden Then
                         GoTo NxtFile
                     Else
                         Dim file1 As TreeNode
@@ -985,9 +987,10 @@ NxtFile:
 
             Dim FilePath As String = fp_SelectFile()
             If FilePath = Nothing Then Exit Sub
+            If pref_document_template.gf_GetIdFromPath(FilePath) <> "" Then Exit Sub
 
             FilePath = (FilePath.Replace("/", "\"))
-            Dim fileName As String = FilePath.Substring(FilePath.LastIndexOf("/") + 1, FilePath.Length - FilePath.LastIndexOf("/") - 1)
+            Dim fileName As String = FilePath.Substring(FilePath.LastIndexOf("\") + 1, FilePath.Length - FilePath.LastIndexOf("\") - 1)
             Dim Doc_Type_ext As String = fileName.Substring(fileName.LastIndexOf(".") + 1, fileName.Length - fileName.LastIndexOf(".") - 1)
             Dim Doc_Type_ID As String = pref_document_type.gf_GetDocType(Doc_Type_ext, False)
             Call ff_New(False, fileName, FilePath, Doc_Type_ID)
@@ -999,7 +1002,7 @@ NxtFile:
             Dim FilePath As String = (ViewState("StoragePathWin") & hdnNewFolder.Value)
             FilePath = (FilePath.Replace("/", "\"))
             If Not IsInsideFolder(CStr(ViewState("StoragePathWin")), FilePath) Then Exit Sub
-            Dim fileName As String = FilePath.Substring(FilePath.LastIndexOf("/") + 1, FilePath.Length - FilePath.LastIndexOf("/") - 1)
+            Dim fileName As String = FilePath.Substring(FilePath.LastIndexOf("\") + 1, FilePath.Length - FilePath.LastIndexOf("\") - 1)
             Dim Doc_Type_ext As String = fileName.Substring(fileName.LastIndexOf(".") + 1, fileName.Length - fileName.LastIndexOf(".") - 1)
             Dim Doc_Type_ID As String = pref_document_type.gf_GetDocType(Doc_Type_ext, True)
             Dim NewNode As New TreeNode
@@ -1029,7 +1032,7 @@ NxtFile:
             hdnParentID.Value = pref_document_template.gf_GetIdFromPath(tvTemplate.SelectedNode.Value.Split(New Char() {"^"c})(2))
             FilePath = (FilePath.Replace("/", "\"))
             If Not IsInsideFolder(tvTemplate.SelectedNode.Value.Split(New Char() {"^"c})(2).Replace("/", "\"), FilePath) Then Exit Sub
-            Dim fileName As String = FilePath.Substring(FilePath.LastIndexOf("/") + 1, FilePath.Length - FilePath.LastIndexOf("/") - 1)
+            Dim fileName As String = FilePath.Substring(FilePath.LastIndexOf("\") + 1, FilePath.Length - FilePath.LastIndexOf("\") - 1)
             Dim Doc_Type_ext As String = fileName.Substring(fileName.LastIndexOf(".") + 1, fileName.Length - fileName.LastIndexOf(".") - 1)
             Dim Doc_Type_ID As String = pref_document_type.gf_GetDocType(Doc_Type_ext, True)
             Dim NewNode As New TreeNode
@@ -1071,7 +1074,7 @@ NxtFile:
         Dim IsSystemFile As Boolean
         For Each subDir In dirInfo.GetDirectories
             IsSystemFile = False
-            If "Labels Envelopes Monarch Invoices General".Contains(subDir.Name) Then
+            If Array.IndexOf(New String() {"Labels", "Envelopes", "Monarch", "Invoices", "General"}, subDir.Name) >= 0 Then
                 IsSystemFile = True
             End If
 
@@ -1128,12 +1131,12 @@ NxtFile:
                 .create_date = System.DateTime.Now
                 .modify_date = docDate
                 If docType = "File" Then
-                    .file_title = docName.Replace(docName.Substring(docName.LastIndexOf("."), docName.Length - docName.LastIndexOf(".")), "")
+                    .file_title = IO.Path.GetFileNameWithoutExtension(docName)
                 Else
                     .file_title = docName
                 End If
                 .add_to_projects = 1
-                .ol_client_id = 1
+                .ol_client_id = Session("gs_ol_client")
                 .created_by_id = Guid.Parse(Session("gs_user_id"))
                 .modified_by_id = Guid.Parse(Session("gs_user_id"))
                 .file_name = docName
