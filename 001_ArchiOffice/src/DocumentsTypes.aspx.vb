@@ -76,7 +76,7 @@ Partial Class DocumentsTypes
             Document.gf_Create_Directory(Server.MapPath("~/AOPhotos/DocumentTypes"))
 
             Dim filename As String = Guid.NewGuid().ToString + ext
-            Dim upload_filename As String = hdnPrefDocTypeId.Value + ext
+            Dim upload_filename As String = Guid.Parse(hdnPrefDocTypeId.Value).ToString + ext
 
             dlgFileUpload.SaveAs(Server.MapPath("..\AOPhotos\DocumentTypes\" + filename))
             dlgFileUpload.FileContent.Dispose()
@@ -107,7 +107,7 @@ Partial Class DocumentsTypes
             End If
 
         Catch ex As Exception
-            'Nothing to do
+            ScriptManager.RegisterStartupScript(Page, GetType(DocumentsTypes), "Alert Message", "javascript: gf_DisplayUpdateAddMessage('The image could not be uploaded.','MID');", True)
         End Try
 
     End Sub
@@ -128,7 +128,7 @@ Partial Class DocumentsTypes
             bindGrid()
 
         Catch ex As Exception
-            'Nothing to do
+            ScriptManager.RegisterStartupScript(Page, GetType(DocumentsTypes), "Alert Message", "javascript: gf_DisplayUpdateAddMessage('The image could not be removed.','MID');", True)
         End Try
 
     End Sub
@@ -170,7 +170,7 @@ Partial Class DocumentsTypes
             Exit Sub
         End If
 
-        If e.Item.Cells(1).Text = "" Or e.Item.Cells(1).Text = " &nbsp;" Then
+        If e.Item.Cells(1).Text = "" Or e.Item.Cells(1).Text = "&nbsp;" Then
         Else
             imgh = e.Item.FindControl("imgext")
             imgh.ImageUrl = "~/UploadedImages/" & e.Item.Cells(1).Text
