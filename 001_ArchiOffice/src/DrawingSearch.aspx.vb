@@ -88,7 +88,7 @@ Public Class DrawingSearch : Inherits System.Web.UI.Page
             End If
 
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
@@ -230,10 +230,12 @@ Public Class DrawingSearch : Inherits System.Web.UI.Page
                     Dim lResults = dtPreviousResultsDataTable.AsEnumerable().Except(dtResultedDataTable.AsEnumerable(), DataRowComparer.Default)
 
                     ' The guard is needed because CopyToDataTable throws on an empty sequence.
-                    ' When no rows remain, the cached table becomes Nothing and the previous table
-                    ' is still shown.
+                    ' When no rows remain, an empty table with the same columns is cached and
+                    ' shown.
                     If lResults IsNot Nothing AndAlso lResults.Count > 0 Then
                         dtTempTable = lResults.CopyToDataTable()
+                    Else
+                        dtTempTable = dtPreviousResultsDataTable.Clone()
                     End If
 
                     Session("dtPreviousSearchTableDrawing") = dtTempTable
@@ -286,7 +288,7 @@ Public Class DrawingSearch : Inherits System.Web.UI.Page
                 Server.Transfer(searchSQL)
             End If
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
