@@ -341,8 +341,11 @@ Public Class Calendar
 
     End Function
 
-    <System.Web.Services.WebMethod> _
+    <System.Web.Services.WebMethod(True)> _
     Public Shared Function addEvent(improperEvent As ImproperCalendarEvent) As Integer
+        If System.Web.HttpContext.Current.Session("ID") <> System.Web.HttpContext.Current.Session.SessionID Then
+            Return -1
+        End If
         Dim calevent As New CalendarEvent()
 
         With calevent
@@ -357,8 +360,8 @@ Public Class Calendar
             .alldayflag_chktype = improperEvent.alldayflag_chktype
             .project_Name = improperEvent.project_Name
             .Duration = improperEvent.Duration
-            .user_id = improperEvent.user_id
-            .ol_client_id = improperEvent.ol_client_id
+            .user_id = System.Web.HttpContext.Current.Session("gs_user_id")
+            .ol_client_id = System.Web.HttpContext.Current.Session("gs_ol_client")
             .event_type_id = improperEvent.event_type_id
             .rfi_id = Guid.Empty
             If .alldayflag_chktype = "on" Then
@@ -462,6 +465,7 @@ Public Class Calendar
             fp_filldropdown()
         Catch ex As Exception
             Session.Item(lsSessionName) = Nothing
+            Throw
         End Try
 
     End Sub
