@@ -173,9 +173,11 @@ Public Class NotesSearch
 
                     If (Not diff Is Nothing AndAlso diff.Count() > 0) Then
                         rsMergedTable = diff.CopyToDataTable()
+                    Else
+                        rsMergedTable = rsPreviousTable.Clone()
                     End If
-                    ' When every previous row matches, the cached table is set to Nothing and the
-                    ' display falls back to the previous rows.
+                    ' When every previous row matches, the cached table is set to an empty table
+                    ' with the same columns, and the display shows no rows.
                     Session("dtPreviousSearchTableNotes") = rsMergedTable
 
                     If Not rsMergedTable Is Nothing Then
@@ -221,7 +223,7 @@ Public Class NotesSearch
             End If
 
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
