@@ -156,7 +156,7 @@ Namespace Global.ElriTec
 
         Protected Sub btnDefaults_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnDefaults.Click
             Dim myPreferences As New preferences
-            Dim lsSql As String = "DELETE FROM pref_milestones WHERE pref_project_types_id='" & ViewState("ID").ToString() & "'"
+            Dim lsSql As String = "DELETE FROM pref_milestones WHERE pref_project_types_id='" & ViewState("ID").ToString() & "' AND ol_client_id = " & Session("gs_ol_client")
             gf_ExecuteQuery(HttpContext.Current.Session.Item("cnGlobal"), lsSql)
             myPreferences.gp_LoadSystemDefaults("pref_milestones", "WHERE pref_project_types_id={" & ViewState("ID").ToString() & "}")
             bindGrid()
