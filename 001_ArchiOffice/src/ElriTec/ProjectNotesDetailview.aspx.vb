@@ -8,6 +8,8 @@ Namespace Global.ElriTec
 Partial Public Class ProjectNotesDetailview_aspx
     Inherits System.Web.UI.Page
 
+    Private saveFailed As Boolean
+
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim postEventSource As Object
         If Session("ID") <> Session.SessionID Then
@@ -323,12 +325,12 @@ Partial Public Class ProjectNotesDetailview_aspx
                 ToDate = CDate(txtfilterNoteTo.Text.Trim)
                 'Add a day one because the time is 12:00
                 Dim tmpToDate As Date = DateAdd(DateInterval.Day, 1, ToDate)
-                ToDate = gf_GetMeDate(tmpToDate.ToString)
+                ToDate = tmpToDate
             Else
                 Dim tmpToDate As Date = DateAdd(DateInterval.Day, 1, CDate(Date.Today))
-                ToDate = gf_GetMeDate(tmpToDate.ToString)
+                ToDate = tmpToDate
             End If
-            Query = Query & " AND	n.create_date BETWEEN '" & FromDate & "' AND '" & ToDate & "' "
+            Query = Query & " AND	n.create_date BETWEEN '" & FromDate.ToString("yyyy-MM-ddTHH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & ToDate.ToString("yyyy-MM-ddTHH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "' "
             'Filters
             If ddlfilterCreatedBy.Text <> "" AndAlso ddlfilterCreatedBy.Text <> Guid.Empty.ToString Then Query = Query & " AND N.created_by_id = '" & _
                                                                                             fp_SqlText(ddlfilterCreatedBy.SelectedItem.Value) & "'"
@@ -372,7 +374,8 @@ Partial Public Class ProjectNotesDetailview_aspx
             txtCreateTime.Text = wo_dt.Rows(0).Item("create_Time") & ""
             txtclcprojectnamefull.Text = wo_dt.Rows(0).Item("project_fullname") & ""
             txtComments.Text = wo_dt.Rows(0).Item("note_comment") & ""
-            ddlNoteType.SelectedItem.Text = wo_dt.Rows(0).Item("clc_note_type") & ""
+            Dim noteTypeItem As ListItem = ddlNoteType.Items.FindByText(wo_dt.Rows(0).Item("clc_note_type") & "")
+            If noteTypeItem IsNot Nothing Then ddlNoteType.SelectedValue = noteTypeItem.Value
 
         Catch ex As Exception
         End Try
@@ -381,8 +384,12 @@ Partial Public Class ProjectNotesDetailview_aspx
     Protected Sub donBtn_Click(ByVal sender As Object, ByVal e As EventArgs) Handles donBtn.Click
 
         fp_SaveData()
-        'refresh the grid 
-        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "closeme", "window.close();try{window.opener.window.refreshPage('Notes');}catch(e){}", True)
+        If saveFailed Then
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "savefailed", "alert('The note could not be saved.');", True)
+        Else
+            'refresh the grid 
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "closeme", "window.close();try{window.opener.window.refreshPage('Notes');}catch(e){}", True)
+        End If
     End Sub
     Private Sub fp_SaveData(Optional ByVal procName As String = "")
         Try
@@ -421,7 +428,8 @@ Partial Public Class ProjectNotesDetailview_aspx
                 Else
                     ClientDateTime = Date.Now().Date
                 End If
-                Date.TryParse(txtCreatedDate.Text.Trim & " " & txtCreateTime.Text, ClientDateTime)
+                Dim parsedDateTime As Date
+                If Date.TryParse(txtCreatedDate.Text.Trim & " " & txtCreateTime.Text, parsedDateTime) Then ClientDateTime = parsedDateTime
                 noteObj.create_date = ClientDateTime
             End If
 
@@ -491,6 +499,7 @@ Partial Public Class ProjectNotesDetailview_aspx
             If procName <> "" Then ScriptManager.RegisterStartupScript(Me, Me.GetType, "callProcedures", procName, True)
 
         Catch ex As Exception
+            saveFailed = True
         End Try
     End Sub
 
@@ -530,10 +539,10 @@ Partial Public Class ProjectNotesDetailview_aspx
             'Project Section
             If Me.ViewState("Parent_Page") <> "contact" Then
                 If Session("pid") <> Nothing Then Project_ID = Session("pid").ToString
-                noteObj.clc_project_id = Guid.Parse(Project_ID)
+                If Project_ID & "" <> "" Then noteObj.clc_project_id = Guid.Parse(Project_ID)
                 noteObj.clc_project_name = projname
                 noteObj.clc_project_number = projnum
-                noteObj.clc_project_id = Guid.Parse(Project_ID)
+                If Project_ID & "" <> "" Then noteObj.clc_project_id = Guid.Parse(Project_ID)
                 noteObj.clc_project_name_full = projnum & " " & projname
             End If
             'End section
@@ -630,9 +639,9 @@ Partial Public Class ProjectNotesDetailview_aspx
 
             existingQuery = mdlData.gf_ExecuteQueryScalar(existingQuery, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
             If CInt(existingQuery) > 1 Then
-                noteObj.note_id = projcontactObj.note_id
+                noteObj.note_id = Guid.Parse(Me.ViewState("noteID").ToString)
                 noteObj.clc_contact_name = "Multiple"
-                noteObj.Update_note(projcontactObj.note_id)
+                noteObj.Update_note(noteObj.note_id)
             End If
 
 
@@ -683,7 +692,7 @@ Partial Public Class ProjectNotesDetailview_aspx
             Query = mdlData.gf_ExecuteQueryScalar(Query, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
             If CInt(Query) > 1 Then
                 noteObj.clc_contact_name = "Multiple"
-                noteObj.Update_note(projcontactObj.note_id)
+                noteObj.Update_note(Guid.Parse(Me.ViewState("noteID").ToString))
             End If
 
         Catch ex As Exception
@@ -767,7 +776,12 @@ Partial Public Class ProjectNotesDetailview_aspx
             Dim myargs As New EventArgs()
 
             ' Set myNoteID
-            myNoteID = Guid.Parse(CStr(ViewState("noteID")))
+            myNoteID = Guid.Parse(ViewState("noteID").ToString)
+
+            ' Delete rights follow the same rules as the delete links
+            Dim creatorID As String = gf_ExecuteQueryScalar("SELECT created_by_id FROM note WHERE note_id='" & myNoteID.ToString & "'", CType(Session("cnGlobal"), SqlConnection)) & ""
+            Dim isCreator As Boolean = String.Equals(creatorID, CStr(Session("gs_user_id")), StringComparison.OrdinalIgnoreCase)
+            If (isCreator AndAlso CType(Session("NotesSec"), Object)(3) = 0) OrElse (Not isCreator AndAlso CType(Session("NotesSec"), Object)(4) = 0) Then Exit Sub
 
             ' Delete note, note_project, note_contact
             myNewNote.Delete_note(myNoteID)
@@ -881,9 +895,9 @@ Partial Public Class ProjectNotesDetailview_aspx
             Dim ReportName As String
 
             relationID = "Note Detail"
-            wherestr = " {Report_DataTable.NOTEID} = """ & Request.QueryString("noteID") & """"
+            wherestr = " {Report_DataTable.NOTEID} = """ & (Request.QueryString("noteID") & "").Replace("""", """""") & """"
             ReportSessionName = "ReportDocument_" & relationID
-            para = "NOTEID = '" & Request.QueryString("noteID") & "'"
+            para = "NOTEID = '" & fp_SqlText(Request.QueryString("noteID")) & "'"
 
             errstr = report.PrintReport(relationID, 0, wherestr, Nothing, Nothing, Nothing, False, para, "")
 
