@@ -34,7 +34,7 @@ Public Class ProjectSearch
                 pnlmain.Controls.Add(requestFrom)
             End If
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
@@ -105,9 +105,11 @@ Public Class ProjectSearch
                     ' prevents.
                     If results IsNot Nothing AndAlso results.Count > 0 Then
                         dtReduceView = results.CopyToDataTable
+                    Else
+                        dtReduceView = dtPreviousSearch.Clone
                     End If
-                    ' When every row is removed, Session holds Nothing and the full previous set
-                    ' stays on screen.
+                    ' When every row is removed, Session holds an empty table with the same
+                    ' columns and no rows are shown.
                     Session("dtPreviousSearchTableProject") = dtReduceView
                     If dtReduceView IsNot Nothing Then
                         Search.SearchedDataTable = dtReduceView
@@ -137,15 +139,15 @@ Public Class ProjectSearch
             Else
                 If Request.QueryString("AssignProject") = "y" Then
                     ' Server.Transfer ends the request by raising ThreadAbortException, which the
-                    ' empty Catch cannot swallow.
-                    Server.Transfer(requestFromSearchURL & "&LogPage=" & Request.QueryString("LogPage") & "&_id=" & Request.QueryString("_id") & "&assignId=" & Request.QueryString("_id") & "&Pid=" & Request.QueryString("Pid") & "&AssignProject=y&caller=" & Request.QueryString("caller") & "&LogID=" & Request.QueryString("LogID") & "&PName= " & Request.QueryString("PName") & "")
+                    ' Catch cannot swallow.
+                    Server.Transfer(requestFromSearchURL & "&LogPage=" & Server.UrlEncode(Request.QueryString("LogPage")) & "&_id=" & Server.UrlEncode(Request.QueryString("_id")) & "&assignId=" & Server.UrlEncode(Request.QueryString("_id")) & "&Pid=" & Server.UrlEncode(Request.QueryString("Pid")) & "&AssignProject=y&caller=" & Server.UrlEncode(Request.QueryString("caller")) & "&LogID=" & Server.UrlEncode(Request.QueryString("LogID")) & "&PName=" & Server.UrlEncode(Request.QueryString("PName")) & "")
                 Else
                     Server.Transfer(requestFromSearchURL)
                 End If
             End If
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
