@@ -129,7 +129,7 @@ Public Class ProjectSummary
             lf_fillPhaseTotal(tbl)
         End If
 
-        strSQL = "SELECT PJC.*, ISNULL(FeeExp, 0) As FeeExp, AddHours, CASE WHEN ISNULL(budget_fees,0) > 0 THEN ISNULL(te.FeeExp,0)/budget_fees ELSE 0 END As ActPerc, ISNULL(te.FeeExp,0)/AddHours As ActRate, " +
+        strSQL = "SELECT PJC.*, ISNULL(FeeExp, 0) As FeeExp, AddHours, CASE WHEN ISNULL(budget_fees,0) > 0 THEN ISNULL(te.FeeExp,0)/budget_fees ELSE 0 END As ActPerc, CASE WHEN AddHours <> 0 THEN ISNULL(te.FeeExp,0)/AddHours END As ActRate, " +
             "InvFee, CASE WHEN ISNULL(budget_fees,0) > 0 THEN ISNULL(InvFee, 0)/budget_fees ELSE 0 END As InvPct, CASE WHEN ISNULL(budget_fees,0) <> 0 THEN ISNULL(budget_fees, 0) - ISNULL(InvFee, 0) ELSE 0 END As InvRem " +
                  "FROM project_job_code PJC LEFT JOIN (SELECT job_code_id, SUM(ISNULL(total, 0)) As FeeExp, SUM(hours) As AddHours FROM time_expense WHERE slip_type_id = 1 OR (slip_type_id = 2 AND flag_reimbursable = 1) " +
             "GROUP BY job_code_id) TE ON PJC.project_job_code_id = TE.job_code_id " +
@@ -542,6 +542,8 @@ Public Class ProjectSummary
             End If
             fp_fillDates()
         Catch ex As Exception
+            Trace.Write(ex.ToString())
+            Page.ClientScript.RegisterClientScriptBlock(Me.GetType(), "InvGenError", "alert('The invoice could not be generated.');", True)
         End Try
     End Sub
     Private Function fp_FinalizeDraft() As Boolean
