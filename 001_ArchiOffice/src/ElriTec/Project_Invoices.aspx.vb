@@ -145,10 +145,10 @@ Partial Public Class ProjectInvoiceBase
                 Dim sSQL As String = "SELECT  I.invoice_id, CAST(COALESCE (flag_fully_paid, 0) AS bit) AS " & "FLAG, I.invoice_date, I.invoice_number, I.invoice_method, " & "COALESCE(I.cap_amount,0) AS CAP, COALESCE(I.no_cap_amount,0) AS NOCAP, " & "COALESCE(I.expense_amount,0) + COALESCE(I.expense_markup_amount,0) AS EXP, " & "COALESCE(I.clc_total_adjustment,0) AS ADJUST, COALESCE(I.interest,0) AS INTEREST, " & "ISNULL(tax_amount1, 0) + ISNULL(tax_amount2, 0)  AS TAX, COALESCE(I.invoice_amount,0) AS " & "TOTAL, CASE WHEN I.flag_accounting_export = 1 THEN '1' END AS 'Lock Icon', COALESCE(I.invoice_amount,0) - COALESCE(Payments, 0) As " & "Balance FROM invoice I " & "LEFT JOIN (SELECT invoice_id, SUM(amount) AS Payments FROM transaction_items " & "GROUP BY invoice_id) T ON I.invoice_id = T.invoice_id WHERE I.project_id = " & "'" & projectId.ToString() & "'" & " AND  I.ol_client_id = 1 AND  (I.flag_draft IS NULL OR I.flag_draft = 0) "
 
                 If invoicefromdate.HasValue Then
-                    sSQL += "AND I.invoice_date >= '" & invoicefromdate.ToString() & "' "
+                    sSQL += "AND I.invoice_date >= '" & invoicefromdate.Value.ToString("yyyy-MM-ddTHH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "' "
                 End If
                 If invoicetodate.HasValue Then
-                    sSQL += "AND I.invoice_date <= '" & invoicetodate.ToString() & "' "
+                    sSQL += "AND I.invoice_date <= '" & invoicetodate.Value.ToString("yyyy-MM-ddTHH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "' "
                 End If
 
                 If Me.ViewState("sortBy") IsNot Nothing Then
@@ -229,6 +229,7 @@ Partial Public Class ProjectInvoiceBase
 
     Private Sub projectinvoicesGrd_RowCommand(ByVal sender As Object, ByVal e As GridViewCommandEventArgs) Handles projectinvoicesGrd.RowCommand
         Dim dtInvoiceDetail As New DataTable
+        Dim prevSession() As Object = {Session("pid"), Session("pnum"), Session("pnumber"), Session("pname"), Session("clientname")}
         Try
 
             Dim strRecordId As String = CType(e.CommandSource.FindControl("invoiceid"), HiddenField).Value
@@ -246,6 +247,12 @@ Partial Public Class ProjectInvoiceBase
             Session("clientname") = dtInvoiceDetail(0).Item("clc_contact_name").ToString
 
         Catch msg As Exception
+            Session("pid") = prevSession(0)
+            Session("pnum") = prevSession(1)
+            Session("pnumber") = prevSession(2)
+            Session("pname") = prevSession(3)
+            Session("clientname") = prevSession(4)
+            Trace.Warn(msg.Message)
 
 
         End Try
@@ -523,6 +530,8 @@ Partial Public Class ProjectInvoiceBase
             End If
 
         Catch ex As Exception
+            Trace.Warn(ex.Message)
+            Alert.Show("The invoice could not be generated.")
 
         End Try
 
@@ -586,8 +595,10 @@ Partial Public Class ProjectInvoiceBase
                 lnkFinDraft.Visible = False
             End If
         Catch ex As Exception
+            Trace.Warn(ex.Message)
+            Alert.Show("The draft invoice could not be deleted.")
         Finally
-            sdr.Close()
+            If sdr IsNot Nothing Then sdr.Close()
         End Try
         '=================Following code has added to facilitate Get Date Format from DB. (Multicurrency)================================
         '03-11-2014
