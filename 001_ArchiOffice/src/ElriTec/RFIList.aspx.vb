@@ -106,7 +106,7 @@ Public Class RFIList
 
     Private Sub grid_RFIList_PageIndexChanging(sender As Object, e As GridViewPageEventArgs) Handles grid_RFIList.PageIndexChanging
         grid_RFIList.PageIndex = e.NewPageIndex
-        lf_BindGrid()
+        lf_BindGrid(ViewState("FindAll") = True, ViewState("Find") = True)
     End Sub
 
     Private Sub grid_RFIList_RowDataBound(sender As Object, e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles grid_RFIList.RowDataBound
@@ -158,7 +158,7 @@ Public Class RFIList
         If ViewState("FindAll") = True Then
             lf_BindGrid(True)
         Else
-            lf_BindGrid()
+            lf_BindGrid(, ViewState("Find") = True)
         End If
         If Not ViewState("sSortDir") Is Nothing AndAlso ViewState("sSortDir").ToString = "Asc" Then
             ViewState("sSortDir") = "Desc"
@@ -249,7 +249,8 @@ Public Class RFIList
 
     Private Sub cmdFind_Click(sender As Object, e As ImageClickEventArgs) Handles cmdFind.Click
         lf_BindGrid(, True)
-        ViewState("FindAll") = True
+        ViewState("FindAll") = False
+        ViewState("Find") = True
     End Sub
 
 
@@ -269,7 +270,7 @@ Public Class RFIList
             End If
 
         Catch ex As Exception
-
+            System.Web.UI.ScriptManager.RegisterStartupScript(Me, Me.GetType(), "PrintErr", "alert('The report could not be printed.');", True)
         End Try
     End Sub
 
