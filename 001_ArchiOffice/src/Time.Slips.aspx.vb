@@ -117,7 +117,11 @@ Partial Public Class Time1
             'Initialize Control On Grid After Data Update
             lf_InitializeControls(False)
         Catch ex As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock( _
+                                GetType(ContactEdit), _
+                                "Alert Message", _
+                                "<script language=Javascript> gf_DisplayUpdateAddMessage('Time Slip could not be deleted.','MID'); </script>" _
+                                            )
         End Try
     End Sub
 #End Region
@@ -185,7 +189,6 @@ Partial Public Class Time1
                 objTimeExpense.State = BoState.Old
             End If
 
-            objTimeExpense.modified_by_id = objTimeExpense.created_by_id
             listTE.Add("modified_by_id")
 
             If objTimeExpense.State = BoState.Old Then
@@ -197,6 +200,8 @@ Partial Public Class Time1
                     End If
                 Next
             End If
+
+            Guid.TryParse(Session("gs_user_id").ToString, objTimeExpense.modified_by_id)
 
             If Not String.IsNullOrEmpty(txtSlipDateheader.Text) Then
                 objTimeExpense.slip_date = AOCulture.gf_ConvertToSystemDate(txtSlipDateheader.Text)
@@ -286,8 +291,10 @@ Partial Public Class Time1
             End If
             objTimeExpense.description = txtDescriptionHeader.Text
             listTE.Add("description")
-            objTimeExpense.create_date = DateTime.Now
-            listTE.Add("create_date")
+            If objTimeExpense.State = BoState.[New] Then
+                objTimeExpense.create_date = DateTime.Now
+                listTE.Add("create_date")
+            End If
 
             objTimeExpense.modify_date = DateTime.Now
             listTE.Add("modify_date")
@@ -389,7 +396,11 @@ Partial Public Class Time1
 
             fp_FillTE_grid(objTimeExpense.slip_date)
         Catch ex As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock( _
+                                GetType(ContactEdit), _
+                                "Alert Message", _
+                                "<script language=Javascript> gf_DisplayUpdateAddMessage('Time Slip could not be saved.','MID'); </script>" _
+                                            )
         Finally
         End Try
     End Sub
@@ -447,7 +458,7 @@ Partial Public Class Time1
             If Not String.IsNullOrEmpty(ddEmployee.SelectedValue) And Not ddEmployee.SelectedValue = "00000000-0000-0000-0000-000000000000" Then
                 whereclause = " te.user_id='" & ddEmployee.SelectedValue.ToString.Replace("'", "''") & "'  AND  "
             End If
-            whereclause = whereclause & " (te.slip_date >= '" & ldt_fromdate & "' AND te.slip_date <= '" & ldt_fromdate.AddDays(6) & "') AND "
+            whereclause = whereclause & " (te.slip_date >= '" & ldt_fromdate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND te.slip_date <= '" & ldt_fromdate.AddDays(6).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "') AND "
 
             newstr = "ReportDocument_" & rptname
 
