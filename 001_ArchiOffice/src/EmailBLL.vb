@@ -136,6 +136,7 @@ Public Class EmailBLL
                 End If
 
             End If
+            If Not Me.modified_by_id.HasValue Then Me.modified_by_id = Me.created_by_id
             ' Created before contacts and the project are linked, because those rows need the
             ' new document_id.
             Me.document_id = CreateDocument()
@@ -157,12 +158,12 @@ Public Class EmailBLL
                             If Not Byte.TryParse(obj("is_default_contact"), isdefault) Then isdefault = 0
                         End If
                         lf_CreteConatctDoc(cntID, Me.document_id, isdefault)
-                        If cntID = Me.Email_From_id Then ischecked = True
+                        If cntID = Me.FromContactID Then ischecked = True
                     End If
                 Next
-                ' Links Email_From_id as a non-default contact unless it was among the copied
-                ' ones. lf_CreteConatctDoc skips an empty Guid.
-                If Not ischecked Then lf_CreteConatctDoc(Me.Email_From_id, Me.document_id, 0)
+                ' Links the sender's contact, FromContactID, as a non-default contact unless it
+                ' was among the copied ones. lf_CreteConatctDoc skips an empty Guid.
+                If Not ischecked Then lf_CreteConatctDoc(Me.FromContactID, Me.document_id, 0)
 
             ElseIf EmailContacts IsNot Nothing Then
                 ' The first row with a valid contact_id becomes the default contact. The rest
@@ -180,7 +181,7 @@ Public Class EmailBLL
                     End If
                 Next
             Else
-                lf_CreteConatctDoc(Me.contact_id, Me.document_id, 1)
+                lf_CreteConatctDoc(If(Me.contact_id, Guid.Empty), Me.document_id, 1)
                 ' The sender's own contact is added as non-default only when it differs from
                 ' the recipient and is not empty.
                 If Not Me.contact_id = Me.FromContactID AndAlso Me.FromContactID <> Guid.Empty Then
@@ -454,8 +455,11 @@ vbTab & "c.contact_id = '" & Replace(contactid, "'", "''") & "'"
                 Else
                     subject = esub
                 End If
+            Else
+                strOriginalHeader = String.Empty
+                subject = String.Concat(Me.email_subject, "")
             End If
-            Dim autleghe As String = email_text_body
+            Dim autleghe As String = If(String.IsNullOrEmpty(_emailHtmlBody), email_text_body, _emailHtmlBody)
 
             Me.email_text_body &= NewLine.ToString & strOriginalHeader
 
@@ -625,7 +629,7 @@ vbTab & "c.contact_id = '" & Replace(contactid, "'", "''") & "'"
                     .ol_client_id = 1
                     .clc_file_type_id = Guid.NewGuid
                     .clc_file_type = "EmailAttachment"
-                    .clc_file_ext = "eml"
+                    .clc_file_ext = ext
                     .created_by_id = Me.modified_by_id
                     .modified_by_id = Me.modified_by_id
                     ' This is a substring match: "doc" also matches an ext_pc entry holding
