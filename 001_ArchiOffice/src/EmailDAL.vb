@@ -7,7 +7,7 @@ Imports System.Data.SqlClient
 Public Class EmailDAL
 
     ''' <summary>
-    ''' Shared by every call; each method replaces it with a new command before use.
+    ''' Not used by the methods below; each one declares its own local command.
     ''' </summary>
     Private Shared _cmd As SqlCommand
 
@@ -18,7 +18,7 @@ Public Class EmailDAL
     ''' </summary>
     Public Shared Function gf_save(ByVal _email As EmailBLL, ByVal _con As SqlConnection, ByVal _trn As SqlTransaction) As Integer
 
-        _cmd = _con.CreateCommand()
+        Dim _cmd As SqlCommand = _con.CreateCommand()
         With _cmd
             ' Parameters bind by name, so the order they are added below need not follow this
             ' column list. Every placeholder here needs a matching parameter.
@@ -119,7 +119,7 @@ Public Class EmailDAL
     ''' </summary>
     Public Shared Function gf_Update(ByVal _email As EmailBLL, ByVal _con As SqlConnection, ByVal _trn As SqlTransaction) As Integer
 
-        _cmd = _con.CreateCommand()
+        Dim _cmd As SqlCommand = _con.CreateCommand()
 
         ' This list also names not_in_email, which gf_save does not insert.
         Dim _fields = "email_id, " & _
@@ -148,6 +148,7 @@ Public Class EmailDAL
         ' email_id is both in the field list and the key argument.
         TypeHelper.gf_InitilizeUpdateCommand(_cmd, " EMAIL", _fields, "email_id", _email)
 
+        _cmd.Transaction = _trn
         Return _cmd.ExecuteNonQuery
     End Function
 End Class
