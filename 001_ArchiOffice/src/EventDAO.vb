@@ -69,8 +69,8 @@ Public Class EventDAO
                 e.id = CInt(dataReader("event_id"))
                 e.title = dataReader("name") & ""
                 e.description = dataReader("description") & ""
-                e.start = CDate(IIf(IsDate(dataReader("start_dateTime") & ""), CDate(dataReader("start_dateTime")), ""))
-                e.end = CDate(IIf(IsDate(dataReader("end_dateTime") & ""), CDate(dataReader("end_dateTime")), ""))
+                e.start = If(IsDate(dataReader("start_dateTime") & ""), CDate(dataReader("start_dateTime")), Nothing)
+                e.end = If(IsDate(dataReader("end_dateTime") & ""), CDate(dataReader("end_dateTime")), Nothing)
                 e.Duration = CDbl(IIf(IsNumeric(dataReader("duration") & ""), dataReader("duration"), 0))
                 e.project_id = Convert.ToString(dataReader("project_id") & "")
                 If e.project_id.Trim = "" Then
@@ -143,14 +143,14 @@ Public Class EventDAO
         end_time = Format([end], "hh:mm tt")
         event_date = Format(start, "d")
         If st_time.ToUpper().Contains("AM") = False And st_time.ToUpper().Contains("PM") = False Then
-            If start.ToString().ToUpper().Contains("AM") Then
+            If start.Hour < 12 Then
                 st_time = st_time & "AM"
             Else
                 st_time = st_time & "PM"
             End If
         End If
         If end_time.ToUpper().Contains("AM") = False And end_time.ToUpper().Contains("PM") = False Then
-            If [end].ToString().ToUpper().Contains("AM") Then
+            If [end].Hour < 12 Then
                 end_time = end_time & "AM"
             Else
                 end_time = end_time & "PM"
@@ -226,14 +226,14 @@ Public Class EventDAO
         end_time = Format(cevent.end, "hh:mm tt")
         event_date = Format(cevent.start, "d")
         If st_time.ToUpper().Contains("AM") = False And st_time.ToUpper().Contains("PM") = False Then
-            If cevent.start.ToString().ToUpper().Contains("AM") Then
+            If cevent.start.Hour < 12 Then
                 st_time = st_time & "AM"
             Else
                 st_time = st_time & "PM"
             End If
         End If
         If end_time.ToUpper().Contains("AM") = False And end_time.ToUpper().Contains("PM") = False Then
-            If cevent.end.ToString().ToUpper().Contains("AM") Then
+            If cevent.end.Hour < 12 Then
                 end_time = end_time & "AM"
             Else
                 end_time = end_time & "PM"
