@@ -66,14 +66,15 @@ Public Class Expense
                 Time_Expense.State = BoState.Old
             End If
             '-------condition changed------------------
-            Time_Expense.modified_by_id = Time_Expense.created_by_id
+            Guid.TryParse(Session("gs_user_id").ToString(), Time_Expense.modified_by_id)
             ParamList.Add("modified_by_id") '4
             If Time_Expense.State = BoState.Old Then
                 dsReturnValues = Time_Expense.gf_GetTimeExpenseDetail(Time_Expense.time_expense_id)
-                If Not dsReturnValues Is Nothing OrElse dsReturnValues.Rows.Count > 0 Then
+                If Not dsReturnValues Is Nothing AndAlso dsReturnValues.Rows.Count > 0 Then
                     BoValue = Time_Expense
                     TypeHelper.gf_FillObjectProperties(BoValue, dsReturnValues.AsEnumerable.ElementAtOrDefault(0))
                     Time_Expense = BoValue
+                    Guid.TryParse(Session("gs_user_id").ToString(), Time_Expense.modified_by_id)
                 End If
             End If
             '-------condition changed------------------
@@ -253,7 +254,7 @@ Public Class Expense
             Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('" & If(bState = BoState.New, "Expense Slip Saved Successfully.", "Expense Slip Updated Successfully.") & "','MID'); </script>")
             fp_FillELGrid(Time_Expense.slip_date)
         Catch ex As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Expense Slip could not be saved.','MID'); </script>")
         End Try
     End Sub
     Private Sub lf_InitializeControls(Optional loadpreviourecord As Boolean = False)
@@ -774,7 +775,7 @@ Public Class Expense
                 RecFormula = " te.user_id='" & ddEmployee.SelectedValue & "'  AND  "
 
             End If
-            RecFormula = RecFormula & " (te.slip_date >= '" & dteSelectedDate & "' AND te.slip_date <= '" & dteSelectedDate.AddDays(6.0#) & "') AND "
+            RecFormula = RecFormula & " (te.slip_date >= '" & dteSelectedDate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND te.slip_date <= '" & dteSelectedDate.AddDays(6.0#).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "') AND "
             LabelContentFields(0) = """" & ddEmployee.SelectedItem.Text & """"
 
 
