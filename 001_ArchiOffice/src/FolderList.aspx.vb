@@ -88,7 +88,7 @@ Public Class FolderList
                 For Each strFolderName As String In listFolders
                     If System.IO.Directory.Exists(strDirectory & "\" & strFolderName) Then
                         Call fp_PopulateDirectories(strDirectory & "\" & strFolderName)
-                    Else : Exit Sub
+                    Else : Continue For
                     End If
                 Next
             End If
@@ -190,7 +190,10 @@ Public Class FolderList
 
             If Session("pSelMode") = "File" Then
                 If Session("pIsAbsolutePath") = False Then
-                    phyDirectoryToRead = Session("pRootFolder") & "\" & e.Node.Value
+                    phyDirectoryToRead = e.Node.ValuePath
+                    phyDirectoryToRead = phyDirectoryToRead.Substring(phyDirectoryToRead.LastIndexOf("\") + 1)
+                    phyDirectoryToRead = phyDirectoryToRead.Substring(phyDirectoryToRead.IndexOf("/") + 1)
+                    phyDirectoryToRead = Session("pRootFolder") & "\" & phyDirectoryToRead.Replace("/", "\")
                 Else
                     phyDirectoryToRead = e.Node.ValuePath
                     phyDirectoryToRead = phyDirectoryToRead.Replace("/", "\")
