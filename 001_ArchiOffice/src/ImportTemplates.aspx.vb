@@ -102,6 +102,9 @@ Partial Public Class ImportTemplates
 
         ' The template's source rows are removed before the template itself, so no source rows are
         ' left pointing at a deleted template.
+        If Me.ddTemplate.SelectedItem Is Nothing Then
+            Exit Sub
+        End If
         objImportSource.Delete_import_source_by_import_template_id(System.Guid.Parse(Me.ddTemplate.SelectedItem.Value))
         objImportTemplate.Delete_import_template(System.Guid.Parse(Me.ddTemplate.SelectedItem.Value))
 
