@@ -36,7 +36,7 @@ Partial Public Class Invoice
 
 
         Catch oErr As Exception
-            liSlipOnHold = 0
+            Throw
         End Try
 
         Return liSlipOnHold
@@ -93,7 +93,7 @@ Partial Public Class Invoice
             liSlipUnapproved = gf_ExecuteQueryScalar(strSQL, HttpContext.Current.Session("cnGlobal"))
 
         Catch oErr As Exception
-            liSlipUnapproved = 0
+            Throw
         End Try
 
         Return liSlipUnapproved
@@ -121,7 +121,7 @@ Partial Public Class Invoice
 
 
         Catch oErr As Exception
-            liSlipIncomplete = 0
+            Throw
         End Try
 
         Return liSlipIncomplete
@@ -269,11 +269,11 @@ Partial Public Class Invoice
                 End If
             Next
             If iCount > 0 Then
-                LastIndex = sOldNum.IndexOf(sepItem, 0)
+                LastIndex = sOldNum.LastIndexOf(sepItem)
             Else
                 LastIndex = 0
             End If
-            oldInvNumStamp = sOldNum.Substring(sOldNum.Length - LastIndex)
+            oldInvNumStamp = sOldNum.Substring(LastIndex + 1)
             zeroDifference = sOldNum.Length - LastIndex
             invStartString = sOldNum.Substring(0, sOldNum.Length - zeroDifference + 1)
             invNumStamp = CDbl(oldInvNumStamp) + 1
@@ -378,7 +378,7 @@ Partial Public Class Invoice
                 End If
 
                 If tmp_dt.Rows(iRow).Item("flag_tax1") & "" <> "" AndAlso (tmp_dt.Rows(iRow).Item("flag_tax1") & "" = True And IsNumeric(tmp_dt.Rows(iRow).Item("tax1") & "") And tmp_dt.Rows(iRow).Item("tax_method") & "" <> "no_tax") Then loSlip.total_with_tax = tmp_dt.Rows(iRow).Item("tax1") * loSlip.total
-                If tmp_dt.Rows(iRow).Item("flag_tax2") & "" <> "" AndAlso (tmp_dt.Rows(iRow).Item("flag_tax2") & "" = "True" And IsNumeric((tmp_dt.Rows(iRow).Item("tax1") & "")) And tmp_dt.Rows(iRow).Item("tax_method") & "" = "two_rates") Then loSlip.total_with_tax += tmp_dt.Rows(iRow).Item("tax2") * loSlip.total
+                If tmp_dt.Rows(iRow).Item("flag_tax2") & "" <> "" AndAlso (tmp_dt.Rows(iRow).Item("flag_tax2") & "" = "True" And IsNumeric((tmp_dt.Rows(iRow).Item("tax2") & "")) And tmp_dt.Rows(iRow).Item("tax_method") & "" = "two_rates") Then loSlip.total_with_tax += tmp_dt.Rows(iRow).Item("tax2") * loSlip.total
                 loSlip.total_with_tax = loSlip.total + loSlip.total_with_tax
                 lUpdates.Add("total_with_tax")
 
