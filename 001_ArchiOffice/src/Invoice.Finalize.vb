@@ -121,7 +121,7 @@ Partial Public Class Invoice
                 Dim pdrTrans As DataRow = ldrTransactions.Rows(x)
                 pAmount = CType(pdrTrans("amount"), Decimal)
 
-                If pAmount > (pRem + pApplied) Then pAmount = pRem - pApplied
+                If pAmount > (pRem - pApplied) Then pAmount = pRem - pApplied
 
                 TypeHelper.gf_FillObjectProperties(objTransItem, ldrTransactions.Rows(x))
                 If pNewInvAmount >= pAmount Then
@@ -140,8 +140,8 @@ Partial Public Class Invoice
                         objInvoice.flag_fully_paid = 1
                     End If
                     objInvoice.invoice_id = Guid.Parse(pInvID)
-                    objInvoice.invoice_paid = pAmount
-                    objInvoice.invoice_remaining = ldrInvoice.Rows(0)("invoice_amount") - pAmount
+                    objInvoice.invoice_paid = pApplied + pAmount
+                    objInvoice.invoice_remaining = ldrInvoice.Rows(0)("invoice_amount") - (pApplied + pAmount)
                     InvoiceDAL.gf_UpdateInvoice(objInvoice, pCn, ldttrans, "flag_fully_paid,invoice_paid,invoice_remaining,invoice_id")
                     If Not ldttrans Is Nothing Then ldttrans.Commit()
 
@@ -167,8 +167,8 @@ Partial Public Class Invoice
 
                     objInvoice.invoice_id = Guid.Parse(pInvID)
                     objInvoice.flag_fully_paid = 1
-                    objInvoice.invoice_paid = pNewInvAmount
-                    objInvoice.invoice_remaining = ldrInvoice.Rows(0)("invoice_amount") - pAmount
+                    objInvoice.invoice_paid = pApplied + pNewInvAmount
+                    objInvoice.invoice_remaining = ldrInvoice.Rows(0)("invoice_amount") - pApplied - pNewInvAmount
                     InvoiceDAL.gf_UpdateInvoice(objInvoice, pCn, ldttrans, "flag_fully_paid,invoice_paid,invoice_remaining,invoice_id")
                     If Not ldttrans Is Nothing Then ldttrans.Commit()
                     pApplied = pApplied + pAmount
@@ -179,10 +179,12 @@ Partial Public Class Invoice
 
                 If pRem - pApplied <= 0 Then
                     checkOverPayments = True
+                    pCn.Close()
                     Exit Function
                 End If
             Next
         End If
+        pCn.Close()
         Return checkOverPayments
     End Function
 
@@ -247,7 +249,7 @@ Partial Public Class Invoice
                 pAmount = CType(pdrTrans("amount"), Decimal)
 
                 'REMEMBER THAT IF WE WANT TO MAKE THE INVOICE AMOUNT EXCEED FEES CAP THEN WE HAVE TO COMMENT THIS ONE OUT
-                If pAmount > (pRem + pApplied) Then pAmount = pRem - pApplied
+                If pAmount > (pRem - pApplied) Then pAmount = pRem - pApplied
 
                 TypeHelper.gf_FillObjectProperties(objTransItem, ldrTransactions.Rows(x))
 
@@ -267,8 +269,8 @@ Partial Public Class Invoice
                         objInvoice.flag_fully_paid = 1
                     End If
                     objInvoice.invoice_id = Guid.Parse(pInvID)
-                    objInvoice.invoice_paid = pAmount
-                    objInvoice.invoice_remaining = ldrInvoice.Rows(0)("invoice_amount") - pAmount
+                    objInvoice.invoice_paid = pApplied + pAmount
+                    objInvoice.invoice_remaining = ldrInvoice.Rows(0)("invoice_amount") - (pApplied + pAmount)
                     InvoiceDAL.gf_UpdateInvoice(objInvoice, pCn, ldttrans, "flag_fully_paid,invoice_paid,invoice_remaining,invoice_id,invoice_id_on")
                     If Not ldttrans Is Nothing Then ldttrans.Commit()
 
@@ -296,8 +298,8 @@ Partial Public Class Invoice
 
                     objInvoice.invoice_id = Guid.Parse(pInvID)
                     objInvoice.flag_fully_paid = 1
-                    objInvoice.invoice_paid = pNewInvAmount
-                    objInvoice.invoice_remaining = ldrInvoice.Rows(0)("invoice_amount") - pAmount
+                    objInvoice.invoice_paid = pApplied + pNewInvAmount
+                    objInvoice.invoice_remaining = ldrInvoice.Rows(0)("invoice_amount") - pApplied - pNewInvAmount
                     InvoiceDAL.gf_UpdateInvoice(objInvoice, pCn, ldttrans, "flag_fully_paid,invoice_paid,invoice_remaining,invoice_id")
                     If Not ldttrans Is Nothing Then ldttrans.Commit()
                     pApplied = pApplied + pAmount
@@ -309,10 +311,12 @@ Partial Public Class Invoice
 
                 If pRem - pApplied <= 0 Then
                     checkCredits = True
+                    pCn.Close()
                     Exit Function
                 End If
             Next
         End If
+        pCn.Close()
         Return checkCredits
     End Function
 
