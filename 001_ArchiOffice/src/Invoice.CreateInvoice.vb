@@ -3,8 +3,8 @@ Imports System.Data.SqlClient
 Partial Public Class Invoice
 #Region "Variables"
     ''' <summary>
-    ''' Shared fields hold one value for every caller in the application; iTotal is reset at the
-    ''' start of gf_CreateInvoice.
+    ''' Shared fields hold one value for every caller in the application; gf_CreateInvoice keeps
+    ''' its subtotal in a local iTotal instead.
     ''' </summary>
     Private Shared dtBillDefaults As DataTable
     Private Shared iTotal As Double
@@ -19,6 +19,7 @@ Partial Public Class Invoice
     Public Shared Function gf_CreateInvoice(lb_FromProject As Boolean, objInv As Invoice, bCutOffStart As Boolean, lb_ShowRetainer As Boolean, ls_TextonTop As String, Optional ByRef pInvNo As String = "", Optional ByVal pPermitted As Boolean = False, Optional ByVal pPreview As Boolean = True)
         Dim ls_project_id As String = ""
         Dim ll_ReturnValue As Object
+        Dim iTotal As Double
         ls_project_id = objInv.project_id.ToString
         iTotal = 0
 
@@ -74,12 +75,12 @@ Partial Public Class Invoice
         objInv.invoice_id = Guid.NewGuid
         objInv.project_id = Guid.Parse(ls_project_id)
         objInv.numberPrevious = getLastInvoiceNumber(ls_project_id)
-        ' Only this first candidate is wrapped in angle brackets; numbers drawn by the loop below
-        ' are not.
+        ' Each candidate, including numbers drawn by the loop below, is wrapped in angle
+        ' brackets.
         objInv.invoice_number = "<" & gf_AutoIncrement(HttpContext.Current.Session, "DRAFT") & ">"
         If fp_checkInvoiceNumberInUse(objInv.invoice_number) Then
             Do While fp_checkInvoiceNumberInUse(objInv.invoice_number)
-                objInv.invoice_number = gf_AutoIncrement(HttpContext.Current.Session, "DRAFT")
+                objInv.invoice_number = "<" & gf_AutoIncrement(HttpContext.Current.Session, "DRAFT") & ">"
             Loop
         End If
         objInv.timeTotal = 0
