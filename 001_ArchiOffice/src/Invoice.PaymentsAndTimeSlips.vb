@@ -45,7 +45,7 @@ Partial Public Class Invoice
                     objinv.retainerFromForInvoice += dtTransTi.Rows(i)("amount") * -1 ' 03/19/14
 
                     If objinv.showRetainer = "hide" Then
-                        objinv.payments = objinv.payments + objinv.retainerFromForInvoice ' 03/19/14
+                        objinv.payments = objinv.payments + dtTransTi.Rows(i)("amount") * -1 ' 03/19/14
 
                     Else
                         objinv.payments = objinv.payments + objinv.retainerFrom ' 03/11/14: Add retainer amount with payments
@@ -241,7 +241,7 @@ Partial Public Class Invoice
         Dim dtTemp As New DataTable()
         Dim i As Integer
 
-        lSql = "SELECT time_expense_id, invoiced_amount from time_expense where time_expense_id IN (" & objInv.timeSQLQuery & ")"
+        lSql = "SELECT time_expense_id, isnull(invoiced_amount,0) as invoiced_amount from time_expense where time_expense_id IN (" & objInv.timeSQLQuery & ")"
         dtTemp = gf_GetDataTable2(HttpContext.Current.Session("cnGlobal"), lSql)
 
         If Not dtTemp Is Nothing Then
@@ -298,6 +298,8 @@ Partial Public Class Invoice
                     Else
                         lSql &= 0
                     End If
+                Else
+                    lSql &= "ISNULL(invoiced_amount, 0)"
                 End If
             End If
             lSql += " WHERE time_expense_id = '" & lDataTable.Rows(lInt)("time_expense_id").ToString & "'"
@@ -439,6 +441,7 @@ Partial Public Class Invoice
     End Function
 
     Private Shared Function applyTax(pRow As DataRow, ByRef objinv As Invoice) As Boolean
+        Dim iTotal As Double
         objinv.tax1 = 0
         objinv.tax2 = 0
 
