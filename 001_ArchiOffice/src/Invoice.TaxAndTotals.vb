@@ -3,7 +3,7 @@ Imports System.Web
 Imports System.Web.Mail
 Imports System.Drawing.Imaging
 Partial Public Class Invoice
-    Private Shared strSQL As String
+    <ThreadStatic()> Private Shared strSQL As String
 
     Private Shared Function applyTax_time(ByRef objinv As Invoice, ByVal pQType As String) As Boolean
         'here we calculate both the taxes
@@ -58,11 +58,13 @@ Partial Public Class Invoice
         objinv.timeTax1 = time_tax1
         objinv.timeTax2 = time_tax2
         objinv.timeTaxTotal += (objinv.timeTax1 + objinv.timeTax2)
+        Return True
     End Function
     Private Shared Function calculateHourlyBasicSvcTotal(ByRef objinv As Invoice) As Boolean
         Dim SQLHelper As New SQLNative()
         Dim hourlyAmountDatatable As New DataTable
         Dim strHourAmountsSqlQuery As String = "SELECT time_expense_id, invoiced_amount from time_expense where time_expense_id IN " & "(" & objinv.hourlyBasicSvcSQLQuery & ")"
+        Dim iTotal As Double
         iTotal = 0 ' initialize total
         Dim i As Integer
         hourlyAmountDatatable = SQLHelper.ExecuteSqlDatatable(strHourAmountsSqlQuery)
@@ -94,7 +96,7 @@ Partial Public Class Invoice
             End If
             Return (CType(lsBalance, Double))
         Catch ex As Exception
-            Return (CType(0, Double))
+            Throw
         End Try
     End Function
     '====================================================================================
@@ -150,8 +152,8 @@ Partial Public Class Invoice
     Private Shared Function ff_AllTaxCalcs(ByRef objinv As Invoice) As Boolean
         'to prevent errors if there has been no tax created yet
         Try
-            objinv.tax_amount1 = (objinv.timeTax1 + objinv.expenseTax1 + objinv.fixedFeeTax1 + objinv.timeTaxTotal)
-            objinv.tax_amount2 = (objinv.timeTax2 + objinv.expenseTax2 + objinv.fixedFeeTax2 + objinv.timeTaxTotal)
+            objinv.tax_amount1 = (objinv.timeTax1 + objinv.expenseTax1 + objinv.fixedFeeTax1)
+            objinv.tax_amount2 = (objinv.timeTax2 + objinv.expenseTax2 + objinv.fixedFeeTax2)
             objinv.taxTotal = CType(objinv.tax_amount1 + objinv.tax_amount2, Double)
         Catch ex As Exception
             Return False
@@ -321,11 +323,15 @@ Partial Public Class Invoice
 
                 dataReader = SQLHelper.ExecuteSqlReader(strSQL)
                 If dataReader.HasRows Then
-                    dataReader.Read()
-                    objInv.timeTax1 = dataReader.Item("Tax1")
-                    objInv.timeTax2 = dataReader.Item("Tax2")
+                    objInv.timeTax1 = 0
+                    objInv.timeTax2 = 0
+                    objInv.hourlyBasicSvcTotal = 0
+                    While dataReader.Read()
+                        objInv.timeTax1 += dataReader.Item("Tax1")
+                        objInv.timeTax2 += dataReader.Item("Tax2")
+                        objInv.hourlyBasicSvcTotal += dataReader.Item("Amt")
+                    End While
                     objInv.timeTaxTotal = objInv.timeTax1 + objInv.timeTax2
-                    objInv.hourlyBasicSvcTotal = dataReader.Item("Amt")
                     If objInv.hourlyBasicSvcTotal > 0 Then
                         objInv.showTimeAdj = "1"
                         objInv.timeTotal += objInv.hourlyBasicSvcTotal
@@ -343,11 +349,15 @@ Partial Public Class Invoice
                          "AND slip_type_id = 2 GROUP BY flag_tax1, flag_tax2"
                 dataReader = SQLHelper.ExecuteSqlReader(strSQL)
                 If dataReader.HasRows Then
-                    dataReader.Read() '1 here because there is only 1 row of data 
-                    objInv.expenseTax1 = dataReader.Item("Tax1")
-                    objInv.expenseTax2 = dataReader.Item("Tax2")
-                    objInv.expense_tax_percent = objInv.timeTax1 + objInv.timeTax2
-                    objInv.expenseTotal = dataReader.Item("Amt")
+                    objInv.expenseTax1 = 0
+                    objInv.expenseTax2 = 0
+                    objInv.expenseTotal = 0
+                    While dataReader.Read()
+                        objInv.expenseTax1 += dataReader.Item("Tax1")
+                        objInv.expenseTax2 += dataReader.Item("Tax2")
+                        objInv.expenseTotal += dataReader.Item("Amt")
+                    End While
+                    objInv.expense_tax_percent = objInv.expenseTax1 + objInv.expenseTax2
 
                     If objInv.expense_amount > 0 Then
                         objInv.expenseTotal = objInv.expenseTotal + objInv.expense_amount
@@ -356,10 +366,12 @@ Partial Public Class Invoice
                 End If
 
             Catch ex As Exception
-
+                Throw
+            Finally
+                If dataReader IsNot Nothing Then dataReader.Close()
             End Try
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
