@@ -123,6 +123,7 @@ Partial Public Class Invoice
         Dim capReached As Boolean
         Dim dtTimeIDs As New DataTable
         Dim dtCurrent2 As New DataTable
+        Dim iTotal As Double
         Dim cmd As Integer
         Dim strProjectJobCodeIDs As String
         Dim sql As New SQLNative
@@ -142,7 +143,7 @@ Partial Public Class Invoice
         strProjectJobCodeIDs = "SELECT time_expense_id, invoiced_amount from time_expense TE INNER JOIN project_phase PP ON TE.phase_id=PP.project_phase_id where time_expense_id IN (" & objinv.hourlyBasicSvcSQLQuery & ") ORDER BY flag_hourly_cap DESC, invoiced_amount"
         dtCurrent2 = sql.ExecuteSqlDatatable(strProjectJobCodeIDs)
 
-        ' iTotal is Shared, so it is reset before use and again at the end.
+        ' iTotal is local here and hides the shared one; it is reset before use and again at the end.
         iTotal = 0
         If Not dtTimeIDs Is Nothing Then
             If dtTimeIDs.Rows.Count > 0 Then
@@ -193,7 +194,7 @@ Partial Public Class Invoice
 
     ''' <summary>
     ''' Adds a percentage or fixed adjustment to each slip and totals what was added. Runs only when
-    ''' adjustmentMethod is 1 and the value is nonzero. Exceptions are swallowed; slips written
+    ''' adjustmentMethod is 1 and the value is nonzero. Exceptions are passed on; slips written
     ''' before one keep their new amounts.
     ''' </summary>
     Public Shared Sub applyAdjustment(ByVal objinv As Invoice, ByVal Type As String, ByVal pQType As String)
@@ -207,6 +208,7 @@ Partial Public Class Invoice
             Dim decAdjustment As Decimal
 
             Dim time_expense_add_sql As New SQLNative
+            Dim strSQL As String
             Dim timeExpense As Time_Expense
             Dim rowIDs As ArrayList
 
@@ -277,6 +279,7 @@ Partial Public Class Invoice
 
 
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
@@ -334,7 +337,7 @@ Partial Public Class Invoice
 
     Public Shared Function getFixedFees(ByRef objInv As Invoice, ByVal ls_ProjectID As String, ByVal ol_client_id As String) As Boolean
         Dim sql As New SQLNative
-        Dim reader As SqlClient.SqlDataReader
+        Dim reader As SqlClient.SqlDataReader = Nothing
         Dim strSQL As String
 
         Try
@@ -420,6 +423,8 @@ Partial Public Class Invoice
             Return True
         Catch ex As Exception
             Return False
+        Finally
+            If reader IsNot Nothing AndAlso Not reader.IsClosed Then reader.Close()
         End Try
     End Function
 
