@@ -369,7 +369,7 @@ Public Class InvoiceList
             sReports = "Invoice List" 'Report list name need the claplication look in the table list into Report_application db
             ' This uses the same quoted id list as the sort rebind, so the report matches the rows
             ' last bound.
-            sWhereClauseCriteria = "INVID IN (" & Session("invoiceIDs") & ")"
+            sWhereClauseCriteria = "INVID IN (" & If(String.IsNullOrEmpty(CStr(Session("invoiceIDs"))), "'" & Guid.Empty.ToString() & "'", CStr(Session("invoiceIDs"))) & ")"
             ' The name contains a space, which is why it is URL-encoded in the script below.
             sSessionName = "ReportDocument_" & sReports
 
