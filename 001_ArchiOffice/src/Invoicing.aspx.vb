@@ -74,7 +74,7 @@ Public Class Invoicing
                 objSeries.Points.Clear()
                 Invoicing_Chart.Series.Clear()
             Else
-                ViewState("FullQuery") = ViewState("FullQuery").ToString.Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today()) & "' AND '" & Today() & "' AND ")
+                ViewState("FullQuery") = ViewState("FullQuery").ToString.Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today()).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & Today().ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
             End If
             If Not ViewState("FullQuery") Is Nothing Then
 
@@ -101,7 +101,7 @@ Public Class Invoicing
             vr_sdr.Close()
             vr_sdr = Nothing
         Catch ex As Exception
-
+            System.Diagnostics.Trace.TraceError(ex.ToString())
         Finally
             f_dt = Nothing
             If vr_sdr IsNot Nothing Then vr_sdr.Close()
