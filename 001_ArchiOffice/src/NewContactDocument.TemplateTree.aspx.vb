@@ -61,7 +61,7 @@ Partial Public Class NewContactDocument
             End If
             ClientScript.RegisterStartupScript(Me.Page.GetType(), "closeme", "<script> window.close();try{window.opener.window.refreshWindowFromChild();}catch(e){}</script>")
         Catch ex As Exception
-
+            ClientScript.RegisterStartupScript(Me.Page.GetType(), "createerror", "<script>alert('The document could not be created.');</script>")
         End Try
     End Sub
 
@@ -125,7 +125,7 @@ Partial Public Class NewContactDocument
                     Else
                         treenode.Text = x.Name
                     End If
-                    If ((treenode.Text.ToUpper = "EMAILATTACHMENTS") Or (treenode.Text = "_Temp") Or (treenode.Text = "Expense_Receipts")) Then
+                    If ((x.Name.ToUpper = "EMAILATTACHMENTS") Or (x.Name = "_Temp") Or (x.Name = "Expense_Receipts")) Then
                         GoTo a
                     End If
                     treenode.Value = "folder^^" + x.FullName + "^" + x.Name + "^" + x.CreationTime + "^0"
@@ -134,7 +134,10 @@ Partial Public Class NewContactDocument
                     node.ChildNodes.Add(treenode)
                     FillChildNodes(pPath & "\" & x.Name, treenode, TreeViewName)
                     If TreeViewName = "" Then
-                        fill_SubChildNodes(x.FullName, treenode, TreeViewName)
+                        Try
+                            fill_SubChildNodes(x.FullName, treenode, TreeViewName)
+                        Catch
+                        End Try
                     End If
                 End If
 a:
@@ -147,7 +150,7 @@ a:
     Private Sub fill_SubChildNodes(ByVal pPath As String, ByVal node As TreeNode, Optional ByVal TreeViewName As String = "")
         Dim DirInfo As New DirectoryInfo(pPath)
         For Each x In DirInfo.GetFiles
-            If (x.Attributes = (FileAttributes.Hidden + FileAttributes.Archive)) Or (x.Attributes = (FileAttributes.Hidden)) Then
+            If (x.Attributes And FileAttributes.Hidden) = FileAttributes.Hidden Then
             Else
                 Dim treenode As New TreeNode(x.Name)
                 If Me.ViewState("ShowDocColorScheme") = True Then
@@ -169,19 +172,19 @@ a:
         Try
             sqlnative = New SQLNative
             tv_quickdocs.Nodes.Clear()
-            sql_data = "SELECT  pref_document_template_id,file_name,file_unc_path FROM pref_document_template WHERE is_quick_doc =1 AND ol_client_id = 1 AND clc_file_type_id <> '00000016-0000-0000-0000-000000000000' AND (file_unc_path IS NOT NULL OR file_unc_path<>'') ORDER  by file_title;"
+            sql_data = "SELECT  pref_document_template_id,file_name,file_unc_path FROM pref_document_template WHERE is_quick_doc =1 AND ol_client_id = 1 AND clc_file_type_id <> '00000016-0000-0000-0000-000000000000' AND (file_unc_path IS NOT NULL AND file_unc_path<>'') ORDER  by file_title;"
             dataset = sqlnative.ExecuteSqlDataSet(sql_data)
             Dim tn As New TreeNode
             For Each detailrow As DataRow In dataset.Tables(0).Rows
                 tn = New TreeNode()
                 If Me.ViewState("ShowDocColorScheme") = True Then
                     If IO.File.Exists(detailrow("file_unc_path")) Then
-                        tn.Text = detailrow("file_name")
+                        tn.Text = detailrow("file_name").ToString
                     Else
-                        tn.Text = "<FONT COLOR='red'>" + detailrow("file_name") + "</FONT>"
+                        tn.Text = "<FONT COLOR='red'>" + detailrow("file_name").ToString + "</FONT>"
                     End If
                 Else
-                    tn.Text = detailrow("file_name")
+                    tn.Text = detailrow("file_name").ToString
                 End If
 
                 tn.Value = detailrow("pref_document_template_id").ToString
@@ -225,7 +228,7 @@ a:
     End Sub
 
     Protected Sub tv_SelectedNodeChanged(ByVal sender As Object, ByVal e As EventArgs) Handles tv.SelectedNodeChanged
-        If tv.SelectedNode.Value.Split("^")(0) = "folder" Then
+        If tv.SelectedNode.Value.Split("^")(0) = "folder" OrElse tv.SelectedNode.Value.Split("^").Length < 3 Then
             Me.hdnDocType.Value = ""
         Else
             If lf_CheckFileExists(tv.SelectedNode.Value.Split("^")(2).Replace("/", "\"), "AllDocs") = True Then
@@ -265,13 +268,14 @@ a:
             Dim strFile As String
             If lblDocIsUnsaved.Visible = False Then
                 If Me.hdnFileUncPath.Value.Contains("'") Then
-                    strFile = Me.hdnFileUncPath.Value.Replace("'", "\'")
+                    strFile = HttpUtility.JavaScriptStringEncode(Me.hdnFileUncPath.Value)
                 Else
-                    strFile = Me.hdnFileUncPath.Value
+                    strFile = HttpUtility.JavaScriptStringEncode(Me.hdnFileUncPath.Value)
                 End If
                 ClientScript.RegisterStartupScript(Me.Page.GetType(), "stropenApplet", ("<script>try{gf_LaunchDoc('" + strFile + "');}catch(e){}</script>"))
             End If
         Catch
+            ClientScript.RegisterStartupScript(Me.Page.GetType(), "createerror", "<script>alert('The document could not be created.');</script>")
         End Try
     End Sub
 
@@ -336,7 +340,7 @@ a:
     Private Sub fp_hasNoparentInProjectStructure()
         Try
             Dim strProject As String = ""
-            If Not Me.Hidden_Project_Name.Value = "|." Then
+            If Not (Me.Hidden_Project_Name.Value = "|." OrElse Me.Hidden_Project_Name.Value = "") Then
                 strProject = Me.Hidden_Project_Name.Value.Split("|")(0)
             Else
                 strProject = Session("pid")
