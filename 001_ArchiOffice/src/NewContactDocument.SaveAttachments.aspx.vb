@@ -84,10 +84,10 @@ Partial Public Class NewContactDocument
 
             Dim strExt As String = ""
             strExt = Path.GetExtension(txt_pathdesc.Text)
-            txt_title.Text = txt_pathdesc.Text.Replace(strExt, "")
+            txt_title.Text = If(strExt = "", txt_pathdesc.Text, txt_pathdesc.Text.Replace(strExt, ""))
             txt_filter.Text = ""
         Catch ex As Exception
-
+            Alert.Show("Unable to attach the selected file.")
         End Try
     End Sub
 #End Region
@@ -154,9 +154,6 @@ Partial Public Class NewContactDocument
                         Dim tempDesPath As String
                         tempDesPath = newPath & "/" & TempDocFile.Name
                         TempDocFile.CopyTo(tempDesPath, True)
-                        If System.IO.File.Exists(tempDesPath) Then
-                            System.IO.File.Delete(ViewState("TempDoc") + "/" + TempDocFile.Name)
-                        End If
                         Dim creatinDate As Date
                         If Not (Session("ClientDate") Is Nothing) Then
                             creatinDate = Session("ClientDate").Date
@@ -165,6 +162,9 @@ Partial Public Class NewContactDocument
                         End If
 
                         InsertAttachMentDocument(TempDocFile.Name, creatinDate, newPath, "File", tempDesPath)
+                        If System.IO.File.Exists(tempDesPath) Then
+                            System.IO.File.Delete(ViewState("TempDoc") + "/" + TempDocFile.Name)
+                        End If
                     Next
                     txt_pathdesc.Text = newPath & "/" & fileUploaddocument.FileName
                     btn_view.Enabled = True
@@ -214,6 +214,7 @@ Partial Public Class NewContactDocument
 
             ClientScript.RegisterStartupScript(Me.Page.GetType(), "stropenApplet", "<script>try{gf_LaunchDoc('" & strFilePath & "')}catch(e){}</script>")
         Catch ex As Exception
+            Alert.Show("Unable to save the document.")
         End Try
     End Sub
 #End Region
@@ -437,7 +438,7 @@ Partial Public Class NewContactDocument
                     End If
                 End If
                 .create_date = Date.Now
-                .modify_date = System.IO.File.GetLastWriteTime(fileUncPath)
+                .modify_date = System.IO.File.GetLastWriteTime(docFullName)
                 .description = txt_Description.Text
                 .title = docName
                 Dim strfileUncPath As String = fileUncPath + "/" + docName
@@ -520,7 +521,7 @@ Partial Public Class NewContactDocument
             ViewState("docId") = document11.document_id
             AssignDocumentContact()
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
