@@ -50,6 +50,7 @@ Partial Class NewContactDocument
                 getSubFolders(childFolder1.Name, childFolder.FullName, childFolder1.FullName)
             Next
         Catch ex As Exception
+            Throw
 
         End Try
     End Sub
@@ -260,6 +261,7 @@ Partial Class NewContactDocument
             End If
 
         Catch ex As Exception
+            Me.lblDocIsUnsaved.Visible = True
 
         End Try
     End Sub
@@ -451,6 +453,7 @@ Partial Class NewContactDocument
                 End If
             End If
         Catch ex As Exception
+            Me.lblDocIsUnsaved.Visible = True
 
         End Try
     End Sub
