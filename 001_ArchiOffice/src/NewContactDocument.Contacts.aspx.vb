@@ -133,7 +133,7 @@ Partial Public Class NewContactDocument
             ' unfilled.
             sproject_id = Hidden_Project_Number.Value.Split("|")(0)
             If sproject_id = "" Then
-                If Session("contactid") IsNot Nothing Then
+                If Session("contactid") IsNot Nothing AndAlso Request.QueryString("Projectid") IsNot Nothing Then
                     sproject_id = Request.QueryString("Projectid").Split("^")(0)
                 Else
                     Exit Sub
@@ -168,7 +168,7 @@ Partial Public Class NewContactDocument
 
 
         Catch ex As Exception
-
+            ClientScript.RegisterStartupScript(Page.GetType(), "contactListError", "<script>alert('The project contacts could not be loaded.');</script>")
         End Try
     End Sub
 
@@ -250,7 +250,7 @@ Partial Public Class NewContactDocument
 
             End If
 
-            ' If the lookup returns no row, Rows(0) throws and the catch drops the add with no
+            ' If the lookup returns no row, Rows(0) throws and the catch drops the add and shows a
             ' message.
             drowNew("contact_name") = DtCheck.Rows(0)("contact_name")
             drowNew("company_name") = DtCheck.Rows(0)("company_name")
@@ -276,13 +276,14 @@ Partial Public Class NewContactDocument
 
 
         Catch ex As Exception
+            ClientScript.RegisterStartupScript(Page.GetType(), "addContactError", "<script>alert('The contact could not be added.');</script>")
         End Try
     End Sub
     Private Sub AssignDocumentContact()
         Try
             fp_UpdateContactDatatable()
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
     Protected Sub btnAddAllContact_Click(ByVal sender As Object,
@@ -292,7 +293,7 @@ Partial Public Class NewContactDocument
             Dim spID As String = Hidden_Project_Number.Value.Split("|")(0)
 
             If spID = "" Then
-                If Session("contactid") IsNot Nothing Then
+                If Session("contactid") IsNot Nothing AndAlso Request.QueryString("Projectid") IsNot Nothing Then
                     spID = Request.QueryString("Projectid").Split("^")(0)
                 Else
                     Exit Sub
@@ -356,7 +357,7 @@ Partial Public Class NewContactDocument
             End If
             ViewState("dt_Contact") = dtContact
         Catch ex As Exception
-
+            ClientScript.RegisterStartupScript(Page.GetType(), "addAllContactsError", "<script>alert('The project contacts could not be added.');</script>")
         End Try
     End Sub
 
@@ -543,7 +544,7 @@ Partial Public Class NewContactDocument
             End If
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
@@ -595,7 +596,7 @@ Partial Public Class NewContactDocument
             End If
             If sfilter <> "" Then
                 If ddlTypeFilter.Text <> String.Empty Then
-                    sfilter = sfilter & " AND "
+                    sfilter = "(" & sfilter & ") AND "
                 End If
             End If
             If ddlTypeFilter.Text <> String.Empty Then
