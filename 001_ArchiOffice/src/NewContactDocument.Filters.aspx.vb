@@ -22,7 +22,7 @@ Partial Public Class NewContactDocument
 
             idt = mdlData.gf_GetDataTable2(CType(HttpContext.Current.Session.Item("cnGlobal"), SqlConnection), sSql)
 
-            If idt Is Nothing Or idt.Rows.Count < 1 Then Exit Sub
+            If idt Is Nothing OrElse idt.Rows.Count < 1 Then Exit Sub
 
             For Each oRow In idt.Rows
                 listUncPath.Add(oRow("file_unc_path").ToString().Replace("/", "\"))
@@ -34,8 +34,8 @@ Partial Public Class NewContactDocument
             End If
 
             tv.Nodes(0).ChildNodes.Clear()
-            Dim root As New TreeNode
             For i As Integer = 0 To listUncPath.Count - 1
+                Dim root As New TreeNode
 
                 If listUncPath(i).ToString() = "" Then Continue For
 
@@ -53,19 +53,20 @@ Partial Public Class NewContactDocument
                         filenode.Value = "file^" & fl.Extension & "^" & fl.FullName & "^" & fl.Name & "^" & fl.CreationTime & "^" & fl.Length
                         tv.Nodes(0).ChildNodes.Add(filenode)
                     Else
-                        If tv.Nodes(0).ChildNodes.Count = 0 Then
-                            tv.Nodes(0).ChildNodes.Add(root)
-                        End If
+                        Dim folderNode As TreeNode = Nothing
 
                         For m As Integer = 0 To tv.Nodes(0).ChildNodes.Count - 1
                             Dim child As String = tv.Nodes(0).ChildNodes(m).Value.Split("^"c)(2)
-                            If tv.Nodes(0).ChildNodes(m).Value.Split("^"c)(2) <> folderInfo.FullName Then
-                                If tv.Nodes(0).ChildNodes(m).Value.Split("^"c)(0) <> "file" Then
-                                    root.Value = "folder^^" & folderInfo.FullName & "^" & folderInfo.Name & "^" & folderInfo.CreationTime & "^0"
-                                    tv.Nodes(0).ChildNodes.Add(root)
-                                End If
+                            If child = folderInfo.FullName AndAlso tv.Nodes(0).ChildNodes(m).Value.Split("^"c)(0) <> "file" Then
+                                folderNode = tv.Nodes(0).ChildNodes(m)
                             End If
                         Next
+
+                        If folderNode Is Nothing Then
+                            tv.Nodes(0).ChildNodes.Add(root)
+                        Else
+                            root = folderNode
+                        End If
 
                         Dim fl As New FileInfo(listUncPath(i).ToString)
                         Dim filenode As New TreeNode(fl.Name)
@@ -93,13 +94,13 @@ Partial Public Class NewContactDocument
             sqlnative = New SQLNative()
             Dim sSql As String = ""
             tv_quickdocs.Nodes.Clear()
-            sSql = "SELECT  pref_document_template_id,file_name,file_unc_path FROM pref_document_template WHERE is_quick_doc =1 AND ol_client_id = 1  AND " & fFilter & " ORDER  by file_title "
+            sSql = "SELECT  pref_document_template_id,file_name,file_unc_path FROM pref_document_template WHERE is_quick_doc =1 AND ol_client_id = 1  AND (" & fFilter & ") ORDER  by file_title "
             dataset = sqlnative.ExecuteSqlDataSet(sSql)
 
             Dim docNode As New TreeNode
             For Each row As Object In dataset.Tables(0).Rows
                 docNode = New TreeNode
-                docNode.Text = CStr(row("file_name"))
+                docNode.Text = row("file_name").ToString()
                 docNode.Value = row("pref_document_template_id").ToString()
                 docNode.Expanded = False
                 tv_quickdocs.Nodes.Add(docNode)
