@@ -59,7 +59,8 @@ Partial Public Class NewContactDocument
                         Hidden_Project_Number.Value = Session("pid")
                         Hidden_Project_Name.Value = Session("pid") & "|." & Session("pid")
 
-                        If System.IO.Directory.Exists(hdnDocPath.Value & "_Temp") Then
+                        fp_getDefaultDocLinkPath()
+                        If fp_IsUnderDocLinkPath(hdnDocPath.Value & "_Temp") AndAlso System.IO.Directory.Exists(hdnDocPath.Value & "_Temp") Then
                             System.IO.Directory.Delete(hdnDocPath.Value & "_Temp", True)
                         End If
                     End If
@@ -148,6 +149,17 @@ Partial Public Class NewContactDocument
             AOCulture.gf_AddDateFormatAndCurrencyInfo(Me)
         End Try
     End Sub
+
+    Private Function fp_IsUnderDocLinkPath(ByVal path As String) As Boolean
+        Try
+            Dim root As String = CStr(ViewState("DocLinkPath"))
+            If String.IsNullOrEmpty(root) Then Return False
+            root = System.IO.Path.GetFullPath(root).TrimEnd("\"c) & "\"
+            Return System.IO.Path.GetFullPath(path).StartsWith(root, StringComparison.OrdinalIgnoreCase)
+        Catch ex As Exception
+            Return False
+        End Try
+    End Function
 
     Private Sub fp_getDefaultDocLinkPath()
         Try
