@@ -97,7 +97,13 @@ Public Class NotesList
     End Sub
     Private Sub GrdNotesList_PageIndexChanging(sender As Object, e As GridViewPageEventArgs) Handles GrdNotesList.PageIndexChanging
         GrdNotesList.PageIndex = e.NewPageIndex
-        lf_BindGrid()
+        If Me.ViewState("QuickFind") = True Then
+            lf_BindGrid(False, True)
+        ElseIf Me.ViewState("FindAll") = True Then
+            lf_BindGrid(True)
+        Else
+            lf_BindGrid()
+        End If
     End Sub
 
     Private Sub GrdNotesList_RowDataBound(sender As Object, e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles GrdNotesList.RowDataBound
@@ -116,7 +122,9 @@ Public Class NotesList
     Private Sub GrdNotesList_Sorting(sender As Object, e As System.Web.UI.WebControls.GridViewSortEventArgs) Handles GrdNotesList.Sorting
         Dim strSortOrder As String
         '' Populate the object with data from store or DB
-        If Me.ViewState("FindAll") = True Then
+        If Me.ViewState("QuickFind") = True Then
+            lf_BindGrid(False, True)
+        ElseIf Me.ViewState("FindAll") = True Then
             lf_BindGrid(True)
         Else
             lf_BindGrid()
@@ -165,6 +173,7 @@ Public Class NotesList
     Private Sub lnkbtnFindAll_Click(sender As Object, e As EventArgs) Handles lnkbtnFindAll.Click
         lf_BindGrid(True)
         Me.ViewState("FindAll") = True
+        Me.ViewState("QuickFind") = False
     End Sub
 
     Private Sub lnk_return_Click(sender As Object, e As EventArgs) Handles lnk_return.Click
@@ -220,7 +229,8 @@ Public Class NotesList
 
     Private Sub cmdFind_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdFind.Click
         lf_BindGrid(False, True)
-        Me.ViewState("FindAll") = True
+        Me.ViewState("FindAll") = False
+        Me.ViewState("QuickFind") = True
     End Sub
 
     Private Sub lnkPrintNotelist_Click(sender As Object, e As EventArgs) Handles lnkPrintNotelist.Click
@@ -236,6 +246,7 @@ Public Class NotesList
                 End If
             End If
         Catch ex As Exception
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "RptErr", "alert('Unable to generate the report.');", True)
         End Try
     End Sub
 End Class
