@@ -58,7 +58,7 @@ Partial Public Class ProjectOptions
             ViewState("pbID") = mdlData.gf_ExecuteQueryScalar("SELECT project_bill_id from project_bill WHERE project_id = '" & Replace(CStr(Context.Session("pid")), "'", "''") & "'", Context.Session("cnGlobal"))
             ' Guid.Parse throws if pid is not a valid GUID. The result is stored as text in a
             ' hidden field.
-            hdnDraftExists.Value = CStr(Invoice.HasDraftInvoice(Guid.Parse(Session("pid")).ToString(), "1"))
+            If Session("pid") & "" <> "" Then hdnDraftExists.Value = CStr(Invoice.HasDraftInvoice(Guid.Parse(Session("pid")).ToString(), "1"))
             hdnHelper.Value = mdlData.gf_ExecuteQueryScalar("SELECT project_type_display from project WHERE project_id = '" & Replace(CStr(Context.Session("pid")), "'", "''") & "'", Context.Session("cnGlobal"))
             ' A draft count of 0 or less hides every draft action. Mode is set to NEW only when
             ' there is no draft.
