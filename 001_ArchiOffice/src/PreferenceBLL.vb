@@ -4,7 +4,7 @@ Public Class PreferenceBLL
 
     ''' <summary>
     ''' Recomputes every parent's budget hours for one task type in memory, then writes budget_hours
-    ''' back for every row. Errors are swallowed, so rows written before a failure stay written.
+    ''' back for every row. Errors are passed to the caller; rows written before a failure stay written.
     ''' </summary>
     Public Shared Sub fp_RecalcTasks(ByVal id As String)
         Dim dtTaskHeader As New DataTable
@@ -41,7 +41,7 @@ Public Class PreferenceBLL
             Next
 
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
