@@ -10,6 +10,7 @@ Imports System.Web.UI.HtmlControls
 Imports System.Web.UI.DataVisualization.Charting
 Imports System.Data.SqlClient
 Imports System.Drawing.Color
+Imports System.Globalization
 
 ''' <summary>
 ''' Code-behind for the profitability chart page. It builds three series from SQL templates stored
@@ -38,7 +39,7 @@ Public Class Profitability
 
         oSqlNative = New SQLNative
         Dim Chart_Filters As chartRTFilters = New ChartFilters().LoadFilterData("969EA518-5D3C-4FC1-AAF7-629D435A1206")
-        ' The Catch is empty, so any failure below leaves the chart with whatever series were
+        ' The Catch only logs, so any failure below leaves the chart with whatever series were
         ' added before it.
         Try
 
@@ -143,9 +144,9 @@ Public Class Profitability
                 Else
                     ' With no filters and no save, the window runs from one year before today up
                     ' to today.
-                    ViewState("FullQueryGross") = ViewState("FullQueryGross").ToString().Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today) & "' AND '" & Today & "' AND ")
-                    ViewState("FullQueryCost") = ViewState("FullQueryCost").ToString().Replace("WHERE", "WHERE TE.slip_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today) & "' AND '" & Today & "' AND ")
-                    ViewState("Unionquery") = ViewState("Unionquery").ToString().Replace("WHERE  I.ol_client_id = 1 AND", "WHERE  I.ol_client_id = 1 AND I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today) & "' AND '" & Today & "' AND ").Replace("WHERE TE.ol_client_id = 1 AND", "WHERE TE.ol_client_id = 1 AND TE.slip_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today) & "' AND '" & Today & "' AND ")
+                    ViewState("FullQueryGross") = ViewState("FullQueryGross").ToString().Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyyMMdd", CultureInfo.InvariantCulture) & "' AND '" & Today.ToString("yyyyMMdd", CultureInfo.InvariantCulture) & "' AND ")
+                    ViewState("FullQueryCost") = ViewState("FullQueryCost").ToString().Replace("WHERE", "WHERE TE.slip_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyyMMdd", CultureInfo.InvariantCulture) & "' AND '" & Today.ToString("yyyyMMdd", CultureInfo.InvariantCulture) & "' AND ")
+                    ViewState("Unionquery") = ViewState("Unionquery").ToString().Replace("WHERE  I.ol_client_id = 1 AND", "WHERE  I.ol_client_id = 1 AND I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyyMMdd", CultureInfo.InvariantCulture) & "' AND '" & Today.ToString("yyyyMMdd", CultureInfo.InvariantCulture) & "' AND ").Replace("WHERE TE.ol_client_id = 1 AND", "WHERE TE.ol_client_id = 1 AND TE.slip_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyyMMdd", CultureInfo.InvariantCulture) & "' AND '" & Today.ToString("yyyyMMdd", CultureInfo.InvariantCulture) & "' AND ")
                 End If
 
                 ' The union result sets the x axis. Each series gets a zero point per month in row
@@ -212,7 +213,7 @@ Public Class Profitability
                 f_dt = Nothing
             End If
         Catch ex As Exception
-
+            System.Diagnostics.Trace.TraceError(ex.ToString())
         Finally
             f_dt = Nothing
             ' Readers are closed again in Finally in case an exception skipped the earlier Close
