@@ -435,7 +435,7 @@ Public Class ProjectAddNewProject
             obj.project_type_display = "Internal"
             obj.clc_category = "Internal"
         End If
-        obj.clc_category = ""
+        If obj.clc_category Is Nothing Then obj.clc_category = ""
         Dim qry As String
         Dim str_ProjectType As String = ""
         qry = ""
@@ -529,7 +529,10 @@ Public Class ProjectAddNewProject
             ' They must be loaded before CopyDirectory, which matches against them.
             Dim tempQuery As String = "SELECT * FROM pref_document_template WHERE add_to_projects=1 AND file_unc_path IS NOT NULL AND clc_file_type_id='00000016-0000-0000-0000-000000000000' AND is_system_folder <>1;"
             _dtPrefDocs = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), tempQuery)
-            CopyDirectory(SourcePath, DestinationPath, False)
+            If Not CopyDirectory(SourcePath, DestinationPath, False) Then
+                hdnDocErr.Value = "true"
+                Return False
+            End If
 
 
             Return True
@@ -547,6 +550,7 @@ Public Class ProjectAddNewProject
     Private Function CopyDirectory(ByVal SourcePath As String, ByVal DestinationPath As String, ByVal overwriteexisting As Boolean) As Boolean
         Try
             Dim strTargetDir As String
+            Dim copyOk As Boolean = True
             If Directory.Exists(SourcePath) Then
                 If Not Directory.Exists(DestinationPath) Then
                     Directory.CreateDirectory(DestinationPath)
@@ -561,14 +565,14 @@ Public Class ProjectAddNewProject
                             strTargetDir &= "/"
                         End If
                         If Not CopyDirectory(IO_Dir, strTargetDir, overwriteexisting) Then
-                            CopyDirectory = False
+                            copyOk = False
                         End If
 
                     End If
 
                 Next
             End If
-            Return True
+            Return copyOk
         Catch ex As Exception
             Return False
         End Try
@@ -619,12 +623,12 @@ Public Class ProjectAddNewProject
                     Dim qry As String = ""
                     Dim parentDocId As String
                     Dim parentDocument As String = ""
-                    qry = "SELECT pref_document_template_id from pref_document_template  WHERE parent_id= '" & dr(0)("parent_id").ToString & "'"
+                    qry = "SELECT pref_document_template_id from pref_document_template  WHERE pref_document_template_id= '" & dr(0)("parent_id").ToString & "'"
                     parentDocument = mdlData.gf_ExecuteQueryScalar(qry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
                     ' The parent document is linked only if a document from the related template
                     ' row already exists. CopyDirectory handles a folder before its subfolders.
                     If parentDocument <> "" Then
-                        qry = "SELECT document_id from document  WHERE pref_document_template_id= '" & parentDocument & "'"
+                        qry = "SELECT d.document_id from document d INNER JOIN document_project dp ON d.document_id = dp.document_id WHERE d.pref_document_template_id= '" & parentDocument & "' AND dp.project_id = '" & prjid.ToString & "'"
                         parentDocId = mdlData.gf_ExecuteQueryScalar(qry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
                         If parentDocId <> "" Then
                             .parent_id = System.Guid.Parse(parentDocId)
@@ -1220,10 +1224,10 @@ Public Class ProjectAddNewProject
 
 
                     ''Expense markup info
-                    .expense_markup_by = CShort(dt.Rows(0)("expense_markup_use_percent").ToString)
                     If dt.Rows(0)("expense_markup_use_percent") & "" = "" Then
                         .expense_markup_amount = 0
                     Else
+                        .expense_markup_by = CShort(dt.Rows(0)("expense_markup_use_percent").ToString)
                         If dt.Rows(0)("expense_markup") & "" = "" Then
                             dt.Rows(0).Item("expense_markup") = 0
                         End If
@@ -1282,6 +1286,7 @@ Public Class ProjectAddNewProject
                 If Not dt Is Nothing AndAlso dt.Rows.Count > 0 Then
 
                     For i As Integer = 0 To dt.Rows.Count - 1
+                        taxRateJobCodes = New project_job_code
                         With taxRateJobCodes
                             If IsNumeric(dt.Rows(i)("tax_rate_percent").ToString()) Then
                                 ' Percent to fraction, as in Add_Project_Job_Codes.
