@@ -13,8 +13,8 @@ Partial Public Class ProjectAddress
 #Region "Project -> Detail Tabs"
 
     Private Sub fp_UpdateProject()
-        ' An exception anywhere in this method ends it silently, so neither the success message
-        ' nor BindData runs after a failed save.
+        ' An exception anywhere in this method ends it with an error alert, so neither the success
+        ' message nor BindData runs after a failed save.
         Try
             ''For setting activity log
             Dim l_objproject_address As New project_address
@@ -103,6 +103,7 @@ Partial Public Class ProjectAddress
             Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('" + "Project detail updated successfully." + "','MID'); </script>")
             BindData()
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Alert Message", "<script language=Javascript> alert('Project detail could not be updated.'); </script>")
         End Try
     End Sub
 
@@ -144,7 +145,12 @@ Partial Public Class ProjectAddress
 
                 Rename(ViewState("pDocPath"), l_strNewpath)
 
-                UpdateFileUncPath(l_strOldpath, l_oProject.folder)
+                Try
+                    UpdateFileUncPath(l_strOldpath, l_oProject.folder)
+                Catch
+                    Rename(l_strNewpath, ViewState("pDocPath"))
+                    Throw
+                End Try
 
             End If
             l_oProject.Update_project(Guid.Parse(Session("pid")), False)
@@ -157,6 +163,7 @@ Partial Public Class ProjectAddress
             ' renamed folder.
             fp_ValidateProjectNumber()
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Alert Message", "<script language=Javascript> alert('Project folder could not be updated.'); </script>")
         End Try
     End Sub
 
@@ -168,6 +175,7 @@ Partial Public Class ProjectAddress
             l_strSql = "UPDATE document SET file_unc_path=REPLACE(file_unc_path,'" & Replace(OldpNum, "'", "''") & "','" & Replace(NewpNum, "'", "''") & "')"
             gf_ExecuteQuery(Current.Session("cnGlobal"), l_strSql)
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
