@@ -321,7 +321,7 @@ Partial Public Class ProjectAddress
             End If
 
         Catch ex As Exception
-
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Project phase could not be updated.','MID'); </script>")
         End Try
     End Sub
 
@@ -338,7 +338,7 @@ Partial Public Class ProjectAddress
             lsSql = "SELECT SUM(budget_hours) as budget_hours FROM  project_phase  WHERE parent_id = '" & lsParentId & "';"
             lsNewBudget = mdlData.gf_ExecuteQueryScalar(lsSql, HttpContext.Current.Session("cnGlobal"))
 
-            lsSql = "UPDATE project_phase SET budget_hours=" & lsNewBudget & ",clc_budget_hours=" & lsNewBudget & " WHERE project_phase_id = '" & lsParentId & "';"
+            lsSql = "UPDATE project_phase SET budget_hours=" & lsNewBudget.ToString(System.Globalization.CultureInfo.InvariantCulture) & ",clc_budget_hours=" & lsNewBudget.ToString(System.Globalization.CultureInfo.InvariantCulture) & " WHERE project_phase_id = '" & lsParentId & "';"
             gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), lsSql)
             If tv.Parent IsNot Nothing Then
                 fp_updateParentBudgetedHRS(tv.Parent)
@@ -586,8 +586,8 @@ Partial Public Class ProjectAddress
     ' Delete the child nodes of the selected job code
     Private Sub fp_FindJobcodeChildren()
 
-        ' A phase must also be selected in treeviewPhases. For each child job code, this removes
-        ' the job code and its link to that phase. Like fp_FindChildren, it recurses through
+        ' For each child job code, this removes the job code and its link to the phase selected
+        ' in treeviewPhases, if any. Like fp_FindChildren, it recurses through
         ' SelectedNode, so each child is selected first. lChildNode is declared as Object, so its
         ' members are bound late.
         Dim lChildNode As Object, lProjectJobcode As project_phase_job_code, lstrProjectJobcode As project_job_code
@@ -600,7 +600,9 @@ Partial Public Class ProjectAddress
 
                 fp_DeleteJobCode(lChildNode.Value)
                 lProjectJobcode = New project_phase_job_code
-                lProjectJobcode.Delete_project_phase_job_code_By_PhaseID(Guid.Parse(treeviewPhases.SelectedNode.Value), Guid.Parse(lChildNode.Value), True)
+                If Not treeviewPhases.SelectedNode Is Nothing Then
+                    lProjectJobcode.Delete_project_phase_job_code_By_PhaseID(Guid.Parse(treeviewPhases.SelectedNode.Value), Guid.Parse(lChildNode.Value), True)
+                End If
 
                 If lChildNode.ChildNodes.Count > 0 Then
                     lstrProjectJobcode = New project_job_code
