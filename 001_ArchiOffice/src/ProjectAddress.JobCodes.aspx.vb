@@ -257,11 +257,13 @@ Partial Public Class ProjectAddress
                 Dim newPhase As New project_phase_job_code
                 If pChecked Then
                     pnode.Checked = True
+                    If Not CBool(fp_GetCheckState(pValue)) Then
                     newPhase.ol_client_id = CShort(Session("gs_ol_client").ToString())
                     newPhase.project_phase_job_code_id = Guid.NewGuid
                     newPhase.project_phase_id = Guid.Parse(phaseId)
                     newPhase.project_job_code_id = Guid.Parse(pValue)
                     newPhase.Insert_project_phase_job_code()
+                    End If
                 Else
                 End If
                 AssignParents(pChecked, pValue, pnode)
@@ -424,13 +426,17 @@ Partial Public Class ProjectAddress
             Dim project_job_code As New project_job_code
             project_job_code.Delete_project_job_code(Guid.Parse(treeviewJobCodes.SelectedNode.Value), "")
             Dim project_phase_job_code As New project_phase_job_code
+            If Not treeviewPhases.SelectedNode Is Nothing Then
             project_phase_job_code.Delete_project_phase_job_code_By_PhaseID(Guid.Parse(treeviewPhases.SelectedNode.Value), Guid.Parse(treeviewJobCodes.SelectedNode.Value), True)
+            End If
             Dim selectedNode As TreeNode = treeviewJobCodes.SelectedNode
             For Each childNode As TreeNode In treeviewJobCodes.SelectedNode.ChildNodes
                 childNode.Selected = True
                 childNode.Expanded = True
                 fp_DeleteJobCode(childNode.Value)
+                If Not treeviewPhases.SelectedNode Is Nothing Then
                 project_phase_job_code.Delete_project_phase_job_code_By_PhaseID(Guid.Parse(treeviewPhases.SelectedNode.Value), Guid.Parse(childNode.Value), True)
+                End If
                 fp_FindJobcodeChildren()
             Next
             ' The loop selected each child in turn, so the deleted node is reselected before its
@@ -474,7 +480,7 @@ Partial Public Class ProjectAddress
     Public Sub fp_JobCodeClearControls()
         txtJobCodeDetails.Text = ""
         txtBillRate.Text = ""
-        chkActive.Checked = False
+        chkJovcodeActive.Checked = False
         radAdditional.Checked = False
         radBasic.Checked = True
         treeviewJobCodes.Nodes.Clear()
