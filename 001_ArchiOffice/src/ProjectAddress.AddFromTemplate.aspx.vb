@@ -82,7 +82,7 @@ Partial Public Class ProjectAddress
 
                 lsTemp = lsTemp + fp_InsertPhase(dr)
 
-                lsTemp = lsTemp + fp_FindPrefPhaseChildren(dtTemp, dr.Item("pref_phase_id").ToString(), lsTemp)
+                lsTemp = fp_FindPrefPhaseChildren(dtTemp, dr.Item("pref_phase_id").ToString(), lsTemp)
             Next
             Return lsTemp
         Catch ex As Exception
@@ -160,6 +160,7 @@ Partial Public Class ProjectAddress
 
                 If Not dTable Is Nothing AndAlso dTable.Rows.Count > 0 Then
                     For i As Integer = 0 To dTable.Rows.Count - 1
+                        p = New project_job_code
                         p.project_job_code_id = Guid.NewGuid()
                         p.pref_job_code_id = dTable.Rows(i).Item("pref_job_code_id")
                         p.ol_client_id = Session("gs_ol_client").ToString()
@@ -228,7 +229,7 @@ Partial Public Class ProjectAddress
             PopulateJobCodeRootLevel()
             LoadTemplateJobcodes()
         Catch ex As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Alert Message", "<script language=Javascript> alert('Job code could not be added.'); </script>")
         End Try
 
     End Sub
@@ -276,11 +277,12 @@ Partial Public Class ProjectAddress
                     sqlQuery = "UPDATE project_job_code SET node_has_children=1 WHERE project_job_code_id = '" & parentid & "';"
                     gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), sqlQuery)
 
+                    pnew = New project_job_code
                 Next
             End If
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
     Private Sub fp_findSubchildJobcodes(ByVal prefjobcodeid As String, ByVal parentid As String)
@@ -327,10 +329,11 @@ Partial Public Class ProjectAddress
                     sqlQuery = "UPDATE project_job_code SET node_has_children=1 WHERE project_job_code_id = '" & parentid & "';"
                     gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), sqlQuery)
 
+                    pnew = New project_job_code
                 Next
             End If
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
     Protected Sub linkAddMainphase_Click(sender As Object, e As EventArgs) Handles linkAddMainphase.Click
