@@ -27,8 +27,8 @@ Partial Public Class ProjectAddress
                 hdnTaskReq.Value = CStr(True)
             End If
 
-            ' Throws when no node is selected or the value is not a GUID. The empty Catch then
-            ' ends the handler without any message.
+            ' Throws when no node is selected or the value is not a GUID. The Catch then
+            ' ends the handler with an error message.
             Dim selectedPhaseId As String = Guid.Parse(treeviewPhases.SelectedNode.Value).ToString
 
             If Not CBool(hdnTaskReq.Value) Then
@@ -74,6 +74,7 @@ Partial Public Class ProjectAddress
                 End If
             End If
         Catch ex As Exception
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "errAddChildPhase", "javascript: alert('The sub-phase could not be added. Please select a phase and try again.');", True)
         End Try
     End Sub
 
@@ -187,6 +188,7 @@ Partial Public Class ProjectAddress
 
             End If
         Catch ex As Exception
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "errAddSubPhase", "javascript: alert('An error occurred while adding the sub-phase. Please check the phase and its sub-phases.');", True)
         End Try
     End Sub
 
@@ -238,6 +240,7 @@ Partial Public Class ProjectAddress
             PopulateJobCodeRootLevel()
             txtJobcodeParent.Text = ""
         Catch ex As Exception
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "errClearJobcodeParent", "javascript: alert('An error occurred while clearing the job code parent.');", True)
         End Try
 
 
@@ -283,6 +286,7 @@ Partial Public Class ProjectAddress
             treeviewJobCodes_SelectedNodeChanged(Nothing, Nothing)
 
         Catch ex As Exception
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "errAddRootJobcode", "javascript: alert('An error occurred while adding the job code.');", True)
         End Try
 
     End Sub
