@@ -88,7 +88,8 @@ Partial Public Class ProjectAddress
             Else
 
                 If _node.ChildNodes.Count > 0 Then
-                    sMaxIndex = "SELECT max(sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id='" + prjId + "' AND parent_id IS NULL;"
+                    sMaxIndex = "SELECT max(sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id='" + prjId + "' AND parent_id='" + sParentId + "';"
+                    sMaxIndex = mdlData.gf_ExecuteQueryScalar(sMaxIndex, Session("cnGlobal"))
                 Else
                     sMaxIndex = "SELECT max(sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id='" + prjId + "' AND parent_id='" + sParentId + "';"
                     sMaxIndex = mdlData.gf_ExecuteQueryScalar(sMaxIndex, Session("cnGlobal"))
@@ -99,11 +100,15 @@ Partial Public Class ProjectAddress
                         GoTo enditall
                     End If
 
-                    query = "SELECT MAX(sort_order) FROM project_phase WHERE project_id='" + prjId + "' AND sort_order < '" & CInt(iSortOrder) & "' AND parent_id IS NULL;"
+                    query = "SELECT MAX(sort_order) FROM project_phase WHERE project_id='" + prjId + "' AND sort_order < '" & CInt(iSortOrder) & "' AND parent_id='" + sParentId + "';"
                     sPrevIndex = mdlData.gf_ExecuteQueryScalar(query, Session("cnGlobal"))
 
                     query = "SELECT project_phase_id FROM project_phase WHERE project_id='" + prjId + "' AND sort_order='" + sPrevIndex + "' AND parent_id='" + sParentId + "';"
                     sPrevPhaseID = mdlData.gf_ExecuteQueryScalar(query, Session("cnGlobal"))
+
+                    If sPrevPhaseID = "" Then
+                        GoTo enditall
+                    End If
 
                     Dim updatePreviousPrev As String = "UPDATE project_phase SET sort_order='" & CInt(iSortOrder) & "' WHERE project_id='" + prjId + "' AND project_phase_id='" + sPrevPhaseID + "';"
                     mdlData.gf_ExecuteQuery(Session("cnGlobal"), updatePreviousPrev)
@@ -116,11 +121,15 @@ Partial Public Class ProjectAddress
                         GoTo enditall
                     End If
 
-                    query = "SELECT MIN(sort_order) FROM project_phase WHERE project_id='" + prjId + "' AND sort_order > '" & CInt(iSortOrder) & "' AND parent_id IS NULL;"
+                    query = "SELECT MIN(sort_order) FROM project_phase WHERE project_id='" + prjId + "' AND sort_order > '" & CInt(iSortOrder) & "' AND parent_id='" + sParentId + "';"
                     sPrevIndex = mdlData.gf_ExecuteQueryScalar(query, Session("cnGlobal"))
 
                     query = "SELECT project_phase_id FROM project_phase WHERE project_id='" + prjId + "' AND sort_order='" + sPrevIndex + "' AND parent_id='" + sParentId + "';"
                     sPrevPhaseID = mdlData.gf_ExecuteQueryScalar(query, Session("cnGlobal"))
+
+                    If sPrevPhaseID = "" Then
+                        GoTo enditall
+                    End If
 
                     Dim updatePreviousPrev As String = "UPDATE project_phase SET sort_order='" & CInt(iSortOrder) & "' WHERE project_id='" + prjId + "' AND project_phase_id='" + sPrevPhaseID + "';"
                     mdlData.gf_ExecuteQuery(Session("cnGlobal"), updatePreviousPrev)
@@ -178,7 +187,8 @@ Partial Public Class ProjectAddress
 
             Else
                 If _node.ChildNodes.Count > 0 Then
-                    sMaxIndex = "SELECT max(invoice_sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id='" + prjId + "' AND parent_id IS NULL;"
+                    sMaxIndex = "SELECT max(invoice_sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id = '" + prjId + "' AND parent_id = '" + sParentId + "';"
+                    sMaxIndex = mdlData.gf_ExecuteQueryScalar(sMaxIndex, Session("cnGlobal"))
                 Else
                     sMaxIndex = "SELECT max(invoice_sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id = '" + prjId + "' AND parent_id = '" + sParentId + "';"
                     sMaxIndex = mdlData.gf_ExecuteQueryScalar(sMaxIndex, Session("cnGlobal"))
@@ -191,6 +201,10 @@ Partial Public Class ProjectAddress
 
                     query = "SELECT project_phase_id FROM project_phase WHERE project_id='" + prjId + "' AND invoice_sort_order = '" & CInt(iSortOrder) - 1 & "' AND parent_id = '" + sParentId + "';"
                     sPrevPhaseID = mdlData.gf_ExecuteQueryScalar(query, Session("cnGlobal"))
+
+                    If sPrevPhaseID = "" Then
+                        GoTo enditall
+                    End If
 
                     Dim updatePreviousPrev As String = "UPDATE project_phase SET invoice_sort_order = '" & CInt(iSortOrder) & "' WHERE project_id = '" + prjId + "' AND project_phase_id = '" + sPrevPhaseID + "';"
                     mdlData.gf_ExecuteQuery(Session("cnGlobal"), updatePreviousPrev)
@@ -205,6 +219,10 @@ Partial Public Class ProjectAddress
 
                     query = "SELECT project_phase_id FROM project_phase WHERE project_id = '" + prjId + "' AND invoice_sort_order = '" + (CInt(iSortOrder) + 1).ToString + "' AND parent_id = '" + sParentId + "';"
                     sPrevPhaseID = mdlData.gf_ExecuteQueryScalar(query, Session("cnGlobal"))
+
+                    If sPrevPhaseID = "" Then
+                        GoTo enditall
+                    End If
 
                     Dim updatePreviousPrev As String = "UPDATE project_phase SET invoice_sort_order = '" & CInt(iSortOrder) & "' WHERE project_id = '" + prjId + "' AND project_phase_id = '" + sPrevPhaseID + "';"
                     mdlData.gf_ExecuteQuery(Session("cnGlobal"), updatePreviousPrev)
@@ -226,14 +244,14 @@ enditall:
 
                 If Not IsNothing(parNode) Then
                     parNode.Expand()
-                End If
 
-                For Each _cnode As TreeNode In parNode.ChildNodes
-                    If _cnode.Value = _node.Value Then
-                        _cnode.Selected = True
-                        Exit For
-                    End If
-                Next
+                    For Each _cnode As TreeNode In parNode.ChildNodes
+                        If _cnode.Value = _node.Value Then
+                            _cnode.Selected = True
+                            Exit For
+                        End If
+                    Next
+                End If
             Else
                 Dim curNode As TreeNode = treeviewPhases.FindNode(_node.Value)
                 curNode.Selected = True
