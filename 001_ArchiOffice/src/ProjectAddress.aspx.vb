@@ -22,8 +22,8 @@ Partial Public Class ProjectAddress
         JS.RegisterHiddenField("hdnMode", gs_ProductMode)
 
 
-        ' Any exception in the setup below is swallowed and skips the remaining steps, including
-        ' the permission checks that disable fields.
+        ' Any exception in the setup below is swallowed and skips the remaining steps; on first
+        ' load the restricted fields are then disabled instead of being checked one by one.
         Try
             If Not IsPostBack Then
                 fillAjaxSessions()
@@ -157,6 +157,23 @@ Partial Public Class ProjectAddress
             End If
 
         Catch ex As Exception
+            If Not IsPostBack Then
+                hdnCreatePhase.Value = "false"
+                hdnDeletePhase.Value = "false"
+                hdnJobCodeCreate.Value = "false"
+                hdnDeleteJobCode.Value = "false"
+                txtPhaseDetails.Enabled = False
+                txtBudgetHrs.Enabled = False
+                chkCap.Enabled = False
+                chkActive.Enabled = False
+                chkHourly.Enabled = False
+                txtJobCodeDetails.Enabled = False
+                txtBillRate.Enabled = False
+                radBasic.Enabled = False
+                radAdditional.Enabled = False
+                chkJovcodeActive.Enabled = False
+                txtPrjNo.Enabled = False
+            End If
         End Try
 
         '-------------------------
