@@ -43,14 +43,14 @@ Public Class ProjectAjax
         Dim ProjNum As String = context.Request.Form("pnum")
         Dim ProjName As String = context.Request.Form("pname")
 
-        Dim SplitChar() As String = {"\"}
+        Dim SplitChar() As String = {"/", "?", "*", ":", "<", ">", "\"}
 
         If (ProjNum <> "" AndAlso ProjNum <> "undefined") Then
 
             Dim charArry As Char() = ProjNum.ToCharArray()
             For Each character As Char In charArry
 
-                If (SplitChar.Contains(character)) Then
+                If (SplitChar.Contains(character) OrElse ProjNum.EndsWith(" ") OrElse ProjNum.EndsWith(".")) Then
 
                     context.Response.Write("The Project Number cannot contain restricted characters\n Such as '/?*:<>\' \n or end with a space or period")
                     Exit Sub
@@ -74,7 +74,7 @@ Public Class ProjectAjax
             Dim charArry As Char() = ProjName.ToCharArray()
             For Each character As Char In charArry
 
-                If (SplitChar.Contains(character)) Then
+                If (SplitChar.Contains(character) OrElse ProjName.EndsWith(" ") OrElse ProjName.EndsWith(".")) Then
                     context.Response.Write("The Project Name cannot contain restricted characters\n Such as '/?*:<>\' \n or end with a space or period")
                     Exit Sub
                 End If
