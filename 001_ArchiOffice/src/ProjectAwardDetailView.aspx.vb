@@ -45,7 +45,7 @@ Public Class ProjectAwardDetailView
             End If
 
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
@@ -70,7 +70,7 @@ Public Class ProjectAwardDetailView
 
             fp_FillGridProjectAward()
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
@@ -133,6 +133,7 @@ Public Class ProjectAwardDetailView
             dt = gridAward.DataSource
             If dt.Rows.Count > 0 Then
                 ViewState("ProjectAwardID") = dt.Rows(0).Item("project_award_id").ToString()
+                hdn_ProjectAwardId.Value = dt.Rows(0).Item("project_award_id").ToString()
                 fp_FillProjectAwardData()
             Else
                 clear_ctrls()
@@ -226,6 +227,7 @@ Public Class ProjectAwardDetailView
             End With
 
         Catch ex As Exception
+            Throw
         End Try
 
 
