@@ -74,7 +74,7 @@ Public Class ProjectBugdets
                 Me.hdnHelper.Value = mdlData.gf_ExecuteQueryScalar("SELECT project_type_display from project WHERE project_id = '" & Context.Session("pid") & "'", Context.Session("cnGlobal"))
             Else
                 If (Request.Form(postEventSourceID).Trim() = "deleteJobCode") Then
-                    ff_DeleteJobCode(Request.Form(postEventArgumentID).Trim())
+                    If Session("ProjectSec")(13) <> "0" Then ff_DeleteJobCode(Request.Form(postEventArgumentID).Trim())
                     lf_fillControl()
 
                 ElseIf (Request.Form(postEventSourceID).Trim() = "deletephase") Then
@@ -85,7 +85,7 @@ Public Class ProjectBugdets
                         ScriptManager.RegisterStartupScript(Me, Me.GetType(), "checkslip", "alert('This phase can not be deleted as it is already in use by slips for this project')", True)
                         Exit Sub
                     End If
-                    oprojectphase.delete_PhasesTasksCodes(oprojectphaseid.ToString())
+                    If Session("ProjectSec")(14) <> "0" Then oprojectphase.delete_PhasesTasksCodes(oprojectphaseid.ToString())
                     lf_fillControl()
 
                 ElseIf (Request.Form(postEventSourceID).Trim() = "fp_FinalizeDraft") Then
@@ -161,6 +161,7 @@ Public Class ProjectBugdets
                 Me.hdnFixedFeeToo.Value = oTable(0).Item("clc_phase_t_bgt_fees_fix").ToString
             End If
         End If
+        oDr.Close()
     End Sub
 
     Public Function TruncateString(ByVal strText As String, ByVal truncteove As Integer) As String
@@ -256,6 +257,7 @@ Public Class ProjectBugdets
                 oprojectbill.poc_percent = ocomissionFee
                 oprojectbill.Update_project_bill(odrProjectBill("project_bill_id"))
             End If
+            odrProjectBill.Close()
         End If
     End Sub
 #End Region
@@ -356,7 +358,7 @@ Public Class ProjectBugdets
                 End If
             Next
         Catch ex As Exception
-
+            Alert.Show("The phases could not be saved.")
         Finally
         End Try
         lf_fillControl()
@@ -514,7 +516,7 @@ Public Class ProjectBugdets
             Next
 
         Catch ex As Exception
-
+            Alert.Show("The job codes could not be saved.")
         Finally
         End Try
 
@@ -574,7 +576,7 @@ Public Class ProjectBugdets
                 Me.hdnPermitted.Value = "False"
             End If
         Catch ex As Exception
-
+            Alert.Show("The invoice could not be created.")
         End Try
     End Sub
 
