@@ -179,6 +179,7 @@ Public Class ProjectCheckListTaskView
             txtdescription.Text = datareaderDetails.Item("task_comment").ToString
 
         End If
+        datareaderDetails.Close()
     End Sub
 
     Protected Sub btdone_Click(sender As Object, e As EventArgs) Handles btdone.Click
@@ -338,13 +339,14 @@ Public Class ProjectCheckListTaskView
             Next
             fp_MakeVisibleTODO(ControlEvents.Event_id)
         Catch ex As Exception
-
+            Alert.Show("The To Do could not be created.")
         End Try
 
     End Sub
 
     Function fp_MakeVisibleTODO(ByVal todo_id As Integer)
         hdnEventTOIDexits.Value = "true"
+        hdnEventTODOID.Value = todo_id
         chkbox.Checked = True
         lnkViewToDo.Visible = True
         lnkViewToDo.Attributes.Add("target", "_blank")
@@ -423,11 +425,15 @@ Public Class ProjectCheckListTaskView
         If hdnEventTODOID.Value = String.Empty Then Return False Else Return True
     End Function
     Protected Sub chkbox_CheckedChanged(sender As Object, e As EventArgs) Handles chkbox.CheckedChanged
-        If chkbox.Checked And IsProjectTeamAssigned() = True Then
-            fp_SaveToDo()
+        If chkbox.Checked Then
+            If IsProjectTeamAssigned() = True Then
+                fp_SaveToDo()
+            Else
+                chkbox.Checked = False
+                Alert.Show("You need to make someone responsible for this task before a To Do can be created.")
+            End If
         Else
-            chkbox.Checked = False
-            Alert.Show("You need to make someone responsible for this task before a To Do can be created.")
+            fp_deleteToDO()
         End If
 
     End Sub
