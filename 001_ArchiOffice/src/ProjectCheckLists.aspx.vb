@@ -62,8 +62,8 @@ Partial Public Class ProjectCheckLists
             ' A database 1 times -1 gives -1, which converts to True; 0 gives False.
             chkUseTFT.Checked = dr.Item(0) * -1 'Converts a 0(false) an 1(true) at db level 
             chkUseCompProg.Checked = dr.Item(1) * -1 'Converts a 0(false) an 1(true) at db level 
-            dr.Close()
         End If
+        dr.Close()
     End Sub
 
     Private Sub fp_FillGridChecklistTop()
@@ -97,7 +97,7 @@ Partial Public Class ProjectCheckLists
                 gridCheckListTop.DataBind()
             End If
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
@@ -206,7 +206,7 @@ Partial Public Class ProjectCheckLists
         End If
 
         If CType(Me.ViewState("PhaseTable"), DataTable).Rows.Count > 0 _
-            AndAlso CType(Me.ViewState("PhaseTable"), DataTable).Select("project_phase_id = '" & hdnSelectedPhaseId.Value.ToString & "'")(0).ToString() = "" Then
+            AndAlso CType(Me.ViewState("PhaseTable"), DataTable).Select("project_phase_id = '" & hdnSelectedPhaseId.Value.ToString & "'").Length = 0 Then
             Exit Sub
         End If
 
@@ -385,18 +385,18 @@ Partial Public Class ProjectCheckLists
         End If
         str = "SELECT project_task_id, pref_task_id, parent_id " & _
             "FROM project_task " & _
-            "WHERE project_id = '" & Session("pid").ToString & "'"
+            "WHERE project_id = '" & Session("pid").ToString & "' AND phase_id = '" & hdnSelectedPhaseId.Value.ToString & "'"
         ' Read after the inserts so the tasks created above are included in the lookup.
         dt = mdlData.gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), str)
 
         ' Tasks were inserted with the template's parent id. Each is now re-pointed to the project
-        ' task created from that template parent, found in the project tasks re-read just above,
+        ' task created from that template parent, found in the phase's tasks re-read just above,
         ' and that task is marked as having children.
         For Each parentNode As String In nodesHasTasks
             Dim foundRows As DataRow() = dt.Select("pref_task_id = '" & parentNode & "'")
             Dim dr4 As DataRow = Nothing
             If foundRows.Length > 0 Then dr4 = foundRows(0)
-            ' The template parent has no task in this project, so its children keep the template
+            ' The template parent has no task in this phase, so its children keep the template
             ' id as parent.
             If dr4 Is Nothing Then
                 Continue For 'task notys in this phase 
