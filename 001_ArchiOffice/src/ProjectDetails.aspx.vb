@@ -223,6 +223,11 @@ Public Class ProjectDetails
                     Session("pnum") = dt.Rows(0)("project_number").ToString
                     Session("pname") = dt.Rows(0)("project_name").ToString
                     ScriptManager.RegisterStartupScript(Me, Me.GetType(), "tab", "window.location='../Project/ProjectDetailView.aspx?Page=Project'", True)
+                Else
+                    ScriptManager.RegisterStartupScript(Me, Me.GetType(), "tab", "window.location='../Project/ProjectList.aspx?Page=Project'", True)
+                    Session("pid") = Nothing
+                    Session("pnum") = Nothing
+                    Session("pname") = Nothing
                 End If
 
 
@@ -245,12 +250,13 @@ Public Class ProjectDetails
             Dim sqlNewProNum As String = "SELECT Project_id FROM Project WHERE Project_number='" & Replace(hdnProjectNumber.Value, "'", "''") & "';"
 
             newPropjectID = mdlData.gf_ExecuteQueryScalar(sqlNewProNum, HttpContext.Current.Session("cnGlobal"))
+            If String.IsNullOrEmpty(newPropjectID) Then Throw New InvalidOperationException("Project not found.")
 
 
             Project.gf_DuplicateProject(newPropjectID, Page.Request.Params.Get(postEventArgumentID), False)
 
         Catch ex As Exception
-
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "msg", "alert('The project could not be duplicated.');", True)
         End Try
 
     End Sub
