@@ -152,6 +152,7 @@ Partial Public Class Project_Documents
             fp_setGridtotalRecords(lintRecordCnt)
 
         Catch ex As Exception
+            If grid.CurrentPageIndex = 0 Then Throw
             grid.CurrentPageIndex = grid.CurrentPageIndex - 1
             grid.DataBind()
         End Try
@@ -174,7 +175,7 @@ Partial Public Class Project_Documents
             Dim fi As FileInfo
             For Each fi In Listfile
                 If fi Is Nothing Then
-                ElseIf fi.Attributes = (FileAttributes.Hidden Or FileAttributes.Archive) Or fi.Attributes = FileAttributes.Hidden Then
+                ElseIf (fi.Attributes And FileAttributes.Hidden) = FileAttributes.Hidden Then
                 Else
                     Dim dr As DataRow = dt.NewRow
                     Dim lsExtType As String = fi.Extension
@@ -442,7 +443,7 @@ Partial Public Class Project_Documents
                         ldt_image = gf_GetDataTable2(CType(HttpContext.Current.Session.Item("cnGlobal"), SqlConnection), lspref_document_type)
 
 
-                        If Not ldt_image Is Nothing Then
+                        If Not ldt_image Is Nothing AndAlso ldt_image.Rows.Count > 0 Then
                             .clc_file_type = ldt_image.Rows(0)("ext_type")
                             .clc_file_type_icon = ldt_image.Rows(0)("clc_image_scaled")
                         End If
