@@ -163,9 +163,12 @@ Partial Class ProjectEvents
             grid_event.DataBind()
 
         Catch ex As Exception
-            grid_event.CurrentPageIndex -= 1
-            grid_event.DataBind()
-            Throw ex
+            If TypeOf ex Is HttpException AndAlso grid_event.CurrentPageIndex > 0 Then
+                grid_event.CurrentPageIndex -= 1
+                grid_event.DataBind()
+            Else
+                Throw
+            End If
         End Try
 
 
@@ -189,7 +192,7 @@ Partial Class ProjectEvents
             ddl_FilterAssignedContact.Items.Insert(0, New ListItem(" ", String.Empty))
 
         Catch ex As Exception
-
+            Throw
         End Try
 
 
@@ -228,7 +231,7 @@ Partial Class ProjectEvents
             'Fill dropdownlist for filtering by Event Status
             Dim ls_pid As String = Session("pid").ToString
             Dim ls_sql As String
-            ls_sql = "SELECT DISTINCT clc_eventstatus  from event WHERE clc_eventstatus IS NOT null OR clc_eventstatus <>' ';"
+            ls_sql = "SELECT DISTINCT clc_eventstatus  from event WHERE clc_eventstatus IS NOT null AND clc_eventstatus <>' ';"
 
             Dim ldt As New Data.DataTable
             ldt = gf_GetDataTable2(System.Web.HttpContext.Current.Session("cnGlobal"), ls_sql)
@@ -257,7 +260,7 @@ Partial Class ProjectEvents
             bindGrid()
             Fill_dropdownFilterAssignedContacts()
         Catch ex As Exception
-
+            Alert.Show("An error occurred while deleting the event.")
         End Try
     End Sub
 
@@ -417,7 +420,7 @@ Partial Class ProjectEvents
             clearCtrls()
             Fill_dropdownFilterAssignedContacts()
         Catch ex As Exception
-
+            Alert.Show("The event could not be added. Please check the type, date, start time and hours.")
         End Try
 
     End Sub
@@ -617,6 +620,7 @@ Partial Class ProjectEvents
 
             ls_pid = Session("pid")
         Catch ex As Exception
+            Alert.Show("The new event could not be created.")
         End Try
     End Sub
     Private Sub bt_add_PreRender(sender As Object, e As EventArgs) Handles bt_add.PreRender
