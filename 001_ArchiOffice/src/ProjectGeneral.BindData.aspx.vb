@@ -336,14 +336,14 @@ Partial Public Class ProjectGeneral
             obj.notes_secure = txtNotes.Text.Trim
             obj.Update_project_misc(System.Guid.Parse(obj.project_misc_id.ToString))
 
-            ' With the empty string stored here, the Nothing checks on the next save treat the
-            ' record as new, as they do for a missing entry.
-            ViewState("projectmiscid") = ""
+            ' Storing the id here makes the next save on the same page update this record
+            ' instead of inserting a new one.
+            ViewState("projectmiscid") = obj.project_misc_id
             ' RegisterClientScriptBlock keeps one script per type and key pair. A second message
             ' registered with the same pair in the same request is ignored.
             Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Saved successfully.','MID'); </script>")
         Catch ex As Exception
-
+            Throw
         End Try
 
 
@@ -387,7 +387,7 @@ Partial Public Class ProjectGeneral
                 .construction_cost = System.Convert.ToDouble(AOCulture.gf_ConvertAOCurrencyFormatedValueToSystemDecimalValue(txtConstrCost.Text.Trim))
                 If txtSiteArea.Text.Trim <> "" Then
                     ' CDbl parses with the current culture. Text that is not a number throws, and
-                    ' the outer Catch then drops the whole save, so no insert, update or message
+                    ' the outer Catch then passes the error on, so no insert, update or message
                     ' happens.
                     .sitework_measurement = CDbl(txtSiteArea.Text)
                 Else
@@ -413,6 +413,7 @@ Partial Public Class ProjectGeneral
                 ViewState("projectmiscid") = .project_misc_id
             End With
         Catch ex As Exception
+            Throw
         End Try
 
     End Sub
