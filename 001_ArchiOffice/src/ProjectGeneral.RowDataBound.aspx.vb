@@ -19,11 +19,12 @@ Partial Public Class ProjectGeneral
             hdnDocumentId.Value = HttpUtility.UrlEncode(hdnDocumentId.Value)
             Try
                 If Session("Mode") = "HOST" Then
-                    CType(e.Item.FindControl("lnkEditDoc"), System.Web.UI.WebControls.Image).Attributes.Add("onclick", "javascript: __doPostBack('downloadphoto', '" & Server.UrlDecode(e.Item.Cells(2).Text.Replace("\", "/")) & "')")
+                    CType(e.Item.FindControl("lnkEditDoc"), System.Web.UI.WebControls.Image).Attributes.Add("onclick", "javascript: __doPostBack('downloadphoto', '" & HttpUtility.JavaScriptStringEncode(Server.UrlDecode(e.Item.Cells(2).Text.Replace("\", "/"))) & "')")
                     CType(e.Item.FindControl("lnkEditDoc"), System.Web.UI.WebControls.Image).ToolTip = "download photo"
                     CType(e.Item.FindControl("cmd_deleteDoc"), System.Web.UI.WebControls.Image).Attributes.Add("onclick", "javascript:BtnCallType('" & hdnDocumentId.Value & "');return false;")
                 Else
                     CType(e.Item.FindControl("lnkEditDoc"), System.Web.UI.WebControls.Image).Attributes.Add("onclick", "window.open('ProjectDocumentInfoView.aspx?docId=" & docID & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=600,width=1080,left=80,top=50');")
+                    If Session("DocSec") Is Nothing Then Session("DocSec") = LorleNia.Security.gf_getSecurity(LorleNia.Security.SecModules.Documents)
                     If Session("DocSec")(0) = "0" Then
                         CType(e.Item.FindControl("cmd_deleteDoc"), System.Web.UI.WebControls.Image).Attributes.Add("onclick", "javascript: ShowSecurityMessage('Delete', 'Document');return false;")
                     Else
@@ -31,7 +32,7 @@ Partial Public Class ProjectGeneral
                     End If
                 End If
             Catch ex As Exception
-                CType(e.Item.FindControl("cmd_deleteDoc"), System.Web.UI.WebControls.Image).Attributes.Add("onclick", "javascript:BtnCallType('" & hdnDocumentId.Value & "');return false;")
+                CType(e.Item.FindControl("cmd_deleteDoc"), System.Web.UI.WebControls.Image).Attributes.Add("onclick", "javascript: ShowSecurityMessage('Delete', 'Document');return false;")
             End Try
 
         End If
