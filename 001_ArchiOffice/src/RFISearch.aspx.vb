@@ -156,10 +156,12 @@ Partial Public Class RFISearch
                     ' Narrowing removes rows that match the new criteria from the previous set.
                     ' For example, a previous set {A,B,C} and a new match {B} give {A,C}.
                     Dim query = dtSearchedRecordsTobeReduced.AsEnumerable.Except(dtSearchedRecords.AsEnumerable, DataRowComparer.Default)
-                    ' CopyToDataTable throws on an empty sequence, so an empty difference leaves
-                    ' the table as Nothing.
+                    ' CopyToDataTable throws on an empty sequence, so an empty difference gives an
+                    ' empty table with the previous columns.
                     If query IsNot Nothing AndAlso query.Count > 0 Then
                         dtDartaTableNew = query.CopyToDataTable
+                    Else
+                        dtDartaTableNew = dtSearchedRecordsTobeReduced.Clone()
                     End If
                     Session("dtPreviousSearchTableRFI") = dtDartaTableNew
                     If Not dtDartaTableNew Is Nothing Then

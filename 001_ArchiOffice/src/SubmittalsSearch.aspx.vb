@@ -184,10 +184,12 @@ Public Class SubmittalsSearch
                     Dim lenumerableRowCollection As IEnumerable(Of DataRow) = ldt_PreviousSearch.AsEnumerable.Except(ldt_result.AsEnumerable, DataRowComparer.Default)
                     If Not lenumerableRowCollection Is Nothing AndAlso lenumerableRowCollection.Count > 0 Then
                         ldt_resultReduce = lenumerableRowCollection.CopyToDataTable()
+                    Else
+                        ldt_resultReduce = ldt_PreviousSearch.Clone()
                     End If
 
-                    ' When every previous row matched, Nothing is stored here, and the next extend
-                    ' or reduce rebuilds the base table from the stored query.
+                    ' When every previous row matched, an empty table with the same columns is
+                    ' stored and shown.
                     Session("dtPreviousSearchTableSubmittal") = ldt_resultReduce
 
                     If Not ldt_resultReduce Is Nothing Then

@@ -160,9 +160,11 @@ Public Class TimeSearch
                     Dim results = rsPreviousSearch.AsEnumerable().Except(rsSearch.AsEnumerable, DataRowComparer.Default)
                     If (results IsNot Nothing AndAlso results.Count > 0) Then
                         dtRes = results.CopyToDataTable()
+                    Else
+                        dtRes = rsPreviousSearch.Clone()
                     End If
-                    ' When nothing remains, Nothing is stored, so the next extend or reduce
-                    ' reloads from the saved query.
+                    ' When nothing remains, an empty table with the same columns is stored and
+                    ' shown.
                     Session("dtPreviousSearchTableTime") = dtRes
                     If dtRes Is Nothing = False Then
                         Search.SearchedDataTable = dtRes

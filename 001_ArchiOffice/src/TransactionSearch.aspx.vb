@@ -125,6 +125,8 @@ Public Class TransactionSearch
 
                     If differenceQuery IsNot Nothing AndAlso differenceQuery.Count > 0 Then
                         dtDifference = differenceQuery.CopyToDataTable()
+                    Else
+                        dtDifference = dtPreviousTable.Clone()
                     End If
 
                     'Set the session to the searched unique data table

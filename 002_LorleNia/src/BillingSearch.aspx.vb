@@ -127,9 +127,11 @@ Public Class BillingSearch
                     Dim rowCount = If(rows Is Nothing, 0, rows.Count())
                     If rowCount > 0 Then
                         dtResult = rows.CopyToDataTable()
+                    Else
+                        dtResult = PreviousSearchUnion.Clone()
                     End If
-                    ' When every row is removed, the stored table becomes Nothing, so the next
-                    ' extend or reduce rebuilds the previous set from the stored query.
+                    ' When every row is removed, an empty table with the same columns is stored
+                    ' and shown.
                     Session("dtPreviousSearchTableBill") = dtResult
                     If Not IsNothing(dtResult) Then
                         Search.SearchedDataTable = dtResult

@@ -145,11 +145,13 @@ Public Class CalendarEventSearch
                     'based on search condition from prevoiudataset hold in Session("PreviousSearchQuery") session object
                     Dim reducedDataTable = dtPreviousTable.AsEnumerable().Except(dt.AsEnumerable(), DataRowComparer.Default)
                     Dim reducedTable As DataTable = Nothing
-                    ' CopyToDataTable throws on an empty sequence, so reducedTable stays Nothing
-                    ' when the reduce query matched every previous row.
+                    ' CopyToDataTable throws on an empty sequence, so when the reduce query matched
+                    ' every previous row an empty table with the previous columns is used instead.
                     If reducedDataTable IsNot Nothing AndAlso reducedDataTable.Count > 0 Then
 
                         reducedTable = reducedDataTable.CopyToDataTable()
+                    Else
+                        reducedTable = dtPreviousTable.Clone()
                     End If
 
                     Session("dtPreviousSearchTableCal") = reducedTable
@@ -165,7 +167,7 @@ Public Class CalendarEventSearch
             ElseIf pSearchType = "NEW" Then
                 Session("PreviousSearchQueryCal") = Nothing
 
-                dt = objsearch.SearchResultSet(Me, gs_SQL, "event", String.Empty, String.Empty, "", "", "")
+                dt = objsearch.SearchResultSet(Me, gs_SQL, "event", String.Empty, String.Empty, gsSQL, "", "")
                 Session("PreviousSearchQueryCal") = gsSQL
                 Session("dtPreviousSearchTableCal") = Nothing
                 Search.SearchedDataTable = dt

@@ -141,9 +141,11 @@ Public Class ChecklistTaskSearch
                     Dim diffQuery = dtReduceSearch.AsEnumerable().Except(dt.AsEnumerable(), DataRowComparer.Default)
                     If Not (diffQuery Is Nothing) AndAlso (diffQuery.Count > 0) Then
                         dtnew = diffQuery.CopyToDataTable()
+                    Else
+                        ' When every previous row matched, an empty table with the previous columns
+                        ' is stored and shown.
+                        dtnew = dtReduceSearch.Clone()
                     End If
-                    ' When every previous row matched, the session table is cleared but the full
-                    ' previous set is still shown.
                     Session("dtPreviousSearchTableTask") = dtnew
                     If Not (dtnew Is Nothing) Then
                         Search.SearchedDataTable = dtnew
@@ -179,7 +181,7 @@ Public Class ChecklistTaskSearch
                 Server.Transfer(strTargetURL)
             End If
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 End Class

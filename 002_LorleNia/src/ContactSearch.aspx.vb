@@ -181,10 +181,12 @@ Public Class ContactSearch
 
                     If Not duResult Is Nothing AndAlso duResult.Count > 0 Then
                         dtSearchdata = duResult.CopyToDataTable
+                    Else
+                        ' When every row is removed, an empty table with the previous columns is
+                        ' stored and shown.
+                        dtSearchdata = dtPreviousSearchTable.Clone()
                     End If
 
-                    ' When every row is removed this stores Nothing. The next EXTEND or REDUCE
-                    ' then reruns the stored query, and the list shows the previous set.
                     Session("dtPreviousSearchTableContact") = dtSearchdata
                     If Not dtSearchdata Is Nothing Then
                         Search.SearchedDataTable = dtSearchdata
@@ -227,6 +229,7 @@ Public Class ContactSearch
                 If Not IsNothing(dtSearchTable) Then
                     lreccount = dtSearchTable.Rows.Count
                 End If
+                txtcommunication_type_id_ft.Text = strcommType
                 ClientScript.RegisterStartupScript(Page.GetType, "close", "<script>fp_SetRecordCount(" & lreccount & ");</script>")
                 ' Reset so that later searches transfer to the list as usual.
                 Search.gb_RequestFromReportCenter = False
@@ -244,15 +247,16 @@ Public Class ContactSearch
                 Server.Transfer("../Contact/ContactList.aspx?Page=Contact&_setTab=ProjectDetails&requestFromSearch=true&AssignContact=y&pEventID=" & Request.QueryString("pEventID").Split(","c)(0) & "")
             End If
             If Request.QueryString("AssignContact") = "y" Then
-                Server.Transfer(gs_RedirectURl & "&LogPage=" & Request.QueryString("LogPage") & "&_id=" & Request.QueryString("_id") & "&AssignContact=y&LogID=" & Request.QueryString("LogID") & "&PName= " & Request.QueryString("PName") & "&_setTab=" & Request.QueryString("_setTab") & "")
+                Server.Transfer(gs_RedirectURl & "&LogPage=" & Request.QueryString("LogPage") & "&_id=" & Request.QueryString("_id") & "&AssignContact=y&LogID=" & Request.QueryString("LogID") & "&PName=" & Request.QueryString("PName") & "&_setTab=" & Request.QueryString("_setTab") & "")
             End If
             If Request.QueryString("AddContact") = "y" Then
-                Server.Transfer(gs_RedirectURl & "&LogPage=" & Request.QueryString("LogPage") & "&_id=" & Request.QueryString("_id") & "&AddContact=y&PName= " & Request.QueryString("PName") & "&_setTab=" & Request.QueryString("_setTab") & "")
+                Server.Transfer(gs_RedirectURl & "&LogPage=" & Request.QueryString("LogPage") & "&_id=" & Request.QueryString("_id") & "&AddContact=y&PName=" & Request.QueryString("PName") & "&_setTab=" & Request.QueryString("_setTab") & "")
             Else
                 Server.Transfer(gs_RedirectURl)
             End If
 
         Catch ex As Exception
+            Throw
         End Try
 
     End Sub

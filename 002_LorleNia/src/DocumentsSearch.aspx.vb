@@ -175,13 +175,14 @@ Public Class DocumentsSearch
                     ' Rows are compared on every column value. The rows matching the new search
                     ' are removed from the last result.
                     Dim diffQuery = dtLastTable.AsEnumerable().Except(oSearchedDataTable.AsEnumerable(), DataRowComparer.Default)
-                    ' CopyToDataTable throws on an empty sequence, so an empty difference leaves
-                    ' result as Nothing.
+                    ' CopyToDataTable throws on an empty sequence, so an empty difference gives an
+                    ' empty table with the earlier columns.
                     If (diffQuery IsNot Nothing) AndAlso (diffQuery.Count > 0) Then
                         result = diffQuery.CopyToDataTable()
+                    Else
+                        result = dtLastTable.Clone()
                     End If
-                    ' When nothing remains, the cached table is cleared and the earlier table is
-                    ' still shown. The next extend or reduce then rebuilds from the stored query.
+                    ' When nothing remains, the empty table is cached and shown.
                     Session("dtPreviousSearchTableDoc") = result
 
                     If (Not result Is Nothing) Then
@@ -217,7 +218,7 @@ Public Class DocumentsSearch
             ElseIf Request.QueryString("AssignDocument") = "y" Then
                 ' Server.Transfer keeps the list page on the same request and passes the
                 ' assign-document values through the query string.
-                Server.Transfer(szPageLink & "&LogPage=" & Request.QueryString("LogPage") & "&cancel=" & Request.QueryString("cancel") & "&_id=" & Request.QueryString("_id") & "&AssignDocument=y&LogID=" & Request.QueryString("LogID") & "&PName= " & Request.QueryString("PName") & "") 'ADDED CANCEL ON 25-11-2011
+                Server.Transfer(szPageLink & "&LogPage=" & Request.QueryString("LogPage") & "&cancel=" & Request.QueryString("cancel") & "&_id=" & Request.QueryString("_id") & "&AssignDocument=y&LogID=" & Request.QueryString("LogID") & "&PName=" & Request.QueryString("PName") & "") 'ADDED CANCEL ON 25-11-2011
             Else
                 Server.Transfer(szPageLink)
             End If

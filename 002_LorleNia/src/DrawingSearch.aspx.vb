@@ -162,8 +162,11 @@ Public Class DrawingSearch
                     ' remain.
                     If Not dv Is Nothing AndAlso dv.Count > 0 Then
                         dtNew = dv.CopyToDataTable()
+                    Else
+                        dtNew = dtPreviousQuery.Clone()
                     End If
-                    ' Storing Nothing makes the next widen or narrow run the stored query again.
+                    ' When no rows remain, an empty table with the same columns is stored and
+                    ' shown.
                     Session("dtPreviousSearchTableDrawing") = dtNew
                     If Not dtNew Is Nothing Then
                         Search.SearchedDataTable = dtNew

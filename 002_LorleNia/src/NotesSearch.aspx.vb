@@ -141,9 +141,11 @@ Public Class NotesSearch
                     ' rows remain.
                     If result IsNot Nothing AndAlso result.Count > 0 Then
                         dtnew = result.CopyToDataTable()
+                    Else
+                        dtnew = dtSearchResults.Clone()
                     End If
-                    ' When this is Nothing, the next extend or reduce reloads its rows from the
-                    ' saved query.
+                    ' When no rows remain, an empty table with the same columns is stored and
+                    ' shown.
                     Session("dtPreviousSearchTableNotes") = dtnew
                     If dtnew IsNot Nothing Then
                         Search.SearchedDataTable = dtnew

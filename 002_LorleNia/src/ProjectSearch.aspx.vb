@@ -39,6 +39,7 @@ Public Class ProjectSearch
                 pnlmain.Controls.Add(xhdnrequestFrom)
             End If
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
@@ -113,10 +114,11 @@ Public Class ProjectSearch
                     ' rows minus 2 matches leave 3.
                     Dim querySearchedData As IEnumerable(Of DataRow) = xdtTablePrevious.AsEnumerable().Except(xdtTable.AsEnumerable(), DataRowComparer.Default)
                     ' CopyToDataTable throws on an empty sequence, hence the count check. When
-                    ' every row is removed, the cached table is cleared and the previous set is
-                    ' shown.
+                    ' every row is removed, an empty table with the same columns is kept.
                     If querySearchedData IsNot Nothing AndAlso querySearchedData.Count > 0 Then
                         xFinalDT = querySearchedData.CopyToDataTable()
+                    Else
+                        xFinalDT = xdtTablePrevious.Clone()
                     End If
                     Session("dtPreviousSearchTableProject") = xFinalDT
                     If Not xFinalDT Is Nothing Then
@@ -154,12 +156,13 @@ Public Class ProjectSearch
                 If Request.QueryString("AssignProject") = "y" Then
                     ' The "&" separators assume the URL already carries a query string, as the
                     ' default list URL does.
-                    Server.Transfer(xRedirectionUrl & "&LogPage=" & Request.QueryString("LogPage") & "&_id=" & Request.QueryString("_id") & "&assignId=" & Request.QueryString("_id") & "&Pid=" & Request.QueryString("Pid") & "&AssignProject=y&caller=" & Request.QueryString("caller") & "&LogID=" & Request.QueryString("LogID") & "&PName= " & Request.QueryString("PName") & "")
+                    Server.Transfer(xRedirectionUrl & "&LogPage=" & Server.UrlEncode(Request.QueryString("LogPage")) & "&_id=" & Server.UrlEncode(Request.QueryString("_id")) & "&assignId=" & Server.UrlEncode(Request.QueryString("_id")) & "&Pid=" & Server.UrlEncode(Request.QueryString("Pid")) & "&AssignProject=y&caller=" & Server.UrlEncode(Request.QueryString("caller")) & "&LogID=" & Server.UrlEncode(Request.QueryString("LogID")) & "&PName=" & Server.UrlEncode(Request.QueryString("PName")) & "")
                 Else
                     Server.Transfer(xRedirectionUrl)
                 End If
             End If
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 

@@ -129,9 +129,9 @@ Public Class RFISearch
                     ' all column values. For example, 5 previous rows minus 2 matches leaves 3.
                     Dim query As IEnumerable(Of DataRow) = PreviousSearchTable.AsEnumerable().Except(dtTemp.AsEnumerable(), DataRowComparer.Default)
 
-                    ' CopyToDataTable throws on an empty sequence, so an empty difference leaves
-                    ' dtList as Nothing.
-                    If Not query Is Nothing AndAlso query.Count > 0 Then dtList = query.CopyToDataTable
+                    ' CopyToDataTable throws on an empty sequence, so an empty difference gives an
+                    ' empty table with the previous columns.
+                    If Not query Is Nothing AndAlso query.Count > 0 Then dtList = query.CopyToDataTable Else dtList = PreviousSearchTable.Clone()
 
                     Session("dtPreviousSearchTableRFI") = dtList
 

@@ -159,10 +159,12 @@ Public Class SubmittalsSearch
 
 
                     ' CopyToDataTable throws on an empty sequence, hence the count check. When
-                    ' every row is removed, the cached table becomes Nothing and the unreduced set
-                    ' is shown.
+                    ' every row is removed, an empty table with the same columns is cached and
+                    ' shown.
                     If list IsNot Nothing AndAlso list.Count > 0 Then
                         ldt_NewTable = list.CopyToDataTable()
+                    Else
+                        ldt_NewTable = ldt_CurrentTable.Clone()
                     End If
                     Session("dtPreviousSearchTableSubmittal") = ldt_NewTable
 

@@ -171,11 +171,12 @@ Partial Public Class TimeSearch
                     ' rows remain.
                     If ExceptedRows IsNot Nothing AndAlso ExceptedRows.Count > 0 Then
                         FinalSearchResult = ExceptedRows.CopyToDataTable
+                    Else
+                        FinalSearchResult = dtPreviousSearchData.Clone()
                     End If
 
-                    ' When every row is removed, the cached table is set to Nothing but the
-                    ' unreduced previous table is still shown. A later EXTEND or REDUCE then
-                    ' rebuilds from the stored query.
+                    ' When every row is removed, an empty table with the same columns is cached
+                    ' and shown.
                     Session("dtPreviousSearchTableTime") = FinalSearchResult
 
                     If FinalSearchResult IsNot Nothing Then

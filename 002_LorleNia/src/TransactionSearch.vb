@@ -107,13 +107,13 @@ Public Class TransactionSearch
                         dtPrevious.AsEnumerable().Except(dt.AsEnumerable(), DataRowComparer.Default)
                     If Not result Is Nothing AndAlso result.Count > 0 Then
                         dtsearched = result.CopyToDataTable
+                    Else
+                        dtsearched = dtPrevious.Clone()
                     End If
                     Session("dtPreviousSearchTableTransaction") = dtsearched
                     If Not dtsearched Is Nothing Then
                         Search.SearchedDataTable = dtsearched
                     Else
-                        ' An empty difference clears the cache but still shows the previous full
-                        ' result.
                         Search.SearchedDataTable = dtPrevious
                     End If
                     Call SearchedResultSet.FillSearchedResultSet(Me, "transaction_table", Search.SearchedDataTable)
