@@ -122,6 +122,7 @@ Partial Public Class Invoice
         Dim dAmt As Double
         Dim clsSQL As New SQLNative
         Dim strQuery As String
+        Dim iTotal As Double
 
         'Get the cap information for the project
         strQuery = "SELECT SUM(TE.invoiced_amount) As invoiced_amount FROM time_expense TE " & _
@@ -203,6 +204,7 @@ Partial Public Class Invoice
             Dim clsSQLAdjust As New SQLNative 'to track successful updates to adjustment value
             Dim cTE As New Time_Expense
             Dim aryColClientMaint As New ArrayList
+            Dim strSQL As String
 
 
             If objinv.adjustmentMethod = 1 And objinv.adjustmentValue <> 0 Then
@@ -262,7 +264,7 @@ Partial Public Class Invoice
                 Next
             End If
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
@@ -343,9 +345,9 @@ Partial Public Class Invoice
     '    10/24/2018 -- Include invoice_bill_fees 
     '*******************************************************************************************
     Public Shared Function getFixedFees(ByRef objInv As Invoice, ls_ProjectID As String, ol_client_id As String) As Boolean
+        Dim sqlRdrFF As SqlDataReader = Nothing
         Try
             Dim clsSQL As New SQLNative
-            Dim sqlRdrFF As SqlDataReader
             Dim strSQL As String
 
             objInv.fixedFeeTotal = 0
@@ -414,6 +416,8 @@ Partial Public Class Invoice
             Return True
         Catch objException As Exception
             Return False
+        Finally
+            If sqlRdrFF IsNot Nothing AndAlso Not sqlRdrFF.IsClosed Then sqlRdrFF.Close()
         End Try
     End Function
 

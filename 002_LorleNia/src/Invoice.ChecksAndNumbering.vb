@@ -10,8 +10,7 @@ Imports System.Text.RegularExpressions
 Partial Public Class Invoice
 
     ''' <summary>
-    ''' Counts slips on hold: the hold image and charge_status_id -1. Any failure, including a
-    ''' non-numeric client id in CInt, returns 0, the same as no slips.
+    ''' Counts slips on hold: the hold image and charge_status_id -1. Any failure is passed on.
     ''' </summary>
     Public Shared Function checkSlipsOnHold(ByVal ls_ProjectID As String, ByVal ol_client_id As String, ByVal bCutOffStart As Boolean, ByVal ls_cutOffStart As String, ByVal ls_cutOffEnd As String) As Integer
         Try
@@ -32,7 +31,7 @@ Partial Public Class Invoice
             Return CInt(gf_ExecuteQueryScalar(strSQL, HttpContext.Current.Session("cnGlobal")))
 
         Catch ex As Exception
-            Return 0
+            Throw
         End Try
     End Function
 
@@ -78,7 +77,7 @@ Partial Public Class Invoice
 
     ''' <summary>
     ''' Counts slips marked complete whose approval flag is NULL or 0, within the same date rules as
-    ''' the hold count. Returns 0 on failure.
+    ''' the hold count. Failures are passed on.
     ''' </summary>
     Public Shared Function checkSlipsUnapproved(ByVal ls_ProjectID As String, ByVal ol_client_id As String, ByVal bCutOffStart As Boolean, ByVal ls_cutOffStart As String, ByVal ls_cutOffEnd As String) As Integer
         Try
@@ -98,13 +97,13 @@ Partial Public Class Invoice
             Return gf_ExecuteQueryScalar(strSQL, HttpContext.Current.Session("cnGlobal"))
 
         Catch ex As Exception
-            Return 0
+            Throw
         End Try
     End Function
 
     ''' <summary>
-    ''' Counts slips whose image path contains slip_incomplete, within the same date rules. Returns
-    ''' 0 on failure.
+    ''' Counts slips whose image path contains slip_incomplete, within the same date rules. Failures
+    ''' are passed on.
     ''' </summary>
     Public Shared Function checkSlipsIncomplete(ByVal ls_ProjectID As String, ByVal ol_client_id As String, ByVal bCutOffStart As Boolean, ByVal ls_cutOffStart As String, ByVal ls_cutOffEnd As String) As Integer
         Try
@@ -123,7 +122,7 @@ Partial Public Class Invoice
             Return gf_ExecuteQueryScalar(strSQL, HttpContext.Current.Session("cnGlobal"))
 
         Catch ex As Exception
-            Return 0
+            Throw
         End Try
     End Function
 
@@ -291,11 +290,11 @@ Partial Public Class Invoice
 
             Dim indexOfHyphen As Integer
             If iHyphens > 0 Then
-                indexOfHyphen = sOldNum.IndexOf(sDelimeter, 0)
+                indexOfHyphen = sOldNum.LastIndexOf(sDelimeter)
             Else
                 indexOfHyphen = 0
             End If
-            sDbNumIncr = sOldNum.Substring(sOldNum.Length - indexOfHyphen)
+            sDbNumIncr = sOldNum.Substring(indexOfHyphen + 1)
             iLenNumIncr = sOldNum.Length - indexOfHyphen
             sChar = sOldNum.Substring(0, sOldNum.Length - iLenNumIncr + 1)
 

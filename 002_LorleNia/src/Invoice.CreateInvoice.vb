@@ -11,8 +11,8 @@ Public Partial Class Invoice
     ''' </summary>
     Public Shared Function gf_CreateInvoice(ByVal lb_FromProject As Boolean, ByVal objInv As Invoice, ByVal bCutOffStart As Boolean, ByVal lb_ShowRetainer As Boolean, ByVal ls_TextonTop As String, Optional ByRef pInvNo As String = "", Optional ByVal pPermitted As Boolean = False, Optional ByVal pPreview As Boolean = True)
         Dim lsProjectID As String = ""
+        Dim iTotal As Double
         lsProjectID = objInv.project_id.ToString()
-        ' iTotal is shared state. It is cleared here and set at 284 before its use at 312.
         iTotal = 0
 
         Dim lbApprovalReq As Boolean = fnSlipApprovalRequird(lsProjectID)

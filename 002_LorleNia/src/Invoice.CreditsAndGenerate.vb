@@ -87,7 +87,7 @@ Partial Public Class Invoice
 
                         ' Cut the row down to the credit left in the pool after what this call has
                         ' already applied, so one pass never applies more than the pool.
-                        If tmpAmount > tmpTotalCreditAmount + tmpNewAmount Then
+                        If tmpAmount > tmpTotalCreditAmount - tmpNewAmount Then
                             tmpAmount = tmpTotalCreditAmount - tmpNewAmount
                         End If
 
@@ -116,11 +116,11 @@ Partial Public Class Invoice
                             End If
 
                             tmpInvobj.invoice_id = Guid.Parse(pInvID)
-                            tmpInvobj.invoice_paid = tmpAmount
-                            ' The remaining amount is taken from the stored invoice amount, not
-                            ' from the running remainder. With 1000 invoiced and a 300 credit,
-                            ' invoice_paid is 300 and invoice_remaining is 700.
-                            tmpInvobj.invoice_remaining = dtInvoices.Rows(0).Item("invoice_amount") - tmpAmount
+                            tmpInvobj.invoice_paid = tmpNewAmount + tmpAmount
+                            ' Paid and remaining count every credit applied in this call. With 1000
+                            ' invoiced and credits of 300 then 200, invoice_paid is 500 and
+                            ' invoice_remaining is 500.
+                            tmpInvobj.invoice_remaining = dtInvoices.Rows(0).Item("invoice_amount") - (tmpNewAmount + tmpAmount)
 
                             InvoiceDAL.gf_UpdateInvoice(tmpInvobj, tmpConn, tmptransaction, "flag_fully_paid,invoice_paid,invoice_remaining,invoice_id,invoice_id_on")
 
@@ -159,8 +159,8 @@ Partial Public Class Invoice
                             tmpInvobj = New Invoice
                             tmpInvobj.invoice_id = Guid.Parse(pInvID)
                             tmpInvobj.flag_fully_paid = 1
-                            tmpInvobj.invoice_paid = tmpInvoiceRemaining
-                            tmpInvobj.invoice_remaining = dtInvoices.Rows(0).Item("invoice_amount") - tmpAmount
+                            tmpInvobj.invoice_paid = tmpNewAmount + tmpInvoiceRemaining
+                            tmpInvobj.invoice_remaining = dtInvoices.Rows(0).Item("invoice_amount") - tmpNewAmount - tmpInvoiceRemaining
                             InvoiceDAL.gf_UpdateInvoice(tmpInvobj, tmpConn, tmptransaction, "flag_fully_paid,invoice_paid,invoice_remaining,invoice_id")
 
 
@@ -174,6 +174,7 @@ Partial Public Class Invoice
                         If tmpCheckCreditBoolean Then Exit For
                         If (tmpTotalCreditAmount - tmpNewAmount) <= 0 Then
                             checkCredits = True
+                            tmpConn.Close()
                             Exit Function
                         End If
                     End With
@@ -181,6 +182,7 @@ Partial Public Class Invoice
                 Next
 
             End If
+            tmpConn.Close()
 
         End If
 

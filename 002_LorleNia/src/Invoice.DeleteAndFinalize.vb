@@ -332,6 +332,7 @@ Partial Public Class Invoice
         dt1 = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), iString)
 
         If dt1 Is Nothing OrElse dt1.Rows.Count <= 0 Then
+            sqlNewCN.Close()
             Return False
         End If
 
@@ -349,7 +350,7 @@ Partial Public Class Invoice
 
 
                 'Check
-                If newNumPayment > (totalOverpayment + paymentAmount) Then
+                If newNumPayment > (totalOverpayment - paymentAmount) Then
                     newNumPayment = totalOverpayment - paymentAmount
                 End If
 
@@ -376,8 +377,8 @@ Partial Public Class Invoice
                     End If
 
                     newInv.invoice_id = Guid.Parse(pInvID)
-                    newInv.invoice_paid = Convert.ToDouble(newNumPayment)
-                    newInv.invoice_remaining = dt1.Rows(0)("invoice_amount") - newNumPayment
+                    newInv.invoice_paid = Convert.ToDouble(paymentAmount + newNumPayment)
+                    newInv.invoice_remaining = dt1.Rows(0)("invoice_amount") - (paymentAmount + newNumPayment)
                     InvoiceDAL.gf_UpdateInvoice(newInv, sqlNewCN, trans, "flag_fully_paid,invoice_paid,invoice_remaining,invoice_id")
 
                     If (Not trans Is Nothing) Then
@@ -414,8 +415,8 @@ Partial Public Class Invoice
                     newInv = New Invoice
                     newInv.invoice_id = Guid.Parse(pInvID)
                     newInv.flag_fully_paid = 1
-                    newInv.invoice_paid = Convert.ToDouble(paid)
-                    newInv.invoice_remaining = dt1.Rows(0)("invoice_amount") - newNumPayment
+                    newInv.invoice_paid = Convert.ToDouble(paymentAmount + paid)
+                    newInv.invoice_remaining = dt1.Rows(0)("invoice_amount") - paymentAmount - paid
                     InvoiceDAL.gf_UpdateInvoice(newInv, sqlNewCN, trans, "flag_fully_paid,invoice_paid,invoice_remaining,invoice_id")
 
                     If (Not trans Is Nothing) Then
@@ -434,11 +435,13 @@ Partial Public Class Invoice
 
             ' This stops once the applied payments use up the available overpayment.
             If Decimal.Subtract(totalOverpayment, paymentAmount) <= 0 Then
+                sqlNewCN.Close()
                 Return True
             End If
 
         Next
 
+        sqlNewCN.Close()
         Return False
     End Function
 End Class

@@ -38,7 +38,7 @@ Partial Public Class Invoice
                 Else
                     objinv.retainerFromForInvoice += dt.Rows(i)("amount") * -1
                     If objinv.showRetainer = "hide" Then
-                        objinv.payments += objinv.retainerFromForInvoice
+                        objinv.payments += dt.Rows(i)("amount") * -1
                     Else
                         objinv.payments += objinv.retainerFrom
                     End If
@@ -219,7 +219,7 @@ Partial Public Class Invoice
         Dim dt as new DataTable
         Dim slip_total as Decimal = 0
 
-        dim SQL as String = "SELECT time_expense_id, invoiced_amount from time_expense where time_expense_id IN (" & objInv.timeSQLQuery & ")"
+        dim SQL as String = "SELECT time_expense_id, isnull(invoiced_amount,0) as invoiced_amount from time_expense where time_expense_id IN (" & objInv.timeSQLQuery & ")"
         dt = gf_GetDataTable2( DirectCast( System.Web.HttpContext.Current.Session( "cnGlobal" ), SqlConnection), SQL )
         If dt IsNot Nothing Then
             For i As Integer = 0 To dt.Rows.Count - 1
@@ -273,6 +273,8 @@ Partial Public Class Invoice
                     Else
                         SQL &= 0
                     End If
+                Else
+                    SQL &= "ISNULL(invoiced_amount, 0)"
                 End If
                 SQL &= " WHERE time_expense_id = '" & dt.Rows(i)("time_expense_id").ToString & "'"
                 objsql.ExecuteSql(SQL, False)
@@ -379,6 +381,7 @@ Partial Public Class Invoice
         Return True
     End function
     private Shared function applyTax(pRow as DataRow, ByRef objinv as Invoice) As Boolean
+        Dim iTotal As Double
         objinv.tax1 = 0
         objinv.tax2 = 0
 

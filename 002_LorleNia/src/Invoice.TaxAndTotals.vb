@@ -90,6 +90,7 @@ Partial Public Class Invoice
     Private Shared Function calculateHourlyBasicSvcTotal(ByRef objinv As Invoice) As Boolean
         Dim sqlnative As New SQLNative()
         Dim dt As New DataTable
+        Dim iTotal As Double
         iTotal = 0
 
         Dim strSQL As String = "SELECT time_expense_id, invoiced_amount from time_expense where time_expense_id IN (" & objinv.hourlyBasicSvcSQLQuery & ")"
@@ -124,7 +125,7 @@ Partial Public Class Invoice
             Return CDbl(pBal)
 
         Catch ex As Exception
-            Return 0.0
+            Throw
         End Try
     End Function
 
@@ -171,8 +172,8 @@ Partial Public Class Invoice
 
     Private Shared Function ff_AllTaxCalcs(ByRef objinv As Invoice) As Boolean
         Try
-            objinv.tax_amount1 = objinv.timeTax1 + objinv.expenseTax1 + objinv.fixedFeeTax1 + objinv.timeTaxTotal
-            objinv.tax_amount2 = objinv.timeTax2 + objinv.expenseTax2 + objinv.fixedFeeTax2 + objinv.timeTaxTotal
+            objinv.tax_amount1 = objinv.timeTax1 + objinv.expenseTax1 + objinv.fixedFeeTax1
+            objinv.tax_amount2 = objinv.timeTax2 + objinv.expenseTax2 + objinv.fixedFeeTax2
             objinv.taxTotal = objinv.tax_amount1 + objinv.tax_amount2
         Catch
             Return False
@@ -355,7 +356,7 @@ Partial Public Class Invoice
             '         tax1 =  sum of (value * accrued * tax1) 
             '         tax2 =  Sum of (value * accrued * tax2)
             '------------------------------------------------------------
-            Dim dread As SqlDataReader
+            Dim dread As SqlDataReader = Nothing
             Dim sqlnative As New SQLNative()
             Try
                 ls_ProjectID = Replace(ls_ProjectID, "'", "''")
@@ -374,12 +375,15 @@ Partial Public Class Invoice
                 dread = sqlnative.ExecuteSqlReader(strSQL)
 
                 If dread.HasRows Then
-                    dread.Read()
-
-                    objInv.timeTax1 = CDbl(dread("Tax1"))
-                    objInv.timeTax2 = CDbl(dread("Tax2"))
+                    objInv.timeTax1 = 0
+                    objInv.timeTax2 = 0
+                    objInv.hourlyBasicSvcTotal = 0
+                    While dread.Read()
+                        objInv.timeTax1 += CDbl(dread("Tax1"))
+                        objInv.timeTax2 += CDbl(dread("Tax2"))
+                        objInv.hourlyBasicSvcTotal += CDbl(dread("Amt"))
+                    End While
                     objInv.timeTaxTotal = objInv.timeTax1 + objInv.timeTax2
-                    objInv.hourlyBasicSvcTotal = CDbl(dread("Amt"))
                     If objInv.hourlyBasicSvcTotal > 0.0 Then
                         objInv.showTimeAdj = "1"
                         objInv.timeTotal += objInv.hourlyBasicSvcTotal
@@ -404,20 +408,27 @@ Partial Public Class Invoice
                 dread = sqlnative.ExecuteSqlReader(strSQL)
 
                 If dread.HasRows Then
-                    dread.Read()
-                    objInv.expenseTax1 = CDbl(dread("Tax1"))
-                    objInv.expenseTax2 = CDbl(dread("Tax2"))
-                    objInv.expense_tax_percent = objInv.timeTax1 + objInv.timeTax2
-                    objInv.expenseTotal = CDbl(dread("Amt"))
+                    objInv.expenseTax1 = 0
+                    objInv.expenseTax2 = 0
+                    objInv.expenseTotal = 0
+                    While dread.Read()
+                        objInv.expenseTax1 += CDbl(dread("Tax1"))
+                        objInv.expenseTax2 += CDbl(dread("Tax2"))
+                        objInv.expenseTotal += CDbl(dread("Amt"))
+                    End While
+                    objInv.expense_tax_percent = objInv.expenseTax1 + objInv.expenseTax2
                     If objInv.expense_amount > 0.0 Then
                         objInv.expenseTotal = objInv.expenseTotal + objInv.expense_amount
                     End If
                     dread.Close()
                 End If
             Catch ex As Exception
+                Throw
+            Finally
+                If dread IsNot Nothing Then dread.Close()
             End Try
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub

@@ -7,7 +7,7 @@ Partial Public Class Invoice
     ''' </summary>
     Private Shared dtBillDefaults As DataTable
 
-    Private Shared strSQL As String
+    <ThreadStatic()> Private Shared strSQL As String
 
     'Declare this as a property of the invoice class or as a
     'local variable in the create invoice procedure
