@@ -297,10 +297,10 @@ Public Class DeployDatabaseChanges
                 ' The new line gets ol_client_id 1 and is shown on the invoice, expanded for
                 ' billing.
                 l_sql = l_sqlInsert & System.Guid.NewGuid.ToString & "', '" & pProject_id & "', '" & pInvId & "', 1, '" & pPhaseId & "', " & "" & myReader("amount") & "," & myReader("clc_budget_percent") & ", " & myReader("clc_budget_fees_fixed") & ", " & myReader("clc_actual_percent") & ", " & "" & myReader("clc_invoiced_percent") & "," & myReader("clc_invoiced_fees_fixed") & ", " & myReader("invoice_bill_percent") & ", " & myReader("invoice_bill_fees") & ", " & "" & myReader("clc_invoiced_fees_remaining") & ", 1, 1)"
-                gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), l_sql)
                 ' lcmd_get is reused below and still carries @phaseId, so the lookup reads this
                 ' phase's parent.
                 myReader.Close()
+                gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), l_sql)
                 l_sql = "Select parent_id from project_phase PP WHERE project_phase_id = @phaseId"
                 lcmd_get.CommandText = l_sql
                 ' A NULL parent_id comes back as DBNull, whose ToString is empty. That ends the
@@ -422,7 +422,7 @@ Public Class DeployDatabaseChanges
 
         'create index for timeexpense createdate
         l_sql = "IF NOT EXISTS (SELECT name FROM sysindexes WHERE name = 'pk_timeexpense_createdate')"
-        l_sql &= " CREATE INDEX pk_timeexpense_createdate ON Project(create_date);"
+        l_sql &= " CREATE INDEX pk_timeexpense_createdate ON time_expense(create_date);"
         gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), l_sql)
 
         'create index for timeExpense start_time

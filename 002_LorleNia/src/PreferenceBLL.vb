@@ -6,8 +6,8 @@ Public Class PreferenceBLL
 
     ''' <summary>
     ''' Sets each parent task's budget_hours to the sum of its direct children, up to the root, then
-    ''' writes every task of the type. Any error stops the run silently, and tasks already written
-    ''' stay written.
+    ''' writes every task of the type. Any error stops the run and is passed to the caller; tasks
+    ''' already written stay written.
     ''' </summary>
     Public Shared Sub fp_RecalcTasks(ByVal id As String)
         Dim resultTask As pref_task
@@ -42,7 +42,7 @@ Public Class PreferenceBLL
                 resultTask.Update_pref_task(dr("pref_task_id"))
             Next
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 

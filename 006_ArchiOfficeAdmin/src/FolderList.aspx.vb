@@ -100,7 +100,10 @@ Partial Public Class FolderList
                 Dim strDirectory() As String
 
                 If Session("pIsAbsolutePath") = False Then
-                    sTempPath = Session("pRootFolder") & "\" & e.Node.Value
+                    sTempPath = e.Node.ValuePath
+                    sTempPath = sTempPath.Substring(sTempPath.LastIndexOf("\") + 1)
+                    sTempPath = sTempPath.Substring(sTempPath.IndexOf("/") + 1)
+                    sTempPath = Session("pRootFolder") & "\" & sTempPath.Replace("/", "\")
                 Else
                     sTempPath = e.Node.ValuePath
                     sTempPath = sTempPath.Replace("/", "\")
