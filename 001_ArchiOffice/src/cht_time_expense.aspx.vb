@@ -173,7 +173,7 @@ Public Class TimeExpense
                     chart_time_expense.Series.Clear()
                 Else
                     ' no filters at all
-                    whereOraCriteria = "WHERE TE.Slip_Date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today) & "' AND '" & Today & "' AND "
+                    whereOraCriteria = "WHERE TE.Slip_Date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & Today.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND "
                     allExpenseMonthQuery = allExpenseMonthQuery.Replace("WHERE", whereOraCriteria)
                     chargeMonthQuery = chargeMonthQuery.Replace("WHERE", whereOraCriteria)
                     noChargeMonthQuery = noChargeMonthQuery.Replace("WHERE", whereOraCriteria)
