@@ -92,7 +92,7 @@ Public Class DrawingList
     End Sub
     Private Sub grddring_PageIndexChanging(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles grddring.PageIndexChanging
         grddring.PageIndex = e.NewPageIndex
-        lf_BindGrid()
+        lf_BindGrid(ViewState("FindAll") = True, ViewState("Find") = True)
     End Sub
     Private Sub grddring_RowDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles grddring.RowDataBound
 
@@ -126,7 +126,7 @@ Public Class DrawingList
         If ViewState("FindAll") = True Then
             lf_BindGrid(True)
         Else
-            lf_BindGrid() 'find others
+            lf_BindGrid(, ViewState("Find") = True) 'find others
         End If
 
         Dim sortExpression As String
@@ -241,7 +241,8 @@ Public Class DrawingList
     End Sub
     Private Sub cmdFind_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdFind.Click
         Call lf_BindGrid(False, True)
-        ViewState("FindAll") = True
+        ViewState("FindAll") = False
+        ViewState("Find") = True
     End Sub
     Private Sub lnkPrintDrawinglist_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkPrintDrawinglist.Click
         Dim strCriteria As String

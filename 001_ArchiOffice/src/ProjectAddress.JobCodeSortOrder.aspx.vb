@@ -81,9 +81,9 @@ Partial Public Class ProjectAddress
 
                 Dim parentVal As String = Replace(_node.Parent.Value, "'", "''")
                 Dim maxSortOrd As String
-                If _node.ChildNodes.Count > 0 Then 'sub to root level Max value
-                    maxSortOrd = "SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" & prjId & "' AND parent_id IS NULL;"
-
+                If _node.ChildNodes.Count > 0 Then
+                    maxSortOrd = "SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" & prjId & "' AND parent_id='" & parentVal & "';"
+                    maxSortOrd = mdlData.gf_ExecuteQueryScalar(maxSortOrd, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
                 Else
                     maxSortOrd = "SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" & prjId & "' AND parent_id='" & parentVal & "';"
                     maxSortOrd = mdlData.gf_ExecuteQueryScalar(maxSortOrd, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))

@@ -300,11 +300,13 @@ Partial Public Class ProjectPhasesJobCodes
         Dim _tskMap As New pref_phases_job_codes()
         If pChecked = True Then
             pnode.Checked = True
+            If Not CBool(fp_GetCheckState(pValue)) Then
             _tskMap.ol_client_id = Session("gs_ol_client").ToString()
             _tskMap.pref_phase_job_code_id = System.Guid.NewGuid()
             _tskMap.pref_phase_id = System.Guid.Parse(lsPhaseID)
             _tskMap.pref_job_code_id = System.Guid.Parse(pValue)
             _tskMap.Insert_pref_phases_job_codes()
+            End If
         End If
         AssignParents(pChecked, pValue, pnode)
 

@@ -101,6 +101,7 @@ Public Class ProjectPublicationDetailView
                 End If
             End With
         Catch ex As Exception
+            Throw
         End Try
     End Sub
     Private Sub gridPublications_DeleteCommand(source As Object, e As DataGridCommandEventArgs) Handles gridPublications.DeleteCommand
@@ -113,6 +114,7 @@ Public Class ProjectPublicationDetailView
             dt = CType(gridPublications.DataSource, DataTable)
             If dt.Rows.Count > 0 Then
                 ViewState("ProjectPublicationID") = dt.Rows(0)("project_publication_id").ToString()
+                hdn_ProjectPublicationID.Value = dt.Rows(0)("project_publication_id").ToString()
                 fp_FillProjectPublicationData()
             Else
                 clear_ctrls()
@@ -174,6 +176,7 @@ Public Class ProjectPublicationDetailView
             End With
             fp_FillGridProjectPublication()
         Catch ex As Exception
+            Throw
         End Try
     End Sub
     Protected Sub lnkDelete_Click(sender As Object, e As EventArgs) Handles lnkDelete.Click

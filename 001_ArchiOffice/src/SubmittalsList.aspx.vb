@@ -126,10 +126,9 @@ Partial Class SubmittalsList
 
     Private Sub GridSubmittalsList_PageIndexChanging(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles GridSubmittalsList.PageIndexChanging
 
-        ' The new index must be set before rebinding. Paging always rebinds with the default
-        ' arguments.
+        ' The new index must be set before rebinding.
         Me.GridSubmittalsList.PageIndex = e.NewPageIndex
-        lf_BindGrid()
+        lf_BindGrid(Me.ViewState("FindAll") = True, Me.ViewState("Find") = True)
 
     End Sub
 
@@ -162,7 +161,7 @@ Partial Class SubmittalsList
         If Me.ViewState("FindAll") = True Then
             lf_BindGrid(True)
         Else
-            lf_BindGrid()
+            lf_BindGrid(, Me.ViewState("Find") = True)
         End If
 
         '
@@ -303,8 +302,8 @@ Partial Class SubmittalsList
 
     Private Sub cmdFind_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdFind.Click
         lf_BindGrid(False, True)
-        ' The quick search marks FindAll as well, which Sorting relies on.
-        ViewState("FindAll") = True
+        ViewState("FindAll") = False
+        ViewState("Find") = True
     End Sub
 
     Private Sub lnkPrintSubmittallist_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkPrintSubmittallist.Click

@@ -6,7 +6,7 @@ Imports System.Data.SqlClient
 ''' </summary>
 Public Class TransactionDAL
     ''' <summary>
-    ''' The SqlCommand object for executing database commands.
+    ''' Not used by the methods below; each one declares its own local command.
     ''' </summary>
     Private Shared _cmd As SqlCommand
 
@@ -17,6 +17,7 @@ Public Class TransactionDAL
     ''' Nullable members that have no value are stored as NULL.
     ''' </summary>
     Public Shared Function gf_AddTransaction(transObj As Transaction, _con As SqlConnection, _trn As SqlTransaction) As Integer
+        Dim _cmd As SqlCommand
         Try
             _cmd = _con.CreateCommand()
             With _cmd
@@ -91,6 +92,7 @@ Public Class TransactionDAL
     ''' <returns>Integer Value</returns>
     Public Shared Function gf_AddTransaction(ByVal trans_id As Guid, ByVal project_id As Guid, ByVal contact_id As Guid, ByVal ol_client_id As String, ByVal create_date As DateTime, ByVal account_code As String, ByVal account_name As String, ByVal amount As Decimal, ByVal flag_credit As Boolean, ByVal flag_exported_to_accounting As Boolean, ByVal project_number As String, ByVal notes As String, ByVal flag_payment As Boolean, flag_payment_to_retainer As Boolean, ByVal flag_refund As Boolean, ByVal flag_refund_retainer As Boolean, ByVal transaction_date As DateTime, ByVal flag_retainer As Boolean, ByVal last_bill_id As Integer, ByVal clc_refund As Decimal?, ByVal clc_retainer As Decimal?, ByVal clc_payment As Decimal?, ByVal clc_credit As Decimal?, ByVal created_by_id As Guid, ByVal clc_contact_name As String, ByVal clc_project_number As String, ByVal clc_project_name As String, ByVal credit_amount As Decimal?, ByVal retainer_amount As Decimal?, ByVal temp_project_number As String, ByVal clc_transaction_type As String, ByVal flag_payment_from_retainer As Boolean, ByVal clc_amount_remaining As Decimal?, ByVal clc_account_balance As Decimal?, ByVal clc_retainer_balance As Decimal?, ByVal qblinkid As String, ByVal _con As SqlConnection, ByVal _trn As SqlTransaction) As Integer
 
+        Dim _cmd As SqlCommand
         Try
             _cmd = _con.CreateCommand()
             With _cmd
@@ -164,7 +166,7 @@ Public Class TransactionDAL
         Dim da As SqlDataAdapter
         Dim dt As DataTable
 
-        _cmd = _con.CreateCommand()
+        Dim _cmd As SqlCommand = _con.CreateCommand()
 
         With _cmd
 
@@ -172,7 +174,7 @@ Public Class TransactionDAL
             ' and the parent transaction's flags, and the first matching WHEN wins. For example, a
             ' RETAINER item of 250 whose parent has flag_payment_from_retainer = 1 and no retainer
             ' refund flag shows Payment 250 and Retainer -250.
-            .CommandText = "SELECT T.trans_id, T.transaction_item_id, T1.transaction_date, I.invoice_number, T.notes, CASE WHEN upper(T.trans_type) = 'RETAINER' AND t1.flag_payment_from_retainer = 1 AND (t.flag_retainer_refund IS NULL OR t.flag_retainer_refund = 0) THEN T.amount WHEN upper(T.trans_type) = 'OVERPAYMENT' OR upper(T.trans_type) = 'PAYMENT' THEN T.amount ELSE 0 END AS 'Payment', CASE WHEN T.trans_type = 'CREDIT' THEN T.amount ELSE 0 END AS 'Credit',  CASE WHEN upper(T.trans_type) = 'RETAINER' AND t1.flag_payment_to_retainer = 1 THEN T.amount WHEN upper(T.trans_type) = 'RETAINER' AND t1.flag_payment_from_retainer = 1 THEN T.amount * -1 WHEN upper(T.trans_type) = 'RETAINER' AND t1.flag_payment_from_retainer = 2 OR t1.flag_payment_from_retainer = 3 THEN T.amount  ELSE 0 END AS 'Retainer', CASE WHEN upper(T.trans_type) = 'REFUND' THEN T.amount WHEN upper(T.trans_type) = 'RETAINER' AND T.flag_retainer_refund = 1 THEN T.amount ELSE 0 END AS 'Refund',  T.flag_exported_for_accounting  as  'Lock' FROM transaction_items AS T LEFT OUTER JOIN [transaction_table] AS t1 ON T.trans_id = t1.trans_id LEFT OUTER JOIN invoice AS I ON T.invoice_id = I.invoice_id      WHERE           T.project_id = @project_id AND           T.ol_client_id = @ol_client_id   AND     T.tran_item_date  BETWEEN @fromdate AND @todate order by t.create_date desc "
+            .CommandText = "SELECT T.trans_id, T.transaction_item_id, T1.transaction_date, I.invoice_number, T.notes, CASE WHEN upper(T.trans_type) = 'RETAINER' AND t1.flag_payment_from_retainer = 1 AND (t.flag_retainer_refund IS NULL OR t.flag_retainer_refund = 0) THEN T.amount WHEN upper(T.trans_type) = 'OVERPAYMENT' OR upper(T.trans_type) = 'PAYMENT' THEN T.amount ELSE 0 END AS 'Payment', CASE WHEN T.trans_type = 'CREDIT' THEN T.amount ELSE 0 END AS 'Credit',  CASE WHEN upper(T.trans_type) = 'RETAINER' AND t1.flag_payment_to_retainer = 1 THEN T.amount WHEN upper(T.trans_type) = 'RETAINER' AND t1.flag_payment_from_retainer = 1 THEN T.amount * -1 WHEN upper(T.trans_type) = 'RETAINER' AND (t1.flag_payment_from_retainer = 2 OR t1.flag_payment_from_retainer = 3) THEN T.amount  ELSE 0 END AS 'Retainer', CASE WHEN upper(T.trans_type) = 'REFUND' THEN T.amount WHEN upper(T.trans_type) = 'RETAINER' AND T.flag_retainer_refund = 1 THEN T.amount ELSE 0 END AS 'Refund',  T.flag_exported_for_accounting  as  'Lock' FROM transaction_items AS T LEFT OUTER JOIN [transaction_table] AS t1 ON T.trans_id = t1.trans_id LEFT OUTER JOIN invoice AS I ON T.invoice_id = I.invoice_id      WHERE           T.project_id = @project_id AND           T.ol_client_id = @ol_client_id   AND     T.tran_item_date  BETWEEN @fromdate AND @todate order by t.create_date desc "
 
             .CommandType = CommandType.Text
             .Transaction = _trn
@@ -198,7 +200,7 @@ Public Class TransactionDAL
         Dim da As SqlDataAdapter
         Dim dt As DataTable
 
-        _cmd = _con.CreateCommand()
+        Dim _cmd As SqlCommand = _con.CreateCommand()
 
         With _cmd
 
@@ -222,7 +224,7 @@ Public Class TransactionDAL
     Public Shared Function gf_UpdateTransaction(trans As Transaction, _con As SqlConnection, _trn As SqlTransaction) As Int16
 
 
-        _cmd = _con.CreateCommand()
+        Dim _cmd As SqlCommand = _con.CreateCommand()
         _cmd.Transaction = _trn
         ' Unlike the insert statement, trans_no and transfer_trans_id are not in this list.
         Dim s As String = "trans_id, project_id, contact_id, ol_client_id, create_date, modify_date, account_code, account_name, amount, flag_credit, flag_exported_to_accounting, project_number, notes, flag_payment," & _
@@ -239,7 +241,7 @@ Public Class TransactionDAL
     ''' </summary>
     ''' <returns>Integer Value</returns>
     Public Shared Function gf_Delete(trans_id As Guid, _con As SqlConnection, _trn As SqlTransaction) As Int16
-        _cmd = _con.CreateCommand()
+        Dim _cmd As SqlCommand = _con.CreateCommand()
         _cmd.Transaction = _trn
         _cmd.CommandType = CommandType.Text
         _cmd.CommandText = "delete from transaction_table where trans_id=@trans_id"
@@ -255,7 +257,7 @@ Public Class TransactionDAL
     ''' </summary>
     ''' <returns>Integer Value</returns>
     Public Shared Function gf_GetNewTransactionNumber(_con As SqlConnection, _trn As SqlTransaction) As Int16
-        _cmd = _con.CreateCommand()
+        Dim _cmd As SqlCommand = _con.CreateCommand()
         _cmd.Transaction = _trn
         _cmd.CommandType = CommandType.Text
         ' An empty table gives ISNULL(NULL,0)+1 = 1. If the highest trans_no is 41, the result is
