@@ -38,11 +38,11 @@
   <ao:MonoDataGrid ID="gridCommunication" runat="server" AutoGenerateColumns="false">
     <Columns>
       <asp:BoundColumn DataField="communication_type_id"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundColumn>
-      <asp:TemplateColumn HeaderText=""><ItemTemplate><asp:ImageButton ID="imgcom" runat="server" AlternateText="type" /></ItemTemplate></asp:TemplateColumn>
+      <asp:TemplateColumn HeaderText=""><ItemTemplate><asp:ImageButton ID="imgcom" runat="server" AlternateText="type" /><asp:HiddenField ID="hndImageType" runat="server" /></ItemTemplate></asp:TemplateColumn>
       <asp:BoundColumn DataField="item_image"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundColumn>
       <asp:TemplateColumn HeaderText="Description"><ItemTemplate><asp:TextBox ID="txtDescription" runat="server" Text='<%# Eval("description") %>' /><asp:HiddenField ID="hdnRowChanged" runat="server" /></ItemTemplate></asp:TemplateColumn>
       <asp:BoundColumn DataField="addflag"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundColumn>
-      <asp:TemplateColumn HeaderText="Add"><ItemTemplate><asp:CheckBox ID="chkAdd" runat="server" Checked='<%# Eval("addflag").ToString() == "1" || Eval("addflag").ToString() == "True" %>' /></ItemTemplate></asp:TemplateColumn>
+      <asp:TemplateColumn HeaderText="Add"><ItemTemplate><asp:CheckBox ID="chkAddFlag" runat="server" Checked='<%# Eval("addflag").ToString() == "1" || Eval("addflag").ToString() == "True" %>' /></ItemTemplate></asp:TemplateColumn>
       <asp:BoundColumn DataField="system_type_id"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundColumn>
       <asp:TemplateColumn><ItemTemplate><asp:LinkButton ID="lnkDel" runat="server" CommandName="Delete"><asp:Image ID="lnkDelete" runat="server" AlternateText="Delete" /></asp:LinkButton></ItemTemplate></asp:TemplateColumn>
       <asp:TemplateColumn><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:TemplateColumn>
@@ -55,11 +55,12 @@
   <ao:MonoDataGrid ID="gridAddress" runat="server" AutoGenerateColumns="false">
     <Columns>
       <asp:BoundColumn DataField="vl_values_id"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundColumn>
-      <asp:TemplateColumn HeaderText="Description"><ItemTemplate><asp:TextBox ID="txtDescription" runat="server" Text='<%# Eval("description") %>' /><asp:HiddenField ID="hdnRowChanged" runat="server" /></ItemTemplate></asp:TemplateColumn>
+      <asp:TemplateColumn HeaderText="Description"><ItemTemplate><asp:TextBox ID="txtDescription" runat="server" Text='<%# Eval("description") %>' /><asp:HiddenField ID="hdnRowChanged" runat="server" /></ItemTemplate><FooterTemplate><asp:TextBox ID="txtFooterDescription" runat="server" /></FooterTemplate></asp:TemplateColumn>
       <asp:BoundColumn DataField="sort_order"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundColumn>
       <asp:ButtonColumn CommandName="Delete" Text="Delete" />
       <asp:BoundColumn DataField="addflag"><ItemStyle CssClass="hide" /><HeaderStyle CssClass="hide" /></asp:BoundColumn>
       <asp:ButtonColumn CommandName="Moveupdown" Text="Move" />
+      <asp:TemplateColumn HeaderText="Add"><ItemTemplate><asp:CheckBox ID="chkAddFlag" runat="server" Checked='<%# Eval("addflag").ToString() == "1" || Eval("addflag").ToString() == "True" %>' /></ItemTemplate></asp:TemplateColumn>
     </Columns>
   </ao:MonoDataGrid>
   <asp:LinkButton ID="lnkSave" runat="server" Text="lnkSave" />
