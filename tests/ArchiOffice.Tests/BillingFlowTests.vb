@@ -99,6 +99,26 @@ Public Class BillingFlowTests
     End Sub
 
     <Fact>
+    Public Sub GenerateInvoices_WithACompletedSlipWithoutATotal_MakesTheDraft()
+        Dim project = Invoiced("F-4006")
+        Dim client As Guid = CType(_f.Scalar("SELECT contact_id FROM project WHERE project_id = @p0", project), Guid)
+        _f.Scalar("INSERT INTO project_bill (project_bill_id, project_id, ol_client_id, invoice_method, flag_invoice_time, flag_invoice_exp, invoice_report, invoice_balance_due, flag_show_retainer, tax_method, " &
+                  "expense_markup_by, expense_markup_amount, adjustment_type, adjustment_by, adjustment_apply_to, adjustment_amount, flag_cap, hourly_cap_amount) " &
+                  "VALUES (NEWID(), @p0, 1, 'Hourly Rate', 1, 1, 'c0a1e5b2-7d4e-4f0a-9a51-3e2b8f6d1a03', 1, 0, 'no_tax', 1, 0, 0, 0, 0, 0, 0, 0)", project)
+        ' A completed slip of 2 hours on the project's job code, with no total (and so nothing invoiced yet).
+        Dim jobCode As Guid = Guid.NewGuid()
+        _f.Scalar("INSERT INTO project_job_code (project_job_code_id, project_id, job_code_name, ol_client_id, flag_cap) VALUES (@p0, @p1, 'Design', 1, 0)", jobCode, project)
+        _f.Scalar("INSERT INTO time_expense (time_expense_id, project_id, user_id, job_code_id, slip_date, slip_type_id, hours, total, invoiced_amount, charge_status_id, completion_image, ol_client_id) " &
+                  "VALUES (NEWID(), @p0, @p1, @p2, @p3, 1, 2, NULL, NULL, 1, '../AO_Images/slip_complete.png', 1)", project, _f.AdminID, jobCode, Date.Today)
+        Dim b = New Browser(_f).Login("Admin", "Admin", NameOf(BillingFlowTests)).Get("Main/Dashboard.aspx").Get("Billing/Billing.aspx")
+        b.Get("Billing/Billing_Projects.aspx").Post("Billing/Billing_Projects.aspx", "ddlclients=" & client.ToString(), "__EVENTTARGET=ddlclients")
+        Dim row As String = Regex.Match(b.Html, "id=""projectsGrd_(ctl\d+)_hdnpid[^""]*""[^>]*>" & project.ToString(), RegexOptions.IgnoreCase).Groups(1).Value
+        b.Post("Billing/Billing_Projects.aspx", "ddlclients=" & client.ToString(), "projectsGrd$" & row & "$hdnSltd=true", "projectsGrd$" & row & "$chkSelect=on",
+               "txtInvoiceDate=" & Date.Today.ToString("MM/dd/yyyy"), "btnGenerateInvoice=Generate Invoices")
+        Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM invoice WHERE project_id = @p0 AND flag_draft = 1", project)))
+    End Sub
+
+    <Fact>
     Public Sub Outstanding_EmailLink_OpensTheTickedInvoicesMailToItsClient()
         Dim project = Invoiced("F-4002")
         Dim b = Outstanding(project)
@@ -141,5 +161,14 @@ Public Class BillingFlowTests
         ' The window's save writes the path; the page, reloaded, reads it.
         _f.Scalar("UPDATE invoice_defaults SET invoices_path_pc = '/srv/f-4004/invoices'")
         Assert.Contains("value=""/srv/f-4004/invoices""", b.Get("Preference/BillingDefaults.aspx").Html)
+    End Sub
+
+    <Fact>
+    Public Sub BillingDefaults_Save_KeepsTheMacInvoicesPath()
+        _f.Scalar("UPDATE invoice_defaults SET invoices_path_mac = '/Volumes/inv'")
+        Dim b = New Browser(_f).Login("Admin", "Admin", NameOf(BillingFlowTests)).Get("Main/Dashboard.aspx").Get("Preference/BillingDefaults.aspx")
+        b.Submit("Preference/BillingDefaults.aspx", "__EVENTTARGET=lnkSave")
+        Assert.Equal(200, b.Status)
+        Assert.Equal("/Volumes/inv", _f.Scalar("SELECT invoices_path_mac FROM invoice_defaults"))
     End Sub
 End Class

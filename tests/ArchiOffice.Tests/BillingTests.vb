@@ -341,6 +341,18 @@ Public Class BillingTests
         Assert.Equal(50.0, CDbl(_f.Scalar("SELECT amount FROM transaction_items WHERE project_id = @p0 AND trans_type = 'Refund'", project)))
     End Sub
 
+    <Fact>
+    Public Sub FinalizeDraft_WithTwoOverpaymentsOnTheProject_IsPaidFromBoth()
+        Dim project = NewProject("B-3073", True, 500D)
+        Dim b = Generate(Start(), project)
+        For Each amount In {100, 150}
+            _f.Scalar("INSERT INTO transaction_items (transaction_item_id, trans_id, project_id, trans_type, amount, ol_client_id) VALUES (NEWID(), NEWID(), @p0, 'Overpayment', @p1, 1)", project, amount)
+        Next
+        OnDraft(b, project, "btnFinalizeInvoice")
+        Assert.Equal(250.0, CDbl(_f.Scalar("SELECT invoice_paid FROM invoice WHERE project_id = @p0", project)))
+        Assert.Equal(250.0, CDbl(_f.Scalar("SELECT invoice_remaining FROM invoice WHERE project_id = @p0", project)))
+    End Sub
+
 
     <Fact>
     Public Sub History_ByPayment_ShowsThePaidInvoiceOnlyAsFullyPaid()

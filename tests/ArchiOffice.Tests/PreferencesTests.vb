@@ -257,6 +257,16 @@ Partial Public Class PreferencesTests
     End Sub
 
     <Fact>
+    Public Sub ContactDefaults_ACommunicationTypesNewDescription_IsSaved()
+        Dim b = OpenAs("Admin", "Admin", "Preference/ContactDefaults.aspx")
+        Ok(b.Submit("Preference/ContactDefaults.aspx", "DDList=18", "__EVENTTARGET=DDList"))
+        Dim name As String = Regex.Match(b.Html, "value=""Fax"" name=""(gridCommunication\$ctl\d+\$txtDescription)""").Groups(1).Value
+        Assert.True(name <> "", b.Html)
+        Ok(b.Submit("Preference/ContactDefaults.aspx", name & "=Fax line", name.Replace("txtDescription", "hdnRowChanged") & "=RowChanged", "__EVENTTARGET=lnkSave"))
+        Assert.Equal("Fax line", _f.Scalar("SELECT description FROM pref_communication_types WHERE communication_type_id = '00000003-0000-0000-0000-000000000000'"))
+    End Sub
+
+    <Fact>
     Public Sub BillingAccounting_ANewExpenseCode_IsOfferedOnTheExpenseSlip()
         Dim b = OpenAs("Admin", "Admin", "Preference/BillingAccounting.aspx")
         Ok(b.Submit("Preference/BillingAccounting.aspx", "btnAddRecord.x=1", "btnAddRecord.y=1"))

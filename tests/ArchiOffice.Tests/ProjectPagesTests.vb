@@ -172,6 +172,9 @@ Public Class ProjectPagesTests
         Assert.Equal("acres", _f.Scalar("SELECT sitework_unit FROM project_misc WHERE project_id = @p0 AND description_short = 'Visitor center' AND construction_cost = 2500000 AND sitework_measurement = 3.5", project))
         b.Post(page, "__EVENTTARGET=lnkSaveMisc", "txtNotes=Gate code 4321", "perf=radioAccured")
         Assert.Equal("Gate code 4321", _f.Scalar("SELECT notes_secure FROM project_misc WHERE project_id = @p0", project))
+        b.Post(page, "__EVENTTARGET=lnkSaveMisc", "txtNotes=Gate code 9876", "perf=radioAccured")   ' saved again: the same record
+        Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM project_misc WHERE project_id = @p0", project)))
+        Assert.Equal("Gate code 9876", _f.Scalar("SELECT notes_secure FROM project_misc WHERE project_id = @p0", project))
         b.Post(page, "btnAddMilestones=Add", "txtMilestones=Permit issued", "perf=radioAccured")
         Assert.Equal("Pending", _f.Scalar("SELECT clc_eventstatus FROM event WHERE project_id = @p0 AND name = 'Permit issued' AND event_type_id = '00000001-0000-0000-0000-000000000000'", project))
         Assert.Contains("value=""Permit issued""", b.Html) ' the milestone grid
