@@ -97,13 +97,7 @@ Public Class NotesList
     End Sub
     Private Sub GrdNotesList_PageIndexChanging(sender As Object, e As GridViewPageEventArgs) Handles GrdNotesList.PageIndexChanging
         GrdNotesList.PageIndex = e.NewPageIndex
-        If Me.ViewState("QuickFind") = True Then
-            lf_BindGrid(False, True)
-        ElseIf Me.ViewState("FindAll") = True Then
-            lf_BindGrid(True)
-        Else
-            lf_BindGrid()
-        End If
+        lf_BindGrid(Me.ViewState("FindAll") = True, Me.ViewState("QuickFind") = True)
     End Sub
 
     Private Sub GrdNotesList_RowDataBound(sender As Object, e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles GrdNotesList.RowDataBound
@@ -122,13 +116,7 @@ Public Class NotesList
     Private Sub GrdNotesList_Sorting(sender As Object, e As System.Web.UI.WebControls.GridViewSortEventArgs) Handles GrdNotesList.Sorting
         Dim strSortOrder As String
         '' Populate the object with data from store or DB
-        If Me.ViewState("QuickFind") = True Then
-            lf_BindGrid(False, True)
-        ElseIf Me.ViewState("FindAll") = True Then
-            lf_BindGrid(True)
-        Else
-            lf_BindGrid()
-        End If
+        lf_BindGrid(Me.ViewState("FindAll") = True, Me.ViewState("QuickFind") = True)
         If Not ViewState("sSortDir") Is Nothing AndAlso ViewState("sSortDir").ToString() = "Asc" Then
             ViewState("sSortDir") = "Desc"
         Else

@@ -81,13 +81,8 @@ Partial Public Class ProjectAddress
 
                 Dim parentVal As String = Replace(_node.Parent.Value, "'", "''")
                 Dim maxSortOrd As String
-                If _node.ChildNodes.Count > 0 Then
-                    maxSortOrd = "SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" & prjId & "' AND parent_id='" & parentVal & "';"
-                    maxSortOrd = mdlData.gf_ExecuteQueryScalar(maxSortOrd, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
-                Else
-                    maxSortOrd = "SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" & prjId & "' AND parent_id='" & parentVal & "';"
-                    maxSortOrd = mdlData.gf_ExecuteQueryScalar(maxSortOrd, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
-                End If
+                maxSortOrd = "SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" & prjId & "' AND parent_id='" & parentVal & "';"
+                maxSortOrd = mdlData.gf_ExecuteQueryScalar(maxSortOrd, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
 
                 If sortType = "MoveUp" Then 'sort up
                     If NodeSortOrder = "" Or NodeSortOrder = "1" Then 'Node already reached top, can not sort up furthur!

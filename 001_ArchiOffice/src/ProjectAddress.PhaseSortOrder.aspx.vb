@@ -87,13 +87,8 @@ Partial Public Class ProjectAddress
                 End If
             Else
 
-                If _node.ChildNodes.Count > 0 Then
-                    sMaxIndex = "SELECT max(sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id='" + prjId + "' AND parent_id='" + sParentId + "';"
-                    sMaxIndex = mdlData.gf_ExecuteQueryScalar(sMaxIndex, Session("cnGlobal"))
-                Else
-                    sMaxIndex = "SELECT max(sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id='" + prjId + "' AND parent_id='" + sParentId + "';"
-                    sMaxIndex = mdlData.gf_ExecuteQueryScalar(sMaxIndex, Session("cnGlobal"))
-                End If
+                sMaxIndex = "SELECT max(sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id='" + prjId + "' AND parent_id='" + sParentId + "';"
+                sMaxIndex = mdlData.gf_ExecuteQueryScalar(sMaxIndex, Session("cnGlobal"))
 
                 If sortType = "MoveUp" Then
                     If iSortOrder = "" Or iSortOrder = "1" Then
@@ -186,13 +181,8 @@ Partial Public Class ProjectAddress
                 End If
 
             Else
-                If _node.ChildNodes.Count > 0 Then
-                    sMaxIndex = "SELECT max(invoice_sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id = '" + prjId + "' AND parent_id = '" + sParentId + "';"
-                    sMaxIndex = mdlData.gf_ExecuteQueryScalar(sMaxIndex, Session("cnGlobal"))
-                Else
-                    sMaxIndex = "SELECT max(invoice_sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id = '" + prjId + "' AND parent_id = '" + sParentId + "';"
-                    sMaxIndex = mdlData.gf_ExecuteQueryScalar(sMaxIndex, Session("cnGlobal"))
-                End If
+                sMaxIndex = "SELECT max(invoice_sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id = '" + prjId + "' AND parent_id = '" + sParentId + "';"
+                sMaxIndex = mdlData.gf_ExecuteQueryScalar(sMaxIndex, Session("cnGlobal"))
 
                 If sortType = "MoveUp" Then
                     If iSortOrder = "" Or iSortOrder = "1" Then
