@@ -81,6 +81,7 @@ Partial Public Class ProjectList
             End If
 
         Catch ex As Exception
+            ScriptManager.RegisterStartupScript(Me, Me.GetType, "loadErr", "alert('The project list could not be loaded.');", True)
         End Try
     End Sub
 
@@ -197,7 +198,7 @@ Partial Public Class ProjectList
 
                 If dt Is Nothing OrElse dt.Rows.Count = 0 Then
 
-                    If Listtype = "All" AndAlso dt.Rows.Count < 1 Then
+                    If Listtype = "All" Then
                         Exit Sub
                     Else
                         Listtype = "All"
@@ -305,7 +306,7 @@ Partial Public Class ProjectList
 
     Private Sub gridProject_PageIndexChanged(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridPageChangedEventArgs) Handles gridProject.PageIndexChanged
         gridProject.CurrentPageIndex = e.NewPageIndex
-        BindGrid(ViewState("ListType"), )
+        BindGrid(ViewState("ListType"), 0, True)
     End Sub
 
     Private Sub gridProject_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles gridProject.SelectedIndexChanged
@@ -450,6 +451,7 @@ Partial Public Class ProjectList
             ClientScript.RegisterClientScriptBlock(Me.Page.GetType, "_go", "<script language='javascript'>_openAssignedWindowsURL('" & backbutton & "')</script>")
 
         Catch ex As Exception
+            ScriptManager.RegisterStartupScript(Me, Me.GetType, "assignErr", "alert('The project could not be assigned.');", True)
         End Try
 
 
