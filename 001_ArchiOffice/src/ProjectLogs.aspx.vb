@@ -69,7 +69,7 @@ Partial Class ProjectLogs
                 str_Query = "SELECT TOP(1) contact_name, C.contact_id FROM contact C INNER JOIN project_contact PC ON C.contact_id = PC.contact_id WHERE PC.project_id = '" & Session("pid") & "' AND PC.is_default = 1;"
                 Dim dt_Default_Contact As DataTable = gf_GetDataTable2(HttpContext.Current.Session("cnGlobal"), str_Query)
                 If Not dt_Default_Contact Is Nothing AndAlso dt_Default_Contact.Rows.Count > 0 Then
-                    txt_Contact_Name.Text = CStr(dt_Default_Contact.Rows(0).Item("contact_name"))
+                    txt_Contact_Name.Text = dt_Default_Contact.Rows(0).Item("contact_name").ToString()
                     Hidden_Contact_Name.Value = dt_Default_Contact.Rows(0).Item("contact_id").ToString()
                 End If
                 fillAjaxSessions()
@@ -493,6 +493,10 @@ Partial Class ProjectLogs
 
     Private Sub grid_DeleteCommand(ByVal source As System.Object, ByVal e As System.Web.UI.WebControls.DataGridCommandEventArgs) Handles grid.DeleteCommand
         Try
+            If Session("ProjectSec")(36) = "0" And Session("gs_user_id") = CType(e.Item.FindControl("hdnuserid"), HiddenField).Value _
+                     Or ((Session("ProjectSec")(37) = "0") And (Session("gs_user_id") <> CType(e.Item.FindControl("hdnuserid"), HiddenField).Value)) Then
+                Exit Sub
+            End If
             Dim SESS_PID As Guid = Guid.Parse(Session("pid"))
             Dim ID As Guid = Guid.Parse(e.Item.Cells(0).Text)
 
@@ -577,6 +581,7 @@ Partial Class ProjectLogs
             clear_ctrls_notes()
             fp_fillCombo("Notes")
         Catch ex As Exception
+            ScriptManager.RegisterStartupScript(Me, Me.GetType, "noteErr", "alert('The note could not be saved. Check its date, time, type and contact.');", True)
         End Try
     End Sub
 
@@ -729,6 +734,10 @@ Partial Class ProjectLogs
 
     Private Sub gridsubmitals_DeleteCommand(ByVal source As System.Object, ByVal e As System.Web.UI.WebControls.DataGridCommandEventArgs) Handles gridsubmitals.DeleteCommand
         Try
+            If Session("ProjectSec")(48) = "0" And Session("gs_user_id") = CType(e.Item.Cells(11).Text, String) _
+            Or Session("ProjectSec")(49) = "0" And Session("gs_user_id") <> CType(e.Item.Cells(11).Text, String) Then
+                Exit Sub
+            End If
             Dim SESS_PID As Guid = Guid.Parse(Session("pid"))
             Dim ID As Guid = Guid.Parse(e.Item.Cells(0).Text)
 
@@ -805,6 +814,10 @@ Partial Class ProjectLogs
 
     Private Sub gridDrawing_DeleteCommand(ByVal source As System.Object, ByVal e As System.Web.UI.WebControls.DataGridCommandEventArgs) Handles gridDrawing.DeleteCommand
         Try
+            If (Session("ProjectSec")(42) = "0" And Session("gs_user_id") = CType(e.Item.FindControl("hdndrawinguserid"), HiddenField).Value) _
+            Or (Session("ProjectSec")(43) = "0" And Session("gs_user_id") <> CType(e.Item.FindControl("hdndrawinguserid"), HiddenField).Value) Then
+                Exit Sub
+            End If
             Dim SESS_PID As Guid = Guid.Parse(Session("pid"))
             Dim ID As Guid = Guid.Parse(e.Item.Cells(0).Text)
             Dim _drawing As New drawing
@@ -921,6 +934,7 @@ Partial Class ProjectLogs
             clear_ctrls_drawings()
             fp_fillCombo("Drawings")
         Catch ex As Exception
+            ScriptManager.RegisterStartupScript(Me, Me.GetType, "drawingErr", "alert('The drawing could not be saved. Check its date issued and status.');", True)
         End Try
     End Sub
 
@@ -936,6 +950,10 @@ Partial Class ProjectLogs
 
     Private Sub gridRFI_DeleteCommand(ByVal source As System.Object, ByVal e As System.Web.UI.WebControls.DataGridCommandEventArgs) Handles gridRFI.DeleteCommand
         Try
+            If Session("ProjectSec")(54) = "0" And Session("gs_user_id") = CType(e.Item.FindControl("hdnRFIuserid"), HiddenField).Value _
+            Or (Session("ProjectSec")(55) = "0" And Session("gs_user_id") <> CType(e.Item.FindControl("hdnRFIuserid"), HiddenField).Value) Then
+                Exit Sub
+            End If
             Dim SESS_PID As Guid = Guid.Parse(Session("pid"))
             Dim ID As Guid = Guid.Parse(e.Item.Cells(0).Text)
             Dim _rfi As New rfi
@@ -1053,6 +1071,7 @@ Partial Class ProjectLogs
             End If
         Next
         gf_WriteSettings("", "ProjectSubmittalsSortOrder|" & Session("gs_user_Id").ToString, _SortHeaders & "|" & Me.ViewState("sortBySubmittal"))
+        Me.ViewState("sortSubmittalsBy") = Me.ViewState("sortBySubmittal")
 
         dt = TryCast(gridsubmitals.DataSource, DataTable)
         If Not dt Is Nothing Then
@@ -1116,6 +1135,7 @@ Partial Class ProjectLogs
             End If
         Next
         gf_WriteSettings("", "ProjectRFISortOrder|" & Session("gs_user_Id").ToString, _SortHeaders & "|" & Me.ViewState("sortByRfi"))
+        Me.ViewState("sortRFIBy") = Me.ViewState("sortByRfi")
 
         dt = TryCast(gridRFI.DataSource, DataTable)
         If Not dt Is Nothing Then
@@ -1175,6 +1195,7 @@ Partial Class ProjectLogs
             End If
         Next
         gf_WriteSettings("", "ProjectDrawingsSortOrder|" & Session("gs_user_Id").ToString, _SortHeaders & "|" & Me.ViewState("sortByDrawing"))
+        Me.ViewState("sortDrawingsBy") = Me.ViewState("sortByDrawing")
 
         dt = TryCast(gridDrawing.DataSource, DataTable)
         If Not dt Is Nothing Then
