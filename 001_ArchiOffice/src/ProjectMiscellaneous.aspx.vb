@@ -162,11 +162,16 @@ Public Class ProjectMiscellaneous
 
         Dim loProjCustomFields As New project_custom_field
         Dim dtPrefs As DataTable
-        Dim sSql As String = "SELECT project_id FROM project ORDER BY project_id ASC;"
-        Dim dtProjectID As DataTable = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), sSql)
+        Dim sSql As String
+        ' The session client's projects and fields only.
+        Dim daClient As New SqlDataAdapter("SELECT project_id FROM project WHERE ol_client_id = @client ORDER BY project_id ASC;", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+        daClient.SelectCommand.Parameters.AddWithValue("@client", CInt(Session("gs_ol_client")))
+        Dim dtProjectID As New DataTable
+        daClient.Fill(dtProjectID)
         Dim rwProjectID As Integer
-        sSql = "SELECT * FROM pref_project_custom_field;"
-        dtPrefs = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), sSql)
+        daClient.SelectCommand.CommandText = "SELECT * FROM pref_project_custom_field WHERE ol_client_id = @client;"
+        dtPrefs = New DataTable
+        daClient.Fill(dtPrefs)
 
         Dim rwPrefs As Integer
         ' This runs one count query for each field and project pair. For example, 5 fields and 200
