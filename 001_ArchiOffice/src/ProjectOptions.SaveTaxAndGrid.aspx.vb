@@ -34,6 +34,7 @@ Partial Public Class ProjectOptions
                 pstRate = (Me.txtapplyPST.Text.Trim) / 100
             End If
             obj.tax_rate1 = pstRate
+            pstRate = 0
             If IsNumeric(Me.txtapplyGST.Text.Trim) Then
                 pstRate = (Me.txtapplyGST.Text.Trim) / 100
             End If
@@ -84,7 +85,7 @@ Partial Public Class ProjectOptions
         ' The loop stops at the first grid name not found on the page.
         For i = 1 To 4
             If i > 1 Then
-                ctrlName = ctrlName & i
+                ctrlName = "gridDetails" & i
             End If
             If Not (Me.FindControl(ctrlName) Is Nothing) Then
                 gv = Me.FindControl(ctrlName)
@@ -254,8 +255,10 @@ Partial Public Class ProjectOptions
                 End If
 
                 'Delete Settings
-                sql = "DELETE FROM AOSTABLE WHERE ParamName = '" & cmd(0).ToString.Replace("'", "''") & "_CustomInvNo'"
-                Call gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), sql)
+                If cmd.HasRows = True Then
+                    sql = "DELETE FROM AOSTABLE WHERE ParamName = '" & cmd(0).ToString.Replace("'", "''") & "_CustomInvNo'"
+                    Call gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), sql)
+                End If
 
                 'Set controlls
                 Me.hdnDraftExists.Value = 0
@@ -274,7 +277,7 @@ Partial Public Class ProjectOptions
         Finally
             ' Finally runs after the Exit Sub above and after any caught error, so the reader is
             ' always closed and the dates are always refilled.
-            cmd.Close()
+            If cmd IsNot Nothing Then cmd.Close()
             fp_fillDates()
 
         End Try
