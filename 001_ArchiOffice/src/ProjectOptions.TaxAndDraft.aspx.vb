@@ -105,7 +105,7 @@ Partial Public Class ProjectOptions
                         lstFieldNames.Add("flag_tax1")
                         lstFieldNames.Add("flag_tax2")
                     Case "two_rates"
-                        If dr("job_code_id") = Nothing Then
+                        If IsDBNull(dr("job_code_id")) OrElse dt_projectjobcodes.Select("project_job_code_id = '" & dr("job_code_id").ToString & "'").Length = 0 Then
                             GoTo EndSub
                         End If
                         objTimeItem = dt_projectjobcodes.Select("project_job_code_id = '" & dr("job_code_id").ToString & "'")(0)
@@ -131,20 +131,24 @@ Partial Public Class ProjectOptions
                 If dr("charge_status_id") = 0 And dr("slip_type_id") = 1 Then
                     singleTime.total = 0
                     FinalTotal = 0
-                ElseIf Not (dr("rate_type_id") & "" <> "" AndAlso dr("rate_type_id") = 1) And dr("hours") & "" <> "" And dr("bill_rate") & "" <> "" Then
-                    singleTime.total = dr("hours") * dr("bill_rate")
-                ElseIf Not (dr("rate_type_id") & "" <> "" AndAlso dr("rate_type_id") = 2) And dr("bill_rate") & "" <> "" Then
+                ElseIf dr("rate_type_id") & "" = "2" And dr("bill_rate") & "" <> "" Then
+                    ' Rate type 2 is a flat rate; any other type bills hours times rate, as the slip
+                    ' page does. Without hours or rate the stored total is kept.
                     singleTime.total = dr("bill_rate")
+                ElseIf dr("hours") & "" <> "" And dr("bill_rate") & "" <> "" Then
+                    singleTime.total = dr("hours") * dr("bill_rate")
+                Else
+                    singleTime.total = If(IsDBNull(dr("total")), 0, dr("total"))
                 End If
                 lstFieldNames.Add("total")
                 If dr("flag_tax1") & "" <> "" And dr("tax1") & "" <> "" And (aProject(0) & "" <> "" And aProject(0) & "" <> "no_tax") Then 'tax1
-                    FinalTotal = singleTime.tax1 * dr("total")
+                    FinalTotal = singleTime.tax1 * singleTime.total
                 End If
                 If Not ((dr("flag_tax2") & "" <> "" And dr("tax2") & "" <> "" And aProject(0) & "" <> "" AndAlso aProject(0) & "" <> "no_tax")) Then
                 Else
                     FinalTotal = FinalTotal + (singleTime.tax2 * singleTime.total)
                 End If
-                singleTime.total_with_tax = dr("total") + FinalTotal
+                singleTime.total_with_tax = singleTime.total + FinalTotal
                 lstFieldNames.Add("total_with_tax")
                 singleTime.tax_method = aProject(0)
                 lstFieldNames.Add("tax_method")
