@@ -39,7 +39,8 @@ Partial Public Class ProjectOptions
             Dim objTransactionItemList As New TransactionDetailInvoiceList()
             Dim cnLocal As SqlConnection = Session("cnGlobal")
             dt = gf_GetDataTable2(cnLocal, "SELECT * FROM invoice WHERE invoice_id = '" & fnid & "'")
-            If Not dt Is Nothing Then
+            If dt Is Nothing OrElse dt.Rows.Count = 0 Then
+                Exit Sub
             End If
 
             objTransaction.trans_id = Guid.NewGuid()
@@ -95,8 +96,8 @@ Partial Public Class ProjectOptions
             'Pay with retainer
 
             sSQL = "UPDATE invoice SET retainer_payment_from= isnull(retainer_payment_from,0) + amount, retainer_balance = ISNULL(retainer_balance, 0) - amount, account_balance = ISNULL(account_balance, 0) - amount" & _
-               " FROM transaction_items TI INNER JOIN invoice ON TI.invoice_id = invoice.invoice_id" & _
-               " WHERE TI.invoice_id='" & fnid & "' AND invoice_id_on IS NULL"
+               " FROM invoice INNER JOIN (SELECT invoice_id, SUM(amount) AS amount FROM transaction_items" & _
+               " WHERE invoice_id='" & fnid & "' AND invoice_id_on IS NULL GROUP BY invoice_id) TI ON TI.invoice_id = invoice.invoice_id"
             ' This must run before the next statement, because both select items with
             ' invoice_id_on IS NULL. For example, an item of 200 moves retainer_balance from 500
             ' to 300 and raises retainer_payment_from by 200.
