@@ -35,12 +35,14 @@ Partial Class ProjectOptions
 
             If Not myDataTable Is Nothing Then
 
-                For Each r As DataRow In myDataTable.Rows
+                For i As Integer = myDataTable.Rows.Count - 1 To 0 Step -1
+                    Dim r As DataRow = myDataTable.Rows(i)
                     'update the fields
                     If ((r("node_has_children") & "") <> "" And (r("node_has_children") & "") <> "0") Then
                         ' Sums only direct children, using their values at this point of the loop.
-                        ' A child's own rollup is included only if its row came earlier in
-                        ' sort_order. Compute gives DBNull when no child has a value, and the
+                        ' Rows are visited last to first, so a child's own rollup is included
+                        ' when its row comes later in sort_order. Compute gives DBNull when no
+                        ' child has a value, and the
                         ' IsNumeric checks below then skip it.
                         r("FeeExp") = myDataTable.Compute("SUM(FeeExp)", "parent_id = '" & r("project_phase_id").ToString & "'")
                         r("clc_invoiced_fees_fixed") = myDataTable.Compute("SUM(clc_invoiced_fees_fixed)", "parent_id = '" & r("project_phase_id").ToString & "'")
@@ -79,7 +81,8 @@ Partial Class ProjectOptions
 
             End If
         Catch ex As Exception
-
+            ' Callers go on (a draft just made or deleted keeps its follow-up steps); the user is told.
+            Alert.Show("The project phases could not be loaded.")
         End Try
     End Sub
 
@@ -98,7 +101,7 @@ Partial Class ProjectOptions
 
             fp_SetCtrlVals()
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
