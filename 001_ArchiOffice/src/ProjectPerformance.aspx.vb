@@ -39,6 +39,8 @@ Public Class ProjectPerformance
             If Session("radioAccured") Is Nothing Then
                 Session("radioAccured") = 1
             End If
+            radioAccured.Checked = (CInt(Session("radioAccured")) = 1)
+            radioCash.Checked = Not radioAccured.Checked
 
             fp_FillQuickViewData()
             fp_BindBasicQVGrid()
@@ -122,8 +124,8 @@ Public Class ProjectPerformance
         ' parent_id was converted to VARCHAR(36) in SQL.
         Dim drs() As DataRow = dtBasic.Select("node_has_children=1")
         For i = 0 To drs.Length - 1
-            drs(i)("clc_qv_cost") = Val(dtTree.Compute("SUM(clc_qv_cost)", "parent_id='" & drs(i)("project_phase_id").ToString() & "'") & "")
-            drs(i)("clc_qv_billed") = Val(dtTree.Compute("SUM(clc_qv_billed)", "parent_id='" & drs(i)("project_phase_id").ToString() & "'") & "")
+            drs(i)("clc_qv_cost") = Val(dtTree.Compute("SUM(clc_qv_cost)", "parent_id='" & drs(i)("project_phase_id").ToString() & "' AND node_has_children=0") & "")
+            drs(i)("clc_qv_billed") = Val(dtTree.Compute("SUM(clc_qv_billed)", "parent_id='" & drs(i)("project_phase_id").ToString() & "' AND node_has_children=0") & "")
             ' node_has_children=0 limits the sum to leaves, so a mid-level phase on the same path
             ' is not added on top of its own children.
             drs(i)("clc_qv_remaining") = Val(dtTree.Compute("SUM(clc_qv_remaining)", "parent_id='" & drs(i)("project_phase_id").ToString() & "' AND node_has_children=0") & "")
@@ -362,7 +364,7 @@ Public Class ProjectPerformance
         ElseIf zeroFlag = False Then
             ' Share of revenue left after cost: 1 − 6,000 / 10,000 = 0.4.
             Perc = 1 - (TotalCostToDateVal / NetAccruedVal)
-            If Not Perc Then
+            If Not Double.IsNaN(Perc) Then
                 flag = 1
             Else
                 Perc = 0
