@@ -63,7 +63,7 @@ Partial Public Class ProjectPhaseTable
                 ProjectPhaseGrd.DataBind()
             End If
         Catch ex As Exception
-
+            System.Diagnostics.Trace.TraceError("ProjectPhaseTable.lf_fillprojectPhase: " & ex.ToString())
         End Try
     End Sub
 
