@@ -47,6 +47,7 @@ Partial Public Class ProjectSlips
                 hdnviewslipvalue.Value = "false"
             End If
         Catch eh As Exception
+            Throw
         End Try
     End Sub
 
@@ -157,6 +158,7 @@ Partial Public Class ProjectSlips
                     row("clc_expenses") = PhaseTable.Compute("SUM(clc_expenses)", "parent_id='" & row("project_phase_id").ToString() & "'")
                     row("clc_actual_hours") = PhaseTable.Compute("SUM(clc_actual_hours)", "parent_id='" & row("project_phase_id").ToString() & "'")
                     row("clc_actual_fees_total") = PhaseTable.Compute("SUM(clc_actual_fees_total)", "parent_id='" & row("project_phase_id").ToString() & "'")
+                    row("clc_variance_hours") = PhaseTable.Compute("SUM(clc_variance_hours)", "parent_id='" & row("project_phase_id").ToString() & "'")
                     row("clc_variance_fees_total") = PhaseTable.Compute("SUM(clc_variance_fees_total)", "parent_id='" & row("project_phase_id").ToString() & "'")
                 End If
             Next
