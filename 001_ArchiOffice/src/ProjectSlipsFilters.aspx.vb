@@ -200,15 +200,17 @@ Partial Public Class ProjectSlipsFilters
     End Sub
     ''' <summary>
     ''' This writes to the same three labels as SlipTimeFooterTotals, so whichever runs last sets
-    ''' the text. The expense total is shown without a view_values check.
+    ''' the text. The expense total is shown only with view_values.
     ''' </summary>
     Public Sub SlipExpenseFooterTotals(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs)
         Try
             Dim dt As DataTable = gridExpense.DataSource
 
             lblTEHrs.Text = dt.AsEnumerable().Select(Function(tbl) Convert.ToDecimal(If(String.IsNullOrEmpty(tbl("hours").ToString()), 0, tbl("hours")))).Sum()
-            ExpTotal = dt.AsEnumerable().Select(Function(tbl) Convert.ToDecimal(If(String.IsNullOrEmpty(tbl("total").ToString()), 0, tbl("total")))).Sum()
-            lblTETotal.Text = AOCulture.gf_ApplyCurrencyFormat(ExpTotal, 2)
+            If LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_values") = True Then
+                ExpTotal = dt.AsEnumerable().Select(Function(tbl) Convert.ToDecimal(If(String.IsNullOrEmpty(tbl("total").ToString()), 0, tbl("total")))).Sum()
+                lblTETotal.Text = AOCulture.gf_ApplyCurrencyFormat(ExpTotal, 2)
+            End If
             lblTESlips.Text = "Total Slips: " & Me.ViewState("TotalExp") & ""
         Catch ex As Exception
         End Try
