@@ -239,6 +239,7 @@ Public Class ProjectSubmittals
         gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection), lsQuery)
 
         pref.gp_LoadSystemDefaults("value_lists_values", "WHERE vl_id=" & liRET & "")
+        bindGrid()
 
     End Sub
 
