@@ -74,7 +74,9 @@ Partial Public Class Project_Documents
 
                 End If
                 If Request.Form.Item(postEventSourceID).Trim = "Link" Or Request.Form.Item(postEventSourceID).Trim = "Both" Then
-                    fp_DeleteDocumentFromGrid(Request.Form.Item(postEventSourceID).Trim)
+                    If Session("DocSec")(0) <> "0" Then
+                        fp_DeleteDocumentFromGrid(Request.Form.Item(postEventSourceID).Trim)
+                    End If
                 End If
                 If Request.Form.Item(postEventSourceID).Trim = "OpenDoc" Then
                     downLoadFile()
@@ -93,7 +95,9 @@ Partial Public Class Project_Documents
                     fp_MoveDocuments(Request.Form.Item(postEventSourceID).Trim)
                 End If
                 If Request.Form.Item(postEventSourceID).Trim = "fp_deleteRedDocs" Then
-                    fp_deleteRedDocs(Request.Form.Item(postEventArgumentID).Trim)
+                    If Session("DocSec")(0) <> "0" Then
+                        fp_deleteRedDocs(Request.Form.Item(postEventArgumentID).Trim)
+                    End If
                 End If
                 If Request.Form.Item(postEventSourceID).Trim = "fp_deleteOrpDocs" Then
                     fp_DeleteOrphanDocuments()
@@ -103,7 +107,7 @@ Partial Public Class Project_Documents
                 txtDocPath.Text = hdnStoreDocPath.Value
             End If
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
     Private Sub downLoadFile()
@@ -240,7 +244,7 @@ Partial Public Class Project_Documents
                             drArr = dt.Select("pref_document_template_id = '" & ddlDocTemplate.Items(intCount).Value & "'")(0)
                             strId = ff_AddTemplatesDocs("", drArr, "")
                             strFolderpath = drArr("file_unc_path").ToString
-                            If Not strFolderpath = "" Then
+                            If Not strFolderpath = "" AndAlso strId <> "" Then
                                 fp_CreatechildLevelTemplates(strFolderpath, dt, strId)
                             End If
                         End If
