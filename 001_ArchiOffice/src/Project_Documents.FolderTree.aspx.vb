@@ -270,6 +270,7 @@ Partial Public Class Project_Documents
 
             Directory.CreateDirectory(UncPath)
             tvDocuments_SelectedNodeChanged("dummy", Nothing)
+            Me.hdnParentID.Value = ""
             InsertDocument(UncPath, sEXt)
 
             fp_checkTreehasNode()
@@ -412,7 +413,7 @@ Partial Public Class Project_Documents
                     fpSelectFileParent(e.Item.Cells(1).Text)
                 End If
 
-                If CheckNodeIsSaved(tvDocuments.SelectedNode, tvDocuments.SelectedNode.Value.Split(CChar("^"))(2).Replace("/", "\"), dtDocumentIds) = False Then
+                If tvDocuments.SelectedNode Is Nothing OrElse CheckNodeIsSaved(tvDocuments.SelectedNode, tvDocuments.SelectedNode.Value.Split(CChar("^"))(2).Replace("/", "\"), dtDocumentIds) = False Then
                     ScriptManager.RegisterStartupScript(Me, Me.GetType, "ShowMsg", "alert('Selected document cannot be saved. Save its parent in left side first');", True)
                     Exit Sub
                 End If
@@ -431,12 +432,12 @@ Partial Public Class Project_Documents
                     Dim docTypeId As String
 
                     sTitle = DirectCast(e.Item.FindControl("hdnfileTitle"), HiddenField).Value
-                    sExt = sTitle.Substring(sTitle.LastIndexOf(".") + 1)
-                    docTypeId = pref_document_type.gf_GetDocType(sExt, False)
+                    sExt = If(sTitle.LastIndexOf(".") >= 0, sTitle.Substring(sTitle.LastIndexOf(".") + 1), "")
+                    docTypeId = If(sExt = "", Guid.Empty.ToString, pref_document_type.gf_GetDocType(sExt, False))
                     sSql = "SELECT  pref_document_type_id,ext_type,clc_image_scaled from pref_document_type where pref_document_type_id='" & docTypeId & "';"
                     dt = New DataTable
                     dt = gf_GetDataTable2(Session("cnGlobal"), sSql)
-                    If Not dt Is Nothing Then
+                    If Not dt Is Nothing AndAlso dt.Rows.Count > 0 Then
                         .pref_document_type_id = dt.Rows(0).Item("pref_document_type_id")
                         .clc_file_type_icon = dt.Rows(0).Item("clc_image_scaled")
                         .clc_file_type_id = .pref_document_type_id
@@ -483,7 +484,7 @@ Partial Public Class Project_Documents
 
             End If
         Catch ex As Exception
-
+            ScriptManager.RegisterStartupScript(Me, Me.GetType, "ShowMsg", "alert('Selected document could not be saved.');", True)
         End Try
     End Sub
 
