@@ -42,7 +42,7 @@ Partial Public Class Project_Documents
 
 
                 '*** Get Session Variables                        ***'
-                .title = tvDocuments.SelectedNode.Text
+                .title = tvDocuments.SelectedNode.Text.Replace("<FONT COLOR='green'>", "").Replace("</FONT>", "")
                 .is_folder = 1
                 .ol_client_id = 1
                 .clc_file_type_id = .pref_document_type_id
@@ -84,7 +84,7 @@ Partial Public Class Project_Documents
                 .Insert_document_project()
             End With
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
     Protected Sub lnkSaveNode_Click(sender As Object, e As EventArgs) Handles lnkSaveNode.Click
@@ -165,8 +165,8 @@ Partial Public Class Project_Documents
             If txtTitle.Text.Trim <> String.Empty Then
                 ' Title and description terms are prefix matches because of the trailing %. Quotes
                 ' are doubled for the RowFilter literal. With title "Plan", contains "roof",
-                ' operator "OR" and type "PDF", the filter is "Title LIKE 'Plan%' OR Description
-                ' LIKE 'roof%' AND  clc_file_type LIKE 'PDF%'".
+                ' operator "OR" and type "PDF", the filter is "(Title LIKE 'Plan%' OR Description
+                ' LIKE 'roof%') AND  clc_file_type LIKE 'PDF%'".
                 sFilter = "Title LIKE '" & txtTitle.Text.Trim.Replace("'", "''") & "%'"
                 If txtContains.Text.Trim <> String.Empty Then
                     sFilter = sFilter & " " & ddlOperator.Text
@@ -179,7 +179,7 @@ Partial Public Class Project_Documents
                 ' The emptiness check reads the selected value, but the term at 179 matches the
                 ' item's display text.
                 If ddlTypeFilter.Text <> String.Empty Then
-                    sFilter = sFilter & " AND "
+                    sFilter = "(" & sFilter & ") AND "
                 End If
             End If
             If ddlTypeFilter.Text <> String.Empty Then
@@ -262,7 +262,7 @@ Partial Public Class Project_Documents
                     ' without children.
                     If tvDocuments.Nodes(0).ChildNodes.Count = 0 Then
                         tvDocuments.Nodes(0).ChildNodes.Add(tnode)
-                        treeNodeAdded = tnode.Text
+                        treeNodeAdded = di.FullName
                     End If
                 End If
             Next
@@ -311,9 +311,9 @@ Partial Public Class Project_Documents
                             ' levels are built.
                             If cid = tnode.Text Then
                                 tn.Value = "folder^^" & dirinfo.FullName & "^" & dirinfo.Name & "^" & dirinfo.CreationTime & "^0"
-                                If treeNodeAdded.Contains(tn.Text) = False Then
+                                If Array.IndexOf(treeNodeAdded.Split("|"c), dirinfo.FullName) < 0 Then
                                     tvDocuments.Nodes(0).ChildNodes.Add(tn)
-                                    treeNodeAdded = treeNodeAdded & "|" & tnode.Text
+                                    treeNodeAdded = treeNodeAdded & "|" & dirinfo.FullName
                                 End If
                                 Continue For
                             End If
@@ -341,14 +341,14 @@ Partial Public Class Project_Documents
                                     tn1.Text = dirinfo2.Name
                                 End If
                                 tn1.Value = "folder^^" & dirinfo2.FullName & "^" & dirinfo2.Name & "^" & dirinfo2.CreationTime & "^0"
-                                If treeNodeAdded.Contains(tn1.Text) = False Then
+                                If Array.IndexOf(treeNodeAdded.Split("|"c), dirinfo2.FullName) < 0 Then
                                     tvDocuments.Nodes(0).ChildNodes.Add(tn1)
-                                    treeNodeAdded = treeNodeAdded & "|" & tn1.Text
+                                    treeNodeAdded = treeNodeAdded & "|" & dirinfo2.FullName
                                 End If
                                 For Each di2 As DirectoryInfo In dirinfo2.GetDirectories()
-                                    ' This is a substring test against the whole file path, so any
-                                    ' subfolder whose name appears in the path is followed.
-                                    If uncPath.Contains(di2.Name) = True Then
+                                    ' Only a subfolder that is the folder path itself or one of its
+                                    ' ancestors is followed.
+                                    If uncPath.Equals(di2.FullName, StringComparison.OrdinalIgnoreCase) OrElse uncPath.StartsWith(di2.FullName & Path.DirectorySeparatorChar, StringComparison.OrdinalIgnoreCase) Then
 
                                         Dim tn2 As New TreeNode(di2.FullName)
                                         If ViewState("ShowDocColorScheme") = True Then
@@ -361,10 +361,10 @@ Partial Public Class Project_Documents
                                             tn2.Text = di2.Name
                                         End If
                                         tn2.Value = "folder^^" & di2.FullName & "^" & di2.Name & "^" & di2.CreationTime & "^0"
-                                        If treeNodeAdded.Contains(tn2.Text) = False Then
+                                        If Array.IndexOf(treeNodeAdded.Split("|"c), di2.FullName) < 0 Then
                                             If txtTitle.Text.Trim <> "" Or txtContains.Text.Trim <> "" Then
                                                 tn1.ChildNodes.Add(tn2)
-                                                treeNodeAdded = treeNodeAdded & "|" & tn2.Text
+                                                treeNodeAdded = treeNodeAdded & "|" & di2.FullName
                                                 Call fpChildNodes(uncPath, di2.FullName, tn2)
                                             Else
                                                 ' Without text filters, the subfolder is attached to
@@ -374,7 +374,7 @@ Partial Public Class Project_Documents
                                                 For Each tnParent As TreeNode In tvDocuments.Nodes(0).ChildNodes
                                                     If tnParent.Value = tn1.Value Then
                                                         tnParent.ChildNodes.Add(tn2)
-                                                        treeNodeAdded = treeNodeAdded & "|" & tn2.Text
+                                                        treeNodeAdded = treeNodeAdded & "|" & di2.FullName
                                                         Call fpChildNodes(uncPath, di2.FullName, tn2)
                                                     End If
                                                 Next
@@ -393,10 +393,10 @@ Partial Public Class Project_Documents
     Private Sub fpChildNodes(ByVal uncPath As String, ByVal pNodePath As String, ByVal pNode As TreeNode)
         Try
             Dim dirinfo As New DirectoryInfo(pNodePath)
-            ' The walk is depth first and follows only folders whose names occur in uncPath. It
-            ' recurses into tn3 even when tn3 was not attached.
+            ' The walk is depth first and follows only a subfolder that is uncPath itself or one
+            ' of its ancestors. It recurses into tn3 even when tn3 was not attached.
             For Each di2 As DirectoryInfo In dirinfo.GetDirectories()
-                If uncPath.Contains(di2.Name) = True Then
+                If uncPath.Equals(di2.FullName, StringComparison.OrdinalIgnoreCase) OrElse uncPath.StartsWith(di2.FullName & Path.DirectorySeparatorChar, StringComparison.OrdinalIgnoreCase) Then
                     Dim tn3 As New TreeNode(di2.FullName)
 
                     If ViewState("ShowDocColorScheme") = True Then
@@ -409,8 +409,8 @@ Partial Public Class Project_Documents
                         tn3.Text = di2.Name
                     End If
                     tn3.Value = "folder^^" & di2.FullName & "^" & di2.Name & "^" & di2.CreationTime & "^0"
-                    If treeNodeAdded.Contains(tn3.Text) = False Then
-                        treeNodeAdded = treeNodeAdded & "|" & tn3.Text
+                    If Array.IndexOf(treeNodeAdded.Split("|"c), di2.FullName) < 0 Then
+                        treeNodeAdded = treeNodeAdded & "|" & di2.FullName
                         pNode.ChildNodes.Add(tn3)
                     End If
                     fpChildNodes(uncPath, di2.FullName, tn3)
@@ -427,6 +427,7 @@ Partial Public Class Project_Documents
                 If sKeepNodes.Contains(tvDocuments.Nodes(0).ChildNodes(j).Value.Split("^")(2)) = False Then
                     tvDocuments.Nodes(0).ChildNodes.Remove(tvDocuments.Nodes(0).ChildNodes(j))
                     iMaxCount = iMaxCount - 1
+                    j = j - 1
                 End If
             Next
         Catch ex As Exception
