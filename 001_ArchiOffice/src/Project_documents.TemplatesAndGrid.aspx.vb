@@ -18,9 +18,11 @@ Partial Public Class Project_Documents
             Dim directories() As DirectoryInfo = di.GetDirectories()
             Dim d As DirectoryInfo
             For Each d In directories
-                ' Select(...)(0) throws when no row matches this folder's path. The outer Catch
-                ' then ends the loop, and the remaining subfolders are skipped without notice.
-                Dim drtemp As DataRow = dtTemp.Select("file_unc_path = '" & d.FullName.Replace("'", "''") & "'")(0)
+                ' A folder with no matching row is skipped, and the loop goes on with the
+                ' remaining subfolders.
+                Dim drMatches As DataRow() = dtTemp.Select("file_unc_path = '" & d.FullName.Replace("'", "''") & "'")
+                If drMatches.Length = 0 Then Continue For
+                Dim drtemp As DataRow = drMatches(0)
                 Dim subDocpath As String = Document.getdocFileUNCPath(parentId, False, Session("pid").ToString()) + "\" + d.Name
                 Dim prefId As String = ff_AddTemplatesDocs(subDocpath, drtemp, "")
                 ' An empty id means no template was added, so its children are not created.
@@ -54,7 +56,9 @@ Partial Public Class Project_Documents
                 ' pParentId. The loop here keeps its own row array, so later siblings are
                 ' unaffected.
                 hdn_PrefDocId.Value = d("pref_document_template_id").ToString()
-                fp_AddChildNodes(dtTemp, prefId)
+                If prefId <> "" Then
+                    fp_AddChildNodes(dtTemp, prefId)
+                End If
             End If
         Next
     End Sub
@@ -145,6 +149,7 @@ Partial Public Class Project_Documents
             End If
             fp_checkTreehasNode()
         Catch ex As Exception
+            Throw
         End Try
     End Sub
     Private Function fp_IsInsideFolder(ByVal baseFolder As String, ByVal targetPath As String) As Boolean
@@ -290,7 +295,7 @@ Partial Public Class Project_Documents
             'Bind to grid
             If chkShowAll.Checked = True Then
                 ' Paging stays off for an empty result.
-                If IsNothing(dtTemp) Or dtTemp.Rows.Count = 0 Then
+                If IsNothing(dtTemp) OrElse dtTemp.Rows.Count = 0 Then
                     grid.AllowPaging = False
                 Else
                     grid.AllowPaging = True
@@ -330,14 +335,19 @@ Partial Public Class Project_Documents
             fp_setGridtotalRecords(iRowCount)
             Return dtTemp
         Catch ex As Exception
-            grid.CurrentPageIndex = grid.CurrentPageIndex - 1
-            grid.DataBind()
+            If grid.CurrentPageIndex > 0 Then
+                grid.CurrentPageIndex = grid.CurrentPageIndex - 1
+                grid.DataBind()
+            Else
+                Throw
+            End If
         End Try
 
     End Function
     Private Sub fp_GetTreeviewsNodesUNCPath(ByVal dtTemp As DataTable)
         Dim nodeChildItem As TreeNode
         ' Only descendants of the root node are matched, not the root itself.
+        If tvDocuments.Nodes.Count = 0 Then Exit Sub
         For Each nodeChildItem In tvDocuments.Nodes(0).ChildNodes
             Match_SPhysicalFiles(nodeChildItem, nodeChildItem.Value.Split("^"c)(2).ToString().Replace("/", "\"), dtTemp, False)
             fp_GetTreeviesSubNodesUNCPath(dtTemp, nodeChildItem)
@@ -419,6 +429,8 @@ Partial Public Class Project_Documents
                             dv.Sort = ViewState("OrderBy")
                             grid.DataSource = dv
                             grid.DataBind()
+                        Else
+                            fp_FillGrid()
                         End If
                     Else
                         tvDocuments_SelectedNodeChanged(Nothing, Nothing)
