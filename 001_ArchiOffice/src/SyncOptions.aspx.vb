@@ -23,7 +23,7 @@ Public Class SyncOptions
         Dim strQuery As String = ""
         If TimeLockRegLic.gs_ProdFlavorFullName.ToUpper = "BASIC" Then Return
         Try
-            Dim blnIsMACUser As Boolean = System.Web.HttpContext.Current.Request.ServerVariables("HTTP_USER_AGENT").ToUpper.Contains("MACINTOSH")
+            Dim blnIsMACUser As Boolean = (System.Web.HttpContext.Current.Request.ServerVariables("HTTP_USER_AGENT") & "").ToUpper.Contains("MACINTOSH")
             If blnIsMACUser = False Then
                 Call SetSyncOption()
             Else
@@ -34,7 +34,7 @@ Public Class SyncOptions
                 hdnLoggedUser.Value = CStr(Session("gs_user_id"))
             End If
         Catch ex As Exception
-
+            System.Diagnostics.Trace.TraceError(ex.ToString())
         End Try
     End Sub
 
@@ -91,6 +91,7 @@ Public Class SyncOptions
                 hdnissyncenable.Value = 0
             End If
         Catch ex As Exception
+            System.Diagnostics.Trace.TraceError(ex.ToString())
         End Try
     End Sub
 
@@ -110,7 +111,7 @@ Public Class SyncOptions
                 Me.twoWaysync = Me.Page.Request.QueryString("twoWaysync") = 1
             End If
 
-            hdnhdnArchiOfficeConnection.Value = New SQLNative().ConnectionString
+            hdnhdnArchiOfficeConnection.Value = Server.UrlEncode("AO_ENCRYPTED_CONNECTION_" & mdlEncryption.DoEncryptSafeMode(New SQLNative().ConnectionString))
             hdnUserId.Value = Session("gs_user_id").ToString.Trim
             hdnaction.Value = Me.Action
             hdnactionID.Value = Me.ActionID
@@ -125,14 +126,14 @@ Public Class SyncOptions
             'end 04022201
             Dim dtData As DataTable = TypeHelper.gf_GetDataTable(strQuery)
             If Not dtData Is Nothing AndAlso dtData.Rows.Count > 0 Then
-                If dtData(0).Item("use_sync_flag") = 1 Then
-                    If dtData(0).Item("sync_contacts_flag") = 1 Then
+                If dtData(0).Item("use_sync_flag").ToString = "1" Then
+                    If dtData(0).Item("sync_contacts_flag").ToString = "1" Then
                         chkcontacts.Checked = True
                     End If
-                    If dtData(0).Item("sync_emails_flag") = 1 Then
+                    If dtData(0).Item("sync_emails_flag").ToString = "1" Then
                         chkemails.Checked = True
                     End If
-                    If dtData(0).Item("sync_events_flag") = 1 Then
+                    If dtData(0).Item("sync_events_flag").ToString = "1" Then
                         chkevents.Checked = True
                     End If
                     pnlsyncchkoptions.Visible = True
@@ -147,17 +148,17 @@ Public Class SyncOptions
                     hdnappPath.Value = dtData(0).Item("sync_folder") & "" & "/Applescript/Application/"
 
 
-                    If dtData(0).Item("mac_contacts_client") = "Entourage" Then
+                    If dtData(0).Item("mac_contacts_client") & "" = "Entourage" Then
                         hdncontactSyncID.Value = "sync_id_entourage"
                     Else
                         hdncontactSyncID.Value = "sync_id_apple"
                     End If
-                    If dtData(0).Item("mac_events_client") = "Entourage" Then
+                    If dtData(0).Item("mac_events_client") & "" = "Entourage" Then
                         hdneventSyncID.Value = "sync_id_entourage"
                     Else
                         hdneventSyncID.Value = "sync_id_apple"
                     End If
-                    If dtData(0).Item("mac_email_client") = "Entourage" Then
+                    If dtData(0).Item("mac_email_client") & "" = "Entourage" Then
                         hdnmailSyncID.Value = "sync_id_entourage"
                     Else
                         hdnmailSyncID.Value = "sync_id_apple"
@@ -176,7 +177,7 @@ Public Class SyncOptions
                     hdnContactSyncApp.Value = dtData(0).Item("mac_contacts_client") & ""
                     hdnEventSyncApp.Value = dtData(0).Item("mac_events_client") & ""
                     hdnEmailSyncApp.Value = dtData(0).Item("mac_email_client") & ""
-                    hdnSyncFolder.Value = dtData(0).Item("sync_folder")
+                    hdnSyncFolder.Value = dtData(0).Item("sync_folder") & ""
                     hdnFlagUploadAttachments.Value = dtData(0).Item("flag_upload_attachment_on_server") & ""
 
                     'Start: 20035644 ( Setting Sync Utility file last modified date to sync Utility MDT field )
@@ -198,6 +199,7 @@ Public Class SyncOptions
                 hdnissyncenable.Value = 0
             End If
         Catch ex As Exception
+            System.Diagnostics.Trace.TraceError(ex.ToString())
         End Try
     End Sub
 
@@ -205,13 +207,14 @@ Public Class SyncOptions
         Dim curTimeZone As System.TimeZone = System.TimeZone.CurrentTimeZone
         Dim st As String = ""
         st = "ZONEID:" & curTimeZone.StandardName.Replace(" ", "#") & "|."
-        st &= "YEAR:" & DateTime.Now.Year & "|."
-        st &= "MONTH:" & DateTime.Now.Month & "|."
-        st &= "DAY:" & DateTime.Now.Day & "|."
-        st &= "HOUR:" & DateTime.Now.Hour & "|."
-        st &= "MINUTE:" & DateTime.Now.Minute & "|."
-        st &= "SECOND:" & DateTime.Now.Second & "|."
-        st &= "MILLISECOND:" & DateTime.Now.Millisecond & "|."
+        Dim dtNow As DateTime = DateTime.Now
+        st &= "YEAR:" & dtNow.Year & "|."
+        st &= "MONTH:" & dtNow.Month & "|."
+        st &= "DAY:" & dtNow.Day & "|."
+        st &= "HOUR:" & dtNow.Hour & "|."
+        st &= "MINUTE:" & dtNow.Minute & "|."
+        st &= "SECOND:" & dtNow.Second & "|."
+        st &= "MILLISECOND:" & dtNow.Millisecond & "|."
         Return st
     End Function
 End Class
