@@ -52,11 +52,17 @@ Public Class SystemPrintSetUp
         Dim dt As DataTable = gf_GetDataTable2(cnAO, "SELECT * FROM preferences_printer WHERE ol_client_id = '" & Replace(CStr(Session.Item("gs_ol_client")), "'", "''") & "';")
         ' With no row for the account, each dropdown keeps its first item.
         If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
-            ' A stored value that is not in the list makes SelectedValue throw
-            ' ArgumentOutOfRangeException.
-            ddStandardPaper.SelectedValue = dt.Rows(0).Item("standard_paper").ToString
-            ddStandardLabel.SelectedValue = dt.Rows(0).Item("standard_label").ToString
-            ddStandardEnvelope.SelectedValue = dt.Rows(0).Item("standard_envelope").ToString
+            ' A stored value that is no longer in its list is skipped, and that dropdown keeps
+            ' its first item.
+            If ddStandardPaper.Items.FindByValue(dt.Rows(0).Item("standard_paper").ToString) IsNot Nothing Then
+                ddStandardPaper.SelectedValue = dt.Rows(0).Item("standard_paper").ToString
+            End If
+            If ddStandardLabel.Items.FindByValue(dt.Rows(0).Item("standard_label").ToString) IsNot Nothing Then
+                ddStandardLabel.SelectedValue = dt.Rows(0).Item("standard_label").ToString
+            End If
+            If ddStandardEnvelope.Items.FindByValue(dt.Rows(0).Item("standard_envelope").ToString) IsNot Nothing Then
+                ddStandardEnvelope.SelectedValue = dt.Rows(0).Item("standard_envelope").ToString
+            End If
         End If
     End Sub
     Private Sub fp_FillStandardLabelDropdown()
@@ -92,13 +98,14 @@ Public Class SystemPrintSetUp
         Dim lsSQL As String
         Dim lsID As String
 
-        ' Any failing step below is skipped and the rest still run, so the inline-report setting
-        ' is written even when the printer row is not saved.
-        On Error Resume Next
+        ' Any failing step below raises its error, so the steps after it do not run and the
+        ' caller does not go on to report success. An empty label or envelope list (no such
+        ' templates) leaves that column as it is.
+        On Error GoTo 0
 
         myPrinterPreference.standard_paper = ddStandardPaper.SelectedItem.Text
-        myPrinterPreference.standard_label = ddStandardLabel.SelectedItem.Text
-        myPrinterPreference.standard_envelope = ddStandardEnvelope.SelectedItem.Text
+        If ddStandardLabel.SelectedItem IsNot Nothing Then myPrinterPreference.standard_label = ddStandardLabel.SelectedItem.Text
+        If ddStandardEnvelope.SelectedItem IsNot Nothing Then myPrinterPreference.standard_envelope = ddStandardEnvelope.SelectedItem.Text
 
         lsSQL = "SELECT preferences_printer_id FROM preferences_printer WHERE ol_client_id = '" & Replace(CStr(Session.Item("gs_ol_client")), "'", "''") & "';"
         lsID = mdlData.gf_ExecuteQueryScalar(lsSQL, HttpContext.Current.Session.Item("cnGlobal"))
