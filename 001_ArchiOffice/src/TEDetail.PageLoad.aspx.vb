@@ -94,7 +94,7 @@ Partial Public Class TEDetail
             Me.Page.MaintainScrollPositionOnPostBack = True
 
         Catch ex As Exception
-            'do nothing
+            If Page.IsPostBack Then Throw
         Finally
 
             'TO automatically handle Date format on TE due Page Load
@@ -373,7 +373,7 @@ Partial Public Class TEDetail
             Session("DVEMP") = ddEmployee.SelectedValue
             Session("DVPRJ") = ddProject.SelectedValue
 
-            If Request.Form(postEventSourceID).Trim = "selctrowid" Then
+            If Not IsNothing(Request.Form(postEventSourceID)) AndAlso Request.Form(postEventSourceID).Trim = "selctrowid" Then
 
                 If (Not dt Is Nothing) AndAlso (dt.Rows.Count > 0) Then
                     Dim slipsid As String = String.Join(",", dt.AsEnumerable().Select(Function(ss) ss("TEID").ToString()).ToArray)
