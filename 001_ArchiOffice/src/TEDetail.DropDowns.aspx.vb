@@ -33,10 +33,10 @@ Partial Public Class TEDetail
                 ddlteemployee.Items.Insert(0, New ListItem("", Guid.Empty.ToString))
             Else
                 ddlteemployee.SelectedIndex = -1
-                ddlteemployee.SelectedIndex = 1
+                ddlteemployee.SelectedIndex = 0
             End If
             If Request.QueryString("Emp") = "" Then
-                ddlteemployee.SelectedIndex = 1
+                ddlteemployee.SelectedIndex = Math.Min(1, ddlteemployee.Items.Count - 1)
             Else
                 ddlteemployee.SelectedValue = Request.QueryString("Emp")
             End If
@@ -61,7 +61,7 @@ Partial Public Class TEDetail
                 ddEmployee.Items.Insert(0, New ListItem("", Guid.Empty.ToString))
             Else
                 ddEmployee.SelectedIndex = -1
-                ddEmployee.SelectedIndex = 1
+                ddEmployee.SelectedIndex = 0
             End If
             ' Without an Emp query value the logged-in user is the default employee.
             If Request.QueryString("Emp") = "" Then
