@@ -541,6 +541,10 @@ Partial Public Class TEDetail
             ' The state is captured before the save so the message can tell a new slip from an
             ' updated one.
             StoredState = _timeexpObj.State
+            ' An update is keyed by time_expense_id, so it must be in the list even when the field
+            ' copy above was skipped.
+            If _IsUpdate AndAlso Not _newParamList.Contains("time_expense_id") Then _newParamList.Add("time_expense_id")
+            _timeexpObj.ParamList = _newParamList
             _timeexpObj.CreateUpdateTimeExpense(_IsUpdate, False)
 
             If (_timeexpObj.slip_type_id = 2) Then
@@ -573,7 +577,7 @@ Partial Public Class TEDetail
             End If
 
         Catch ex As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Error Message", "<script language=Javascript> alert('Slip could not be saved.'); </script>")
         Finally
             ' This runs even when the save throws, and logs the page view against
             ' _timeexpenseObj's id.
