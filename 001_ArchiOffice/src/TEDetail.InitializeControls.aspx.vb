@@ -314,7 +314,8 @@ Partial Public Class TEDetail
             Next
             hdnprojecttaxdetail.Value = lc_taxString
         Catch ex As Exception
-
+            hdnprojecttaxdetail.Value = ""
+            Hiddenusertaskfortask.Value = "0"
         End Try
     End Sub
 
@@ -391,7 +392,8 @@ Partial Public Class TEDetail
             ' The page is refilled from the object so the controls reflect the saved state.
             Call fp_InitilizeControl()
         Catch ex As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ArchiOffice.ContactEdit), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage(' Slip could not be updated.','MID'); </script>")
+            Call fp_InitilizeControl()
         End Try
     End Sub
 #End Region
