@@ -228,8 +228,7 @@ Partial Public Class TEDetail
       Dim Header As String = "Attachment; Filename=""" & filename & """"
       Response.AppendHeader("Content-Disposition", Header)
       Dim Dfile As System.IO.FileInfo = New System.IO.FileInfo(filename)
-      Response.TransmitFile(filename)
-      Response.WriteFile(Dfile.FullName)
+      Response.TransmitFile(Dfile.FullName)
     Catch ex As Exception
     End Try
   End Sub
@@ -343,6 +342,7 @@ Partial Public Class TEDetail
       fp_InitilizeControl()
       Session("_timeExpObj") = _timeexpenseObj
     Catch ex As Exception
+      If Not Page.IsCallback Then Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage(' Slip could not be updated.','MID'); </script>")
     End Try
   End Sub
 
