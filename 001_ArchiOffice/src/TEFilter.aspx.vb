@@ -58,24 +58,24 @@ Public Class TEFilter
                     End If
 
                     If Session("TEFilter_ddlStatus") <> "" Then
-                        ddStatus.SelectedValue = CStr(Session("TEFilter_ddlStatus"))
+                        ddStatus.SelectedIndex = ddStatus.Items.IndexOf(ddStatus.Items.FindByValue(CStr(Session("TEFilter_ddlStatus"))))
                     End If
                     If Session("TEFilter_ddEmployee") <> "" Then
-                        ddEmployee.SelectedValue = CStr(Session("TEFilter_ddEmployee"))
+                        ddEmployee.SelectedIndex = ddEmployee.Items.IndexOf(ddEmployee.Items.FindByValue(CStr(Session("TEFilter_ddEmployee"))))
                     End If
                     If Session("TEFilter_ddlType") <> "" Then
-                        ddType.SelectedValue = CStr(Session("TEFilter_ddlType"))
+                        ddType.SelectedIndex = ddType.Items.IndexOf(ddType.Items.FindByValue(CStr(Session("TEFilter_ddlType"))))
                     End If
                     If Session("TEFilter_ddlProjectNo") <> "" Then
-                        ddProject.SelectedValue = Session("TEFilter_ddlProjectNo").ToString
-                        ddProjectName.SelectedValue = Session("TEFilter_ddlProjectNo").ToString
+                        ddProject.SelectedIndex = ddProject.Items.IndexOf(ddProject.Items.FindByValue(Session("TEFilter_ddlProjectNo").ToString))
+                        ddProjectName.SelectedIndex = ddProjectName.Items.IndexOf(ddProjectName.Items.FindByValue(Session("TEFilter_ddlProjectNo").ToString))
                     End If
                     If Session("TEFilter_ddlProjectPhase") <> "" Then
-                        ddProjectPhase.SelectedValue = Session("TEFilter_ddlProjectPhase").ToString
+                        ddProjectPhase.SelectedIndex = ddProjectPhase.Items.IndexOf(ddProjectPhase.Items.FindByValue(Session("TEFilter_ddlProjectPhase").ToString))
 
                     End If
                     If Session("TEFilter_ddlProjectJobcode") <> "" Then
-                        ddProjectJobcode.SelectedValue = Session("TEFilter_ddlProjectJobcode").ToString
+                        ddProjectJobcode.SelectedIndex = ddProjectJobcode.Items.IndexOf(ddProjectJobcode.Items.FindByValue(Session("TEFilter_ddlProjectJobcode").ToString))
 
                     End If
                 Catch ex As Exception
@@ -297,6 +297,7 @@ Public Class TEFilter
                 fp_FillGrid(0)
             End If
         Catch ex As Exception
+            ClientScript.RegisterStartupScript(Page.GetType(), "billerror", "<script>alert('The selected slip(s) could not be marked as billed.');</script>")
 
         End Try
     End Sub
@@ -324,6 +325,7 @@ Public Class TEFilter
             Time_Expense.gf_Update(Me, Time_Expense.UpdateType.CHARGESTATUS, newValue, " (upper(completion_image) like '%COMPLETE%' or upper(completion_image) like '%HOLD%' or upper(completion_image) like '%APPROVED%'  or upper(completion_image) like '%charge%' ) ", False)
             fp_FillGrid(0)
         Catch ex As Exception
+            ClientScript.RegisterStartupScript(Page.GetType(), "updateerror", "<script>alert('The selected slip(s) could not be updated.');</script>")
 
         End Try
     End Sub
@@ -338,13 +340,13 @@ Public Class TEFilter
             Dim temp As Decimal = 0.0
             If Decimal.TryParse(s, temp) Then
                 newValue.NewValue = txtCostRate.Text
-                Dim sqlstr As String = "Update Time_Expense set Cost_Rate=" & txtCostRate.Text.Trim & " Where 1=1 "
+                Dim sqlstr As String = "Update Time_Expense set Cost_Rate=" & temp.ToString(System.Globalization.CultureInfo.InvariantCulture) & " Where 1=1 "
                 If gf_GetOneSecurity(SecModules.TimeExpense, "edit_time_cost") AndAlso gf_GetOneSecurity(SecModules.TimeExpense, "edit_expense_cost") Then
-                    sqlstr = "Update Time_Expense set Cost_Rate=" & txtCostRate.Text.Trim & " Where 1=1 "
+                    sqlstr = "Update Time_Expense set Cost_Rate=" & temp.ToString(System.Globalization.CultureInfo.InvariantCulture) & " Where 1=1 "
                 ElseIf CBool(gf_GetOneSecurity(SecModules.TimeExpense, "edit_time_cost")) Then
-                    sqlstr = "Update Time_Expense set Cost_Rate=" & txtCostRate.Text.Trim & " Where slip_type_id=1 "
+                    sqlstr = "Update Time_Expense set Cost_Rate=" & temp.ToString(System.Globalization.CultureInfo.InvariantCulture) & " Where slip_type_id=1 "
                 ElseIf CBool(gf_GetOneSecurity(SecModules.TimeExpense, "edit_expense_cost")) Then
-                    sqlstr = "Update Time_Expense set Cost_Rate=" & txtCostRate.Text.Trim & " Where slip_type_id=2 "
+                    sqlstr = "Update Time_Expense set Cost_Rate=" & temp.ToString(System.Globalization.CultureInfo.InvariantCulture) & " Where slip_type_id=2 "
                 Else
                     Exit Sub
                 End If
@@ -352,6 +354,7 @@ Public Class TEFilter
                 fp_FillGrid(0)
             End If
         Catch ex As Exception
+            ClientScript.RegisterStartupScript(Page.GetType(), "updateerror", "<script>alert('The selected slip(s) could not be updated.');</script>")
 
         End Try
 
@@ -402,6 +405,7 @@ Public Class TEFilter
                 fp_FillGrid(0)
             End If
         Catch ex As Exception
+            ClientScript.RegisterStartupScript(Page.GetType(), "updateerror", "<script>alert('The selected slip(s) could not be updated.');</script>")
 
         Finally
 
@@ -419,6 +423,7 @@ Public Class TEFilter
                 fp_FillGrid(0)
             End If
         Catch ex As Exception
+            ClientScript.RegisterStartupScript(Page.GetType(), "updateerror", "<script>alert('The selected slip(s) could not be updated.');</script>")
 
         End Try
     End Sub
@@ -481,7 +486,7 @@ Public Class TEFilter
                     isExectureQueryUpdate = True
                 Case "lnkEmpNotPaidOut"
                     updateType = Time_Expense.UpdateType.EMP_NOTPAIDOUT
-                    whereCondition = whereCondition.Replace("EMP_RMB_PAIDOUT", "or upper(completion_image)  like '%BILLED%'   or upper(completion_image)  like '%DRAFT%'  or upper(completion_image)  like '%NO_CHARGE%' ")
+                    whereCondition = whereCondition.Replace("EMP_RMB_PAIDOUT", "or upper(completion_image)  like '%BILLED%'   or upper(completion_image)  like '%DRAFT%'  or upper(completion_image)  like '%SLIP_NOCHARGE%' ")
                     whereCondition = "Update Time_Expense set flag_employee_paid_out=0 Where slip_type_id=2 and " & whereCondition
                     isExectureQueryUpdate = True
                 Case "lnkApplyMarkUP"
@@ -502,6 +507,7 @@ Public Class TEFilter
             fp_FillGrid(0)
 
         Catch ex As Exception
+            ClientScript.RegisterStartupScript(Page.GetType(), "updateerror", "<script>alert('The selected slip(s) could not be updated.');</script>")
 
         End Try
 
@@ -526,7 +532,7 @@ Public Class TEFilter
             If sSettings = "" Then
                 Me.ViewState("OrderBy") = "project_name"
             Else
-                Me.ViewState("OrderBy") = sSettings.Split("|"c)(2)
+                Me.ViewState("OrderBy") = sSettings.Split("|"c)(sSettings.Split("|"c).Length - 1)
                 slastSortedColumnIndex = CInt(sSettings.Split("|"c)(0))
                 gridTimeExpense.Columns(slastSortedColumnIndex).HeaderStyle.CssClass = sSettings.Split("|"c)(1)
             End If
@@ -753,7 +759,7 @@ Public Class TEFilter
 
             If (Not gf_GetOneSecurity(SecModules.TimeExpense, "view_all") = True OrElse Not gf_GetOneSecurity(SecModules.TimeExpense, "view_hours_all") = True) Then
                 ddEmployee.SelectedIndex = -1
-                ddEmployee.SelectedIndex = 1
+                ddEmployee.SelectedIndex = 0
             Else
                 Dim li2 As ListItem = New ListItem("", "")
                 ddEmployee.Items.Insert(0, li2)
