@@ -61,7 +61,9 @@ Partial Public Class TEList
             If Session("slipsid") IsNot Nothing AndAlso Session("slipsid").ToString = "''" Then
                 Session("slipsid") = "'" & Guid.Empty.ToString & "'"
             End If
-            If findall Then
+            If Not (Request.QueryString("requestFromInvoice") Is Nothing) AndAlso Not findall AndAlso Not pFind Then
+                ' grid already bound to the invoice slips above
+            ElseIf findall Then
                 Dim isFullAcess As Integer
                 If Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_all") = True AndAlso Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_hours_all") = True Then
                     isFullAcess = 0
@@ -353,6 +355,7 @@ Partial Public Class TEList
                 BindUpdatedSlips()
             End If
         Catch ex As Exception
+            Me.ClientScript.RegisterStartupScript(Me.Page.GetType(), "billerror", "<script>alert('The selected slip(s) could not be marked as billed.');</script>")
 
         End Try
     End Sub
@@ -374,6 +377,7 @@ Partial Public Class TEList
             Time_Expense.gf_Update(Me, Time_Expense.UpdateType.CHARGESTATUS, updateParam, " (upper(completion_image) like '%COMPLETE%' or upper(completion_image) like '%HOLD%' or upper(completion_image) like '%APPROVED%' or upper(completion_image) like '%SLIP_NOCHARGE%' ) ", False)
             BindUpdatedSlips()
         Catch ex As Exception
+            Me.ClientScript.RegisterStartupScript(Me.Page.GetType(), "updateerror", "<script>alert('The selected slip(s) could not be updated.');</script>")
 
         End Try
     End Sub
@@ -383,13 +387,13 @@ Partial Public Class TEList
             Dim dec As Decimal = 0.0
             If Decimal.TryParse(Me.txtCostRate.Text, dec) = True Then
                 updateParam.NewValue = Me.txtCostRate.Text
-                Dim sSQl As String = "Update Time_Expense set Cost_Rate=" & Me.txtCostRate.Text.Trim & " Where 1=1 "
+                Dim sSQl As String = "Update Time_Expense set Cost_Rate=" & dec.ToString(System.Globalization.CultureInfo.InvariantCulture) & " Where 1=1 "
                 If Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "edit_time_cost") = True AndAlso Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "edit_expense_cost") = True Then
-                    sSQl = "Update Time_Expense set Cost_Rate=" & Me.txtCostRate.Text.Trim & " Where 1=1 "
+                    sSQl = "Update Time_Expense set Cost_Rate=" & dec.ToString(System.Globalization.CultureInfo.InvariantCulture) & " Where 1=1 "
                 ElseIf Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "edit_time_cost") = True Then
-                    sSQl = "Update Time_Expense set Cost_Rate=" & Me.txtCostRate.Text.Trim & " Where slip_type_id=1 "
+                    sSQl = "Update Time_Expense set Cost_Rate=" & dec.ToString(System.Globalization.CultureInfo.InvariantCulture) & " Where slip_type_id=1 "
                 ElseIf Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "edit_expense_cost") = True Then
-                    sSQl = "Update Time_Expense set Cost_Rate=" & Me.txtCostRate.Text.Trim & " Where slip_type_id=2 "
+                    sSQl = "Update Time_Expense set Cost_Rate=" & dec.ToString(System.Globalization.CultureInfo.InvariantCulture) & " Where slip_type_id=2 "
                 Else
                     Exit Sub
                 End If
@@ -397,6 +401,7 @@ Partial Public Class TEList
                 BindUpdatedSlips()
             End If
         Catch ex As Exception
+            Me.ClientScript.RegisterStartupScript(Me.Page.GetType(), "updateerror", "<script>alert('The selected slip(s) could not be updated.');</script>")
 
         End Try
 
@@ -406,7 +411,7 @@ Partial Public Class TEList
             Dim chose As String = Me.hdnoptionChose.Value
             If String.IsNullOrEmpty(chose) Then Exit Sub
             Dim updateParam As New Time_Expense.UpdateParamValue
-            Dim whereClauseStr As String = " (upper(completion_image) not like '%BILLED%' or upper(completion_image) not like '%DRAFT%' ) "
+            Dim whereClauseStr As String = " (upper(completion_image) not like '%BILLED%' and upper(completion_image) not like '%DRAFT%' ) "
             If chose = "0" Then
                 updateParam.NewPhaseName = Me.txtPhase.Text
                 updateParam.NewJobCodeName = Me.txtjobCode.Text
@@ -429,6 +434,7 @@ Partial Public Class TEList
                 BindUpdatedSlips()
             End If
         Catch ex As Exception
+            Me.ClientScript.RegisterStartupScript(Me.Page.GetType(), "updateerror", "<script>alert('The selected slip(s) could not be updated.');</script>")
 
         End Try
     End Sub
@@ -441,6 +447,7 @@ Partial Public Class TEList
                 BindUpdatedSlips()
             End If
         Catch ex As Exception
+            Me.ClientScript.RegisterStartupScript(Me.Page.GetType(), "updateerror", "<script>alert('The selected slip(s) could not be updated.');</script>")
 
         End Try
     End Sub
@@ -515,6 +522,7 @@ Partial Public Class TEList
             Time_Expense.gf_Update(Me, updateType, updateParam, whereClauseStr, isUpdate)
             BindUpdatedSlips()
         Catch ex As Exception
+            Me.ClientScript.RegisterStartupScript(Me.Page.GetType(), "updateerror", "<script>alert('The selected slip(s) could not be updated.');</script>")
 
         End Try
     End Sub
@@ -548,6 +556,9 @@ Partial Public Class TEList
             Dim gu As New Guid
             If Guid.TryParse(tSlip, gu) Then
                 Dim ssql As String = "Delete FROM time_expense WHERE time_expense_id ='" + tSlip + "' and (upper(completion_image)  like '%COMPLETE%' OR upper(completion_image)  like '%NOCHARGE%')"
+                If Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "delete_all") <> True Then
+                    ssql += " and user_id='" + Session("gs_user_id").ToString + "'"
+                End If
                 gf_ExecuteQuery(Session("cnGlobal"), ssql)
                 BindGrid()
             End If
@@ -581,7 +592,7 @@ Partial Public Class TEList
             If sImage = "" Then
                 Me.ViewState("OrderBy") = "project_number ASC"
             Else
-                Dim tOrderBy As String = sImage.Split("|")(2)
+                Dim tOrderBy As String = sImage.Split("|")(sImage.Split("|").Length - 1)
                 If lf_IsGridSortOrder(tOrderBy) Then
                     Me.ViewState("OrderBy") = tOrderBy
                     i = sImage.Split("|")(0)
