@@ -45,7 +45,7 @@ Public Class TaskList
             ' Only a postback raised by "Tasks" rebinds; other postbacks leave the grid to their
             ' own handlers.
             If eventTarget = "Tasks" Then
-                lf_BindGrid()
+                lf_BindGrid(pFind:=CStr(ViewState("QuickFind")) = "1")
             End If
         End If
 
@@ -105,7 +105,7 @@ Public Class TaskList
         ' The new index must be set before rebinding, or the old page is shown again.
         grddTaskList.PageIndex = e.NewPageIndex
 
-        lf_BindGrid()
+        lf_BindGrid(pFind:=CStr(ViewState("QuickFind")) = "1")
     End Sub
 
     Private Sub grddTaskList_RowDataBound(ByVal sender As Object, ByVal e As GridViewRowEventArgs) Handles grddTaskList.RowDataBound
@@ -134,18 +134,19 @@ Public Class TaskList
             strtxt.DeletePTCUsingTask(TaskId.ToString)
             struser.DeletePTUUsingTask(TaskId.ToString)
             str.Delete_project_task(TaskId)
-            lf_BindGrid()
+            lf_BindGrid(pFind:=CStr(ViewState("QuickFind")) = "1")
         End If
 
     End Sub
 
     Private Sub lnkbtnFindAll_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkbtnFindAll.Click
+        ViewState("QuickFind") = Nothing
         lf_BindGrid(True)
     End Sub
     Private Sub grddTaskList_Sorting(ByVal sender As Object, ByVal e As GridViewSortEventArgs) Handles grddTaskList.Sorting
         Dim arrgv1 As String = Nothing
         ' Rebinding first puts a fresh DataTable in DataSource for the DataView below.
-        lf_BindGrid()
+        lf_BindGrid(pFind:=CStr(ViewState("QuickFind")) = "1")
 
         Dim SortType As Integer
         ' Toggles the direction, but the header loop below overrides it for the clicked column.
@@ -233,6 +234,7 @@ Public Class TaskList
     End Sub
 
     Private Sub cmdFind_Click(sender As Object, e As ImageClickEventArgs) Handles cmdFind.Click
+        ViewState("QuickFind") = "1"
         lf_BindGrid(pFind:=True)
     End Sub
 
@@ -255,7 +257,7 @@ Public Class TaskList
                 End If
             End If
         Catch ex As Exception
-            ' do nothing
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "PrintErr", "alert('The report could not be printed.');", True)
         End Try
     End Sub
 
