@@ -58,7 +58,7 @@ Partial Public Class Time1
 
 
             ' Within a day, the most recently created slip comes first.
-            ls_SQL = ls_SQL & "ORDER BY Slip_Date,Time_Expense.create_date DESC;"
+            ls_SQL = ls_SQL & "ORDER BY Time_Expense.Slip_Date,Time_Expense.create_date DESC;"
 
             cmCommand.CommandText = ls_SQL
             Dim daTimeExpense As New SqlDataAdapter(cmCommand)
@@ -99,7 +99,7 @@ Partial Public Class Time1
             Else
                 txtSlipDateheader.Text = AOCulture.gf_ApplyDateFormat(Split(HiddenContextDayDate.Value, "*")(0))
             End If
-            If dtblTimeExpense Is Nothing OrElse dtblTimeExpense.Rows.Count = 0 Then
+            If dtblTimeExpense Is Nothing OrElse dtblTimeExpense.Rows.Count = 0 OrElse isEmptyTable Then
                 Session("slipsid") = "'1'"
             Else
                 If dtblTimeExpense.Rows.Count > 0 Then
@@ -111,9 +111,10 @@ Partial Public Class Time1
             End If
         Catch ex As Exception
         Finally
-            ' This runs even if the query failed. The placeholder's null Hours are ignored by sum.
+            ' This runs even if the query failed. A sum over only null Hours (the placeholder) shows 0.00.
             If Not (dtblTimeExpense Is Nothing) Then
-                txttotaltime.Text = dtblTimeExpense.Compute("sum(Hours)", String.Empty).ToString()
+                Dim totalHours As Object = dtblTimeExpense.Compute("sum(Hours)", String.Empty)
+                txttotaltime.Text = If(IsDBNull(totalHours), "0.00", totalHours.ToString())
                 dtblTimeExpense.Dispose()
             Else
                 txttotaltime.Text = "0.00"
@@ -164,11 +165,11 @@ End Sub
             ddEmployee.DataValueField = "User_ID"
             ddEmployee.DataBind()
 
-            ' Lacking any one of the three rights selects the second item. The -1 clears any
+            ' Lacking any one of the three rights selects the user's own row, the only one in the list. The -1 clears any
             ' selection made by DataBind.
             If Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_all") = False OrElse Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_hours_all") = False OrElse Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "edit_all") = False Then
                 ddEmployee.SelectedIndex = -1
-                ddEmployee.SelectedIndex = 1
+                ddEmployee.SelectedIndex = 0
             Else
                 ddEmployee.SelectedIndex = -1
                 ddEmployee.Items.Insert(0, New ListItem("", Guid.Empty.ToString))
@@ -247,10 +248,10 @@ End Sub
                     dtempcost = TypeHelper.gf_GetDataTable(sql_str)
 
                     If Not dtempcost Is Nothing AndAlso dtempcost.Rows.Count > 0 Then
-                        Dim _cost_rate As String = dtempcost(0).Item("cost_rate")
+                        Dim _cost_rate As String = dtempcost(0).Item("cost_rate").ToString()
                         Dim parsed As Boolean = Decimal.TryParse(_cost_rate, obj.bill_rate)
                         If Not parsed Then ' check whether the value available in prefernce set
-                            Dim _default_cost_rate As String = dtempcost(0).Item("default_cost_rate")
+                            Dim _default_cost_rate As String = dtempcost(0).Item("default_cost_rate").ToString()
                             Dim parsed1 As Boolean = Decimal.TryParse(_default_cost_rate, obj.bill_rate)
                             If Not parsed1 Then
                                 obj.bill_rate = 0
