@@ -111,7 +111,7 @@ Public Class TimeSearch
             SearchEngine.ListOfRelation.Add("project")
             Dim strQuery As String = String.Empty
             Dim rsSearch As DataTable = Nothing
-            Dim strSearchCriteria As String = "WHERE time_expense.ol_client_id = 1 "
+            Dim strSearchCriteria As String = "WHERE time_expense.ol_client_id = " & Session("gs_ol_client") & " "
             ' Without both view permissions, users see only their own entries. Single quotes are
             ' doubled for the SQL literal.
             If Not (Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_all") AndAlso Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_hours_all")) Then
@@ -143,7 +143,7 @@ Public Class TimeSearch
                     ' An empty search result keeps the previous set and the previous query.
                     Search.SearchedDataTable = rsPreviousSearch
                 End If
-            ElseIf pSearchType = "REDUCE" Then 'Intersect
+            ElseIf pSearchType = "REDUCE" Then 'Except: the new matches are taken out of the previous results
                 Dim rsPreviousSearch As DataTable = Nothing
                 If Session("dtPreviousSearchTableTime") Is Nothing Then
                     rsPreviousSearch = TypeHelper.gf_GetDataTable(Session("PreviousSearchQueryTime").ToString)
@@ -204,7 +204,7 @@ Public Class TimeSearch
             End If
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
