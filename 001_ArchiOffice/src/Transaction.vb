@@ -698,10 +698,10 @@ Public Class Transaction
         Dim _dt As DataTable
         Try
             Using cn As New SqlConnection(New SQLNative().ConnectionString)
-                Me.trans_no = TransactionDAL.gf_GetNewTransactionNumber(cn, Nothing)
                 If cn.State <> ConnectionState.Open Then
                     cn.Open()
                 End If
+                Me.trans_no = TransactionDAL.gf_GetNewTransactionNumber(cn, Nothing)
                 Dim _pjcolumnsList As New List(Of String)({"SUM(clc_t_project_balance)"})
                 ' The list is cleared so only the retainer balance column is requested.
                 _pjcolumnsList.Clear()
