@@ -6,11 +6,26 @@ Public Class TransactionDetail
     Inherits System.Web.UI.Page
 
     ''' <summary>
-    ''' Shared, so each of these holds one value for the whole application rather than one per page
-    ''' instance. The first load of the page clears both before any query string is read.
+    ''' Shared, but each of these is kept in the user's session, so it holds one value per user;
+    ''' TransactionDetailInvoiceList reads them in its own later requests. The first load of the
+    ''' page clears both before any query string is read.
     ''' </summary>
-    Public Shared _projectId As Guid?
-    Public Shared _clientid As Guid?
+    Public Shared Property _projectId As Guid?
+        Get
+            Return CType(System.Web.HttpContext.Current.Session("TransactionDetail._projectId"), Guid?)
+        End Get
+        Set(value As Guid?)
+            System.Web.HttpContext.Current.Session("TransactionDetail._projectId") = value
+        End Set
+    End Property
+    Public Shared Property _clientid As Guid?
+        Get
+            Return CType(System.Web.HttpContext.Current.Session("TransactionDetail._clientid"), Guid?)
+        End Get
+        Set(value As Guid?)
+            System.Web.HttpContext.Current.Session("TransactionDetail._clientid") = value
+        End Set
+    End Property
     ''' <summary>
     ''' Per-request object. On postbacks it is restored from Session("transObj"), so changes made to
     ''' it during a request persist only if the same object is written back to that session key.
@@ -88,7 +103,7 @@ Public Class TransactionDetail
                 End If
 
                 ' TransID is required whenever any query string is present. Without it, ToUpper
-                ' throws and the outer Catch ends the load, leaving the lists empty.
+                ' throws and the outer Catch reports the error.
                 If Me.Page.Request.QueryString.Count > 0 Then
                     ' if so then check whether existing or new transaction
                     Dim idqstring As String = Me.Page.Request.QueryString("TransID")
@@ -177,6 +192,8 @@ Public Class TransactionDetail
             End If
 
         Catch ex As Exception
+            ' The user is told; the page still renders what was filled before the failure.
+            ClientScript.RegisterStartupScript(Me.Page.GetType(), "loadError", "<script>alert('The transaction could not be " & If(Me.Page.IsPostBack, "processed", "loaded") & ".');</script>")
         Finally
             ' This sits in Finally so the date and currency hidden fields are written even when
             ' the load above fails.
@@ -219,7 +236,7 @@ Public Class TransactionDetail
 
         ' The type is matched without regard to case. An unrecognised type leaves every radio
         ' button as the markup sets it.
-        Select Case _transaction.clc_transaction_type.ToUpper
+        Select Case If(_transaction.clc_transaction_type, "").ToUpper
             Case "Payment".ToUpper
                 paymentRdo.Checked = True
                 _transaction.flag_payment = 1
@@ -281,10 +298,12 @@ Public Class TransactionDetail
     End Sub
     ''' <summary>
     ''' Builds an unsaved transaction, stores it in Session("transObj") and fills the form from it.
-    ''' Any exception is swallowed and the form keeps its markup values.
+    ''' Any exception is passed on to the caller.
     ''' </summary>
     Public Sub CreateNewTransaction()
         Try
+            ' An earlier transaction must not stay in session if building this one fails.
+            Session("transObj") = Nothing
             If _transactiontype = TransactionType.Refund Then
                 Dim _trantype As String
                 ' create a transaction object of refund type and populate its attributes
@@ -304,6 +323,7 @@ Public Class TransactionDetail
                 hdnTransactionAmount.Value = _transaction.amount
             Else
                 _transaction = New Transaction(_projectId, _clientid, 1)
+                Session("transObj") = _transaction
                 paymentRdo.Checked = True
                 ' get the invoices related to selected project
                 _transaction.InvoiceCollection = Invoice.gf_GetInvoicesByProjectID(_projectId, 1)
@@ -347,13 +367,14 @@ Public Class TransactionDetail
             billingclinetTXt.Text = _transaction.clc_contact_name
             transnoTxt.Text = _transaction.trans_no.ToString
         Catch ex As Exception
+            Throw
         End Try
     End Sub
     Private Sub lf_SetTransactionMiscellaneousData(ByVal _trnsobj As Transaction, ByVal isnew As Boolean)
         Try
 
-            ' Requires _clientid to have a value. Otherwise .Value throws, the Catch skips
-            ' everything below, and Session("transObj") is not stored.
+            ' Requires _clientid to have a value. Otherwise .Value throws, the Catch passes the
+            ' error on, and Session("transObj") is not stored.
             _trnsobj.HelperTable = Project.gf_GetClientProjects(_clientid.Value, 1, "")
             ' update the table with balance amounts
             Dim _projGuid As Guid
@@ -389,6 +410,7 @@ Public Class TransactionDetail
             creditaccountlst.DataValueField = "code"
             creditaccountlst.DataBind()
         Catch ex As Exception
+            Throw
         End Try
 
     End Sub
