@@ -51,7 +51,7 @@ Partial Public Class TransactionDetailPojectList
 
             End If
             'transaction item grid.
-            transItemDetailGrd.DataSource = (From t In _transaction.TransactionItems Where t.State <> BoState.Deleted).DefaultIfEmpty().ToList()
+            transItemDetailGrd.DataSource = (From t In _transaction.TransactionItems Where t.State <> BoState.Deleted).ToList()
             transItemDetailGrd.DataBind()
 
 
@@ -99,7 +99,7 @@ Partial Public Class TransactionDetailPojectList
                 If Not (_value Is DBNull.Value AndAlso _value IsNot Nothing) Then
                     _row.Item(_strColumnName) = _value - _transactionAmount
                 Else
-                    _row.Item(_strColumnName) = _transactionAmount
+                    _row.Item(_strColumnName) = -_transactionAmount
                 End If
                 _strColumnName = "clc_t_project_balance"
             End If
@@ -109,7 +109,7 @@ Partial Public Class TransactionDetailPojectList
             If Not (_value Is DBNull.Value AndAlso _value IsNot Nothing) Then
                 _row.Item(_strColumnName) = _value - _transactionAmount
             Else
-                _row.Item(_strColumnName) = _transactionAmount
+                _row.Item(_strColumnName) = -_transactionAmount
             End If
         End If
 
