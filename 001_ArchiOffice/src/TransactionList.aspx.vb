@@ -49,7 +49,7 @@ Partial Public Class TransactionList
                     onDate1 = AOCulture.gf_ConvertToSystemDate(fdate.ToString())
                 Else
                     If Session("transactionfromdate") IsNot Nothing AndAlso
-                                DateTime.TryParse(Session("invoicefromdate").ToString, fdate) Then
+                                DateTime.TryParse(Session("transactionfromdate").ToString, fdate) Then
                         onDate1 = AOCulture.gf_ConvertToSystemDate(fdate.ToString())
                     End If
                 End If
@@ -60,7 +60,7 @@ Partial Public Class TransactionList
                     onDate2 = AOCulture.gf_ConvertToSystemDate(tdate.ToString())
                 Else
                     If Session("transactiontodate") IsNot Nothing AndAlso
-                        DateTime.TryParse(Session("invoicetodate").ToString, tdate) Then
+                        DateTime.TryParse(Session("transactiontodate").ToString, tdate) Then
                         onDate2 = AOCulture.gf_ConvertToSystemDate(tdate.ToString())
                     End If
                 End If
