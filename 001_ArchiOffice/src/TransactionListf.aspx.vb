@@ -60,9 +60,10 @@ Public Class TransactionListf
             Else
 
                 ' A client postback whose event source is "Reload" rebinds through the loadtable
-                ' branch, which respects requestFromSearch.
+                ' branch, which respects requestFromSearch, or through the quick search while one
+                ' is active.
                 If IsNothing(Request.Form(postEventSourceID)) = False AndAlso Request.Form(postEventSourceID).Trim = "Reload" Then
-                    lf_BindGrid(, True)
+                    lf_BindGrid(, True, CBool(ViewState("_pFind")))
                 End If
 
             End If
@@ -127,8 +128,9 @@ Public Class TransactionListf
 
                 Dim dv As DataView = New DataView(dataTabletransactions)
                 ' Sorting goes through a DataView copy. _rowCount is taken from the unsorted
-                ' table, which has the same number of rows.
-                dv.Sort = Me.ViewState("sortBy")
+                ' table, which has the same number of rows. An empty table without columns (no
+                ' search result) is left unsorted.
+                If dataTabletransactions.Columns.Count > 0 Then dv.Sort = Me.ViewState("sortBy")
                 projecttransactionGrd.DataSource = dv.ToTable()
 
                 projecttransactionGrd.DataBind()
@@ -140,7 +142,7 @@ Public Class TransactionListf
             ScriptManager.RegisterStartupScript(Me, Me.GetType(), "Tot", "gf_SetGridTotalRecords('projecttransactionGrd', " & _rowCount & ", 25)", True)
 
         Catch ex As Exception
-
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "BindErr", "alert('The transaction list could not be loaded.');", True)
         End Try
     End Sub
 
@@ -159,7 +161,7 @@ Public Class TransactionListf
     Protected Sub grdtransactions_PageIndexChanging(sender As Object, e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles projecttransactionGrd.PageIndexChanging
         Try
             projecttransactionGrd.PageIndex = e.NewPageIndex
-            lf_BindGrid()
+            lf_BindGrid(, , CBool(ViewState("_pFind")))
         Catch ex As Exception
         End Try
     End Sub
@@ -175,7 +177,7 @@ Public Class TransactionListf
     ''' </summary>
     Protected Sub projecttransactionGrd_Sorting(sender As Object, e As GridViewSortEventArgs) Handles projecttransactionGrd.Sorting
         Try
-            lf_BindGrid()
+            lf_BindGrid(, , CBool(ViewState("_pFind")))
             Dim _tempNewSortExpression As String
 
             If ViewState("fs_LastSortField") = e.SortExpression.ToString Then
@@ -321,7 +323,7 @@ Public Class TransactionListf
 
             ' With no saved setting for this user, the list starts with this default sort.
             If _TempSortOrder = "" Then
-                ViewState("sortBy") = "note_comment ASC"
+                ViewState("sortBy") = "notes ASC"
 
             Else
                 ' The sort string is the third part of the saved setting. The first part is the
@@ -338,6 +340,7 @@ Public Class TransactionListf
     End Sub
 
     Private Sub cmdFind_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdFind.Click
+        ViewState("_pFind") = True
         lf_BindGrid(, , True)
     End Sub
 
