@@ -190,6 +190,7 @@ Partial Class UsersDetails
                 fp_fillContactDetails(gridUser.SelectedItem.Cells(9).Text, True)
             End If
         Catch ex As Exception
+            System.Web.UI.ScriptManager.RegisterStartupScript(Me.Page, Me.GetType(), "RefreshError", "alert('Unable to load user details.');", True)
         End Try
     End Sub
     Private Sub UsersDetails_PreRender(sender As Object, e As System.EventArgs) Handles Me.PreRender
@@ -331,7 +332,7 @@ Partial Class UsersDetails
     End Sub
 
     Private Sub ddType_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ddType.SelectedIndexChanged
-        fp_GetAddressDetails(Me.ViewState("Contact_id"), ddType.SelectedIndex + 1)
+        fp_GetAddressDetails(Me.ViewState("Contact_id"), ddType.SelectedValue)
         fp_GetCommunicationDetails(Me.ViewState("Contact_id"))
         getUserAddType(Me.ViewState("Contact_id"))
         System.Web.UI.ScriptManager.RegisterStartupScript(Me.Page, Me.GetType(), "ReAssign", "javascript: ReassignAjaxList();", True)
@@ -424,7 +425,7 @@ Partial Class UsersDetails
                 fp_fillDropdowns()
             End If
         Catch ex As Exception
-
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "msg", "alert('Unable to delete the project member.');", True)
         End Try
     End Sub
 
