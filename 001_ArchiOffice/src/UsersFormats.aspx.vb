@@ -59,7 +59,7 @@ Partial Class UsersFormats
                 sb.AppendFormat("st[1] = '{0}';" + vbCrLf, HttpUtility.JavaScriptStringEncode(ldt_User.Rows(0).Item("first_name").ToString().Substring(0, 1)))
                 sb.AppendFormat("st[2] = '{0}';" + vbCrLf, HttpUtility.JavaScriptStringEncode(ldt_User.Rows(0).Item("first_name").ToString()))
             End If
-            If ldt_User.Rows(0).Item("first_name").ToString() <> "" Then sb.AppendFormat("st[3] = '{0}';" + vbCrLf, HttpUtility.JavaScriptStringEncode(ldt_User.Rows(0).Item("middle_initial").ToString()))
+            If ldt_User.Rows(0).Item("middle_initial").ToString() <> "" Then sb.AppendFormat("st[3] = '{0}';" + vbCrLf, HttpUtility.JavaScriptStringEncode(ldt_User.Rows(0).Item("middle_initial").ToString()))
             If ldt_User.Rows(0).Item("last_name").ToString() <> "" Then
                 sb.AppendFormat("st[4] = '{0}';" + vbCrLf, HttpUtility.JavaScriptStringEncode(ldt_User.Rows(0).Item("last_name").ToString().Substring(0, 1)))
                 sb.AppendFormat("st[5] = '{0}';" + vbCrLf, HttpUtility.JavaScriptStringEncode(ldt_User.Rows(0).Item("last_name").ToString()))
