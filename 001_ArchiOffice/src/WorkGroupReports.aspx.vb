@@ -51,7 +51,8 @@ Public Class WorkGroupReports
         ' group. A non-null USG_ID marks a group as in use.
         SQL &= "LEFT JOIN (SELECT DISTINCT security_group_id FROM [user_table] WHERE (is_deleted IS NULL OR is_deleted = 0) AND ol_client_id = " & Session("gs_ol_client") & ") UT "
         SQL &= "ON UT.security_group_id = security_group.security_group_id "
-        SQL &= "ORDER BY name ASC;"
+        SQL &= "WHERE security_group.ol_client_id = " & Session("gs_ol_client") & " "
+        SQL &= "ORDER BY " & If(Me.ViewState("OrderBy") & "" <> "", CStr(Me.ViewState("OrderBy")), "name ASC") & ";"
 
         Me.gridGroup.DataSource = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), SQL)
         Me.gridGroup.DataBind()
