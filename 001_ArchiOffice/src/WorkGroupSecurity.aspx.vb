@@ -48,7 +48,8 @@ Partial Public Class WorkGroupSecurity
         & " WHERE (is_deleted IS NULL OR is_deleted = 0)" _
         & " AND ol_client_id = " & Session("gs_ol_client") _
         & ") UT ON UT.security_group_id = security_group.security_group_id" _
-        & " ORDER BY name ASC;"
+        & " WHERE security_group.ol_client_id = " & Session("gs_ol_client") _
+        & " ORDER BY " & If(CStr(ViewState("OrderBy") & "") <> "", CStr(ViewState("OrderBy")), "name ASC") & ";"
         gridGroup.DataSource = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), lsSQLQuery)
         gridGroup.DataBind()
     End Sub
