@@ -2,6 +2,7 @@ Imports System.Data.SqlClient
 Public Class calenderslip
     Inherits System.Web.UI.Page
     Dim ls_sql As String = ""
+    Dim slip_failed As Boolean = False
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
@@ -71,17 +72,19 @@ Public Class calenderslip
     End Sub
 
     ''' <summary>
-    ''' The window closes even when slip creation failed, because errors are caught inside
-    ''' fp_CreateSlip.
+    ''' The window stays open with a message when slip creation failed inside fp_CreateSlip.
     ''' </summary>
     Private Sub fp_saverecord()
         fp_CreateSlip()
-        fp_Close()
+        If slip_failed Then
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(calenderslip), "Save Failed", "<script language=Javascript> alert('The time slips could not all be created.'); </script>")
+        Else
+            fp_Close()
+        End If
     End Sub
     Public Sub fp_CreateSlip()
         Try
-            ' Declared once outside the loop, so once a slip is flagged incomplete, every later
-            ' slip in the same run is flagged too.
+            ' Declared once outside the loop and cleared at the start of each slip.
             Dim error_found As Boolean
             Dim rsEvent As DataTable
             Dim dtAssignee As DataTable
@@ -102,6 +105,7 @@ Public Class calenderslip
             For Each newUser As Object In dtAssignee.Rows
 
                 timeExp = New Time_Expense
+                error_found = False
                 ' A fresh list per attendee, so each save names only the fields set for that slip.
                 paramList = New ArrayList
                 timeExp.time_expense_id = Guid.NewGuid
@@ -240,6 +244,7 @@ Public Class calenderslip
 
         Catch ex As Exception
             Trace.Write(ex.ToString)
+            slip_failed = True
         End Try
     End Sub
 
