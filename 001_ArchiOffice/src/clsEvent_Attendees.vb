@@ -134,11 +134,12 @@ Public Class clsEvent_Attendees
             End If
             If Not IsNothing(clc_user_name_Attendee) Then dr("clc_user_name") = clc_user_name_Attendee
             _dt_AssignProjectConatctsAsEventAttendee.Rows.Add(dr)
-            ' If Update throws, the new row stays in the table in Added state. The next Update on
-            ' this instance sends it again.
+            ' If Update throws, the pending row is rejected and leaves the table, so the next Update
+            ' on this instance does not send it again.
             _da_AssignProjectConatctsAsEventAttendee.Update(_dt_AssignProjectConatctsAsEventAttendee)
             Return True
         Catch ex As Exception
+            _dt_AssignProjectConatctsAsEventAttendee.RejectChanges()
             Return False
         Finally
         End Try
@@ -171,8 +172,8 @@ Public Class clsEvent_Attendees
             End If
             Return False
         Catch ex As Exception
-            ' Any error reports "not listed", so the caller's insert goes ahead.
-            Return False
+            ' Any error reports "listed", so the caller's insert does not go ahead.
+            Return True
         End Try
     End Function
 End Class
