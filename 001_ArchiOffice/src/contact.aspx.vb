@@ -68,6 +68,7 @@ Partial Class ContactEdit
                         objProect.gf_ReplaceMergeFields(ls_DestFileName)
                     End If
                 Catch ex As Exception
+                    Alert.Show(ex.Message)
                 End Try
                 fp_FillContactCommunication()
             Catch ioex As IO.IOException
@@ -134,10 +135,10 @@ Partial Class ContactEdit
             ls_SQL = ls_SQL & " from  [value_lists_values] where vl_id=19 AND "
             ls_SQL = ls_SQL & "convert(varchar(100),[value_lists_values].description ) NOT IN "
             ls_SQL = ls_SQL & "(SELECT convert(varchar(100),tab_name) from address"
-            ls_SQL = ls_SQL & " where contact_id = '" & ViewState("ContactId").ToString() & "') and ol_client_id = " & CInt(Session("gs_ol_client")) & " AND description <> ''"
+            ls_SQL = ls_SQL & " where tab_name IS NOT NULL AND contact_id = '" & ViewState("ContactId").ToString() & "') and ol_client_id = " & CInt(Session("gs_ol_client")) & " AND description <> ''"
         Else
             ls_SQL = "SELECT DISTINCT  convert(varchar(100),[pref_address_tab].description) AS tab_name"
-            ls_SQL = ls_SQL & " from  [pref_address_tab] WHERE convert(varchar(100),[pref_address_tab].description ) NOT IN (SELECT convert(varchar(100),tab_name) from address) "
+            ls_SQL = ls_SQL & " from  [pref_address_tab] WHERE convert(varchar(100),[pref_address_tab].description ) NOT IN (SELECT convert(varchar(100),tab_name) from address where tab_name IS NOT NULL AND contact_id = '" & Guid.Empty.ToString() & "') "
         End If
         ViewState("Tabnames") = gf_GetDataTable(Session("cnGlobal"), ls_SQL, 0, 4, CInt(Session("MaximumRecords")), True)
         If TryCast(ViewState("Tabnames"), DataTable).Rows.Count <= 0 Then
