@@ -27,7 +27,7 @@ Partial Public Class contact_documents : Inherits System.Web.UI.Page
 
         JS.RegisterHiddenField("hdnFlavor", TimeLockRegLic.gs_ProdFlavorFullName)
         JS.RegisterHiddenField("hdnMode", gs_ProductMode)
-        Me.ViewState("orderby") = "description ASC"
+        If Me.ViewState("orderby") Is Nothing Then Me.ViewState("orderby") = "description ASC"
 
         If Not Page.IsPostBack Then
             ViewState("ShowDocColorScheme") = Document.Show_document_colorScheme(Session("gs_user_id").ToString)
@@ -46,7 +46,7 @@ Partial Public Class contact_documents : Inherits System.Web.UI.Page
         End If
 
         If Page.IsPostBack() AndAlso Not IsNothing(Request.Form(Me.postEventSourceID)) Then
-            If Request.Form(Me.postEventSourceID).Trim = "Link" Or Request.Form(Me.postEventSourceID).Trim = "Both" Then
+            If (Request.Form(Me.postEventSourceID).Trim = "Link" Or Request.Form(Me.postEventSourceID).Trim = "Both") AndAlso Session("SecContact")(5).ToString = "1" Then
                 fp_DeleteDocumentFromGrid(Request.Form(Me.postEventSourceID).Trim)
             End If
             If Request.Form(Me.postEventSourceID).Trim = "ReBindGrid" Then
@@ -105,6 +105,7 @@ Partial Public Class contact_documents : Inherits System.Web.UI.Page
                 End If
             End If
         Catch ex As Exception
+            Page.ClientScript.RegisterStartupScript(Me.GetType(), "DocumentDeleteError", "alert('The document could not be fully deleted.');", True)
         Finally
             fp_GetContactDocuments()
 
@@ -255,7 +256,7 @@ Partial Public Class contact_documents : Inherits System.Web.UI.Page
             ls_SQL &= " select  a.clc_project_number + ': ' + a.clc_project_name as display_column,a.clc_project_id from document a "
             ls_SQL &= " inner join document_project b on a.document_id = b.document_id "
             ls_SQL &= " inner join project c on b.project_id = c.project_id "
-            ls_SQL &= " inner join document_contact d on d.contact_id ='" & Session("ContactId").ToString & "'"
+            ls_SQL &= " inner join document_contact d on d.document_id = a.document_id and d.contact_id ='" & Session("ContactId").ToString & "'"
 
             ls_SQL &= " where a.clc_file_type != 'Folder' and a.ol_client_id = " & Session("gs_ol_client").ToString & " order by display_column "
 
@@ -316,7 +317,7 @@ Partial Public Class contact_documents : Inherits System.Web.UI.Page
         Dim ipref As New Contact
 
         pnlactionstrip.Enabled = True
-        ipref.DeletedocumentDetail(System.Guid.Parse(Me.ViewState("doc_id")))
+        Document.Delete_document_Link(System.Guid.Parse(Me.ViewState("doc_id")), System.Guid.Parse(Session("ContactId").ToString), "CONTACT")
 
         PanelDeletedocumentAlert.Visible = False
 
