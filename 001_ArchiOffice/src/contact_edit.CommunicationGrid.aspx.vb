@@ -86,6 +86,7 @@ Partial Public Class ContactEdit
                 End If
             End If
         Catch ex As Exception
+            ScriptManager.RegisterStartupScript(Me.Page, GetType(ContactEdit), "LoadContactError", "alert('Unable to load the contact details. Please try again.');", True)
         End Try
     End Sub
 
@@ -204,7 +205,7 @@ Partial Public Class ContactEdit
             End If
 
         Catch ex As Exception
-
+            ScriptManager.RegisterStartupScript(Me.Page, GetType(ContactEdit), "RowCommandError", "alert('Unable to update the communication details. Please refresh and try again.');", True)
         End Try
 
     End Sub
@@ -278,7 +279,7 @@ Partial Public Class ContactEdit
                     objContactCom.communication_id = Guid.NewGuid()
                     objContactCom.address_id = Guid.Parse(ViewState("address_id"))
                 End If
-            Catch ex As ApplicationException
+            Catch ex As Exception
                 Continue For
             End Try
 
