@@ -59,7 +59,7 @@ Public Class contact_projects
             sqlnative = New SQLNative
             Dim dt As DataTable
             If Session("ContactId") IsNot Nothing OrElse Session("ContactId") & "" <> "" Then
-                ls_SQL = " SELECT DISTINCT PJ.project_id,PJ.project_number,PJ.project_name,pj.status,PJ.project_type_display as clc_category,PJ.project_leader_id,PJ.principle_id,PJ.clc_project_type_name   from project PJ inner join project_contact pc on pc.contact_id = PJ.contact_id AND PJ.project_id IN (SELECT DISTINCT(pc.project_id) FROM project_contact pc  WHERE pc.contact_id = '" & Session("ContactId").ToString & "'  AND PJ.ol_client_id =" & Session("gs_ol_client").ToString & ")"
+                ls_SQL = " SELECT DISTINCT PJ.project_id,PJ.project_number,PJ.project_name,pj.status,PJ.project_type_display as clc_category,PJ.project_leader_id,PJ.principle_id,PJ.clc_project_type_name   from project PJ inner join project_contact pc on pc.project_id = PJ.project_id AND PJ.project_id IN (SELECT DISTINCT(pc.project_id) FROM project_contact pc  WHERE pc.contact_id = '" & Session("ContactId").ToString & "'  AND PJ.ol_client_id =" & Session("gs_ol_client").ToString & ")"
 
                 ' Index 0 is the blank item inserted after binding, and it means no filter.
                 If DDcategory.SelectedIndex > 0 Then
@@ -77,7 +77,7 @@ Public Class contact_projects
                 gridproject.DataBind()
             End If
 
-        Catch ex As Exception
+        Catch ex As Exception When gridproject.CurrentPageIndex > 0
             ' DataGrid throws when CurrentPageIndex is past the last page, for example after the
             ' only row on the last page is removed. In that case one page back is tried.
             gridproject.CurrentPageIndex -= 1
