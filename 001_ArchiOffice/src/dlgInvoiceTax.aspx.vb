@@ -51,7 +51,7 @@ Partial Public Class dlgInvoiceTax
             gridDetails.DataSource = dt
             gridDetails.DataBind()
         Catch ex As Exception
-
+            System.Diagnostics.Trace.TraceError("dlgInvoiceTax.fp_FillTEGrid: " & ex.ToString())
         End Try
     End Sub
 
