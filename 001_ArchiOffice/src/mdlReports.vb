@@ -156,8 +156,8 @@ Public Module mdlReports
 
             Dim lAppVirturalPath = System.Web.HttpRuntime.AppDomainAppVirtualPath
 
-            If String.IsNullOrWhiteSpace(lAppVirturalPath) Then
-                lAppVirturalPath &= "/"
+            If String.IsNullOrWhiteSpace(lAppVirturalPath) OrElse lAppVirturalPath = "/" Then
+                lAppVirturalPath = ""
             End If
 
             'Host URL: http://<server name>
@@ -176,8 +176,8 @@ Public Module mdlReports
 
                 Dim lAppVirturalPath = System.Web.HttpRuntime.AppDomainAppVirtualPath
 
-                If String.IsNullOrWhiteSpace(lAppVirturalPath) Then
-                    lAppVirturalPath &= "/"
+                If String.IsNullOrWhiteSpace(lAppVirturalPath) OrElse lAppVirturalPath = "/" Then
+                    lAppVirturalPath = ""
                 End If
 
                 'Analytics URL: http://<server name>/<company DB>
@@ -206,8 +206,8 @@ Public Module mdlReports
 
                     Dim lAppVirturalPath = System.Web.HttpRuntime.AppDomainAppVirtualPath
 
-                    If String.IsNullOrWhiteSpace(lAppVirturalPath) Then
-                        lAppVirturalPath &= "/"
+                    If String.IsNullOrWhiteSpace(lAppVirturalPath) OrElse lAppVirturalPath = "/" Then
+                        lAppVirturalPath = ""
                     End If
 
                     'Analytics URL: http://<server name>/<company DB>
