@@ -38,7 +38,7 @@ Public Class project_misc
     ''' <summary>
     ''' Loads the row whose project_misc_id is p_id. Each column whose name matches a property name
     ''' exactly, case included, is copied. DBNull columns and a missing row leave properties
-    ''' Nothing. Any exception ends loading quietly and keeps the values copied so far.
+    ''' Nothing. Any exception while loading is passed on to the caller.
     ''' </summary>
     Public Sub New(p_id As String)
         Dim dtProjectMisc As New DataTable
@@ -55,7 +55,7 @@ Public Class project_misc
                 Next
             End If
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
     ''' <summary>
