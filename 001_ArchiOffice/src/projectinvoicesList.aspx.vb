@@ -48,8 +48,9 @@ Public Class projectInvoicesList
                 ' TryParse writes into fdate even when it fails, leaving DateTime.MinValue there.
                 If Date.TryParse(Page.Request.QueryString("fromdate"), fdate) Then
                     fromdate = fdate
-                ElseIf (Session("invoicefromdate") IsNot Nothing AndAlso Date.TryParse(Session("invoicefromdate").ToString, fdate)) Then
-                    fromdate = fdate
+                ElseIf (Session("invoicefromdate") IsNot Nothing AndAlso Session("invoicefromdate").ToString <> "") Then
+                    ' The session holds the text typed on the invoices tab, in the user's date format.
+                    fromdate = AOCulture.gf_ConvertToSystemDate(Session("invoicefromdate").ToString)
                 End If
                 Dim todate As Date? = Nothing
 
@@ -58,8 +59,8 @@ Public Class projectInvoicesList
                 ' parameter.
                 If (Page.Request.QueryString.Count > 1 AndAlso Date.TryParse(Page.Request.QueryString(1), tdate)) Then
                     todate = tdate
-                ElseIf (Session("invoicetodate") IsNot Nothing AndAlso Date.TryParse(Session("invoicetodate").ToString, tdate)) Then
-                    todate = todate
+                ElseIf (Session("invoicetodate") IsNot Nothing AndAlso Session("invoicetodate").ToString <> "") Then
+                    todate = AOCulture.gf_ConvertToSystemDate(Session("invoicetodate").ToString)
                 End If
                 ' Draft invoices are excluded. 'Lock Icon' is '1' for exported invoices and NULL
                 ' otherwise, which RowDataBound relies on to hide the lock image.
@@ -80,6 +81,12 @@ Public Class projectInvoicesList
                                 " I.project_id = '" + projectId.ToString + "' AND " + _
                                 " I.ol_client_id = " + ol_GetClientID.ToString() + " AND  " + _
                                 " (I.flag_draft IS NULL OR I.flag_draft = 0) "
+                If fromdate.HasValue Then
+                    strSQL += " AND I.invoice_date >= '" + fromdate.Value.Date.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) + "' "
+                End If
+                If todate.HasValue Then
+                    strSQL += " AND I.invoice_date < '" + todate.Value.Date.AddDays(1).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) + "' "
+                End If
 
                 Dim dt As New DataTable
 
