@@ -133,7 +133,7 @@ Public Class UsersDashBoardsDefault
     Protected Sub bindGridElements()
 
         Dim strSQL As String
-        If ddLayoutUsed.SelectedItem Is Nothing Then
+        If ddLayoutUsed.SelectedItem Is Nothing OrElse gridExisting.SelectedItem Is Nothing Then
             Exit Sub
         End If
         strSQL = "SELECT * FROM home_elements WHERE [home_id] = '" & fp_SqlText(gridExisting.SelectedItem.Cells(0).Text) & "' AND master_item_id ='" & fp_SqlText(ddLayoutUsed.SelectedItem.Value) & "';"
@@ -161,7 +161,7 @@ Public Class UsersDashBoardsDefault
             txtallowedElements.Text = "0"
         End If
 
-        If pUserChanged Then
+        If pUserChanged AndAlso gridExisting.SelectedItem IsNot Nothing Then
             'Now we have to update the Dashboard that is changed to the new Dashboard
             Dim dt As DataTable
             Dim rw As Object
@@ -256,6 +256,9 @@ Public Class UsersDashBoardsDefault
     Private Sub btnDelete_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnDelete.Click
         'Delete a home
         Dim home As New home
+        If gridExisting.SelectedItem Is Nothing Then
+            Exit Sub
+        End If
         home.Delete_home(Guid.Parse(gridExisting.SelectedItem.Cells(0).Text))
         fp_fillDefaultDropDownNExistingGrid()
         fp_Refresh()
@@ -394,6 +397,7 @@ Public Class UsersDashBoardsDefault
         home_elements = New home_elements
 
         For Each rwHome_element In dtHome_elements.Rows
+            home_elements = New home_elements
 
             home_elements.home_element_id = Guid.NewGuid
             If rwHome_element("element_name") IsNot DBNull.Value Then home_elements.element_name = rwHome_element("element_name")
