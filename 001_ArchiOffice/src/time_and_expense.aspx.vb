@@ -89,10 +89,12 @@ Inherits System.Web.UI.Page
                 ' empty string.
                 Dim userPrjList As String = lf_CheckUserProject(Me, userTePref.time_expense_slip_emp.ToString(), Page.Request.QueryString("ProjectId"))
 
-                ' On a failed parse TryParse sets the project ID to Guid.Empty, while hasProjectID
-                ' keeps its earlier value.
+                ' On a failed parse TryParse sets the project ID to Guid.Empty, and hasProjectID
+                ' is cleared to match.
                 If Guid.TryParse(userPrjList, userTePref.time_expense_slip_proj_id) Then
                     userTePref.hasProjectID = True
+                Else
+                    userTePref.hasProjectID = False
                 End If
 
                 If Not Page.Request.QueryString("slipType") Is Nothing Then
@@ -142,7 +144,7 @@ Inherits System.Web.UI.Page
             End If
 
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
@@ -203,7 +205,7 @@ Inherits System.Web.UI.Page
             End If
             Return projectInfoSet
         Catch ex As Exception
-
+            projectInfoSet = False
             Return False
         Finally
 
@@ -238,7 +240,9 @@ Inherits System.Web.UI.Page
                     timeExp.flag_approved = 0
 
                     ' A copy starts unapproved, so an approved image becomes complete.
-                    timeExp.completion_image = timeExp.completion_image.Replace("slip_approved.png", "slip_complete.png")
+                    If timeExp.completion_image IsNot Nothing Then
+                        timeExp.completion_image = timeExp.completion_image.Replace("slip_approved.png", "slip_complete.png")
+                    End If
 
                     timeExp.modify_date = DateTime.Now
                     timeExp.create_date = DateTime.Now
@@ -249,7 +253,7 @@ Inherits System.Web.UI.Page
                         timeExp.modified_by_id = timeExp.created_by_id
                     End If
 
-                    If timeExp.completion_image.Contains("slip_billed.png") OrElse timeExp.completion_image.Contains("slip_draft.png") Then
+                    If timeExp.completion_image IsNot Nothing AndAlso (timeExp.completion_image.Contains("slip_billed.png") OrElse timeExp.completion_image.Contains("slip_draft.png")) Then
                         timeExp.completion_image = timeExp.completion_image.Replace("slip_billed.png", "slip_complete.png").Replace("slip_draft.png", "slip_complete.png")
                         timeExp.invoiced_amount = 0
                         timeExp.clc_invoice_number = ""
