@@ -9,6 +9,8 @@ Imports System.Web.HttpContext
 Imports System.Web.UI
 Imports System.Drawing.Color
 Imports System.Web.Script.Serialization
+Imports System.Linq
+Imports System.Text.RegularExpressions
 
 Partial Public Class AOAjax
     Implements System.Web.IHttpHandler, System.Web.SessionState.IRequiresSessionState
@@ -165,10 +167,11 @@ Partial Public Class AOAjax
                 End If
             Case "SetSessionsFromAJAX"
                 Dim Sessions() As String = context.Request.QueryString("Sessions").Split("^")
+                Dim protectedKeys() As String = {"ID", "gs_user_id", "cnGlobal"}
                 If Sessions.Length > 0 Then
                     For i = 0 To Sessions.Length - 1
                         Dim tp() As String = Sessions(i).Split("=")
-                        If tp.Length > 1 Then
+                        If tp.Length > 1 AndAlso Not protectedKeys.Contains(tp(0), StringComparer.OrdinalIgnoreCase) Then
                             Current.Session(tp(0)) = tp(1)
                         End If
                     Next
@@ -367,10 +370,22 @@ Partial Public Class AOAjax
         Dim textFld As String = context.Request.QueryString("textFld").ToString
         Dim valueFld As String = context.Request.QueryString("valueFld").ToString
 
-        If Not context.Request.QueryString("maxRowDisplayCount") Is Nothing Then
-            [sTop] = "TOP " & context.Request.QueryString("maxRowDisplayCount") & " "
+        ' The table may carry one "WHERE column = number" filter (aocommon.js ProjectTeams_Role).
+        If Not lf_IsSqlName(tblName, True) OrElse Not lf_IsSqlName(textFld) OrElse Not lf_IsSqlName(valueFld) Then
+            Throw New ArgumentException("Invalid table or field name.")
+        End If
+
+        Dim maxRows As Integer
+        If Integer.TryParse(context.Request.QueryString("maxRowDisplayCount"), maxRows) AndAlso maxRows > 0 Then
+            [sTop] = "TOP " & maxRows & " "
         End If
         lf_buildSQL = "SELECT distinct " & [sTop] & textFld & " as text ," & valueFld & "  as value From " & tblName
+    End Function
+
+    Private Shared Function lf_IsSqlName(ByVal name As String, Optional ByVal allowFilter As Boolean = False) As Boolean
+        Dim part As String = "(\[[A-Za-z0-9_ ]+\]|[A-Za-z_][A-Za-z0-9_]*)"
+        Dim filter As String = If(allowFilter, "(\s+WHERE\s+" & part & "\s*=\s*-?\d+)?", "")
+        Return Regex.IsMatch(name, "^" & part & "(\." & part & ")*" & filter & "\s*\z", RegexOptions.IgnoreCase)
     End Function
 
     ''' <summary>
