@@ -11,7 +11,7 @@ Public Class AOCulture
             ' Only "DD/MM/YYYY", in any letter case, maps to day-first. Every other stored value
             ' yields the month-first .NET pattern. The getter therefore returns one of two .NET
             ' patterns, not the stored text.
-            If _dateformat.ToUpper = "DD/MM/YYYY" Then
+            If (_dateformat & "").ToUpper = "DD/MM/YYYY" Then
                 Return "dd/MM/yyyy"
             Else
                 Return "MM/dd/yyyy"
@@ -104,7 +104,7 @@ Public Class AOCulture
     Private Shared Property _aoCultureInfo As CultureInfo
         Get
             If System.Web.HttpContext.Current.Session(_AoCultureID) Is Nothing Then
-                System.Web.HttpContext.Current.Session(_AoCultureID) = New AOCulture
+                Return Nothing
             End If
             Return TryCast(System.Web.HttpContext.Current.Session(_AoCultureID), CultureInfo)
 
@@ -151,7 +151,7 @@ Public Class AOCulture
 
         ' The stored locale may use an underscore, as in "en_US", but CultureInfo needs "en-US".
         ' An unknown name makes the constructor throw.
-        MyCulture.Cultrue = MyCulture.Cultrue.Replace("_", "-")
+        MyCulture.Cultrue = If(MyCulture.Cultrue, CultureInfo.CurrentCulture.Name).Replace("_", "-")
         _aoCultureInfo = New CultureInfo(MyCulture.Cultrue)
 
     End Sub
@@ -282,8 +282,7 @@ Public Class AOCulture
                                       CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator)
             End If
             If Not _aoCultureInfo.NumberFormat.CurrencyGroupSeparator = "." Then
-                value = value.Replace(_aoCultureInfo.NumberFormat.CurrencyGroupSeparator,
-                                      CultureInfo.CurrentCulture.NumberFormat.CurrencyGroupSeparator)
+                value = value.Replace(_aoCultureInfo.NumberFormat.CurrencyGroupSeparator, "")
             End If
             If Not _aoCultureInfo.NumberFormat.CurrencyDecimalSeparator = "," Then
                 value = value.Replace(_aoCultureInfo.NumberFormat.CurrencyDecimalSeparator,
@@ -300,8 +299,8 @@ Public Class AOCulture
     End Function
     ''' <summary>
     ''' First tries the user's culture, allowing only a decimal point and thousands separators. A
-    ''' sign or a leftover symbol fails that attempt and falls through to mapping the user's
-    ''' separators onto the server's. Group separators are mapped before decimal separators.
+    ''' sign or a leftover symbol fails that attempt and falls through to removing the user's
+    ''' group separators and mapping the decimal separator onto the server's.
     ''' Example: de-DE "1.234,5" parses to 1234.5 on the first attempt.
     ''' </summary>
     Public Shared Function gf_ConvertAODecToSysDecValue(value As String) As Decimal
@@ -317,8 +316,7 @@ Public Class AOCulture
                 Return Decimal.Parse(value, lstyl, _aoCultureInfo)
 
             End If
-            value = value.Replace(_aoCultureInfo.NumberFormat.NumberGroupSeparator,
-                                  CultureInfo.CurrentCulture.NumberFormat.NumberGroupSeparator)
+            value = value.Replace(_aoCultureInfo.NumberFormat.NumberGroupSeparator, "")
             value = value.Replace(_aoCultureInfo.NumberFormat.NumberDecimalSeparator,
                                   CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
             Return Decimal.Parse(value.Trim(), NumberStyles.Currency)
@@ -500,7 +498,7 @@ Public Class AOCulture
         End If
         Dim testValue As Decimal = 12345600.568D
         If Not crInfoPanel.FindControl("sysTestValue") Is Nothing Then
-            CType(crInfoPanel.FindControl("sysTestValue"), HiddenField).Value = 123456.256.ToString("c", _aoCultureInfo)
+            CType(crInfoPanel.FindControl("sysTestValue"), HiddenField).Value = 123456.256.ToString("c", CultureInfo.CurrentCulture)
         End If
         If Not crInfoPanel.FindControl("sysDecimalSeperator") Is Nothing Then
             CType(crInfoPanel.FindControl("sysDecimalSeperator"), HiddenField).Value = objnumberFormat.CurrencyDecimalSeparator
