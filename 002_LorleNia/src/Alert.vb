@@ -45,10 +45,12 @@ Public Class Alert
         End If
     End Sub
     Public Shared Function RemoveSingleQuotes(ByVal pStringWithQuotes As String) As String
-        Dim search As New Regex("(\w'|\s'|!'|@'|#'|\$'|%'|\^'|&'|\*'|\('|\)'|\-'|\+'|='|:'|;'|""'|,'|<'|\.'|>'|/'|\?'|\['|\]'|\{'|\}'|'')[^\']")
+        ' The lookahead leaves the next character unmatched, so a quote one character later is
+        ' still found. A quote at the start or the end of the text is escaped too.
+        Dim search As New Regex("(^'|\w'|\s'|!'|@'|#'|\$'|%'|\^'|&'|\*'|\('|\)'|\-'|\+'|='|:'|;'|""'|,'|<'|\.'|>'|/'|\?'|\['|\]'|\{'|\}'|'')(?=[^\']|$)")
         Dim matches = search.Matches(pStringWithQuotes)
-        For i = 0 To matches.Count - 1
-            pStringWithQuotes = pStringWithQuotes.Replace(matches(i).Value, matches(i).Value.Replace("'", "\'"))
+        For i = matches.Count - 1 To 0 Step -1
+            pStringWithQuotes = pStringWithQuotes.Remove(matches(i).Index, matches(i).Length).Insert(matches(i).Index, matches(i).Value.Replace("'", "\'"))
         Next
         Return pStringWithQuotes
     End Function
@@ -56,7 +58,7 @@ Public Class Alert
         Dim AlertScriptBuilder As New StringBuilder()
         Dim ClientScriptBuilder As New StringBuilder()
 
-        pMessage = HttpUtility.JavaScriptStringEncode(pMessage)
+        pMessage = HttpUtility.JavaScriptStringEncode(HttpUtility.HtmlEncode(pMessage))
         ' In VB this literal is the three characters \\n. JavaScriptStringEncode produces that
         ' from a literal backslash followed by n in the message, and each such sequence becomes an
         ' HTML line break. Real newline characters are not affected.
