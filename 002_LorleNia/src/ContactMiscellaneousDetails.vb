@@ -201,6 +201,7 @@ Public Class ContactMiscellaneousDetails
         ' this object was loaded with.
         sql = String.Format("Update contact_misc Set {0} Where contacts_misc_id = @contacts_misc_id", sb.ToString())
         reader = native.ExecuteSqlReader(sql)
+        reader.Close()
     End Sub
 
     ''' <summary>
