@@ -232,7 +232,7 @@ Public Class ContextReportLanding
                                 ClientScript.RegisterClientScriptBlock(GetType(ContextReportLanding), "MyWin2", "<script language='javascript'> CallMultipileReports('" & HttpContext.Current.Session("isInvoiceStatement") & "','" & HttpContext.Current.Session("isInvoiceStatementSession") & "',1);</script>")
                                 Page.ClientScript.RegisterClientScriptBlock(Me.GetType(), "MyWin", "<script language=Javascript>keepOpened = true; window.open('../ReportCenter/ReportCenter/ReportView.aspx','Test','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');</script>")
                                 HttpContext.Current.Session("isInvoiceStatement") = Nothing
-                                HttpContext.Current.Session("isInvoiceStatement") = Nothing
+                                HttpContext.Current.Session("isInvoiceStatementSession") = Nothing
                             End If
 
                         End If
