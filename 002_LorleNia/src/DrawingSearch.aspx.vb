@@ -171,7 +171,7 @@ Public Class DrawingSearch
                     If Not dtNew Is Nothing Then
                         Search.SearchedDataTable = dtNew
                     Else
-                        Search.SearchedDataTable = dtPreviousQuery
+                        Search.SearchedDataTable = dtPreviousQuery.Clone()
                     End If
                     SearchedResultSet.FillSearchedResultSet(Me, "DRAWING", Search.SearchedDataTable)
                 End If
@@ -206,7 +206,7 @@ Public Class DrawingSearch
                 Server.Transfer(sListURL)
             End If
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
