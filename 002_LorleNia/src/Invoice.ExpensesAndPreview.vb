@@ -79,6 +79,8 @@ Partial Public Class Invoice
 
         For r = 0 To dtExp.Rows.Count - 1
 
+            ' flag_reimbursable = 1 marks a non-reimbursable slip (the slip page's "Client NR" box,
+            ' the list's Non Reimbursable link), so those slips are billed at 0.
             If dtExp.Rows(r)("flag_reimbursable") & "" = "1" Then
 
                 strSQL = "UPDATE time_expense SET invoiced_amount = 0" _
@@ -114,7 +116,7 @@ Partial Public Class Invoice
         If dtExpense IsNot Nothing Then
             For s = 0 To dtExpense.Rows.Count - 1
                 If objInv.expense_markup_by = 0 And dtExpense.Rows(s)("flag_markup") & "" = "1" Then
-                    decMarkup = dtExpense.Rows(s)("invoiced_amount") * objInv.expenseMarkup
+                    decMarkup = If(IsDBNull(dtExpense.Rows(s)("invoiced_amount")), 0D, CDec(dtExpense.Rows(s)("invoiced_amount")) * objInv.expenseMarkup)
                 Else
                     If objInv.expense_markup_by = 1 And dtExpense.Rows(s)("flag_markup") & "" = "1" And dtExpense.Rows(s)("invoiced_amount") & "" <> "0" Then
                         decMarkup = objInv.expenseMarkup
