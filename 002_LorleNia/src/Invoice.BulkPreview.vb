@@ -62,7 +62,8 @@ Partial Public Class Invoice
                 StrInvoiceNumber = StrInvoiceNumber + "'" + Replace(pInvNo(j), "'", "''") + "',"
             End If
         Next j
-        ' Drops the trailing comma. At least one non-null invoice number is required.
+        ' Drops the trailing comma. Returns False when no non-null invoice number is given.
+        If StrInvoiceNumber = "" Then Return False
         StrInvoiceNumber = StrInvoiceNumber.Substring(0, StrInvoiceNumber.Length - 1)
 
         ' Lists every template in use across all invoices, not just the requested ones.
