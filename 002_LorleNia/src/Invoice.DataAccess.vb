@@ -146,9 +146,14 @@ Partial Public Class Invoice
                     keyname = dr.ColumnName
                     Dim o As System.Reflection.PropertyInfo = objType.GetProperty(keyname)
                     If o IsNot Nothing Then
-                        ' The column value must be assignable to the property type. A mismatch,
-                        ' such as a decimal column feeding a Double property, throws.
-                        o.SetValue(retInvoice, _row(dr), Nothing)
+                        ' A column value that is not already of the property type, such as a
+                        ' decimal column feeding a Double property, is converted to that type first.
+                        Dim colValue As Object = _row(dr)
+                        Dim propType As Type = If(Nullable.GetUnderlyingType(o.PropertyType), o.PropertyType)
+                        If Not propType.IsInstanceOfType(colValue) AndAlso Not propType.IsEnum AndAlso TypeOf colValue Is IConvertible Then
+                            colValue = Convert.ChangeType(colValue, propType)
+                        End If
+                        o.SetValue(retInvoice, colValue, Nothing)
                     End If
                 End If
 
