@@ -152,14 +152,17 @@ Partial Public Class Invoice
             '---Set the required Email Name
             ls_SQLQuery = "SELECT contact_id, principle_id FROM PROJECT WHERE project_id='{" & Replace(ls_ProjectID, "'", "''") & "}'"
             Dim o_dataReader As SqlDataReader = o_data.ExecuteSqlReader(ls_SQLQuery)
-            If o_dataReader.HasRows = True Then
-                o_dataReader.Read()
-                objInv.contact_id = o_dataReader("contact_id")
-                If o_dataReader("principle_id").ToString <> "" Then
-                    objInv.principle_id = o_dataReader("principle_id")
+            Try
+                If o_dataReader.HasRows = True Then
+                    o_dataReader.Read()
+                    objInv.contact_id = o_dataReader("contact_id")
+                    If o_dataReader("principle_id").ToString <> "" Then
+                        objInv.principle_id = o_dataReader("principle_id")
+                    End If
                 End If
-            End If
-            o_dataReader.Close()
+            Finally
+                o_dataReader.Close()
+            End Try
 
             objInv.create_date = Date.Now
             objInv.created_by_id = Guid.Parse(HttpContext.Current.Session("gs_user_id"))
