@@ -11,8 +11,8 @@ Imports System.Web.UI
 Public Class InvoiceLineItemDAL
 
     ''' <summary>
-    ''' Shared by every call in the application; each insert assigns a new command here before
-    ''' setting it up.
+    ''' Not used by the inserts; each insert sets up its own local command so that concurrent
+    ''' calls do not share one.
     ''' </summary>
     Private Shared _cmd As SqlCommand
 
@@ -27,15 +27,15 @@ Public Class InvoiceLineItemDAL
 
     ''' <summary>
     ''' Inserts one line item inside the caller's transaction and returns the rows affected, 1 on
-    ''' success. The command runs on the session connection cnGlobal, so _trn must have been begun
-    ''' on that same open connection or ExecuteNonQuery throws.
+    ''' success. The command runs on _con, or on the session connection cnGlobal when _con is
+    ''' Nothing, so _trn must have been begun on that same open connection or ExecuteNonQuery throws.
     ''' </summary>
     Public Shared Function gf_CreateNewInvoiceLineItem(ByVal newinvoicelineitem As InvoiceLineItem, ByVal _con As SqlConnection, ByVal _trn As SqlTransaction) As Integer
 
-        _cmd = New SqlCommand
+        Dim _cmd As SqlCommand = New SqlCommand
 
-        ' use connection already established in mdb
-        _cmd.Connection = HttpContext.Current.Session("cnGlobal")
+        ' use the caller's connection, else the one already established in mdb
+        _cmd.Connection = If(_con IsNot Nothing, _con, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
 
         ' set up parameters for stored procedure
         With _cmd
