@@ -74,14 +74,14 @@ Public Class JS
 
     ''' <summary>
     ''' Escapes a quote as \' when it follows a word character, whitespace or one of the listed
-    ''' symbols and is followed by a non-quote character. For example, it's becomes it\'s. A quote
-    ''' at the very start or end of the string is left alone.
+    ''' symbols, or starts the string, and is followed by a non-quote character or ends the string.
+    ''' For example, it's becomes it\'s.
     ''' </summary>
     Public Shared Function RemoveSingleQuotes(ByVal pStringWithQuotes As String) As String
-        Dim search As New Regex("(\w'|\s'|!'|@'|#'|\$'|%'|\^'|&'|\*'|\('|\)'|\-'|\+'|='|:'|;'|""'|,'|<'|\.'|>'|/'|\?'|\['|\]'|\{'|\}'|'')[^\']")
+        Dim search As New Regex("(^'|\w'|\s'|!'|@'|#'|\$'|%'|\^'|&'|\*'|\('|\)'|\-'|\+'|='|:'|;'|""'|,'|<'|\.'|>'|/'|\?'|\['|\]'|\{'|\}'|'')(?=[^\']|$)")
         Dim matches = search.Matches(pStringWithQuotes)
-        For i = 0 To matches.Count - 1
-            pStringWithQuotes = pStringWithQuotes.Replace(matches(i).Value, matches(i).Value.Replace("'", "\'"))
+        For i = matches.Count - 1 To 0 Step -1
+            pStringWithQuotes = pStringWithQuotes.Remove(matches(i).Index, matches(i).Length).Insert(matches(i).Index, matches(i).Value.Replace("'", "\'"))
         Next
         Return pStringWithQuotes
     End Function
