@@ -1549,7 +1549,14 @@ Public Class Project
                         oStringAndNumber = sline
                     Else
 
-                        intSpot = oStringAndNumber.LastIndexOf(m)
+                        If m Is Nothing Then
+                            intSpot = oStringAndNumber.Length - 1
+                            While intSpot >= 0 AndAlso Char.IsDigit(oStringAndNumber(intSpot))
+                                intSpot -= 1S
+                            End While
+                        Else
+                            intSpot = oStringAndNumber.LastIndexOf(m)
+                        End If
                         SubString = Left(oStringAndNumber, intSpot + 1)
                         subStringAndNumber = Right(oStringAndNumber, (oStringAndNumber.Length - 1 - intSpot))
                         Dim oSubStringNumber As Integer = subStringAndNumber + 1
@@ -1575,7 +1582,9 @@ Public Class Project
                 HttpContext.Current.Response.Redirect("../Project/ProjectDetailView.aspx?page=Project", False)
             End If
 
+            Return True
         Catch ex As Exception
+            Return False
         End Try
     End Function
     Public Shared Function gf_IsProjectSlipsRequiredApproval(ByVal projectId As Guid) As Boolean
@@ -1730,6 +1739,7 @@ Public Class Project
             If qblinkid Is Nothing = False Then NewRow("qblinkid") = qblinkid
             If clc_phase_t_inv_prcnt_fix IsNot Nothing Then NewRow("clc_phase_t_inv_prcnt_fix") = clc_phase_t_inv_prcnt_fix
             If invoice_output IsNot Nothing Then NewRow("invoice_output") = invoice_output
+            If flag_use_estimated_progress IsNot Nothing Then NewRow("flag_use_estimated_progress") = flag_use_estimated_progress
             NewRow.EndEdit()
             _ds_project.Tables(0).Rows.Add(NewRow)
             _da_project.Update(_ds_project)
