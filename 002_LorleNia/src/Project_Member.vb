@@ -442,7 +442,7 @@ Public Class Project_member
             Update_project_member = True
 
         Catch ex As Exception
-            Update_project_member = True
+            Update_project_member = False
         End Try
     End Function
 
