@@ -2,6 +2,7 @@ Imports System.Configuration
 Imports System.Data.Common
 Imports System.Data.SqlClient
 Imports System.Data.Odbc
+Imports System.Data.OleDb
 Imports System.Collections.Generic
 
 Public Class ProviderFactory
@@ -16,7 +17,7 @@ Public Class ProviderFactory
             Case EnumProviders.SQLClient
                 Return New SqlConnection()
             Case EnumProviders.OLEDB
-                Return New SqlConnection()
+                Return New OleDbConnection()
             Case Else
                 Return Nothing
         End Select
