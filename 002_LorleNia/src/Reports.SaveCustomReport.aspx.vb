@@ -296,7 +296,7 @@ Partial Public Class Reports
             ' Stores the node's value path as the user's page view for the Reports module.
             gf_SaveUserPageView(Me, SecModules.Reports, tvStandardReports.SelectedNode.ValuePath, "")
         Catch ex As Exception
-
+            Alert.Show(ex.Message)
         End Try
 
     End Sub
@@ -407,6 +407,7 @@ Partial Public Class Reports
 
 
         result = SQL.ExecuteSqlReader(SearchSQL)
+        Try
         If result.HasRows Then
 
 
@@ -638,7 +639,7 @@ Partial Public Class Reports
         End If
 
 
-        If objReport.Insert_report() Then
+        If result.HasRows AndAlso objReport.Insert_report() Then
             Page.ClientScript.RegisterClientScriptBlock(GetType(Reports), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Saved successfully.'); </script>")
         End If
 
@@ -647,7 +648,9 @@ Partial Public Class Reports
 
         gridCustomReports.DataBind()
 
-        If result.IsClosed = False Then result.Close()
+        Finally
+            If result.IsClosed = False Then result.Close()
+        End Try
 
     End Sub
 
