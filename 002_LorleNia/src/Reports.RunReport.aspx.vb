@@ -52,7 +52,7 @@ Partial Class Reports
                 ' Everything before the first SELECT in the stored command is cut off. "EXEC x
                 ' SELECT a FROM t" becomes "SELECT a FROM t". If there is no SELECT, IndexOf gives
                 ' -1, Remove throws, and the Catch below shows the message.
-                sSQL = sSQL.TrimStart.Remove(0, sSQL.IndexOf("SELECT", StringComparison.OrdinalIgnoreCase))
+                sSQL = sSQL.Remove(0, sSQL.IndexOf("SELECT", StringComparison.OrdinalIgnoreCase))
 
                 If fp_IsSQLFliterReady() Then
                     ' This query only needs the result's columns: the first column's caption
@@ -97,6 +97,7 @@ Partial Class Reports
             ViewState("sColumnName") = ads.Tables(0).Columns(0).Caption
             ads.Dispose()
         Catch ex As Exception
+            Session("ReportDS") = Nothing
             Alert.Show(ex.Message)
         End Try
 
@@ -378,6 +379,7 @@ Partial Class Reports
                             ds.Dispose()
                         Catch ex As Exception
                             Alert.Show(ex.Message)
+                            Exit Sub
                         End Try
                     End If
 
