@@ -233,7 +233,7 @@ Partial Public Class Reports
                 End Select
             End If
         End If
-        tData.Dispose()
+        If tData IsNot Nothing Then tData.Dispose()
         tData = Nothing
 
     End Sub
