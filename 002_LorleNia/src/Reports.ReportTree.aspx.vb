@@ -159,6 +159,7 @@ Partial Public Class Reports
            ' Read the record
            Dim LocalSQL As New SQLNative
            Dim SqlDR As SqlDataReader = LocalSQL.ExecuteSqlReader(lsSQL)
+           Try
            SqlDR.Read()
 
            If Me.ViewState("CustomReportSelected") = True Then
@@ -179,7 +180,7 @@ Partial Public Class Reports
                    larPamsNum = SqlDR.Item("mreports_param09").ToString.Split(",")
                    lPam9 = New Integer() {0, 0, 0}
 
-                   If Not (larPamsNum Is Nothing) And larPamsNum.Length > 1 Then
+                   If Not (larPamsNum Is Nothing) AndAlso larPamsNum(0).Trim <> "" Then
                        If larPamsNum.Length >= 1 Then lPam9(0) = larPamsNum(0)
                        If larPamsNum.Length >= 2 Then lPam9(1) = larPamsNum(1)
                        If larPamsNum.Length >= 3 Then lPam9(2) = larPamsNum(2)
@@ -194,9 +195,11 @@ Partial Public Class Reports
 
            End Select
 
+           Finally
            If SqlDR.IsClosed = False Then
                SqlDR.Close()
            End If
+           End Try
 
        End Function
 
