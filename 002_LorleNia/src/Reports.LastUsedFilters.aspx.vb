@@ -53,6 +53,7 @@ Partial Public Class Reports
         Dim SQLString As String = "SELECT mreports_param10 FROM report WHERE report_id = '" + Guid.Parse(Session("Reports_report_id").ToString()).ToString() + "'"
         Dim obj As New SQLNative
         idr = obj.ExecuteSqlReader(SQLString)
+        Try
         ' Read is not checked here. HasRows guards every column access below.
         idr.Read()
 
@@ -86,9 +87,11 @@ Partial Public Class Reports
                 lblProjectStatus.Visible = False
         End Select
 
+        Finally
         If idr.IsClosed = False Then
             idr.Close()
         End If
+        End Try
 
     End Sub
 
@@ -100,6 +103,7 @@ Partial Public Class Reports
         Dim SQLString As String = "SELECT mreports_param11, mreports_param12 FROM report WHERE report_id = '" + Guid.Parse(Session("Reports_report_id").ToString()).ToString() + "'"
         Dim obj As New SQLNative
         idr = obj.ExecuteSqlReader(SQLString)
+        Try
         idr.Read()
         Dim dateStart As String
         Dim dateEnd As String
@@ -143,9 +147,11 @@ Partial Public Class Reports
                 drsstart_date_ft.Visible = False
         End Select
 
+        Finally
         If idr.IsClosed = False Then
             idr.Close()
         End If
+        End Try
 
     End Sub
 
@@ -361,6 +367,7 @@ Partial Public Class Reports
             '   Date Range
             If drsstart_date_ft.Visible = True And Not IsNothing(drsstart_date_ft.FromDate) Then
                 rdo.mreports_param11 = drsstart_date_ft.FromDate & "|" & drsstart_date_ft.ToDate
+                rdo.mreports_param12 = drsstart_date_ft.ddRange
             End If
 
         End If
