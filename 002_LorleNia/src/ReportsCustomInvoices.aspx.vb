@@ -130,8 +130,8 @@ Partial Public Class ReportsCustomInvoices
             cust.Delete_pref_document_template(Guid.Parse(e.Item.Cells(0).Text))
         End If
 
-        ' The row is matched by the title shown in txtname, and only the first match is removed.
-        Dim dtrs() As DataRow = Session("dtCustomInvoices").Select("file_title = '" & DirectCast(e.Item.FindControl("txtname"), TextBox).Text.Replace("'", "''") & "'")
+        ' The row is matched by the file name shown in txtname, and only the first match is removed.
+        Dim dtrs() As DataRow = Session("dtCustomInvoices").Select("file_name = '" & DirectCast(e.Item.FindControl("txtname"), TextBox).Text.Replace("'", "''") & "'")
         If Not dtrs Is Nothing AndAlso dtrs.Length > 0 Then
             dtrs(0).Delete()
         End If
@@ -272,6 +272,8 @@ Partial Public Class ReportsCustomInvoices
                 End If
                 fp_Refresh()
             Catch ex As Exception
+                fp_Refresh()
+                Alert.Show("The title and description could not be saved.")
             End Try
         End If
     End Sub
