@@ -106,7 +106,7 @@ Public Class ReportsCustomReports
                 strFiles(i) = Path.GetFileNameWithoutExtension(strFiles(i))
 
                 Dim row() As DataRow
-                row = dtCustomReports.Select("name = '" & strFiles(i) & "'")
+                row = dtCustomReports.Select("name = '" & strFiles(i).Replace("'", "''") & "'")
                 If row IsNot Nothing AndAlso row.Length > 0 Then
                     row(0).Item("IsAdded") = 1
                     row(0).Item("IsInFolder") = 1
@@ -147,7 +147,7 @@ Public Class ReportsCustomReports
             fp_DeleteReport(e.Item.Cells(0).Text)
         End If
 
-        Dim _dr() As DataRow = Session("dtCustomReports").Select("name = '" & (CType(e.Item.FindControl("txtname"), TextBox)).Text & "'")
+        Dim _dr() As DataRow = Session("dtCustomReports").Select("name = '" & (CType(e.Item.FindControl("txtname"), TextBox)).Text.Replace("'", "''") & "'")
         If _dr IsNot Nothing AndAlso _dr.Length > 0 Then
             _dr(0).Delete()
         End If
@@ -238,16 +238,21 @@ Public Class ReportsCustomReports
                 If gridReports.SelectedItem.Cells(4).Text = "&nbsp;" Then
                     ddbase_table_name.SelectedIndex = 0
                 Else
-                    ddbase_table_name.SelectedValue = gridReports.SelectedItem.Cells(4).Text
+                    ' A stored value missing from the list selects the first item instead of
+                    ' keeping the previous row's choice.
+                    Dim liTable As ListItem = ddbase_table_name.Items.FindByValue(gridReports.SelectedItem.Cells(4).Text)
+                    ddbase_table_name.SelectedIndex = If(liTable Is Nothing, 0, ddbase_table_name.Items.IndexOf(liTable))
                 End If
 
                 If gridReports.SelectedItem.Cells(5).Text = "&nbsp;" Then
                     ddCategory.SelectedIndex = 0
                 Else
-                    ddCategory.SelectedValue = gridReports.SelectedItem.Cells(5).Text
+                    Dim liCategory As ListItem = ddCategory.Items.FindByValue(gridReports.SelectedItem.Cells(5).Text)
+                    ddCategory.SelectedIndex = If(liCategory Is Nothing, 0, ddCategory.Items.IndexOf(liCategory))
                 End If
             End If
         Catch ex As Exception
+            Alert.Show(ex.Message)
         End Try
 
     End Sub
@@ -345,7 +350,7 @@ Public Class ReportsCustomReports
                 Next
 
                 Dim row() As DataRow
-                row = Session("dtCustomReports").Select("name = '" & mR.name & "'")
+                row = Session("dtCustomReports").Select("name = '" & mR.name.Replace("'", "''") & "'")
                 If row IsNot Nothing AndAlso row.Length > 0 Then
                     row(0).Item("title") = mR.title
                     row(0).Item("report_id") = mR.report_id
@@ -400,6 +405,7 @@ Public Class ReportsCustomReports
 
             fp_Refresh()
         Catch ex As Exception
+            Alert.Show(ex.Message)
         End Try
     End Sub
 
