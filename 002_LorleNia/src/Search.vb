@@ -73,7 +73,7 @@ Public Class Search
                     'if txprinciple id is the controlvalue here just add Name or the query
                     If tablename = "Invoice" AndAlso( _
                         controlvalue.Contains("user_table.clc_user_name")) Then
-                        whereclaus = whereclaus + " " + controlvalue + " OR "
+                        whereclaus = whereclaus + " " + controlvalue + " And "
                     Else
                         whereclaus = whereclaus + " " + controlvalue + " And "
                     End If
@@ -137,7 +137,7 @@ Public Class Search
             SearchedResultSet.FillSearchedResultSet(searchform, tablename, SearchedDataTable)
             Return SearchedDataTable
         Catch ex As Exception
-            Return Nothing
+            Throw
         End Try
     End Function
 
@@ -250,7 +250,8 @@ Public Class Search
             ControlValue = GetHiddenFieldValue(ControlText, searchControls, Me.PageControlsWithHiddenFields)
 
             If String.IsNullOrEmpty(ControlValue) Then
-                ControlValue = gf_CleanString(ControlText.Text)
+                ' The quotes are doubled once, in lf_GetWhareClausValue.
+                ControlValue = ControlText.Text.Trim()
             End If
             Return lf_GetWhareClausValue(ControlId.Substring(3), ControlValue, tablename, _
                                          ControlText.Attributes("tablename"), ControlText.Attributes("MatchType"), ControlText.ID)
@@ -305,10 +306,10 @@ Public Class Search
                 ControlValue &= "FromDate:" & dateControl.FromDate.Value.ToShortDateString()
                 ControlValue &= ";ToDate:" & dateControl.ToDate.Value.ToShortDateString()
                 ControlId = ControlId & " >= '" & _
-                                                dateControl.FromDate.Value.Date & "' And "
+                                                dateControl.FromDate.Value.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture) & "' And "
 
                 dateSubString = dateSubString & " <= '" & _
-                                                dateControl.ToDate.Value.Date & "' "
+                                                dateControl.ToDate.Value.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture) & "' "
                 ControlId = ControlId & dateSubString
                 EitherDateHasValue = True
             ElseIf dateControl.FromDate.HasValue Then
@@ -317,7 +318,7 @@ Public Class Search
                                                 dateControl.FromDate.Value.ToShortDateString()
                 ControlValue &= "FromDate:" & dateControl.FromDate.Value.ToShortDateString()
                 ControlId = ControlId & " >= '" & _
-                                                gf_GetMeDate(dateControl.FromDate.Value.Date) & "'  "
+                                                dateControl.FromDate.Value.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture) & "'  "
                 EitherDateHasValue = True
             ElseIf dateControl.ToDate.HasValue Then
                 Current.Session(dateControl.ID) = "To^" & _
@@ -325,7 +326,7 @@ Public Class Search
                                                 dateControl.ToDate.Value.ToShortDateString()
                 ControlValue &= "ToDate:" & dateControl.ToDate.Value.ToShortDateString()
                 ControlId = ControlId & " <= '" & _
-                                                dateControl.ToDate.Value.Date & "' "
+                                                dateControl.ToDate.Value.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture) & "' "
                 EitherDateHasValue = True
             Else
                 'skip no values found
@@ -609,9 +610,6 @@ Public Class Search
         If Not String.IsNullOrEmpty(fldvalue) Then
             If fldvalue.Contains("'") Then
                 fldvalue = fldvalue.Replace("'", "''")
-                If fldvalue.IndexOf("'") <> 0 Then
-                    fldvalue = fldvalue.Substring(0, fldvalue.LastIndexOf("'") + 1)
-                End If
                 
             End If
         End If
@@ -628,7 +626,8 @@ Public Class Search
         Dim controllist As List(Of Object) = (From ct In pnl.Controls Where TypeOf ct Is Panel Select ct).ToList()
         If controllist.Count = 0 Then
             controllist.Add(pnl)
-            Return Nothing
+            searchcontrols.AddRange((From ct In pnl.Controls Where ((TypeOf ct Is LiteralControl) = False And (TypeOf ct Is Label) = False) And searchcontrols.Contains(ct) = False Select ct).ToList())
+            Return searchcontrols
         End If
         Dim li As New List(Of Object)
         For Each p As Panel In controllist
@@ -695,9 +694,10 @@ Public Class Search
                 srs.DataTable = Nothing
             End If
 
+            ' Without a reload the page's own result set is bound, or Nothing when it has none.
             If loadtable Then
                 resultDatatable = TypeHelper.gf_GetDataTable(sqlquery)
-            ElseIf Not SearchedDataTable Is Nothing Then
+            Else
                 resultDatatable = srs.DataTable
             End If
             
@@ -718,6 +718,7 @@ Public Class Search
             grid.DataBind()
 
         Catch ex As Exception
+            Throw
           
         End Try
     End Sub
@@ -806,7 +807,9 @@ Public Class Search
                     Dim sessionValueAray() As String = _
                         Current.Session(dateTimeControl.ID).ToString.Split("^")
 
-                    CType(dateTimeControl.FindControl("ddlrange"), DropDownList).SelectedItem.Text = sessionValueAray(1)
+                    Dim ddlRange As DropDownList = CType(dateTimeControl.FindControl("ddlrange"), DropDownList)
+                    Dim rangeItem As ListItem = ddlRange.Items.FindByText(sessionValueAray(1))
+                    If rangeItem IsNot Nothing Then ddlRange.SelectedIndex = ddlRange.Items.IndexOf(rangeItem)
 
                     If Current.Session(dateTimeControl.ID).ToString().Contains("Both") Then
                         CType(dateTimeControl.FindControl("txtfromdate"), TextBox).Text = AOCulture.gf_ApplyDateFormat(sessionValueAray(2))
@@ -855,16 +858,18 @@ Public Class Search
     End Function
 
     Public Shared Function gf_GetControlCaption(ByVal controlName As String) As String
-        If PageControlsCaptions.Keys.Contains(controlName) Then
-            Return PageControlsCaptions(controlName)
-        Else
-            lf_InitilizeControlCaptions()
+        SyncLock PageControlsCaptions
             If PageControlsCaptions.Keys.Contains(controlName) Then
                 Return PageControlsCaptions(controlName)
             Else
-                Return String.Empty
+                lf_InitilizeControlCaptions()
+                If PageControlsCaptions.Keys.Contains(controlName) Then
+                    Return PageControlsCaptions(controlName)
+                Else
+                    Return String.Empty
+                End If
             End If
-        End If
+        End SyncLock
     End Function
 
     Public Shared PageControlsCaptions As Dictionary(Of String, String) = _
@@ -1000,7 +1005,7 @@ Public Class Search
             captionText = gf_GetControlCaption(pageName.ToUpper.Substring(0, 2) & "_" & control.Key)
             If Not String.IsNullOrEmpty(captionText) Then
 
-                If control.Value.Contains("Date") Then
+                If control.Value.StartsWith("FromDate:") AndAlso control.Value.Contains(";ToDate:") Then
                     controlValue = control.Value.Replace("FromDate:", "")
                     controlValue = controlValue.Replace("ToDate:", "")
 
