@@ -879,6 +879,7 @@ Public Class Time_Expense
             For Each tDataRow In daTimeExpense.Tables(0).Rows
                 Try
                     Dim updateApproveTag As String = String.Empty
+                    checkapprovebool = False
 
                     ' billed or draft slips may only be billed or unbilled
                     If updatType = UpdateType.UNBILL OrElse updatType = UpdateType.BILL Then
@@ -1110,7 +1111,7 @@ Public Class Time_Expense
                         If Guid.TryParse(tDataRow("project_id").ToString, projectid) Then
                             checkstr = "select isnull(flag_approve_slips,0) as flag_approve_slips  from project_member where project_id='" & tDataRow("project_id").ToString & "' and user_id='" & sender.Session("gs_user_id").ToString & "'"
                             Dim approveFlag As String = gf_ExecuteQueryScalar(checkstr, CType(sender.Session("cnGlobal"), System.Data.SqlClient.SqlConnection))
-                            If Not (String.IsNullOrEmpty(approveFlag) OrElse approveFlag <> "0") Then Continue For
+                            If String.IsNullOrEmpty(approveFlag) OrElse approveFlag = "0" Then Continue For
                         Else
                             Continue For
                         End If
@@ -1135,7 +1136,7 @@ Public Class Time_Expense
                         If Guid.TryParse(tDataRow("project_id").ToString, projectid) Then
                             checkstr = "select isnull(flag_approve_slips,0) as flag_approve_slips  from project_member where project_id='" & tDataRow("project_id").ToString & "' and user_id='" & sender.Session("gs_user_id").ToString & "'"
                             Dim approveFlag As String = gf_ExecuteQueryScalar(checkstr, CType(sender.Session("cnGlobal"), System.Data.SqlClient.SqlConnection))
-                            If Not (String.IsNullOrEmpty(approveFlag) OrElse approveFlag <> "0") Then Continue For
+                            If String.IsNullOrEmpty(approveFlag) OrElse approveFlag = "0" Then Continue For
                         Else
                             Continue For
                         End If
@@ -1270,7 +1271,8 @@ Public Class Time_Expense
                     End If
                     tDataRow.EndEdit()
                 Catch ex As Exception
-                    ' continue with the next slip
+                    ' drop this slip's partial edits and continue with the next slip
+                    tDataRow.CancelEdit()
                 End Try
             Next tDataRow
 
@@ -1354,7 +1356,7 @@ Public Class Time_Expense
     Public Shared Sub updateBillRate(ByRef oTimeExpense As System.Data.DataRow, ByVal param As UpdateParamValue)
         Try
             Dim strBillrate As String
-            strBillrate = CType(oTimeExpense("bill_rate"), String)
+            strBillrate = oTimeExpense("bill_rate").ToString
             Dim decContractFees As Decimal = 0
 
             If Decimal.TryParse(strBillrate, decContractFees) AndAlso Decimal.Parse(oTimeExpense("bill_rate")) <> 0 Then
@@ -1368,7 +1370,7 @@ Public Class Time_Expense
 
                 Dim itemId As Guid
 
-                If oTimeExpense("slip_type_id").ToString = "2" AndAlso Guid.TryParse(oTimeExpense("account_id").ToString, itemId) Then
+                If oTimeExpense("slip_type_id").ToString = "2" AndAlso Guid.TryParse(oTimeExpense("account_code_id").ToString, itemId) Then
 
                     ' expense slip: look for a bill rate on the account code
                     If Not Guid.TryParse(param.NewValue, itemId) OrElse param.NewValue = Guid.Empty.ToString Then Return
@@ -1378,7 +1380,7 @@ Public Class Time_Expense
                     If Not accountCodeDT Is Nothing AndAlso accountCodeDT.Rows.Count > 0 Then
                         Dim strAccountCodeBR = accountCodeDT(0)("default_amount").ToString
                         If Decimal.TryParse(strAccountCodeBR, decContractFees) Then
-                            oTimeExpense("bill_rate") = dtProjectMember(0)("default_amount")
+                            oTimeExpense("bill_rate") = decContractFees
                             Return
                         End If
                     End If
@@ -1390,12 +1392,12 @@ Public Class Time_Expense
                 If Guid.TryParse(oTimeExpense("job_code_id").ToString, itemId) Then
 
                     decRate = project_job_code.gf_GetBillRate(Guid.Parse(oTimeExpense("job_code_id").ToString))
-                    If Decimal.TryParse(oTimeExpense("bill_rate"), decContractFees) AndAlso Decimal.Parse(oTimeExpense("bill_rate")) = 0 Then
+                    If Not Decimal.TryParse(strBillrate, decContractFees) OrElse decContractFees = 0 Then
 
                         ' -1 means ambiguous, 0 means no rate on the job code
                         If decRate = -1 OrElse decRate = 0 Then
                             If Not (dtProjectMember Is Nothing OrElse dtProjectMember.Rows.Count <= 0) Then
-                                If Decimal.TryParse(dtProjectMember(0)("bill_rate"), decContractFees) Then
+                                If Decimal.TryParse(dtProjectMember(0)("bill_rate").ToString, decContractFees) Then
                                     oTimeExpense("bill_rate") = dtProjectMember(0)("bill_rate")
                                 Else : oTimeExpense("bill_rate") = 0
                                 End If
@@ -1405,7 +1407,7 @@ Public Class Time_Expense
                         End If
 
                         ' still no rate: use the cost rate of the user
-                        If Decimal.Parse(oTimeExpense("bill_rate")) = 0 Then
+                        If Not Decimal.TryParse(oTimeExpense("bill_rate").ToString, decContractFees) OrElse decContractFees = 0 Then
                             Dim sqlUserCostRate As String = " SELECT user_hr.cost_rate, preferences_user_defaults.cost_rate as default_cost_rate " &
                            "  FROM user_table as usertable, user_hr, preferences_user_defaults " &
                            "  WHERE usertable.user_id = '" & oTimeExpense("user_id").ToString & "' " & _
@@ -1414,9 +1416,9 @@ Public Class Time_Expense
 
                             dtProjectMember = TypeHelper.gf_GetDataTable(sqlUserCostRate)
                             If Not (dtProjectMember Is Nothing OrElse dtProjectMember.Rows.Count <= 0) Then
-                                If Decimal.TryParse(dtProjectMember(0)("cost_rate"), decContractFees) Then
+                                If Decimal.TryParse(dtProjectMember(0)("cost_rate").ToString, decContractFees) Then
                                     oTimeExpense("bill_rate") = dtProjectMember(0)("cost_rate")
-                                ElseIf Not Decimal.TryParse(dtProjectMember(0)("default_cost_rate"), decContractFees) Then
+                                ElseIf Decimal.TryParse(dtProjectMember(0)("default_cost_rate").ToString, decContractFees) Then
                                     oTimeExpense("bill_rate") = dtProjectMember(0)("default_cost_rate")
                                 Else
                                     oTimeExpense("bill_rate") = 0
@@ -1959,7 +1961,7 @@ Public Class Time_Expense
                     objTaskType.project_task_type_id = Guid.NewGuid
 
                     objTaskType.Insert_project_task_type()
-                    Return objTaskType.pref_task_type_id
+                    Return objTaskType.project_task_type_id
                 Next
             Else
                 Return Guid.Parse(CStr(id))
@@ -2250,7 +2252,7 @@ Public Class Time_Expense
         Try
             ' time entry security component
             Dim security() As String = LorleNia.Security.gf_getSecurity(LorleNia.Security.SecModules.TimeExpense)
-            Dim sPermissionSetting As String = security(iSecurityBit)
+            Dim sPermissionSetting As String = "0"
 
             If security.Length > iSecurityBit AndAlso security(iSecurityBit) IsNot Nothing Then
                 sPermissionSetting = security(iSecurityBit)
@@ -2267,7 +2269,7 @@ Public Class Time_Expense
                 Return True
             End If
         Catch ex As Exception
-            Return True
+            Return False
         End Try
 
     End Function
@@ -2799,7 +2801,7 @@ Public Class Time_Expense
 
 
                 If ParamList.Contains("clc_total") Then
-                    gf.AddParameter("@clc_total", SqlDbType.Int, clc_total)
+                    gf.AddParameter("@clc_total", SqlDbType.Float, clc_total)
                     If Not pIsUpdate Then
                         sb.Append(", @clc_total")
                     Else
