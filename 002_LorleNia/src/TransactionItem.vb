@@ -101,7 +101,7 @@ Public Class TransactionItem
 
                 If Me.State = BoState.New Then
                     TransactionItemDALC.gf_CreateNewTransactionItem(Me, db_a, db_t)
-                ElseIf Me.State = BoState.Old Then
+                ElseIf Me.State = BoState.Old OrElse Me.State = BoState.Dirty Then
                     TransactionItemDALC.gf_UpdateTransactionItem(Me, db_a, db_t)
                 End If
                 If db_t IsNot Nothing Then
