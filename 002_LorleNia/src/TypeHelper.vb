@@ -89,6 +89,8 @@ Public Class TypeHelper
             Dim _objPropertyInfo = _typ.GetProperty(Col.Trim)
             If Not _objPropertyInfo Is Nothing Then
                 strBuilder.Append(Col.Trim & "=@" & Col.Trim & " ,")
+                Prmsqltyp = SqlDbType.Variant
+                prmvalue = If(_objPropertyInfo.GetValue(classObject, Nothing), DBNull.Value)
                 gf_SetPrmSQlTypeAndValue(classObject, _objPropertyInfo, Prmsqltyp, prmvalue)
                 _prm = New SqlClient.SqlParameter
                 _prm.SqlDbType = Prmsqltyp
