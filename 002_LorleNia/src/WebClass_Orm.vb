@@ -106,7 +106,7 @@ Public Class submittal_status_history
         ' NULL are kept too, because NULL=0 is not true in SQL.
         Dim strSQLString As String = "DELETE FROM submittal_status_history WHERE submittal_status_history_id = '" & p_id.ToString & "' AND is_system=0;"
         Dim c = New LorleNia.SQLNative()
-        c.ExecuteSql(strSQLString, False)
+        Return c.ExecuteSql(strSQLString, False) <> 0
 
     End Function
 
