@@ -86,7 +86,7 @@ Public Class document_contact
         ' The string parameter is compared, so "" counts as Nothing and the column is left
         ' unchanged in the id branch.
         If document_id <> Nothing Then
-            r("document_id") = document_id
+            r("document_id") = New Guid(document_id)
         End If
         ' An empty Guid keeps the stored contact.
         If Me.contact_id <> System.Guid.Empty Then
