@@ -84,7 +84,7 @@ Public Class document_project
         ' This is the parameter, not the property. Nothing equals "" for strings here, so it is
         ' set only in the document_id branch.
         If document_id <> Nothing Then
-            r("document_id") = document_id
+            r("document_id") = New Guid(document_id)
         End If
         If Me.project_id <> System.Guid.Empty Then
             r("project_id") = Me.project_id
