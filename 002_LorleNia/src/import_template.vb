@@ -43,7 +43,7 @@ Public Class import_template
     
     Public Property sort_order() As Integer
         Get
-            Return _sort_order
+            Return _sort_order.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _sort_order = Value
@@ -52,7 +52,7 @@ Public Class import_template
     
     Public Property ol_client_id() As Integer
         Get
-            Return _ol_client_id
+            Return _ol_client_id.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _ol_client_id = Value
