@@ -122,12 +122,13 @@ Public Class jQuery
 
     ''' <summary>
     ''' Escapes rather than strips: a quote preceded by a word character, whitespace, listed
-    ''' punctuation or another quote, and followed by a non-quote character, becomes \'. Example:
-    ''' "it's" gives "it\'s". A quote at the very start or end of the text is not matched. An empty
-    ''' string returns unchanged.
+    ''' punctuation or another quote, or standing at the start of the text, and followed by a
+    ''' non-quote character or the end of the text, becomes \'. Example: "it's" gives "it\'s". An
+    ''' empty string returns unchanged.
     ''' </summary>
     Public Shared Function RemoveSingleQuotes(pStringWithQuotes As String) As String
         Dim rgx As New Regex("(" & _
+                             "^'|" & _
                              "\w'|" & _
                              "\s'|" & _
                              "!'|" & _
@@ -158,13 +159,13 @@ Public Class jQuery
                              "\}'|" & _
                              "''" & _
                              ")" & _
-                             "[^\']")
+                             "(?=[^\']|$)")
 
         Dim vMatches As System.Text.RegularExpressions.MatchCollection = rgx.Matches(pStringWithQuotes)
-        For i As Integer = 0 To vMatches.Count - 1
-            ' Each matched text is replaced wherever it occurs, so a later identical match finds
-            ' nothing left to change.
-            pStringWithQuotes = pStringWithQuotes.Replace(vMatches(i).Value, vMatches(i).Value.Replace("'", "\'"))
+        ' Each match is replaced at its own position, from the last one back, so the earlier
+        ' positions stay valid.
+        For i As Integer = vMatches.Count - 1 To 0 Step -1
+            pStringWithQuotes = pStringWithQuotes.Remove(vMatches(i).Index, vMatches(i).Length).Insert(vMatches(i).Index, vMatches(i).Value.Replace("'", "\'"))
         Next
 
         Return pStringWithQuotes
