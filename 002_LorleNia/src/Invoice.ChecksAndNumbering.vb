@@ -126,6 +126,10 @@ Partial Public Class Invoice
         End Try
     End Function
 
+    ' One request at a time reads and advances the stored number, so two requests cannot be
+    ' handed the same one.
+    Private Shared ReadOnly invoiceNumberLock As New Object
+
     ''' <summary>
     ''' Reads the stored invoice number, returns it, and stores the next one. Example: "INV-0041"
     ''' splits at the last "-", "0041" becomes 42, and it is padded back to width 4, so "INV-0042"
@@ -138,6 +142,7 @@ Partial Public Class Invoice
         Dim delimArray As String()
         Dim newSqlNative As New SQLNative
 
+        SyncLock invoiceNumberLock
         Dim strSQL As String = "SELECT Top 1 invoice_number FROM Invoice_defaults"
         sCurrNum = newSqlNative.ExecuteScalar(strSQL)
 
@@ -214,6 +219,7 @@ Partial Public Class Invoice
 
 
         Return sCurrNum
+        End SyncLock
 
     End Function
 

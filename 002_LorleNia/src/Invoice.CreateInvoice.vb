@@ -218,18 +218,23 @@ Public Partial Class Invoice
             setDraftStatus_time_expense(objInv, "Time", "Time")
 
         Else
-            objInv.hourlyBasicSvcSQLQuery = "NULL"
-            objInv.hourlyBasicSvcTax1 = 0
-            objInv.hourlyBasicSvcTax2 = 0
-            objInv.hourlyBasicSvcTaxTotal = 0
-            objInv.hourlyBasicSvcTotal = 0
-            objInv.hourlyBasicSvcTotal_withTax = 0
+            objInv.timeSQLQuery = "NULL"
+            ' Fixed-fee methods took their basic services above whatever timeShow is, and the
+            ' time totals and taxes hold only those amounts here, so they are kept.
+            If Not (objInv.invoice_method = "Stipulated Sum" Or objInv.invoice_method = "Percent of Construction" Or objInv.invoice_method = "Unit Cost") Then
+                objInv.hourlyBasicSvcSQLQuery = "NULL"
+                objInv.hourlyBasicSvcTax1 = 0
+                objInv.hourlyBasicSvcTax2 = 0
+                objInv.hourlyBasicSvcTaxTotal = 0
+                objInv.hourlyBasicSvcTotal = 0
+                objInv.hourlyBasicSvcTotal_withTax = 0
 
-            objInv.timeTax1 = 0
-            objInv.timeTax2 = 0
-            objInv.timeTaxTotal = 0
-            objInv.timeTotal = 0
-            objInv.timeTaxTotal = 0
+                objInv.timeTax1 = 0
+                objInv.timeTax2 = 0
+                objInv.timeTaxTotal = 0
+                objInv.timeTotal = 0
+                objInv.timeTaxTotal = 0
+            End If
 
         End If
 

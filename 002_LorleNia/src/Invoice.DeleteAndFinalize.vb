@@ -148,9 +148,9 @@ Partial Public Class Invoice
                     gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), iSQL)
 
                     ' This must follow the fee update, since it reads the new
-                    ' clc_invoiced_fees_fixed. A null budget divides by 1. For example, 600 / 1500
+                    ' clc_invoiced_fees_fixed. A null or zero budget divides by 1. For example, 600 / 1500
                     ' gives 0.4.
-                    iSQL = "UPDATE project_phase SET clc_invoiced_percent = clc_invoiced_fees_fixed / ISNULL(budget_fees_fixed, 1) WHERE project_phase_id = '" + dr("project_phase_id").ToString() + "'"
+                    iSQL = "UPDATE project_phase SET clc_invoiced_percent = clc_invoiced_fees_fixed / ISNULL(NULLIF(budget_fees_fixed, 0), 1) WHERE project_phase_id = '" + dr("project_phase_id").ToString() + "'"
                     gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), iSQL)
                 End If
             Next

@@ -37,13 +37,16 @@ Partial Public Class Invoice
                     objinv.retainerFrom += dt.Rows(i)("amount") * -1
                 Else
                     objinv.retainerFromForInvoice += dt.Rows(i)("amount") * -1
-                    If objinv.showRetainer = "hide" Then
-                        objinv.payments += dt.Rows(i)("amount") * -1
-                    Else
-                        objinv.payments += objinv.retainerFrom
-                    End If
                 End If
             Next
+            ' Added to payments once, and only when a row is for this invoice.
+            If objinv.retainerFromForInvoice <> 0 Then
+                If objinv.showRetainer = "hide" Then
+                    objinv.payments += objinv.retainerFromForInvoice
+                Else
+                    objinv.payments += objinv.retainerFrom
+                End If
+            End If
         Else
             objinv.retainerFrom = 0
             objinv.retainerFromForInvoice = 0

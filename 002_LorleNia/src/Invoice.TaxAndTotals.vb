@@ -97,7 +97,7 @@ Partial Public Class Invoice
         dt = sqlnative.ExecuteSqlDatatable(strSQL)
         For idx As Integer = 0 To dt.Rows.Count - 1
 
-            iTotal += dt.Rows(idx).Item("invoiced_amount")
+            If IsNumeric(dt.Rows(idx).Item("invoiced_amount")) Then iTotal += dt.Rows(idx).Item("invoiced_amount")
 
         Next
 
