@@ -181,6 +181,7 @@ Partial Public Class CalendarEventSearch
                 Server.Transfer(NavigatePath)
             End If
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 End Class

@@ -255,7 +255,12 @@ Partial Public Class DocumentsSearch
             Else
                 Server.Transfer(strTargetURL)
             End If
+        Catch ex As Threading.ThreadAbortException
+            ' Server.Transfer ends the request this way; it is raised again after this Catch.
         Catch ex As Exception
+            ' An alert, not an error page: a search on the created-by or modified-by name, or an
+            ' extend or reduce on the contact name, fails in the query, and the user keeps the form.
+            Alert.Show("The search could not be run. Check the search fields and try again.")
         End Try
     End Sub
 

@@ -207,6 +207,7 @@ Partial Public Class RFISearch
                 Server.Transfer(sRedirectURL)
             End If
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 

@@ -60,6 +60,7 @@ Public Class SubmittalsSearch
                 pnlmain.Controls.Add(HiddenField)
             End If
         Catch ex As Exception
+            Throw
         End Try
     End Sub
     ' ****************************************************************************************************
@@ -238,6 +239,7 @@ Public Class SubmittalsSearch
             Server.Transfer(ls_SearchURL)
 
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 End Class

@@ -162,7 +162,7 @@ Public Class TransactionSearch
                 Server.Transfer(StrRedirect)
             End If
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 End Class

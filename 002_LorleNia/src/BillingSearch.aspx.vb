@@ -171,7 +171,7 @@ Public Class BillingSearch
             End If
 
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub

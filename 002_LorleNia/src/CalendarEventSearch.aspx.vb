@@ -199,7 +199,7 @@ Public Class CalendarEventSearch
 
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 

@@ -45,7 +45,7 @@ Public Class ContactSearch
                 pnlmain.Controls.Add(hndfld)
             End If
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub

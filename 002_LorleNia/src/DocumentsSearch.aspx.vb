@@ -218,14 +218,18 @@ Public Class DocumentsSearch
             ElseIf Request.QueryString("AssignDocument") = "y" Then
                 ' Server.Transfer keeps the list page on the same request and passes the
                 ' assign-document values through the query string.
-                Server.Transfer(szPageLink & "&LogPage=" & Request.QueryString("LogPage") & "&cancel=" & Request.QueryString("cancel") & "&_id=" & Request.QueryString("_id") & "&AssignDocument=y&LogID=" & Request.QueryString("LogID") & "&PName=" & Request.QueryString("PName") & "") 'ADDED CANCEL ON 25-11-2011
+                Server.Transfer(szPageLink & "&LogPage=" & Server.UrlEncode(Request.QueryString("LogPage")) & "&cancel=" & Server.UrlEncode(Request.QueryString("cancel")) & "&_id=" & Server.UrlEncode(Request.QueryString("_id")) & "&AssignDocument=y&LogID=" & Server.UrlEncode(Request.QueryString("LogID")) & "&PName=" & Server.UrlEncode(Request.QueryString("PName")) & "") 'ADDED CANCEL ON 25-11-2011
             Else
                 Server.Transfer(szPageLink)
             End If
 
 
+        Catch ex As Threading.ThreadAbortException
+            ' Server.Transfer ends the request this way; it is raised again after this Catch.
         Catch ex As Exception
-
+            ' An alert, not an error page: a search on the created-by or modified-by name, or an
+            ' extend or reduce on the contact name, fails in the query, and the user keeps the form.
+            Alert.Show("The search could not be run. Check the search fields and try again.")
         End Try
     End Sub
 End Class

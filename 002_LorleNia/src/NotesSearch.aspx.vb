@@ -181,6 +181,7 @@ Public Class NotesSearch
                 Server.Transfer(SearchPagePath)
             End If
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 

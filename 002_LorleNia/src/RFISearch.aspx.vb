@@ -169,7 +169,7 @@ Public Class RFISearch
             End If
 
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub

@@ -210,7 +210,7 @@ Partial Public Class TimeSearch
                 End If
             End If
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub

@@ -141,7 +141,7 @@ Public Class TransactionSearch
             Server.Transfer(sRedirectURL)
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 End Class
