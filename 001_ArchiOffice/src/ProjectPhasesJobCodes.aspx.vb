@@ -44,6 +44,7 @@ Partial Public Class ProjectPhasesJobCodes
                 AOCulture.gf_SaveUserPageView(Me, LorleNia.Security.SecModules.Preferances, "Phases:ProjectPhasesJobCodes", "")
             End If
         Catch Ex As Exception
+            Alert.Show("The phases and job codes could not be loaded.")
         Finally
             AOCulture.gf_AddDateFormatAndCurrencyInfo(Me)
         End Try
@@ -358,15 +359,7 @@ Partial Public Class ProjectPhasesJobCodes
         Call fp_DeletPhaseJobCodes(treeviewPhases.SelectedNode.Value)
 
         vVal = treeviewPhases.SelectedNode
-        If treeviewPhases.SelectedNode.Parent Is Nothing Then
-            For Each nVal In treeviewPhases.SelectedNode.ChildNodes
-                nVal.Selected = True
-                fp_DeletePhase(nVal.Value)
-                Call fp_DeletPhaseJobCodes(nVal.Value)
-                Call fp_DeletPhaseTasks(nVal.Value)
-                Call fp_FindChildren()
-            Next
-        End If
+        Call fp_DeletePhaseChildren(treeviewPhases.SelectedNode.Value)
         vVal.Selected = True
 
         nVal = treeviewPhases.SelectedNode
@@ -395,6 +388,18 @@ Partial Public Class ProjectPhasesJobCodes
 
         _p.Delete_pref_phases(System.Guid.Parse(pPhaseId))
 
+    End Sub
+
+    ' Sub-phases at every depth, with their tasks and job-code links (read from the database, as
+    ' the tree fills its nodes on demand).
+    Private Sub fp_DeletePhaseChildren(ByVal pParentId As String)
+        Dim _dt As DataTable = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), "SELECT pref_phase_id FROM pref_phases WHERE parent_id='" + fp_SqlGuid(pParentId) + "'")
+        For Each _row As DataRow In _dt.Rows
+            fp_DeletePhaseChildren(_row("pref_phase_id").ToString)
+            fp_DeletePhase(_row("pref_phase_id").ToString)
+            Call fp_DeletPhaseJobCodes(_row("pref_phase_id").ToString)
+            Call fp_DeletPhaseTasks(_row("pref_phase_id").ToString)
+        Next
     End Sub
 
     Sub fp_ClearControls()
@@ -642,16 +647,12 @@ Partial Public Class ProjectPhasesJobCodes
         Dim nVal As TreeNode
         Dim _jc As New pref_job_codes()
 
-        If treeviewJobCodes.SelectedNode.Parent Is Nothing Then 'if no parent found
-            For Each nVal In treeviewJobCodes.SelectedNode.ChildNodes
-                _jc.Delete_pref_job_codes(System.Guid.Parse(nVal.Value))
-            Next
-        End If
+        Call fp_DeleteJobCodeChildren(treeviewJobCodes.SelectedNode.Value)
 
         _jc.Delete_pref_job_codes(System.Guid.Parse(treeviewJobCodes.SelectedNode.Value))
         If treeviewJobCodes.SelectedNode.Parent IsNot Nothing Then
             Dim _sSql As String
-            _sSql = "SELECT COUNT(pref_phase_id) FROM pref_phases WHERE parent_id='" + fp_SqlGuid(treeviewJobCodes.SelectedNode.Parent.Value) + "'"
+            _sSql = "SELECT COUNT(pref_job_code_id) FROM pref_job_codes WHERE parent_id='" + fp_SqlGuid(treeviewJobCodes.SelectedNode.Parent.Value) + "'"
             _sSql = mdlData.gf_ExecuteQueryScalar(_sSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
             If CInt(_sSql) = 0 Then
                 Dim parentJobCode As New pref_job_codes
@@ -670,6 +671,16 @@ Partial Public Class ProjectPhasesJobCodes
 
         fp_JobCodeClearControls()
         LoadTemplateJobcodes()
+    End Sub
+
+    ' Sub-codes at every depth (read from the database, as the tree fills its nodes on demand).
+    Private Sub fp_DeleteJobCodeChildren(ByVal pParentId As String)
+        Dim _jc As New pref_job_codes()
+        Dim _dt As DataTable = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), "SELECT pref_job_code_id FROM pref_job_codes WHERE parent_id='" + fp_SqlGuid(pParentId) + "'")
+        For Each _row As DataRow In _dt.Rows
+            fp_DeleteJobCodeChildren(_row("pref_job_code_id").ToString)
+            _jc.Delete_pref_job_codes(System.Guid.Parse(_row("pref_job_code_id").ToString))
+        Next
     End Sub
 
     Sub fp_JobCodeClearControls()
@@ -833,6 +844,8 @@ Partial Public Class ProjectPhasesJobCodes
                 treeviewJobCodes.Visible = If(treeviewPhases.SelectedNode.PopulateOnDemand, False, True)
             End If
         Catch Ex As Exception
+            fp_ClearControls()
+            Alert.Show("The selected phase could not be loaded.")
         End Try
 
     End Sub
@@ -1196,15 +1209,20 @@ Partial Public Class ProjectPhasesJobCodes
 
         'get sortorder of parent
         If _node.Parent Is Nothing Then
-            ls_parent_id = " AND parent_id IS NULL"
+            ls_parent_id = " AND parent_id IS NULL AND pref_project_types_id = '" + fp_SqlGuid(ViewState("ID").ToString) + "'"
         Else
             ls_parent_id = " AND parent_id = '" + fp_SqlGuid(_node.Parent.Value) + "'"
         End If
 
+        ' The nearest sibling above or below; sort orders need not be consecutive.
         If sortType = "MoveUp" Then
-            lsSortOrder = CInt(lsSelSortOrder) - 1
+            lsSql = "SELECT MAX(sort_order) FROM " & pTable & " WHERE sort_order < " & CInt(lsSelSortOrder) & ls_parent_id + ";"
         Else
-            lsSortOrder = CInt(lsSelSortOrder) + 1
+            lsSql = "SELECT MIN(sort_order) FROM " & pTable & " WHERE sort_order > " & CInt(lsSelSortOrder) & ls_parent_id + ";"
+        End If
+        lsSortOrder = mdlData.gf_ExecuteQueryScalar(lsSql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+        If lsSortOrder = "" Then
+            Exit Sub
         End If
 
         lsSql = "SELECT " & _for & " FROM " & pTable & " WHERE sort_order='" & lsSortOrder & "'" & ls_parent_id + ";"

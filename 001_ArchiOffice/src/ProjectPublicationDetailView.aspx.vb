@@ -58,7 +58,7 @@ Public Class ProjectPublicationDetailView
             txt_Year.Text = dt.Rows(0)("publication_year").ToString()
             txt_Page.Text = dt.Rows(0)("page_number").ToString()
         Catch ex As Exception
-
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "loaderror", "alert('The publication could not be loaded.');", True)
         End Try
     End Sub
     Private Sub fp_FillGridProjectPublication()
@@ -141,6 +141,7 @@ Public Class ProjectPublicationDetailView
 
                 obj.Update_project_publication(Guid.Parse(e.Item.Cells(0).Text))
                 ViewState("ProjectPublicationID") = Guid.Parse(e.Item.Cells(0).Text)
+                hdn_ProjectPublicationID.Value = Guid.Parse(e.Item.Cells(0).Text).ToString()
                 fp_FillGridProjectPublication()
                 fp_FillProjectPublicationData()
             End If

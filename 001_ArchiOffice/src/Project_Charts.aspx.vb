@@ -127,11 +127,15 @@ Public Class ChartDetail
 
             If empl <> "" Then
                 txtPrincipal.Text = empl.Split(",").Length.ToString + " Users(s) Selected"
+                hdn_selectedPrincipalCount.Value = "0"
                 For i As Integer = 0 To (empl.Split(",").Length - 1)
 
-                    chkPrincipal.Items(chkPrincipal.Items.IndexOf(chkPrincipal.Items.FindByValue(empl.Split(",")(i)))).Selected = True
+                    Dim savedItem As ListItem = chkPrincipal.Items.FindByValue(empl.Split(",")(i))
+                    If savedItem IsNot Nothing Then
+                        savedItem.Selected = True
+                        hdn_selectedPrincipalCount.Value = CType(hdn_selectedPrincipalCount.Value, Double) + 1
+                    End If
                     Me.ViewState("fb_HasSavedFilters") = True
-                    hdn_selectedPrincipalCount.Value = CType(hdn_selectedPrincipalCount.Value, Double) + 1
                 Next
             End If
 
@@ -200,7 +204,7 @@ Public Class ChartDetail
 
                     If dateRange.FromDate IsNot Nothing AndAlso dateRange.ToDate IsNot Nothing Then
                         If dateRange.FromDate.Value.ToString <> "" AndAlso dateRange.ToDate.Value.ToString <> "" Then
-                            Me.ViewState("Invoiced") = (Me.ViewState("Invoiced").ToString).Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate) & "' AND ")
+                            Me.ViewState("Invoiced") = (Me.ViewState("Invoiced").ToString).Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
                         End If
 
 
@@ -242,9 +246,9 @@ Public Class ChartDetail
 
                     If dateRange.FromDate IsNot Nothing AndAlso dateRange.ToDate IsNot Nothing Then
                         If dateRange.FromDate.Value.ToString <> "" AndAlso dateRange.ToDate.Value.ToString <> "" Then
-                            Me.ViewState("UnionQuery") = (Me.ViewState("UnionQuery").ToString).Replace("WHERE", "WHERE TE.slip_date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate) & "' AND ")
-                            Me.ViewState("Charge") = (Me.ViewState("Charge").ToString).Replace("WHERE", "WHERE TE.slip_date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate) & "' AND ")
-                            Me.ViewState("NoCharge") = (Me.ViewState("NoCharge").ToString).Replace("WHERE", "WHERE TE.slip_date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate) & "' AND ")
+                            Me.ViewState("UnionQuery") = (Me.ViewState("UnionQuery").ToString).Replace("WHERE", "WHERE TE.slip_date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
+                            Me.ViewState("Charge") = (Me.ViewState("Charge").ToString).Replace("WHERE", "WHERE TE.slip_date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
+                            Me.ViewState("NoCharge") = (Me.ViewState("NoCharge").ToString).Replace("WHERE", "WHERE TE.slip_date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
                         End If
                     End If
                     If chkPrincipal.SelectedItem IsNot Nothing Then
@@ -283,17 +287,20 @@ Public Class ChartDetail
                 chargeHours.Color = System.Drawing.ColorTranslator.FromHtml("#2F9143")
                 chargeHours.BackGradientStyle = DataVisualization.Charting.GradientStyle.TopBottom
                 chargeHours.BackSecondaryColor = System.Drawing.ColorTranslator.FromHtml("#96C440")
-                While reader1.Read
-                    'Index of charge hour(per employee) in the table(table[0])
-                    k = dt.Rows.IndexOf(dt.Select("MyMonthName='" + reader1("MyMonthName") + "'")(0))
+                Try
+                    While reader1.Read
+                        'Index of charge hour(per employee) in the table(table[0])
+                        k = dt.Rows.IndexOf(dt.Select("MyMonthName='" + reader1("MyMonthName") + "'")(0))
 
 
-                    chargeHours.Points(k).SetValueY(reader1("Hours"))
-                    chargeHours.Points(k).ToolTip = reader1("Hours")
+                        chargeHours.Points(k).SetValueY(reader1("Hours"))
+                        chargeHours.Points(k).ToolTip = reader1("Hours")
 
 
-                End While
-                reader1.Close()
+                    End While
+                Finally
+                    reader1.Close()
+                End Try
 
 
                 Dim reader2 = nativeSql.ExecuteSqlReader(Me.ViewState("NoCharge"))
@@ -346,9 +353,9 @@ Public Class ChartDetail
                 If ((Request(postEventSourceID) IsNot Nothing) AndAlso Request(postEventSourceID).Equals("btnSaveFilters")) OrElse (Me.ViewState("fb_HasSavedFilters") = True) Then
                     If dateRange.FromDate IsNot Nothing AndAlso dateRange.ToDate IsNot Nothing Then
                         If dateRange.FromDate.Value.ToString <> "" AndAlso dateRange.ToDate.Value.ToString <> "" Then
-                            Me.ViewState("Charge") = (Me.ViewState("Charge").ToString).Replace("WHERE  TE.ol_client_id = 1", "WHERE  TE.ol_client_id = 1 AND TE.Slip_Date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate) & "' ").Replace("WHERE  T.ol_client_id = 1", "WHERE  T.ol_client_id = 1 AND T.Slip_Date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate) & "' ")
-                            Me.ViewState("NoCharge") = (Me.ViewState("NoCharge").ToString).Replace("WHERE  TE.ol_client_id = 1", "WHERE  TE.ol_client_id = 1 AND TE.Slip_Date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate) & "' ").Replace("WHERE  T.ol_client_id = 1", "WHERE  T.ol_client_id = 1 AND T.Slip_Date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate) & "' ")
-                            Me.ViewState("UnionQuery") = (Me.ViewState("UnionQuery").ToString).Replace("WHERE  TE.ol_client_id = 1", "WHERE  TE.ol_client_id = 1 AND TE.Slip_Date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate) & "' ").Replace("WHERE  T.ol_client_id = 1", "WHERE  T.ol_client_id = 1 AND T.Slip_Date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate) & "' ")
+                            Me.ViewState("Charge") = (Me.ViewState("Charge").ToString).Replace("WHERE  TE.ol_client_id = 1", "WHERE  TE.ol_client_id = 1 AND TE.Slip_Date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' ").Replace("WHERE  T.ol_client_id = 1", "WHERE  T.ol_client_id = 1 AND T.Slip_Date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' ")
+                            Me.ViewState("NoCharge") = (Me.ViewState("NoCharge").ToString).Replace("WHERE  TE.ol_client_id = 1", "WHERE  TE.ol_client_id = 1 AND TE.Slip_Date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' ").Replace("WHERE  T.ol_client_id = 1", "WHERE  T.ol_client_id = 1 AND T.Slip_Date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' ")
+                            Me.ViewState("UnionQuery") = (Me.ViewState("UnionQuery").ToString).Replace("WHERE  TE.ol_client_id = 1", "WHERE  TE.ol_client_id = 1 AND TE.Slip_Date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' ").Replace("WHERE  T.ol_client_id = 1", "WHERE  T.ol_client_id = 1 AND T.Slip_Date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' ")
 
                         End If
                     End If
@@ -444,9 +451,11 @@ Public Class ChartDetail
                 If ((Request(postEventSourceID) IsNot Nothing) AndAlso Request(postEventSourceID).Equals("btnSaveFilters")) OrElse (Me.ViewState("fb_HasSavedFilters") = True) Then
                     If dateRange.FromDate IsNot Nothing AndAlso dateRange.ToDate IsNot Nothing Then
                         If dateRange.FromDate.Value.ToString <> "" AndAlso dateRange.ToDate.Value.ToString <> "" Then
-                            Me.ViewState("Charge") = (Me.ViewState("Charge").ToString).Replace("WHERE", "WHERE TE.Slip_Date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate) & "' AND ")
-                            Me.ViewState("NoCharge") = (Me.ViewState("NoCharge").ToString).Replace("WHERE", "WHERE TE.Slip_Date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate) & "' AND ")
-                            Me.ViewState("UnionQuery") = (Me.ViewState("UnionQuery").ToString).Replace("WHERE", "WHERE TE.Slip_Date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate) & "' AND ")
+                            Me.ViewState("Charge") = (Me.ViewState("Charge").ToString).Replace("WHERE", "WHERE TE.Slip_Date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
+                            Me.ViewState("NoCharge") = (Me.ViewState("NoCharge").ToString).Replace("WHERE", "WHERE TE.Slip_Date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
+                            Me.ViewState("UnionQuery") = (Me.ViewState("UnionQuery").ToString).Replace("WHERE", "WHERE TE.Slip_Date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
+                            Me.ViewState("Reimbursable") = (Me.ViewState("Reimbursable").ToString).Replace("WHERE", "WHERE TE.Slip_Date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
+                            Me.ViewState("NonReimbursable") = (Me.ViewState("NonReimbursable").ToString).Replace("WHERE", "WHERE TE.Slip_Date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
 
                         End If
                     End If
@@ -467,6 +476,8 @@ Public Class ChartDetail
                         Me.ViewState("Charge") = (Me.ViewState("Charge").ToString).Replace("WHERE", "WHERE TE.User_ID  IN(" & strpd & " ) AND ")
                         Me.ViewState("NoCharge") = (Me.ViewState("NoCharge").ToString).Replace("WHERE", "WHERE TE.User_ID  IN(" & strpd & " ) AND ")
                         Me.ViewState("UnionQuery") = (Me.ViewState("UnionQuery").ToString).Replace("WHERE", "WHERE TE.User_ID  IN(" & strpd & " ) AND ")
+                        Me.ViewState("Reimbursable") = (Me.ViewState("Reimbursable").ToString).Replace("WHERE", "WHERE TE.User_ID  IN(" & strpd & " ) AND ")
+                        Me.ViewState("NonReimbursable") = (Me.ViewState("NonReimbursable").ToString).Replace("WHERE", "WHERE TE.User_ID  IN(" & strpd & " ) AND ")
 
                     End If
                     feesChargeHours.Points.Clear()
@@ -575,9 +586,9 @@ Public Class ChartDetail
                 If ((Request(postEventSourceID) IsNot Nothing) AndAlso Request(postEventSourceID).Equals("btnSaveFilters")) OrElse (Me.ViewState("fb_HasSavedFilters") = True) Then
                     If dateRange.FromDate IsNot Nothing AndAlso dateRange.ToDate IsNot Nothing Then
                         If dateRange.FromDate.Value.ToString <> "" AndAlso dateRange.ToDate.Value.ToString <> "" Then
-                            Me.ViewState("Gross") = (Me.ViewState("Gross").ToString).Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate) & "' AND ")
-                            Me.ViewState("Cost") = (Me.ViewState("Cost").ToString).Replace("WHERE", "WHERE TE.Slip_Date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate) & "' AND ")
-                            Me.ViewState("UnionQuery") = (Me.ViewState("UnionQuery").ToString).Replace("WHERE  I.ol_client_id = 1 AND", "WHERE  I.ol_client_id = 1 AND I.invoice_date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate) & "'  AND ").Replace("WHERE TE.ol_client_id = 1 AND", "WHERE TE.ol_client_id = 1 AND  TE.slip_date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate) & "' AND ")
+                            Me.ViewState("Gross") = (Me.ViewState("Gross").ToString).Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
+                            Me.ViewState("Cost") = (Me.ViewState("Cost").ToString).Replace("WHERE", "WHERE TE.Slip_Date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
+                            Me.ViewState("UnionQuery") = (Me.ViewState("UnionQuery").ToString).Replace("WHERE  I.ol_client_id = 1 AND", "WHERE  I.ol_client_id = 1 AND I.invoice_date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "'  AND ").Replace("WHERE TE.ol_client_id = 1 AND", "WHERE TE.ol_client_id = 1 AND  TE.slip_date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
 
                         End If
                     End If
@@ -668,9 +679,9 @@ Public Class ChartDetail
                 If ((Request(postEventSourceID) IsNot Nothing) AndAlso Request(postEventSourceID).Equals("btnSaveFilters")) OrElse (Me.ViewState("fb_HasSavedFilters") = True) Then
                     If dateRange.FromDate IsNot Nothing AndAlso dateRange.ToDate IsNot Nothing Then
                         If dateRange.FromDate.ToString <> "" AndAlso dateRange.ToDate.ToString <> "" Then
-                            Me.ViewState("FullQuery_Payments") = (Me.ViewState("FullQuery_Payments").ToString).Replace("WHERE", "WHERE T.transaction_date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate) & "' AND ")
-                            Me.ViewState("FullQuery_Retainer") = (Me.ViewState("FullQuery_Retainer").ToString).Replace("WHERE", "WHERE T.transaction_date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate) & "' AND ")
-                            Me.ViewState("Unionquery") = (Me.ViewState("Unionquery").ToString).Replace("WHERE", "WHERE T.transaction_date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate) & "' AND ")
+                            Me.ViewState("FullQuery_Payments") = (Me.ViewState("FullQuery_Payments").ToString).Replace("WHERE", "WHERE T.transaction_date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
+                            Me.ViewState("FullQuery_Retainer") = (Me.ViewState("FullQuery_Retainer").ToString).Replace("WHERE", "WHERE T.transaction_date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
+                            Me.ViewState("Unionquery") = (Me.ViewState("Unionquery").ToString).Replace("WHERE", "WHERE T.transaction_date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
                         End If
                     End If
                     If chkExcludeThisMonth.Checked Then
@@ -682,10 +693,12 @@ Public Class ChartDetail
                     If chkPrincipal.SelectedItem IsNot Nothing Then
                         Dim strpd As String = ""
                         For Each li In chkPrincipal.Items
-                            If strpd = "" Then
-                                strpd += "'" & Replace(li.ToString, "'", "''") & "'"
-                            Else
-                                strpd += ",'" & Replace(li.ToString, "'", "''") & "'"
+                            If li.Selected Then
+                                If strpd = "" Then
+                                    strpd += "'" & Replace(li.ToString, "'", "''") & "'"
+                                Else
+                                    strpd += ",'" & Replace(li.ToString, "'", "''") & "'"
+                                End If
                             End If
                         Next
                         Me.ViewState("FullQuery_Payments") = (Me.ViewState("FullQuery_Payments").ToString).Replace("WHERE", "WHERE  P.department  IN(" & strpd & " ) AND ")
@@ -839,14 +852,14 @@ Public Class ChartDetail
                 preview_chart.Series.Add(sixtyninety)
                 preview_chart.Series.Add(nintyUp)
 
-                preview_chart.ChartAreas("chartArea").AxisX.Title = "Month/Year"
+                preview_chart.ChartAreas("chartArea").AxisX.Title = "Age (Days)"
                 preview_chart.ChartAreas("chartArea").AxisY.Title = AOCulture.gf_getCurrencySymbol() & " Invoiced"
                 preview_chart.ChartAreas("chartArea").AxisX.MajorGrid.Enabled = False
 
             End If
 
-        Catch
-
+        Catch ex As Exception
+            System.Diagnostics.Trace.TraceError("Project chart: " & ex.ToString())
         End Try
 
     End Sub

@@ -26,7 +26,7 @@ Public Class TimeExpense
 #Region "Chart Methods"
     ''' <summary>
     ''' Draws only for the ENTERPRISE product flavour; otherwise the chart stays empty. The result
-    ''' is always Nothing. Any exception is swallowed after the reader is closed, so a failing query
+    ''' is always Nothing. Any exception is logged after the reader is closed, so a failing query
     ''' leaves a partly built or empty chart.
     ''' </summary>
     Private Function fp_BuildTimeExpenseChart()
@@ -292,8 +292,9 @@ Public Class TimeExpense
 
         Catch ex As Exception
             ' A reader left open by a failing read loop is closed here; the exception itself is
-            ' discarded.
+            ' written to the trace log.
             If Not rdr Is Nothing Then rdr.Close()
+            System.Diagnostics.Trace.TraceError("TimeExpense chart: " & ex.ToString())
 
         Finally
 
