@@ -43,7 +43,10 @@ Public Class DocumentList
 
         If Page.IsPostBack AndAlso Not IsNothing(Request.Form(postEventSourceID)) Then
             If Request.Form(postEventSourceID).Trim = "Link" Or Request.Form(postEventSourceID).Trim = "Both" Then
-                Call fp_DeleteDocumentFromGrid(Request.Form(postEventSourceID).Trim)
+                ' The delete right is checked here as well as in grdDocus_RowDataBound.
+                If Session("DocSec")(0) <> "0" Then
+                    Call fp_DeleteDocumentFromGrid(Request.Form(postEventSourceID).Trim)
+                End If
             ElseIf Request.Form(postEventSourceID).Trim = "_refreshGrid" Then
                 If Me.ViewState("FindAll") = True Then
                     lf_BindGrid(True)

@@ -400,7 +400,7 @@ Public Class Expense
             If Not LorleNia.Security.gf_GetOneSecurity(LorleNia.Security.SecModules.TimeExpense, "view_all") Then
                 ls_SQL += " AND Time_Expense.user_id ='" & Session("gs_user_id").ToString() & "' "
             End If
-            ls_SQL += "ORDER BY Slip_Date,Time_Expense.create_date DESC;"
+            ls_SQL += "ORDER BY Time_Expense.Slip_Date,Time_Expense.create_date DESC;"
             sqlCmd.CommandText = ls_SQL
             Dim da As New SqlDataAdapter(sqlCmd)
             dt = New DataTable
@@ -429,7 +429,7 @@ Public Class Expense
                 txtSlipDateheader.Text = AOCulture.gf_ApplyDateFormat(Date.Parse(Split(HiddenContextDayDate.Value, "*")(0)))
             End If
 
-            If dt Is Nothing OrElse dt.Rows.Count = 0 Then
+            If dt Is Nothing OrElse dt.Rows.Count = 0 OrElse hasdata Then
                 Session("slipsid") = "'" & 1 & "'"
             ElseIf dt.Rows.Count > 0 Then
                 'when there is no data avoid assigning 1 to slipsid

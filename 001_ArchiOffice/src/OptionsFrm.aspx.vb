@@ -447,8 +447,8 @@ Public Class OptionsFrm
                         oTEItem.flag_tax1 = 1
                         oTEItem.flag_tax2 = 0
                     Case "slip_specific"
-                        ' The slip's job_code_id must match a row in dtProjectJobCode. Otherwise
-                        ' Select returns an empty array and indexing it throws.
+                        ' A slip whose job code matches no row is skipped.
+                        If dtProjectJobCode.Select("project_job_code_id = '" & tmr.Item("job_code_id").ToString & "'").Length = 0 Then Continue For
                         Dim JobcodeRow As DataRow = dtProjectJobCode.Select("project_job_code_id = '" & tmr.Item("job_code_id").ToString & "'")(0)
                         If IsNumeric(JobcodeRow.Item("tax_slipspecific_rate") & "") Then
                             ' A slip_type_id of 1 takes tax_rate_time; any other slip type takes
@@ -466,7 +466,7 @@ Public Class OptionsFrm
                         oTEItem.flag_tax1 = 1
                         oTEItem.flag_tax2 = 0
                     Case "two_rates"
-                        If tmr.Item("job_code_id") = Nothing Then Continue For
+                        If IsDBNull(tmr.Item("job_code_id")) OrElse dtProjectJobCode.Select("project_job_code_id = '" & tmr.Item("job_code_id").ToString & "'").Length = 0 Then Continue For
                         Dim JobcodeRow As DataRow = dtProjectJobCode.Select("project_job_code_id = '" & tmr.Item("job_code_id").ToString & "'")(0)
                         If JobcodeRow.Item("tax_tworates_userate1") = 1 Then
                             oTEItem.tax1 = sngTax1

@@ -134,7 +134,7 @@ Partial Public Class Project_Documents
                 Match_SPhysicalFiles(tvDocuments.SelectedNode, lsPath, ldt_grid, "False")
             End If
             grid.PageSize = Integer.Parse(ddrowsel.SelectedValue)
-            If IsNothing(ldt_grid) Or ldt_grid.Rows.Count = 0 Then
+            If IsNothing(ldt_grid) OrElse ldt_grid.Rows.Count = 0 Then
                 grid.AllowPaging = False
             Else
                 grid.AllowPaging = True

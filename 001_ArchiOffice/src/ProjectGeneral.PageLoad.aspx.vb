@@ -93,7 +93,11 @@ Partial Public Class ProjectGeneral
             If Page.IsPostBack AndAlso Not IsNothing(Request.Form(postEventSourceID)) Then
 
                 If Request.Form(postEventSourceID).Trim = "Link" Or Request.Form(postEventSourceID).Trim = "Both" Then
-                    fp_DeleteDocumentFromGrid(Request.Form(postEventSourceID).Trim)
+                    ' The delete right is checked here as in gridProjectPhoto_ItemDataBound (HOST mode has no check there).
+                    If Session("Mode") <> "HOST" AndAlso Session("DocSec") Is Nothing Then Session("DocSec") = LorleNia.Security.gf_getSecurity(LorleNia.Security.SecModules.Documents)
+                    If Session("Mode") = "HOST" OrElse Session("DocSec")(0) <> "0" Then
+                        fp_DeleteDocumentFromGrid(Request.Form(postEventSourceID).Trim)
+                    End If
                 Else
                     If (Request.Form(postEventSourceID) = "DocDeleted" AndAlso Session("Mode") = "HOST") Then
                         fp_FillProjectPhotoGrid(String.Empty)
@@ -228,8 +232,8 @@ Partial Public Class ProjectGeneral
         Dim row() As DataRow = dtBasic.Select("node_has_children=1")
 
         For i As Integer = 0 To row.Length - 1
-            row(i).Item("clc_qv_cost") = Val(dtTime.Compute("SUM(clc_qv_cost)", "parent_id='" + row(i).Item("project_phase_id").ToString + "'") & "")
-            row(i).Item("clc_qv_billed") = Val(dtTime.Compute("SUM(clc_qv_billed)", "parent_id='" + row(i).Item("project_phase_id").ToString + "'") & "")
+            row(i).Item("clc_qv_cost") = Val(dtTime.Compute("SUM(clc_qv_cost)", "parent_id='" + row(i).Item("project_phase_id").ToString + "' AND node_has_children=0") & "")
+            row(i).Item("clc_qv_billed") = Val(dtTime.Compute("SUM(clc_qv_billed)", "parent_id='" + row(i).Item("project_phase_id").ToString + "' AND node_has_children=0") & "")
             row(i).Item("clc_qv_remaining") = Val(dtTime.Compute("SUM(clc_qv_remaining)", "parent_id='" + row(i).Item("project_phase_id").ToString + "' AND node_has_children=0") & "")
             row(i).Item("TotalHours") = Val(dtTime.Compute("SUM(TotalHours)", "parent_id='" + row(i).Item("project_phase_id").ToString + "'  AND node_has_children=0") & "")
             row(i).Item("BudgetedHours") = Val(dtTime.Compute("SUM(BudgetedHours)", "parent_id='" + row(i).Item("project_phase_id").ToString + "'  AND node_has_children=0") & "")

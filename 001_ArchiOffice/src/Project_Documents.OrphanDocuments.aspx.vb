@@ -14,9 +14,10 @@ Partial Public Class Project_Documents
                 ViewState("OrderBy") = "document_date ASC"
             Else
                 ' The saved setting reads "column index|header CSS class|order expression", so
-                ' "2|sortAsc|title ASC" sorts by title ASC and styles column 2. Any malformed
-                ' value is swallowed below, keeping whatever OrderBy was already set.
-                ViewState("OrderBy") = sVals.Split("|"c)(2)
+                ' "2|sortAsc|title ASC" sorts by title ASC and styles column 2. When no column
+                ' matched it reads "|order expression": the order expression is the last part
+                ' and the empty index is swallowed below.
+                ViewState("OrderBy") = sVals.Split("|"c)(sVals.Split("|"c).Length - 1)
                 Dim iCol As Integer = CInt(sVals.Split("|"c)(0))
                 grid.Columns(iCol).HeaderStyle.CssClass = sVals.Split("|"c)(1)
             End If
