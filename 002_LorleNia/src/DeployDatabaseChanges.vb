@@ -238,7 +238,7 @@ Public Class DeployDatabaseChanges
         Catch ex As Exception
             Return False
         End Try
-        Return False
+        Return True
     End Function
     Private Shared Function fp_MarkBillFlagForParents()
         Dim lrows_data As New DataTable

@@ -470,8 +470,8 @@ Public Module mdlReports
 
             Dim lAppVirturalPath = System.Web.HttpRuntime.AppDomainAppVirtualPath
 
-            If String.IsNullOrWhiteSpace(lAppVirturalPath) Then
-                lAppVirturalPath &= "/"
+            If String.IsNullOrWhiteSpace(lAppVirturalPath) OrElse lAppVirturalPath = "/" Then
+                lAppVirturalPath = ""
             End If
 
             'Host URL: http://<server name>
@@ -490,8 +490,8 @@ Public Module mdlReports
 
                 Dim lAppVirturalPath = System.Web.HttpRuntime.AppDomainAppVirtualPath
 
-                If String.IsNullOrWhiteSpace(lAppVirturalPath) Then
-                    lAppVirturalPath &= "/"
+                If String.IsNullOrWhiteSpace(lAppVirturalPath) OrElse lAppVirturalPath = "/" Then
+                    lAppVirturalPath = ""
                 End If
 
                 'Analytics URL: http://<server name>/<company DB>
@@ -520,8 +520,8 @@ Public Module mdlReports
 
                     Dim lAppVirturalPath = System.Web.HttpRuntime.AppDomainAppVirtualPath
 
-                    If String.IsNullOrWhiteSpace(lAppVirturalPath) Then
-                        lAppVirturalPath &= "/"
+                    If String.IsNullOrWhiteSpace(lAppVirturalPath) OrElse lAppVirturalPath = "/" Then
+                        lAppVirturalPath = ""
                     End If
 
                     'Analytics URL: http://<server name>/<company DB>

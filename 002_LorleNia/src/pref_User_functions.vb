@@ -92,9 +92,10 @@ Public Class pref_User_functions
                     .Parameters.Add(New SqlParameter("@event_id", SqlDbType.Decimal)).Value = Decimal.Parse(syncid)
                     .Parameters.Add(New SqlParameter("@flag_for_search", SqlDbType.Int)).Value = isActive
                 ElseIf UsersyncType = UserSync.email Then
-                    .CommandText = "insert into user_sync_email(user_sync_email_id,user_id,email_id) values(@user_sync_email_id,@user_id,@email_id)"
+                    .CommandText = "insert into user_sync_email(user_sync_email_id,user_id,email_id,flag_for_search) values(@user_sync_email_id,@user_id,@email_id,@flag_for_search)"
                     .Parameters.Add(New SqlParameter("@user_sync_email_id", SqlDbType.UniqueIdentifier)).Value = Guid.NewGuid
                     .Parameters.Add(New SqlParameter("@email_id", SqlDbType.UniqueIdentifier)).Value = Guid.Parse(syncid)
+                    .Parameters.Add(New SqlParameter("@flag_for_search", SqlDbType.Int)).Value = isActive
                 End If
 
                 .Parameters.Add(New SqlParameter("@user_id", SqlDbType.UniqueIdentifier)).Value = user_id
@@ -592,7 +593,7 @@ Public Class pref_User_functions
             If txtStart.Text.Trim <> "" Then
                 lsName &= " ( clc_user_name LIKE '" & txtStart.Text.Replace("'", "''") & "%' "
             End If
-            If txtStart.Text.Trim <> "" And txtContains.Text <> "" Then
+            If txtStart.Text.Trim <> "" And txtContains.Text.Trim <> "" Then
                 lsName &= " " & If(String.Equals((ddOrAnd.SelectedItem.Value & "").Trim, "OR", StringComparison.OrdinalIgnoreCase), "OR", "AND") & " "
             End If
             If txtContains.Text.Trim <> "" Then
@@ -1049,6 +1050,7 @@ Public Class pref_User_functions
             If bIsHTMLTemplate Then
                 myStream = New IO.StreamReader(pFileName)
                 myBody = myStream.ReadToEnd
+                myStream.Close()
             Else
                 myStream = New IO.StreamReader(pFileName)
                 'getting email subject from template if blank getting from session
@@ -1065,6 +1067,7 @@ Public Class pref_User_functions
                 End If
 
                 myBody = myStream.ReadToEnd
+                myStream.Close()
             End If
 
             Try
@@ -1160,14 +1163,14 @@ Public Class pref_User_functions
             myMailMessage.Subject = myEmailSubject
         Else
             myBody = Body
-            myMailMessage.From = HttpContext.Current.Session("EmailFrom")
+            myMailMessage.From = New MailAddress(CStr(HttpContext.Current.Session("EmailFrom")))
             myMailMessage.Subject = Subject
         End If
 
         'Send email
-        fromAddress = New MailAddress(HttpContext.Current.Session("EmailFrom"), "ArchiOffice Online")
+        fromAddress = New MailAddress(If(myEmailFrom <> "", myEmailFrom, CStr(HttpContext.Current.Session("EmailFrom"))), "ArchiOffice Online")
         myMailMessage.From = fromAddress
-        myMailMessage.Subject = Subject
+        myMailMessage.Subject = If(myEmailSubject <> "", myEmailSubject, Subject)
         myMailMessage.Body = myBody
         If bIsHTMLTemplate Then
             myMailMessage.IsBodyHtml = True
@@ -1215,6 +1218,7 @@ Public Class pref_User_functions
                 sendEmailMessages = 1
             End Try
         End If
+        If myMailMessage IsNot Nothing Then myMailMessage.Dispose()
         myMailMessage = Nothing
     End Function
     ''' <summary>A generated password keeps only its letters and digits, so it reads back the same in mail and SQL text.</summary>

@@ -25,7 +25,7 @@ Public Class project_misc
 
     ''' <summary>
     ''' No matching row leaves every property at its default. Any exception while loading is
-    ''' swallowed, so properties already copied keep their values and the rest stay at defaults.
+    ''' passed on to the caller.
     ''' </summary>
     Sub New(p_id As String)
         Dim dt As New DataTable
@@ -50,7 +50,7 @@ Public Class project_misc
             Next
 
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
