@@ -516,6 +516,20 @@ Public Class BillingTests
     End Sub
 
     <Fact>
+    Public Sub InvoiceOptions_FlatTax_KeepsAnHourlySlipsHoursTimesRateAndAFlatRateSlipsRate()
+        Dim project = NewProject("B-3074", True, 250D, 100D)
+        _f.Scalar("UPDATE time_expense SET tax1 = 0, flag_tax1 = 0 WHERE project_id = @p0", project)
+        _f.Scalar("UPDATE time_expense SET rate_type_id = 1 WHERE project_id = @p0 AND total = 250", project)             ' 2.5 hours at 100
+        _f.Scalar("UPDATE time_expense SET rate_type_id = 2, hours = 3 WHERE project_id = @p0 AND total = 100", project)  ' a flat 100 for 3 hours
+        Dim b = Options(Start(), project)
+        b.Submit("Billing/ProjectOptions.aspx", "ddlTaxType=flat_rate", "txtapplyPST=7", "btntaxdone=btntaxdone")
+        Assert.Equal(250.0, CDbl(_f.Scalar("SELECT total FROM time_expense WHERE project_id = @p0 AND rate_type_id = 1", project)), 2)
+        Assert.Equal(267.5, CDbl(_f.Scalar("SELECT total_with_tax FROM time_expense WHERE project_id = @p0 AND rate_type_id = 1", project)), 2)
+        Assert.Equal(100.0, CDbl(_f.Scalar("SELECT total FROM time_expense WHERE project_id = @p0 AND rate_type_id = 2", project)), 2)
+        Assert.Equal(107.0, CDbl(_f.Scalar("SELECT total_with_tax FROM time_expense WHERE project_id = @p0 AND rate_type_id = 2", project)), 2)
+    End Sub
+
+    <Fact>
     Public Sub InvoiceTaxDialog_ListsTheProjectsJobCodesWithTheirTaxRates()
         Dim project = NewProject("B-3031", True)
         _f.Scalar("UPDATE project_job_code SET tax_tworates_userate1 = 1, tax_slipspecific_rate = 0.05 WHERE project_id = @p0", project)
@@ -640,6 +654,14 @@ Public Class BillingTests
         Assert.Matches("<td>" & number & "</td><td><span[^>]*>Hourly-Rate</span></td>(<td>[\d.]+</td>){6}<td>180\.00</td>", b.Html)
         Assert.Equal(1, Regex.Matches(b.Html, ">Hourly-Rate<").Count)   ' the draft is not listed
         Assert.Matches("<td>\D?180\.00</td><td>&nbsp;</td>\s*</tr>", b.Html)   ' the footer's total (in the server culture's currency)
+        ' The Invoices tab's from and to dates: a range after the invoice's date leaves it out of the list, one around it keeps it.
+        Dim day = Function(d As Integer) Date.Today.AddDays(d).ToString("MM/dd/yyyy", Globalization.CultureInfo.InvariantCulture)
+        b.Get("Billing/ProjectBilling.aspx").Get("Billing/ProjectInvoices.aspx").Post("Billing/ProjectInvoices.aspx", "invoicefromdateTxt=" & day(1), "invoicetodateTxt=" & day(30))
+        b.Get("Billing/projectinvoicesList.aspx")
+        Assert.True(b.Status = 200, b.Html)
+        Assert.DoesNotContain("<td>" & number & "</td>", b.Html)
+        b.Get("Billing/ProjectInvoices.aspx").Post("Billing/ProjectInvoices.aspx", "invoicefromdateTxt=" & day(-1), "invoicetodateTxt=" & day(0))
+        Assert.Contains("<td>" & number & "</td>", b.Get("Billing/projectinvoicesList.aspx").Html)
     End Sub
 
     ''' <summary>A finalized invoice of the project and the History page listing it; the invoice's number.</summary>

@@ -428,10 +428,13 @@ Partial Public Class PreferencesTests
         Ok(b.Submit(page, "txtPhaseDetails=Punch list", "chkActive=on", "__EVENTTARGET=lnkbtnSavePhases"))
         Dim child As Guid = CType(_f.Scalar("SELECT pref_phase_id FROM pref_phases WHERE description = 'Punch list' AND parent_id = @p0", phase), Guid)
         _f.Scalar("INSERT INTO pref_task_type (pref_task_type_id, pref_phase_id, pref_project_type_id, description, ol_client_id) VALUES (NEWID(), @p0, '00000001-0000-0000-0000-000000000000', 'Walkthrough', 1)", child)
+        ' A sub-phase of the sub-phase.
+        Dim grandchild As Guid = Guid.NewGuid()
+        _f.Scalar("INSERT INTO pref_phases (pref_phase_id, parent_id, description, active_flag, pref_project_types_id, sort_order, ol_client_id) VALUES (@p0, @p1, 'Keys handover', 1, '00000001-0000-0000-0000-000000000000', 1, 1)", grandchild, child)
 
         Ok(b.Submit(page, "__EVENTTARGET=treeviewPhases", "__EVENTARGUMENT=" & NodeArgument(b, "treeviewPhases", "Closeout")))
         Ok(b.Submit(page, "__EVENTTARGET=lnkbtnDeletePhases"))
-        Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM pref_phases WHERE pref_phase_id IN (@p0, @p1)", phase, child)))
+        Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM pref_phases WHERE pref_phase_id IN (@p0, @p1, @p2)", phase, child, grandchild)))
         Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM pref_task_type WHERE pref_phase_id = @p0", child)))
         Assert.DoesNotContain(">Closeout<", b.Html)
     End Sub

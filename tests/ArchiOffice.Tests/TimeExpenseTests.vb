@@ -270,6 +270,30 @@ Public Class TimeExpenseTests
         Assert.Equal(180D, CDec(_f.Scalar("SELECT total FROM time_expense WHERE time_expense_id = @p0", id)))
     End Sub
     <Fact>
+    Public Sub SlipFilter_NewPhaseOnTheSameJobCode_GivesASlipWithoutARateTheJobCodesRate()
+        Dim kiosk As Guid = Guid.NewGuid(), design As Guid = Guid.NewGuid(), build As Guid = Guid.NewGuid(), drafting As Guid = Guid.NewGuid(), id As Guid = Guid.NewGuid()
+        _f.Scalar("INSERT INTO project (project_id, project_number, project_name, status, ol_client_id) VALUES (@p0, 'TE-2002', 'Ferry Kiosk', 'Active', 1)", kiosk)
+        _f.Scalar("INSERT INTO project_member (project_member_id, project_id, user_id, flag_active, ol_client_id) VALUES (NEWID(), @p0, @p1, 1, 1)", kiosk, _f.AdminID)
+        _f.Scalar("INSERT INTO project_phase (project_phase_id, project_id, phase_name, flag_active, ol_client_id) VALUES (@p0, @p1, 'Design', 1, 1)", design, kiosk)
+        _f.Scalar("INSERT INTO project_phase (project_phase_id, project_id, phase_name, flag_active, ol_client_id) VALUES (@p0, @p1, 'Construction', 1, 1)", build, kiosk)
+        _f.Scalar("INSERT INTO project_job_code (project_job_code_id, project_id, job_code_name, bill_rate, flag_active, flag_cap, ol_client_id) VALUES (@p0, @p1, 'Drafting', 75, 1, 0, 1)", drafting, kiosk)
+        _f.Scalar("INSERT INTO project_phase_job_code (project_phase_job_code_id, project_phase_id, project_job_code_id, ol_client_id) VALUES (NEWID(), @p0, @p1, 1)", design, drafting)
+        ' A time slip on the job code, 2 hours with no bill rate yet.
+        _f.Scalar("INSERT INTO time_expense (time_expense_id, project_id, user_id, phase_id, job_code_id, slip_date, slip_type_id, hours, rate_type_id, charge_status_id, description, completion_image, ol_client_id) " &
+                  "VALUES (@p0, @p1, @p2, @p3, @p4, @p5, 1, 2, 1, 1, 'Kiosk drawings', '../AO_Images/slip_Incomplete.png', 1)", id, kiosk, _f.AdminID, design, drafting, Date.Today)
+        Dim b = Start()
+        b.Get("TimeExpense/TEFilter.aspx")
+        b.Post("TimeExpense/TEFilter.aspx", FormFields(b, "__EVENTTARGET=ddProject", "ddProject=" & kiosk.ToString(), "ddType="))
+        Assert.Contains("Kiosk drawings", b.Html)
+        ' Phase and job code: the Construction phase, the same job code.
+        b.Post("TimeExpense/TEFilter.aspx", FormFields(b, "hdnoptionChose=0", "newPhaseID=" & build.ToString(), "txtPhase=Construction",
+               "newJobCode=" & drafting.ToString(), "txtjobCode=Drafting", "btnUpdatePhJb=Update"))
+        Assert.Equal(build, CType(_f.Scalar("SELECT phase_id FROM time_expense WHERE time_expense_id = @p0", id), Guid))
+        Assert.Equal(75D, CDec(_f.Scalar("SELECT ISNULL(bill_rate, 0) FROM time_expense WHERE time_expense_id = @p0", id)))
+        Assert.Equal(150D, CDec(_f.Scalar("SELECT ISNULL(total, 0) FROM time_expense WHERE time_expense_id = @p0", id)))
+    End Sub
+
+    <Fact>
     Public Sub SlipDetail_SavesAnExpenseWithItsReceiptInTheProjectFolder()
         Dim folder As String = Path.Combine(Path.GetTempPath(), "pier_" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(folder) ' a project's own folder is used while it exists
