@@ -204,7 +204,9 @@ Public Class ChartDetail
 
                     If dateRange.FromDate IsNot Nothing AndAlso dateRange.ToDate IsNot Nothing Then
                         If dateRange.FromDate.Value.ToString <> "" AndAlso dateRange.ToDate.Value.ToString <> "" Then
-                            Me.ViewState("Invoiced") = (Me.ViewState("Invoiced").ToString).Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
+                            Dim sqlFrom As String = AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture)
+                            Dim sqlTo As String = AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture)
+                            Me.ViewState("Invoiced") = (Me.ViewState("Invoiced").ToString).Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & sqlFrom & "' AND '" & sqlTo & "' AND ")
                         End If
 
 
@@ -246,9 +248,11 @@ Public Class ChartDetail
 
                     If dateRange.FromDate IsNot Nothing AndAlso dateRange.ToDate IsNot Nothing Then
                         If dateRange.FromDate.Value.ToString <> "" AndAlso dateRange.ToDate.Value.ToString <> "" Then
-                            Me.ViewState("UnionQuery") = (Me.ViewState("UnionQuery").ToString).Replace("WHERE", "WHERE TE.slip_date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
-                            Me.ViewState("Charge") = (Me.ViewState("Charge").ToString).Replace("WHERE", "WHERE TE.slip_date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
-                            Me.ViewState("NoCharge") = (Me.ViewState("NoCharge").ToString).Replace("WHERE", "WHERE TE.slip_date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
+                            Dim sqlFrom As String = AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture)
+                            Dim sqlTo As String = AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture)
+                            Me.ViewState("UnionQuery") = (Me.ViewState("UnionQuery").ToString).Replace("WHERE", "WHERE TE.slip_date BETWEEN '" & sqlFrom & "' AND '" & sqlTo & "' AND ")
+                            Me.ViewState("Charge") = (Me.ViewState("Charge").ToString).Replace("WHERE", "WHERE TE.slip_date BETWEEN '" & sqlFrom & "' AND '" & sqlTo & "' AND ")
+                            Me.ViewState("NoCharge") = (Me.ViewState("NoCharge").ToString).Replace("WHERE", "WHERE TE.slip_date BETWEEN '" & sqlFrom & "' AND '" & sqlTo & "' AND ")
                         End If
                     End If
                     If chkPrincipal.SelectedItem IsNot Nothing Then
@@ -353,9 +357,11 @@ Public Class ChartDetail
                 If ((Request(postEventSourceID) IsNot Nothing) AndAlso Request(postEventSourceID).Equals("btnSaveFilters")) OrElse (Me.ViewState("fb_HasSavedFilters") = True) Then
                     If dateRange.FromDate IsNot Nothing AndAlso dateRange.ToDate IsNot Nothing Then
                         If dateRange.FromDate.Value.ToString <> "" AndAlso dateRange.ToDate.Value.ToString <> "" Then
-                            Me.ViewState("Charge") = (Me.ViewState("Charge").ToString).Replace("WHERE  TE.ol_client_id = 1", "WHERE  TE.ol_client_id = 1 AND TE.Slip_Date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' ").Replace("WHERE  T.ol_client_id = 1", "WHERE  T.ol_client_id = 1 AND T.Slip_Date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' ")
-                            Me.ViewState("NoCharge") = (Me.ViewState("NoCharge").ToString).Replace("WHERE  TE.ol_client_id = 1", "WHERE  TE.ol_client_id = 1 AND TE.Slip_Date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' ").Replace("WHERE  T.ol_client_id = 1", "WHERE  T.ol_client_id = 1 AND T.Slip_Date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' ")
-                            Me.ViewState("UnionQuery") = (Me.ViewState("UnionQuery").ToString).Replace("WHERE  TE.ol_client_id = 1", "WHERE  TE.ol_client_id = 1 AND TE.Slip_Date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' ").Replace("WHERE  T.ol_client_id = 1", "WHERE  T.ol_client_id = 1 AND T.Slip_Date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' ")
+                            Dim sqlFrom As String = AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture)
+                            Dim sqlTo As String = AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture)
+                            Me.ViewState("Charge") = (Me.ViewState("Charge").ToString).Replace("WHERE  TE.ol_client_id = 1", "WHERE  TE.ol_client_id = 1 AND TE.Slip_Date BETWEEN '" & sqlFrom & "' AND '" & sqlTo & "' ").Replace("WHERE  T.ol_client_id = 1", "WHERE  T.ol_client_id = 1 AND T.Slip_Date BETWEEN '" & sqlFrom & "' AND '" & sqlTo & "' ")
+                            Me.ViewState("NoCharge") = (Me.ViewState("NoCharge").ToString).Replace("WHERE  TE.ol_client_id = 1", "WHERE  TE.ol_client_id = 1 AND TE.Slip_Date BETWEEN '" & sqlFrom & "' AND '" & sqlTo & "' ").Replace("WHERE  T.ol_client_id = 1", "WHERE  T.ol_client_id = 1 AND T.Slip_Date BETWEEN '" & sqlFrom & "' AND '" & sqlTo & "' ")
+                            Me.ViewState("UnionQuery") = (Me.ViewState("UnionQuery").ToString).Replace("WHERE  TE.ol_client_id = 1", "WHERE  TE.ol_client_id = 1 AND TE.Slip_Date BETWEEN '" & sqlFrom & "' AND '" & sqlTo & "' ").Replace("WHERE  T.ol_client_id = 1", "WHERE  T.ol_client_id = 1 AND T.Slip_Date BETWEEN '" & sqlFrom & "' AND '" & sqlTo & "' ")
 
                         End If
                     End If
@@ -451,11 +457,13 @@ Public Class ChartDetail
                 If ((Request(postEventSourceID) IsNot Nothing) AndAlso Request(postEventSourceID).Equals("btnSaveFilters")) OrElse (Me.ViewState("fb_HasSavedFilters") = True) Then
                     If dateRange.FromDate IsNot Nothing AndAlso dateRange.ToDate IsNot Nothing Then
                         If dateRange.FromDate.Value.ToString <> "" AndAlso dateRange.ToDate.Value.ToString <> "" Then
-                            Me.ViewState("Charge") = (Me.ViewState("Charge").ToString).Replace("WHERE", "WHERE TE.Slip_Date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
-                            Me.ViewState("NoCharge") = (Me.ViewState("NoCharge").ToString).Replace("WHERE", "WHERE TE.Slip_Date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
-                            Me.ViewState("UnionQuery") = (Me.ViewState("UnionQuery").ToString).Replace("WHERE", "WHERE TE.Slip_Date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
-                            Me.ViewState("Reimbursable") = (Me.ViewState("Reimbursable").ToString).Replace("WHERE", "WHERE TE.Slip_Date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
-                            Me.ViewState("NonReimbursable") = (Me.ViewState("NonReimbursable").ToString).Replace("WHERE", "WHERE TE.Slip_Date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
+                            Dim sqlFrom As String = AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture)
+                            Dim sqlTo As String = AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture)
+                            Me.ViewState("Charge") = (Me.ViewState("Charge").ToString).Replace("WHERE", "WHERE TE.Slip_Date BETWEEN '" & sqlFrom & "' AND '" & sqlTo & "' AND ")
+                            Me.ViewState("NoCharge") = (Me.ViewState("NoCharge").ToString).Replace("WHERE", "WHERE TE.Slip_Date BETWEEN '" & sqlFrom & "' AND '" & sqlTo & "' AND ")
+                            Me.ViewState("UnionQuery") = (Me.ViewState("UnionQuery").ToString).Replace("WHERE", "WHERE TE.Slip_Date BETWEEN '" & sqlFrom & "' AND '" & sqlTo & "' AND ")
+                            Me.ViewState("Reimbursable") = (Me.ViewState("Reimbursable").ToString).Replace("WHERE", "WHERE TE.Slip_Date BETWEEN '" & sqlFrom & "' AND '" & sqlTo & "' AND ")
+                            Me.ViewState("NonReimbursable") = (Me.ViewState("NonReimbursable").ToString).Replace("WHERE", "WHERE TE.Slip_Date BETWEEN '" & sqlFrom & "' AND '" & sqlTo & "' AND ")
 
                         End If
                     End If
@@ -586,9 +594,11 @@ Public Class ChartDetail
                 If ((Request(postEventSourceID) IsNot Nothing) AndAlso Request(postEventSourceID).Equals("btnSaveFilters")) OrElse (Me.ViewState("fb_HasSavedFilters") = True) Then
                     If dateRange.FromDate IsNot Nothing AndAlso dateRange.ToDate IsNot Nothing Then
                         If dateRange.FromDate.Value.ToString <> "" AndAlso dateRange.ToDate.Value.ToString <> "" Then
-                            Me.ViewState("Gross") = (Me.ViewState("Gross").ToString).Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
-                            Me.ViewState("Cost") = (Me.ViewState("Cost").ToString).Replace("WHERE", "WHERE TE.Slip_Date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
-                            Me.ViewState("UnionQuery") = (Me.ViewState("UnionQuery").ToString).Replace("WHERE  I.ol_client_id = 1 AND", "WHERE  I.ol_client_id = 1 AND I.invoice_date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "'  AND ").Replace("WHERE TE.ol_client_id = 1 AND", "WHERE TE.ol_client_id = 1 AND  TE.slip_date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
+                            Dim sqlFrom As String = AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture)
+                            Dim sqlTo As String = AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture)
+                            Me.ViewState("Gross") = (Me.ViewState("Gross").ToString).Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & sqlFrom & "' AND '" & sqlTo & "' AND ")
+                            Me.ViewState("Cost") = (Me.ViewState("Cost").ToString).Replace("WHERE", "WHERE TE.Slip_Date BETWEEN '" & sqlFrom & "' AND '" & sqlTo & "' AND ")
+                            Me.ViewState("UnionQuery") = (Me.ViewState("UnionQuery").ToString).Replace("WHERE  I.ol_client_id = 1 AND", "WHERE  I.ol_client_id = 1 AND I.invoice_date BETWEEN '" & sqlFrom & "' AND '" & sqlTo & "'  AND ").Replace("WHERE TE.ol_client_id = 1 AND", "WHERE TE.ol_client_id = 1 AND  TE.slip_date BETWEEN '" & sqlFrom & "' AND '" & sqlTo & "' AND ")
 
                         End If
                     End If
@@ -679,9 +689,11 @@ Public Class ChartDetail
                 If ((Request(postEventSourceID) IsNot Nothing) AndAlso Request(postEventSourceID).Equals("btnSaveFilters")) OrElse (Me.ViewState("fb_HasSavedFilters") = True) Then
                     If dateRange.FromDate IsNot Nothing AndAlso dateRange.ToDate IsNot Nothing Then
                         If dateRange.FromDate.ToString <> "" AndAlso dateRange.ToDate.ToString <> "" Then
-                            Me.ViewState("FullQuery_Payments") = (Me.ViewState("FullQuery_Payments").ToString).Replace("WHERE", "WHERE T.transaction_date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
-                            Me.ViewState("FullQuery_Retainer") = (Me.ViewState("FullQuery_Retainer").ToString).Replace("WHERE", "WHERE T.transaction_date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
-                            Me.ViewState("Unionquery") = (Me.ViewState("Unionquery").ToString).Replace("WHERE", "WHERE T.transaction_date BETWEEN '" & AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
+                            Dim sqlFrom As String = AOCulture.gf_ConvertToSystemDate(dateRange.FromDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture)
+                            Dim sqlTo As String = AOCulture.gf_ConvertToSystemDate(dateRange.ToDate).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture)
+                            Me.ViewState("FullQuery_Payments") = (Me.ViewState("FullQuery_Payments").ToString).Replace("WHERE", "WHERE T.transaction_date BETWEEN '" & sqlFrom & "' AND '" & sqlTo & "' AND ")
+                            Me.ViewState("FullQuery_Retainer") = (Me.ViewState("FullQuery_Retainer").ToString).Replace("WHERE", "WHERE T.transaction_date BETWEEN '" & sqlFrom & "' AND '" & sqlTo & "' AND ")
+                            Me.ViewState("Unionquery") = (Me.ViewState("Unionquery").ToString).Replace("WHERE", "WHERE T.transaction_date BETWEEN '" & sqlFrom & "' AND '" & sqlTo & "' AND ")
                         End If
                     End If
                     If chkExcludeThisMonth.Checked Then
@@ -710,9 +722,11 @@ Public Class ChartDetail
                     retainerPayments.Points.Clear()
                     preview_chart.Series.Clear()
                 Else
-                    Me.ViewState("FullQuery_Payments") = (Me.ViewState("FullQuery_Payments").ToString).Replace("WHERE  T.ol_client_id = 1", "WHERE  T.ol_client_id = 1 AND T.transaction_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & Today.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' ")
-                    Me.ViewState("FullQuery_Retainer") = (Me.ViewState("FullQuery_Retainer").ToString).Replace("WHERE  T.ol_client_id = 1", "WHERE  T.ol_client_id = 1 AND T.transaction_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & Today.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' ")
-                    Me.ViewState("Unionquery") = (Me.ViewState("Unionquery").ToString).Replace("WHERE  T.ol_client_id = 1", "WHERE  T.ol_client_id = 1 AND T.transaction_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & Today.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' ")
+                    Dim sqlYearAgo As String = DateAdd(DateInterval.Year, -1, Today).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture)
+                    Dim sqlToday As String = Today.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture)
+                    Me.ViewState("FullQuery_Payments") = (Me.ViewState("FullQuery_Payments").ToString).Replace("WHERE  T.ol_client_id = 1", "WHERE  T.ol_client_id = 1 AND T.transaction_date BETWEEN '" & sqlYearAgo & "' AND '" & sqlToday & "' ")
+                    Me.ViewState("FullQuery_Retainer") = (Me.ViewState("FullQuery_Retainer").ToString).Replace("WHERE  T.ol_client_id = 1", "WHERE  T.ol_client_id = 1 AND T.transaction_date BETWEEN '" & sqlYearAgo & "' AND '" & sqlToday & "' ")
+                    Me.ViewState("Unionquery") = (Me.ViewState("Unionquery").ToString).Replace("WHERE  T.ol_client_id = 1", "WHERE  T.ol_client_id = 1 AND T.transaction_date BETWEEN '" & sqlYearAgo & "' AND '" & sqlToday & "' ")
 
 
                 End If
