@@ -118,10 +118,10 @@ Addeded:
                 Exit Function
             End Try
 
-            ' Major and minor must be at least the installed ones and the build strictly greater.
-            ' Example: remote 15.2.10 against installed 15.1.20 gives no notice, because 10 is not
-            ' greater than 20. Non-numeric parts throw and return an empty string.
-            If (CInt(MajorVersion) >= CInt(AppMajor)) And (CInt(MinorVersion) >= CInt(AppMinor)) And (CInt(BuildNumber) > CInt(AppBuild)) Then
+            ' Versions are compared major first, then minor, then build.
+            ' Example: remote 15.2.10 against installed 15.1.20 gives a notice, because 2 is
+            ' greater than 1. Non-numeric parts throw and return an empty string.
+            If (CInt(MajorVersion) > CInt(AppMajor)) Or ((CInt(MajorVersion) = CInt(AppMajor)) And ((CInt(MinorVersion) > CInt(AppMinor)) Or ((CInt(MinorVersion) = CInt(AppMinor)) And (CInt(BuildNumber) > CInt(AppBuild))))) Then
                 ' A tenth-line value of "1" suppresses the notice, and the result is an empty
                 ' string.
                 If Not (NewsTitle = "1") Then
@@ -200,14 +200,15 @@ Addeded:
 
             ' Timeout after 5  secs
             req.Timeout = 5000
-            Dim resp As System.Net.WebResponse = req.GetResponse()
-            If ShowProgress = True Then
+            Using resp As System.Net.WebResponse = req.GetResponse()
+                If ShowProgress = True Then
 
-            Else
-                Dim sr As New System.IO.StreamReader(resp.GetResponseStream(), System.Text.Encoding.UTF7)
-                sb = sr.ReadToEnd()
-                sr.Close()
-            End If
+                Else
+                    Dim sr As New System.IO.StreamReader(resp.GetResponseStream(), System.Text.Encoding.UTF8)
+                    sb = sr.ReadToEnd()
+                    sr.Close()
+                End If
+            End Using
             gf_GetWebDoc = sb
         Catch ex As Exception
             gf_GetWebDoc = Nothing
@@ -240,13 +241,14 @@ Addeded:
                 pResponseObject = pRequestObject.GetResponse()
             Catch ex As Exception
                 ' The retry without a proxy is chosen by matching the exception message text. Any
-                ' other failure leaves pResponseObject as Nothing, so the function returns
-                ' Nothing. A failing retry falls to the outer Catch.
+                ' other failure, like a failing retry, falls to the outer Catch.
                 If ex.Message.Contains("Proxy") Or ex.Message.Contains("proxy") Or ex.Message.Contains("Authentication") Then
                     pRequestObject = Nothing
                     pRequestObject = gf_CreateRequestObject(URL, pDataIn, pContentType, pMethod, UseProxy, ProxyAddress, ProxyPort, Domain, UserName, PassWord, pTimeOut)
                     pRequestObject.Proxy = Nothing
                     pResponseObject = pRequestObject.GetResponse()
+                Else
+                    Throw
                 End If
             End Try
 
@@ -323,7 +325,7 @@ Addeded:
             pRequestObject.Method = pMethod
             pRequestObject.Timeout = pTimeOut
             pRequestObject.ContentType = pContentType
-            pRequestObject.ContentLength = (pDataIn.Length)
+            pRequestObject.ContentLength = (Encoding.UTF8.GetByteCount(pDataIn))
             gf_CreateRequestObject = pRequestObject
         Catch ex As Exception
             gf_CreateRequestObject = Nothing
@@ -376,9 +378,12 @@ Public Class NewsList
 
     End Sub
     Private Shared m_newslst As List(Of News)
+    Private Shared ReadOnly m_lock As New Object()
     Public Shared gs_News As String = String.Empty
     Public Shared Sub Add_News(ByVal pNews As String, ByVal pURL As String)
-        GetNewsList.Add(New News() With {.NewsText = pNews, .NewsUrl = pURL})
+        SyncLock m_lock
+            GetNewsList.Add(New News() With {.NewsText = pNews, .NewsUrl = pURL})
+        End SyncLock
     End Sub
 
     Public Shared Function GetNewsList()
@@ -423,13 +428,16 @@ Public Class NewsList
             Dim responseText As String = gs_News
             responseText = responseText.Replace(Chr(10), "")
             Dim mydata As String() = responseText.Split(Chr(13))
-            If UBound(mydata) > 0 Then 'Will Do Only  if news data is available.
-                Dim i As Integer = 0
-                While i < mydata.Count - 1
-                    Add_News(mydata(i).ToString, "")
-                    i += 1
-                End While
-            End If
+            ' One request fills the list; another that fetched the feed meanwhile adds nothing.
+            SyncLock m_lock
+                If UBound(mydata) > 0 AndAlso GetNewsList.Count = 0 Then 'Will Do Only  if news data is available.
+                    Dim i As Integer = 0
+                    While i < mydata.Count - 1
+                        Add_News(mydata(i).ToString, "")
+                        i += 1
+                    End While
+                End If
+            End SyncLock
         Catch ex As Exception
 
         End Try
