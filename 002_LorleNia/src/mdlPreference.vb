@@ -96,6 +96,7 @@ Public Module mdlPreference
                     file.SaveAs(strSaveLocAndName)
                     sDestination = strSaveLocAndName
                 Catch exp As Exception
+                    Return "Selected file does not have proper permissions or file has been removed."
                 End Try
             End If
         End If
@@ -105,10 +106,12 @@ Public Module mdlPreference
         Dim dtTable As DataTable = Nothing
         Dim dtCmdBld As SqlClient.SqlCommandBuilder = Nothing
         Dim drRow As DataRow = Nothing
+        Dim imgStream As System.Drawing.Image = Nothing
+        Dim sTempUpload As String = sDestination
 
         Try
             Dim sExtension As String = Mid(sDestination, sDestination.LastIndexOf(".") + 2)
-            Dim imgStream As System.Drawing.Image = System.Drawing.Image.FromFile(sDestination)
+            imgStream = System.Drawing.Image.FromFile(sDestination)
             Dim tempHgt As Integer = imgStream.Height
             Dim tempWdt As Integer = imgStream.Width
             Dim usrDocWidth As Integer = 0
@@ -135,6 +138,12 @@ Public Module mdlPreference
                 bUpdateImage = True
             End If
 
+            If bUpdateImage Then
+                Dim imgShrunk As System.Drawing.Image = ff_ShrinkLogoImage(imgStream, Math.Max(1, usrDocWidth), Math.Max(1, usrDocHeight), CInt(imgStream.HorizontalResolution), CInt(imgStream.VerticalResolution))
+                imgStream.Dispose()
+                imgStream = imgShrunk
+            End If
+
             Dim ms As New System.IO.MemoryStream()
             imgLogo.ImageUrl = "~/Preference/frmDisplayImage.aspx?pField=" & pField
             sDestination = sDestination.Replace(System.IO.Path.GetFileName(sDestination), pField & ".bmp")
@@ -147,7 +156,7 @@ Public Module mdlPreference
                 If System.IO.File.Exists(sDestination) Then
                     System.IO.File.Delete(sDestination)
                 End If
-                imgStream.Save(sDestination)
+                imgStream.Save(sDestination, System.Drawing.Imaging.ImageFormat.Bmp)
 
                 If System.IO.File.Exists(sLogoSavePath & System.IO.Path.GetFileName(sDestination)) Then
                     System.IO.File.Delete(sLogoSavePath & System.IO.Path.GetFileName(sDestination))
@@ -155,6 +164,7 @@ Public Module mdlPreference
                 System.IO.File.Copy(sDestination, System.IO.Path.Combine(sLogoSavePath, System.IO.Path.GetFileName(sDestination)))
                 sLogoSavePath = sLogoSavePath & System.IO.Path.GetFileName(sDestination)
             Catch exc As Exception
+                Throw
             End Try
 
             Dim bytes As Byte() = System.IO.File.ReadAllBytes(sDestination)
@@ -174,6 +184,7 @@ Public Module mdlPreference
                 End With
                 cmdDB.Update(dtTable)
             Catch exp As Exception
+                Return "The logo could not be saved."
             End Try
         Catch ex As Exception
             If ex.GetType() Is (New BadImageFormatException()).GetType() OrElse ex.GetType() Is (New OutOfMemoryException()).GetType() Then
@@ -187,6 +198,13 @@ Public Module mdlPreference
             If Not dtCmdBld Is Nothing Then dtCmdBld.Dispose()
             dtCmdBld = Nothing
             drRow = Nothing
+            If Not imgStream Is Nothing Then imgStream.Dispose()
+            imgStream = Nothing
+            Try
+                If System.IO.File.Exists(sTempUpload) Then System.IO.File.Delete(sTempUpload)
+                If System.IO.File.Exists(sDestination) Then System.IO.File.Delete(sDestination)
+            Catch exDel As Exception
+            End Try
         End Try
     End Function
 
@@ -338,6 +356,7 @@ Public Module mdlPreference
             End If
         End If
 
+        If gridUser.Items.Count = 0 Then Exit Sub
         If iSelectedIdx = -1 Then iSelectedIdx = 0
         gridUser.SelectedIndex = iSelectedIdx
         HttpContext.Current.Session("gridUser_SelectedIndex") = gridUser.Items(iSelectedIdx).ItemIndex
