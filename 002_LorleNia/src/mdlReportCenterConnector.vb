@@ -182,8 +182,7 @@ Module mdlReportCenterConnector
 
             HttpContext.Current.Session("EvaluateTORTAZASampleDBView") = If(nvc.GetValues("EvaluateTORTAZASampleDBView") IsNot Nothing, nvc.GetValues("EvaluateTORTAZASampleDBView")(0), "False")
 
-            HttpContext.Current.Session("gs_ConnectString") = "Data Source=" & HttpContext.Current.Session("gs_ServerName") & ";Initial Catalog=" & HttpContext.Current.Session("gs_InitialCatalog") & _
-            ";User ID=" & HttpContext.Current.Session("gs_saUID") & ";Password=" & (HttpContext.Current.Session("gs_saPWD"))
+            HttpContext.Current.Session("gs_ConnectString") = sbldr.ConnectionString
 
             ls_FullSettingsPath = HttpContext.Current.Server.MapPath(".") & "\Setting\AO2015Setting.ini"
 
