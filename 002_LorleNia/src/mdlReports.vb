@@ -84,18 +84,18 @@ Public Module mdlReports
             End With
 
             With m_crPropBag
-                m_crSubConnInfos(0).Attributes("QE_LogonProperties") = m_crPropBag
+                m_crSubConnInfos(j).Attributes("QE_LogonProperties") = m_crPropBag
             End With
 
-            m_crSubConnInfos(0).Attributes("QE_ServerDescription") = System.Web.HttpContext.Current.Session("gs_ServerName")
+            m_crSubConnInfos(j).Attributes("QE_ServerDescription") = System.Web.HttpContext.Current.Session("gs_ServerName")
 
             ' Receives the catalog without the "ARK" suffix in both modes; only Initial Catalog
             ' carries it.
-            m_crSubConnInfos.Item(0).Attributes.Item("QE_DatabaseName") = System.Web.HttpContext.Current.Session("gs_InitialCatalog")
+            m_crSubConnInfos.Item(j).Attributes.Item("QE_DatabaseName") = System.Web.HttpContext.Current.Session("gs_InitialCatalog")
             ' With integrated security the user name and password are not touched.
             If System.Web.HttpContext.Current.Session("UseWinAuth") = 0 Then
-                m_crSubConnInfos.Item(0).UserName = CStr(System.Web.HttpContext.Current.Session("gs_saUID"))
-                m_crSubConnInfos.Item(0).Password = CStr(System.Web.HttpContext.Current.Session("gs_saPWD"))
+                m_crSubConnInfos.Item(j).UserName = CStr(System.Web.HttpContext.Current.Session("gs_saUID"))
+                m_crSubConnInfos.Item(j).Password = CStr(System.Web.HttpContext.Current.Session("gs_saPWD"))
             End If
 
             ' The copy and the connection entry share this one bag, so both carry this pass's
@@ -104,7 +104,7 @@ Public Module mdlReports
             m_crSubConnInfos.Add(m_crOrgConnInfo)
 
             CType(m_crSubConnInfos, CrystalDecisions.ReportAppServer.DataDefModel.ISCRConnectionInfos).Item(j) = m_crOrgConnInfo
-            m_crSubConnInfo = m_crSubConnInfos.Item(j)
+            m_crSubConnInfo = m_crSubreportClientDoc.DatabaseController.GetConnectionInfos(Nothing).Item(j)
 
             m_crDBFields = m_crSubreportClientDoc.DataDefController.DataDefinition.ParameterFields
 
@@ -303,7 +303,7 @@ Public Module mdlReports
 
                                         Frm2.FieldFormat.NumericFormat.CurrencyPosition = CrystalDecisions.ReportAppServer.ReportDefModel.CrCurrencyPositionFormatEnum.crCurrencyPositionFormatTrailingCurrencyInsideNegative
                                         Frm2.FieldFormat.NumericFormat.CurrencySymbolFormat = CrystalDecisions.ReportAppServer.ReportDefModel.CrCurrencySymbolTypeEnum.crCurrencySymbolTypeFloatingSymbol
-                                        prpt.ReportClientDocument.ReportDefController.ReportObjectController.Modify(txtResult, txtResult)
+                                        oneSubClientDoc.ReportDefController.ReportObjectController.Modify(txtResult, txtResult)
                                     End If
                                 Next
                             Next
