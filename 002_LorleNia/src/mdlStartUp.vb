@@ -125,6 +125,7 @@ Public Module mdlStartUp
                         Dim cn As New SqlClient.SqlConnection(Current.Session("gs_ConnectString"))
                         Try
                             cn.Open()
+                            CType(Current.Session("cnGlobal"), SqlConnection).Dispose()
                             Current.Session("cnGlobal") = cn
                         Catch ex As SqlException
                             ls_ErrorMSG = Current.Session("gs_MyProductName") + " encountered problem when trying to open your database.<BR><BR>"
