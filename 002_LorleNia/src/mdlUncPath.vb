@@ -65,7 +65,7 @@ Public Module mdlUncPath
 
             'if the file is not on a mapped drive, just return the file path
             If sFilePath.StartsWith("\") Then
-                Return New Uri(sFilePath).ToString
+                Return sFilePath
             End If
 
             'Pass in the path to the file as a query, looking for the remote name.
