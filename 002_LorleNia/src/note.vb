@@ -133,9 +133,9 @@ Public Class note
         If clc_project_name IsNot Nothing Then
             dr_note("clc_project_name") = clc_project_name
         End If
-        ' Here an empty clc_contact_name also counts as unset, because VB string comparison treats
-        ' "" as equal to Nothing. The other strings use IsNot and do write "".
-        If clc_contact_name <> Nothing Then
+        ' Like the other strings, clc_contact_name uses IsNot, so an empty string is written
+        ' and only Nothing counts as unset.
+        If clc_contact_name IsNot Nothing Then
             dr_note("clc_contact_name") = clc_contact_name
         End If
         If clc_project_number IsNot Nothing Then
