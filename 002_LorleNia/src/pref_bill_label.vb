@@ -47,7 +47,7 @@ Public Class pref_bill_label
     End Property
     Public Property ol_client_id() As Integer
         Get
-            Return _ol_client_id
+            Return _ol_client_id.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _ol_client_id = Value
@@ -87,7 +87,7 @@ Public Class pref_bill_label
     End Property
     Public Property sort_order() As Integer
         Get
-            Return _sort_order
+            Return _sort_order.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _sort_order = Value
@@ -95,7 +95,7 @@ Public Class pref_bill_label
     End Property
     Public Property shuffle() As Integer
         Get
-            Return _shuffle
+            Return _shuffle.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _shuffle = Value
