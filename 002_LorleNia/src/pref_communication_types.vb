@@ -48,7 +48,7 @@ Public Class pref_communication_types
     End Property
     Property ol_client_id() As Integer
         Get
-            Return _ol_client_id
+            Return _ol_client_id.GetValueOrDefault()
         End Get
         Set(value As Integer)
             _ol_client_id = value
@@ -56,7 +56,7 @@ Public Class pref_communication_types
     End Property
     Property addflag() As Integer
         Get
-            Return _addflag
+            Return _addflag.GetValueOrDefault()
         End Get
         Set(value As Integer)
             _addflag = value
@@ -72,7 +72,7 @@ Public Class pref_communication_types
     End Property
     Property item_image() As Integer
         Get
-            Return _item_image
+            Return _item_image.GetValueOrDefault()
         End Get
         Set(value As Integer)
             _item_image = value
@@ -80,7 +80,7 @@ Public Class pref_communication_types
     End Property
     Property sort_order() As Integer
         Get
-            Return _sort_order
+            Return _sort_order.GetValueOrDefault()
         End Get
         Set(value As Integer)
             _sort_order = value
@@ -88,7 +88,7 @@ Public Class pref_communication_types
     End Property
     Property shuffle() As Integer
         Get
-            Return _shuffle
+            Return _shuffle.GetValueOrDefault()
         End Get
         Set(value As Integer)
             _shuffle = value
@@ -96,7 +96,7 @@ Public Class pref_communication_types
     End Property
     Property system_type_id() As Integer
         Get
-            Return _system_type_id
+            Return _system_type_id.GetValueOrDefault()
         End Get
         Set(value As Integer)
             _system_type_id = value
@@ -104,7 +104,7 @@ Public Class pref_communication_types
     End Property
     Property is_system_type() As Integer
         Get
-            Return _is_system_type
+            Return _is_system_type.GetValueOrDefault()
         End Get
         Set(value As Integer)
             _is_system_type = value
