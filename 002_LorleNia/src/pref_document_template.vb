@@ -463,7 +463,7 @@ Public Class pref_document_template
     Public Shared Function gf_GetIdFromPath(ByVal pPath As String) As Object
         ' Single quotes are doubled so the path stays inside the SQL literal. For example, a path
         ' containing O'Brien is sent as O''Brien.
-        Dim lcStrSql As String = "SELECT pref_document_template_id From pref_document_template WHERE file_unc_path = '" & Replace(pPath, "'", "''") & "';"
+        Dim lcStrSql As String = "SELECT pref_document_template_id From pref_document_template WHERE file_unc_path = N'" & Replace(pPath, "'", "''") & "';"
         ' The session value cnGlobal is passed as it stands, and the helper receives it as its
         ' connection.
         gf_GetIdFromPath = mdlData.gf_ExecuteQueryScalar(lcStrSql, System.Web.HttpContext.Current.Session("cnGlobal"))
