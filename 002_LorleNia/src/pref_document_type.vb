@@ -120,9 +120,11 @@ Public Class pref_document_type
             ' LIKE wildcards.
             Dim pExtSafe As String = pExt.ToLower.Replace("'", "''")
             ' This is a substring match on either column, so "DOC" becomes "doc" and also matches
-            ' a row whose ext_pc holds "docx". Max picks one id when several rows match and yields
-            ' NULL when none do.
-            pSqlStmnt = "SELECT Max(CAST(pref_document_type_id AS VARCHAR(100))) FROM pref_document_type WHERE LOWER(ext_pc) LIKE '%" & pExtSafe & "%' OR LOWER(ext_mac) LIKE '%" & pExtSafe & "%'"
+            ' a row whose ext_pc holds "docx". When a row lists the extension as a whole entry of
+            ' its comma-separated list ("doc, docx, rtf" lists "doc"), only such rows are kept. Max
+            ' picks one id when several rows match and yields NULL when none do.
+            Dim pWhole As String = "',' + REPLACE(LOWER(ext_pc), ' ', '') + ',' LIKE '%," & pExtSafe & ",%' OR ',' + REPLACE(LOWER(ext_mac), ' ', '') + ',' LIKE '%," & pExtSafe & ",%'"
+            pSqlStmnt = "SELECT Max(CAST(pref_document_type_id AS VARCHAR(100))) FROM pref_document_type WHERE (LOWER(ext_pc) LIKE '%" & pExtSafe & "%' OR LOWER(ext_mac) LIKE '%" & pExtSafe & "%') AND (" & pWhole & " OR NOT EXISTS (SELECT 1 FROM pref_document_type WHERE " & pWhole & "))"
         End If
         Return mdlData.gf_ExecuteQueryScalar(pSqlStmnt, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
     End Function
