@@ -42,7 +42,7 @@ Public Class pref_phases
     End Property
     Public Property hourly_flag() As Integer
         Get
-            Return _hourly_flag
+            Return _hourly_flag.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _hourly_flag = Value
@@ -50,7 +50,7 @@ Public Class pref_phases
     End Property
     Public Property active_flag() As Integer
         Get
-            Return _active_flag
+            Return _active_flag.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _active_flag = Value
@@ -58,7 +58,7 @@ Public Class pref_phases
     End Property
     Public Property add_flag() As Integer
         Get
-            Return _add_flag
+            Return _add_flag.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _add_flag = Value
@@ -82,7 +82,7 @@ Public Class pref_phases
     End Property
     Public Property ol_client_id() As Integer
         Get
-            Return _ol_client_id
+            Return _ol_client_id.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _ol_client_id = Value
@@ -90,7 +90,7 @@ Public Class pref_phases
     End Property
     Public Property shuffle() As Integer
         Get
-            Return _shuffle
+            Return _shuffle.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _shuffle = Value
@@ -98,7 +98,7 @@ Public Class pref_phases
     End Property
     Public Property sort_order() As Integer
         Get
-            Return _sort_order
+            Return _sort_order.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _sort_order = Value
@@ -106,7 +106,7 @@ Public Class pref_phases
     End Property
     Public Property allocated() As Integer
         Get
-            Return _allocated
+            Return _allocated.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _allocated = Value
