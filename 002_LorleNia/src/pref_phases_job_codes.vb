@@ -46,7 +46,7 @@ Public Class pref_phases_job_codes
     End Property
     Public Property ol_client_id() As Integer
         Get
-            Return _ol_client_id
+            Return _ol_client_id.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _ol_client_id = Value
