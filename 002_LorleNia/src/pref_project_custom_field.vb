@@ -29,7 +29,7 @@ Public Class pref_project_custom_field
     ''' </summary>
     Public Property ol_client_id() As Integer
         Get
-            Return _ol_client_id
+            Return _ol_client_id.GetValueOrDefault()
         End Get
         Set(value As Integer)
             _ol_client_id = value
@@ -38,7 +38,7 @@ Public Class pref_project_custom_field
     Private _sort_order As Integer?
     Public Property sort_order() As Integer
         Get
-            Return _sort_order
+            Return _sort_order.GetValueOrDefault()
         End Get
         Set(value As Integer)
             _sort_order = value
@@ -47,7 +47,7 @@ Public Class pref_project_custom_field
     Private _shuffle As Integer?
     Public Property shuffle() As Integer
         Get
-            Return _shuffle
+            Return _shuffle.GetValueOrDefault()
         End Get
         Set(value As Integer)
             _shuffle = value
@@ -65,7 +65,7 @@ Public Class pref_project_custom_field
     Private _flag_use As Integer?
     Public Property flag_use() As Integer
         Get
-            Return _flag_use
+            Return _flag_use.GetValueOrDefault()
         End Get
         Set(value As Integer)
             _flag_use = value
