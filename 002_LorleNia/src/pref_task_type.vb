@@ -153,11 +153,12 @@ Public Class pref_task_type
         ' The type row is deleted first, then every pref_task that uses it.
         v_sql = "DELETE FROM pref_task_type WHERE pref_task_type_id = '" & p_id.ToString & "';"
         v_native = New SQLNative
-        ' This first result is ignored; only the second delete decides the return value.
-        v_native.ExecuteSql(v_sql, False)
+        ' The result tells whether the type row was deleted; the task delete does not change it.
+        Dim typeDeleted As Boolean = v_native.ExecuteSql(v_sql, False) > 0
         ' pref_task_user rows that point to the removed tasks stay in place.
         v_sql = "DELETE FROM pref_task WHERE pref_task_type_id = '" & p_id.ToString & "';"
-        Return v_native.ExecuteSql(v_sql, False)
+        v_native.ExecuteSql(v_sql, False)
+        Return typeDeleted
 
     End Function
 
