@@ -32,7 +32,7 @@ Public Class preferences
     Private _ol_client_id As Integer?
     Public Property ol_client_id() As Integer
         Get
-            Return _ol_client_id
+            Return _ol_client_id.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _ol_client_id = Value
@@ -86,7 +86,7 @@ Public Class preferences
     Private _preferences_printer_id As Integer?
     Public Property preferences_printer_id() As Integer
         Get
-            Return _preferences_printer_id
+            Return _preferences_printer_id.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _preferences_printer_id = Value
@@ -149,7 +149,7 @@ Public Class preferences
     Private _use_contact_address As Integer?
     Public Property use_contact_address() As Integer
         Get
-            Return _use_contact_address
+            Return _use_contact_address.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _use_contact_address = Value
@@ -167,7 +167,7 @@ Public Class preferences
     Private _use_contact_address_rfp As Integer?
     Public Property use_contact_address_rfp() As Integer
         Get
-            Return _use_contact_address_rfp
+            Return _use_contact_address_rfp.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _use_contact_address_rfp = Value
@@ -176,7 +176,7 @@ Public Class preferences
     Private _doc_filename_sequence_number As Integer?
     Public Property doc_filename_sequence_number() As Integer
         Get
-            Return _doc_filename_sequence_number
+            Return _doc_filename_sequence_number.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _doc_filename_sequence_number = Value
@@ -203,7 +203,7 @@ Public Class preferences
     Private _flag_use_tasks_for_time As Integer?
     Public Property flag_use_tasks_for_time() As Integer
         Get
-            Return _flag_use_tasks_for_time
+            Return _flag_use_tasks_for_time.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _flag_use_tasks_for_time = Value
@@ -212,7 +212,7 @@ Public Class preferences
     Private _flag_csi_format As Integer?
     Public Property flag_csi_format() As Integer
         Get
-            Return _flag_csi_format
+            Return _flag_csi_format.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _flag_csi_format = Value
