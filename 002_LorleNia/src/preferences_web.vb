@@ -30,7 +30,7 @@ Public Class preferences_web
     Private _ol_client_id As Integer?
     Public Property ol_client_id() As Integer
         Get
-            Return _ol_client_id
+            Return _ol_client_id.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _ol_client_id = Value
