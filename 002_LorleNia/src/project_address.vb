@@ -65,7 +65,7 @@ Public Class project_address
             Return True
 
         Catch ex As Exception
-            Return True
+            Return False
         End Try
     End Function
     ''' <summary>
