@@ -167,7 +167,7 @@ Public Class project_bill
             Return (True)
 
         Catch e As Exception
-            Return True
+            Return False
         End Try
     End Function
 
