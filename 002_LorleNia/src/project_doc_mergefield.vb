@@ -76,18 +76,17 @@ Public Class project_doc_mergefield
                    New String(vbTab, myRow("node_level")) & myRow.Field(Of String)("phase_name")).ToArray)
                     tableValue_fees = String.Join("\line ", sqlDs.Tables(rowNo).AsEnumerable().Select(Function(myRow) _
                     AOCulture.gf_ApplyCurrencyFormat(myRow.Field(Of String)("fees"), 2)).ToArray)
-                    tableValue_NonHourly = String.Join("\line ", sqlDs.Tables(rowNo).AsEnumerable().Where(Function(myRow) myRow.Field(Of Integer)("flag_hourly_fee") = "0").Select(Function(myRow) _
+                    tableValue_NonHourly = String.Join("\line ", sqlDs.Tables(rowNo).AsEnumerable().Where(Function(myRow) If(myRow.IsNull("flag_hourly_fee"), 0, CInt(myRow("flag_hourly_fee"))) = 0).Select(Function(myRow) _
                    New String(vbTab, myRow("node_level")) & myRow.Field(Of String)("phase_name")).ToArray)
-                    tableValue_NonHourlyBudget = String.Join("\line ", sqlDs.Tables(rowNo).AsEnumerable().Where(Function(myRow) myRow.Field(Of Integer)("flag_hourly_fee") = "0").Select(Function(myRow) _
+                    tableValue_NonHourlyBudget = String.Join("\line ", sqlDs.Tables(rowNo).AsEnumerable().Where(Function(myRow) If(myRow.IsNull("flag_hourly_fee"), 0, CInt(myRow("flag_hourly_fee"))) = 0).Select(Function(myRow) _
                     AOCulture.gf_ApplyCurrencyFormat(myRow.Field(Of String)("PhaseBudget"), 2)).ToArray)
-                    tableValue_NonHourlyFees = String.Join("\line ", sqlDs.Tables(rowNo).AsEnumerable().Where(Function(myRow) myRow.Field(Of Integer)("flag_hourly_fee") = "0").Select(Function(myRow) _
+                    tableValue_NonHourlyFees = String.Join("\line ", sqlDs.Tables(rowNo).AsEnumerable().Where(Function(myRow) If(myRow.IsNull("flag_hourly_fee"), 0, CInt(myRow("flag_hourly_fee"))) = 0).Select(Function(myRow) _
                     AOCulture.gf_ApplyCurrencyFormat(myRow.Field(Of String)("fees"), 2)).ToArray)
                 For Each mf As String In mergeFieldsArr
                     Dim mergeFields = If(mf.Split("|.").Length > 2, mf.Split("|.")(2), mf)
                     Select Case mergeFields
-                        ' Table18 is only queried for ProjectPhases, ProjectPhasesBudget or
-                        ' ProjectPhasesNonHourly. The fee variants below are replaced only when
-                        ' one of those is also in the template.
+                        ' Table18 is queried for any of the ProjectPhases placeholders below, so
+                        ' each of them is replaced on its own.
                         Case "ProjectPhases"
                             ' Replace with start 1 and no count replaces every occurrence,
                             ' case-sensitively, and keeps the text from the first character. A
@@ -125,7 +124,7 @@ Public Class project_doc_mergefield
                                         Dim dtDocdate As DateTime
                                         ' A value that does not parse leaves the placeholder
                                         ' empty.
-                                        If DateTime.TryParse(sqlDs.Tables(rowNo)(0)(strTblColName), dtDocdate) Then
+                                        If DateTime.TryParse(sqlDs.Tables(rowNo)(0)(strTblColName).ToString, dtDocdate) Then
                                             dtDocdate = DateTime.Parse(sqlDs.Tables(rowNo)(0)(strTblColName))
                                             mergeFieldsValue = AOCulture.gf_ApplyDateFormat(dtDocdate.ToShortDateString)
                                         End If
@@ -140,10 +139,10 @@ Public Class project_doc_mergefield
                                     ElseIf strTblColName = "FileName" Then
                                         ' The file name is taken from the path, not from the title
                                         ' column. For "C:\docs\plan.rtf" the last '\' is at 7 and
-                                        ' the '.' at 12, giving start 8 and length 5: "plan.", dot
-                                        ' included. With no '.' after the last '\', the length is
+                                        ' the '.' at 12, giving start 8 and length 4: "plan", dot
+                                        ' excluded. With no '.' after the last '\', the length is
                                         ' negative, Substring throws and the method returns 1.
-                                        mergeFieldsValue = strFilePath.Substring(strFilePath.LastIndexOf("\") + 1, strFilePath.LastIndexOf(".") - strFilePath.LastIndexOf("\"))
+                                        mergeFieldsValue = strFilePath.Substring(strFilePath.LastIndexOf("\") + 1, strFilePath.LastIndexOf(".") - strFilePath.LastIndexOf("\") - 1)
                                     Else
                                         mergeFieldsValue = sqlDs.Tables(rowNo)(0)(strTblColName).ToString
                                     End If
@@ -453,7 +452,7 @@ Public Class project_doc_mergefield
                             "project_address.project_city 'ProjectCity', project_address.project_state 'ProjectState', project_address.project_zip " & _
                             "'ProjectZip', project_address.project_country 'ProjectCountry', " & _
                             "(SELECT TOP 1 u.clc_user_name FROM project_member pm, [user_table] u WHERE pm.user_id = u.user_id " & _
-                            "AND project.project_id = pm.project_id AND pm.member_role = 'ProjectManager' OR pm.member_role = 'Project Manager' ) AS ProjectManager, " & _
+                            "AND project.project_id = pm.project_id AND (pm.member_role = 'ProjectManager' OR pm.member_role = 'Project Manager') ) AS ProjectManager, " & _
                             "(SELECT TOP 1 c.contact_name FROM project_contact pc, contact c WHERE pc.contact_id = c.contact_id AND project.project_id = pc.project_id AND " & _
                             "pc.contact_role =  'LeadAE' ) AS LeadAE,(SELECT TOP 1 c.contact_name FROM project_contact pc, contact c WHERE pc.contact_id = c.contact_id " & _
                             "AND project.project_id = pc.project_id AND pc.contact_role = 'OtherAE' ) AS  OtherAE, " & _
@@ -462,11 +461,11 @@ Public Class project_doc_mergefield
                             "AND project.project_id = pc.project_id AND pc.contact_role = 'MEP' ) AS MEP, (SELECT TOP 1 CONVERT(VARCHAR(8), e.event_date, 1) FROM [event] e WHERE " & _
                             "e.project_id = project.project_id AND e.event_type_id = '00000001-0000-0000-0000-000000000000' AND e.name = 'VerbalReportDue' ) AS VerbalReportDue, " & _
                             "(SELECT TOP 1 CONVERT(VARCHAR(8), e.event_date, 1) FROM [event] e WHERE e.project_id = project.project_id AND e.event_type_id = " & _
-                            "'00000001-0000-0000-0000-000000000000' AND e.name = 'PerCostSectionsDue' OR e.name = 'Per Cost Sections Due' ) AS PerCostSectionsDue, (SELECT TOP 1 " & _
+                            "'00000001-0000-0000-0000-000000000000' AND (e.name = 'PerCostSectionsDue' OR e.name = 'Per Cost Sections Due') ) AS PerCostSectionsDue, (SELECT TOP 1 " & _
                             "CONVERT(VARCHAR(8), e.event_date, 1) FROM [event] e WHERE e.project_id = project.project_id AND e.event_type_id = '00000001-0000-0000-0000-000000000000' AND " & _
-                            "e.name = 'DraftReportDue' OR e.name = 'Draft Report Due' ) AS DraftReportDue, (SELECT TOP 1 CONVERT(VARCHAR(8), e.event_date, 1) FROM [event] e " & _
-                            "WHERE e.project_id = project.project_id AND e.event_type_id = '00000001-0000-0000-0000-000000000000' AND e.name = 'ReportDue' " & _
-                            "OR e.name = 'Report Due' ) AS ReportDue FROM address, contact, project LEFT OUTER JOIN project_address ON project_address.project_id = project.project_id LEFT OUTER JOIN " & _
+                            "(e.name = 'DraftReportDue' OR e.name = 'Draft Report Due') ) AS DraftReportDue, (SELECT TOP 1 CONVERT(VARCHAR(8), e.event_date, 1) FROM [event] e " & _
+                            "WHERE e.project_id = project.project_id AND e.event_type_id = '00000001-0000-0000-0000-000000000000' AND (e.name = 'ReportDue' " & _
+                            "OR e.name = 'Report Due') ) AS ReportDue FROM address, contact, project LEFT OUTER JOIN project_address ON project_address.project_id = project.project_id LEFT OUTER JOIN " & _
                             "project_misc ON project.project_id = project_misc.project_id WHERE project.project_id = @ProjID AND address.contact_id = project.contact_id " & _
                             "AND (address.mailing_flag = 1 OR address.tab_number = 1) AND contact.contact_id = address.contact_id "
 
@@ -475,7 +474,7 @@ Public Class project_doc_mergefield
                     If strSql(6) <> "" Then Exit Select
                     strSql(6) = "SELECT TOP 1 address.address1 'CustomerAddress1', address.address2 'CustomerAddress2', address.city 'CustomerCity', address.state " & _
                                 "'CustomerState', address.zip 'CustomerZipcode', address.first_name 'CustomerFirst', address.last_name 'CustomerLast', contact.job_title 'CustomerTitle', address.salutation 'CustomerSal', " & _
-                                "address.country 'CustomerCountry', RTRIM(address.salutation + ' ' + address.first_name + ' ' + address.last_name) as 'CustomerName', " & _
+                                "address.country 'CustomerCountry', RTRIM(ISNULL(address.salutation,'') + ' ' + ISNULL(address.first_name,'') + ' ' + ISNULL(address.last_name,'')) as 'CustomerName', " & _
                                 "( SELECT TOP 1 communications.description FROM communications WHERE communications.address_id = address.address_id AND communications.system_type_id = 2 " & _
                                 "ORDER BY communications.sort_order ASC) as 'CustomerFax', (SELECT TOP 1 communications.description FROM communications WHERE communications.address_id = " & _
                                 "address.address_id AND communications.system_type_id = 1 ORDER BY communications.sort_order ASC ) as 'CustomerPhone', (SELECT TOP 1 communications.description " & _
@@ -528,7 +527,7 @@ Public Class project_doc_mergefield
                     'Contact List
                 Case "contact_id", "CompanyName", "Name", "Fax", "last_name", "first_name"
                     If strSql(14) <> "" Then Exit Select
-                    strSql(14) = "SELECT DISTINCT c.contact_id, c.company_name 'CompanyName', RTRIM(a.salutation + ' ' + a.first_name + ' ' + a.last_name) as 'Name', " & _
+                    strSql(14) = "SELECT DISTINCT c.contact_id, c.company_name 'CompanyName', RTRIM(ISNULL(a.salutation,'') + ' ' + ISNULL(a.first_name,'') + ' ' + ISNULL(a.last_name,'')) as 'Name', " & _
                                 "(SELECT TOP 1 communications.description FROM communications WHERE communications.address_id = a.address_id AND communications.system_type_id = 2 ORDER BY " & _
                                 "communications.sort_order ASC ) as 'Fax', a.last_name, a.first_name FROM document_contact dc INNER JOIN contact c ON dc.contact_id = c.contact_id " & _
                                 "LEFT OUTER JOIN address a ON dc.contact_id = a.contact_id AND (a.mailing_flag = 1 OR a.tab_number = 1) WHERE dc.document_id = @DocID AND dc.ol_client_id = 1 " & _
@@ -545,7 +544,7 @@ Public Class project_doc_mergefield
                 ' always runs.
                 Case "_customField"
                     strSql(17) = strSqlCustom
-                Case "ProjectPhases", "ProjectPhasesBudget", "ProjectPhasesNonHourly"
+                Case "ProjectPhases", "ProjectPhasesBudget", "ProjectPhasesNonHourly", "ProjectPhasesFees", "ProjectPhasesNonHourlyFees", "ProjectPhasesNonHourlyBudget"
                     If strSql(18) <> "" Then Exit Select
                     ' The INNER JOIN drops phases with no invoice line items. The budget comes
                     ' from the hourly or the fixed column depending on flag_hourly_fee, and fees
