@@ -121,13 +121,14 @@ Public Class project_job_code
             ' from SQLNative.
             count = gf_ExecuteQueryScalar(count, System.Web.HttpContext.Current.Session("cnGlobal"))
 
-            ' An empty result is read as zero entries.
+            ' COUNT always returns a row, so an empty result means the query failed; the code is
+            ' then reported as in use.
             If count = "" Then
-                count = CStr(0)
+                Return True
             End If
 
         Catch ex As Exception
-            count = CStr(0)
+            Return True
         End Try
 
         ' CBool turns "0" into False and any other numeric count into True, so one or more entries
@@ -729,7 +730,7 @@ Public Class project_job_code
 
             Return True
         Catch ex As Exception
-            Return True
+            Return False
         End Try
     End Function
 
@@ -806,7 +807,7 @@ Public Class project_job_code
 
             Return True
         Catch ex As Exception
-            Return True
+            Return False
         End Try
     End Function
 
@@ -831,7 +832,7 @@ Public Class project_job_code
             ' The result is True when ExecuteSql returns a non-zero value.
             Return Asql.ExecuteSql(isql, False) <> 0
         Catch ex As Exception
-            Return True
+            Return False
         End Try
     End Function
 
