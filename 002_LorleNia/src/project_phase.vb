@@ -232,6 +232,13 @@ Public Class project_phase
         If dToCompare = 0 Then
             sSql = "update project_phase set clc_tasks_percent = 0 ,clc_tasks_percent_estimated = 0  where project_phase_id = '" & pPhaseId & "'"
             gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), sSql)
+
+            sSql = "SELECT parent_id FROM project_phase WHERE project_phase_id = '" & pPhaseId & "'"
+            strRes = gf_ExecuteQueryScalar(sSql, HttpContext.Current.Session("cnGlobal"))
+
+            If strRes <> String.Empty Then
+                updateParentProgress(strRes)
+            End If
             Return True
         Else
             strRes = dt.Compute("SUM(budget_hours)", "status='Completed' AND PCE = 0 AND node_has_children = 0").ToString
@@ -299,7 +306,7 @@ Public Class project_phase
                 Next
             End If
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
     Private Shared Sub fp_UpdateChildSortOrder(ByRef dtTemp As DataTable, dChildRows As DataRow(), pPhaseId As String, ByRef k As Int32, pNodeLevel As Int32)
@@ -364,14 +371,15 @@ Public Class project_phase
             "WHERE project_phase_id = '" & pPhaseId & "'  OR parent_id = '" & pPhaseId & "') OR parent_id IN " & _
             "(select project_phase_id from project_phase WHERE project_phase_id = '" & pPhaseId & "'  OR parent_id = '" & pPhaseId & "'))))"
             iCount = gf_ExecuteQueryScalar(sSQL, HttpContext.Current.Session("cnGlobal"))
+            ' COUNT always returns a row, so an empty result means the query failed.
             If iCount = "" Then
-                iCount = "0"
+                Throw New Exception("The slips of the phase could not be counted.")
             End If
             If CInt(iCount) > 0 Then
                 Return True
             End If
         Catch ex As Exception
-            Return False
+            Throw
         End Try
     End Function
     Private Shared Function updateParentProgress(pPhaseId As String)
@@ -402,9 +410,10 @@ Public Class project_phase
                 updateParentProgress(pPhaseId)
             End If
         Catch ex As Exception
-            If dr.IsClosed = False Then
+            If dr IsNot Nothing AndAlso dr.IsClosed = False Then
                 dr.Close()
             End If
+            Throw
         End Try
     End Function
 
@@ -933,6 +942,26 @@ Public Class project_phase
 
         If modify_date.HasValue = True Then
             myRow("modify_date") = modify_date
+        End If
+
+
+        If invoice_sort_order.HasValue = True Then
+            myRow("invoice_sort_order") = invoice_sort_order
+        End If
+
+
+        If node_level.HasValue = True Then
+            myRow("node_level") = node_level
+        End If
+
+
+        If start_date.HasValue = True Then
+            myRow("start_date") = start_date
+        End If
+
+
+        If end_date.HasValue = True Then
+            myRow("end_date") = end_date
         End If
 
     End Sub
