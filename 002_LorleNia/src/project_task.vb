@@ -601,10 +601,13 @@ Public Class project_task
                         ptTemp.budget_amount = 0
                     End If
 
+                    ' Update_project_task clears an unset start date, so the stored one is carried.
+                    If Not IsDBNull(detailRow("budget_start_date")) Then ptTemp.budget_start_date = detailRow("budget_start_date")
                     ptTemp.Update_project_task(detailRow("project_task_id"))
                 End If
             Next
         Catch ex As Exception
+            Throw
 
         End Try
     End Sub
@@ -870,7 +873,7 @@ Public Class project_task
             r.Item("task") = _task
         End If
 
-        ' An unset start date clears the column to NULL instead of keeping the stored value.
+        ' An unset start date clears the column to NULL, so a date cleared on a page is cleared.
         If _budget_start_date <> Nothing Then
             r.Item("budget_start_date") = _budget_start_date
         Else
@@ -946,7 +949,7 @@ Public Class project_task
         str_fields = "SELECT project_task.task, project_task.budget_hours, project_task.budget_amount from project_task " & _
                      "where project_task.parent_id='" & parentTaskId.ToString & "';"
 
-        Dim rd As SqlDataReader = client.ExecuteSqlReader(str_fields)
+        Using rd As SqlDataReader = client.ExecuteSqlReader(str_fields)
 
         If rd.HasRows Then
             Do While rd.Read
@@ -958,6 +961,7 @@ Public Class project_task
                 End If
             Loop
         End If
+        End Using
 
 
         Return {taskHours, taskAmount}
@@ -1101,6 +1105,7 @@ Public Class project_task
             UpdateTaskStatus(pParentId)
         Catch ex As Exception
             If pRS IsNot Nothing AndAlso Not pRS.IsClosed Then pRS.Close()
+            Throw
 
         End Try
     End Sub
