@@ -65,6 +65,7 @@ Partial Public Class report
             If String.IsNullOrEmpty(sPath) Or String.IsNullOrWhiteSpace(sPath) Then
                 Exit Sub
             End If
+            If Not ExportOption.StartsWith(".") Then ExportOption = "." & ExportOption
             sPath = Replace(sPath, ".rpt", "_" & Date.Today.ToShortDateString.Replace("/", "_") & ExportOption, Compare:=CompareMethod.Text)
             strFileName = Path.GetFileName(sPath)
             strFileName = strFileName.Remove(strFileName.LastIndexOf(".")).Replace(" ", "_")
@@ -123,7 +124,7 @@ Partial Public Class report
                     myExportOptions = New ExportOptions()
                     myDiskFileDestinationOptions = ExportOptions.CreateDiskFileDestinationOptions()
                     myExportOptions.FormatOptions = CType(1, CsvExportSectionsOption)
-                    myExportOptions.ExportFormatType = CrystalDecisions.[Shared].ExportFormatType.ExcelRecord
+                    myExportOptions.ExportFormatType = CrystalDecisions.[Shared].ExportFormatType.CharacterSeparatedValues
                     myExportOptions.ExportDestinationType = ExportDestinationType.DiskFile
                     myDiskFileDestinationOptions.DiskFileName = sPath
                     myExportOptions.ExportDestinationOptions = myDiskFileDestinationOptions
@@ -135,7 +136,7 @@ Partial Public Class report
                     _rptDoc_view_report.Export(myExportOptions)
             End Select
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
@@ -229,13 +230,15 @@ Partial Public Class report
             Case "DRAWING"
                 sFindCriteria = Search.gf_GetSearchControlCaption(Search.currentTable, HttpContext.Current.Session("DrawingSearchFindControl"))
 
+            Case Else
+                Return ""
         End Select
 
         sFindCriteria = sFindCriteria.Replace("ToDate", " To ")
         sFindCriteria = sFindCriteria.Replace("FromDate", " From ")
         sFindCriteria = sFindCriteria.Replace("|.", ": ")
         sFindCriteria = sFindCriteria.Replace("|~", ControlChars.Quote + " + chr(10) + " + ControlChars.Quote)
-        sFindCriteria = sFindCriteria.Remove(sFindCriteria.Length - 15)
+        If sFindCriteria.Length >= 15 Then sFindCriteria = sFindCriteria.Remove(sFindCriteria.Length - 15)
         sFindCriteria = "Search Criteria:" + ControlChars.Quote + " + Chr(10) + " + ControlChars.Quote + sFindCriteria
 
         Return sFindCriteria
@@ -273,10 +276,15 @@ Partial Public Class report
         If Not rDt Is Nothing AndAlso rDt.Rows.Count > 0 Then
             rDr = rDt.Rows(0)
             ls_ViewRptPath = "../ReportCenter/Reports/" & rDr("name") & ".rpt"
+        Else
+            Return "Report not found."
         End If
 
         If Not ls_WhereClause Is Nothing OrElse ls_ReportID = "00000119-0000-0000-0000-000000000000" OrElse ls_ReportID = "00000028-0000-0000-0000-000000000000" Then
-            rDr("sql_query") = rDr("SPExeCommand").TrimStart.Remove(0, rDr("SPExeCommand").IndexOf("SELECT", StringComparison.OrdinalIgnoreCase))
+            Dim ls_Cmd As String = rDr("SPExeCommand").ToString.TrimStart
+            If ls_Cmd.IndexOf("SELECT", StringComparison.OrdinalIgnoreCase) <> -1 Then
+                rDr("sql_query") = ls_Cmd.Remove(0, ls_Cmd.IndexOf("SELECT", StringComparison.OrdinalIgnoreCase))
+            End If
         End If
 
         'fp_OverrideDayOfWeek - to set DATEFIRST from the start of week day number, so that the date ranges follow it.
@@ -309,7 +317,11 @@ Partial Public Class report
         'To append the selected checkbox condition list into SQL query where clause. 
         If Not IsNothing(ls_WhereClause) AndAlso Not String.IsNullOrEmpty(ls_ReportSQLQuery) Then
             ls_WhereClause = " " & ls_WhereClause
-            ls_ReportSQLQuery = ls_ReportSQLQuery.ToString.ToUpper.Insert(ls_ReportSQLQuery.LastIndexOf("WHERE") + 5, ls_WhereClause.ToUpper)
+            Dim li_WherePos As Integer = ls_ReportSQLQuery.LastIndexOf("WHERE", StringComparison.OrdinalIgnoreCase)
+            If li_WherePos = -1 Then
+                Return "Report query has no WHERE clause."
+            End If
+            ls_ReportSQLQuery = ls_ReportSQLQuery.Insert(li_WherePos + 5, ls_WhereClause.ToUpper)
         End If
 
         rptObj.ReportPath = ls_ViewRptPath
@@ -351,7 +363,7 @@ Partial Public Class report
             End Try
             ls_sortFieldValue = String.Empty
         Else
-            Exit Function
+            Return "Report file not found."
         End If
         Return ls_sortFieldValue
     End Function
@@ -417,8 +429,8 @@ Partial Public Class report
                 If oReportClientDoc.DataDefController.DataDefinition.ResultFields.FindIndexOf(oReportClientDoc.DataDefController.DataDefinition.ParameterFields(li_pCount)) <> -1 OrElse oReportClientDoc.DataDefController.DataDefinition.ParameterFields(li_pCount).Usage <> 2 Then
                     If oReportClientDoc.DataDefController.DataDefinition.ParameterFields(li_pCount).Description <> "BRINOMEX_RUNTIME_PARAMETER" Then
                         li_pFlag = 1
+                        Exit For
                     End If
-                    Exit For
                 End If
             Next
             Return li_pFlag

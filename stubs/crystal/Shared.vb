@@ -12,6 +12,7 @@ Namespace CrystalDecisions.Shared
         HTML32 = 6
         HTML40 = 7
         ExcelRecord = 8
+        CharacterSeparatedValues = 9
     End Enum
 
     Public Enum ExportDestinationType
