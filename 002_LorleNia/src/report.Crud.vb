@@ -663,11 +663,11 @@ Partial Public Class report
         Dim dr As DataRow
 
         Dim sSql As String
-        ' The row holds only these columns, and the command builder builds its UPDATE from them.
-        ' report_id is in the list because the builder needs a key or unique column in the SELECT.
-        ' A set field whose column is not listed here cannot be written by this method, and its
-        ' assignment below throws.
-        sSql = "SELECT report_id,output_format,mreports_param01,mreports_param02,mreports_param03,mreports_param04,mreports_param05,mreports_param06,mreports_param07,mreports_param08,mreports_param09,mreports_param10,mreports_param11,mreports_param12,embedded_eval,foundset_size,foundset_pks,foundset_use,description,title,sql_query,base_table_name,parent_id FROM report WHERE report_id = '" & p_id.ToString & "';"
+        ' The row holds every report column, and the command builder builds its UPDATE from them.
+        ' report_id is among them, which the builder needs as a key or unique column in the SELECT.
+        ' Every set field has its column in the row, so each one below can be written by this
+        ' method.
+        sSql = "SELECT * FROM report WHERE report_id = '" & p_id.ToString & "';"
 
         ' Each call replaces the adapter, data set and command builder kept in the fields, so
         ' calls on one instance share them.
