@@ -72,6 +72,7 @@ Public Class rfi
             If Not IsNothing(Me.clc_due_date) Then .Item("clc_due_date") = Me.clc_due_date
             If Not Me.clc_project_number Is Nothing Then .Item("clc_project_number") = Me.clc_project_number
             If Not Me.clc_contact_name Is Nothing Then .Item("clc_contact_name") = Me.clc_contact_name
+            If Not Me.clc_project_name Is Nothing Then .Item("clc_project_name") = Me.clc_project_name
             If Not Me.clc_project_name_full Is Nothing Then .Item("clc_project_name_full") = Me.clc_project_name_full
             .EndEdit()
 
@@ -119,7 +120,7 @@ Public Class rfi
             If Not IsNothing(Me.clc_due_date) Then .Item("clc_due_date") = Me.clc_due_date
             If Not Me.clc_project_number Is Nothing Then .Item("clc_project_number") = Me.clc_project_number
             If Not Me.clc_contact_name Is Nothing Then .Item("clc_contact_name") = Me.clc_contact_name
-            If Not Me.clc_project_name_full Is Nothing Then .Item("clc_project_name_full") = Me.clc_project_name_full
+            If Not Me.clc_project_name Is Nothing Then .Item("clc_project_name") = Me.clc_project_name
             If Not Me.clc_project_name_full Is Nothing Then .Item("clc_project_name_full") = Me.clc_project_name_full
 
             .EndEdit()
