@@ -173,8 +173,9 @@ Public Class security_group
     End Function
     
     ''' <summary>
-    ''' The UPDATE has no WHERE, so it clears is_default on every security_group row, for all
-    ''' ol_client_id values. Call this before the Insert or Update that stores the new default; if
+    ''' The UPDATE clears is_default on every security_group row of this object's ol_client_id, or,
+    ''' when that is not set, of the session's client. Call this before the Insert or Update that
+    ''' stores the new default; if
     ''' it runs afterwards, it also clears that new default.
     ''' </summary>
     Public Function Reset_Default_Field_security_group() As Boolean
@@ -185,9 +186,10 @@ Public Class security_group
         End If
         
         Dim strSql As String
-        strSql = "UPDATE security_group SET is_default= 0;"
+        strSql = "UPDATE security_group SET is_default= 0 WHERE ol_client_id = @ol_client_id;"
         Dim oSql As New SQLNative
-        Dim intRecAffected As Integer = oSql.ExecuteSql(strSql, False)
+        oSql.AddParameter("@ol_client_id", SqlDbType.Int, If(_ol_client_id, CInt(HttpContext.Current.Session("gs_ol_client"))))
+        Dim intRecAffected As Integer = oSql.ExecuteSql(strSql)
         ' Returns False when ExecuteSql reports no affected rows, for example on an empty table.
         If intRecAffected = 0 Then
             Return False
