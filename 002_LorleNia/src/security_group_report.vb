@@ -51,7 +51,7 @@ Public Class security_group_report
     
     Public Property is_allowed() As Integer
         Get
-            Return _is_allowed
+            Return _is_allowed.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _is_allowed = Value
@@ -60,7 +60,7 @@ Public Class security_group_report
     
     Public Property ol_client_id() As Integer
         Get
-            Return _ol_client_id
+            Return _ol_client_id.GetValueOrDefault()
         End Get
         Set(ByVal Value As Integer)
             _ol_client_id = Value
