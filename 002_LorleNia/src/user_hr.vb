@@ -38,7 +38,7 @@ Public Class user_hr
     ''' </summary>
     Public Property ol_client_id() As Integer
         Get
-            Return _ol_client_id
+            Return _ol_client_id.GetValueOrDefault()
         End Get
         Set(value As Integer)
             _ol_client_id = value
@@ -47,7 +47,7 @@ Public Class user_hr
     Private _bill_rate As Double?
     Public Property bill_rate() As Double
         Get
-            Return _bill_rate
+            Return _bill_rate.GetValueOrDefault()
         End Get
         Set(value As Double)
             _bill_rate = value
@@ -65,7 +65,7 @@ Public Class user_hr
     Private _cost_rate As Double?
     Public Property cost_rate() As Double
         Get
-            Return _cost_rate
+            Return _cost_rate.GetValueOrDefault()
         End Get
         Set(value As Double)
             _cost_rate = value
@@ -74,7 +74,7 @@ Public Class user_hr
     Private _dpe_salary As Double?
     Public Property dpe_salary() As Double
         Get
-            Return _dpe_salary
+            Return _dpe_salary.GetValueOrDefault()
         End Get
         Set(value As Double)
             _dpe_salary = value
@@ -83,7 +83,7 @@ Public Class user_hr
     Private _dse_salary As Double?
     Public Property dse_salary() As Double
         Get
-            Return _dse_salary
+            Return _dse_salary.GetValueOrDefault()
         End Get
         Set(value As Double)
             _dse_salary = value
@@ -101,7 +101,7 @@ Public Class user_hr
     Private _hourly_date_of_adjustment As Date?
     Public Property hourly_date_of_adjustment() As Date
         Get
-            Return _hourly_date_of_adjustment
+            Return _hourly_date_of_adjustment.GetValueOrDefault()
         End Get
         Set(value As Date)
             _hourly_date_of_adjustment = value
@@ -110,7 +110,7 @@ Public Class user_hr
     Private _hourly_wage As Double?
     Public Property hourly_wage() As Double
         Get
-            Return _hourly_wage
+            Return _hourly_wage.GetValueOrDefault()
         End Get
         Set(value As Double)
             _hourly_wage = value
@@ -119,7 +119,7 @@ Public Class user_hr
     Private _overhead_tag As Integer?
     Public Property overhead_tag() As Integer
         Get
-            Return _overhead_tag
+            Return _overhead_tag.GetValueOrDefault()
         End Get
         Set(value As Integer)
             _overhead_tag = value
@@ -132,7 +132,7 @@ Public Class user_hr
     Private _req_hours1 As Double?
     Public Property req_hours1() As Double
         Get
-            Return _req_hours1
+            Return _req_hours1.GetValueOrDefault()
         End Get
         Set(value As Double)
             _req_hours1 = value
@@ -141,7 +141,7 @@ Public Class user_hr
     Private _req_hours2 As Double?
     Public Property req_hours2() As Double
         Get
-            Return _req_hours2
+            Return _req_hours2.GetValueOrDefault()
         End Get
         Set(value As Double)
             _req_hours2 = value
@@ -150,7 +150,7 @@ Public Class user_hr
     Private _req_hours3 As Double?
     Public Property req_hours3() As Double
         Get
-            Return _req_hours3
+            Return _req_hours3.GetValueOrDefault()
         End Get
         Set(value As Double)
             _req_hours3 = value
@@ -159,7 +159,7 @@ Public Class user_hr
     Private _req_hours4 As Double?
     Public Property req_hours4() As Double
         Get
-            Return _req_hours4
+            Return _req_hours4.GetValueOrDefault()
         End Get
         Set(value As Double)
             _req_hours4 = value
@@ -168,7 +168,7 @@ Public Class user_hr
     Private _req_hours5 As Double?
     Public Property req_hours5() As Double
         Get
-            Return _req_hours5
+            Return _req_hours5.GetValueOrDefault()
         End Get
         Set(value As Double)
             _req_hours5 = value
@@ -177,7 +177,7 @@ Public Class user_hr
     Private _req_hours6 As Double?
     Public Property req_hours6() As Double
         Get
-            Return _req_hours6
+            Return _req_hours6.GetValueOrDefault()
         End Get
         Set(value As Double)
             _req_hours6 = value
@@ -186,7 +186,7 @@ Public Class user_hr
     Private _req_hours7 As Double?
     Public Property req_hours7() As Double
         Get
-            Return _req_hours7
+            Return _req_hours7.GetValueOrDefault()
         End Get
         Set(value As Double)
             _req_hours7 = value
@@ -195,7 +195,7 @@ Public Class user_hr
     Private _salary_annual As Double?
     Public Property salary_annual() As Double
         Get
-            Return _salary_annual
+            Return _salary_annual.GetValueOrDefault()
         End Get
         Set(value As Double)
             _salary_annual = value
@@ -204,7 +204,7 @@ Public Class user_hr
     Private _salary_date_of_adjustment As Date?
     Public Property salary_date_of_adjustment() As Date
         Get
-            Return _salary_date_of_adjustment
+            Return _salary_date_of_adjustment.GetValueOrDefault()
         End Get
         Set(value As Date)
             _salary_date_of_adjustment = value
@@ -262,7 +262,7 @@ Public Class user_hr
     Private _is_hourly As Integer?
     Public Property is_hourly() As Integer
         Get
-            Return _is_hourly
+            Return _is_hourly.GetValueOrDefault()
         End Get
         Set(value As Integer)
             _is_hourly = value
@@ -272,7 +272,7 @@ Public Class user_hr
     Private _is_te_prefilled As Integer?
     Public Property is_te_prefilled() As Integer
         Get
-            Return _is_te_prefilled
+            Return _is_te_prefilled.GetValueOrDefault()
         End Get
         Set(value As Integer)
             _is_te_prefilled = value
@@ -344,7 +344,7 @@ Public Class user_hr
     Private _modify_date As Date?
     Public Property modify_date() As Date
         Get
-            Return _modify_date
+            Return _modify_date.GetValueOrDefault()
         End Get
         Set(value As Date)
             _modify_date = value
