@@ -54,7 +54,7 @@ Public Class user_security_privilege
     ''' </summary>
     Public Property is_allowed() As Integer
         Get
-            Return _is_allowed
+            Return _is_allowed.GetValueOrDefault()
         End Get
 
         Set(ByVal value As Integer)
@@ -73,7 +73,7 @@ Public Class user_security_privilege
 
     Public Property ol_client_id() As Integer
         Get
-            Return _ol_client_id
+            Return _ol_client_id.GetValueOrDefault()
         End Get
 
         Set(ByVal value As Integer)
@@ -83,7 +83,7 @@ Public Class user_security_privilege
 
     Public Property is_custom() As Integer
         Get
-            Return _is_custom
+            Return _is_custom.GetValueOrDefault()
         End Get
 
         Set(ByVal value As Integer)
@@ -181,8 +181,8 @@ Public Class user_security_privilege
     Public Function Update_user_security_privilege_by_security_privilege_id(ByVal p_grp_id As Guid, ByVal p_id As Guid) As Integer
         Dim sSQL As String = ""
         sSQL = " update [user_security_privilege] SET"
-        sSQL = sSQL & " is_allowed =" & If(_is_allowed.HasValue, CStr(_is_allowed.GetValueOrDefault()), Nothing)
-        sSQL = sSQL & " , is_custom =" & If(_is_custom.HasValue, CStr(_is_custom.GetValueOrDefault()), Nothing)
+        sSQL = sSQL & " is_allowed =" & If(_is_allowed.HasValue, CStr(_is_allowed.GetValueOrDefault()), "[user_security_privilege].is_allowed")
+        sSQL = sSQL & " , is_custom =" & If(_is_custom.HasValue, CStr(_is_custom.GetValueOrDefault()), "[user_security_privilege].is_custom")
         sSQL = sSQL & " from [user_security_privilege] inner join user_table"
         sSQL = sSQL & " on [user_security_privilege].user_id = user_table.user_id"
         sSQL = sSQL & " where user_table.[security_group_id] = '" & p_grp_id.ToString & "' AND security_privilege_id= '" & p_id.ToString & "';"
