@@ -54,7 +54,7 @@ Public Class user_security_report
     ''' </summary>
     Public Property is_allowed() As Integer
         Get
-            Return _is_allowed
+            Return _is_allowed.GetValueOrDefault()
         End Get
 
         Set(ByVal value As Integer)
@@ -64,7 +64,7 @@ Public Class user_security_report
 
     Public Property ol_client_id() As Integer
         Get
-            Return _ol_client_id
+            Return _ol_client_id.GetValueOrDefault()
         End Get
 
         Set(ByVal value As Integer)
@@ -74,7 +74,7 @@ Public Class user_security_report
 
     Public Property is_custom() As Integer
         Get
-            Return _is_custom
+            Return _is_custom.GetValueOrDefault()
         End Get
 
         Set(ByVal value As Integer)
@@ -163,8 +163,8 @@ Public Class user_security_report
     Public Function Update_by_security_report_id(ByVal p_id As Guid, ByVal p_grp_id As Guid) As Integer
         Dim sSQL As String = ""
         sSQL = " update [user_security_report] SET"
-        sSQL = sSQL & " is_allowed =" & If(_is_allowed.HasValue, CStr(_is_allowed.GetValueOrDefault()), Nothing)
-        sSQL = sSQL & " , is_custom =" & If(_is_custom.HasValue, CStr(_is_custom.GetValueOrDefault()), Nothing)
+        sSQL = sSQL & " is_allowed =" & If(_is_allowed.HasValue, CStr(_is_allowed.GetValueOrDefault()), "[user_security_report].is_allowed")
+        sSQL = sSQL & " , is_custom =" & If(_is_custom.HasValue, CStr(_is_custom.GetValueOrDefault()), "[user_security_report].is_custom")
         sSQL = sSQL & " from [user_security_report] inner join user_table"
         sSQL = sSQL & " on [user_security_report].user_id = user_table.user_id"
         sSQL = sSQL & " where user_table.[security_group_id] = '" & p_grp_id.ToString & "' AND report_id = '" & p_id.ToString & "';"
