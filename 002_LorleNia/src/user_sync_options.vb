@@ -411,7 +411,8 @@ Public Class user_sync_options
 
     ''' <summary>
     ''' Returns False without writing when no row has the id p_id. Otherwise it edits the first
-    ''' matching row, and properties left unset keep their stored values.
+    ''' matching row, and properties left unset keep their stored values, except the three last-sync
+    ''' dates: left unset, they are cleared, so that the next sync starts afresh.
     ''' </summary>
     Public Function Update_user_sync_options(ByVal p_id As Guid) As Boolean
         'Updates an existing row, using the unique identifier of p_id, using the properties which have been set for this object.
@@ -447,9 +448,9 @@ Public Class user_sync_options
             If Not _days_to_sync Is Nothing Then newRow("days_to_sync") = _days_to_sync
             If Not _pc_client Is Nothing Then newRow("pc_client") = _pc_client
             If Not _sync_folder Is Nothing Then newRow("sync_folder") = _sync_folder
-            If _last_sync_contacts Is Nothing Then newRow("last_sync_contacts") = DBNull.Value
-            If _last_sync_events Is Nothing Then newRow("last_sync_events") = DBNull.Value
-            If _last_sync_emails Is Nothing Then newRow("last_sync_emails") = DBNull.Value
+            If _last_sync_contacts Is Nothing Then newRow("last_sync_contacts") = DBNull.Value Else newRow("last_sync_contacts") = _last_sync_contacts
+            If _last_sync_events Is Nothing Then newRow("last_sync_events") = DBNull.Value Else newRow("last_sync_events") = _last_sync_events
+            If _last_sync_emails Is Nothing Then newRow("last_sync_emails") = DBNull.Value Else newRow("last_sync_emails") = _last_sync_emails
 
             If Not _flag_attachments_orig Is Nothing Then newRow("flag_attachments_orig") = _flag_attachments_orig
             If Not _flag_attachments_encoded Is Nothing Then newRow("flag_attachments_encoded") = _flag_attachments_encoded
