@@ -607,7 +607,7 @@ Public Class users
       If Not _user_logon Is Nothing Then
          l_row.Item("user_logon") = _user_logon
       End If
-      If _initials <> Nothing Then
+      If Not _initials Is Nothing Then
          l_row.Item("initials") = _initials
       End If
       If _contact_id <> Nothing Then
@@ -801,7 +801,7 @@ Public Class users
       If Not _user_logon Is Nothing Then
          l_row.Item("user_logon") = _user_logon
       End If
-      If _initials <> Nothing Then
+      If Not _initials Is Nothing Then
          l_row.Item("initials") = _initials
       End If
       If _contact_id <> Nothing Then
