@@ -40,7 +40,7 @@ Public Class Encryption
 
             cStream.FlushFinalBlock()
             cStream.Close()
-            s = System.Text.Encoding.ASCII.GetString(mStream.ToArray)
+            s = System.Text.Encoding.GetEncoding("iso-8859-1").GetString(mStream.ToArray)
             Return s
         Else
             Return ""
@@ -49,7 +49,7 @@ Public Class Encryption
 
     Public Function Decrypt(ByVal str As String) As String
         If Not String.IsNullOrEmpty(str) AndAlso Not String.IsNullOrWhiteSpace(str) Then
-            Dim bytValue() As Byte = System.Text.Encoding.ASCII.GetBytes(str)
+            Dim bytValue() As Byte = System.Text.Encoding.GetEncoding("iso-8859-1").GetBytes(str)
             Dim bytKey() As Byte
 
             Dim mStream As New System.IO.MemoryStream()
@@ -167,7 +167,7 @@ Public Class Encryption
 
                 Return strTotal
             Catch ex As Exception
-                Return ex.Message
+                Return "Error. Input Data could not be decrypted."
             End Try
 
         Else
