@@ -33,7 +33,7 @@ Public Class GlobalProc
     End Sub
 
     ''' <summary>
-    ''' If Fill throws, the exception is caught and the function returns Nothing.
+    ''' If Fill throws, the exception is passed on to the caller.
     ''' </summary>
     Public Shared Function gf_GetDataTableSQL(ByVal pSQL As String, ByRef pConn As SqlConnection) As DataTable
         Dim cmd As SqlDataAdapter = Nothing
@@ -48,6 +48,7 @@ Public Class GlobalProc
             objDT.EndLoadData()
             Return objDT
         Catch ex As Exception
+            Throw
         Finally
             cmd.Dispose()
         End Try
@@ -83,9 +84,10 @@ Public Class GlobalProc
                 Next i
             End If
         Catch ex As Exception
-            ' On an exception the result is an empty string, not the all-zero string.
+            ' On an exception the exception is passed on to the caller.
             errMsg = ex.Message + vbCrLf + "(" + ex.StackTrace + ")" + vbCrLf
             ReturnString = String.Empty
+            Throw
         End Try
 
         Return ReturnString
@@ -117,6 +119,7 @@ Public Class GlobalProc
         Catch ex As Exception
             errMsg = ex.Message + vbCrLf + "(" + ex.StackTrace + ")" + vbCrLf
             ReturnString = String.Empty
+            Throw
         End Try
 
         Return ReturnString
