@@ -51,7 +51,7 @@ Public Class Security
             End If
 
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Function
