@@ -590,6 +590,12 @@ Public Class Time_Expense
                 ' @total_with_tax exist. It reads and replaces them using the stored row's rate
                 ' type and tax settings.
                 SetTotals(pCmd, conn2)
+                pCmd.Parameters("@clc_total").Value = pCmd.Parameters("@total").Value
+                If _isExpSlip Then
+                    pCmd.Parameters("@clc_exp_total").Value = pCmd.Parameters("@total").Value
+                Else
+                    pCmd.Parameters("@clc_time_total").Value = pCmd.Parameters("@total").Value
+                End If
                 ' A Nothing TECharge on update keeps the stored charge status, with a null status
                 ' read as 1.
                 If Not TECharge.HasValue Then
@@ -747,6 +753,7 @@ Public Class Time_Expense
             ' run.
             Return 0
         Finally
+            conn2.Dispose()
             ' Runs even when the write failed. If an update moved the slip to another phase, the
             ' old phase's totals are recomputed as well. toPhaseId stays Guid.Empty, so the
             ' current phase is recomputed whenever Phase_ID is set.
@@ -843,6 +850,7 @@ Public Class Time_Expense
 
             Return False
         Finally
+            conn2.Dispose()
             ' Runs on every exit, including the early returns, so the phase in Phase_ID is
             ' recounted even when nothing was deleted.
             gf_SetPhaseActualHours(Phase_ID)
@@ -921,7 +929,7 @@ Public Class Time_Expense
                     If (Rate = "0" Or Rate = "") And isExpSlip Then
                         .CommandText = " SELECT isnull(default_amount,0) as bill_rate FROM account_code WHERE account_code_id = @account_code_id "
                         .Parameters.Add(New SqlParameter("@account_code_id", SqlDbType.UniqueIdentifier)).Value = account_code_id
-                        Rate = cmd.ExecuteScalar.ToString
+                        Rate = Convert.ToString(cmd.ExecuteScalar)
                     End If
 
                     ' The command keeps the earlier parameters until the Clear below.
@@ -932,7 +940,7 @@ Public Class Time_Expense
                                        " AND project_member.user_id = @user_id"
                         .Parameters.Add(New SqlParameter("@user_id", SqlDbType.UniqueIdentifier)).Value = Employee_ID
                         .Parameters.Add(New SqlParameter("@project_id", SqlDbType.UniqueIdentifier)).Value = Project_ID
-                        Rate = cmd.ExecuteScalar.ToString
+                        Rate = Convert.ToString(cmd.ExecuteScalar)
                     End If
 
                     If Rate = "0" Or Rate = "" Then
