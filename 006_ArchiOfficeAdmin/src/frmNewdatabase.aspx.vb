@@ -256,6 +256,7 @@ Partial Public Class frmNewdatabase
                     If ls_CheckDBMsg <> "" Then
                         txtMessage.Text = ls_CheckDBMsg
                         lb_IsCreated = False
+                        cn.Close()
                         Exit Sub
                     End If
 
@@ -301,6 +302,9 @@ Partial Public Class frmNewdatabase
 
 
                 fp_CopySampleDatafile(ls_DatabaseName)
+                If System.IO.File.Exists(CStr(Session("SampleDBpath"))) = False Then
+                    Exit Sub
+                End If
                 fp_AttachSQLDatabase(ls_SQLServerName, ls_UserID, ls_Password, Session("SampleDBpath"), ls_DatabaseName)
 
                 If chkAuthenticationMode.Items(1).Selected = False Then
@@ -330,6 +334,7 @@ Partial Public Class frmNewdatabase
                     If ls_CheckDBMsg <> "" Then
                         txtMessage.Text = ls_CheckDBMsg
                         lb_IsCreated = False
+                        cn.Close()
                         Exit Sub
                     End If
 
@@ -686,6 +691,7 @@ Partial Public Class frmNewdatabase
 
         Catch ex As Exception
             f_ErrorMessage = ex.Message & "<BR>" & ex.StackTrace
+            pCreateDBErrorMsg = f_ErrorMessage
             Return False
         End Try
 
@@ -758,7 +764,8 @@ Partial Public Class frmNewdatabase
                         txtMessage.Text = ls_Msg
                     End If
                 Catch ex As Exception
-
+                    txtMessage.ForeColor = Drawing.Color.Maroon
+                    txtMessage.Text = ex.Message
                 End Try
 
                 Dim strLogFileName As String
