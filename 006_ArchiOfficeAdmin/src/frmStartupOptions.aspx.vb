@@ -24,8 +24,8 @@ Partial Public Class frmStartupOptions
             Me.cmdCancel.OnClientClick = "javascript:window.close(); return false;"
 
             If Me.Request.QueryString.Count > 0 Then
-                Dim ls_ReturnURL As String = Me.Request.QueryString("ReturnURL").ToString
-                Dim ls_ReturnPath As String = Me.Request.QueryString("ReturnPath").ToString
+                Dim ls_ReturnURL As String = Me.Request.QueryString("ReturnURL") & ""
+                Dim ls_ReturnPath As String = Me.Request.QueryString("ReturnPath") & ""
                 Session("strRequestReturnURL") = ls_ReturnURL
                 Session("strRequestReturnPath") = ls_ReturnPath.Replace("/", "\")
 
