@@ -109,7 +109,7 @@ Public Module mdlGProc
         Dim lLenth As Integer
         Dim sTmp As String = String.Empty
 
-        For lLenth = 1 To Len(Trim(sInput))
+        For lLenth = 1 To Len(sInput)
             If Mid(sInput, lLenth, 1) = "'" Then
                 sTmp = sTmp & "''"
             Else
@@ -151,7 +151,7 @@ Public Module mdlGProc
         Dim Ds As New DataSet
         Dim Tb1 As New DataTable
         strSrcLinesTable = "WS"
-        Dim pStartRecord As Integer = pCurrentPage * pPageSize
+        Dim pStartRecord As Integer = CInt(pCurrentPage) * pPageSize
         Try
             Ds.EnforceConstraints = False
             If GetAllRows Then
@@ -191,6 +191,7 @@ Public Module mdlGProc
         SQL = "SELECT ParamValue FROM AOSTable WHERE ParamName = @ParamName;"
         tmpCmd = New SqlClient.SqlCommand(SQL, System.Web.HttpContext.Current.Session("cnGlobal"))
         tmpCmd.Parameters.AddWithValue("@ParamName", ParamName & "")
+        SQL = ""
         SQL = tmpCmd.ExecuteScalar & ""
 
         If SQL = "" And pDefault <> "" Then SQL = pDefault
@@ -216,8 +217,12 @@ Public Module mdlGProc
         tmpCmd.Parameters.AddWithValue("@ParamName", ParamName & "")
         On Error Resume Next
         onlyCheck = tmpCmd.ExecuteScalar
+        Dim checkEx As Exception = Nothing
+        If Err.Number <> 0 Then checkEx = Err.GetException()
         tmpCmd.Cancel()
         Err.Clear()
+        On Error GoTo 0
+        If checkEx IsNot Nothing Then Throw checkEx
 
         If onlyCheck > 0 Then ' then we already have the Param Eg. LocalString in AOS table
             If value <> "" Then
@@ -317,7 +322,7 @@ Public Module mdlGProc
                     Sql = Sql & "WHERE " & ls_KeyName & " = @KeyValue;"
                     sParamValue = "{" & ls_KeyValue & "}"
                 End If
-            Case "Integer"
+            Case Else ' Integer and other key types
                 Sql = Sql & "WHERE " & ls_KeyName & " = @KeyValue;"
                 sParamValue = ls_KeyValue
         End Select
@@ -644,8 +649,8 @@ Public Module mdlGProc
         End Try
 
         Try
-            dsecurity.AddAccessRule(New FileSystemAccessRule("IUSR", FileSystemRights.FullControl, AccessControlType.Allow))
-            dsecurity.AddAccessRule(New FileSystemAccessRule("IUSR", FileSystemRights.FullControl, InheritanceFlags.ContainerInherit Or InheritanceFlags.ObjectInherit, PropagationFlags.InheritOnly, AccessControlType.Allow))
+            dsecurity.AddAccessRule(New FileSystemAccessRule("IUSR", FileSystemRights.ReadAndExecute, AccessControlType.Allow))
+            dsecurity.AddAccessRule(New FileSystemAccessRule("IUSR", FileSystemRights.ReadAndExecute, InheritanceFlags.ContainerInherit Or InheritanceFlags.ObjectInherit, PropagationFlags.InheritOnly, AccessControlType.Allow))
             pdInfo.SetAccessControl(dsecurity)
         Catch ex As Exception
         End Try
@@ -772,6 +777,7 @@ Public Module mdlGProc
                 'UPDATE DATABASE
                 msqlAONEW.Update(dstData, sTableName)
             Catch ex As Exception
+                Throw
             End Try
         Catch ex As Exception
             Throw ex
@@ -881,6 +887,7 @@ Public Module mdlGProc
                 'UPDATE DATABASE
                 msqlAONEW.Update(dstData, sTableName)
             Catch ex As Exception
+                Throw
             End Try
 
         Catch ex As Exception
@@ -991,9 +998,12 @@ Public Module mdlGProc
         Try
             pcn.Open()
         Catch ex As Exception
+            pcn.Dispose()
+            Return False
         End Try
 
         ls_EditionDetails = gf_ExecuteQueryScalar("SELECT SERVERPROPERTY('edition');", pcn)
+        pcn.Dispose()
         pcn = Nothing
         If ls_EditionDetails <> "" Then
             If ls_EditionDetails.ToUpper.Contains("EXPRESS EDITION") Then Return True Else Return False
