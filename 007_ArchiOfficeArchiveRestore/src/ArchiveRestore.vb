@@ -68,6 +68,7 @@ Public Class ArchiveRestore
         ' the IN list.
         pLstIDs = fnValidIDs(pLstIDs)
 
+        fnCloseConnections()
         cnSource = New SqlConnection(ConnectionString)
         ' Example: Initial Catalog=AO becomes Initial Catalog=AOARK. String.Replace changes
         ' every occurrence of the database name in the connection string.
@@ -135,6 +136,7 @@ Public Class ArchiveRestore
             If sProjectNumber > 0 Then
                 lb_ArchiveSuccessful = False
                 bContactAssociatedToArchiveProject = True
+                sProjectArchived = sProjectArchived & lProjectIDArray(iListIndex) & ","
             Else
                 ' A table runs only while every earlier one returned True, and the project row
                 ' goes first. The last two arguments are the 1-based position and the number
@@ -192,6 +194,7 @@ Public Class ArchiveRestore
                 ' connection, removes whatever of this project was already copied there.
                 If lb_ArchiveSuccessful Then
                     fn_DeleteRecordAfterArchiveFromDB(lProjectIDArray(iListIndex))
+                    sProjectArchived = sProjectArchived & lProjectIDArray(iListIndex) & ","
                 Else
                     fn_DeleteRecordAfterRestoreFromDB(lProjectIDArray(iListIndex))
                 End If
@@ -211,9 +214,9 @@ Public Class ArchiveRestore
         If lb_ArchiveSuccessful Then lb_ArchiveSuccessful = fnArchive_address(pLstIDs)
         If lb_ArchiveSuccessful Then lb_ArchiveSuccessful = fnArchive_communication(pLstIDs)
         ' A failed contact step removes from the archive every project found for the listed
-        ' contacts.
+        ' contacts, except those archived in this run or already in the archive.
         If Not lb_ArchiveSuccessful Then
-            fn_DeleteRecordAfterRestoreFromDB(lProjectIDArray)
+            fn_DeleteRecordAfterRestoreFromDB(lProjectIDArray.Where(Function(id) Not sProjectArchived.Contains(id)).ToArray())
         End If
 
         ' See lb_DeleteContact. The "on error" delete checks each database's own project
@@ -234,6 +237,7 @@ Public Class ArchiveRestore
             SetStatus("", "ArchiveRestoreStatusMessage", "Archive failed. Error occured in following project(s) " & sProjectNo & "")
         End If
 
+        fnCloseConnections()
         If lb_ErrorOccured Then
             Return "Archive data successfull"
         Else
@@ -250,6 +254,7 @@ Public Class ArchiveRestore
     Public Function ArchiveByProject(ByVal pLstIDs() As String, ByVal bOverWrite As Boolean) As String
 
 
+        fnCloseConnections()
         cnSource = New SqlConnection(ConnectionString)
         strConnArchive = cnSource.ConnectionString.Replace(cnSource.Database.ToString, cnSource.Database.ToString & "ARK")
 
@@ -294,6 +299,7 @@ Public Class ArchiveRestore
             ' A project already in the archive is left untouched in the live database.
             If sProjectNumber > 0 Then
                 lb_ArchiveSuccessful = False
+                sProjectArchived = sProjectArchived & IDlst(iReplacedListcount) & ","
             Else
                 ' Same table order as in ArchiveByClient. A table runs only while every
                 ' earlier one returned True.
@@ -347,6 +353,7 @@ Public Class ArchiveRestore
                 If lb_ArchiveSuccessful Then lb_ArchiveSuccessful = fnArchive_transaction_items(IDlst(iReplacedListcount), iReplacedListcount + 1, IDlst.Count)
                 If lb_ArchiveSuccessful Then
                     fn_DeleteRecordAfterArchiveFromDB(IDlst(iReplacedListcount))
+                    sProjectArchived = sProjectArchived & IDlst(iReplacedListcount) & ","
                 Else
                     fn_DeleteRecordAfterRestoreFromDB(IDlst(iReplacedListcount))
                 End If
@@ -354,9 +361,9 @@ Public Class ArchiveRestore
         Next
 
         ' Decided by the last entry only. When that entry failed, every id in the list is
-        ' removed from the archive.
+        ' removed from the archive, except those archived in this run or already there.
         If Not lb_ArchiveSuccessful Then
-            fn_DeleteRecordAfterRestoreFromDB(IDlst)
+            fn_DeleteRecordAfterRestoreFromDB(IDlst.Where(Function(id) Not sProjectArchived.Contains(id)).ToArray())
         End If
 
         If lb_ErrorOccured Then
@@ -367,6 +374,7 @@ Public Class ArchiveRestore
             SetStatus("", "ArchiveRestoreStatusMessage", "Archive failed. Error occured in following project(s) " & sProjectNo & "")
         End If
 
+        fnCloseConnections()
         If lb_ErrorOccured Then
             Return "Archive data successfull"
         Else
@@ -969,9 +977,8 @@ Public Class ArchiveRestore
             Dim sKeyFieldValue As String = ""
             Dim l_dtArchivedData As DataTable = Nothing
 
-            ' The caller assigns this function's return value to lb_ArchiveSuccessful. That
-            ' replaces this assignment and the one in the insert Catch, so neither reaches the
-            ' orchestrator.
+            ' The caller assigns this function's return value to lb_ArchiveSuccessful. The
+            ' return value is this flag, which the insert Catch clears when a page fails.
             lb_ArchiveSuccessful = True
 
             ' strSQL is the class-level query that the orchestrator set for the current
@@ -1041,21 +1048,23 @@ Public Class ArchiveRestore
                 sqlComm.Connection.Open() : End If
 
             Try
-                ' If the count fails and is not retried, l_iRecordCount stays 0. The page loop
-                ' then does not run and the table counts as copied.
+                ' If the count fails and is not retried, the error is rethrown to the outer
+                ' Catch and the table fails.
                 l_iRecordCount = Convert.ToDouble(sqlComm.ExecuteScalar)
             Catch ex As Exception
                 ' Only an error whose message is exactly "Query timeout expired", in any
                 ' letter case, is retried, with a 500-second timeout. An exception from the
-                ' retry leaves through the outer Catch.
+                ' retry, or any other error, leaves through the outer Catch.
                 If ex.Message.ToUpper = "QUERY TIMEOUT EXPIRED" Then
                     sqlComm.CommandTimeout = 500
                     l_iRecordCount = Convert.ToDouble(sqlComm.ExecuteScalar)
+                Else
+                    Throw
                 End If
 
-                ' This runs for every caught count error, even after a successful retry. It
-                ' lists the project and sets the status to Failed but leaves lb_ErrorOccured
-                ' unchanged, so the orchestrator can later overwrite the status with Done.
+                ' This runs only after a successful retry. It lists the project and sets the
+                ' status to Failed but leaves lb_ErrorOccured unchanged, so the orchestrator
+                ' can later overwrite the status with Done.
                 sProjectNo = sProjectNo & gf_ExecuteQueryScalar(strSQL, cnSource) & ","
                 SetStatus("", "ArchiveRestoreStatus", "Failed")
             End Try
@@ -1073,10 +1082,10 @@ Public Class ArchiveRestore
 
             'Get record and page count
             currentPage = 0
-            ' recAnalyzed advances twice per pass, by iPageSize in the body and by 1 at Next,
-            ' so it steps by iPageSize + 1 while currentPage steps by 1. For 120000 rows,
-            ' recAnalyzed is 0, 50001 and 100002 on the three passes, and the pages start at
-            ' rows 0, 50000 and 100000. The progress text shows recAnalyzed + 1, not the first
+            ' recAnalyzed advances twice per pass, by iPageSize - 1 in the body and by 1 at
+            ' Next, so it steps by iPageSize while currentPage steps by 1. For 120000 rows,
+            ' recAnalyzed is 0, 50000 and 100000 on the three passes, and the pages start at
+            ' rows 0, 50000 and 100000. The progress text shows recAnalyzed + 1, the first
             ' row of the page.
             recAnalyzed = 0
 
@@ -1171,13 +1180,13 @@ Public Class ArchiveRestore
                 ' currentPage and recAnalyzed advance together. gf_GetDataTable turns
                 ' currentPage into the start row as currentPage * iPageSize.
                 currentPage = currentPage + 1
-                recAnalyzed = recAnalyzed + iPageSize
+                recAnalyzed = recAnalyzed + iPageSize - 1
 
             Next
 
-            ' This is also reached when pages failed to insert; those failures are recorded
-            ' only in the flags set by the insert Catch.
-            Return True
+            ' This is also reached when pages failed to insert; the insert Catch has then
+            ' cleared lb_ArchiveSuccessful, which is returned.
+            Return lb_ArchiveSuccessful
 
         Catch ex As Exception
             ' Reached for errors outside the per-page Try blocks, such as a missing table, an
@@ -1555,6 +1564,7 @@ Public Class ArchiveRestore
         ' from the IN list, and a blank at either end stays.
         pLstIDs = fnValidIDs(pLstIDs)
 
+        fnCloseConnections()
         cnSource = New SqlConnection(ConnectionString)
         strConnArchive = cnSource.ConnectionString.Replace(cnSource.Database.ToString, cnSource.Database.ToString & "ARK")
 
@@ -1608,6 +1618,7 @@ Public Class ArchiveRestore
             If sProjectNumber > 0 Then
                 bContactAssociatedToArchiveProject = True
                 lb_RestoreSuccessful = False
+                sProjectArchived = sProjectArchived & lProjectIDArray(iListIndex) & ","
             Else
                 ' Same table order as in archiving. A table runs only while every earlier one
                 ' returned True.
@@ -1664,6 +1675,7 @@ Public Class ArchiveRestore
                 ' removes the partial restore.
                 If lb_RestoreSuccessful Then
                     fn_DeleteRecordAfterRestoreFromDB(lProjectIDArray(iListIndex))
+                    sProjectArchived = sProjectArchived & lProjectIDArray(iListIndex) & ","
                 Else
                     fn_DeleteRecordAfterArchiveFromDB(lProjectIDArray(iListIndex))
                 End If
@@ -1681,9 +1693,9 @@ Public Class ArchiveRestore
         If lb_RestoreSuccessful Then lb_RestoreSuccessful = fnRestore_communication(pLstIDs)
 
         ' A failed contact step removes from the live database every project found for the
-        ' listed contacts.
+        ' listed contacts, except those restored in this run or already in the live database.
         If Not lb_RestoreSuccessful Then
-            fn_DeleteRecordAfterArchiveFromDB(lProjectIDArray)
+            fn_DeleteRecordAfterArchiveFromDB(lProjectIDArray.Where(Function(id) Not sProjectArchived.Contains(id)).ToArray())
         End If
 
         ' While lb_DeleteContact is True, contacts are removed from the archive where no
@@ -1703,6 +1715,7 @@ Public Class ArchiveRestore
             SetStatus("", "ArchiveRestoreStatusMessage", "Restore failed. Error occured in following project(s) " & sProjectNo & "")
         End If
 
+        fnCloseConnections()
         If lb_ErrorOccured Then
             Return "Restore data successfull"
         Else
@@ -1718,6 +1731,7 @@ Public Class ArchiveRestore
 
         pLstIDs = fnValidIDs(pLstIDs)
 
+        fnCloseConnections()
         cnSource = New SqlConnection(ConnectionString)
         strConnArchive = cnSource.ConnectionString.Replace(cnSource.Database.ToString, cnSource.Database.ToString & "ARK")
 
@@ -1759,6 +1773,7 @@ Public Class ArchiveRestore
             ' A project already in the live database is left in the archive.
             If sProjectNumber > 0 Then
                 lb_RestoreSuccessful = False
+                sProjectArchived = sProjectArchived & pLstIDs(iListIndex) & ","
             Else
 
                 If lb_RestoreSuccessful Then lb_RestoreSuccessful = fnRestore_project(pLstIDs(iListIndex), iListIndex + 1, pLstIDs.Count)
@@ -1811,6 +1826,7 @@ Public Class ArchiveRestore
                 If lb_RestoreSuccessful Then lb_RestoreSuccessful = fnRestore_transaction_items(pLstIDs(iListIndex), iListIndex + 1, pLstIDs.Count)
                 If lb_RestoreSuccessful Then
                     fn_DeleteRecordAfterRestoreFromDB(pLstIDs(iListIndex))
+                    sProjectArchived = sProjectArchived & pLstIDs(iListIndex) & ","
                 Else
                     fn_DeleteRecordAfterArchiveFromDB(pLstIDs(iListIndex))
                 End If
@@ -1818,9 +1834,9 @@ Public Class ArchiveRestore
         Next
 
         ' Decided by the last entry only. When it failed, every listed id is removed from the
-        ' live database.
+        ' live database, except those restored in this run or already there.
         If Not lb_RestoreSuccessful Then
-            fn_DeleteRecordAfterArchiveFromDB(pLstIDs)
+            fn_DeleteRecordAfterArchiveFromDB(pLstIDs.Where(Function(id) Not sProjectArchived.Contains(id)).ToArray())
         End If
 
         If lb_ErrorOccured Then
@@ -1832,6 +1848,7 @@ Public Class ArchiveRestore
         End If
 
 
+        fnCloseConnections()
         If lb_ErrorOccured Then
             Return "Restore data successfull"
         Else
@@ -2387,7 +2404,7 @@ Public Class ArchiveRestore
     ''' Mirror of fnArchiveData from the archive to the live database. The live rows of the
     ''' project are read with pSQL on cnSource, the insert target is the live table, and the
     ''' count and the pages come from the archive. Pages hold at most 5000 rows. The return rule
-    ''' is the same: True unless an exception escapes the page loop.
+    ''' is the same: False when a page insert fails or an exception escapes the page loop.
     ''' </summary>
     Private Function fnRestoreData(ByVal pSQL As String, ByVal ls_TableName As String, ByVal pCurrentRecord As Integer, pTotalRecCount As Integer) As Boolean
         Try
@@ -2463,21 +2480,22 @@ Public Class ArchiveRestore
                 l_iRecordCount = Convert.ToDouble(sqlComm.ExecuteScalar)
             Catch ex As Exception
                 ' Only an error whose message is exactly "Query timeout expired", in any
-                ' letter case, is retried, with a 500-second timeout. Any other error leaves
-                ' the count at 0 and no pages are read.
+                ' letter case, is retried, with a 500-second timeout. Any other error is
+                ' rethrown to the outer Catch, which fails the table.
                 If ex.Message.ToUpper = "QUERY TIMEOUT EXPIRED" Then
                     sqlComm.CommandTimeout = 500
                     l_iRecordCount = Convert.ToDouble(sqlComm.ExecuteScalar)
+                Else
+                    Throw
                 End If
 
-                ' This runs for every caught count error, even after a successful retry, and
-                ' leaves lb_ErrorOccured unchanged.
+                ' This runs only after a successful retry, and leaves lb_ErrorOccured unchanged.
                 sProjectNo = sProjectNo & gf_ExecuteQueryScalar(strSQL, cnArchive) & ","
                 SetStatus("", "ArchiveRestoreStatus", "Failed")
             End Try
 
             ' Example: 12000 rows give pages starting at rows 0, 5000 and 10000, with
-            ' recAnalyzed at 0, 5001 and 10002 on the three passes.
+            ' recAnalyzed at 0, 5000 and 10000 on the three passes.
             If l_iRecordCount > 5000 Then 'ARK have many details to archive restore hence changes page size
 
                 iPageSize = 5000 'Reset page size to 5000
@@ -2561,14 +2579,14 @@ Public Class ArchiveRestore
                 End Try
 
                 currentPage = currentPage + 1
-                recAnalyzed = recAnalyzed + iPageSize
+                recAnalyzed = recAnalyzed + iPageSize - 1
             Next
 
-            Return True
+            Return lb_RestoreSuccessful
 
         Catch ex As Exception
-            ' Only here does the function return False, which stops the remaining tables of
-            ' this project.
+            ' Returning False here, as after a failed page insert, stops the remaining tables
+            ' of this project.
             sProjectNo = sProjectNo & gf_ExecuteQueryScalar(strSQL, cnArchive) & ","
             SetStatus("", "ArchiveRestoreStatus", "Failed")
             lb_DeleteContact = False
@@ -2809,9 +2827,6 @@ Public Class ArchiveRestore
         strDeleteRecord = "DELETE  FROM invoice_lineitems WHERE project_id IN ('" & sProjectLstIDs & "')"
         gf_ExecuteQuery(cnArchive, strDeleteRecord, "RESTORE")
 
-        strDeleteRecord = "DELETE  FROM note WHERE clc_project_id IN ('" & sProjectLstIDs & "')"
-        gf_ExecuteQuery(cnArchive, strDeleteRecord, "RESTORE")
-
         strDeleteRecord = "DELETE ND FROM note N INNER JOIN note_document ND ON N.note_id = ND.note_id WHERE clc_project_id IN ('" & sProjectLstIDs & "')"
         gf_ExecuteQuery(cnArchive, strDeleteRecord, "RESTORE")
 
@@ -2819,6 +2834,9 @@ Public Class ArchiveRestore
         gf_ExecuteQuery(cnArchive, strDeleteRecord, "RESTORE")
 
         strDeleteRecord = "DELETE NC FROM note N INNER JOIN note_contact NC ON N.note_id = NC.note_id WHERE clc_project_id IN ('" & sProjectLstIDs & "')"
+        gf_ExecuteQuery(cnArchive, strDeleteRecord, "RESTORE")
+
+        strDeleteRecord = "DELETE  FROM note WHERE clc_project_id IN ('" & sProjectLstIDs & "')"
         gf_ExecuteQuery(cnArchive, strDeleteRecord, "RESTORE")
 
         strDeleteRecord = "DELETE  FROM project WHERE project_id IN ('" & sProjectLstIDs & "')"
@@ -2964,6 +2982,15 @@ Public Class ArchiveRestore
     End Sub
 
     ''' <summary>
+    ''' Closes both connection fields, which returns them to the pool. The helpers reopen a
+    ''' closed connection before using it.
+    ''' </summary>
+    Private Sub fnCloseConnections()
+        If cnSource IsNot Nothing Then cnSource.Close()
+        If cnArchive IsNot Nothing Then cnArchive.Close()
+    End Sub
+
+    ''' <summary>
     ''' Creates the archive database, named after the live one with "ARK" appended, on the same
     ''' server with the live connection's SQL login. It then runs the table script and empties
     ''' the contact and user tables in the new database. Returns "True" or "False" as text.
@@ -2973,6 +3000,7 @@ Public Class ArchiveRestore
         Dim lo_ArchiOffice As AONewDB
         Dim ls_ErrorMessage As String
 
+        fnCloseConnections()
         cnSource = New SqlConnection(ConnectionString)
         strConnArchive = cnSource.ConnectionString.Replace(cnSource.Database.ToString, cnSource.Database.ToString & "ARK")
 
@@ -3043,9 +3071,11 @@ Public Class ArchiveRestore
 
             strDeleteRecord = "DELETE FROM contact"
             gf_ExecuteQuery(cnArchive, strDeleteRecord, "ARCHIVE")
+            fnCloseConnections()
             Return "True"
         Else
             SetStatus("", "AOERROR", ls_ErrorMessage)
+            fnCloseConnections()
             Return "False"
         End If
     End Function
