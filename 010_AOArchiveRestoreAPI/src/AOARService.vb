@@ -17,8 +17,10 @@ Public Class AOARService
         pType = pParam(0)
         pTypeBy = pParam(1)
         pID = pParam(4)
+        Dim _i As Integer = 0
         For Each level As Object In pParam(2)
-            _pArray(Array.IndexOf(pParam(2), level.ToString())) = level
+            _pArray(_i) = level
+            _i += 1
         Next
 
         Dim jString As String = ""
@@ -98,6 +100,7 @@ Public Class AOARService
             _usr = EvvaNex.Encryption.DecryptData(_arData(2))
             _pwd = EvvaNex.Encryption.DecryptData(_arData(3))
         Catch ex As Exception
+            Throw New ArgumentException("Invalid token.", "pTokenID", ex)
         End Try
         Dim _builder As New System.Data.Common.DbConnectionStringBuilder()
         _builder("Data Source") = _server
