@@ -47,7 +47,7 @@ Public Class pref_User_functions
                 .Parameters.Clear()
                 .Parameters.Add(New SqlParameter("@user_id", SqlDbType.UniqueIdentifier)).Value = user_id
             End With
-            Costrate = Decimal.Parse(cmd.ExecuteScalar)
+            Costrate = Decimal.Parse(If(cmd.ExecuteScalar, 0))
             gf_GetCostRate = Costrate
         Finally
             If cn IsNot Nothing Then cn.Dispose()
@@ -393,7 +393,7 @@ Public Class pref_User_functions
         Else
             objContact.first_name = sUserName
         End If
-        objContact.last_name = If(Not sUserName.Contains(" "), "", sUserName.Split(" ")(1))
+        objContact.last_name = If(Not sUserName.Contains(" "), "", sUserName.Substring(sUserName.LastIndexOf(" "c) + 1))
         If objContact.first_name.ToString.Length > 50 Then
             objContact.first_name = objContact.first_name.Substring(0, 50)
         End If
@@ -513,7 +513,7 @@ Public Class pref_User_functions
         End If
         lsSQL = "SELECT Count(U.user_id) FROM [user_table] U WHERE U.ol_client_id = " & HttpContext.Current.Session("gs_ol_client") & " AND U.user_logon = '" & gf_CleanString(sUserDetails).Split("^"c)(2) & "' AND U.is_deleted IS NULL"
         If gf_ExecuteQueryScalar(lsSQL, HttpContext.Current.Session("cnGlobal")) > 0 Then
-            sMessage = "The user login " & sUserDetails.Split("^"c)(2) & " is already in use with another user account. \nPlease enter a distinct user login."
+            sMessage &= If(sMessage <> "", "\n", "") & "The user login " & sUserDetails.Split("^"c)(2) & " is already in use with another user account. \nPlease enter a distinct user login."
         End If
         Return sMessage
 
