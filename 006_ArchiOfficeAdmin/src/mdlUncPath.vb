@@ -28,9 +28,9 @@ Public Module mdlUncPath
             End If
 
             If sFilePath.StartsWith("\") Then
-                ' Any exception in this method, including one from Uri parsing or from Substring
-                ' on a one-character path, returns the input unchanged.
-                Return New Uri(sFilePath).ToString()
+                ' Any exception in this method, including one from Substring on a one-character
+                ' path, returns the input unchanged.
+                Return sFilePath
             Else
                 '''lets assume its C:\....
                 Dim win32_Share As New ManagementObjectSearcher("SELECT RemoteName FROM win32_NetworkConnection WHERE LocalName = '" & sFilePath.Substring(0, 2) & "'")
