@@ -616,6 +616,12 @@ Partial Public Class ProjectCheckListsFilters
         oTask.node_expanded = 1
         oTask.modified_by_id = System.Guid.Parse(Session("gs_user_id"))
         oTask.modify_date = Now
+        ' Update_project_task clears an unset start date, so the stored one is carried.
+        Using cmd As New SqlCommand("SELECT budget_start_date FROM project_task WHERE project_task_id = @id", Session("cnGlobal"))
+            cmd.Parameters.AddWithValue("@id", System.Guid.Parse(pParent))
+            Dim oStart As Object = cmd.ExecuteScalar()
+            If oStart IsNot Nothing AndAlso Not IsDBNull(oStart) Then oTask.budget_start_date = oStart
+        End Using
         oTask.Update_project_task(System.Guid.Parse(pParent))
 
     End Sub
@@ -884,6 +890,7 @@ Partial Public Class ProjectCheckListsFilters
                     If CBool(oRow.Item("node_has_children")) Then
                         oProjTask.node_has_children = oRow.Item("node_has_children")
                     End If
+                    If Not IsDBNull(oRow.Item("budget_start_date")) Then oProjTask.budget_start_date = oRow.Item("budget_start_date")
                     oProjTask.Update_project_task(oRow.Item("project_task_id"))
 
                 End If
