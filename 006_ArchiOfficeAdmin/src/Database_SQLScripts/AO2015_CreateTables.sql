@@ -919,6 +919,7 @@ CREATE TABLE [dbo].[ol_client] (
     [backup_type] int NULL,
     [flag_secure_login] int NULL,
     [productcode] nvarchar(255) NULL,
+    [home_logo_Path] varchar(500) NULL,
     [report_header_Path] varchar(500) NULL,
     [report_footer_Path] varchar(500) NULL,
     [invoice_header_Path] varchar(500) NULL,
