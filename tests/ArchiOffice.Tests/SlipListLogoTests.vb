@@ -69,4 +69,21 @@ Public Class SlipListLogoTests
         Assert.Contains("frmDisplayImage.aspx?pField=invoice_footer", b.Html)
         Assert.Equal(200, b.Get("Preference/frmDisplayImage.aspx?pField=invoice_footer").Status)
     End Sub
+
+    <Fact>
+    Public Sub CompanyLogo_AWidePngLogo_IsStoredAsABitmapShrunkToTheLogoBox()
+        Const page As String = "Preference/Company.aspx"
+        Dim b = New Browser(_f).Login("Admin", "Admin", NameOf(SlipListLogoTests)).Get(page)
+        Dim png As Byte()
+        Using wide As New Drawing.Bitmap(1200, 300), ms As New MemoryStream()
+            wide.Save(ms, Drawing.Imaging.ImageFormat.Png)
+            png = ms.ToArray()
+        End Using
+        b.PostFile(page, "myFile", "logo.png", png, "cmdAddLogo=cmdAddLogo")
+        Assert.Equal(200, b.Status)
+        Using stored = Drawing.Image.FromStream(New MemoryStream(CType(_f.Scalar("SELECT home_logo FROM ol_client WHERE ol_client_id = 1"), Byte())))
+            Assert.Equal(Drawing.Imaging.ImageFormat.Bmp.Guid, stored.RawFormat.Guid)
+            Assert.Equal(310, stored.Width)
+        End Using
+    End Sub
 End Class
