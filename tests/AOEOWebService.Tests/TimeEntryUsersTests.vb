@@ -10,18 +10,25 @@ Public Class TimeEntryUsersTests
         _f = f
     End Sub
 
-    ''' <summary>Saves one slip on the fixture's project as the given user; the answer's message.</summary>
-    Private Function SaveSlip(ByVal logon As String, ByVal password As String) As String
+    ''' <summary>Saves one slip on the fixture's project and job code as the given user; the answer's message.</summary>
+    Private Function SaveSlip(ByVal logon As String, ByVal password As String, Optional ByVal teid As Guid = Nothing) As String
         Dim answer = _f.SignIn(password, logon)
         Dim entry As New Dictionary(Of String, Object) From {
-            {"TEID", Guid.NewGuid().ToString()}, {"Project_ID", _f.ProjectID.ToString()}, {"TEHours", 1.5},
+            {"TEID", If(teid = Guid.Empty, Guid.NewGuid(), teid).ToString()}, {"Project_ID", _f.ProjectID.ToString()}, {"job_code_id", _f.JobCodeID.ToString()}, {"TEHours", 1.5},
             {"TEDescription", "Slip of " & logon}, {"TEDate", New DateTime(2024, 7, 1, 10, 0, 0, DateTimeKind.Utc)}, {"ToBeDeleted", False}}
         Return _f.PostJson($"SaveTimeEntryData?tokenid={answer("TokenString")}&empid={answer("EmployeeID")}", {entry})(0)("Message")
     End Function
 
     <Fact>
     Public Sub SaveTimeEntryData_ForTheAdminUser_IsInserted()
-        Assert.StartsWith("Inserted Successfully", SaveSlip("Admin", "Admin"))
+        Dim teid As Guid = Guid.NewGuid()
+        Assert.StartsWith("Inserted Successfully", SaveSlip("Admin", "Admin", teid))
+        ' Admin is no member of the project: the slip takes the job code's bill rate.
+        Using cn As New SqlConnection(_f.ConnectionString), cmd As New SqlCommand("SELECT bill_rate FROM time_expense WHERE time_expense_id = @id", cn)
+            cmd.Parameters.AddWithValue("@id", teid)
+            cn.Open()
+            Assert.Equal(90.0, CDbl(cmd.ExecuteScalar()))
+        End Using
     End Sub
 
     <Fact>

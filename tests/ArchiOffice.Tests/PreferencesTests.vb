@@ -86,8 +86,10 @@ Partial Public Class PreferencesTests
     <Fact>
     Public Sub AddUser_JoinsTheDefaultWorkgroupWithItsPrivileges()
         AddDefaultWorkgroup("Drafters")
-        Dim b = AddUser("Pat Drafter", "pat", "pat-pw")
-        Assert.Contains("Pat Drafter", b.Html)
+        Dim b = AddUser("Pat Ann Drafter", "pat", "pat-pw")
+        Assert.Contains("Pat Ann Drafter", b.Html)
+        ' The user's contact takes the last word of the name as its last name.
+        Assert.Equal("Drafter", _f.Scalar("SELECT c.last_name FROM user_table u JOIN contact c ON c.contact_id = u.contact_id WHERE u.user_logon = 'pat'"))
         Assert.Equal("Drafters", _f.Scalar("SELECT g.name FROM user_table u JOIN security_group g ON g.security_group_id = u.security_group_id WHERE u.user_logon = 'pat'"))
         Assert.Equal(_f.Scalar("SELECT COUNT(*) FROM security_privilege"),
                      _f.Scalar("SELECT COUNT(*) FROM user_security_privilege p JOIN user_table u ON u.user_id = p.user_id WHERE u.user_logon = 'pat' AND p.is_allowed = 0"))

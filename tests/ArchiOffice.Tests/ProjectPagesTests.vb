@@ -718,4 +718,19 @@ Public Class ProjectPagesTests
         Assert.Equal(1, CInt(_f.Scalar("SELECT sort_order FROM project_phase WHERE project_phase_id = @p0", second)))
         Assert.Equal(2, CInt(_f.Scalar("SELECT sort_order FROM project_phase WHERE project_phase_id = @p0", first)))
     End Sub
+
+    <Fact>
+    Public Sub ProjectInfo_PhaseSave_StoresTheTypedDates()
+        Dim project As Guid = NewProject("PD-1001", "Dock House")
+        Dim phase As Guid = Guid.NewGuid()
+        _f.Scalar("INSERT INTO project_phase (project_phase_id, project_id, phase_name, flag_active, sort_order, ol_client_id) VALUES (@p0, @p1, 'Survey', 1, 1, 1)", phase, project)
+        Dim b = Open(project)
+        Const page As String = "Project/ProjectDetails.aspx"
+        b.Get(page)
+        Dim pick As String = Regex.Match(b.Html, "__doPostBack\(&#39;treeviewPhases&#39;,&#39;([^&]+)&#39;\)""[^>]*>Survey<").Groups(1).Value
+        b.Post(page, "__EVENTTARGET=treeviewPhases", "__EVENTARGUMENT=" & pick, "ptype=radBillable", "service=radBasic")
+        b.Submit(page, "txtStartDate=04/06/2026", "txtEndDate=09/25/2026", "imgbtnSavePhases.x=1", "imgbtnSavePhases.y=1")
+        Assert.Equal("2026-04-06 2026-09-25", String.Format("{0:yyyy-MM-dd} {1:yyyy-MM-dd}",
+                     _f.Scalar("SELECT start_date FROM project_phase WHERE project_phase_id = @p0", phase), _f.Scalar("SELECT end_date FROM project_phase WHERE project_phase_id = @p0", phase)))
+    End Sub
 End Class

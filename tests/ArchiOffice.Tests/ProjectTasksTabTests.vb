@@ -6,6 +6,7 @@ Imports System.Text.RegularExpressions
 ''' </summary>
 <Collection("WebApp")>
 Public Class ProjectTasksTabTests
+    Implements IDisposable
     Private ReadOnly _f As WebAppFixture
     Private ReadOnly _project As Guid = Guid.NewGuid(), _phase As Guid = Guid.NewGuid(), _type As Guid = Guid.NewGuid()
     Private ReadOnly _parent As Guid = Guid.NewGuid(), _child As Guid = Guid.NewGuid(), _other As Guid = Guid.NewGuid()
@@ -20,6 +21,12 @@ Public Class ProjectTasksTabTests
         _f.Scalar(task, _parent, _project, _phase, _type, DBNull.Value, "Walls", 1, 1)
         _f.Scalar(task, _child, _project, _phase, _type, _parent, "Doors", 1, DBNull.Value)
         _f.Scalar(task, _other, _project, _phase, _type, DBNull.Value, "Roof", 2, DBNull.Value)
+    End Sub
+
+    ''' <summary>Takes the test's tasks out again: the task list (ListForms/TaskList.aspx) shows the company's tasks 25 to a page.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _f.Scalar("DELETE FROM project_task_user WHERE task_id IN (SELECT project_task_id FROM project_task WHERE project_id = @p0)", _project)
+        _f.Scalar("DELETE FROM project_task WHERE project_id = @p0", _project)
     End Sub
 
     Private ReadOnly Property ListUrl As String
@@ -78,6 +85,7 @@ Public Class ProjectTasksTabTests
 
     <Fact>
     Public Sub TaskWindow_Save_ShowsTheChangeInTheList()
+        _f.Scalar("UPDATE project_task SET budget_start_date = '2026-03-02' WHERE project_task_id = @p0", _parent)
         Dim b = List()
         Dim popupUrl = "Project/ProjectCheckListTaskView.aspx?Task_Id=" & _other.ToString() & "&PhaseId=" & _phase.ToString()
         Dim popup = LoggedIn().Get(popupUrl).Submit(popupUrl, "txtTask=Roof and gutters", "btdone=btdone")
@@ -87,6 +95,25 @@ Public Class ProjectTasksTabTests
         Assert.Matches("function refreshPage\(what\) \{ __doPostBack\(what, ''\); \}", b.Html)
         b.Submit(ListUrl, "__EVENTTARGET=Tasks")
         Assert.Contains("Roof and gutters", b.Html)
+        ' The budgets recalculated on the save and on the refresh keep the parent task's start date.
+        Assert.Equal("2026-03-02", String.Format("{0:yyyy-MM-dd}", _f.Scalar("SELECT budget_start_date FROM project_task WHERE project_task_id = @p0", _parent)))
+    End Sub
+
+    <Fact>
+    Public Sub SubTask_Add_PutsItUnderTheSelectedTaskThatKeepsItsStartDate()
+        _f.Scalar("UPDATE project_task SET budget_start_date = '2026-03-02' WHERE project_task_id = @p0", _parent)
+        Dim b = List()
+        ' The type picked (it posts back), then the task clicked and Add sub-task.
+        b.Submit(ListUrl, "__EVENTTARGET=cmbType", "cmbType=" & _type.ToString())
+        Try
+            b.Submit(ListUrl, "hdnSelectedTaskId=" & _parent.ToString(), "__EVENTTARGET=lnkSub")
+            Assert.True(b.Status = 200, b.Html)
+            Assert.Equal(2, CInt(_f.Scalar("SELECT COUNT(*) FROM project_task WHERE parent_id = @p0", _parent)))
+            Assert.Equal("2026-03-02", String.Format("{0:yyyy-MM-dd}", _f.Scalar("SELECT budget_start_date FROM project_task WHERE project_task_id = @p0", _parent)))
+        Finally
+            ' The pick is kept for the session's next lists.
+            b.Submit(ListUrl, "__EVENTTARGET=cmbType", "cmbType=")
+        End Try
     End Sub
 
     <Fact>
