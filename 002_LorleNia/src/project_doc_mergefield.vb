@@ -76,11 +76,12 @@ Public Class project_doc_mergefield
                    New String(vbTab, myRow("node_level")) & myRow.Field(Of String)("phase_name")).ToArray)
                     tableValue_fees = String.Join("\line ", sqlDs.Tables(rowNo).AsEnumerable().Select(Function(myRow) _
                     AOCulture.gf_ApplyCurrencyFormat(myRow.Field(Of String)("fees"), 2)).ToArray)
-                    tableValue_NonHourly = String.Join("\line ", sqlDs.Tables(rowNo).AsEnumerable().Where(Function(myRow) If(myRow.IsNull("flag_hourly_fee"), 0, CInt(myRow("flag_hourly_fee"))) = 0).Select(Function(myRow) _
+                    Dim nonHourlyRows = sqlDs.Tables(rowNo).AsEnumerable().Where(Function(myRow) If(myRow.IsNull("flag_hourly_fee"), 0, CInt(myRow("flag_hourly_fee"))) = 0)
+                    tableValue_NonHourly = String.Join("\line ", nonHourlyRows.Select(Function(myRow) _
                    New String(vbTab, myRow("node_level")) & myRow.Field(Of String)("phase_name")).ToArray)
-                    tableValue_NonHourlyBudget = String.Join("\line ", sqlDs.Tables(rowNo).AsEnumerable().Where(Function(myRow) If(myRow.IsNull("flag_hourly_fee"), 0, CInt(myRow("flag_hourly_fee"))) = 0).Select(Function(myRow) _
+                    tableValue_NonHourlyBudget = String.Join("\line ", nonHourlyRows.Select(Function(myRow) _
                     AOCulture.gf_ApplyCurrencyFormat(myRow.Field(Of String)("PhaseBudget"), 2)).ToArray)
-                    tableValue_NonHourlyFees = String.Join("\line ", sqlDs.Tables(rowNo).AsEnumerable().Where(Function(myRow) If(myRow.IsNull("flag_hourly_fee"), 0, CInt(myRow("flag_hourly_fee"))) = 0).Select(Function(myRow) _
+                    tableValue_NonHourlyFees = String.Join("\line ", nonHourlyRows.Select(Function(myRow) _
                     AOCulture.gf_ApplyCurrencyFormat(myRow.Field(Of String)("fees"), 2)).ToArray)
                 For Each mf As String In mergeFieldsArr
                     Dim mergeFields = If(mf.Split("|.").Length > 2, mf.Split("|.")(2), mf)

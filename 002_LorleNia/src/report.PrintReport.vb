@@ -282,8 +282,9 @@ Partial Public Class report
 
         If Not ls_WhereClause Is Nothing OrElse ls_ReportID = "00000119-0000-0000-0000-000000000000" OrElse ls_ReportID = "00000028-0000-0000-0000-000000000000" Then
             Dim ls_Cmd As String = rDr("SPExeCommand").ToString.TrimStart
-            If ls_Cmd.IndexOf("SELECT", StringComparison.OrdinalIgnoreCase) <> -1 Then
-                rDr("sql_query") = ls_Cmd.Remove(0, ls_Cmd.IndexOf("SELECT", StringComparison.OrdinalIgnoreCase))
+            Dim li_SelectPos As Integer = ls_Cmd.IndexOf("SELECT", StringComparison.OrdinalIgnoreCase)
+            If li_SelectPos <> -1 Then
+                rDr("sql_query") = ls_Cmd.Remove(0, li_SelectPos)
             End If
         End If
 

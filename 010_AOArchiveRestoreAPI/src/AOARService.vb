@@ -17,10 +17,8 @@ Public Class AOARService
         pType = pParam(0)
         pTypeBy = pParam(1)
         pID = pParam(4)
-        Dim _i As Integer = 0
-        For Each level As Object In pParam(2)
-            _pArray(_i) = level
-            _i += 1
+        For i As Integer = 0 To _pArray.Length - 1
+            _pArray(i) = pParam(2)(i)
         Next
 
         Dim jString As String = ""
