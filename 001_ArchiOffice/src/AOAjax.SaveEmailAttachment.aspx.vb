@@ -116,7 +116,7 @@ Partial Public Class AOAjax
                 ' project folder is found, and if there is no contact row either, nothing is
                 ' saved.
                 If projFolder IsNot DBNull.Value AndAlso projFolder IsNot Nothing AndAlso Not String.IsNullOrEmpty(projFolder) Then
-                    projFolderName = projFolder.ToString
+                    projFolderName = projFolder
                     fName = "Project Docs"
                 Else
                     CmdEx = "SELECT DP.CONTACT_ID,DP.IS_DEFAULT_CONTACT FROM EMAIL_ATTACHMENT EA INNER JOIN EMAIL E ON E.EMAIL_ID=EA.EMAIL_ID INNER JOIN DOCUMENT_CONTACT DP ON DP.DOCUMENT_ID=E.DOCUMENT_ID " _

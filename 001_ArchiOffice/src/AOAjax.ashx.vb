@@ -23,7 +23,7 @@ Partial Public Class AOAjax
                 Exit Try
             End If
             If pSyncApp.ToUpper = "ENTOURAGE" Then _Sync_OK = True
-            Select Case pType.ToString.ToUpper
+            Select Case pType.ToUpper
                 Case "CONTACTS"
                     Dim _ContactTypes As DataTable, _ContactChkTypes As DataTable
                     Dim _C_FOLDER As String
@@ -32,11 +32,11 @@ Partial Public Class AOAjax
                     _ContactChkTypes = mdlData.gf_GetDataTable2(CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), "SELECT vl_values_id,sort_order FROM value_lists_values  WHERE vl_id=20  AND ol_client_ID=" & CInt(System.Web.HttpContext.Current.Session("gs_ol_client")) & " AND addflag=1;")
                     For _A As Integer = 1 To _MERList.Count - 1
                         _MERItem = _MERList(_A).ToString.Split(_Delim, StringSplitOptions.None)
-                        If _MERItem(0).ToString = "0" OrElse _MERItem(0).Trim = "" Then
+                        If _MERItem(0) = "0" OrElse _MERItem(0).Trim = "" Then
                             _MERItem(0) = mdlData.gf_ExecuteQueryScalar("SELECT Contact_ID  FROM user_sync_contact  WHERE sync_id_apple='" & _MERItem(1).Replace("'", "''") & "' OR sync_id_entourage='" & _MERItem(1).Replace("'", "''") & "'", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
                         End If
                         'This If is for New Contact
-                        If _MERItem(0).ToString = "0" OrElse _MERItem(0).ToString.Trim = "" Then
+                        If _MERItem(0) = "0" OrElse _MERItem(0).Trim = "" Then
                             Dim _Contact As New Contact
                             Dim _Address As New ContactAddressdetails
                             Dim _ContactID As Guid = Guid.NewGuid
@@ -304,12 +304,12 @@ Partial Public Class AOAjax
                         Dim _Event_Doc_Cont As New document_contact
                         Dim _EventDoc_Detail As New event_document
                         _MERItem = _MERList(_A).ToString.Split(_Delim, StringSplitOptions.None)
-                        If _MERItem(0).ToString = "0" OrElse _MERItem(0).Trim = "" Then
+                        If _MERItem(0) = "0" OrElse _MERItem(0).Trim = "" Then
                             _MERItem(0) = mdlData.gf_ExecuteQueryScalar("SELECT Event_ID  FROM user_sync_event  WHERE sync_id_apple='" & _MERItem(1).Replace("'", "''") & "' OR sync_id_entourage='" & _MERItem(1).Replace("'", "''") & "'", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
                         End If
 
                         'Condition for new Event
-                        If _MERItem(0).ToString = "0" OrElse _MERItem(0).ToString.Trim = "" Then
+                        If _MERItem(0) = "0" OrElse _MERItem(0).Trim = "" Then
                             Dim _Event_Proj_ID As String
 
                             'Fill up all the values and save record

@@ -299,7 +299,7 @@ Public Class ChartFilters
         End If
         'trae todos los filter posibles
         Dim sSQL As String = "SELECT * FROM ChartFilters where user_id = '" + HttpContext.Current.Session("gs_user_id").ToString.Replace("'", "''") + "' AND " + _
-            " form_name='Dashboard' AND  chart_id = '" + chart_id.ToString.Replace("'", "''") + "'"
+            " form_name='Dashboard' AND  chart_id = '" + chart_id.Replace("'", "''") + "'"
         Dim dtChartfilter As New DataTable
         dtChartfilter = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), System.Data.SqlClient.SqlConnection), sSQL)
 
@@ -343,10 +343,10 @@ Public Class ChartFilters
                     Try
                         ' For the empty Guid and the chart ids listed here, the entries are
                         ' principals. For any other chart they are users.
-                        If chart_id.ToString.ToUpper = "00000000-0000-0000-0000-000000000000" Or
-                            chart_id.ToString.ToUpper = "DE8315BC-5331-4B88-BAF3-D5A51A4C8D3D" Or
-                              chart_id.ToString.ToUpper = "969EA518-5D3C-4FC1-AAF7-629D435A1206" Or
-                              chart_id.ToString.ToUpper = "3B3B98B5-875A-40C0-8699-CFB5E29BA0A7" Then
+                        If chart_id.ToUpper = "00000000-0000-0000-0000-000000000000" Or
+                            chart_id.ToUpper = "DE8315BC-5331-4B88-BAF3-D5A51A4C8D3D" Or
+                              chart_id.ToUpper = "969EA518-5D3C-4FC1-AAF7-629D435A1206" Or
+                              chart_id.ToUpper = "3B3B98B5-875A-40C0-8699-CFB5E29BA0A7" Then
                             objchartRTFilters.principal = CStr(sUserFilter.Split(",").Length) + " Principal(s) Selected"
                             If objchartRTFilters.listPrincipal Is Nothing Then
                                 objchartRTFilters.listPrincipal = New List(Of String)

@@ -89,7 +89,7 @@ Partial Public Class ContactEdit
                 If ls_Temp_array_tabs.Length <= lintI Then
                     lobjAddressdetails.tab_name = "undefined"
                 Else
-                    lobjAddressdetails.tab_name = Left(ls_Temp_array_tabs(lintI).ToString(), 15)
+                    lobjAddressdetails.tab_name = Left(ls_Temp_array_tabs(lintI), 15)
                 End If
 
                 lobjAddressdetails.create_date = Now

@@ -141,7 +141,7 @@ Public Class Dashboard
             gc_NewsURL = "http://updates.example/Userservice/AOONLINE_News.txt"
             Me.chkConnectedUsers.Visible = False
             Me.chkConnectedUsers.Checked = False
-        ElseIf gs_ProductMode.ToString.ToUpper = "ENGINEEROFFICE" Then
+        ElseIf gs_ProductMode.ToUpper = "ENGINEEROFFICE" Then
             gc_NewsURL = "http://updates.example/Userservice/EO2015_News.txt"
         End If
 

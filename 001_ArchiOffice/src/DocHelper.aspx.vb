@@ -22,7 +22,7 @@ Partial Public Class DocHelper
 
         JS.RegisterHiddenField("hdnFlavor", gs_ProdFlavorFullName)
         JS.RegisterHiddenField("hdnMode", gs_ProductMode)
-        If Request.Form.Item(postEventSourceID) <> Nothing AndAlso Request.Form.Item(postEventSourceID).ToString.Trim = "AppletFail" Then
+        If Request.Form.Item(postEventSourceID) <> Nothing AndAlso Request.Form.Item(postEventSourceID).Trim = "AppletFail" Then
             Document.gf_DownloadFile(Me, Server.UrlDecode(Me.hdnFURL.Value), "")
             Response.End()
         End If

@@ -1189,7 +1189,7 @@ NxtFile:
         Try
 
             If Not dt Is Nothing AndAlso dt.Rows.Count > 0 Then
-                Dim rows() As DataRow = dt.Select("file_unc_path = '" & fileUncPath.Replace("'", "''").ToString() & "'")
+                Dim rows() As DataRow = dt.Select("file_unc_path = '" & fileUncPath.Replace("'", "''") & "'")
                 If Not rows Is Nothing AndAlso rows.Length > 0 Then
                     Return True
                 Else

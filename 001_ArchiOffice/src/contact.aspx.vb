@@ -45,7 +45,7 @@ Partial Class ContactEdit
             Dim ls_DocPath As String = Document.get_DocumentPath("", 1)
             ls_DestFileName = ""
             Try
-                Select Case pType.ToUpper.ToString
+                Select Case pType.ToUpper
                     Case "LABEL"
                         lFileInfo = New IO.FileInfo(hdndocPath.Value.Replace("copy", ""))
                         ls_DestFileName = hdndocPath.Value

@@ -146,7 +146,7 @@ Partial Public Class contact_documents : Inherits System.Web.UI.Page
 
             If DDproj.SelectedIndex > 0 Then
 
-                ls_SQL += " AND clc_project_id='" & DDproj.SelectedItem.Value.ToString().Replace("'", "''") & "'"
+                ls_SQL += " AND clc_project_id='" & DDproj.SelectedItem.Value.Replace("'", "''") & "'"
             End If
 
 

@@ -63,10 +63,10 @@ Public Class contact_projects
 
                 ' Index 0 is the blank item inserted after binding, and it means no filter.
                 If DDcategory.SelectedIndex > 0 Then
-                    ls_SQL = ls_SQL & " AND pj.project_type_display='" & DDcategory.SelectedItem.Text.ToString.Replace("'", "''") & "'"
+                    ls_SQL = ls_SQL & " AND pj.project_type_display='" & DDcategory.SelectedItem.Text.Replace("'", "''") & "'"
                 End If
                 If DDproj_status.SelectedIndex > 0 Then
-                    ls_SQL = ls_SQL & " AND pj.status ='" & DDproj_status.SelectedItem.Text.ToString.Replace("'", "''") & "'"
+                    ls_SQL = ls_SQL & " AND pj.status ='" & DDproj_status.SelectedItem.Text.Replace("'", "''") & "'"
                 End If
                 If Not ViewState("OrderBy") Is Nothing Then
                     ls_SQL = ls_SQL + " ORDER BY  " & ViewState("OrderBy") & ""

@@ -81,7 +81,7 @@ Public Class ContactAjax
             Dim counter As Integer = 1
             Dim ls_SwappedTabs As String = ""
             For i As Integer = 0 To arrTabs.Length - 1 Step 2
-                ls_Query = "UPDATE address SET tab_number='" & counter.ToString() & "' WHERE contact_id='" & SqlEncode(ls_ContactId) & "' AND address_id='" & SqlEncode(arrTabs(i + 1).ToString().Trim()) & "'"
+                ls_Query = "UPDATE address SET tab_number='" & counter.ToString() & "' WHERE contact_id='" & SqlEncode(ls_ContactId) & "' AND address_id='" & SqlEncode(arrTabs(i + 1).Trim()) & "'"
                 gf_ExecuteQuery(DirectCast(HttpContext.Current.Session("cnGlobal"), SqlConnection), ls_Query)
                 counter += 1
             Next
@@ -114,7 +114,7 @@ Public Class ContactAjax
                 ls_Sql = ls_Sql & " from  [value_lists_values] where vl_id=19 AND "
                 ls_Sql = ls_Sql & "convert(varchar(100),[value_lists_values].description ) NOT IN "
                 ls_Sql = ls_Sql & "(SELECT Case WHEN convert(varchar(100),tab_name)='undefined' THEN '' Else convert(varchar(100),tab_name)  END  from address"
-                ls_Sql = ls_Sql & " where contact_id = '" & SqlEncode(ls_ContactId.ToString) &
+                ls_Sql = ls_Sql & " where contact_id = '" & SqlEncode(ls_ContactId) &
                 "') and ol_client_id = " & CInt(HttpContext.Current.Session("gs_ol_client")) & " AND description <> '';"
             Else
                 ls_Sql = "SELECT DISTINCT  convert(varchar(100),[pref_address_tab].description) AS tab_name"
@@ -156,7 +156,7 @@ Public Class ContactAjax
             Dim ls_invoice_count As String = ""
 
             If (If(ls_ContactId Is Nothing AndAlso ls_ContactId & "" = "", 0, 1)) Then
-                ls_Sql = "Select billing_flag from address where contact_id='" & SqlEncode(ls_ContactId.ToString()) & "' and address_id='" & SqlEncode(ls_AddressId.ToString()) & "'"
+                ls_Sql = "Select billing_flag from address where contact_id='" & SqlEncode(ls_ContactId) & "' and address_id='" & SqlEncode(ls_AddressId.ToString()) & "'"
             End If
             ls_BillingFlag = gf_ExecuteQueryScalar(ls_Sql, DirectCast(HttpContext.Current.Session("cnGlobal"), SqlConnection))
             If ls_BillingFlag <> "1" Then

@@ -434,7 +434,7 @@ Public Class Contact_Invoice
             Dim filter_criteria As String = "CONID = '" & Session("ContactId") & "'"
 
             Dim sessionname As String = "ReportDocument_" & reporttitle
-            Dim errmsg As String = report.PrintReport(reporttitle, CInt(0), Nothing, Nothing, Nothing, Nothing, Nothing, filter_criteria, "")
+            Dim errmsg As String = report.PrintReport(reporttitle, 0, Nothing, Nothing, Nothing, Nothing, Nothing, filter_criteria, "")
 
             If errmsg = String.Empty Then
                 ' PrintReport leaves the report in Session under "ReportDocument_" plus the title.

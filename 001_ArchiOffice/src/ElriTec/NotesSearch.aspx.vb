@@ -144,7 +144,7 @@ Public Class NotesSearch
                     ' Merging and then taking distinct rows unions the two results, so previous
                     ' rows A,B and new rows B,C give A,B,C.
                     Session("dtPreviousSearchTableNotes") = rsReportdata.DefaultView.ToTable(True)
-                    Search.SearchedDataTable = CType(CType(Session("dtPreviousSearchTableNotes"), DataTable), DataTable)
+                    Search.SearchedDataTable = CType(Session("dtPreviousSearchTableNotes"), DataTable)
                 Else
                     Search.SearchedDataTable = rsPerviousTable
                 End If

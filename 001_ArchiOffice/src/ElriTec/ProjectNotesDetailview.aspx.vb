@@ -327,7 +327,7 @@ Partial Public Class ProjectNotesDetailview_aspx
                 Dim tmpToDate As Date = DateAdd(DateInterval.Day, 1, ToDate)
                 ToDate = tmpToDate
             Else
-                Dim tmpToDate As Date = DateAdd(DateInterval.Day, 1, CDate(Date.Today))
+                Dim tmpToDate As Date = DateAdd(DateInterval.Day, 1, Date.Today)
                 ToDate = tmpToDate
             End If
             Query = Query & " AND	n.create_date BETWEEN '" & FromDate.ToString("yyyy-MM-ddTHH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & ToDate.ToString("yyyy-MM-ddTHH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "' "
@@ -781,7 +781,7 @@ Partial Public Class ProjectNotesDetailview_aspx
             ' Delete rights follow the same rules as the delete links
             Dim creatorID As String = gf_ExecuteQueryScalar("SELECT created_by_id FROM note WHERE note_id='" & myNoteID.ToString & "'", CType(Session("cnGlobal"), SqlConnection)) & ""
             Dim isCreator As Boolean = String.Equals(creatorID, CStr(Session("gs_user_id")), StringComparison.OrdinalIgnoreCase)
-            If (isCreator AndAlso CType(Session("NotesSec"), Object)(3) = 0) OrElse (Not isCreator AndAlso CType(Session("NotesSec"), Object)(4) = 0) Then Exit Sub
+            If (isCreator AndAlso Session("NotesSec")(3) = 0) OrElse (Not isCreator AndAlso Session("NotesSec")(4) = 0) Then Exit Sub
 
             ' Delete note, note_project, note_contact
             myNewNote.Delete_note(myNoteID)

@@ -242,11 +242,11 @@ Public Class ProjectSummary
         If e.Row.RowType = DataControlRowType.DataRow Then
             Dim l As Label
             l = TryCast(e.Row.FindControl("lblBudPer"), Label)
-            l.Text = If(l.Text.Length > 2, TypeHelper.TruncateString(Math.Round(CType(CType(l.Text.Substring(0, l.Text.Length - 2).ToString().Trim(), Integer), Decimal), MidpointRounding.AwayFromZero), 3, True) + " %", l.Text)
+            l.Text = If(l.Text.Length > 2, TypeHelper.TruncateString(Math.Round(CType(CType(l.Text.Substring(0, l.Text.Length - 2).Trim(), Integer), Decimal), MidpointRounding.AwayFromZero), 3, True) + " %", l.Text)
             l = TryCast(e.Row.FindControl("lblPrjActPct"), Label)
-            l.Text = If(l.Text.Length > 2, TypeHelper.TruncateString(Math.Round(CType(CType(l.Text.Substring(0, l.Text.Length - 2).ToString().Trim(), Integer), Decimal), MidpointRounding.AwayFromZero), 3, True) + " %", l.Text)
+            l.Text = If(l.Text.Length > 2, TypeHelper.TruncateString(Math.Round(CType(CType(l.Text.Substring(0, l.Text.Length - 2).Trim(), Integer), Decimal), MidpointRounding.AwayFromZero), 3, True) + " %", l.Text)
             l = TryCast(e.Row.FindControl("lblInvPct"), Label)
-            l.Text = If(l.Text.Length > 2, TypeHelper.TruncateString(Math.Round(CType(CType(l.Text.Substring(0, l.Text.Length - 2).ToString().Trim(), Integer), Decimal), MidpointRounding.AwayFromZero), 3, True) + " %", l.Text)
+            l.Text = If(l.Text.Length > 2, TypeHelper.TruncateString(Math.Round(CType(CType(l.Text.Substring(0, l.Text.Length - 2).Trim(), Integer), Decimal), MidpointRounding.AwayFromZero), 3, True) + " %", l.Text)
         End If
     End Sub
     Private Sub grdprojectPhase_RowDataBound(sender As Object, e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles grdprojectPhase.RowDataBound
@@ -262,11 +262,11 @@ Public Class ProjectSummary
         If e.Row.RowType = DataControlRowType.DataRow Then
             Dim l As Label
             l = TryCast(e.Row.FindControl("lblBudPer"), Label)
-            l.Text = If(l.Text.Length > 2, TypeHelper.TruncateString(Math.Round(CType(CType(l.Text.Substring(0, l.Text.Length - 2).ToString().Trim(), Integer), Decimal), MidpointRounding.AwayFromZero), 3, True) + " %", l.Text)
+            l.Text = If(l.Text.Length > 2, TypeHelper.TruncateString(Math.Round(CType(CType(l.Text.Substring(0, l.Text.Length - 2).Trim(), Integer), Decimal), MidpointRounding.AwayFromZero), 3, True) + " %", l.Text)
             l = TryCast(e.Row.FindControl("lblPrjActPct"), Label)
-            l.Text = If(l.Text.Length > 2, TypeHelper.TruncateString(Math.Round(CType(CType(l.Text.Substring(0, l.Text.Length - 2).ToString().Trim(), Integer), Decimal), MidpointRounding.AwayFromZero), 3, True) + " %", l.Text)
+            l.Text = If(l.Text.Length > 2, TypeHelper.TruncateString(Math.Round(CType(CType(l.Text.Substring(0, l.Text.Length - 2).Trim(), Integer), Decimal), MidpointRounding.AwayFromZero), 3, True) + " %", l.Text)
             l = TryCast(e.Row.FindControl("lblInvPct"), Label)
-            l.Text = If(l.Text.Length > 2, TypeHelper.TruncateString(Math.Round(CType(CType(l.Text.Substring(0, l.Text.Length - 2).ToString().Trim(), Integer), Decimal), MidpointRounding.AwayFromZero), 3, True) + " %", l.Text)
+            l.Text = If(l.Text.Length > 2, TypeHelper.TruncateString(Math.Round(CType(CType(l.Text.Substring(0, l.Text.Length - 2).Trim(), Integer), Decimal), MidpointRounding.AwayFromZero), 3, True) + " %", l.Text)
         End If
     End Sub
 
@@ -304,11 +304,11 @@ Public Class ProjectSummary
 
             l = TryCast(e.Row.FindControl("lblJCActPercent"), Label)
             If l.Text.Contains("%") Then
-                l.Text = If(l.Text.Length > 2, TypeHelper.TruncateString(Math.Round(CType(CType(l.Text.Substring(0, l.Text.Length - 2).ToString().Trim(), Integer), Decimal), MidpointRounding.AwayFromZero), 3, True) + " %", l.Text)
+                l.Text = If(l.Text.Length > 2, TypeHelper.TruncateString(Math.Round(CType(CType(l.Text.Substring(0, l.Text.Length - 2).Trim(), Integer), Decimal), MidpointRounding.AwayFromZero), 3, True) + " %", l.Text)
             End If
             l = TryCast(e.Row.FindControl("lblInvPercent"), Label)
             If l.Text.Contains("%") Then
-                l.Text = If(l.Text.Length > 2, TypeHelper.TruncateString(Math.Round(CType(CType(l.Text.Substring(0, l.Text.Length - 2).ToString().Trim(), Integer), Decimal), MidpointRounding.AwayFromZero), 3, True) + " %", l.Text)
+                l.Text = If(l.Text.Length > 2, TypeHelper.TruncateString(Math.Round(CType(CType(l.Text.Substring(0, l.Text.Length - 2).Trim(), Integer), Decimal), MidpointRounding.AwayFromZero), 3, True) + " %", l.Text)
             End If
         End If
     End Sub
@@ -329,11 +329,11 @@ Public Class ProjectSummary
 
             l = TryCast(e.Row.FindControl("lblJCActPercent"), Label)
             If l.Text.Contains("%") Then
-                l.Text = If(l.Text.Length > 2, TypeHelper.TruncateString(Math.Round(CType(CType(l.Text.Substring(0, l.Text.Length - 2).ToString().Trim(), Integer), Decimal), MidpointRounding.AwayFromZero), 3, True) + " %", l.Text)
+                l.Text = If(l.Text.Length > 2, TypeHelper.TruncateString(Math.Round(CType(CType(l.Text.Substring(0, l.Text.Length - 2).Trim(), Integer), Decimal), MidpointRounding.AwayFromZero), 3, True) + " %", l.Text)
             End If
             l = TryCast(e.Row.FindControl("lblInvPercent"), Label)
             If l.Text.Contains("%") Then
-                l.Text = If(l.Text.Length > 2, TypeHelper.TruncateString(Math.Round(CType(CType(l.Text.Substring(0, l.Text.Length - 2).ToString().Trim(), Integer), Decimal), MidpointRounding.AwayFromZero), 3, True) + " %", l.Text)
+                l.Text = If(l.Text.Length > 2, TypeHelper.TruncateString(Math.Round(CType(CType(l.Text.Substring(0, l.Text.Length - 2).Trim(), Integer), Decimal), MidpointRounding.AwayFromZero), 3, True) + " %", l.Text)
             End If
         End If
     End Sub
