@@ -192,9 +192,7 @@ Partial Public Class AOAjax
                     oDtResults(0)("PATH") = gs_ProductMode
                 End If
             End If
-            Dim iResult2 As String = fp_MakeMERFileString(oDtResults)
-
-            Return iResult2
+            Return fp_MakeMERFileString(oDtResults)
 
         Catch ex As Exception
             fp_LogSyncError(ex, "fp_findEmailsToSync")

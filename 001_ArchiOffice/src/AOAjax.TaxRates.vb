@@ -256,7 +256,6 @@ Partial Public Class AOAjax
     End Function
     '------------------------------------------------------------------------------------
     Private Function fp_PrepDeletedItemsMERFileString(ByRef pType As String, ByRef pContactSyncID As String, ByRef pEventSyncID As String, ByRef pEmailSyncID As String, ByRef pContextSyncApp As String) As String
-        Dim strFile As String = ""
         Dim dt As DataTable
         Dim strSQL As String
         Dim lb_isEntourageSync As Boolean
@@ -300,8 +299,7 @@ Partial Public Class AOAjax
                     End If
                 Next ll_i
             End If
-            strFile = fp_MakeMERFileString(dt)
-            Return strFile
+            Return fp_MakeMERFileString(dt)
         Catch ex As Exception
             fp_LogSyncError(ex, "fp_PrepDeletedItemsMERFileString", "", "", "")
         End Try

@@ -324,11 +324,9 @@ Partial Public Class ProjectNotesDetailview_aspx
             If Not String.IsNullOrEmpty(txtfilterNoteTo.Text) Then
                 ToDate = CDate(txtfilterNoteTo.Text.Trim)
                 'Add a day one because the time is 12:00
-                Dim tmpToDate As Date = DateAdd(DateInterval.Day, 1, ToDate)
-                ToDate = tmpToDate
+                ToDate = DateAdd(DateInterval.Day, 1, ToDate)
             Else
-                Dim tmpToDate As Date = DateAdd(DateInterval.Day, 1, Date.Today)
-                ToDate = tmpToDate
+                ToDate = DateAdd(DateInterval.Day, 1, Date.Today)
             End If
             Query = Query & " AND	n.create_date BETWEEN '" & FromDate.ToString("yyyy-MM-ddTHH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & ToDate.ToString("yyyy-MM-ddTHH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "' "
             'Filters
