@@ -548,9 +548,9 @@ Public Class ProjectSummary
     End Sub
     Private Function fp_FinalizeDraft() As Boolean
         Dim pid As Guid = System.Guid.Parse(CStr(Session("pid")))
-        Dim InvoiceID As String = pid.ToString()
-        Dim strError As String = ""
-        If Invoice.finalizeInvoice(InvoiceID, strError) = True Then
+        Dim strProjectId As String = pid.ToString()
+        Dim strInvoiceNumber As String = ""
+        If Invoice.finalizeInvoice(strProjectId, strInvoiceNumber) = True Then
             Dim dtblclientproject As New DataTable
             dtblclientproject = Project.gf_GetClientProjects(Guid.Parse(Session("clientid").ToString()), 1, Session("pid").ToString)
             If Not dtblclientproject Is Nothing AndAlso dtblclientproject.Rows.Count > 0 Then

@@ -540,9 +540,9 @@ Partial Public Class ProjectInvoiceBase
     Private Function fp_FinalizeDraft() As Boolean
         Dim success As Boolean
         Dim projGUID As Guid = Guid.Parse(Session("pid"))
-        Dim hash = projGUID.ToString()
-        Dim sError As String = ""
-        If Invoice.finalizeInvoice(hash, sError) = True Then
+        Dim sProjectId = projGUID.ToString()
+        Dim sInvoiceNumber As String = ""
+        If Invoice.finalizeInvoice(sProjectId, sInvoiceNumber) = True Then
             ' successfully created invoice
             Dim clientProjects As DataTable 'get client's allowable projects
             clientProjects = New DataTable
