@@ -50,17 +50,17 @@ Public Class BillingLabels
 
         ' Clicking the same column again flips ASC and DESC, and a new column always starts at
         ' ASC. Example: display_label ASC, then display_label DESC, then paramvalue ASC.
-        If Me.ViewState("fs_LastSortField") = e.SortExpression.ToString Then
+        If Me.ViewState("fs_LastSortField") = e.SortExpression Then
             If Me.ViewState("fs_LastSortOrder") = "ASC" Then
-                ViewState("orderby") = e.SortExpression.ToString & " DESC"
+                ViewState("orderby") = e.SortExpression & " DESC"
                 Me.ViewState("fs_LastSortOrder") = "DESC"
             Else
-                ViewState("orderby") = e.SortExpression.ToString & " ASC"
+                ViewState("orderby") = e.SortExpression & " ASC"
                 Me.ViewState("fs_LastSortOrder") = "ASC"
             End If
         Else
-            ViewState("orderby") = e.SortExpression.ToString & " ASC"
-            Me.ViewState("fs_LastSortField") = e.SortExpression.ToString
+            ViewState("orderby") = e.SortExpression & " ASC"
+            Me.ViewState("fs_LastSortField") = e.SortExpression
             Me.ViewState("fs_LastSortOrder") = "ASC"
         End If
 

@@ -198,18 +198,18 @@ Public Class Billing_Drafts
     End Sub
 
     Protected Sub draftsGrd_Sorting(ByVal sender As Object, ByVal e As GridViewSortEventArgs) Handles draftsGrd.Sorting
-        If ViewState("fs_LastSortField") = e.SortExpression.ToString() Then
+        If ViewState("fs_LastSortField") = e.SortExpression Then
             If ViewState("fs_LastSortOrder") = "ASC" Then
-                ViewState("sortBy") = e.SortExpression.ToString() & " DESC"
+                ViewState("sortBy") = e.SortExpression & " DESC"
                 ViewState("fs_LastSortOrder") = "DESC"
             Else
-                ViewState("sortBy") = e.SortExpression.ToString() & " ASC"
+                ViewState("sortBy") = e.SortExpression & " ASC"
                 ViewState("fs_LastSortOrder") = "ASC"
             End If
         Else
             'If previous sort field was different, then set the current sort order to DESC and set the LastSortField to current clicked field
-            ViewState("sortBy") = e.SortExpression.ToString() & " DESC"
-            ViewState("fs_LastSortField") = e.SortExpression.ToString()
+            ViewState("sortBy") = e.SortExpression & " DESC"
+            ViewState("fs_LastSortField") = e.SortExpression
             ViewState("fs_LastSortOrder") = "DESC"
         End If
 
@@ -230,27 +230,27 @@ Public Class Billing_Drafts
             If e.SortExpression = draftsGrd.Columns(i).SortExpression Then
 
                 'Set CSS Class +  Get The Latest Sort Order Where OrderBy is not Specified.
-                If draftsGrd.Columns(i).HeaderStyle.CssClass.ToString.Contains("gridHeaderNoSort") Then
+                If draftsGrd.Columns(i).HeaderStyle.CssClass.Contains("gridHeaderNoSort") Then
                     draftsGrd.Columns(i).HeaderStyle.CssClass = draftsGrd.Columns(i).HeaderStyle.CssClass.Replace("gridHeaderNoSort", "gridHeaderSortDESC")
                     gs_SortIndex = i & "|gridHeaderSortDESC"
-                    ViewState("sortBy") = e.SortExpression.ToString() & " DESC"
-                ElseIf draftsGrd.Columns(i).HeaderStyle.CssClass.ToString.Contains("gridHeaderSortASC") Then
+                    ViewState("sortBy") = e.SortExpression & " DESC"
+                ElseIf draftsGrd.Columns(i).HeaderStyle.CssClass.Contains("gridHeaderSortASC") Then
                     draftsGrd.Columns(i).HeaderStyle.CssClass = draftsGrd.Columns(i).HeaderStyle.CssClass.Replace("gridHeaderSortASC", "gridHeaderSortDESC")
                     gs_SortIndex = i & "|gridHeaderSortDESC"
-                    ViewState("sortBy") = e.SortExpression.ToString() & " DESC"
-                ElseIf draftsGrd.Columns(i).HeaderStyle.CssClass.ToString.Contains("gridHeaderSortDESC") Then
+                    ViewState("sortBy") = e.SortExpression & " DESC"
+                ElseIf draftsGrd.Columns(i).HeaderStyle.CssClass.Contains("gridHeaderSortDESC") Then
                     draftsGrd.Columns(i).HeaderStyle.CssClass = draftsGrd.Columns(i).HeaderStyle.CssClass.Replace("gridHeaderSortDESC", "gridHeaderSortASC")
                     gs_SortIndex = i & "|gridHeaderSortASC"
-                    ViewState("sortBy") = e.SortExpression.ToString() & " ASC"
+                    ViewState("sortBy") = e.SortExpression & " ASC"
                 Else
-                    If draftsGrd.Columns(i).HeaderStyle.CssClass.ToString.Contains("textalignright") Then
+                    If draftsGrd.Columns(i).HeaderStyle.CssClass.Contains("textalignright") Then
                         draftsGrd.Columns(i).HeaderStyle.CssClass = "textalignright gridHeaderNoSort"
                     Else
                         draftsGrd.Columns(i).HeaderStyle.CssClass = "gridHeaderNoSort"
                     End If
                 End If
             Else
-                If draftsGrd.Columns(i).HeaderStyle.CssClass.ToString.Contains("textalignright") Then
+                If draftsGrd.Columns(i).HeaderStyle.CssClass.Contains("textalignright") Then
                     draftsGrd.Columns(i).HeaderStyle.CssClass = "textalignright gridHeaderNoSort"
                 Else
                     draftsGrd.Columns(i).HeaderStyle.CssClass = "gridHeaderNoSort"
@@ -532,7 +532,7 @@ Public Class Billing_Drafts
                 ViewState("sortBy") = gs_SortParamValue.Split("|")(2)
                 intSortIdx = gs_SortParamValue.Split("|")(0)
 
-                If draftsGrd.Columns(intSortIdx).HeaderStyle.CssClass.ToString.Contains("textalignright") Then
+                If draftsGrd.Columns(intSortIdx).HeaderStyle.CssClass.Contains("textalignright") Then
                     draftsGrd.Columns(intSortIdx).HeaderStyle.CssClass = "textalignright " & gs_SortParamValue.Split("|")(1)
                 Else
                     draftsGrd.Columns(intSortIdx).HeaderStyle.CssClass = gs_SortParamValue.Split("|")(1)

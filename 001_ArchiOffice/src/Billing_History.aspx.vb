@@ -286,17 +286,17 @@ Public Class Billing_Histoyr
 
         Dim settingvalue As String
 
-        If Me.ViewState("fs_LastSortField") = e.SortExpression.ToString() Then
+        If Me.ViewState("fs_LastSortField") = e.SortExpression Then
             If Me.ViewState("fs_LastSortOrder") = "ASC" Then
-                Me.ViewState("sortBy") = e.SortExpression.ToString & " DESC"
+                Me.ViewState("sortBy") = e.SortExpression & " DESC"
                 Me.ViewState("fs_LastSortOrder") = "DESC"
             Else
-                Me.ViewState("sortBy") = e.SortExpression.ToString & " ASC"
+                Me.ViewState("sortBy") = e.SortExpression & " ASC"
                 Me.ViewState("fs_LastSortOrder") = "ASC"
             End If
         Else
-            Me.ViewState("sortBy") = e.SortExpression.ToString & " DESC"
-            Me.ViewState("fs_LastSortField") = e.SortExpression.ToString
+            Me.ViewState("sortBy") = e.SortExpression & " DESC"
+            Me.ViewState("fs_LastSortField") = e.SortExpression
             Me.ViewState("fs_LastSortOrder") = "DESC"
         End If
 
@@ -316,31 +316,31 @@ Public Class Billing_Histoyr
                 'compare it with what it has been sorted with
                 If e.SortExpression = historyGrd.Columns(i).SortExpression Then
 
-                    If historyGrd.Columns(i).HeaderStyle.CssClass.ToString.Contains("gridHeaderNoSort") Then
+                    If historyGrd.Columns(i).HeaderStyle.CssClass.Contains("gridHeaderNoSort") Then
                         'if it is not sorted 
                         'now it can be sorted either ascending or descending 
                         'set the value to descending at first
                         historyGrd.Columns(i).HeaderStyle.CssClass = historyGrd.Columns(i).HeaderStyle.CssClass.Replace("gridHeaderNoSort", "gridHeaderSortDESC")
                         settingvalue = i & "|gridHeaderSortDESC"
 
-                        Me.ViewState("sortBy") = e.SortExpression.ToString & " DESC"
+                        Me.ViewState("sortBy") = e.SortExpression & " DESC"
 
-                    ElseIf historyGrd.Columns(i).HeaderStyle.CssClass.ToString.Contains("gridHeaderSortASC") Then
+                    ElseIf historyGrd.Columns(i).HeaderStyle.CssClass.Contains("gridHeaderSortASC") Then
                         'if it is sorted Ascending
                         'set it to descending
                         historyGrd.Columns(i).HeaderStyle.CssClass = historyGrd.Columns(i).HeaderStyle.CssClass.Replace("gridHeaderSortASC", "gridHeaderSortDESC")
                         settingvalue = i & "|gridHeaderSortDESC"
-                        Me.ViewState("sortBy") = e.SortExpression.ToString & " DESC"
+                        Me.ViewState("sortBy") = e.SortExpression & " DESC"
 
-                    ElseIf historyGrd.Columns(i).HeaderStyle.CssClass.ToString.Contains("gridHeaderSortDESC") Then
+                    ElseIf historyGrd.Columns(i).HeaderStyle.CssClass.Contains("gridHeaderSortDESC") Then
                         'if it is sorted Descending
                         'set it to ascending
                         historyGrd.Columns(i).HeaderStyle.CssClass = historyGrd.Columns(i).HeaderStyle.CssClass.Replace("gridHeaderSortDESC", "gridHeaderSortASC")
                         settingvalue = i & "|gridHeaderSortASC"
-                        Me.ViewState("sortBy") = e.SortExpression.ToString & " ASC"
+                        Me.ViewState("sortBy") = e.SortExpression & " ASC"
 
                     Else
-                        If historyGrd.Columns(i).HeaderStyle.CssClass.ToString.Contains("textalignright") Then
+                        If historyGrd.Columns(i).HeaderStyle.CssClass.Contains("textalignright") Then
                             historyGrd.Columns(i).HeaderStyle.CssClass = "textalignright gridHeaderNoSort"
                         Else
                             historyGrd.Columns(i).HeaderStyle.CssClass = "gridHeaderNoSort"
@@ -352,7 +352,7 @@ Public Class Billing_Histoyr
                     'if it is not sorted by this column it should be set to not sorted case. 
                     'no sorting will be done on this table when it is not sorted.
 
-                    If historyGrd.Columns(i).HeaderStyle.CssClass.ToString.Contains("textalignright") Then
+                    If historyGrd.Columns(i).HeaderStyle.CssClass.Contains("textalignright") Then
                         historyGrd.Columns(i).HeaderStyle.CssClass = "textalignright gridHeaderNoSort"
                     Else
                         historyGrd.Columns(i).HeaderStyle.CssClass = "gridHeaderNoSort"
@@ -473,7 +473,7 @@ Public Class Billing_Histoyr
 
                 colNo = CInt(sortorder.Split("|")(0))
 
-                If historyGrd.Columns(colNo).HeaderStyle.CssClass.ToString.Contains("textalignright") Then
+                If historyGrd.Columns(colNo).HeaderStyle.CssClass.Contains("textalignright") Then
                     historyGrd.Columns(colNo).HeaderStyle.CssClass = "textalignright " & sortorder.Split("|")(1)
                 Else
                     historyGrd.Columns(colNo).HeaderStyle.CssClass = sortorder.Split("|")(1)

@@ -139,17 +139,17 @@ Public Class Billing_Outstanding
         Dim i As Integer
         Dim result As String
 
-        If CType(Me.ViewState("fs_LastSortField"), String) = e.SortExpression.ToString Then
+        If CType(Me.ViewState("fs_LastSortField"), String) = e.SortExpression Then
             If CType(Me.ViewState("fs_LastSortOrder"), String) = "ASC" Then
-                Me.ViewState("sortBy") = e.SortExpression.ToString() + " DESC"
+                Me.ViewState("sortBy") = e.SortExpression + " DESC"
                 Me.ViewState("fs_LastSortOrder") = "DESC"
             Else
-                Me.ViewState("sortBy") = e.SortExpression.ToString() + " ASC"
+                Me.ViewState("sortBy") = e.SortExpression + " ASC"
                 Me.ViewState("fs_LastSortOrder") = "ASC"
             End If
         Else
-            Me.ViewState("sortBy") = e.SortExpression.ToString() + " DESC"
-            Me.ViewState("fs_LastSortField") = e.SortExpression.ToString()
+            Me.ViewState("sortBy") = e.SortExpression + " DESC"
+            Me.ViewState("fs_LastSortField") = e.SortExpression
             Me.ViewState("fs_LastSortOrder") = "DESC"
         End If
         fillGrid()
@@ -157,23 +157,23 @@ Public Class Billing_Outstanding
         For i = 1 To outstandingGrd.Columns.Count - 1
             If outstandingGrd.Columns(i).SortExpression = "" Then Continue For
             If e.SortExpression = outstandingGrd.Columns(i).SortExpression Then
-                If outstandingGrd.Columns(i).HeaderStyle.CssClass.ToString.Contains("gridHeaderNoSort") Then
+                If outstandingGrd.Columns(i).HeaderStyle.CssClass.Contains("gridHeaderNoSort") Then
                     'this is the sort by column and the arrow was not set to UP so change it
                     outstandingGrd.Columns(i).HeaderStyle.CssClass = outstandingGrd.Columns(i).HeaderStyle.CssClass.Replace("gridHeaderNoSort", "gridHeaderSortDESC")
                     result = i & "|" & "gridHeaderSortDESC"
-                    Me.ViewState("sortBy") = e.SortExpression.ToString() + " DESC"
-                ElseIf outstandingGrd.Columns(i).HeaderStyle.CssClass.ToString.Contains("gridHeaderSortASC") Then
+                    Me.ViewState("sortBy") = e.SortExpression + " DESC"
+                ElseIf outstandingGrd.Columns(i).HeaderStyle.CssClass.Contains("gridHeaderSortASC") Then
                     'this is the sort by column and the arrow was set to UP so change it to down
                     outstandingGrd.Columns(i).HeaderStyle.CssClass = outstandingGrd.Columns(i).HeaderStyle.CssClass.Replace("gridHeaderSortASC", "gridHeaderSortDESC")
                     result = i & "|" & "gridHeaderSortDESC"
-                    Me.ViewState("sortBy") = e.SortExpression.ToString() + " DESC"
-                ElseIf outstandingGrd.Columns(i).HeaderStyle.CssClass.ToString.Contains("gridHeaderSortDESC") Then
+                    Me.ViewState("sortBy") = e.SortExpression + " DESC"
+                ElseIf outstandingGrd.Columns(i).HeaderStyle.CssClass.Contains("gridHeaderSortDESC") Then
                     'this is the sort by column and the arrow was set to DOWN so change it to UP
                     outstandingGrd.Columns(i).HeaderStyle.CssClass = outstandingGrd.Columns(i).HeaderStyle.CssClass.Replace("gridHeaderSortDESC", "gridHeaderSortASC")
                     result = i & "|" & "gridHeaderSortASC"
-                    Me.ViewState("sortBy") = e.SortExpression.ToString() + " ASC"
+                    Me.ViewState("sortBy") = e.SortExpression + " ASC"
                 Else
-                    If outstandingGrd.Columns(i).HeaderStyle.CssClass.ToString.Contains("textalignright") Then
+                    If outstandingGrd.Columns(i).HeaderStyle.CssClass.Contains("textalignright") Then
                         outstandingGrd.Columns(i).HeaderStyle.CssClass = "textalignright gridHeaderNoSort"
                     Else
                         outstandingGrd.Columns(i).HeaderStyle.CssClass = "gridHeaderNoSort"
@@ -181,7 +181,7 @@ Public Class Billing_Outstanding
 
                 End If
             Else
-                If outstandingGrd.Columns(i).HeaderStyle.CssClass.ToString.Contains("textalignright") Then
+                If outstandingGrd.Columns(i).HeaderStyle.CssClass.Contains("textalignright") Then
                     outstandingGrd.Columns(i).HeaderStyle.CssClass = "textalignright gridHeaderNoSort"
                 Else
                     outstandingGrd.Columns(i).HeaderStyle.CssClass = "gridHeaderNoSort"
@@ -384,7 +384,7 @@ Public Class Billing_Outstanding
                 Me.ViewState("sortBy") = result.Split("|")(2)
                 Dim i As Integer = CInt(result.Split("|")(0))
 
-                If outstandingGrd.Columns(i).HeaderStyle.CssClass.ToString.Contains("textalignright") Then
+                If outstandingGrd.Columns(i).HeaderStyle.CssClass.Contains("textalignright") Then
                     outstandingGrd.Columns(i).HeaderStyle.CssClass = "textalignright " & result.Split("|")(1)
                 Else
                     outstandingGrd.Columns(i).HeaderStyle.CssClass = result.Split("|")(1)

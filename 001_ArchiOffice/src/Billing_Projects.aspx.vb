@@ -94,17 +94,17 @@ Public Class Billing_Projects
 
         fillGrid()
 
-        If ViewState("fs_LastSortField") = e.SortExpression.ToString Then
+        If ViewState("fs_LastSortField") = e.SortExpression Then
             If ViewState("fs_LastSortOrder") = "ASC" Then
-                ViewState("sortBy") = e.SortExpression.ToString & " DESC"
+                ViewState("sortBy") = e.SortExpression & " DESC"
                 ViewState("fs_LastSortOrder") = "DESC"
             Else
-                ViewState("sortBy") = e.SortExpression.ToString & " ASC"
+                ViewState("sortBy") = e.SortExpression & " ASC"
                 ViewState("fs_LastSortOrder") = "ASC"
             End If
         Else
-            ViewState("sortBy") = e.SortExpression.ToString & " DESC"
-            ViewState("fs_LastSortField") = e.SortExpression.ToString
+            ViewState("sortBy") = e.SortExpression & " DESC"
+            ViewState("fs_LastSortField") = e.SortExpression
             ViewState("fs_LastSortOrder") = "DESC"
         End If
         ViewState("sortBy") = e.SortExpression
@@ -113,27 +113,27 @@ Public Class Billing_Projects
             If projectsGrd.Columns(Index).SortExpression = "" Then
                 Continue For
             ElseIf e.SortExpression = projectsGrd.Columns(Index).SortExpression Then
-                If projectsGrd.Columns(Index).HeaderStyle.CssClass.ToString.Contains("gridHeaderNoSort") Then
+                If projectsGrd.Columns(Index).HeaderStyle.CssClass.Contains("gridHeaderNoSort") Then
                     projectsGrd.Columns(Index).HeaderStyle.CssClass = projectsGrd.Columns(Index).HeaderStyle.CssClass.Replace("gridHeaderNoSort", "gridHeaderSortDESC")
                     sHeaderinfo = Index & "|gridHeaderSortDESC"
-                    ViewState("sortBy") = e.SortExpression.ToString & " DESC"
-                ElseIf projectsGrd.Columns(Index).HeaderStyle.CssClass.ToString.Contains("gridHeaderSortASC") Then
+                    ViewState("sortBy") = e.SortExpression & " DESC"
+                ElseIf projectsGrd.Columns(Index).HeaderStyle.CssClass.Contains("gridHeaderSortASC") Then
                     projectsGrd.Columns(Index).HeaderStyle.CssClass = projectsGrd.Columns(Index).HeaderStyle.CssClass.Replace("gridHeaderSortASC", "gridHeaderSortDESC")
                     sHeaderinfo = Index & "|gridHeaderSortDESC"
-                    ViewState("sortBy") = e.SortExpression.ToString & " DESC"
-                ElseIf projectsGrd.Columns(Index).HeaderStyle.CssClass.ToString.Contains("gridHeaderSortDESC") Then
+                    ViewState("sortBy") = e.SortExpression & " DESC"
+                ElseIf projectsGrd.Columns(Index).HeaderStyle.CssClass.Contains("gridHeaderSortDESC") Then
                     projectsGrd.Columns(Index).HeaderStyle.CssClass = projectsGrd.Columns(Index).HeaderStyle.CssClass.Replace("gridHeaderSortDESC", "gridHeaderSortASC")
                     sHeaderinfo = Index & "|gridHeaderSortASC"
-                    ViewState("sortBy") = e.SortExpression.ToString & " ASC"
+                    ViewState("sortBy") = e.SortExpression & " ASC"
                 Else
-                    If projectsGrd.Columns(Index).HeaderStyle.CssClass.ToString.Contains("textalignright") Then
+                    If projectsGrd.Columns(Index).HeaderStyle.CssClass.Contains("textalignright") Then
                         projectsGrd.Columns(Index).HeaderStyle.CssClass = "textalignright gridHeaderNoSort"
                     Else
                         projectsGrd.Columns(Index).HeaderStyle.CssClass = "gridHeaderNoSort"
                     End If
                 End If
             Else
-                If projectsGrd.Columns(Index).HeaderStyle.CssClass.ToString.Contains("textalignright") Then
+                If projectsGrd.Columns(Index).HeaderStyle.CssClass.Contains("textalignright") Then
                     projectsGrd.Columns(Index).HeaderStyle.CssClass = "textalignright gridHeaderNoSort"
                 Else
                     projectsGrd.Columns(Index).HeaderStyle.CssClass = "gridHeaderNoSort"
@@ -392,7 +392,7 @@ Public Class Billing_Projects
             Else
                 ViewState("sortBy") = sResult.Split("|"c)(2)
                 iCol = sResult.Split("|"c)(0)
-                If projectsGrd.Columns(iCol).HeaderStyle.CssClass.ToString.Contains("textalignright") Then
+                If projectsGrd.Columns(iCol).HeaderStyle.CssClass.Contains("textalignright") Then
                     projectsGrd.Columns(iCol).HeaderStyle.CssClass = "textalignright " & sResult.Split("|"c)(1)
                 Else
                     projectsGrd.Columns(iCol).HeaderStyle.CssClass = sResult.Split("|"c)(1)

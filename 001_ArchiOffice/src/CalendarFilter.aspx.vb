@@ -396,17 +396,17 @@ Partial Public Class CalendarFilter
         Dim lss_CurrentSortOder As String
 
         ' against sort order & field when it was stored during last applying sort in grid footer
-        If ViewState("fs_LastSortField") = e.SortExpression.ToString Then
+        If ViewState("fs_LastSortField") = e.SortExpression Then
             If ViewState("fs_LastSortOrder") = "ASC" Then
-                ViewState("OrderBy") = e.SortExpression.ToString & " DESC"
+                ViewState("OrderBy") = e.SortExpression & " DESC"
                 ViewState("fs_LastSortOrder") = "DESC"
             Else
-                ViewState("OrderBy") = e.SortExpression.ToString & " ASC"
+                ViewState("OrderBy") = e.SortExpression & " ASC"
                 ViewState("fs_LastSortOrder") = "ASC"
             End If
         Else
-            ViewState("OrderBy") = e.SortExpression.ToString & " DESC"
-            ViewState("fs_LastSortField") = e.SortExpression.ToString
+            ViewState("OrderBy") = e.SortExpression & " DESC"
+            ViewState("fs_LastSortField") = e.SortExpression
             ViewState("fs_LastSortOrder") = "DESC"
         End If
         For fi_SortIndex = 1 To Me.grdCalendar.Columns.Count - 1
@@ -416,15 +416,15 @@ Partial Public Class CalendarFilter
                 If Me.grdCalendar.Columns(fi_SortIndex).HeaderStyle.CssClass = "gridHeaderNoSort" Then
                     Me.grdCalendar.Columns(fi_SortIndex).HeaderStyle.CssClass = "gridHeaderSortDESC"
                     lss_CurrentSortOder = fi_SortIndex & "|" & "gridHeaderSortDESC"
-                    ViewState("OrderBy") = e.SortExpression.ToString & " DESC"
+                    ViewState("OrderBy") = e.SortExpression & " DESC"
                 ElseIf Me.grdCalendar.Columns(fi_SortIndex).HeaderStyle.CssClass = "gridHeaderSortASC" Then
                     Me.grdCalendar.Columns(fi_SortIndex).HeaderStyle.CssClass = "gridHeaderSortDESC"
                     lss_CurrentSortOder = fi_SortIndex & "|" & "gridHeaderSortDESC"
-                    ViewState("OrderBy") = e.SortExpression.ToString & " DESC"
+                    ViewState("OrderBy") = e.SortExpression & " DESC"
                 ElseIf Me.grdCalendar.Columns(fi_SortIndex).HeaderStyle.CssClass = "gridHeaderSortDESC" Then
                     Me.grdCalendar.Columns(fi_SortIndex).HeaderStyle.CssClass = "gridHeaderSortASC"
                     lss_CurrentSortOder = fi_SortIndex & "|" & "gridHeaderSortASC"
-                    ViewState("OrderBy") = e.SortExpression.ToString & " ASC"
+                    ViewState("OrderBy") = e.SortExpression & " ASC"
                 Else
                     Me.grdCalendar.Columns(fi_SortIndex).HeaderStyle.CssClass = "gridHeaderNoSort"
                 End If

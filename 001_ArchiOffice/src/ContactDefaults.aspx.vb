@@ -271,18 +271,18 @@ Public Class ContactDefaults
 
     Private Sub fp_Sort(ByVal e As System.Web.UI.WebControls.DataGridSortCommandEventArgs)
 
-        If Me.ViewState("fs_LastSortField") = e.SortExpression.ToString Then
+        If Me.ViewState("fs_LastSortField") = e.SortExpression Then
             'Alternate sort order
             If Me.ViewState("fs_LastSortOrder") = "ASC" Then
-                Me.ViewState("orderby") = e.SortExpression.ToString & " DESC"
+                Me.ViewState("orderby") = e.SortExpression & " DESC"
                 Me.ViewState("fs_LastSortOrder") = "DESC"
             Else
-                Me.ViewState("orderby") = e.SortExpression.ToString & " ASC"
+                Me.ViewState("orderby") = e.SortExpression & " ASC"
                 Me.ViewState("fs_LastSortOrder") = "ASC"
             End If
         Else
-            Me.ViewState("orderby") = e.SortExpression.ToString & " ASC"
-            Me.ViewState("fs_LastSortField") = e.SortExpression.ToString
+            Me.ViewState("orderby") = e.SortExpression & " ASC"
+            Me.ViewState("fs_LastSortField") = e.SortExpression
             Me.ViewState("fs_LastSortOrder") = "ASC"
         End If
 

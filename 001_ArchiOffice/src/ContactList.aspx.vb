@@ -678,17 +678,17 @@ Public Class ContactList
 
     End Sub
     Private Sub gridContacts_SortCommand(source As Object, e As System.Web.UI.WebControls.DataGridSortCommandEventArgs) Handles gridContacts.SortCommand
-        If ViewState("fs_LastSortField") = e.SortExpression.ToString Then
+        If ViewState("fs_LastSortField") = e.SortExpression Then
             If ViewState("fs_LastSortOrder") = "ASC" Then
-                ViewState("OrderBy") = e.SortExpression.ToString & " DESC"
+                ViewState("OrderBy") = e.SortExpression & " DESC"
                 ViewState("fs_LastSortOrder") = "DESC"
             Else
-                ViewState("OrderBy") = e.SortExpression.ToString & " ASC"
+                ViewState("OrderBy") = e.SortExpression & " ASC"
                 ViewState("fs_LastSortOrder") = "ASC"
             End If
         Else
-            ViewState("OrderBy") = e.SortExpression.ToString & " DESC"
-            ViewState("fs_LastSortField") = e.SortExpression.ToString
+            ViewState("OrderBy") = e.SortExpression & " DESC"
+            ViewState("fs_LastSortField") = e.SortExpression
             ViewState("fs_LastSortOrder") = "DESC"
         End If
         Dim idx As Integer
@@ -700,15 +700,15 @@ Public Class ContactList
                 If gridContacts.Columns(idx).HeaderStyle.CssClass = "gridHeaderNoSort" Then
                     gridContacts.Columns(idx).HeaderStyle.CssClass = "gridHeaderSortDESC"
                     fs_CurrentSortField = idx & "|gridHeaderSortDESC"
-                    ViewState("OrderBy") = e.SortExpression.ToString & " DESC"
+                    ViewState("OrderBy") = e.SortExpression & " DESC"
                 ElseIf gridContacts.Columns(idx).HeaderStyle.CssClass = "gridHeaderSortASC" Then
                     gridContacts.Columns(idx).HeaderStyle.CssClass = "gridHeaderSortDESC"
                     fs_CurrentSortField = idx & "|gridHeaderSortDESC"
-                    ViewState("OrderBy") = e.SortExpression.ToString & " DESC"
+                    ViewState("OrderBy") = e.SortExpression & " DESC"
                 ElseIf gridContacts.Columns(idx).HeaderStyle.CssClass = "gridHeaderSortDESC" Then
                     gridContacts.Columns(idx).HeaderStyle.CssClass = "gridHeaderSortASC"
                     fs_CurrentSortField = idx & "|gridHeaderSortASC"
-                    ViewState("OrderBy") = e.SortExpression.ToString & " ASC"
+                    ViewState("OrderBy") = e.SortExpression & " ASC"
                 Else
                     'shouldn't come here
                     gridContacts.Columns(idx).HeaderStyle.CssClass = "gridHeaderNoSort"

@@ -407,17 +407,17 @@ Public Class Contact_Event
         Dim li_count As Integer
 
         'See if we are reverses the current sort order
-        If Me.ViewState("fs_LastSortField") = e.SortExpression.ToString() Then
+        If Me.ViewState("fs_LastSortField") = e.SortExpression Then
             If Me.ViewState("fs_LastSortOrder") = "ASC" Then
-                Me.ViewState("OrderBy") = e.SortExpression.ToString() & " DESC"
+                Me.ViewState("OrderBy") = e.SortExpression & " DESC"
                 Me.ViewState("fs_LastSortOrder") = "DESC"
             Else
-                Me.ViewState("OrderBy") = e.SortExpression.ToString() & " ASC"
+                Me.ViewState("OrderBy") = e.SortExpression & " ASC"
                 Me.ViewState("fs_LastSortOrder") = "ASC"
             End If
         Else
-            Me.ViewState("OrderBy") = e.SortExpression.ToString() & " DESC"
-            Me.ViewState("fs_LastSortField") = e.SortExpression.ToString()
+            Me.ViewState("OrderBy") = e.SortExpression & " DESC"
+            Me.ViewState("fs_LastSortField") = e.SortExpression
             Me.ViewState("fs_LastSortOrder") = "DESC"
         End If
 
@@ -431,15 +431,15 @@ Public Class Contact_Event
                 If grid_event.Columns(li_count).HeaderStyle.CssClass = "gridHeaderNoSort" Then
                     grid_event.Columns(li_count).HeaderStyle.CssClass = "gridHeaderSortDESC"
                     ls_ColNo = CStr(li_count) & "|gridHeaderSortDESC"
-                    Me.ViewState("OrderBy") = e.SortExpression.ToString() & " DESC"
+                    Me.ViewState("OrderBy") = e.SortExpression & " DESC"
                 ElseIf grid_event.Columns(li_count).HeaderStyle.CssClass = "gridHeaderSortASC" Then
                     grid_event.Columns(li_count).HeaderStyle.CssClass = "gridHeaderSortDESC"
                     ls_ColNo = CStr(li_count) & "|gridHeaderSortDESC"
-                    Me.ViewState("OrderBy") = e.SortExpression.ToString() & " DESC"
+                    Me.ViewState("OrderBy") = e.SortExpression & " DESC"
                 ElseIf grid_event.Columns(li_count).HeaderStyle.CssClass = "gridHeaderSortDESC" Then
                     grid_event.Columns(li_count).HeaderStyle.CssClass = "gridHeaderSortASC"
                     ls_ColNo = CStr(li_count) & "|gridHeaderSortASC"
-                    Me.ViewState("OrderBy") = e.SortExpression.ToString() & " ASC"
+                    Me.ViewState("OrderBy") = e.SortExpression & " ASC"
                 Else
                     grid_event.Columns(li_count).HeaderStyle.CssClass = "gridHeaderNoSort"
                 End If

@@ -914,17 +914,17 @@ Public Class Contact_Log
         Dim dt As DataTable
         Dim ls_SortDirection As String
         Dim GrididvDataView As DataView
-        If Me.ViewState("fs_LastSortField") = e.SortExpression.ToString Then
+        If Me.ViewState("fs_LastSortField") = e.SortExpression Then
             If Me.ViewState("fs_LastSortOrder") = "ASC" Then
-                Me.ViewState("sortByDrawing") = e.SortExpression.ToString & " DESC"
+                Me.ViewState("sortByDrawing") = e.SortExpression & " DESC"
                 Me.ViewState("fs_LastSortOrder") = "DESC"
             Else
-                Me.ViewState("sortByDrawing") = e.SortExpression.ToString & " ASC"
+                Me.ViewState("sortByDrawing") = e.SortExpression & " ASC"
                 Me.ViewState("fs_LastSortOrder") = "ASC"
             End If
         Else
-            Me.ViewState("sortByDrawing") = e.SortExpression.ToString & " DESC"
-            Me.ViewState("fs_LastSortField") = e.SortExpression.ToString
+            Me.ViewState("sortByDrawing") = e.SortExpression & " DESC"
+            Me.ViewState("fs_LastSortField") = e.SortExpression
             Me.ViewState("fs_LastSortOrder") = "DESC"
         End If
 
@@ -936,15 +936,15 @@ Public Class Contact_Log
                 If grid_Drawings.Columns(HeaderIndex).HeaderStyle.CssClass = "gridHeaderNoSort" Then
                     grid_Drawings.Columns(HeaderIndex).HeaderStyle.CssClass = "gridHeaderSortDESC"
                     ls_SortDirection = HeaderIndex & "|gridHeaderSortDESC"
-                    Me.ViewState("sortByDrawing") = e.SortExpression.ToString & " DESC"
+                    Me.ViewState("sortByDrawing") = e.SortExpression & " DESC"
                 ElseIf grid_Drawings.Columns(HeaderIndex).HeaderStyle.CssClass = "gridHeaderSortASC" Then
                     grid_Drawings.Columns(HeaderIndex).HeaderStyle.CssClass = "gridHeaderSortDESC"
                     ls_SortDirection = HeaderIndex & "|gridHeaderSortDESC"
-                    Me.ViewState("sortByDrawing") = e.SortExpression.ToString & " DESC"
+                    Me.ViewState("sortByDrawing") = e.SortExpression & " DESC"
                 ElseIf grid_Drawings.Columns(HeaderIndex).HeaderStyle.CssClass = "gridHeaderSortDESC" Then
                     grid_Drawings.Columns(HeaderIndex).HeaderStyle.CssClass = "gridHeaderSortASC"
                     ls_SortDirection = HeaderIndex & "|gridHeaderSortASC"
-                    Me.ViewState("sortByDrawing") = e.SortExpression.ToString & " ASC"
+                    Me.ViewState("sortByDrawing") = e.SortExpression & " ASC"
                 Else
                     grid_Drawings.Columns(HeaderIndex).HeaderStyle.CssClass = "gridHeaderNoSort"
                 End If
@@ -986,17 +986,17 @@ Public Class Contact_Log
         Dim dt As DataTable
         Dim ls_SortDirection As String
         Dim GrididvDataView As DataView
-        If Me.ViewState("fs_LastSortField") = e.SortExpression.ToString Then
+        If Me.ViewState("fs_LastSortField") = e.SortExpression Then
             If Me.ViewState("fs_LastSortOrder") = "ASC" Then
-                Me.ViewState("sortByNotes") = e.SortExpression.ToString & " DESC"
+                Me.ViewState("sortByNotes") = e.SortExpression & " DESC"
                 Me.ViewState("fs_LastSortOrder") = "DESC"
             Else
-                Me.ViewState("sortByNotes") = e.SortExpression.ToString & " ASC"
+                Me.ViewState("sortByNotes") = e.SortExpression & " ASC"
                 Me.ViewState("fs_LastSortOrder") = "ASC"
             End If
         Else
-            Me.ViewState("sortByNotes") = e.SortExpression.ToString & " DESC"
-            Me.ViewState("fs_LastSortField") = e.SortExpression.ToString
+            Me.ViewState("sortByNotes") = e.SortExpression & " DESC"
+            Me.ViewState("fs_LastSortField") = e.SortExpression
             Me.ViewState("fs_LastSortOrder") = "DESC"
         End If
 
@@ -1008,17 +1008,17 @@ Public Class Contact_Log
                 If grid_notes.Columns(HeaderIndex).HeaderStyle.CssClass = "gridHeaderNoSort" Then
                     grid_notes.Columns(HeaderIndex).HeaderStyle.CssClass = "gridHeaderSortDESC"
                     ls_SortDirection = HeaderIndex & "|gridHeaderSortDESC"
-                    Me.ViewState("sortByNotes") = e.SortExpression.ToString & " DESC"
+                    Me.ViewState("sortByNotes") = e.SortExpression & " DESC"
                 Else
                     If grid_notes.Columns(HeaderIndex).HeaderStyle.CssClass = "gridHeaderSortASC" Then
                         grid_notes.Columns(HeaderIndex).HeaderStyle.CssClass = "gridHeaderSortDESC"
                         ls_SortDirection = HeaderIndex & "|gridHeaderSortDESC"
-                        Me.ViewState("sortByNotes") = e.SortExpression.ToString & " DESC"
+                        Me.ViewState("sortByNotes") = e.SortExpression & " DESC"
                     Else
                         If grid_notes.Columns(HeaderIndex).HeaderStyle.CssClass = "gridHeaderSortDESC" Then
                             grid_notes.Columns(HeaderIndex).HeaderStyle.CssClass = "gridHeaderSortASC"
                             ls_SortDirection = HeaderIndex & "|gridHeaderSortASC"
-                            Me.ViewState("sortByNotes") = e.SortExpression.ToString & " ASC"
+                            Me.ViewState("sortByNotes") = e.SortExpression & " ASC"
                         Else
                             grid_notes.Columns(HeaderIndex).HeaderStyle.CssClass = "gridHeaderNoSort"
                         End If
@@ -1058,17 +1058,17 @@ Public Class Contact_Log
         Dim dt As DataTable
         Dim ls_SortDirection As String
         Dim GrididvDataView As DataView
-        If Me.ViewState("fs_LastSortField") = e.SortExpression.ToString Then
+        If Me.ViewState("fs_LastSortField") = e.SortExpression Then
             If Me.ViewState("fs_LastSortOrder") = "ASC" Then
-                Me.ViewState("sortByRfi") = e.SortExpression.ToString & " DESC"
+                Me.ViewState("sortByRfi") = e.SortExpression & " DESC"
                 Me.ViewState("fs_LastSortOrder") = "DESC"
             Else
-                Me.ViewState("sortByRfi") = e.SortExpression.ToString & " ASC"
+                Me.ViewState("sortByRfi") = e.SortExpression & " ASC"
                 Me.ViewState("fs_LastSortOrder") = "ASC"
             End If
         Else
-            Me.ViewState("sortByRfi") = e.SortExpression.ToString & " DESC"
-            Me.ViewState("fs_LastSortField") = e.SortExpression.ToString
+            Me.ViewState("sortByRfi") = e.SortExpression & " DESC"
+            Me.ViewState("fs_LastSortField") = e.SortExpression
             Me.ViewState("fs_LastSortOrder") = "DESC"
         End If
 
@@ -1080,15 +1080,15 @@ Public Class Contact_Log
                 If grid_RFI.Columns(HeaderIndex).HeaderStyle.CssClass = "gridHeaderNoSort" Then
                     grid_RFI.Columns(HeaderIndex).HeaderStyle.CssClass = "gridHeaderSortDESC"
                     ls_SortDirection = HeaderIndex & "|gridHeaderSortDESC"
-                    Me.ViewState("sortByRfi") = e.SortExpression.ToString & " DESC"
+                    Me.ViewState("sortByRfi") = e.SortExpression & " DESC"
                 ElseIf grid_RFI.Columns(HeaderIndex).HeaderStyle.CssClass = "gridHeaderSortASC" Then
                     grid_RFI.Columns(HeaderIndex).HeaderStyle.CssClass = "gridHeaderSortDESC"
                     ls_SortDirection = HeaderIndex & "|gridHeaderSortDESC"
-                    Me.ViewState("sortByRfi") = e.SortExpression.ToString & " DESC"
+                    Me.ViewState("sortByRfi") = e.SortExpression & " DESC"
                 ElseIf grid_RFI.Columns(HeaderIndex).HeaderStyle.CssClass = "gridHeaderSortDESC" Then
                     grid_RFI.Columns(HeaderIndex).HeaderStyle.CssClass = "gridHeaderSortASC"
                     ls_SortDirection = HeaderIndex & "|gridHeaderSortASC"
-                    Me.ViewState("sortByRfi") = e.SortExpression.ToString & " ASC"
+                    Me.ViewState("sortByRfi") = e.SortExpression & " ASC"
                 Else
                     grid_RFI.Columns(HeaderIndex).HeaderStyle.CssClass = "gridHeaderNoSort"
                 End If
@@ -1126,17 +1126,17 @@ Public Class Contact_Log
         Dim dt As DataTable
         Dim ls_SortDirection As String
         Dim GrididvDataView As DataView
-        If Me.ViewState("fs_LastSortField") = e.SortExpression.ToString Then
+        If Me.ViewState("fs_LastSortField") = e.SortExpression Then
             If Me.ViewState("fs_LastSortOrder") = "ASC" Then
-                Me.ViewState("sortBySubmittal") = e.SortExpression.ToString & " DESC"
+                Me.ViewState("sortBySubmittal") = e.SortExpression & " DESC"
                 Me.ViewState("fs_LastSortOrder") = "DESC"
             Else
-                Me.ViewState("sortBySubmittal") = e.SortExpression.ToString & " ASC"
+                Me.ViewState("sortBySubmittal") = e.SortExpression & " ASC"
                 Me.ViewState("fs_LastSortOrder") = "ASC"
             End If
         Else
-            Me.ViewState("sortBySubmittal") = e.SortExpression.ToString & " DESC"
-            Me.ViewState("fs_LastSortField") = e.SortExpression.ToString
+            Me.ViewState("sortBySubmittal") = e.SortExpression & " DESC"
+            Me.ViewState("fs_LastSortField") = e.SortExpression
             Me.ViewState("fs_LastSortOrder") = "DESC"
         End If
 
@@ -1148,15 +1148,15 @@ Public Class Contact_Log
                 If grid_Submittals.Columns(HeaderIndex).HeaderStyle.CssClass = "gridHeaderNoSort" Then
                     grid_Submittals.Columns(HeaderIndex).HeaderStyle.CssClass = "gridHeaderSortDESC"
                     ls_SortDirection = HeaderIndex & "|gridHeaderSortDESC"
-                    Me.ViewState("sortBySubmittal") = e.SortExpression.ToString & " DESC"
+                    Me.ViewState("sortBySubmittal") = e.SortExpression & " DESC"
                 ElseIf grid_Submittals.Columns(HeaderIndex).HeaderStyle.CssClass = "gridHeaderSortASC" Then
                     grid_Submittals.Columns(HeaderIndex).HeaderStyle.CssClass = "gridHeaderSortDESC"
                     ls_SortDirection = HeaderIndex & "|gridHeaderSortDESC"
-                    Me.ViewState("sortBySubmittal") = e.SortExpression.ToString & " DESC"
+                    Me.ViewState("sortBySubmittal") = e.SortExpression & " DESC"
                 ElseIf grid_Submittals.Columns(HeaderIndex).HeaderStyle.CssClass = "gridHeaderSortDESC" Then
                     grid_Submittals.Columns(HeaderIndex).HeaderStyle.CssClass = "gridHeaderSortASC"
                     ls_SortDirection = HeaderIndex & "|gridHeaderSortASC"
-                    Me.ViewState("sortBySubmittal") = e.SortExpression.ToString & " ASC"
+                    Me.ViewState("sortBySubmittal") = e.SortExpression & " ASC"
                 Else
                     grid_Submittals.Columns(HeaderIndex).HeaderStyle.CssClass = "gridHeaderNoSort"
                 End If

@@ -251,17 +251,17 @@ Public Class Contact_Transaction
 
         ' Clicking the same column again flips ASC/DESC, and a new column starts at DESC. The
         ' header loop below then sets OrderBy again from the column's current CSS class.
-        If Me.ViewState("fs_LastSortField") = e.SortExpression.ToString() Then
+        If Me.ViewState("fs_LastSortField") = e.SortExpression Then
             If Me.ViewState("fs_LastSortOrder") = "ASC" Then
-                Me.ViewState("OrderBy") = e.SortExpression.ToString() & " DESC"
+                Me.ViewState("OrderBy") = e.SortExpression & " DESC"
                 Me.ViewState("fs_LastSortOrder") = "DESC"
             Else
-                Me.ViewState("OrderBy") = e.SortExpression.ToString() & " ASC"
+                Me.ViewState("OrderBy") = e.SortExpression & " ASC"
                 Me.ViewState("fs_LastSortOrder") = "ASC"
             End If
         Else
-            Me.ViewState("OrderBy") = e.SortExpression.ToString() & " DESC"
-            Me.ViewState("fs_LastSortField") = e.SortExpression.ToString()
+            Me.ViewState("OrderBy") = e.SortExpression & " DESC"
+            Me.ViewState("fs_LastSortField") = e.SortExpression
             Me.ViewState("fs_LastSortOrder") = "DESC"
         End If
         Dim fs_ColumnNumber As String = Nothing
@@ -275,15 +275,15 @@ Public Class Contact_Transaction
                 If Me.grid_Transaction.Columns(i).HeaderStyle.CssClass = "gridHeaderNoSort" Then
                     Me.grid_Transaction.Columns(i).HeaderStyle.CssClass = "gridHeaderSortDESC"
                     fs_ColumnNumber = i & "|gridHeaderSortDESC"
-                    Me.ViewState("OrderBy") = e.SortExpression.ToString() & " DESC"
+                    Me.ViewState("OrderBy") = e.SortExpression & " DESC"
                 ElseIf Me.grid_Transaction.Columns(i).HeaderStyle.CssClass = "gridHeaderSortASC" Then
                     Me.grid_Transaction.Columns(i).HeaderStyle.CssClass = "gridHeaderSortDESC"
                     fs_ColumnNumber = i & "|gridHeaderSortDESC"
-                    Me.ViewState("OrderBy") = e.SortExpression.ToString() & " DESC"
+                    Me.ViewState("OrderBy") = e.SortExpression & " DESC"
                 ElseIf Me.grid_Transaction.Columns(i).HeaderStyle.CssClass = "gridHeaderSortDESC" Then
                     Me.grid_Transaction.Columns(i).HeaderStyle.CssClass = "gridHeaderSortASC"
                     fs_ColumnNumber = i & "|gridHeaderSortASC"
-                    Me.ViewState("OrderBy") = e.SortExpression.ToString() & " ASC"
+                    Me.ViewState("OrderBy") = e.SortExpression & " ASC"
                 Else
                     Me.grid_Transaction.Columns(i).HeaderStyle.CssClass = "gridHeaderNoSort"
                 End If

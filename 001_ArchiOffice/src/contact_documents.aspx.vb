@@ -399,19 +399,19 @@ Partial Public Class contact_documents : Inherits System.Web.UI.Page
         'such as "firstname ASC". This is the string used in the ORDER BY clause of the query.
 
         'Look to see if previous sort
-        If Me.ViewState("fs_LastSortField") = e.SortExpression.ToString Then
+        If Me.ViewState("fs_LastSortField") = e.SortExpression Then
             'Previous sort, current direction?
             If Me.ViewState("fs_LastSortOrder") = "ASC" Then
-                Me.ViewState("orderby") = e.SortExpression.ToString & " DESC"
+                Me.ViewState("orderby") = e.SortExpression & " DESC"
                 Me.ViewState("fs_LastSortOrder") = "DESC"
             Else
-                Me.ViewState("orderby") = e.SortExpression.ToString & " ASC"
+                Me.ViewState("orderby") = e.SortExpression & " ASC"
                 Me.ViewState("fs_LastSortOrder") = "ASC"
             End If
         Else
             'New search order - SortExpression
-            Me.ViewState("orderby") = e.SortExpression.ToString & " ASC"
-            Me.ViewState("fs_LastSortField") = e.SortExpression.ToString
+            Me.ViewState("orderby") = e.SortExpression & " ASC"
+            Me.ViewState("fs_LastSortField") = e.SortExpression
             Me.ViewState("fs_LastSortOrder") = "ASC"
         End If
 

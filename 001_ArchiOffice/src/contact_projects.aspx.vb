@@ -248,17 +248,17 @@ Public Class contact_projects
         Dim gridSortInfo As String
         Dim SortSetting As String
         ' Clicking the same column again flips its order. A new column starts DESC.
-        If ViewState("fs_LastSortField") = e.SortExpression.ToString Then
+        If ViewState("fs_LastSortField") = e.SortExpression Then
             If ViewState("fs_LastSortOrder") = "ASC" Then
-                ViewState("OrderBy") = e.SortExpression.ToString & " DESC"
+                ViewState("OrderBy") = e.SortExpression & " DESC"
                 ViewState("fs_LastSortOrder") = "DESC"
             Else
-                ViewState("OrderBy") = e.SortExpression.ToString & " ASC"
+                ViewState("OrderBy") = e.SortExpression & " ASC"
                 ViewState("fs_LastSortOrder") = "ASC"
             End If
         Else
-            ViewState("OrderBy") = e.SortExpression.ToString & " DESC"
-            ViewState("fs_LastSortField") = e.SortExpression.ToString
+            ViewState("OrderBy") = e.SortExpression & " DESC"
+            ViewState("fs_LastSortField") = e.SortExpression
             ViewState("fs_LastSortOrder") = "DESC"
         End If
         'Highlight the column being sorted
@@ -270,15 +270,15 @@ Public Class contact_projects
                     If gridproject.Columns(col).HeaderStyle.CssClass = "gridHeaderNoSort" Then
                         gridproject.Columns(col).HeaderStyle.CssClass = "gridHeaderSortDESC"
                         gridSortInfo = col & "|" & "gridHeaderSortDESC"
-                        ViewState("OrderBy") = e.SortExpression.ToString & " DESC"
+                        ViewState("OrderBy") = e.SortExpression & " DESC"
                     ElseIf gridproject.Columns(col).HeaderStyle.CssClass = "gridHeaderSortASC" Then
                         gridproject.Columns(col).HeaderStyle.CssClass = "gridHeaderSortDESC"
                         gridSortInfo = col & "|" & "gridHeaderSortDESC"
-                        ViewState("OrderBy") = e.SortExpression.ToString & " DESC"
+                        ViewState("OrderBy") = e.SortExpression & " DESC"
                     ElseIf gridproject.Columns(col).HeaderStyle.CssClass = "gridHeaderSortDESC" Then
                         gridproject.Columns(col).HeaderStyle.CssClass = "gridHeaderSortASC"
                         gridSortInfo = col & "|" & "gridHeaderSortASC"
-                        ViewState("OrderBy") = e.SortExpression.ToString & " ASC"
+                        ViewState("OrderBy") = e.SortExpression & " ASC"
                     Else
                         gridproject.Columns(col).HeaderStyle.CssClass = "gridHeaderNoSort"
                     End If

@@ -269,17 +269,17 @@ Public Class Contact_Invoice
             fp_fillgrid()
         End If
         'decide if you are sorting ASC or DESC.
-        If Me.ViewState("fs_LastSortField") = e.SortExpression.ToString Then
+        If Me.ViewState("fs_LastSortField") = e.SortExpression Then
             If Me.ViewState("fs_LastSortOrder") = "ASC" Then
-                Me.ViewState("OrderBy") = e.SortExpression.ToString & " DESC"
+                Me.ViewState("OrderBy") = e.SortExpression & " DESC"
                 Me.ViewState("fs_LastSortOrder") = "DESC"
             Else
-                Me.ViewState("OrderBy") = e.SortExpression.ToString & " ASC"
+                Me.ViewState("OrderBy") = e.SortExpression & " ASC"
                 Me.ViewState("fs_LastSortOrder") = "ASC"
             End If
         Else
-            Me.ViewState("OrderBy") = e.SortExpression.ToString & " DESC"
-            Me.ViewState("fs_LastSortField") = e.SortExpression.ToString
+            Me.ViewState("OrderBy") = e.SortExpression & " DESC"
+            Me.ViewState("fs_LastSortField") = e.SortExpression
             Me.ViewState("fs_LastSortOrder") = "DESC"
         End If
         'set class for column just clicked for sort and remove class from all other columns
@@ -293,15 +293,15 @@ Public Class Contact_Invoice
                 If grid_invoice.Columns(ii_index).HeaderStyle.CssClass = "gridHeaderNoSort" Then
                     grid_invoice.Columns(ii_index).HeaderStyle.CssClass = "gridHeaderSortDESC"
                     fs_sort = ii_index & "|" & "gridHeaderSortDESC"
-                    Me.ViewState("OrderBy") = e.SortExpression.ToString & " DESC"
+                    Me.ViewState("OrderBy") = e.SortExpression & " DESC"
                 ElseIf grid_invoice.Columns(ii_index).HeaderStyle.CssClass = "gridHeaderSortASC" Then
                     grid_invoice.Columns(ii_index).HeaderStyle.CssClass = "gridHeaderSortDESC"
                     fs_sort = ii_index & "|" & "gridHeaderSortDESC"
-                    Me.ViewState("OrderBy") = e.SortExpression.ToString & " DESC"
+                    Me.ViewState("OrderBy") = e.SortExpression & " DESC"
                 ElseIf grid_invoice.Columns(ii_index).HeaderStyle.CssClass = "gridHeaderSortDESC" Then
                     grid_invoice.Columns(ii_index).HeaderStyle.CssClass = "gridHeaderSortASC"
                     fs_sort = ii_index & "|" & "gridHeaderSortASC"
-                    Me.ViewState("OrderBy") = e.SortExpression.ToString & " ASC"
+                    Me.ViewState("OrderBy") = e.SortExpression & " ASC"
                 Else
                     grid_invoice.Columns(ii_index).HeaderStyle.CssClass = "gridHeaderNoSort"
                 End If

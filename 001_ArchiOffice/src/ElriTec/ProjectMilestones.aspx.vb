@@ -137,17 +137,17 @@ Namespace Global.ElriTec
 
         Private Sub fp_Sort(ByVal e As DataGridSortCommandEventArgs)
             'Sort grid on column selected:
-            If ViewState("fs_LastSortField") = e.SortExpression.ToString() Then
+            If ViewState("fs_LastSortField") = e.SortExpression Then
                 If ViewState("fs_LastSortOrder") = "ASC" Then
-                    ViewState("orderby") = e.SortExpression.ToString() & " DESC"
+                    ViewState("orderby") = e.SortExpression & " DESC"
                     ViewState("fs_LastSortOrder") = "DESC"
                 Else
-                    ViewState("orderby") = e.SortExpression.ToString() & " ASC"
+                    ViewState("orderby") = e.SortExpression & " ASC"
                     ViewState("fs_LastSortOrder") = "ASC"
                 End If
             Else
-                ViewState("orderby") = e.SortExpression.ToString() & " ASC"
-                ViewState("fs_LastSortField") = e.SortExpression.ToString()
+                ViewState("orderby") = e.SortExpression & " ASC"
+                ViewState("fs_LastSortField") = e.SortExpression
                 ViewState("fs_LastSortOrder") = "ASC"
             End If
 

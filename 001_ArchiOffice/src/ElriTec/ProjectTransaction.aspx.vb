@@ -232,18 +232,18 @@ Public Class ProjectTransaction
         Try
 
             Dim _lastid As String
-            If ViewState("fs_LastSortField") = e.SortExpression.ToString Then
+            If ViewState("fs_LastSortField") = e.SortExpression Then
 
                 If ViewState("fs_LastSortOrder") = "ASC" Then
-                    ViewState("sortBy") = e.SortExpression.ToString & " DESC"
+                    ViewState("sortBy") = e.SortExpression & " DESC"
                     ViewState("fs_LastSortOrder") = "DESC"
                 Else
-                    ViewState("sortBy") = e.SortExpression.ToString & " ASC"
+                    ViewState("sortBy") = e.SortExpression & " ASC"
                     ViewState("fs_LastSortOrder") = "ASC"
                 End If
             Else
-                ViewState("sortBy") = e.SortExpression.ToString & " DESC"
-                ViewState("fs_LastSortField") = e.SortExpression.ToString
+                ViewState("sortBy") = e.SortExpression & " DESC"
+                ViewState("fs_LastSortField") = e.SortExpression
                 ViewState("fs_LastSortOrder") = "DESC"
             End If
 
@@ -255,26 +255,26 @@ Public Class ProjectTransaction
 
                 If e.SortExpression = projecttransactionGrd.Columns(i).SortExpression Then
 
-                    If projecttransactionGrd.Columns(i).HeaderStyle.CssClass.ToString().Contains("gridHeaderNoSort") Then
+                    If projecttransactionGrd.Columns(i).HeaderStyle.CssClass.Contains("gridHeaderNoSort") Then
 
                         projecttransactionGrd.Columns(i).HeaderStyle.CssClass = projecttransactionGrd.Columns(i).HeaderStyle.CssClass.Replace("gridHeaderNoSort", "gridHeaderSortDESC")
                         _lastid = i & "|gridHeaderSortDESC"
-                        ViewState("sortBy") = e.SortExpression.ToString & " DESC"
+                        ViewState("sortBy") = e.SortExpression & " DESC"
 
-                    ElseIf projecttransactionGrd.Columns(i).HeaderStyle.CssClass.ToString().Contains("gridHeaderSortASC") Then
+                    ElseIf projecttransactionGrd.Columns(i).HeaderStyle.CssClass.Contains("gridHeaderSortASC") Then
 
                         projecttransactionGrd.Columns(i).HeaderStyle.CssClass = projecttransactionGrd.Columns(i).HeaderStyle.CssClass.Replace("gridHeaderSortASC", "gridHeaderSortDESC")
                         _lastid = i & "|gridHeaderSortDESC"
-                        ViewState("sortBy") = e.SortExpression.ToString & " DESC"
+                        ViewState("sortBy") = e.SortExpression & " DESC"
 
-                    ElseIf projecttransactionGrd.Columns(i).HeaderStyle.CssClass.ToString().Contains("gridHeaderSortDESC") Then
+                    ElseIf projecttransactionGrd.Columns(i).HeaderStyle.CssClass.Contains("gridHeaderSortDESC") Then
 
                         projecttransactionGrd.Columns(i).HeaderStyle.CssClass = projecttransactionGrd.Columns(i).HeaderStyle.CssClass.Replace("gridHeaderSortDESC", "gridHeaderSortASC")
                         _lastid = i & "|gridHeaderSortASC"
-                        ViewState("sortBy") = e.SortExpression.ToString & " ASC"
+                        ViewState("sortBy") = e.SortExpression & " ASC"
 
                     Else
-                        If projecttransactionGrd.Columns(i).HeaderStyle.CssClass.ToString().Contains("textalignright") Then
+                        If projecttransactionGrd.Columns(i).HeaderStyle.CssClass.Contains("textalignright") Then
                             projecttransactionGrd.Columns(i).HeaderStyle.CssClass = "textalignright gridHeaderNoSort"
                         Else
                             projecttransactionGrd.Columns(i).HeaderStyle.CssClass = "gridHeaderNoSort"
@@ -285,7 +285,7 @@ Public Class ProjectTransaction
 
                 Else
 
-                    If projecttransactionGrd.Columns(i).HeaderStyle.CssClass.ToString().Contains("textalignright") Then
+                    If projecttransactionGrd.Columns(i).HeaderStyle.CssClass.Contains("textalignright") Then
                         projecttransactionGrd.Columns(i).HeaderStyle.CssClass = "textalignright gridHeaderNoSort"
                     Else
                         projecttransactionGrd.Columns(i).HeaderStyle.CssClass = "gridHeaderNoSort"
@@ -327,7 +327,7 @@ Public Class ProjectTransaction
                 ViewState("sortBy") = _sortOrder.Split("|"c)(2)
                 _index = _sortOrder.Split("|"c)(0)
 
-                If projecttransactionGrd.Columns.Item(_index).HeaderStyle.CssClass.ToString().Contains("textalignright") Then
+                If projecttransactionGrd.Columns.Item(_index).HeaderStyle.CssClass.Contains("textalignright") Then
 
                     projecttransactionGrd.Columns(_index).HeaderStyle.CssClass = "textalignright " & _
                         _sortOrder.Split("|"c)(1)

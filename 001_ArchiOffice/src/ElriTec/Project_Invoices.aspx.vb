@@ -306,17 +306,17 @@ Partial Public Class ProjectInvoiceBase
 
     Private Sub projectinvoicesGrd_Sorting(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewSortEventArgs) Handles projectinvoicesGrd.Sorting
         Dim sortcolumn As String
-        If ViewState("fs_LastSortField") = e.SortExpression.ToString Then
+        If ViewState("fs_LastSortField") = e.SortExpression Then
             If ViewState("fs_LastSortOrder") = "ASC" Then
-                ViewState("sortBy") = e.SortExpression.ToString & " DESC"
+                ViewState("sortBy") = e.SortExpression & " DESC"
                 ViewState("fs_LastSortOrder") = "DESC"
             Else
-                ViewState("sortBy") = e.SortExpression.ToString & " ASC"
+                ViewState("sortBy") = e.SortExpression & " ASC"
                 ViewState("fs_LastSortOrder") = "ASC"
             End If
         Else
-            ViewState("sortBy") = e.SortExpression.ToString & " DESC"
-            ViewState("fs_LastSortField") = e.SortExpression.ToString
+            ViewState("sortBy") = e.SortExpression & " DESC"
+            ViewState("fs_LastSortField") = e.SortExpression
             ViewState("fs_LastSortOrder") = "DESC"
         End If
 
@@ -325,26 +325,26 @@ Partial Public Class ProjectInvoiceBase
             'skip for select
             If projectinvoicesGrd.Columns(ictr).SortExpression = "" Then Continue For
             If e.SortExpression = projectinvoicesGrd.Columns(ictr).SortExpression Then
-                If projectinvoicesGrd.Columns(ictr).HeaderStyle.CssClass.ToString.Contains("gridHeaderNoSort") Then
+                If projectinvoicesGrd.Columns(ictr).HeaderStyle.CssClass.Contains("gridHeaderNoSort") Then
                     projectinvoicesGrd.Columns(ictr).HeaderStyle.CssClass = projectinvoicesGrd.Columns(ictr).HeaderStyle.CssClass.Replace("gridHeaderNoSort", "gridHeaderSortDESC")
                     sortcolumn = ictr & "|gridHeaderSortDESC"
-                    ViewState("sortBy") = e.SortExpression.ToString & " DESC"
-                ElseIf projectinvoicesGrd.Columns(ictr).HeaderStyle.CssClass.ToString.Contains("gridHeaderSortASC") Then
+                    ViewState("sortBy") = e.SortExpression & " DESC"
+                ElseIf projectinvoicesGrd.Columns(ictr).HeaderStyle.CssClass.Contains("gridHeaderSortASC") Then
                     projectinvoicesGrd.Columns(ictr).HeaderStyle.CssClass = projectinvoicesGrd.Columns(ictr).HeaderStyle.CssClass.Replace("gridHeaderSortASC", "gridHeaderSortDESC")
                     sortcolumn = ictr & "|gridHeaderSortDESC"
-                    ViewState("sortBy") = e.SortExpression.ToString & " DESC"
-                ElseIf projectinvoicesGrd.Columns(ictr).HeaderStyle.CssClass.ToString.Contains("gridHeaderSortDESC") Then
+                    ViewState("sortBy") = e.SortExpression & " DESC"
+                ElseIf projectinvoicesGrd.Columns(ictr).HeaderStyle.CssClass.Contains("gridHeaderSortDESC") Then
                     projectinvoicesGrd.Columns(ictr).HeaderStyle.CssClass = projectinvoicesGrd.Columns(ictr).HeaderStyle.CssClass.Replace("gridHeaderSortDESC", "gridHeaderSortASC")
                     sortcolumn = ictr & "|gridHeaderSortASC"
-                    ViewState("sortBy") = e.SortExpression.ToString & " ASC"
-                ElseIf projectinvoicesGrd.Columns(ictr).HeaderStyle.CssClass.ToString.Contains("textalignright") Then
+                    ViewState("sortBy") = e.SortExpression & " ASC"
+                ElseIf projectinvoicesGrd.Columns(ictr).HeaderStyle.CssClass.Contains("textalignright") Then
                     projectinvoicesGrd.Columns(ictr).HeaderStyle.CssClass = "textalignright gridHeaderNoSort"
                 Else
                     projectinvoicesGrd.Columns(ictr).HeaderStyle.CssClass = "gridHeaderNoSort"
                 End If
 
             Else
-                If projectinvoicesGrd.Columns(ictr).HeaderStyle.CssClass.ToString.Contains("textalignright") Then
+                If projectinvoicesGrd.Columns(ictr).HeaderStyle.CssClass.Contains("textalignright") Then
                     projectinvoicesGrd.Columns(ictr).HeaderStyle.CssClass = "textalignright gridHeaderNoSort"
                 Else
                     projectinvoicesGrd.Columns(ictr).HeaderStyle.CssClass = "gridHeaderNoSort"
@@ -435,7 +435,7 @@ Partial Public Class ProjectInvoiceBase
             Else
                 ViewState("sortBy") = strSortBy.Split("|")(2)
                 Dim valcol As Integer = CInt(strSortBy.Split("|")(0))
-                If projectinvoicesGrd.Columns(valcol).HeaderStyle.CssClass.ToString.Contains("textalignright") Then
+                If projectinvoicesGrd.Columns(valcol).HeaderStyle.CssClass.Contains("textalignright") Then
                     projectinvoicesGrd.Columns(valcol).HeaderStyle.CssClass = "textalignright " & strSortBy.Split("|")(1)
                 Else
                     projectinvoicesGrd.Columns(valcol).HeaderStyle.CssClass = strSortBy.Split("|")(1)
