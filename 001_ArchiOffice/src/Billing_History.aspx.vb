@@ -461,8 +461,8 @@ Public Class Billing_Histoyr
 
         Try
 
-            Dim labelName As String = "BillingHistorySortOrder|" + Session("gs_user_Id")
-            sortorder = gf_GetSettings("", labelName, "", "String")
+            Dim settingKey As String = "BillingHistorySortOrder|" + Session("gs_user_Id")
+            sortorder = gf_GetSettings("", settingKey, "", "String")
 
 
             If sortorder = "" Then

@@ -375,9 +375,9 @@ Public Class Billing_Outstanding
 
     Private Sub fp_getGridSortOrder()
         Try
-            Dim key As String = ""
-            Dim query As String = "BillingOutstandingSortOrder|" + Session("gs_user_Id")
-            Dim result As String = gf_GetSettings(key, query, "", "String")
+            Dim appName As String = ""
+            Dim key As String = "BillingOutstandingSortOrder|" + Session("gs_user_Id")
+            Dim result As String = gf_GetSettings(appName, key, "", "String")
             If result = "" Then
                 Me.ViewState("sortBy") = "invoice_date ASC"
             Else

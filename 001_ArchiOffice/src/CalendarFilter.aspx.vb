@@ -458,9 +458,9 @@ Partial Public Class CalendarFilter
         Try
 
             '' set sort order (Sort by cordinates & sort order) for grid if it has changed before
-            Dim Inizialize As String = ""
-            Dim fs_Setting_Index As String = "CalFilterSortOrder|" + Session("gs_user_Id")
-            fs_value = gf_GetSettings(Inizialize, fs_Setting_Index, "", "String")
+            Dim fs_AppName As String = ""
+            Dim fs_SettingKey As String = "CalFilterSortOrder|" + Session("gs_user_Id")
+            fs_value = gf_GetSettings(fs_AppName, fs_SettingKey, "", "String")
             If fs_value = "" Then
                 Me.ViewState("OrderBy") = "name"
             Else

@@ -293,11 +293,11 @@ Public Class Contact_Transaction
         Next
         ' Stored as "column|cssclass|orderby", for example "3|gridHeaderSortDESC|transaction_date
         ' DESC". fp_getGridSortOrder reads the fields back by position 0, 1 and 2.
-        Dim fs_Type As String = "ContactTransactionSortOrder|" & Session("gs_user_Id").ToString()
+        Dim fs_SettingKey As String = "ContactTransactionSortOrder|" & Session("gs_user_Id").ToString()
         ' If no column matched, the first field is empty. On reload, OrderBy is still restored,
         ' but CInt fails before the header class is applied.
         Dim Fs_Value As String = fs_ColumnNumber & "|" & Me.ViewState("OrderBy")
-        gf_WriteSettings("", fs_Type, Fs_Value)
+        gf_WriteSettings("", fs_SettingKey, Fs_Value)
 
         Dim dt As DataTable = TryCast(Me.grid_Transaction.DataSource, DataTable)
         If dt IsNot Nothing Then
@@ -349,9 +349,9 @@ Public Class Contact_Transaction
     Private Sub fp_getGridSortOrder()
         ' Any failure here is swallowed, and whatever OrderBy was already set stays in place.
         Try
-            Dim Fs_Value As String = ""
-            Dim Fs_Type As String = "ContactTransactionSortOrder|" + Session("gs_user_Id")
-            Dim fs_SortOrderString As String = gf_GetSettings(Fs_Value, Fs_Type, "", "String")
+            Dim fs_AppName As String = ""
+            Dim fs_SettingKey As String = "ContactTransactionSortOrder|" + Session("gs_user_Id")
+            Dim fs_SortOrderString As String = gf_GetSettings(fs_AppName, fs_SettingKey, "", "String")
             Dim fs_ColumnNumber As Integer
             ' With no saved setting, the grid sorts by transaction_date with no direction, which
             ' means ascending.

@@ -129,7 +129,7 @@ Public Class DrawingList
             lf_BindGrid(, ViewState("Find") = True) 'find others
         End If
 
-        Dim sortExpression As String
+        Dim sortColumn As String
         Dim direction As Integer
         If ViewState("Sortgrid") IsNot Nothing AndAlso ViewState("Sortgrid").ToString() = "desc" Then
             direction = 1
@@ -148,15 +148,15 @@ Public Class DrawingList
             ElseIf e.SortExpression = grddring.Columns(li_col).SortExpression Then
                 If grddring.Columns(li_col).HeaderStyle.CssClass = "gridHeaderNoSort" Then
                     grddring.Columns(li_col).HeaderStyle.CssClass = "gridHeaderSortDESC"
-                    sortExpression = li_col & "|" & "gridHeaderSortDESC"
+                    sortColumn = li_col & "|" & "gridHeaderSortDESC"
                     ViewState("sSortDir") = "Desc"
                 ElseIf grddring.Columns(li_col).HeaderStyle.CssClass = "gridHeaderSortASC" Then
                     grddring.Columns(li_col).HeaderStyle.CssClass = "gridHeaderSortDESC"
-                    sortExpression = li_col & "|" & "gridHeaderSortDESC"
+                    sortColumn = li_col & "|" & "gridHeaderSortDESC"
                     ViewState("sSortDir") = "Desc"
                 ElseIf grddring.Columns(li_col).HeaderStyle.CssClass = "gridHeaderSortDESC" Then
                     grddring.Columns(li_col).HeaderStyle.CssClass = "gridHeaderSortASC"
-                    sortExpression = li_col & "|" & "gridHeaderSortASC"
+                    sortColumn = li_col & "|" & "gridHeaderSortASC"
                     ViewState("sSortDir") = "Asc"
                 Else
                     grddring.Columns(li_col).HeaderStyle.CssClass = "gridHeaderNoSort"
@@ -168,7 +168,7 @@ Public Class DrawingList
         Next
 
         Dim gs_Key As String = "ListDrawingListSortOrder|" & Session("gs_user_Id").ToString()
-        Dim gs_Value As String = sortExpression & "|" & ViewState("sortBy")
+        Dim gs_Value As String = sortColumn & "|" & ViewState("sortBy")
         Call gf_WriteSettings("", gs_Key, gs_Value)
 
         Dim dt As DataTable = TryCast(grddring.DataSource, DataTable)
@@ -225,9 +225,9 @@ Public Class DrawingList
         Dim lstr_GridSortSetting As String
         Dim lstr_GridSortCol As Integer
         Try
-            Dim gs_Key As String = ""
-            Dim gs_Value As String = "ListDrawingListSortOrder|" + Session("gs_user_Id")
-            lstr_GridSortSetting = gf_GetSettings(gs_Key, gs_Value, "", "String")
+            Dim gs_AppName As String = ""
+            Dim gs_Key As String = "ListDrawingListSortOrder|" + Session("gs_user_Id")
+            lstr_GridSortSetting = gf_GetSettings(gs_AppName, gs_Key, "", "String")
             If lstr_GridSortSetting = "" Then
                 ViewState("sortBy") = "title"
             Else

@@ -411,9 +411,9 @@ Public Class Contact_Invoice
     Private Sub fp_getGridSortOrder()
         Try
             Dim fs_Value As String
-            Dim fs_OrderBy As String = ""
-            Dim fs_UserControl As String = "ContactInvoiceSortOrder|" + Session("gs_user_Id")
-            fs_Value = gf_GetSettings(fs_OrderBy, fs_UserControl, "", "String")
+            Dim fs_AppName As String = ""
+            Dim fs_SettingKey As String = "ContactInvoiceSortOrder|" + Session("gs_user_Id")
+            fs_Value = gf_GetSettings(fs_AppName, fs_SettingKey, "", "String")
             If fs_Value = "" Then
                 Me.ViewState("OrderBy") = "invoice_number"
             Else

@@ -231,7 +231,7 @@ Public Class ProjectTransaction
     Private Sub projecttransactionGrd_Sorting(sender As Object, e As GridViewSortEventArgs) Handles projecttransactionGrd.Sorting
         Try
 
-            Dim _lastid As String
+            Dim _sortColumn As String
             If ViewState("fs_LastSortField") = e.SortExpression Then
 
                 If ViewState("fs_LastSortOrder") = "ASC" Then
@@ -258,19 +258,19 @@ Public Class ProjectTransaction
                     If projecttransactionGrd.Columns(i).HeaderStyle.CssClass.Contains("gridHeaderNoSort") Then
 
                         projecttransactionGrd.Columns(i).HeaderStyle.CssClass = projecttransactionGrd.Columns(i).HeaderStyle.CssClass.Replace("gridHeaderNoSort", "gridHeaderSortDESC")
-                        _lastid = i & "|gridHeaderSortDESC"
+                        _sortColumn = i & "|gridHeaderSortDESC"
                         ViewState("sortBy") = e.SortExpression & " DESC"
 
                     ElseIf projecttransactionGrd.Columns(i).HeaderStyle.CssClass.Contains("gridHeaderSortASC") Then
 
                         projecttransactionGrd.Columns(i).HeaderStyle.CssClass = projecttransactionGrd.Columns(i).HeaderStyle.CssClass.Replace("gridHeaderSortASC", "gridHeaderSortDESC")
-                        _lastid = i & "|gridHeaderSortDESC"
+                        _sortColumn = i & "|gridHeaderSortDESC"
                         ViewState("sortBy") = e.SortExpression & " DESC"
 
                     ElseIf projecttransactionGrd.Columns(i).HeaderStyle.CssClass.Contains("gridHeaderSortDESC") Then
 
                         projecttransactionGrd.Columns(i).HeaderStyle.CssClass = projecttransactionGrd.Columns(i).HeaderStyle.CssClass.Replace("gridHeaderSortDESC", "gridHeaderSortASC")
-                        _lastid = i & "|gridHeaderSortASC"
+                        _sortColumn = i & "|gridHeaderSortASC"
                         ViewState("sortBy") = e.SortExpression & " ASC"
 
                     Else
@@ -294,7 +294,7 @@ Public Class ProjectTransaction
             Next
 
             Dim key As String = "ProjectTransactionSortOrder|" + Session("gs_user_Id").ToString()
-            Dim value As String = _lastid & "|" & ViewState("sortBy")
+            Dim value As String = _sortColumn & "|" & ViewState("sortBy")
             gf_WriteSettings("", key, value)
             lf_FillInvoiceGrid()
 
@@ -318,9 +318,9 @@ Public Class ProjectTransaction
     Private Sub fp_getGridSortOrder()
         Try
             Dim _index As Integer
-            Dim _key As String = ""
-            Dim value As String = "ProjectTransactionSortOrder|" + Session("gs_user_Id")
-            Dim _sortOrder As String = gf_GetSettings(_key, value, "", "String")
+            Dim _appName As String = ""
+            Dim _settingKey As String = "ProjectTransactionSortOrder|" + Session("gs_user_Id")
+            Dim _sortOrder As String = gf_GetSettings(_appName, _settingKey, "", "String")
             If _sortOrder = "" Then
                 ViewState("sortBy") = "transaction_date ASC"
             Else

@@ -352,9 +352,9 @@ Partial Public Class ProjectInvoiceBase
             End If
         Next
 
-        Dim instance As String = "ProjectInvoiceSortOrder|" & Session("gs_user_Id").ToString
+        Dim settingKey As String = "ProjectInvoiceSortOrder|" & Session("gs_user_Id").ToString
         Dim value As String = sortcolumn & "|" & ViewState("sortBy")
-        gf_WriteSettings("", instance, value)
+        gf_WriteSettings("", settingKey, value)
         If projectinvoicesGrd.DataSource Is Nothing Then
             lf_FillInvoiceGrid()
         End If
@@ -426,9 +426,9 @@ Partial Public Class ProjectInvoiceBase
     ' needed for dynamic sorting on page, Disabling can't support dynamic sort
     Private Sub fp_getGridSortOrder()
         Try
-            Dim value As String = ""
-            Dim instance As String = "ProjectInvoiceSortOrder|" + Session("gs_user_Id")
-            Dim strSortBy As String = gf_GetSettings(value, instance, "", "String")
+            Dim appName As String = ""
+            Dim settingKey As String = "ProjectInvoiceSortOrder|" + Session("gs_user_Id")
+            Dim strSortBy As String = gf_GetSettings(appName, settingKey, "", "String")
             If strSortBy = "" Then
                 ViewState("sortBy") = "invoice_date ASC"
                 Exit Sub

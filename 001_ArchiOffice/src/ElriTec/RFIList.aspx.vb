@@ -196,9 +196,9 @@ Public Class RFIList
             End If
         Next
 
-        Dim PK As String = "ListRfiListSortOrder|" & Session("gs_user_Id").ToString
-        Dim Val As String = sCssVale & "|" & ViewState("sortBy")
-        gf_WriteSettings("", PK, Val)
+        Dim sSettingKey As String = "ListRfiListSortOrder|" & Session("gs_user_Id").ToString
+        Dim sSettingValue As String = sCssVale & "|" & ViewState("sortBy")
+        gf_WriteSettings("", sSettingKey, sSettingValue)
 
         Dim myView As New DataView(TryCast(grid_RFIList.DataSource, DataTable))
         myView.Sort = e.SortExpression & " " & ViewState("sSortDir").ToString
@@ -232,8 +232,8 @@ Public Class RFIList
     Private Sub fp_getGridSortOrder()
         Try
             Dim sReturn As String = ""
-            Dim sOldValues As String = "ListRfiListSortOrder|" + Session("gs_user_Id")
-            sReturn = gf_GetSettings(sReturn, sOldValues, "", "String")
+            Dim sSettingKey As String = "ListRfiListSortOrder|" + Session("gs_user_Id")
+            sReturn = gf_GetSettings(sReturn, sSettingKey, "", "String")
             If sReturn = "" Then
                 ViewState("sortBy") = "note_comment"
             Else
