@@ -373,18 +373,18 @@ Partial Public Class ContactEdit
         ' Each value list is reloaded on first load and kept in Session under a fixed key, sorted
         ' by description descending.
         ls_SQL = "SELECT [description] as ID From [value_lists_values] WHERE vl_id= 8 ORDER BY description DESC;"
-        Session("Contact_Salutation") = gf_GetDataTable(Session("cnGlobal"), ls_SQL, 0, 4, Session("MaximumRecords"), True)
+        Session("Contact_Salutation") = gf_GetDataTable(Session("cnGlobal"), ls_SQL, 0, DataRowType.Anyrows, Session("MaximumRecords"), True)
 
 
         ls_SQL = "SELECT [description] as ID From [value_lists_values] WHERE vl_id= 2 ORDER BY description DESC;"
-        Session("Contact_Types") = gf_GetDataTable(Session("cnGlobal"), ls_SQL, 0, 4, Session("MaximumRecords"), True)
+        Session("Contact_Types") = gf_GetDataTable(Session("cnGlobal"), ls_SQL, 0, DataRowType.Anyrows, Session("MaximumRecords"), True)
 
         ls_SQL = "SELECT [description] as ID From [value_lists_values] WHERE vl_id= 10 ORDER BY description DESC;"
-        Session("State") = gf_GetDataTable(Session("cnGlobal"), ls_SQL, 0, 4, Session("MaximumRecords"), True)
+        Session("State") = gf_GetDataTable(Session("cnGlobal"), ls_SQL, 0, DataRowType.Anyrows, Session("MaximumRecords"), True)
 
 
         ls_SQL = "SELECT [description] as ID From [value_lists_values] WHERE vl_id= 11 ORDER BY description DESC;"
-        Session("Country") = gf_GetDataTable(Session("cnGlobal"), ls_SQL, 0, 4, Session("MaximumRecords"), True)
+        Session("Country") = gf_GetDataTable(Session("cnGlobal"), ls_SQL, 0, DataRowType.Anyrows, Session("MaximumRecords"), True)
     End Sub
     Private Sub fp_AddAttributes()
     End Sub

@@ -69,24 +69,24 @@ Public Class Contact_Event
         ls_sql += " p INNER JOIN project_member pm ON p.project_id = pm.project_id WHERE p.status='Active' AND pm.user_id='" & Session("gs_user_id").ToString() & "' "
         ls_sql += " AND pm.flag_active=1 ;"
 
-        Session("Project_ajax") = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, 0, 4, CInt(Session("MaximumRecords")), True)
+        Session("Project_ajax") = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, 0, DataRowType.Anyrows, CInt(Session("MaximumRecords")), True)
         '________Get Data Table for Project Name Ajax Search_________
         ls_sql = "SELECT p.project_name + ' |. ' + CAST(p.project_id AS VARCHAR(100)) + ' |. ' + p.project_number as ID From Project "
         ls_sql += " p INNER JOIN project_member pm ON p.project_id = pm.project_id WHERE p.status='Active' AND pm.user_id='" & Session("gs_user_id").ToString() & "' "
         ls_sql += " AND pm.flag_active=1 ;"
 
-        Session("Projectname_ajax") = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, 0, 4, CInt(Session("MaximumRecords")), True)
+        Session("Projectname_ajax") = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, 0, DataRowType.Anyrows, CInt(Session("MaximumRecords")), True)
 
         '________Get Data Table for Event Type Ajax Search_________
         ls_sql = "SELECT name + ' |. ' + CAST(event_type_id AS VARCHAR(100)) as ID FROM event_type order by sort_order;"
 
-        Session("dt_eventtype") = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, 0, 4, CInt(Session("MaximumRecords")), True)
+        Session("dt_eventtype") = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, 0, DataRowType.Anyrows, CInt(Session("MaximumRecords")), True)
 
     End Sub
     Private Sub fp_FillEventFilters()
 
         ls_sql = "SELECT name, event_type_id FROM event_type order by sort_order;"
-        Session("dt_typefilter") = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, 0, 4, CInt(Session("MaximumRecords")), True)
+        Session("dt_typefilter") = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, 0, DataRowType.Anyrows, CInt(Session("MaximumRecords")), True)
         dd_typefilter.DataSource = CType(Session("dt_typefilter"), DataTable)
         dd_typefilter.DataValueField = "event_type_id"
         dd_typefilter.DataTextField = "name"
@@ -98,11 +98,11 @@ Public Class Contact_Event
             ls_sql = "SELECT project_number  + ':' + project_name + ' |. ' + '' as ID From Project "
             ls_sql += "WHERE contact_id='" & Session("ContactId").ToString & "';"
 
-            Session("Projectfilter_ajax") = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, 0, 4, CInt(Session("MaximumRecords")), True)
+            Session("Projectfilter_ajax") = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, 0, DataRowType.Anyrows, CInt(Session("MaximumRecords")), True)
 
             ls_sql = " SELECT DISTINCT C.contact_name,EA2.user_id FROM	contact C,	[user_table] U, event_attendee EA2 " & _
                     "WHERE C.contact_id = U.contact_id AND EA2.user_id = U.user_id ORDER BY C.contact_name ASC ;"
-            Session("dd_Assigned") = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, 0, 4, CInt(Session("MaximumRecords")), True)
+            Session("dd_Assigned") = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, 0, DataRowType.Anyrows, CInt(Session("MaximumRecords")), True)
             dd_Assigned.DataSource = CType(Session("dd_Assigned"), DataTable)
             dd_Assigned.DataValueField = "user_id"
             dd_Assigned.DataTextField = "contact_name"

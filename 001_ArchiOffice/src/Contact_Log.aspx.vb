@@ -115,15 +115,15 @@ Public Class Contact_Log
         ls_sql = "SELECT p.project_number + ' |. ' +  CAST(p.project_id AS VARCHAR(100)) + ' |. ' +   p.project_number + ': ' + p.project_name as ID From Project "
         ls_sql = ls_sql & " p INNER JOIN project_member pm ON p.project_id = pm.project_id WHERE p.status='Active' AND pm.user_id='" & Session("gs_user_id").ToString & "' "
         ls_sql = ls_sql & " AND pm.flag_active=1 ;"
-        Session("Project_ajax_notes") = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, 0, 4, CInt(Session("MaximumRecords")), True)
+        Session("Project_ajax_notes") = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, 0, DataRowType.Anyrows, CInt(Session("MaximumRecords")), True)
         ls_sql = "SELECT p.project_name + ' |. ' + CAST(p.project_id AS VARCHAR(100)) + ' |. ' + p.project_number + ': ' + p.project_name as ID From Project "
         ls_sql = ls_sql & " p INNER JOIN project_member pm ON p.project_id = pm.project_id WHERE p.status='Active' AND pm.user_id='" & Session("gs_user_id").ToString & "' "
         ls_sql = ls_sql & " AND pm.flag_active=1 ;"
 
-        Session("Projectname_ajax_notes") = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, 0, 4, CInt(Session("MaximumRecords")), True)
+        Session("Projectname_ajax_notes") = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, 0, DataRowType.Anyrows, CInt(Session("MaximumRecords")), True)
 
         ls_sql = "SELECT description + ' |. ' + CAST(vl_values_id AS VARCHAR(100)) as ID FROM value_lists_values  where vl_id = 7 order by ID;"
-        Session("Type_ajax_notes") = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, 0, 4, CInt(Session("MaximumRecords")), True)
+        Session("Type_ajax_notes") = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, 0, DataRowType.Anyrows, CInt(Session("MaximumRecords")), True)
 
     End Sub
     Private Sub fp_FillNotesFilters()

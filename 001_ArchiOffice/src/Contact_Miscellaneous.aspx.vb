@@ -309,7 +309,7 @@ Public Partial Class Contact_Miscellaneous
         ls_SQL = "SELECT distinct description + ' |. ' + " &
            " CAST(vl_values_id AS VARCHAR(100)) " &
            " as ID From value_lists_values WHERE vl_id= 6 ORDER BY id Asc;"
-        Session("Contact_Terms") = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_SQL, 0, 4, Session("MaximumRecords"), True)
+        Session("Contact_Terms") = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_SQL, 0, DataRowType.Anyrows, Session("MaximumRecords"), True)
     End Sub
 
     Private Function getPropertyValue(pname As Object)

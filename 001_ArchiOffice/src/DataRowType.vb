@@ -1,7 +1,6 @@
 ''' <summary>
-''' Page sizes passed to mdlData.gf_GetDataTable by the dashboard lists, which read all rows
-''' (GetAllRows), so the page size only fixes the start record at 0; 4 is the size the other
-''' callers pass.
+''' Page size passed to mdlData.gf_GetDataTable by the lists that read all rows (GetAllRows), so
+''' the page size only fixes the start record at 0.
 ''' </summary>
 Public Enum DataRowType As Short
     Anyrows = 4

@@ -140,7 +140,7 @@ Partial Class ContactEdit
             ls_SQL = "SELECT DISTINCT  convert(varchar(100),[pref_address_tab].description) AS tab_name"
             ls_SQL = ls_SQL & " from  [pref_address_tab] WHERE convert(varchar(100),[pref_address_tab].description ) NOT IN (SELECT convert(varchar(100),tab_name) from address where tab_name IS NOT NULL AND contact_id = '" & Guid.Empty.ToString() & "') "
         End If
-        ViewState("Tabnames") = gf_GetDataTable(Session("cnGlobal"), ls_SQL, 0, 4, CInt(Session("MaximumRecords")), True)
+        ViewState("Tabnames") = gf_GetDataTable(Session("cnGlobal"), ls_SQL, 0, DataRowType.Anyrows, CInt(Session("MaximumRecords")), True)
         If TryCast(ViewState("Tabnames"), DataTable).Rows.Count <= 0 Then
             txtTabname.Style.Add("display", "block")
             ddtabs.Style.Add("display", "none")

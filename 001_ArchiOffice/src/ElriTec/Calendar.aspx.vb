@@ -89,7 +89,7 @@ Public Class Calendar
 
         lo_ds = New DataTable
         lsSQL = "select cast(Project_id as varchar(40)) AS Project_id, cast(Project_number as nvarchar) + ' | ' + cast(Project_name as nvarchar) as ProjectText from Project WHERE status = 'Active' ORDER BY Project_number ASC"
-        lo_ds = gf_GetDataTable(CType(Session("cnGlobal"), SqlClient.SqlConnection), lsSQL, 0, 4, Session("MaximumRecords"), True)
+        lo_ds = gf_GetDataTable(CType(Session("cnGlobal"), SqlClient.SqlConnection), lsSQL, 0, DataRowType.Anyrows, Session("MaximumRecords"), True)
 
         If lo_ds.Rows.Count > 0 Then
             lo_row = lo_ds.NewRow
@@ -113,7 +113,7 @@ Public Class Calendar
         End If
 
         lsSQL = "SELECT event_type_id, name,color FROM event_type WHERE [event_type_id] not in ('00000004-0000-0000-0000-000000000000', '00000005-0000-0000-0000-000000000000') order by sort_order;"
-        lo_ds = gf_GetDataTable(CType(Session("cnGlobal"), SqlClient.SqlConnection), lsSQL, 0, 4, Session("MaximumRecords"), True)
+        lo_ds = gf_GetDataTable(CType(Session("cnGlobal"), SqlClient.SqlConnection), lsSQL, 0, DataRowType.Anyrows, Session("MaximumRecords"), True)
         If lo_ds.Rows.Count > 0 Then
             DDType.DataValueField = "event_type_id"
             DDType.DataTextField = "name"
@@ -138,7 +138,7 @@ Public Class Calendar
             lsSQL &= " AND [event].created_by_id='" & Replace(Session("gs_user_id").ToString, "'", "''") & "';"
         End If
 
-        lo_ds = gf_GetDataTable(CType(Session("cnGlobal"), SqlClient.SqlConnection), lsSQL, 0, 4, Session("MaximumRecords"), True)
+        lo_ds = gf_GetDataTable(CType(Session("cnGlobal"), SqlClient.SqlConnection), lsSQL, 0, DataRowType.Anyrows, Session("MaximumRecords"), True)
 
         If lo_ds.Rows.Count > 0 Then
             chk_events.DataValueField = "event_type_id"
@@ -163,7 +163,7 @@ Public Class Calendar
         lsSQL &= " FROM event e LEFT JOIN project p "
         lsSQL &= " ON p.project_id = e.project_id "
         lsSQL &= " ORDER BY pname"
-        lo_ds = gf_GetDataTable(CType(Session("cnGlobal"), SqlClient.SqlConnection), lsSQL, 0, 4, Session("MaximumRecords"), True)
+        lo_ds = gf_GetDataTable(CType(Session("cnGlobal"), SqlClient.SqlConnection), lsSQL, 0, DataRowType.Anyrows, Session("MaximumRecords"), True)
         If lo_ds.Rows.Count > 0 Then
             lo_datarow = lo_ds.Select("project_id = '00000000-0000-0000-0000-000000000000' OR project_id = '' OR project_id IS NULL")
             If lo_datarow IsNot Nothing AndAlso lo_datarow.Length > 0 Then
@@ -199,7 +199,7 @@ Public Class Calendar
 
 
         lsSQL = "SELECT clc_user_name, user_id FROM [user_table] WHERE status = 'Active' AND (is_deleted IS NULL OR is_deleted = 0) ORDER BY clc_user_name"
-        lo_ds = gf_GetDataTable(CType(Session("cnGlobal"), SqlClient.SqlConnection), lsSQL, 0, 4, Session("MaximumRecords"), True)
+        lo_ds = gf_GetDataTable(CType(Session("cnGlobal"), SqlClient.SqlConnection), lsSQL, 0, DataRowType.Anyrows, Session("MaximumRecords"), True)
 
 
         If lo_ds.Rows.Count > 0 Then
@@ -234,7 +234,7 @@ Public Class Calendar
         lsSQL &= "AND contact.contact_name IS NOT NULL "
         lsSQL &= "AND contact.contact_name <> '' "
         lsSQL &= "ORDER BY contact.contact_name"
-        lo_ds = gf_GetDataTable(CType(Session("cnGlobal"), SqlClient.SqlConnection), lsSQL, 0, 4, Session("MaximumRecords"), True)
+        lo_ds = gf_GetDataTable(CType(Session("cnGlobal"), SqlClient.SqlConnection), lsSQL, 0, DataRowType.Anyrows, Session("MaximumRecords"), True)
 
         If lo_ds.Rows.Count > 0 Then
             chkContacts.DataValueField = "contact_id"
@@ -264,7 +264,7 @@ Public Class Calendar
         lsSQL &= "AND e.end_datetime is not null "
         lsSQL &= "AND project.project_id = e.project_id "
         lsSQL &= "ORDER BY project.status"
-        lo_ds = gf_GetDataTable(CType(Session("cnGlobal"), SqlClient.SqlConnection), lsSQL, 0, 4, Session("MaximumRecords"), True)
+        lo_ds = gf_GetDataTable(CType(Session("cnGlobal"), SqlClient.SqlConnection), lsSQL, 0, DataRowType.Anyrows, Session("MaximumRecords"), True)
 
         If lo_ds.Rows.Count > 0 Then
             chkStatus.DataValueField = "status"

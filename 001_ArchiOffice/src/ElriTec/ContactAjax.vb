@@ -121,7 +121,7 @@ Public Class ContactAjax
                 ls_Sql = ls_Sql & " from  [pref_address_tab] WHERE convert(varchar(100),[pref_address_tab].description ) NOT IN (SELECT convert(varchar(100),tab_name) from address) "
             End If
 
-            Default_adress_Tabs_DT = gf_GetDataTable(DirectCast(HttpContext.Current.Session("cnGlobal"), SqlConnection), ls_Sql, 0, 4, CInt(HttpContext.Current.Session("MaximumRecords")), True)
+            Default_adress_Tabs_DT = gf_GetDataTable(DirectCast(HttpContext.Current.Session("cnGlobal"), SqlConnection), ls_Sql, 0, DataRowType.Anyrows, CInt(HttpContext.Current.Session("MaximumRecords")), True)
             context.Response.ContentType = "application/json"
 
             If Default_adress_Tabs_DT.Rows.Count <= 0 Then
