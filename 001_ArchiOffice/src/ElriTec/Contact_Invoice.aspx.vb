@@ -483,8 +483,8 @@ Public Class Contact_Invoice
         Dim inv_array() As String = New String(0) {}
         Dim msg_array() As String = New String(0) {}
         Dim invoice_number As String = ""
-        Dim uniqueKeys As String = ""
-        Dim selectInvNos As String = ""
+        Dim invoiceNumbers As String = ""
+        Dim selectClientID As String = ""
         Dim strFromMailBcc As String = ""
         Dim selectProjectID As String = ""
         Dim pMsgID As String = ""
@@ -536,12 +536,12 @@ Public Class Contact_Invoice
                         If reader.Read() Then
                             Try
                                 'Create Invoice No list
-                                selectInvNos = reader("ClientID").ToString() & ""
+                                selectClientID = reader("ClientID").ToString() & ""
                                 selectProjectID = reader("ProjectID").ToString() & ""
                                 invoice_number = reader("invoice_number").ToString() & ""
                                 ' Builds a comma-separated list of invoice numbers with a trailing
                                 ' comma.
-                                uniqueKeys &= reader("invoice_number").ToString() & ","
+                                invoiceNumbers &= reader("invoice_number").ToString() & ","
                             Catch
                             Finally
                                 reader.Close()
@@ -596,7 +596,7 @@ Public Class Contact_Invoice
                 End If
 
             Next
-            Invoice.gf_PreviewInvoice(uniqueKeys, True, activeinvids, CBool(Session("gbAttachInvtoSingleEmail")), False)
+            Invoice.gf_PreviewInvoice(invoiceNumbers, True, activeinvids, CBool(Session("gbAttachInvtoSingleEmail")), False)
         End If
     End Sub
     Private Function fp_getGridSelectedItemsCount() As Integer
