@@ -93,7 +93,7 @@ Partial Public Class Invoice
                                 ' is left alone, and the next one is cut to 0.
                                 If (dPhaseBudget - dPhaseInvoiced - currentInvoiceTotal - dtTimeIDs.Rows(cmdIDs).Item("invoiced_amount")) < 0 Then
                                     dAmount = dPhaseBudget - dPhaseInvoiced - currentInvoiceTotal
-                                    objTE.invoiced_amount = CDbl(dAmount)
+                                    objTE.invoiced_amount = dAmount
                                     rowIDs.Add("invoiced_amount")
                                     capReached = True
                                 End If
@@ -173,7 +173,7 @@ Partial Public Class Invoice
                 ' leaves that slip as is and still zeroes the rest.
                 If (((objinv.capAmount - iTotal) - dSum) <= 0) Then
                     dAmount = CType(dtCurrent2.Rows(cmd).Item("invoiced_amount"), Double)
-                    sqlUpdateQuery &= (dtCurrent2.Rows(cmd).Item("invoiced_amount") - CType(((iTotal + dSum) - objinv.capAmount), Double))
+                    sqlUpdateQuery &= (dtCurrent2.Rows(cmd).Item("invoiced_amount") - ((iTotal + dSum) - objinv.capAmount))
                     capReached = True
                 Else
                     ' An empty statement means this slip is still under the cap and is not

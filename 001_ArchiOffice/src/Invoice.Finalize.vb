@@ -52,9 +52,9 @@ Partial Public Class Invoice
 
             fp_UpdatePhaseCals(pProjID, lstrInvID, Invoice.Action.Finalized)
 
-            checkOverPayments(pProjID, lstrInvID.ToString)
+            checkOverPayments(pProjID, lstrInvID)
 
-            checkCredits(pProjID, lstrInvID.ToString)
+            checkCredits(pProjID, lstrInvID)
 
         End If
 

@@ -143,9 +143,9 @@ Partial Public Class Invoice
             If Not IsNumeric(lsPayTerms) Then
                 lsPayTerms = 30 'default pay terms in days
             End If
-            Return (CType(DateAdd(DateInterval.Day, CType(lsPayTerms, Integer), DateTime.Parse(objinv.invoice_date)), Date))
+            Return (DateAdd(DateInterval.Day, CType(lsPayTerms, Integer), DateTime.Parse(objinv.invoice_date)))
         Catch ex As Exception
-            Return (CType(Date.MinValue, Date))
+            Return (Date.MinValue)
         End Try
     End Function
     'sums the time, expense and fixed fee taxes into the invoice tax totals
