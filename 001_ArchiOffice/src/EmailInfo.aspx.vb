@@ -76,9 +76,9 @@ Public Class EmailInfo
 
                     Dim delsql As String = "DELETE FROM document WHERE document_id = '" & documentid & "';"
                     gf_ExecuteQueryScalar(delsql, HttpContext.Current.Session("cnGlobal"))
-                    delsql = "DELETE FROM email_attachment where email_id in (select email_id from email  WHERE document_id = '" & documentid.ToString() & "');"
+                    delsql = "DELETE FROM email_attachment where email_id in (select email_id from email  WHERE document_id = '" & documentid & "');"
                     gf_ExecuteQueryScalar(delsql, HttpContext.Current.Session("cnGlobal"))
-                    delsql = "DELETE FROM document_contact where document_id = '" & documentid.ToString() & "';"
+                    delsql = "DELETE FROM document_contact where document_id = '" & documentid & "';"
                     gf_ExecuteQueryScalar(delsql, HttpContext.Current.Session("cnGlobal"))
                     delsql = "DELETE FROM email WHERE document_id = '" & documentid & "';"
                     gf_ExecuteQueryScalar(delsql, HttpContext.Current.Session("cnGlobal"))
@@ -214,7 +214,7 @@ Public Class EmailInfo
         Dim isFromContact As Boolean = False
         Dim Docs As DataTable = Nothing
         If (Not folder Is DBNull.Value AndAlso Not folder Is Nothing AndAlso Not String.IsNullOrEmpty(folder)) Then
-            attachementName = folder.ToString()
+            attachementName = folder
             docType = "Project Docs"
         Else
             sql = "select dp.contact_id,dp.is_default_contact from email_attachment ea inner join email e on e.email_id=ea.email_id inner join document_contact dp on dp.document_id=e.document_id where ea.email_attachment_id ='" + attachment.ToString() + "'"

@@ -1196,7 +1196,7 @@ endof:
             strSQL = strSQL & "LEFT JOIN  Events_Recurrence ON Events.Recurrence_id=Events_Recurrence.Recurrence_id"
 
 
-            strSQL = strSQL & "Where Events.start_datetime=" & CDbl(dDate.ToOADate) - 2 & ""
+            strSQL = strSQL & "Where Events.start_datetime=" & dDate.ToOADate - 2 & ""
 
             cmdFetchRec = New SqlCommand(strSQL, clsEvents.Connection)
             dtrFetchRec = cmdFetchRec.ExecuteReader
@@ -1303,8 +1303,8 @@ endof:
         Dim li_perOffset As Short
 
         ls_sql = "Select Event.*,Event_Recurrence.* From Event,Event_Recurrence " & _
-                "Where Event.Start_datetime <= " & CDbl(ldt_Date.ToOADate) & _
-                " And Event.end_datetime >= " & CDbl(ldt_Date.ToOADate)
+                "Where Event.Start_datetime <= " & ldt_Date.ToOADate & _
+                " And Event.end_datetime >= " & ldt_Date.ToOADate
 
         ls_sql = ls_sql & " And Event.flag_repeating_event <> 0 And Event.Recurrence_id=Event_Recurrence.Recurrence_id "
 
@@ -1723,7 +1723,7 @@ endof:
 
         ViewState("sEventID") = ViewState("sEventID") & ""
 
-        LnkRepeatEvent.Attributes("onclick") = "javascript:OpenRepeatEventPopUpWindow('" & txtDate.Text & "','" & txtStartTime.Text & "','" & txtEndTime.Text & "','" & ViewState("sEventID").ToString() & "','" & hdnRepeating.Value.ToString & "','" & LnkRepeatEvent.Enabled & "','" & txtHrs.Text & "','" & txtDate.Text & "'); return false"
+        LnkRepeatEvent.Attributes("onclick") = "javascript:OpenRepeatEventPopUpWindow('" & txtDate.Text & "','" & txtStartTime.Text & "','" & txtEndTime.Text & "','" & ViewState("sEventID").ToString() & "','" & hdnRepeating.Value & "','" & LnkRepeatEvent.Enabled & "','" & txtHrs.Text & "','" & txtDate.Text & "'); return false"
 
         '-------------------------------------------------
         ' Assign Project Id and select as required.

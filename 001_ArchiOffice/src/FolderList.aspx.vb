@@ -66,8 +66,8 @@ Public Class FolderList
 
         If Not Page.IsPostBack Then
             If Not Request.QueryString("SpecificPath") Is Nothing Then
-                If Not Request.QueryString("SpecificPath").ToString = "" Then
-                    Call fp_PopulatePointedLocation(Request.QueryString("SpecificPath").ToString)
+                If Not Request.QueryString("SpecificPath") = "" Then
+                    Call fp_PopulatePointedLocation(Request.QueryString("SpecificPath"))
                 Else
                     Call fp_PopulateCurrentSystemDrives()
                 End If

@@ -26,7 +26,7 @@ Public Class Billing
         If Not IsPostBack Then
 
             If Not (Request.QueryString("SelTab") = Nothing) Then
-                I_TabName = (Request.QueryString("SelTab").ToString())
+                I_TabName = (Request.QueryString("SelTab"))
                 If I_TabName = "Outstanding" Then
                     I_TabName = "outstandingTab"
                 ElseIf I_TabName = "History" Then

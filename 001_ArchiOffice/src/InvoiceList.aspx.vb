@@ -295,7 +295,7 @@ Public Class InvoiceList
         If IsNothing(Request.QueryString("ReturnPage")) Then
             strReturnPage = "Project_Invoices"
         Else
-            strReturnPage = Request.QueryString("ReturnPage").ToString
+            strReturnPage = Request.QueryString("ReturnPage")
         End If
         Select Case strReturnPage
             Case "Contact_Invoices"

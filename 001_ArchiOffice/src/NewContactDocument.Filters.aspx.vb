@@ -152,7 +152,7 @@ Partial Public Class NewContactDocument
 
             If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
                 Dim documents() As DataRow
-                documents = dt.Select("file_unc_path = '" & fileUncPath.Replace("'", "''").ToString() & "'")
+                documents = dt.Select("file_unc_path = '" & fileUncPath.Replace("'", "''") & "'")
                 If documents IsNot Nothing AndAlso documents.Length > 0 Then
                     Return True
                 Else

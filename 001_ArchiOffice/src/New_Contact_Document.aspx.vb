@@ -108,7 +108,7 @@ Partial Public Class NewContactDocument
 
                 End If
 
-                If Not (Request.QueryString("projectId") Is Nothing OrElse Request.QueryString("projectId").ToString = "") Then
+                If Not (Request.QueryString("projectId") Is Nothing OrElse Request.QueryString("projectId") = "") Then
                     Hidden_Project_Name.Value = Request.QueryString("projectId").Split("^")(0) & "|." & Request.QueryString("projectId").Split("^")(0)
                     txt_Project_Number.Text = Request.QueryString("projectId").Split("^")(1)
                     txt_Project_Name.Text = Request.QueryString("projectId").Split("^")(2)

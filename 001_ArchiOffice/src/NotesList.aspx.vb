@@ -49,7 +49,7 @@ Public Class NotesList
         Dim intTotalRec As Single
         Dim s_Where As String = ""
         Dim intProjCount As Integer
-        If Request.QueryString("pid") Is Nothing OrElse (Request.QueryString("pid").ToString = "") Then
+        If Request.QueryString("pid") Is Nothing OrElse (Request.QueryString("pid") = "") Then
             intProjCount = 0
         Else
             intProjCount = 1
@@ -58,7 +58,7 @@ Public Class NotesList
             s_Where = " WHERE note_project.project_id='" & Request.QueryString("pid").Replace("'", "''") & "'"
         End If
         Dim intContactCount As Integer
-        If Request.QueryString("Contact_Id") Is Nothing OrElse (Request.QueryString("Contact_Id").ToString = "") Then
+        If Request.QueryString("Contact_Id") Is Nothing OrElse (Request.QueryString("Contact_Id") = "") Then
             intContactCount = 0
         Else
             intContactCount = 1
