@@ -406,7 +406,6 @@ Partial Public Class Invoice
     ''' </summary>
     Public Shared Function gf_GetInvoiceDetail(_invoiceid As Guid) As Invoice
         Try
-            Dim _invoice As Invoice
             Dim selectedConnection As New SQLNative
             Dim dt As DataTable
             Using con As SqlConnection = New SqlConnection(selectedConnection.ConnectionString())
@@ -416,8 +415,7 @@ Partial Public Class Invoice
                 End If
                 dt = InvoiceDAL.gf_GetInvoiceDetail(_invoiceid, con, Nothing)
                 If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
-                    _invoice = convertToInvoice(dt(0))
-                    Return _invoice
+                    Return convertToInvoice(dt(0))
 
                 End If
                 Return Nothing
