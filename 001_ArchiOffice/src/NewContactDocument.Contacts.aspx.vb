@@ -484,8 +484,7 @@ Partial Public Class NewContactDocument
             ' Backslashes become forward slashes, so "Docs\A\b.pdf" gives "Docs/A/b.pdf". Without
             ' a stored path, Replace throws and the function returns Nothing.
             Dim docLinkPath As String = ViewState("DocLinkPath")
-            docLinkPath = docLinkPath.Replace("\", "/")
-            Return docLinkPath
+            Return docLinkPath.Replace("\", "/")
         Catch ex As Exception
 
         End Try

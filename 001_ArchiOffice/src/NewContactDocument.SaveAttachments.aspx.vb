@@ -120,8 +120,7 @@ Partial Public Class NewContactDocument
         If Not baseFull.EndsWith(Path.DirectorySeparatorChar.ToString()) Then
             baseFull &= Path.DirectorySeparatorChar.ToString()
         End If
-        Dim fullPath As String = Path.GetFullPath(pPath)
-        Return fullPath.StartsWith(baseFull, StringComparison.OrdinalIgnoreCase)
+        Return Path.GetFullPath(pPath).StartsWith(baseFull, StringComparison.OrdinalIgnoreCase)
     End Function
 #End Region
 
@@ -149,8 +148,7 @@ Partial Public Class NewContactDocument
                 Case "Move File"
                     Dim docPaths() As String = Directory.GetFiles(ViewState("TempDoc"))
                     For i = 0 To docPaths.Length - 1
-                        Dim str As String = docPaths(i)
-                        Dim TempDocFile As FileInfo = New FileInfo(str)
+                        Dim TempDocFile As FileInfo = New FileInfo(docPaths(i))
                         Dim tempDesPath As String
                         tempDesPath = newPath & "/" & TempDocFile.Name
                         TempDocFile.CopyTo(tempDesPath, True)
@@ -175,8 +173,7 @@ Partial Public Class NewContactDocument
                 Case "Duplicate File"
                     Dim docPaths() As String = Directory.GetFiles(ViewState("TempDoc"))
                     For i = 0 To docPaths.Length - 1
-                        Dim str As String = docPaths(i)
-                        Dim TempDocFile As FileInfo = New FileInfo(str)
+                        Dim TempDocFile As FileInfo = New FileInfo(docPaths(i))
                         Dim tempDesPath As String
                         tempDesPath = newPath & "/" & TempDocFile.Name
                         TempDocFile.CopyTo(tempDesPath, True)
@@ -245,8 +242,7 @@ Partial Public Class NewContactDocument
                 gp_ApplyFolderPermission(DatesSubDir)
                 Dim docPaths() As String = Directory.GetFiles(hdnAttachmentDocPath.Value)
                 For i = 0 To docPaths.Length - 1
-                    Dim str As String = docPaths(i)
-                    Dim TempDocFile As FileInfo = New FileInfo(str)
+                    Dim TempDocFile As FileInfo = New FileInfo(docPaths(i))
                     InsertAttachMentDocument(TempDocFile.Name, TempDocFile.CreationTime, fileUncPath + "\" + orgName, "File", TempDocFile.FullName)
                     TempDocFile.CopyTo(fileUncPath & "\" & orgName & "\" & TempDocFile.Name, True)
                 Next

@@ -35,8 +35,7 @@ Partial Public Class NewContactDocument
             tvProjectStructure.Nodes.Clear()
             Dim nodeProject As New TreeNode("Project Documents")
             tvProjectStructure.Nodes.Add(nodeProject)
-            Dim pPath As String = projectUnCpath
-            FillChildNodes(pPath, nodeProject, "ProjectDocs")
+            FillChildNodes(projectUnCpath, nodeProject, "ProjectDocs")
             tvProjectStructure.Nodes(0).Expanded = True
         End If
     End Sub
