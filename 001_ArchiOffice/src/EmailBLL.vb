@@ -459,15 +459,15 @@ vbTab & "c.contact_id = '" & Replace(contactid, "'", "''") & "'"
                 strOriginalHeader = String.Empty
                 subject = String.Concat(Me.email_subject, "")
             End If
-            Dim autleghe As String = If(String.IsNullOrEmpty(_emailHtmlBody), email_text_body, _emailHtmlBody)
+            Dim originalBody As String = If(String.IsNullOrEmpty(_emailHtmlBody), email_text_body, _emailHtmlBody)
 
             Me.email_text_body &= NewLine.ToString & strOriginalHeader
 
             ' The header is HTML-encoded after its line breaks become "<br/>". Those tags are
             ' stored encoded and come back as tags through the email_html_body getter.
-            ' autleghe holds the body from before the header was appended, so the header
+            ' originalBody holds the body from before the header was appended, so the header
             ' appears only once.
-            Me.email_html_body = autleghe & "<br/>" & HtmlEncode(strOriginalHeader.Replace(NewLine, "<br/>"))
+            Me.email_html_body = originalBody & "<br/>" & HtmlEncode(strOriginalHeader.Replace(NewLine, "<br/>"))
             ' Replace is case-sensitive, so "Re:" or "Fw:" survive. Example: "[1203][Library]
             ' FW: Plans" becomes "[1203][Library] Plans", and a reply then reads "RE:
             ' [1203][Library] Plans".

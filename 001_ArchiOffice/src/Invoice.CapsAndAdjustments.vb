@@ -34,7 +34,7 @@ Partial Public Class Invoice
         Dim dAmount As Double
         Dim dPhaseBudget As Double
         Dim dPhaseInvoiced As Double
-        Dim galID As Guid
+        Dim phaseID As Guid
         Dim rowIDs As ArrayList
         Dim currentInvoiceTotal As Double
 
@@ -66,7 +66,7 @@ Partial Public Class Invoice
 
                     'PHASE REVIEW
                     dPhaseBudget = dtPhases.Rows(cmdPhases).Item(1)
-                    galID = CType(dtPhases.Rows(cmdPhases).Item(0), Guid)
+                    phaseID = CType(dtPhases.Rows(cmdPhases).Item(0), Guid)
                     dPhaseInvoiced = dtPhases.Rows(cmdPhases).Item(2)
                     ' Holds this run's slip amounts for the current phase only.
                     currentInvoiceTotal = 0
@@ -81,7 +81,7 @@ Partial Public Class Invoice
                         ' A fresh list per slip so field names from the previous slip are not sent
                         ' again.
                         rowIDs = New ArrayList
-                        If (CType(dtTimeIDs.Rows(cmdIDs).Item("phase_id"), Guid) = galID) Then
+                        If (CType(dtTimeIDs.Rows(cmdIDs).Item("phase_id"), Guid) = phaseID) Then
                             objTE = New Time_Expense
                             If capReached = True Then
                                 objTE.invoiced_amount = 0
