@@ -11,7 +11,7 @@ Imports BQTimeLock2015Netx64
 
 Imports System.Resources
 
-' The rest of this module moved to LorleNia (002) mdlGlobalProcs, where LorleNia's own code reaches it.
+' The other global procedures are in LorleNia's mdlGlobalProcs, where LorleNia's own code reaches them.
 Module mdlGlobalProcsHost
 
 #Region "Launch Mainpage for Host"
