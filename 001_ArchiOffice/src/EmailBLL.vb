@@ -428,13 +428,13 @@ vbTab & "c.contact_id = '" & Replace(contactid, "'", "''") & "'"
                     Me.email_cc = lf_GetFieldValue(dtMe.Rows(0)("email_cc"))
                     Me.email_bcc = lf_GetFieldValue(dtMe.Rows(0)("email_bcc"))
                 End If
-                strOriginalHeader = NewLine.ToString & "-----Original Message-----" & NewLine.ToString
-                strOriginalHeader &= "From: " & lf_GetFieldValue(dtMe.Rows(0)("email_from")) & NewLine.ToString
-                strOriginalHeader &= "Sent: " & lf_GetFieldValue(dtMe.Rows(0)("email_sent_on")) & NewLine.ToString
-                strOriginalHeader &= "To: " & lf_GetFieldValue(dtMe.Rows(0)("email_to")) & NewLine.ToString
-                If Not String.IsNullOrEmpty(lf_GetFieldValue(dtMe.Rows(0)("email_cc"))) Then strOriginalHeader &= "CC: " & lf_GetFieldValue(dtMe.Rows(0)("email_cc")) & NewLine.ToString
-                If Not String.IsNullOrEmpty(lf_GetFieldValue(dtMe.Rows(0)("email_bcc"))) Then strOriginalHeader &= "BCC: " & lf_GetFieldValue(dtMe.Rows(0)("email_bcc")) & NewLine.ToString
-                strOriginalHeader &= "Subject: " & lf_GetFieldValue(dtMe.Rows(0)("email_subject")) & NewLine.ToString & NewLine.ToString
+                strOriginalHeader = NewLine & "-----Original Message-----" & NewLine
+                strOriginalHeader &= "From: " & lf_GetFieldValue(dtMe.Rows(0)("email_from")) & NewLine
+                strOriginalHeader &= "Sent: " & lf_GetFieldValue(dtMe.Rows(0)("email_sent_on")) & NewLine
+                strOriginalHeader &= "To: " & lf_GetFieldValue(dtMe.Rows(0)("email_to")) & NewLine
+                If Not String.IsNullOrEmpty(lf_GetFieldValue(dtMe.Rows(0)("email_cc"))) Then strOriginalHeader &= "CC: " & lf_GetFieldValue(dtMe.Rows(0)("email_cc")) & NewLine
+                If Not String.IsNullOrEmpty(lf_GetFieldValue(dtMe.Rows(0)("email_bcc"))) Then strOriginalHeader &= "BCC: " & lf_GetFieldValue(dtMe.Rows(0)("email_bcc")) & NewLine
+                strOriginalHeader &= "Subject: " & lf_GetFieldValue(dtMe.Rows(0)("email_subject")) & NewLine & NewLine
                 strOriginalHeader &= lf_GetFieldValue(dtMe.Rows(0)("email_text_body"))
 
                 If dtMe.Rows(0)("project_number") IsNot DBNull.Value AndAlso Not String.IsNullOrEmpty(dtMe.Rows(0)("project_number").ToString) Then
@@ -461,7 +461,7 @@ vbTab & "c.contact_id = '" & Replace(contactid, "'", "''") & "'"
             End If
             Dim originalBody As String = If(String.IsNullOrEmpty(_emailHtmlBody), email_text_body, _emailHtmlBody)
 
-            Me.email_text_body &= NewLine.ToString & strOriginalHeader
+            Me.email_text_body &= NewLine & strOriginalHeader
 
             ' The header is HTML-encoded after its line breaks become "<br/>". Those tags are
             ' stored encoded and come back as tags through the email_html_body getter.
@@ -665,7 +665,7 @@ vbTab & "c.contact_id = '" & Replace(contactid, "'", "''") & "'"
             If Not Me.Email_From_id.HasValue Then Me.Email_From_id = Guid.Empty
             Dim dt As DataTable = TypeHelper.gf_GetDataTable("select top(1) ISNULL(email_signature,'') as email_signature, isnull(email_signature_type,'') as email_signature_type from user_sync_options where user_id='" & Me.Email_From_id.Value.ToString & "'")
             For Each obj As Object In dt.Rows
-                Me.email_text_body = NewLine.ToString & System.Environment.NewLine.ToString
+                Me.email_text_body = NewLine & System.Environment.NewLine
                 Me.email_text_body = obj("email_signature")
                 Me.email_html_body = Me.email_text_body
             Next
