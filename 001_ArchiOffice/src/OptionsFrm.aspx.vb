@@ -517,24 +517,24 @@ Public Class OptionsFrm
 
     End Sub
     ''' <summary>
-    ''' Only the first draft invoice found is deleted. With no draft, canopen stays True and the
+    ''' Only the first draft invoice found is deleted. With no draft, noDraftLeft stays True and the
     ''' buttons are hidden, which matches the no-draft state.
     ''' </summary>
     Private Sub DeleteDraftBtn_Click(sender As Object, e As EventArgs) Handles DeleteDraftBtn.Click
         'check if there is any draft invoice
-        Dim canopen As Boolean
+        Dim noDraftLeft As Boolean
         Dim oReader As SqlDataReader
         Dim oSqlNative As New SQLNative()
         Dim sSql As String
-        canopen = True
+        noDraftLeft = True
         sSql = "SELECT invoice_id from invoice WHERE project_id = '" & Session("pid") & "' AND flag_draft = 1"
         oReader = oSqlNative.ExecuteSqlReader(sSql)
         If oReader.HasRows Then
             oReader.Read()
-            canopen = Invoice.deleteAnyInvoice(oReader(0).ToString, Session("pid").ToString, Session("gs_ol_client").ToString, True)
+            noDraftLeft = Invoice.deleteAnyInvoice(oReader(0).ToString, Session("pid").ToString, Session("gs_ol_client").ToString, True)
         End If
 
-        If canopen Then
+        If noDraftLeft Then
             ViewDraftBtn.Visible = False
             DeleteDraftBtn.Visible = False
             FinalizeBtn.Visible = False
