@@ -462,15 +462,15 @@ endof:
         Dim j As Integer
         Dim k As Integer
         Dim m As Integer
-        Dim backuprequired As Boolean
+        Dim namesMatch As Boolean
         Try
 
             If pgridAttendee.Items.Count > pgridOtherThanAttendee.Items.Count Then
                 For i = 0 To pgridAttendee.Items.Count - 1
                     If pgridOtherThanAttendee.Items.Count > 0 Then
                         For j = 0 To pgridOtherThanAttendee.Items.Count - 1
-                            backuprequired = CType(pgridAttendee.Items(i).FindControl("txtclc_user_name"), TextBox).Text = CType(pgridOtherThanAttendee.Items(j).FindControl(firstcellID), TextBox).Text
-                            If backuprequired = True Then
+                            namesMatch = CType(pgridAttendee.Items(i).FindControl("txtclc_user_name"), TextBox).Text = CType(pgridOtherThanAttendee.Items(j).FindControl(firstcellID), TextBox).Text
+                            If namesMatch = True Then
                                 CType(pgridOtherThanAttendee.Items(j).FindControl(ChkBxName), CheckBox).Checked = True
                             End If
                         Next
@@ -480,8 +480,8 @@ endof:
                 For k = 0 To pgridOtherThanAttendee.Items.Count - 1
                     If pgridAttendee.Items.Count > 0 Then
                         For m = 0 To pgridAttendee.Items.Count - 1
-                            backuprequired = CType(pgridAttendee.Items(m).FindControl("txtclc_user_name"), TextBox).Text = CType(pgridOtherThanAttendee.Items(k).FindControl(firstcellID), TextBox).Text
-                            If backuprequired = True Then
+                            namesMatch = CType(pgridAttendee.Items(m).FindControl("txtclc_user_name"), TextBox).Text = CType(pgridOtherThanAttendee.Items(k).FindControl(firstcellID), TextBox).Text
+                            If namesMatch = True Then
                                 CType(pgridOtherThanAttendee.Items(k).FindControl(ChkBxName), CheckBox).Checked = True
                             End If
                         Next
@@ -817,7 +817,7 @@ endof:
         Dim lclc_eventstatus As String
         Dim lclsAttendee As clsEvent_Attendees
         Dim lclsAttendee1 As clsEvent_Attendees
-        Dim login_id As String
+        Dim lastEventID As String
         Dim ln_id As Integer
 
         hdnBufferState.Value = -1
@@ -836,12 +836,12 @@ endof:
             '-------------------------------------------------
             With lClsEvents
 
-                login_id = mdlData.gf_ExecuteQueryScalar("Select MAX(event_id) FROM event", clsEvents.Connection)
-                If login_id.Trim = "" Then
-                    login_id = 1
+                lastEventID = mdlData.gf_ExecuteQueryScalar("Select MAX(event_id) FROM event", clsEvents.Connection)
+                If lastEventID.Trim = "" Then
+                    lastEventID = 1
                 End If
 
-                ln_id = CInt(login_id) + 1
+                ln_id = CInt(lastEventID) + 1
                 .Event_id = ln_id
 
                 If DDProjectID.SelectedValue <> "" Then
