@@ -39,7 +39,7 @@ Public Class EventDAO
 
         If Not System.Web.HttpContext.Current.Session("calProjects") Is Nothing Then
             mstrsql += "  AND (e.project_id IN " & System.Web.HttpContext.Current.Session("calProjects")
-            If System.Web.HttpContext.Current.Session("calProjects").ToString().Contains("00000000-0000-0000-0000-000000000000") Then
+            If System.Web.HttpContext.Current.Session("calProjects").ToString().Contains(Guid.Empty.ToString) Then
                 mstrsql = mstrsql & "  OR e.project_id IS NULL"
             End If
             mstrsql = mstrsql & " )"

@@ -45,7 +45,6 @@ Public Class Expense
         Dim Time_Expense = New Time_Expense
         Dim ParamList = New ArrayList
         Dim bReturn As Boolean
-        Dim bBlank As Guid
         Dim dsReturnValues As DataTable
         Dim BoValue As Object
         Try
@@ -93,7 +92,7 @@ Public Class Expense
             Else
                 bReturn = True
                 If Time_Expense.State = BoState.Old Then
-                    Time_Expense.phase_id = bBlank
+                    Time_Expense.phase_id = Guid.Empty
                     ParamList.Add("phase_id") '8
                     Time_Expense.clc_display_phasename = Nothing
                     ParamList.Add("clc_display_phasename") '9
@@ -141,7 +140,7 @@ Public Class Expense
             Else
                 bReturn = True
                 If Time_Expense.State = BoState.Old Then
-                    Time_Expense.job_code_id = bBlank
+                    Time_Expense.job_code_id = Guid.Empty
                     ParamList.Add("job_code_id")  '21
                     Time_Expense.clc_display_jobcodename = Nothing
                     ParamList.Add("clc_display_jobcodename") '22
@@ -764,14 +763,14 @@ Public Class Expense
             Dim RecFormula As String = ""
             Dim WhereClause As String = ""
 
-            If Not String.IsNullOrEmpty(ddEmployee.SelectedValue) And ddEmployee.SelectedValue <> "00000000-0000-0000-0000-000000000000" Then
+            If Not String.IsNullOrEmpty(ddEmployee.SelectedValue) And ddEmployee.SelectedValue <> Guid.Empty.ToString Then
                 WhereClause = "{Report_DataTable.USERID}=""" & ddEmployee.SelectedValue & """ AND "
             End If
 
             Dim dteSelectedDate As Date = Date.Parse(AOCulture.gf_ConvertToSystemDate(txtTEWeek.Text))
             Dim ReportSessionName As String = "ReportDocument_" & ReportName
 
-            If Not String.IsNullOrEmpty(ddEmployee.SelectedValue) And ddEmployee.SelectedValue <> "00000000-0000-0000-0000-000000000000" Then
+            If Not String.IsNullOrEmpty(ddEmployee.SelectedValue) And ddEmployee.SelectedValue <> Guid.Empty.ToString Then
                 RecFormula = " te.user_id='" & ddEmployee.SelectedValue & "'  AND  "
 
             End If

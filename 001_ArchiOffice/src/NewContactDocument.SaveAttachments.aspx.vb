@@ -373,7 +373,7 @@ Partial Public Class NewContactDocument
                         .clc_file_type_icon = oDS.Rows(0)("clc_image_scaled").ToString
                     End If
                 Else
-                    .clc_file_type_id = Guid.Parse("00000000-0000-0000-0000-000000000000")
+                    .clc_file_type_id = Guid.Empty
                 End If
 
                 If docType = "Folder" Then
@@ -492,7 +492,7 @@ Partial Public Class NewContactDocument
                         .clc_file_type_icon = oDS.Rows(0)("clc_image_scaled").ToString
                     End If
                 Else
-                    .clc_file_type_id = Guid.Parse("00000000-0000-0000-0000-000000000000")
+                    .clc_file_type_id = Guid.Empty
                 End If
 
                 If docType = "Folder" Then
