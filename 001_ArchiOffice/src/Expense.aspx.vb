@@ -285,7 +285,7 @@ Public Class Expense
                 If PrFormat.Length > 0 Then
                     PrFormat = PrFormat.Replace("[Project_name]", lBo.clc_project_name)
                     PrFormat = PrFormat.Replace("[Project_Number]", lBo.clc_project_number)
-                    If PrFormat.ToString.Replace(":", "").Length > 0 Then
+                    If PrFormat.Replace(":", "").Length > 0 Then
                         txtProjectHeader.Text = PrFormat
                     Else
                         txtProjectHeader.Text = If(lBo IsNot Nothing, lBo.clc_project_name, "")
