@@ -327,11 +327,11 @@ Public Class Expense
                 ddEmployee.Items.Insert(0, New ListItem("", Guid.Empty.ToString))
             End If
 
-            Dim sarch = False
+            Dim hassession = False
             If Session("TEselectedEmpID") IsNot Nothing Then
-                sarch = True
+                hassession = True
             End If
-            cmdMe_Click(Nothing, Nothing, sarch)
+            cmdMe_Click(Nothing, Nothing, hassession)
 
         Catch ex As Exception
 
