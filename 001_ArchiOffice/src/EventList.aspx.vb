@@ -387,17 +387,17 @@ Partial Public Class EventList
 
         Dim lsSortCssClass As String
 
-        If Me.ViewState("fs_LastSortField") = e.SortExpression.ToString Then
+        If Me.ViewState("fs_LastSortField") = e.SortExpression Then
             If Me.ViewState("fs_LastSortOrder") = "ASC" Then
-                Me.ViewState("OrderBy") = e.SortExpression.ToString & " DESC"
+                Me.ViewState("OrderBy") = e.SortExpression & " DESC"
                 Me.ViewState("fs_LastSortOrder") = "DESC"
             Else
-                Me.ViewState("OrderBy") = e.SortExpression.ToString & " ASC"
+                Me.ViewState("OrderBy") = e.SortExpression & " ASC"
                 Me.ViewState("fs_LastSortOrder") = "ASC"
             End If
         Else
-            Me.ViewState("OrderBy") = e.SortExpression.ToString & " DESC"
-            Me.ViewState("fs_LastSortField") = e.SortExpression.ToString
+            Me.ViewState("OrderBy") = e.SortExpression & " DESC"
+            Me.ViewState("fs_LastSortField") = e.SortExpression
             Me.ViewState("fs_LastSortOrder") = "DESC"
         End If
 
@@ -409,15 +409,15 @@ Partial Public Class EventList
                 If gridEventList.Columns(iCt).HeaderStyle.CssClass = "gridHeaderNoSort" Then
                     gridEventList.Columns(iCt).HeaderStyle.CssClass = "gridHeaderSortDESC"
                     lsSortCssClass = CStr(iCt) & "|gridHeaderSortDESC"
-                    Me.ViewState("OrderBy") = e.SortExpression.ToString & " DESC"
+                    Me.ViewState("OrderBy") = e.SortExpression & " DESC"
                 ElseIf gridEventList.Columns(iCt).HeaderStyle.CssClass = "gridHeaderSortASC" Then
                     gridEventList.Columns(iCt).HeaderStyle.CssClass = "gridHeaderSortDESC"
                     lsSortCssClass = CStr(iCt) & "|gridHeaderSortDESC"
-                    Me.ViewState("OrderBy") = e.SortExpression.ToString & " DESC"
+                    Me.ViewState("OrderBy") = e.SortExpression & " DESC"
                 ElseIf gridEventList.Columns(iCt).HeaderStyle.CssClass = "gridHeaderSortDESC" Then
                     gridEventList.Columns(iCt).HeaderStyle.CssClass = "gridHeaderSortASC"
                     lsSortCssClass = CStr(iCt) & "|gridHeaderSortASC"
-                    Me.ViewState("OrderBy") = e.SortExpression.ToString & " ASC"
+                    Me.ViewState("OrderBy") = e.SortExpression & " ASC"
                 Else
                     gridEventList.Columns(iCt).HeaderStyle.CssClass = "gridHeaderNoSort"
                 End If

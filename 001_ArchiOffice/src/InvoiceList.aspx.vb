@@ -205,19 +205,19 @@ Public Class InvoiceList
             Dim sortIcon As String
 
             ' Clicking the same field flips the direction. A new field starts at DESC.
-            If ViewState("fs_LastSortField") = e.SortExpression.ToString Then
+            If ViewState("fs_LastSortField") = e.SortExpression Then
                 If ViewState("fs_LastSortOrder") = "ASC" Then
-                    ViewState("sortBy") = e.SortExpression.ToString & " DESC"
+                    ViewState("sortBy") = e.SortExpression & " DESC"
                     ViewState("fs_LastSortOrder") = "DESC"
 
                 Else
-                    ViewState("sortBy") = e.SortExpression.ToString & " ASC"
+                    ViewState("sortBy") = e.SortExpression & " ASC"
                     ViewState("fs_LastSortOrder") = "ASC"
 
                 End If
             Else
-                ViewState("sortBy") = e.SortExpression.ToString & " DESC"
-                ViewState("fs_LastSortField") = e.SortExpression.ToString
+                ViewState("sortBy") = e.SortExpression & " DESC"
+                ViewState("fs_LastSortField") = e.SortExpression
                 ViewState("fs_LastSortOrder") = "DESC"
             End If
 
@@ -231,15 +231,15 @@ Public Class InvoiceList
                         If grdInvoices.Columns(i).HeaderStyle.CssClass = "gridHeaderNoSort" Then
                             grdInvoices.Columns(i).HeaderStyle.CssClass = "gridHeaderSortDESC"
                             sortIcon = i & "|" & "gridHeaderSortDESC"
-                            ViewState("sortBy") = e.SortExpression.ToString & " DESC"
+                            ViewState("sortBy") = e.SortExpression & " DESC"
                         ElseIf grdInvoices.Columns(i).HeaderStyle.CssClass = "gridHeaderSortASC" Then
                             grdInvoices.Columns(i).HeaderStyle.CssClass = "gridHeaderSortDESC"
                             sortIcon = i & "|" & "gridHeaderSortDESC"
-                            ViewState("sortBy") = e.SortExpression.ToString & " DESC"
+                            ViewState("sortBy") = e.SortExpression & " DESC"
                         ElseIf grdInvoices.Columns(i).HeaderStyle.CssClass = "gridHeaderSortDESC" Then
                             grdInvoices.Columns(i).HeaderStyle.CssClass = "gridHeaderSortASC"
                             sortIcon = i & "|" & "gridHeaderSortASC"
-                            ViewState("sortBy") = e.SortExpression.ToString & " ASC"
+                            ViewState("sortBy") = e.SortExpression & " ASC"
                         Else
                             grdInvoices.Columns(i).HeaderStyle.CssClass = "gridHeaderNoSort"
                         End If
