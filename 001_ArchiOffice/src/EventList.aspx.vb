@@ -437,10 +437,10 @@ Partial Public Class EventList
     Private Sub fp_getGridSortOrder()
         Try
 
-            Dim sDefaultSortValue As String = ""
-            Dim sSortValue As String = "ListEventListSortOrder|" + Session("gs_user_Id")
+            Dim sAppName As String = ""
+            Dim sSortParameter As String = "ListEventListSortOrder|" + Session("gs_user_Id")
 
-            Dim msSortOrder As String = gf_GetSettings(sDefaultSortValue, sSortValue, "", "String")
+            Dim msSortOrder As String = gf_GetSettings(sAppName, sSortParameter, "", "String")
             Dim iColNo As Integer
 
             If msSortOrder = "" Then

@@ -252,10 +252,10 @@ Public Class InvoiceList
             ' The saved setting is "index|class|sortBy", for example
             ' "3|gridHeaderSortDESC|invoice_number DESC". fp_getGridSortOrder reads the three
             ' parts back in that order.
-            Dim strTableName As String = "ListInvoiceListSortOrder" & "|" & Session("gs_user_Id").ToString
+            Dim strSettingKey As String = "ListInvoiceListSortOrder" & "|" & Session("gs_user_Id").ToString
             ' If no column matched, sortIcon is empty and the first part is blank.
             Dim strSortOrder As String = sortIcon & "|" & ViewState("sortBy")
-            gf_WriteSettings("", strTableName, strSortOrder)
+            gf_WriteSettings("", strSettingKey, strSortOrder)
 
             lf_BindGrid(True)
 
@@ -325,11 +325,11 @@ Public Class InvoiceList
 
     Private Sub fp_getGridSortOrder()
         Try
-            Dim gridSort As String = ""
+            Dim strAppName As String = ""
             ' Each user has a separate sort setting.
-            Dim strTableName As String = "ListInvoiceListSortOrder" + "|" + Session("gs_user_Id")
+            Dim strSettingKey As String = "ListInvoiceListSortOrder" + "|" + Session("gs_user_Id")
             Dim strResult As String
-            strResult = gf_GetSettings(gridSort, strTableName, "", "String")
+            strResult = gf_GetSettings(strAppName, strSettingKey, "", "String")
 
             'set default order
             If strResult = "" Then

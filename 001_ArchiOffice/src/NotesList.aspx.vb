@@ -148,9 +148,9 @@ Public Class NotesList
                 End If
             End If
         Next
-        Dim s_UserIDArr As String = "ListNotesListSortOrder|" & Session("gs_user_Id").ToString()
+        Dim s_SettingKey As String = "ListNotesListSortOrder|" & Session("gs_user_Id").ToString()
         Dim s_value As String = strSortOrder & "|" & ViewState("sortBy")
-        gf_WriteSettings("", s_UserIDArr, s_value)
+        gf_WriteSettings("", s_SettingKey, s_value)
         Dim dataView As New DataView(TryCast(GrdNotesList.DataSource, DataTable))
         dataView.Sort = e.SortExpression & " " & ViewState("sSortDir").ToString()
         GrdNotesList.DataSource = dataView
@@ -202,8 +202,8 @@ Public Class NotesList
         Dim sSortORderArray As String
         Dim iSortColumn As Integer
         Try
-            Dim s_UserID As String = ""
-            sSortORderArray = gf_GetSettings(s_UserID, "ListNotesListSortOrder|" + Session("gs_user_Id"), "", "String")
+            Dim s_AppName As String = ""
+            sSortORderArray = gf_GetSettings(s_AppName, "ListNotesListSortOrder|" + Session("gs_user_Id"), "", "String")
             If sSortORderArray = "" Then
                 Me.ViewState("sortBy") = "note_comment"
             Else
