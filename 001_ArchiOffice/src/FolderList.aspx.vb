@@ -54,11 +54,11 @@ Public Class FolderList
             End Try
         End If
         If Session("pIsAbsolutePath") = True Then
-            Dim strPort As String
+            Dim strDrive As String
 
-            strPort = Server.MapPath(".").Replace("/", "\")
-            strPort = strPort.Substring(0, strPort.IndexOf("\"))
-            Session("pRootFolder") = strPort & "\" & Session("pRootFolder")
+            strDrive = Server.MapPath(".").Replace("/", "\")
+            strDrive = strDrive.Substring(0, strDrive.IndexOf("\"))
+            Session("pRootFolder") = strDrive & "\" & Session("pRootFolder")
         Else
             Session("pRootFolder") = Server.MapPath(".\" & Session("pRootFolder"))
         End If
@@ -97,10 +97,10 @@ Public Class FolderList
         End Try
     End Sub
 
-    Private Sub fp_PopulateDirectories(ByVal strReportDir As String)
+    Private Sub fp_PopulateDirectories(ByVal strDirectory As String)
         Dim rootnode As New TreeNode
-        rootnode.Text = strReportDir
-        If strReportDir = Session("pRootFolder") Then
+        rootnode.Text = strDirectory
+        If strDirectory = Session("pRootFolder") Then
         Else
             rootnode.Collapse()
         End If
@@ -109,7 +109,7 @@ Public Class FolderList
         Dim strName As String
 
         Try
-            For Each strName In Directory.GetDirectories(strReportDir)
+            For Each strName In Directory.GetDirectories(strDirectory)
                 Dim childnode As New TreeNode
                 childnode.SelectAction = TreeNodeSelectAction.SelectExpand
                 childnode.Text = IO.Path.GetFileName(strName)
