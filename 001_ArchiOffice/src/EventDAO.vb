@@ -210,7 +210,7 @@ Public Class EventDAO
         Dim st_time As String
         Dim end_time As String
         Dim event_date As String
-        Dim proj_id As Integer = 0
+        Dim newEventId As Integer = 0
         Dim sProjectno As String = String.Empty
         Dim sProjectName As String = String.Empty
         sProjectno = cevent.project_Name.Split("|")(0)
@@ -279,8 +279,8 @@ Public Class EventDAO
             sqlCmd.ExecuteNonQuery()
             sqlCmd = New SqlCommand("SELECT event_id FROM event where GUIDevent_id=@GUIDevent_id ", sConn)
             sqlCmd.Parameters.AddWithValue("@GUIDevent_id", guid_value)
-            proj_id = CInt(sqlCmd.ExecuteScalar())
+            newEventId = CInt(sqlCmd.ExecuteScalar())
         End Using
-        Return proj_id
+        Return newEventId
     End Function
 End Class
