@@ -98,7 +98,7 @@ Partial Public Class ProjectAddress
     ''' </summary>
     Protected Sub btnPhaseOk_Click(sender As Object, e As EventArgs) Handles btnPhaseOk.Click
         Try
-            If (hdn_phase.Value.ToString() = String.Empty Or hdn_phase.Value.ToString() = "undefined") Then
+            If (hdn_phase.Value = String.Empty Or hdn_phase.Value = "undefined") Then
                 Exit Sub
             End If
             Dim cn As SqlConnection = CType(HttpContext.Current.Session("cnGlobal"), SqlConnection)
@@ -146,7 +146,7 @@ Partial Public Class ProjectAddress
             Dim p As New project_job_code
             Dim pref As New project_job_code
             Dim dTable As New DataTable
-            If (hdn_jobcode.Value.ToString() = String.Empty Or hdn_jobcode.Value.ToString() = "undefined") Then
+            If (hdn_jobcode.Value = String.Empty Or hdn_jobcode.Value = "undefined") Then
                 Exit Sub
             ElseIf (hdn_jobcode.Value = "00000000-0000-0000-0000-000000000000") Then
                 Dim summaryQuery As String = "SELECT PJC.description,PJC.pref_job_code_id,PJC.bill_rate,PJC.cap_flag,PJC.active_flag FROM pref_job_codes PJC WHERE PJC.ol_client_id = 1 AND (PJC.parent_id IS NULL OR PJC.parent_id = '00000000-0000-0000-0000-000000000000') AND PJC.pref_project_types_id ='" & hdnProjectTypeId.Value.Replace("'", "''") & "' " & _

@@ -150,7 +150,7 @@ Public Class ProjectBugdets
             End If
 
         End If
-        sSql = "SELECT * FROM project_bill WHERE project_id = '" & Me.hdnProjectId.Value.ToString() & "'"
+        sSql = "SELECT * FROM project_bill WHERE project_id = '" & Me.hdnProjectId.Value & "'"
 
         oDr = ExecSql.ExecuteSqlReader(sSql)
         If (oDr.HasRows) Then
@@ -240,7 +240,7 @@ Public Class ProjectBugdets
         Else
             ocomissionFee = AOCulture.gf_ConvertAOCurrencyFormatedValueToSystemDecimalValue(Me.hdnFixedFeeToo.Value)
 
-            sSql = "SELECT * FROM project_bill WHERE project_id = '" & Me.hdnProjectId.Value.ToString() & "'"
+            sSql = "SELECT * FROM project_bill WHERE project_id = '" & Me.hdnProjectId.Value & "'"
             odrProjectBill = ExecSql.ExecuteSqlReader(sSql)
             If (odrProjectBill.HasRows) Then
                 odrProjectBill.Read()
@@ -285,7 +285,7 @@ Public Class ProjectBugdets
         Try
             For Each oDataItem As GridViewRow In pGrid.Rows
                 oProjectPhase = New project_phase()
-                oProjectPhase.project_phase_id = New Guid(CType(oDataItem.FindControl("pid"), HiddenField).Value.ToString())
+                oProjectPhase.project_phase_id = New Guid(CType(oDataItem.FindControl("pid"), HiddenField).Value)
                 oProjectPhase.flag_hourly_fee = CShort(IIf(CType(oDataItem.FindControl("chkhourlyfeeflag"), CheckBox).Checked = False, 0, 1))
                 oProjectPhase.flag_hourly_cap = CShort(IIf(CType(oDataItem.FindControl("chkflaghourlycap"), CheckBox).Checked = False, 0, 1))
                 oProjectPhase.flag_active = CShort(IIf(CType(oDataItem.FindControl("chkflag_active"), CheckBox).Checked = False, 0, 1))

@@ -237,8 +237,8 @@ Public Class ProjectCheckListTaskView
         projecttask.task_comment = txtdescription.Text
 
         projecttask.Update_project_task(Guid.Parse(Me.ViewState("Task_Id")))
-        If hdnPhaseId.Value.ToString() <> "" Then project_phase.fp_CalcProgress(hdnPhaseId.Value.ToString) ' Update the phase % complete
-        If hdnPhaseId.Value.ToString() <> "" Then project_task.fp_RecalcTasks(hdnPhaseId.Value.Trim)
+        If hdnPhaseId.Value <> "" Then project_phase.fp_CalcProgress(hdnPhaseId.Value) ' Update the phase % complete
+        If hdnPhaseId.Value <> "" Then project_task.fp_RecalcTasks(hdnPhaseId.Value.Trim)
 
         Dim blncheck As Boolean
         Dim objtaskcontact As project_task_contact
@@ -371,8 +371,8 @@ Public Class ProjectCheckListTaskView
             Dim isthere = projecttask.Delete_project_task(Guid.Parse(Me.ViewState("Task_Id")))
             If isthere = True Then
                 If Not String.Concat(hdnPhaseId.Value, "") = "" Then
-                    project_phase.gf_SetPhaseTaskBudHours(Guid.Parse(hdnPhaseId.Value.ToString))
-                    project_phase.fp_CalcProgress(hdnPhaseId.Value.ToString)
+                    project_phase.gf_SetPhaseTaskBudHours(Guid.Parse(hdnPhaseId.Value))
+                    project_phase.fp_CalcProgress(hdnPhaseId.Value)
                 End If
 
                 Response.Write("<script language='javascript'> { alert('Record Deleted Successfully') } </script>")

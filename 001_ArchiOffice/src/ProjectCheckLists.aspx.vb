@@ -206,7 +206,7 @@ Partial Public Class ProjectCheckLists
         End If
 
         If CType(Me.ViewState("PhaseTable"), DataTable).Rows.Count > 0 _
-            AndAlso CType(Me.ViewState("PhaseTable"), DataTable).Select("project_phase_id = '" & hdnSelectedPhaseId.Value.ToString & "'").Length = 0 Then
+            AndAlso CType(Me.ViewState("PhaseTable"), DataTable).Select("project_phase_id = '" & hdnSelectedPhaseId.Value & "'").Length = 0 Then
             Exit Sub
         End If
 
@@ -259,14 +259,14 @@ Partial Public Class ProjectCheckLists
         'if the relathionship betwee phase and template does not exist at all
         str = "SELECT Top 1 pref_phase_id" & _
               " FROM project_phase" & _
-              " WHERE project_phase_id = '" & hdnSelectedPhaseId.Value.ToString & "'"
+              " WHERE project_phase_id = '" & hdnSelectedPhaseId.Value & "'"
         Dim ss As String = mdlData.gf_ExecuteQueryScalar(str, HttpContext.Current.Session("cnGlobal"))
         ' A phase with no linked template phase skips the task type copy.
         If (Not IsDBNull(ss)) AndAlso ss & "" <> "" Then
             str = "SELECT *" &
                   " From pref_task_type" &
                   " WHERE pref_task_type_id NOT IN (SELECT pref_task_type_id" &
-                  " FROM project_task_type WHERE project_phase_id = '" & hdnSelectedPhaseId.Value.ToString & "') " &
+                  " FROM project_task_type WHERE project_phase_id = '" & hdnSelectedPhaseId.Value & "') " &
                   "and pref_phase_id ='" & ss & "'"
             dtTt = mdlData.gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), str)
             ' Adds each template task type missing from the phase and records its template id for
@@ -275,7 +275,7 @@ Partial Public Class ProjectCheckLists
                 Dim ptt As New project_task_type
                 With ptt
                     .project_task_type_id = System.Guid.NewGuid
-                    .project_phase_id = Guid.Parse(hdnSelectedPhaseId.Value.ToString)
+                    .project_phase_id = Guid.Parse(hdnSelectedPhaseId.Value)
                     .pref_task_type_id = drr("pref_task_type_id")
                     .description = drr("description")
                     .ol_client_id = drr("ol_client_id")
@@ -290,7 +290,7 @@ Partial Public Class ProjectCheckLists
         If list_builder = "" Then
             str = "SELECT pref_task_type_id" &
             " FROM project_task_type" &
-            " WHERE project_phase_id = '" & hdnSelectedPhaseId.Value.ToString & "'"
+            " WHERE project_phase_id = '" & hdnSelectedPhaseId.Value & "'"
             With cmdCheck
                 .CommandText = str
                 .Connection = HttpContext.Current.Session("cnGlobal")
@@ -314,7 +314,7 @@ Partial Public Class ProjectCheckLists
                & " FROM pref_task PT " _
                & " LEFT JOIN " _
                & " (SELECT *  FROM project_task WHERE project_id = '" _
-               & Session("pid").ToString & "' AND phase_id = '" & hdnSelectedPhaseId.Value.ToString & "') PPT " _
+               & Session("pid").ToString & "' AND phase_id = '" & hdnSelectedPhaseId.Value & "') PPT " _
                & "ON PT.pref_task_id = PPT.pref_task_id" _
                & " WHERE  PPT.project_task_id IS NULL" _
                & " AND  pref_project_type_id = '" & ProjectType & "' AND pref_task_type_id IN (" & list_builder & ")"
@@ -347,7 +347,7 @@ Partial Public Class ProjectCheckLists
                     str = "SELECT project_task_type_id " _
                            & "FROM project_task_type " _
                            & "WHERE pref_task_type_id = '" _
-                           & drr("pref_task_type_id").ToString & "' AND project_phase_id = '" & hdnSelectedPhaseId.Value.ToString & "'"
+                           & drr("pref_task_type_id").ToString & "' AND project_phase_id = '" & hdnSelectedPhaseId.Value & "'"
 
                     str = mdlData.gf_ExecuteQueryScalar(str, HttpContext.Current.Session("cnGlobal"))
                     ' The task type id stays unset when the phase has no type for this template
@@ -385,7 +385,7 @@ Partial Public Class ProjectCheckLists
         End If
         str = "SELECT project_task_id, pref_task_id, parent_id " & _
             "FROM project_task " & _
-            "WHERE project_id = '" & Session("pid").ToString & "' AND phase_id = '" & hdnSelectedPhaseId.Value.ToString & "'"
+            "WHERE project_id = '" & Session("pid").ToString & "' AND phase_id = '" & hdnSelectedPhaseId.Value & "'"
         ' Read after the inserts so the tasks created above are included in the lookup.
         dt = mdlData.gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), str)
 
@@ -403,7 +403,7 @@ Partial Public Class ProjectCheckLists
             End If
             str = "UPDATE project_task SET" & _
                   " parent_id = '" & dr4("project_task_id").ToString & _
-                  "' WHERE parent_id = '" & parentNode & "' AND phase_id = '" & hdnSelectedPhaseId.Value.ToString & "' AND project_id = '" & _
+                  "' WHERE parent_id = '" & parentNode & "' AND phase_id = '" & hdnSelectedPhaseId.Value & "' AND project_id = '" & _
                   Session("pid") & "'"
             mdlData.gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), str)
             str = "UPDATE project_task SET node_has_children = 1 WHERE project_task_id = '" & dr4("project_task_id").ToString & "'"

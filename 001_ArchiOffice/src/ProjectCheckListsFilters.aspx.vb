@@ -259,7 +259,7 @@ Partial Public Class ProjectCheckListsFilters
                 cuPTU.DeletePTUUsingTask(id.ToString)
                 blTaskToDelete.Delete_project_task(id)
                 Call project_phase.gf_SetPhaseTaskBudHours(Guid.Parse(hdnPhaseId.Value))
-                Call project_phase.fp_CalcProgress(hdnPhaseId.Value.ToString)
+                Call project_phase.fp_CalcProgress(hdnPhaseId.Value)
 
 
                 Dim url As String = "../Project/ProjectCheckLists.aspx?PhaseId=" & HttpUtility.UrlEncode(Request.QueryString("pid") & "") &
@@ -295,7 +295,7 @@ Partial Public Class ProjectCheckListsFilters
             DirectCast(oRow.FindControl("txtStartDate"), TextBox).Enabled = False
             DirectCast(oRow.FindControl("txtBudHours"), TextBox).Enabled = False
             DirectCast(oRow.FindControl("txtStatus"), Label).Enabled = False
-            Dim oGrid As GridView = DirectCast(DirectCast(oRow.FindControl("gridCheckListBottom1"), GridView), GridView)
+            Dim oGrid As GridView = DirectCast(oRow.FindControl("gridCheckListBottom1"), GridView)
             oGrid.DataSource = ff_GridSource("parent_id = '" & e.Row.DataItem("project_task_id").ToString & "'")
             oGrid.DataBind()
         End If
@@ -443,7 +443,7 @@ Partial Public Class ProjectCheckListsFilters
             DirectCast(oRow.FindControl("txtStartDate"), TextBox).Enabled = False
             DirectCast(oRow.FindControl("txtBudHours"), TextBox).Enabled = False
             DirectCast(oRow.FindControl("txtStatus"), Label).Enabled = False
-            Dim oGrid As GridView = DirectCast(DirectCast(oRow.FindControl(scrName), GridView), GridView)
+            Dim oGrid As GridView = DirectCast(oRow.FindControl(scrName), GridView)
             oGrid.DataSource = ff_GridSource("parent_id = '" & e.Row.DataItem("project_task_id").ToString & "'")
             oGrid.DataBind()
         End If
@@ -599,8 +599,8 @@ Partial Public Class ProjectCheckListsFilters
         hdnNewTaskID.Value = oNewTask.project_task_id.ToString
 
         If pIsChild Then
-            fp_UpdateParent(hdnSelectedTaskId.Value.ToString)
-            hdnNewTaskID.Value = hdnSelectedTaskId.Value.ToString
+            fp_UpdateParent(hdnSelectedTaskId.Value)
+            hdnNewTaskID.Value = hdnSelectedTaskId.Value
         Else
             hdnSelectedTaskId.Value = hdnNewTaskID.Value
         End If
@@ -817,7 +817,7 @@ Partial Public Class ProjectCheckListsFilters
             Next
 
             project_phase.gf_SetPhaseTaskBudHours(Guid.Parse(hdnPhaseId.Value))
-            Call project_phase.fp_CalcProgress(hdnPhaseId.Value.ToString)
+            Call project_phase.fp_CalcProgress(hdnPhaseId.Value)
 
             Dim url As String = "../Project/ProjectCheckLists.aspx?PhaseId=" & HttpUtility.UrlEncode(Request.QueryString("pid") & "") &
                     "&Page=" & "Project"

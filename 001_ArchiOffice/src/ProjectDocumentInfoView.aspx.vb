@@ -278,7 +278,7 @@ Partial Public Class ProjectDocumentInfoView
     Protected Sub btnAddContact_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnAddContact.Click
         Try
             Dim objdocument_contact As New document_contact
-            Dim strChkQuery As String = "SELECT COUNT(dc.document_id) FROM document_contact dc WHERE dc.ol_client_id = 1 AND dc.document_id = '" & ViewState("docId").ToString.Replace("'", "''") & "' AND dc.contact_id = '" & hdn_contact.Value.ToString.Replace("'", "''") & "'"
+            Dim strChkQuery As String = "SELECT COUNT(dc.document_id) FROM document_contact dc WHERE dc.ol_client_id = 1 AND dc.document_id = '" & ViewState("docId").ToString.Replace("'", "''") & "' AND dc.contact_id = '" & hdn_contact.Value.Replace("'", "''") & "'"
 
             Dim strChkReturn As String = gf_ExecuteQueryScalar(strChkQuery, HttpContext.Current.Session("cnGlobal"))
 

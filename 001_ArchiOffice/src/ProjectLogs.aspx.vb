@@ -734,8 +734,8 @@ Partial Class ProjectLogs
 
     Private Sub gridsubmitals_DeleteCommand(ByVal source As System.Object, ByVal e As System.Web.UI.WebControls.DataGridCommandEventArgs) Handles gridsubmitals.DeleteCommand
         Try
-            If Session("ProjectSec")(48) = "0" And Session("gs_user_id") = CType(e.Item.Cells(11).Text, String) _
-            Or Session("ProjectSec")(49) = "0" And Session("gs_user_id") <> CType(e.Item.Cells(11).Text, String) Then
+            If Session("ProjectSec")(48) = "0" And Session("gs_user_id") = e.Item.Cells(11).Text _
+            Or Session("ProjectSec")(49) = "0" And Session("gs_user_id") <> e.Item.Cells(11).Text Then
                 Exit Sub
             End If
             Dim SESS_PID As Guid = Guid.Parse(Session("pid"))

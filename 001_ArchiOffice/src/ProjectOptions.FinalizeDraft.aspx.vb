@@ -38,7 +38,7 @@ Partial Public Class ProjectOptions
                 CType(e.Row.FindControl("txtcurramt"), TextBox).ReadOnly = True
 
                 ''get child grid
-                Dim ChildGrid As GridView = CType(CType(drv.FindControl("ProjectPhaseGrd1"), GridView), GridView)
+                Dim ChildGrid As GridView = CType(drv.FindControl("ProjectPhaseGrd1"), GridView)
                 ChildGrid.DataSource = ff_GridSource("parent_id = '" & e.Row.DataItem("project_phase_id").ToString() & "'")
                 ChildGrid.DataBind()
             End If

@@ -889,10 +889,10 @@ Partial Public Class ProjectPhasesJobCodes
         Else
             p.sort_order = CInt(sPrefphaseSortOrder) + 1
         End If
-        p.description = CStr(CType(dRow("description"), Object))
+        p.description = CStr(dRow("description"))
         p.active_flag = 1
         p.hourly_flag = 0
-        p.pref_phase_id = CType(CType(dRow("pref_phase_id"), Object), Guid)
+        p.pref_phase_id = CType(dRow("pref_phase_id"), Guid)
 
         'this is root part
 

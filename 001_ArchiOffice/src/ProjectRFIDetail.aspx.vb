@@ -600,13 +600,13 @@ Public Class ProjectRFIDetail
     Private Sub btnAddAllContact_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnAddAllContact.Click
         Dim rfi_contact_varname As New rfi_contact
         For i As Integer = 0 To ddlprojectContact.Items.Count - 1
-            If ddlprojectContact.Items(i).Text.ToString <> "" Then
+            If ddlprojectContact.Items(i).Text <> "" Then
 
                 Dim sql As String
                 sql = "SELECT COUNT(r.rfi_id) FROM rfi_contact r " & _
                     "WHERE r.ol_client_id = '" & Session("gs_ol_client").ToString & "'" & _
                     "AND r.rfi_id = '" & ViewState("RFI_ID").ToString & "'" & _
-                    " AND r.contact_id = '" & ddlprojectContact.Items(i).Value.ToString & "';"
+                    " AND r.contact_id = '" & ddlprojectContact.Items(i).Value & "';"
 
                 sql = mdlData.gf_ExecuteQueryScalar(sql, HttpContext.Current.Session("cnGlobal"))
 

@@ -1196,7 +1196,7 @@ Public Class ProjectSubmittalDetailview
                 End If
 
 
-                wstatus = "SELECT COUNT(status_id) from submittal_status_history WHERE submittal_id='" & fp_SqlText(Me.ViewState("SubmittalID")) & "' and status_id='" & fp_SqlText(ddlStatus.SelectedValue.ToString) & "'"
+                wstatus = "SELECT COUNT(status_id) from submittal_status_history WHERE submittal_id='" & fp_SqlText(Me.ViewState("SubmittalID")) & "' and status_id='" & fp_SqlText(ddlStatus.SelectedValue) & "'"
                 wstatus = mdlData.gf_ExecuteQueryScalar(wstatus, clsEvents.Connection())
                 If wstatus = "" Then
                     wstatus = "0"

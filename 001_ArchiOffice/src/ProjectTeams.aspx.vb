@@ -521,7 +521,7 @@ Partial Public Class ProjectTeams
             End If
 
             strsql = "SELECT u.user_id FROM [user_table] u WHERE u.user_id IN (" & strUIDs0 & ") AND NOT EXISTS (Select Project_member.user_id FROM project_member WHERE" &
-                          " project_member.user_id IN (" & strUIDs0 & ") AND project_member.project_id = '" & hdnprojectLst.Value.ToString().Replace("'", "''") & "' " &
+                          " project_member.user_id IN (" & strUIDs0 & ") AND project_member.project_id = '" & hdnprojectLst.Value.Replace("'", "''") & "' " &
                       " AND project_member.user_id = u.user_id )"
 
             Dim oDataTable0 As DataTable = gf_GetDataTable2(System.Web.HttpContext.Current.Session("cnGlobal"), strsql)
@@ -570,7 +570,7 @@ Partial Public Class ProjectTeams
                         pm.flag_approve_slips = IIf((dr(recordIndex)("flag_approve_slips").ToString()) <> "", dr(recordIndex)("flag_approve_slips").ToString(), 0)
 
 
-                        pm.project_id = System.Guid.Parse(hdnprojectLst.Value.ToString)
+                        pm.project_id = System.Guid.Parse(hdnprojectLst.Value)
                         pm.Insert_project_member()
 
                     Next

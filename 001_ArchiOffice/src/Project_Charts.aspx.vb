@@ -91,7 +91,7 @@ Public Class ChartDetail
     Private Sub fp_LoadFilterData()
         Dim sqlstring As String
         ViewState("fb_HasSavedFilters") = False
-        sqlstring = "SELECT * FROM ChartFilters where user_id = '" & Session("gs_user_id").ToString & "' AND  form_name='Project Charts' AND  chart_id = '" & ddCategory.SelectedValue.ToString.Replace("'", "''") & "'"
+        sqlstring = "SELECT * FROM ChartFilters where user_id = '" & Session("gs_user_id").ToString & "' AND  form_name='Project Charts' AND  chart_id = '" & ddCategory.SelectedValue.Replace("'", "''") & "'"
         Dim dtuserfilters As New DataTable
         dtuserfilters = gf_GetDataTable2(Session("cnGlobal"), sqlstring)
         If Not (dtuserfilters Is Nothing OrElse dtuserfilters.Rows.Count <= 0) Then
@@ -902,7 +902,7 @@ Public Class ChartDetail
 
         objchaartFilters.chart_filter_id = Guid.NewGuid
         objchaartFilters.user_id = Guid.Parse(Session("gs_user_id").ToString)
-        objchaartFilters.chart_id = Guid.Parse(ddCategory.SelectedValue.ToString)
+        objchaartFilters.chart_id = Guid.Parse(ddCategory.SelectedValue)
 
         If hdnDateFrom.Value <> "" Then
 
@@ -932,9 +932,9 @@ Public Class ChartDetail
         For i As Integer = 0 To chkPrincipal.Items.Count - 1
             If chkPrincipal.Items(i).Selected Then
                 If selitem = "" Then
-                    selitem += chkPrincipal.Items(i).Value.ToString
+                    selitem += chkPrincipal.Items(i).Value
                 Else
-                    selitem += "," + chkPrincipal.Items(i).Value.ToString
+                    selitem += "," + chkPrincipal.Items(i).Value
                 End If
             End If
         Next
@@ -956,7 +956,7 @@ Public Class ChartDetail
         objchaartFilters.ol_client_id = CInt(Session("gs_ol_client"))
 
         objchaartFilters.filterRange = CType(dateRange.FindControl("ddlrange"), DropDownList).SelectedItem.Value
-        objchaartFilters.saveChartFilters(Session("gs_user_id").ToString, ddCategory.SelectedValue.ToString)
+        objchaartFilters.saveChartFilters(Session("gs_user_id").ToString, ddCategory.SelectedValue)
 
     End Sub
 End Class

@@ -606,14 +606,14 @@ Public Class pref_User_functions
 
             cUserNameDisplayFormat = strTmp
             If sDR("first_name").ToString <> "" Then
-                strFirstname = CStr(sDR("first_name").ToString)
+                strFirstname = sDR("first_name").ToString
                 strFirstInitial = CStr(sDR("first_name").ToString.ElementAt(0))
             End If
             If sDR("middle_initial").ToString <> "" Then
                 strMidInitial = CStr(sDR("middle_initial"))
             End If
             If sDR("last_name").ToString <> "" Then
-                strLastname = CStr(sDR("last_name").ToString)
+                strLastname = sDR("last_name").ToString
                 strLastInitial = CStr(sDR("last_name").ToString.ElementAt(0))
             End If
 
