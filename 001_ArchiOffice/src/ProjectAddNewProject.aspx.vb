@@ -1349,13 +1349,13 @@ Public Class ProjectAddNewProject
     Private Sub Add_Project_Misc(ByVal prjid As Guid)
         Try
             Dim gId As Guid = Guid.NewGuid
-            Dim espm As New project_misc(gId.ToString)
+            Dim projectMisc As New project_misc(gId.ToString)
             Dim qry As String
             qry = "SELECT default_area_unit_of_measure FROM preferences;"
             qry = mdlData.gf_ExecuteQueryScalar(qry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
             If Not qry = "" Then
 
-                With espm
+                With projectMisc
                     .project_id = prjid
                     If .project_misc_id = Guid.Empty Then
                         .project_misc_id = gId

@@ -448,9 +448,9 @@ Partial Public Class ProjectAddress
                 Dim lsSql As String = "SELECT COUNT(project_job_code_id) FROM project_job_code WHERE parent_id='" & Replace(treeviewJobCodes.SelectedNode.Parent.Value, "'", "''") & "'"
                 Dim lsPhases = mdlData.gf_ExecuteQueryScalar(lsSql, Session("cnGlobal"))
                 If CInt(lsPhases) = 0 Then
-                    Dim lopjobCode As New project_job_code
-                    lopjobCode.node_has_children = 0
-                    lopjobCode.Update_project_job_code(Guid.Parse(treeviewJobCodes.SelectedNode.Parent.Value))
+                    Dim parentJobCode As New project_job_code
+                    parentJobCode.node_has_children = 0
+                    parentJobCode.Update_project_job_code(Guid.Parse(treeviewJobCodes.SelectedNode.Parent.Value))
                 End If
             End If
 

@@ -168,29 +168,29 @@ Partial Public Class ProjectAddress : Inherits System.Web.UI.Page
       Me.ViewState("EmpId") = hdn_EmpId.Value
       Dim objProjectMember As New Project_member
       Dim TempId As String
-      Dim CheckPuser As String
-      Dim CountPuser As String
+      Dim sqlText As String
+      Dim existingCount As String
       Dim sortorder As String
       Dim projectID As String = Session("pid").ToString()
-      CheckPuser = "SELECT ISNULL(UH.bill_rate,0) From user_hr UH"
-      CheckPuser &= " INNER JOIN user_table U  ON UH.user_hr_id = U.user_hr_id "
-      CheckPuser &= " WHERE UH.ol_client_id=1"
-      CheckPuser &= " AND U.user_id = '" & Replace(CStr(ViewState("EmpId")), "'", "''") & "' "
+      sqlText = "SELECT ISNULL(UH.bill_rate,0) From user_hr UH"
+      sqlText &= " INNER JOIN user_table U  ON UH.user_hr_id = U.user_hr_id "
+      sqlText &= " WHERE UH.ol_client_id=1"
+      sqlText &= " AND U.user_id = '" & Replace(CStr(ViewState("EmpId")), "'", "''") & "' "
 
       Dim dtUserHrUsers As New DataTable
-      dtUserHrUsers = gf_GetDataTable2(CType(HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection), CheckPuser)
-      CheckPuser = ""
-      CheckPuser = "SELECT count(PM.project_member_id) FROM project_member PM " & _
+      dtUserHrUsers = gf_GetDataTable2(CType(HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection), sqlText)
+      sqlText = ""
+      sqlText = "SELECT count(PM.project_member_id) FROM project_member PM " & _
                    " WHERE PM.ol_client_id = 1 AND PM.project_id = '" & Replace(projectID, "'", "''") & "' AND PM.user_id = '" & Replace(hdn_EmpId.Value, "'", "''") & "'"
-      CountPuser = ""
-      TempId = mdlData.gf_ExecuteQueryScalar(CheckPuser, CType(HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection))
+      existingCount = ""
+      TempId = mdlData.gf_ExecuteQueryScalar(sqlText, CType(HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection))
       ' A user who is already a member of this project is not added again.
       If CInt(TempId) > 0 Then
         Exit Sub
       End If
-      CheckPuser = "SELECT max(PM.sort_order) FROM project_member PM " & _
+      sqlText = "SELECT max(PM.sort_order) FROM project_member PM " & _
                    " WHERE PM.ol_client_id = 1 AND PM.project_id = '" & Replace(projectID, "'", "''") & "';"
-      sortorder = mdlData.gf_ExecuteQueryScalar(CheckPuser, CType(HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection))
+      sortorder = mdlData.gf_ExecuteQueryScalar(sqlText, CType(HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection))
       ' With no members yet, MAX returns nothing, so the first member gets sort_order 1.
       If sortorder = "" Then
         sortorder = 0
@@ -260,22 +260,22 @@ Partial Public Class ProjectAddress : Inherits System.Web.UI.Page
     Try
       Dim objProjectMember As New Project_member
       Dim TeamId As String
-      Dim CheckPuser As String
-      Dim CountPuser As String
+      Dim sqlText As String
+      Dim existingCount As String
       Dim projectID As String = Session("pid").ToString()
 
-      CheckPuser = "SELECT PTM.pref_project_team_id, PTM.user_id,PTM.role_id,isnull(PTM.billing_rate,0)as billing_rate,PTM.flag_active, isnull(PTM.flag_approve_slips,0)as flag_approve_slips,PTM.sort_order FROM pref_project_team PT INNER JOIN pref_project_team_member PTM ON PT.pref_project_team_id = PTM.pref_project_team_id WHERE PT.pref_project_team_id = '" & Replace(hdn_TeamId.Value, "'", "''") & "' AND PT.ol_client_id = 1 AND PTM.flag_active = 1 ORDER BY PTM.sort_order;"
+      sqlText = "SELECT PTM.pref_project_team_id, PTM.user_id,PTM.role_id,isnull(PTM.billing_rate,0)as billing_rate,PTM.flag_active, isnull(PTM.flag_approve_slips,0)as flag_approve_slips,PTM.sort_order FROM pref_project_team PT INNER JOIN pref_project_team_member PTM ON PT.pref_project_team_id = PTM.pref_project_team_id WHERE PT.pref_project_team_id = '" & Replace(hdn_TeamId.Value, "'", "''") & "' AND PT.ol_client_id = 1 AND PTM.flag_active = 1 ORDER BY PTM.sort_order;"
 
       Dim dtTeammembers As New DataTable
-      dtTeammembers = gf_GetDataTable2(CType(HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection), CheckPuser)
+      dtTeammembers = gf_GetDataTable2(CType(HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection), sqlText)
       For i As Integer = 0 To dtTeammembers.Rows.Count - 1
-        CheckPuser = ""
-        CheckPuser = "SELECT count(PM.project_member_id) FROM project_member PM " & _
+        sqlText = ""
+        sqlText = "SELECT count(PM.project_member_id) FROM project_member PM " & _
                      " WHERE PM.ol_client_id = 1 AND PM.project_id = '" & Replace(projectID, "'", "''") & "' AND PM.user_id = '" & dtTeammembers.Rows(i).Item("user_id").ToString() & "'"
-        CountPuser = ""
-        CountPuser = mdlData.gf_ExecuteQueryScalar(CheckPuser, CType(HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection))
+        existingCount = ""
+        existingCount = mdlData.gf_ExecuteQueryScalar(sqlText, CType(HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection))
 
-        If CInt(CountPuser) = 0 Then
+        If CInt(existingCount) = 0 Then
           ' One object is reused, and every field is reassigned for each inserted member.
           objProjectMember.project_member_id = Guid.NewGuid()
           objProjectMember.project_id = Guid.Parse(projectID)
@@ -292,10 +292,10 @@ Partial Public Class ProjectAddress : Inherits System.Web.UI.Page
           Else
             objProjectMember.bill_rate = dtTeammembers.Rows(i).Item("billing_rate")
           End If
-          CheckPuser = ""
+          sqlText = ""
           ' The role is stored as its description text, not as its id.
-          CheckPuser = "SELECT description FROM value_lists_values WHERE vl_values_id='" & dtTeammembers.Rows(i).Item("role_id").ToString() & "' ;"
-          Dim roleDesc As String = mdlData.gf_ExecuteQueryScalar(CheckPuser, CType(HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection))
+          sqlText = "SELECT description FROM value_lists_values WHERE vl_values_id='" & dtTeammembers.Rows(i).Item("role_id").ToString() & "' ;"
+          Dim roleDesc As String = mdlData.gf_ExecuteQueryScalar(sqlText, CType(HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection))
           objProjectMember.member_role = roleDesc
           objProjectMember.ol_client_id = 1
           objProjectMember.Insert_project_member()

@@ -319,8 +319,8 @@ Public Class ProjectCheckListTaskView
             Dim i, c As Object
 
             For Each i In Me.ListofUserID
-                Dim ControlEventAttendeesq As New clsEvent_Attendees
-                With ControlEventAttendeesq
+                Dim eventAttendee As New clsEvent_Attendees
+                With eventAttendee
                     .Event_id_Attendee = ControlEvents.Event_id                 ''Identify event id from 'event' table.
                     .user_id_Attendee = DirectCast(i, DictionaryEntry).Key
                     .clc_user_name_Attendee = DirectCast(i, DictionaryEntry).Value
@@ -329,8 +329,8 @@ Public Class ProjectCheckListTaskView
             Next
 
             For Each c In Me.ListofContactID
-                Dim ControlEventAttendeesq As New clsEvent_Attendees
-                With ControlEventAttendeesq
+                Dim eventAttendee As New clsEvent_Attendees
+                With eventAttendee
                     .Event_id_Attendee = ControlEvents.Event_id                 ''Identify event id from 'event' table.
                     .contact_id_Attendee = DirectCast(c, DictionaryEntry).Key
                     .clc_user_name_Attendee = DirectCast(c, DictionaryEntry).Value

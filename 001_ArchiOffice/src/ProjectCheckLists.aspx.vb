@@ -260,14 +260,14 @@ Partial Public Class ProjectCheckLists
         str = "SELECT Top 1 pref_phase_id" & _
               " FROM project_phase" & _
               " WHERE project_phase_id = '" & hdnSelectedPhaseId.Value & "'"
-        Dim ss As String = mdlData.gf_ExecuteQueryScalar(str, HttpContext.Current.Session("cnGlobal"))
+        Dim prefPhaseId As String = mdlData.gf_ExecuteQueryScalar(str, HttpContext.Current.Session("cnGlobal"))
         ' A phase with no linked template phase skips the task type copy.
-        If (Not IsDBNull(ss)) AndAlso ss & "" <> "" Then
+        If (Not IsDBNull(prefPhaseId)) AndAlso prefPhaseId & "" <> "" Then
             str = "SELECT *" &
                   " From pref_task_type" &
                   " WHERE pref_task_type_id NOT IN (SELECT pref_task_type_id" &
                   " FROM project_task_type WHERE project_phase_id = '" & hdnSelectedPhaseId.Value & "') " &
-                  "and pref_phase_id ='" & ss & "'"
+                  "and pref_phase_id ='" & prefPhaseId & "'"
             dtTt = mdlData.gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), str)
             ' Adds each template task type missing from the phase and records its template id for
             ' the task filter below.

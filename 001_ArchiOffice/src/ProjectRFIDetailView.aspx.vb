@@ -122,12 +122,12 @@ Public Class ProjectRFIDetailView
 			End If
 			If txtfilterRFIFrom.Text <> String.Empty Then
 				If txtfilterRFITo.Text <> String.Empty Then
-					Dim fromstring As String = txtfilterRFIFrom.Text.Trim.Replace("'", "''")
-					Dim tostring As String = txtfilterRFITo.Text.Trim.Replace("'", "''")
+					Dim fromDateText As String = txtfilterRFIFrom.Text.Trim.Replace("'", "''")
+					Dim toDateText As String = txtfilterRFITo.Text.Trim.Replace("'", "''")
 					If projid.Trim <> "" Then
-						strsql = strsql & " AND r.create_date BETWEEN " & "'" & fromstring & "' AND '" & tostring & "'"
+						strsql = strsql & " AND r.create_date BETWEEN " & "'" & fromDateText & "' AND '" & toDateText & "'"
 					Else
-						strsql = strsql & " WHERE r.create_date BETWEEN " & "'" & fromstring & "' AND '" & tostring & "'"
+						strsql = strsql & " WHERE r.create_date BETWEEN " & "'" & fromDateText & "' AND '" & toDateText & "'"
 					End If
 				End If
 			End If

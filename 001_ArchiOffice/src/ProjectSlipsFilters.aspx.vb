@@ -139,8 +139,8 @@ Partial Public Class ProjectSlipsFilters
         ' The onclick opens the slip in the top-level window and returns false to cancel the
         ' postback.
         If Not ((e.Item.ItemType = ListItemType.Footer) Or (e.Item.ItemType = ListItemType.Header)) Then
-            Dim xApId As String = e.Item.Cells(0).Text
-            CType(e.Item.FindControl("cmd_EditExpense"), ImageButton).Attributes.Add("onclick", "javascript:window.parent.parent.location = '../TimeExpense/TimeAndExpense.aspx?Page=Time&destinationpage=TeDetail&id=" + xApId + "'; return false;")
+            Dim slipId As String = e.Item.Cells(0).Text
+            CType(e.Item.FindControl("cmd_EditExpense"), ImageButton).Attributes.Add("onclick", "javascript:window.parent.parent.location = '../TimeExpense/TimeAndExpense.aspx?Page=Time&destinationpage=TeDetail&id=" + slipId + "'; return false;")
         End If
 
         If (e.Item.ItemType = ListItemType.AlternatingItem) Or (e.Item.ItemType = ListItemType.Item) Or (e.Item.ItemType = ListItemType.SelectedItem) Then
@@ -159,8 +159,8 @@ Partial Public Class ProjectSlipsFilters
     End Sub
     Protected Sub gridDetails_ItemDataBound(sender As Object, e As System.Web.UI.WebControls.DataGridItemEventArgs) Handles gridDetails.ItemDataBound
         If Not ((e.Item.ItemType = ListItemType.Footer) Or (e.Item.ItemType = ListItemType.Header)) Then
-            Dim xApId As String = e.Item.Cells(0).Text
-            CType(e.Item.FindControl("cmd_EditTime"), ImageButton).Attributes.Add("onclick", "javascript:window.parent.parent.location = '../TimeExpense/TimeAndExpense.aspx?Page=Time&destinationpage=TeDetail&id=" + xApId + "'; return false;")
+            Dim slipId As String = e.Item.Cells(0).Text
+            CType(e.Item.FindControl("cmd_EditTime"), ImageButton).Attributes.Add("onclick", "javascript:window.parent.parent.location = '../TimeExpense/TimeAndExpense.aspx?Page=Time&destinationpage=TeDetail&id=" + slipId + "'; return false;")
         End If
 
         If (e.Item.ItemType = ListItemType.AlternatingItem) Or (e.Item.ItemType = ListItemType.Item) Or (e.Item.ItemType = ListItemType.SelectedItem) Then
