@@ -268,9 +268,7 @@ Partial Public Class ProjectList
         Dim pnum As String = String.Empty
         If (e.Item.ItemType = WebControls.ListItemType.Header) Then
             For i As Integer = 0 To gridProject.Columns.Count - 1
-                Dim strToolTip As String = "Sort by " + gridProject.Columns(i).HeaderText
-                Dim hdrCell As System.Web.UI.WebControls.TableCell = e.Item.Cells(i)
-                hdrCell.ToolTip = strToolTip
+                e.Item.Cells(i).ToolTip = "Sort by " + gridProject.Columns(i).HeaderText
             Next
         End If
         If (e.Item.ItemType = WebControls.ListItemType.Item Or e.Item.ItemType = WebControls.ListItemType.EditItem Or _

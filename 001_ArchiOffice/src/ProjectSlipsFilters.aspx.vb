@@ -174,9 +174,7 @@ Partial Public Class ProjectSlipsFilters
             ' Header cells line up one to one with Columns, so each tooltip uses the matching
             ' column's HeaderText.
             For i = 0 To gridDetails.Columns.Count - 1
-                Dim pp As String = "Sort by " + gridDetails.Columns(i).HeaderText
-                Dim k As TableCell = e.Item.Cells(i)
-                k.ToolTip = pp
+                e.Item.Cells(i).ToolTip = "Sort by " + gridDetails.Columns(i).HeaderText
             Next
         End If
     End Sub
