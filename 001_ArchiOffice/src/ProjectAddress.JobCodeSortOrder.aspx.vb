@@ -46,7 +46,7 @@ Partial Public Class ProjectAddress
                         If upperNodeId = "" Then
                             Exit Sub 'Node already reached top, can not sort up furthur!
                         End If
-                        Dim _updateSqlQry As String = "UPDATE project_job_code SET sort_order='" & CInt(activeNodeSortOrdr) & "' WHERE project_id='" & prjId & "' AND project_job_code_id='" & upperNodeId & "';"
+                        Dim _updateSqlQry As String = "UPDATE project_job_code SET sort_order='" & activeNodeSortOrdr & "' WHERE project_id='" & prjId & "' AND project_job_code_id='" & upperNodeId & "';"
                         gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), _updateSqlQry)
 
                         _updateSqlQry = "UPDATE project_job_code SET sort_order=" & CInt(NodeSortOrder) & " WHERE project_id='" & prjId & "' AND project_job_code_id='" & selNodeVal & "';"
@@ -68,7 +68,7 @@ Partial Public Class ProjectAddress
                             Exit Sub 'Node already reached bottom, can not sort down furthur!
                         End If
 
-                        Dim _updateSqlQry As String = "UPDATE project_job_code SET sort_order=" & CInt(activeNodeSortOrdr) & "  WHERE project_id='" & prjId & "' AND project_job_code_id='" & lowerNodeId & "';"
+                        Dim _updateSqlQry As String = "UPDATE project_job_code SET sort_order=" & activeNodeSortOrdr & "  WHERE project_id='" & prjId & "' AND project_job_code_id='" & lowerNodeId & "';"
                         gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), _updateSqlQry)
 
                         _updateSqlQry = "UPDATE project_job_code SET sort_order=" & CInt(NodeSortOrder) & " WHERE project_id='" & prjId & "' AND project_job_code_id='" & selNodeVal & "';"
@@ -96,7 +96,7 @@ Partial Public Class ProjectAddress
 
                         Dim upperNodeId As String = mdlData.gf_ExecuteQueryScalar(sqlQry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
 
-                        Dim _updateSqlQry As String = "UPDATE project_job_code SET sort_order=" & CInt(activeNodeSortOrdr) & " WHERE project_id='" & prjId & "' AND project_job_code_id='" & upperNodeId & "';"
+                        Dim _updateSqlQry As String = "UPDATE project_job_code SET sort_order=" & activeNodeSortOrdr & " WHERE project_id='" & prjId & "' AND project_job_code_id='" & upperNodeId & "';"
                         gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), _updateSqlQry)
 
                         _updateSqlQry = "UPDATE project_job_code SET sort_order=" & CInt(NodeSortOrder) & " WHERE project_id='" & prjId & "' AND project_job_code_id='" & selNodeVal & "';"
@@ -114,7 +114,7 @@ Partial Public Class ProjectAddress
                         If NodeSortOrder = "" Then fp_ManageSortOrder(prjId, activeNodeSortOrdr, _node.Parent.Value) 'manage missing sort order
                         Dim lowerNodeId As String = mdlData.gf_ExecuteQueryScalar(sqlQry, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
 
-                        Dim _updateSqlQry As String = "UPDATE project_job_code SET sort_order=" & CInt(activeNodeSortOrdr) & " WHERE project_id='" & prjId & "' AND project_job_code_id='" & lowerNodeId & "';"
+                        Dim _updateSqlQry As String = "UPDATE project_job_code SET sort_order=" & activeNodeSortOrdr & " WHERE project_id='" & prjId & "' AND project_job_code_id='" & lowerNodeId & "';"
                         gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), _updateSqlQry)
 
                         _updateSqlQry = "UPDATE project_job_code SET sort_order=" & CInt(NodeSortOrder) & " WHERE project_id='" & prjId & "' AND project_job_code_id='" & selNodeVal & "';"
@@ -201,9 +201,9 @@ Partial Public Class ProjectAddress
             parentId = Replace(parentId, "'", "''")
             Dim _getSortOrderSqlQry As String
             If parentId <> "" Then
-                _getSortOrderSqlQry = "SELECT project_job_code_id FROM project_job_code WHERE project_id='" & prjId & "' AND sort_order=" & CInt(curSortOrder) & " AND parent_id ='" & parentId & "';"
+                _getSortOrderSqlQry = "SELECT project_job_code_id FROM project_job_code WHERE project_id='" & prjId & "' AND sort_order=" & curSortOrder & " AND parent_id ='" & parentId & "';"
             Else
-                _getSortOrderSqlQry = "SELECT project_job_code_id FROM project_job_code WHERE project_id='" & prjId & "' AND sort_order=" & CInt(curSortOrder) & " AND parent_id IS NULL;"
+                _getSortOrderSqlQry = "SELECT project_job_code_id FROM project_job_code WHERE project_id='" & prjId & "' AND sort_order=" & curSortOrder & " AND parent_id IS NULL;"
             End If
             Dim dt As New DataTable
             dt = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), _getSortOrderSqlQry)
