@@ -163,7 +163,7 @@ Partial Public Class ProjectAddress
             Dim sSqlPhJc As String = "SELECT PPJC.pref_job_code_id, PJC.description " &
                                     "FROM pref_phases_job_codes PPJC " &
                                     "INNER JOIN pref_job_codes PJC ON PPJC.pref_job_code_id = PJC.pref_job_code_id " &
-                                    "WHERE PPJC.ol_client_id = '" & Session("gs_ol_client").ToString() & "' AND PPJC.pref_phase_id = '" & Replace(sPrefPhaseId.ToString(), "'", "''") & "';"
+                                    "WHERE PPJC.ol_client_id = '" & Session("gs_ol_client").ToString() & "' AND PPJC.pref_phase_id = '" & Replace(sPrefPhaseId, "'", "''") & "';"
 
             Dim dtPhaseJcs As New DataTable
             Dim dtProjectJcs As New DataTable

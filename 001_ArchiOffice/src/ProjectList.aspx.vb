@@ -416,7 +416,7 @@ Partial Public Class ProjectList
                         .Update_note_project(Guid.Parse(Request.QueryString("LogID").ToString()), Request.QueryString("LogID").ToString())
                     End With
                     location = "Notes"
-                    backbutton = " ../Project/ProjectNotesDetailview.aspx?noteID=" & assignid.ToString() & _
+                    backbutton = " ../Project/ProjectNotesDetailview.aspx?noteID=" & assignid & _
                                 "&oldProjectId=" & oldProjectId & "&newProjectId=" & oNOTE.project_id.ToString & "&Project_ID=" + oNOTE.project_id.ToString + " "
                 Case "Submittals"
                     With oSubmittal
@@ -424,7 +424,7 @@ Partial Public Class ProjectList
                         .Update_submittal_project(Guid.Parse(Request.QueryString("LogID").ToString()), Request.QueryString("LogID").ToString())
                     End With
                     location = "Submittals"
-                    backbutton = " ../Project/ProjectSubmittalDetailview.aspx?submittalID=" & assignid.ToString() & _
+                    backbutton = " ../Project/ProjectSubmittalDetailview.aspx?submittalID=" & assignid & _
                                 "&oldProjectId=" & oldProjectId & "&newProjectId=" & oSubmittal.project_id.ToString + " "
                 Case "Drawings"
                     With oDWG
@@ -432,7 +432,7 @@ Partial Public Class ProjectList
                         .Update_drawing_project(Guid.Parse(Request.QueryString("LogID").ToString()), Request.QueryString("LogID").ToString())
                     End With
                     location = "Drawings"
-                    backbutton = " ../Project/ProjectDrawingDetailView.aspx?drawingID=" & assignid.ToString() & _
+                    backbutton = " ../Project/ProjectDrawingDetailView.aspx?drawingID=" & assignid & _
                                 "&oldProjectId=" & oldProjectId & "&newProjectId=" & oDWG.project_id.ToString + " "
                 Case "RFI"
                     With orfi
@@ -440,10 +440,10 @@ Partial Public Class ProjectList
                         .Update_rfi_project(Guid.Parse(Request.QueryString("LogID").ToString()), Request.QueryString("LogID").ToString())
                     End With
                     location = "RFI"
-                    backbutton = " ../Project/ProjectRFIDetailView.aspx?RFI_ID=" & assignid.ToString() & _
+                    backbutton = " ../Project/ProjectRFIDetailView.aspx?RFI_ID=" & assignid & _
                                 "&oldProjectId=" & oldProjectId & "&newProjectId=" & orfi.project_id.ToString + "&Project_Id=" + orfi.project_id.ToString + " "
             End Select
-            jobnumber = prjid.ToString
+            jobnumber = prjid
             onaddr = prjname
             error_message = prjnumber
             ClientScript.RegisterClientScriptBlock(Me.Page.GetType, "_go", "<script language='javascript'>_openAssignedWindowsURL('" & backbutton & "')</script>")
