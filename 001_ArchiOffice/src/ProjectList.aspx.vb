@@ -389,9 +389,6 @@ Partial Public Class ProjectList
     Private Sub Assign_project(ByVal assignid As String, ByVal prjid As String, ByVal prjnumber As String, ByVal prjname As String)
         Dim backbutton As String
         Dim caller As String
-        Dim error_message As String
-        Dim jobnumber As String
-        Dim onaddr As String
         Dim location As String
 
         Try
@@ -443,9 +440,6 @@ Partial Public Class ProjectList
                     backbutton = " ../Project/ProjectRFIDetailView.aspx?RFI_ID=" & assignid & _
                                 "&oldProjectId=" & oldProjectId & "&newProjectId=" & orfi.project_id.ToString + "&Project_Id=" + orfi.project_id.ToString + " "
             End Select
-            jobnumber = prjid
-            onaddr = prjname
-            error_message = prjnumber
             ClientScript.RegisterClientScriptBlock(Me.Page.GetType, "_go", "<script language='javascript'>_openAssignedWindowsURL('" & backbutton & "')</script>")
 
         Catch ex As Exception
