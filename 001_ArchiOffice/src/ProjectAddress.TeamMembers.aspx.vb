@@ -35,7 +35,7 @@ Partial Public Class ProjectAddress : Inherits System.Web.UI.Page
   Protected Sub treeviewPhases_SelectedNodeChanged(sender As Object, e As EventArgs) Handles treeviewPhases.SelectedNodeChanged
     Try
       ' With no selection, nothing is queried and the form is left as it is.
-      If Convert.ToString(treeviewPhases.SelectedValue) = "" Then Exit Sub
+      If treeviewPhases.SelectedValue = "" Then Exit Sub
 
       ' The node's Value is used as the project_phase_id in every query below.
       Dim selectedPhaseNodeSortOrder As String = treeviewPhases.SelectedNode.Value

@@ -770,7 +770,7 @@ Partial Public Class ProjectPhasesJobCodes
             Dim dr As DataRow
             Dim dt As DataTable
 
-            If Convert.ToString(treeviewPhases.SelectedValue) = "" Then
+            If treeviewPhases.SelectedValue = "" Then
                 Exit Sub
             End If
 
