@@ -8,9 +8,9 @@ Public Class SubmittalsSearch
     ' ****************************************************************************************************
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
-        'FZ00262: If Session has expired then display the message and stop the execution of the page. 
+        'If Session has expired then display the message and stop the execution of the page. 
         If Session.Item("ID") <> Session.SessionID Then
-            'FZ00133: Session expired flag 
+            'Session expired flag 
             Me.MaintainScrollPositionOnPostBack = False
             gp_DisplaySessionTimeOutMessage()
             Response.Write(gs_SessionExpireMessageRoot)
@@ -21,26 +21,26 @@ Public Class SubmittalsSearch
         JS.RegisterHiddenField("hdnFlavor", TimeLockRegLic.gs_ProdFlavorFullName)
         JS.RegisterHiddenField("hdnMode", gs_ProductMode)
         Dim ls_Table As String
-        ' FZ00369: Smart search on contact name
+        ' Smart search on contact name
         ls_Table = "submittal_contact"
         txtcontact_id_ft.Attributes.Add("tablename", ls_Table)
         txtcontact_id_ft.Attributes.Add("tablename", ls_Table)
         txtcontact_id_ft.Attributes.Add("HiddenField", "hdncontact_id_ft")
-        ' FZ00381: Smart search on project number/name
+        ' Smart search on project number/name
         ls_Table = "project"
         txtproject_number_ft.Attributes.Add("tablename", ls_Table)
         txtproject_name_ft.Attributes.Add("tablename", ls_Table)
-        ' FZ00349: Smart search on submittal status
+        ' Smart search on submittal status
         ls_Table = "value_lists_values"
         ' Status uses the alias V1, while submittal type uses value_lists_values. Each needs the
         ' matching relation added in fp_SearchSubmittals.
         txtstatus_id_ft.Attributes.Add("tablename", "V1")
         txtsubmittal_type_id_ft.Attributes.Add("tablename", ls_Table)
-        ' FZ00542: Smart search on Submittal type
+        ' Smart search on Submittal type
         Try
             If Not IsPostBack Then
                 '---- get the Security ----
-                ' FZ00717: the security level should NOT be read again if it is already in the session variable.
+                ' The security level should NOT be read again if it is already in the session variable.
                 If Session("ProjectSec") Is Nothing Then
                     ' Security is read once per session and then reused.
                     Session("ProjectSec") = LorleNia.Security.gf_getSecurity(LorleNia.Security.SecModules.Projects)
@@ -85,7 +85,7 @@ Public Class SubmittalsSearch
         ' get the search method
         '------------------------
         ls_focus = ls_Scrsearch_Opion.ClientID.ToUpper
-        ' FZ00355: Implement different search options like for the claims
+        ' New, reduce or extend search, by the button that started it
         If ls_focus = "BTNSEARCH" Then
             fp_SearchSubmittals("NEW")  'search new
         ElseIf ls_focus = "BTNREDUCE" Then
@@ -111,7 +111,7 @@ Public Class SubmittalsSearch
             End If
 
             Dim obj As New Search()
-            ' FZ00456: Implement Smart search ON submittal_type, status
+            ' Smart search on submittal type and status
             obj.ListOfRelation.Add("user_table")
             obj.ListOfRelation.Add("submittal_project")
             obj.ListOfRelation.Add("project")
@@ -119,7 +119,6 @@ Public Class SubmittalsSearch
             obj.ListOfRelation.Add("V1")
             ls_SearchTitles = String.Empty
             ldt_result = Nothing
-            ' FZ00328: Based on code added on SubmittalList
             Dim ls_headerCondition As String
             ls_headerCondition = String.Empty
             ' When this security flag is "0", results are limited to submittals created by the
@@ -145,7 +144,7 @@ Public Class SubmittalsSearch
 
                 ldt_result = obj.SearchResultSet(Me, SubmittalsList.gs_SQL, "submittal", SubmittalsList.gs_JoinClaus, ls_headerCondition, ls_SearchTitles, "EXTEND", "")
 
-                'FL2010090201 - Block the possibility to search on an EMPTY datatable
+                'Block the possibility to search on an EMPTY datatable
                 If Not ldt_result Is Nothing Then
 
                     ' The stored query and table change only when the search returned a table; a
@@ -172,7 +171,7 @@ Public Class SubmittalsSearch
                 End If
 
                 ldt_result = obj.SearchResultSet(Me, SubmittalsList.gs_SQL, "submittal", SubmittalsList.gs_JoinClaus, ls_headerCondition, ls_SearchTitles, "", "")
-                'FL2010090201 - Block the possibility to search on an EMPTY datatable
+                'Block the possibility to search on an EMPTY datatable
                 If Not ldt_result Is Nothing Then
 
                     Session("PreviousSearchQuerySubmittal") = ls_SearchTitles
@@ -219,7 +218,7 @@ Public Class SubmittalsSearch
             Session("SubmittalsSearchFindControlHidden") = obj.PageControlsWithHiddenFields
 
 
-            ' FZ00328: Add the list result to the search form when in report center context
+            ' Add the list result to the search form when in report center context
             If bRequestFromReport Then
 
                 ' The count is taken from ldt_result, which after EXTEND holds the merged rows and

@@ -117,13 +117,11 @@ Public Class SyncOptions
             hdnactionID.Value = Me.ActionID
             hdncontext.Value = Me.strContext
             hdnistwoway.Value = IIf(Me.twoWaysync = True, 1, 0)
-            'start 04022201
 
             Dim strQuery As String = "SELECT user_sync_options.*,CONVERT(varchar,last_sync_contacts,101) + ' ' + LTRIM(substring(convert(varchar(20), last_sync_contacts, 9), 13, 8)) + ' ' + substring(convert(varchar(30),  last_sync_contacts, 9), 25, 2)  AS LastSyncContacts, "
             strQuery &= "CONVERT(varchar,last_sync_events,101) + ' ' + LTRIM(substring(convert(varchar(20), last_sync_events, 9), 13, 8)) + ' ' + substring(convert(varchar(30),  last_sync_events, 9), 25, 2)  AS LastSyncEvents,"
             strQuery &= "CONVERT(varchar,last_sync_emails,101) + ' ' + LTRIM(substring(convert(varchar(20), last_sync_emails, 9), 13, 8)) + ' ' + substring(convert(varchar(30),  last_sync_emails, 9), 25, 2)  AS LastSyncEmails "
             strQuery &= "FROM [user_sync_options] WHERE user_id = '" & Session("gs_user_id").ToString.Trim.Replace("'", "''") & "';"
-            'end 04022201
             Dim dtData As DataTable = TypeHelper.gf_GetDataTable(strQuery)
             If Not dtData Is Nothing AndAlso dtData.Rows.Count > 0 Then
                 If dtData(0).Item("use_sync_flag").ToString = "1" Then
@@ -180,13 +178,12 @@ Public Class SyncOptions
                     hdnSyncFolder.Value = dtData(0).Item("sync_folder") & ""
                     hdnFlagUploadAttachments.Value = dtData(0).Item("flag_upload_attachment_on_server") & ""
 
-                    'Start: 20035644 ( Setting Sync Utility file last modified date to sync Utility MDT field )
+                    ' Setting Sync Utility file last modified date to sync Utility MDT field
                     Try
                         hdnSyncUtilityMDT.Value = File.GetLastWriteTime(Server.MapPath("../Sync/BRINOMEX_SyncApplication.zip")).ToString("MM/dd/yyyy hh:mm:ss")
                     Catch ex As Exception
                         hdnSyncUtilityMDT.Value = "NA"
                     End Try
-                    'End: 20035644 ( Setting Sync Utility file last modified date to sync Utility MDT field )
                     hdnAutoArchiveMails.Value = dtData(0).Item("flag_auto_sync_emails") & ""
                 Else
                     pnlsyncchkoptions.Visible = False

@@ -778,7 +778,7 @@ Public Class TEFilter
 
             T_Data = TypeHelper.gf_GetDataTable(sSQL)
 
-            'Image 660 Following code is added for displaying Project name in the dropdown also
+            'Fill the project name dropdown as well
 
             ddProjectName.DataSource = T_Data
             ddProjectName.DataTextField = "project_name"
