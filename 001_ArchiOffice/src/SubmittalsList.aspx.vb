@@ -61,14 +61,14 @@ Partial Class SubmittalsList
 
         ' get the quick search
         ' quick search on project (Link from project Detail view)
-        Dim qsProject As Integer = If(Request.QueryString("pid") Is Nothing OrElse Request.QueryString("pid").ToString = "", 0, 1)
+        Dim qsProject As Integer = If(Request.QueryString("pid") Is Nothing OrElse Request.QueryString("pid") = "", 0, 1)
         If qsProject Then
             ' Single quotes are doubled because the value is placed inside a quoted SQL literal.
             lcWhereclaus = " WHERE submittal_project.project_id='" & Replace(Request.QueryString("pid"), "'", "''") & "'"
         End If
 
         ' quick search on Contact ID (Link from contact Detail view)
-        Dim qsContact As Integer = If(Request.QueryString("Contact_Id") Is Nothing OrElse Request.QueryString("Contact_Id").ToString = "", 0, 1)
+        Dim qsContact As Integer = If(Request.QueryString("Contact_Id") Is Nothing OrElse Request.QueryString("Contact_Id") = "", 0, 1)
         If qsContact Then
             lcWhereclaus = " WHERE sc1.contact_id='" & Replace(Request.QueryString("Contact_Id"), "'", "''") & "'"
         End If

@@ -269,7 +269,7 @@ Partial Public Class TEDetail
                             End If
                         ElseIf dt_member.Rows(0)(2) IsNot DBNull.Value Then
                             Me.ddRole.SelectedIndex = -1
-                            Me.ddRole.Items.FindByValue(dt_member.Rows(0)(2).ToString.ToString).Selected = True
+                            Me.ddRole.Items.FindByValue(dt_member.Rows(0)(2).ToString).Selected = True
                         End If
 
                     End If

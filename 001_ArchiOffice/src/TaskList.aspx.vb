@@ -58,7 +58,7 @@ Public Class TaskList
         Dim rows As Single
 
         Dim pidvalue As Integer
-        If Request.QueryString("pid") Is Nothing OrElse Request.QueryString("pid").ToString = "" Then
+        If Request.QueryString("pid") Is Nothing OrElse Request.QueryString("pid") = "" Then
             pidvalue = 0
         Else : pidvalue = 1
         End If

@@ -456,7 +456,7 @@ Partial Public Class Time1
             ldt_fromdate = DateTime.Parse(AOCulture.gf_ConvertToSystemDate(txtTEWeek.Text))
 
             If Not String.IsNullOrEmpty(ddEmployee.SelectedValue) And Not ddEmployee.SelectedValue = "00000000-0000-0000-0000-000000000000" Then
-                whereclause = " te.user_id='" & ddEmployee.SelectedValue.ToString.Replace("'", "''") & "'  AND  "
+                whereclause = " te.user_id='" & ddEmployee.SelectedValue.Replace("'", "''") & "'  AND  "
             End If
             whereclause = whereclause & " (te.slip_date >= '" & ldt_fromdate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND te.slip_date <= '" & ldt_fromdate.AddDays(6).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "') AND "
 

@@ -64,7 +64,7 @@ Public Class TransactionDetail
                 ' check if we have a projectid in the qstring, 
                 ' if not then get it from the session
                 If Request.QueryString("ProjectID") IsNot Nothing Then
-                    _projectId = New Guid(Request.QueryString("ProjectID").ToString)
+                    _projectId = New Guid(Request.QueryString("ProjectID"))
                 ElseIf Session("Pid") IsNot Nothing Then
                     _projectId = New Guid(Session("Pid").ToString)
                 End If

@@ -313,7 +313,7 @@ Partial Class UsersDetails
             CType(e.Row.FindControl("ddCommunication"), DropDownList).DataValueField = "communication_type_id"
             CType(e.Row.FindControl("ddCommunication"), DropDownList).DataSource = Me.ViewState("CommunicationDD")
             CType(e.Row.FindControl("ddCommunication"), DropDownList).DataBind()
-            If CType(e.Row.FindControl("ddCommunication"), DropDownList).Text.ToString <> "" Then CType(e.Row.FindControl("ddCommunication"), DropDownList).SelectedValue = e.Row.Cells(0).Text
+            If CType(e.Row.FindControl("ddCommunication"), DropDownList).Text <> "" Then CType(e.Row.FindControl("ddCommunication"), DropDownList).SelectedValue = e.Row.Cells(0).Text
             CType(e.Row.FindControl("cmd_CommType"), System.Web.UI.WebControls.ImageButton).ImageUrl = "../images/" & System.Enum.GetName(GetType(pref_communication_types.Image_Type_Vale), CInt(IIf(e.Row.Cells(8).Text.Replace("&nbsp;", "") & "" = "", 0, e.Row.Cells(8).Text))).Replace("__", ".")
             If lsAddedRecord & "" <> "" AndAlso lsAddedRecord = e.Row.Cells(1).Text Then lsAddedRecord = e.Row.RowIndex
             If CType(e.Row.FindControl("ddCommunication"), DropDownList).SelectedItem IsNot Nothing AndAlso CType(e.Row.FindControl("ddCommunication"), DropDownList).SelectedValue = "00000002-0000-0000-0000-000000000000" Then
@@ -343,12 +343,12 @@ Partial Class UsersDetails
         Dim gvr As GridViewRow = TryCast(ddl.Parent.Parent, GridViewRow)
         Dim lsImage As String
 
-        lsImage = mdlData.gf_ExecuteQueryScalar("Select item_image FROM pref_communication_types where communication_type_id='" & Replace(ddl.SelectedItem.Value.ToString, "'", "''") & "'", Session.Item("cnGlobal"))
+        lsImage = mdlData.gf_ExecuteQueryScalar("Select item_image FROM pref_communication_types where communication_type_id='" & Replace(ddl.SelectedItem.Value, "'", "''") & "'", Session.Item("cnGlobal"))
 
 
         If gvr.RowType = DataControlRowType.DataRow Then
             CType(gvr.FindControl("cmd_CommType"), ImageButton).ImageUrl = "../images/" & System.Enum.GetName(GetType(pref_communication_types.Image_Type_Vale), CInt(IIf(lsImage.Replace("&nbsp;", "") & "" = "", 0, lsImage))).Replace("__", ".")
-            gvr.Cells(9).Text = CType(Me.ViewState("CommunicationDD"), DataTable).Select("communication_type_id ='" & ddl.SelectedItem.Value.ToString & "'")(0).Item("system_type_id").ToString
+            gvr.Cells(9).Text = CType(Me.ViewState("CommunicationDD"), DataTable).Select("communication_type_id ='" & ddl.SelectedItem.Value & "'")(0).Item("system_type_id").ToString
         End If
     End Sub
 
@@ -357,11 +357,11 @@ Partial Class UsersDetails
         Dim gvr As GridViewRow = TryCast(ddl.Parent.Parent, GridViewRow)
         Dim lsImage As String
 
-        lsImage = mdlData.gf_ExecuteQueryScalar("Select item_image FROM pref_communication_types where communication_type_id='" & Replace(ddl.SelectedItem.Value.ToString, "'", "''") & "'", Session.Item("cnGlobal"))
+        lsImage = mdlData.gf_ExecuteQueryScalar("Select item_image FROM pref_communication_types where communication_type_id='" & Replace(ddl.SelectedItem.Value, "'", "''") & "'", Session.Item("cnGlobal"))
 
 
         If gvr.RowType = DataControlRowType.Footer Then
-            gvr.Cells(9).Text = CType(Me.ViewState("CommunicationDD"), DataTable).Select("communication_type_id ='" & ddl.SelectedItem.Value.ToString & "'")(0).Item("system_type_id").ToString
+            gvr.Cells(9).Text = CType(Me.ViewState("CommunicationDD"), DataTable).Select("communication_type_id ='" & ddl.SelectedItem.Value & "'")(0).Item("system_type_id").ToString
         End If
     End Sub
 
@@ -577,14 +577,14 @@ Partial Class UsersDetails
         Dim ObjCommDetails As New ContactCommunicationDetails
         'Updating the record of Communication Details
         For i = 0 To gridContactCommunication.Rows.Count - 1
-            If gridContactCommunication.Rows(i).Cells(1).Text.ToString.Trim = "" Then
+            If gridContactCommunication.Rows(i).Cells(1).Text.Trim = "" Then
                 Continue For
             End If
             Dim row As GridViewRow = gridContactCommunication.Rows(i)
             Dim ddlcomm As DropDownList = row.FindControl("ddCommunication")
             Dim txt_desc As TextBox = row.FindControl("txtDescription")
             Dim txtExt As TextBox = row.FindControl("txtExtension")
-            ObjCommDetails.communication_id = Guid.Parse(gridContactCommunication.Rows(i).Cells(1).Text.ToString)
+            ObjCommDetails.communication_id = Guid.Parse(gridContactCommunication.Rows(i).Cells(1).Text)
             ObjCommDetails.communication_type_id = Guid.Parse(ddlcomm.SelectedItem.Value)
             ObjCommDetails.contact_id = Guid.Parse(Me.ViewState("Contact_id"))
             ObjCommDetails.description = txt_desc.Text

@@ -268,7 +268,7 @@ Partial Class UsersOtherOptions
             If Not dTable.Rows(0).Item("flag_maintain_state") Is DBNull.Value Then
                 chkMaintainState.Checked = CType(dTable.Rows(0).Item("flag_maintain_state"), Boolean)
             End If
-            chkShowColorScheme.Checked = Document.Show_document_colorScheme(gridUser.SelectedItem.Cells(0).Text.ToString)
+            chkShowColorScheme.Checked = Document.Show_document_colorScheme(gridUser.SelectedItem.Cells(0).Text)
 
             If gridUser.SelectedItem.Cells(12).Text.Trim <> "" And Not gridUser.SelectedItem.Cells(12).Text.Trim = "&nbsp;" Then
                 hdnIsLinked.Value = CStr(True)
@@ -319,7 +319,7 @@ Partial Class UsersOtherOptions
         dRow.todo_look_ahead = CInt(If(String.IsNullOrEmpty(txtTodoLookAhead.Text), "0", txtTodoLookAhead.Text))
 
         dRow.flag_maintain_state = CByte(Math.Abs(CInt(chkMaintainState.Checked)))
-        gf_WriteSettings("", "DocumentColorScheme|" & gridUser.SelectedItem.Cells(0).Text.ToString, CStr(Math.Abs(CInt(chkShowColorScheme.Checked))))
+        gf_WriteSettings("", "DocumentColorScheme|" & gridUser.SelectedItem.Cells(0).Text, CStr(Math.Abs(CInt(chkShowColorScheme.Checked))))
 
         dRow.Update_users(Guid.Parse(gridUser.SelectedItem.Cells(0).Text))
 

@@ -299,8 +299,8 @@ Public Class UsersSecurity
         If flag = "Row" Then
             If Not hdnSelRowId.Value Is Nothing Then
                 strSplit = hdnSelRowId.Value.Split("^")
-                Session("gridUser_SelectedUserID") = CType(strSplit(0), String)
-                gridUser.SelectedIndex = Convert.ToInt32(CType(strSplit(2), String)) - 1
+                Session("gridUser_SelectedUserID") = strSplit(0)
+                gridUser.SelectedIndex = Convert.ToInt32(strSplit(2)) - 1
                 Session("gridUser_SelectedIndex") = gridUser.SelectedIndex
             End If
         Else

@@ -215,7 +215,7 @@ Partial Public Class WorkGroupSecurity
             DirectCast(e.Item.FindControl("chkDefault"), System.Web.UI.WebControls.CheckBox).Attributes.Add("onclick", "fnCheckUnCheck(this.id);fpSetRowChangedState(this);")
             DirectCast(e.Item.FindControl("txtname"), TextBox).Attributes.Add("onchange", "fpSetRowChangedState(this)")
             'Focus record after add
-            If CStr(lsAddedRecord & "") <> "" AndAlso lsAddedRecord = e.Item.Cells(0).Text Then
+            If lsAddedRecord & "" <> "" AndAlso lsAddedRecord = e.Item.Cells(0).Text Then
                 ' Swaps the saved id for the row index so btnAddRecord_Click can select the new
                 ' row after rebinding.
                 lsAddedRecord = e.Item.ItemIndex
