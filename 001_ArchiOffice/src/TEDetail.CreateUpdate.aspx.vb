@@ -21,7 +21,7 @@ Partial Public Class TEDetail
             '*** Create new empty List used to save the Custom BO Params 
             Dim _newParamList As New ArrayList
             Dim _IsUpdate As Boolean = True
-            Dim noProjectName As Boolean = False
+            Dim isIncomplete As Boolean = False
             Dim IsTimeSlip As Boolean
             Dim StoredState As BoState
 
@@ -81,7 +81,7 @@ Partial Public Class TEDetail
                 _newParamList.Add("slip_type_id")
 
                 ' Every missing required piece (employee, phase, job code, hours, rate, expense
-                ' type, zero total, project) sets noProjectName, which marks the slip Incomplete.
+                ' type, zero total, project) sets isIncomplete, which marks the slip Incomplete.
                 ' Cleared values are written back only for existing slips; a new slip just leaves
                 ' them unset.
                 If (HiddenEmpName.Value.Trim() <> "" AndAlso HiddenEmpName.Value <> Guid.Empty.ToString()) Then
@@ -90,7 +90,7 @@ Partial Public Class TEDetail
                     _timeexpObj.clc_display_user_name = txtEmpName.Text
                     _newParamList.Add("clc_display_user_name")
                 Else
-                    noProjectName = True
+                    isIncomplete = True
                     If _timeexpObj.State = BoState.Old Then
                         _timeexpObj.user_id = Guid.Empty
                         _newParamList.Add("user_id")
@@ -115,7 +115,7 @@ Partial Public Class TEDetail
                         _timeexpObj.old_phase_id = Guid.Parse(hdnOldPhaseID.Value)
                     End If
                 Else
-                    noProjectName = True
+                    isIncomplete = True
                     If _timeexpObj.State = BoState.Old Then
                         _timeexpObj.phase_id = Nothing
                         _newParamList.Add("phase_id")
@@ -132,7 +132,7 @@ Partial Public Class TEDetail
                     _newParamList.Add("clc_display_jobcodename")
 
                 Else
-                    noProjectName = True
+                    isIncomplete = True
                     If _timeexpObj.State = BoState.Old Then
                         _timeexpObj.job_code_id = Guid.Empty
                         _newParamList.Add("job_code_id")
@@ -146,7 +146,7 @@ Partial Public Class TEDetail
                     Decimal.TryParse(txtHours.Text, _timeexpObj.hours)
                     _newParamList.Add("hours")
                 Else
-                    noProjectName = True
+                    isIncomplete = True
                     _timeexpObj.hours = 0
                     _newParamList.Add("hours")
                 End If
@@ -251,7 +251,7 @@ Partial Public Class TEDetail
                     _timeexpObj.bill_rate = AOCulture.gf_ConvertAOCurrencyFormatedValueToSystemDecimalValue(txtRate.Text)
                     _newParamList.Add("bill_rate")
                 Else
-                    noProjectName = True
+                    isIncomplete = True
                     _timeexpObj.bill_rate = 0
                     _newParamList.Add("bill_rate")
                 End If
@@ -284,7 +284,7 @@ Partial Public Class TEDetail
                             _timeexpObj.clc_slip_code = Nothing
                             _newParamList.Add("clc_slip_code")
                         End If
-                        noProjectName = True
+                        isIncomplete = True
                     Else
                         _timeexpObj.account_code_id = Guid.Parse(ddExpenseType.SelectedValue)
                         _newParamList.Add("account_code_id")
@@ -387,7 +387,7 @@ Partial Public Class TEDetail
 
                 ' A zero total also marks the slip incomplete.
                 If _timeexpObj.total = 0 Then
-                    noProjectName = True
+                    isIncomplete = True
                 End If
 
                 ' A task is saved only when the task feature flag in Hiddenusertaskfortask is "1".
@@ -423,13 +423,13 @@ Partial Public Class TEDetail
                 ' incomplete.
                 If Not TimeAndExpense.gf_setProjectInfo(HiddenProjectName.Value, _timeexpObj, _newParamList) Then
 
-                    noProjectName = True
+                    isIncomplete = True
 
                 End If
                 ' Incomplete always wins. A complete slip is then overridden by charge status -1
                 ' (Hold) or 0 (No Charge). These image paths double as the status key: the
                 ' approval check below compares against the same strings.
-                If (noProjectName = True) Then
+                If (isIncomplete = True) Then
 
                     _timeexpObj.completion_image = "../AO_Images/slip_incomplete.png"
                     _newParamList.Add("completion_image")

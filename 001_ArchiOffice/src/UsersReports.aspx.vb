@@ -231,12 +231,12 @@ Partial Public Class UsersReports
     Private Sub fp_gridRowSelect(Optional ByVal flag As String = "N")
         If flag = "Row" Then
             If hdnSelRowId.Value IsNot Nothing Then
-                Dim aIdeb() As String
+                Dim rowIdParts() As String
                 ' The first part is the user ID and the third is a 1-based row number, so at least
                 ' three '^' parts are required.
-                aIdeb = hdnSelRowId.Value.Split("^")
-                Session("gridUser_SelectedUserID") = aIdeb(0)
-                gridUser.SelectedIndex = Convert.ToInt32(aIdeb(2)) - 1
+                rowIdParts = hdnSelRowId.Value.Split("^")
+                Session("gridUser_SelectedUserID") = rowIdParts(0)
+                gridUser.SelectedIndex = Convert.ToInt32(rowIdParts(2)) - 1
                 Session("gridUser_SelectedIndex") = gridUser.SelectedIndex
             End If
         Else
