@@ -72,7 +72,6 @@ Partial Public Class TEDetail
       Session("_timeExpObj") = New Time_Expense
       'set panel fields to initial state ( Default values)
       fp_InitilizeControl()
-      '''Vi-346
       setUserName()
 
     Catch ex As Exception
@@ -291,12 +290,10 @@ Partial Public Class TEDetail
     Dim fullPath As String = System.IO.Path.GetFullPath(filePath)
     Return fullPath.StartsWith(basePath, StringComparison.OrdinalIgnoreCase)
   End Function
-  '''Vi-369
   Private Sub MarkSlipasBilled()
     Try
 
       _timeexpenseObj = Session("_timeExpObj")
-      '''Vi-392
       If _timeexpenseObj Is Nothing OrElse _timeexpenseObj.State = BoState.New Then Exit Sub
       Dim SqlQuery As String
       Dim list As New ArrayList

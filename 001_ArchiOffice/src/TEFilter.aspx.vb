@@ -788,7 +788,6 @@ Public Class TEFilter
             ddProjectName.Items.Insert(0, l_li)
 
 
-            'end of image 660 code changes
             Dim dtView As DataView = T_Data.DefaultView
             dtView.Sort = "project_number asc"
             T_Data = dtView.ToTable
