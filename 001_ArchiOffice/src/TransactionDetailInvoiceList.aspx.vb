@@ -165,8 +165,7 @@ Public Class TransactionDetailInvoiceList
 
     Shared Sub setTransactionControlData(ByRef _transaction As Transaction, ByRef panelcontrol As Panel)
         On Error Resume Next
-        Dim tTransaction = _transaction
-        tTransaction.clc_amount_remaining = Math.Abs(If(_transaction.amount, 0)) - _transaction.TransactionItems.Where(Function(t) t.State <> BoState.Deleted).Sum(Function(t) If(t.amount, 0))
+        _transaction.clc_amount_remaining = Math.Abs(If(_transaction.amount, 0)) - _transaction.TransactionItems.Where(Function(t) t.State <> BoState.Deleted).Sum(Function(t) If(t.amount, 0))
         Dim ctrlObj As Object
         ctrlObj = panelcontrol.FindControl("_transDate")
 
