@@ -103,7 +103,7 @@ Partial Public Class TEDetail
         ddChargeStatus.Items.FindByValue(_timeexpenseObj.charge_status_id).Selected = True
         ' This overrides the earlier setting: only slip_type_id 1 counts as time, so any other
         ' type ends as not time.
-        _istime = If(_timeexpenseObj.slip_type_id = Double.Parse("1"), True, False)
+        _istime = If(_timeexpenseObj.slip_type_id = 1, True, False)
 
         imgSlipstatus.ImageUrl = If(_timeexpenseObj.completion_image.Trim() <> "", _timeexpenseObj.completion_image, "../AO_Images/slip_incomplete.png")
 
