@@ -53,7 +53,7 @@ Public Class ContextReportLanding
                 Dim lv_ParamColl As Specialized.NameValueCollection
 
                 'Get params
-                lv_Params = CType(Request.QueryString("ReportCenterReportInfo"), String)
+                lv_Params = Request.QueryString("ReportCenterReportInfo")
                 ' Response.End aborts the request thread. That abort passes through the Catch
                 ' below, so gp_ExceptionHandler also sees it.
                 If lv_Params Is Nothing Then

@@ -195,7 +195,7 @@ Partial Public Class Reports
 
 
                 'Use the last saved user level selection for printing option.
-                Dim sKey As String = tvStandardReports.SelectedNode.Value.ToString & "_" & Session("gs_user_id")
+                Dim sKey As String = tvStandardReports.SelectedNode.Value & "_" & Session("gs_user_id")
                 Dim sSection As String = "REPORTVIEWOPTION"
                 Dim sValue As String = gf_GetSettings(sKey, sSection, "", "String")
 

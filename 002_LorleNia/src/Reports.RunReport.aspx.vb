@@ -29,7 +29,7 @@ Partial Class Reports
 
         ' These session values are set before any query runs. The "VIEWER" default is replaced by
         ' the chosen option once the report loads.
-        Session("isCustomReport") = CType(ViewState("isCustomReport"), Object)
+        Session("isCustomReport") = ViewState("isCustomReport")
         Session("CalledFrom") = "Reports"
         Session("ViewOption") = "VIEWER"
 
@@ -424,7 +424,7 @@ Partial Class Reports
                             If dv.Table.Columns(0).DataType = Type.GetType("System.Int32") Then
                                 ' An Int32 first column is compared with '0', so only a row with
                                 ' id 0 would still match.
-                                sCurrentfoundSetIDs = sColumnName & " IN ('" & CType(0, [Int32]) & "')"
+                                sCurrentfoundSetIDs = sColumnName & " IN ('" & 0 & "')"
                             Else
                                 sCurrentfoundSetIDs = sColumnName & " IN ('')"
                             End If

@@ -278,7 +278,7 @@ Public Class Search
             End If
         ElseIf controlType = "RadioButtonList" Then
             Dim chk As RadioButtonList = CType(scontrol, RadioButtonList)
-            Return lf_GetWhareClausValue(chk.ID.Substring(3), chk.SelectedValue.ToString(), _
+            Return lf_GetWhareClausValue(chk.ID.Substring(3), chk.SelectedValue, _
                                          tablename, chk.Attributes("tablename"), chk.Attributes("MatchType"), chk.ID)
         ElseIf controlType = "datetimerangeselector_ascx" Then
             Dim dateControl As DateTimeRangeSelector = CType(scontrol, DateTimeRangeSelector)
@@ -826,7 +826,7 @@ Public Class Search
 
         For Each controlId As String In PreviousFieldsValues.Keys
             If Not mainpanel.FindControl(controlId) Is Nothing Then
-                Dim controltype As String = mainpanel.FindControl(controlId).GetType.Name.ToString.ToUpper
+                Dim controltype As String = mainpanel.FindControl(controlId).GetType.Name.ToUpper
                 If controltype = "TEXTBOX" Then
                     If Not PreviousHiddenFieldsValues Is Nothing AndAlso PreviousHiddenFieldsValues.ContainsKey(controlId) Then
                         CType(mainpanel.FindControl(controlId), TextBox).Text = PreviousHiddenFieldsValues(controlId)

@@ -395,7 +395,7 @@ Partial Public Class report
         If ls_ReportID = "00000028-0000-0000-0000-000000000000" Or ls_ReportID = "00000092-0000-0000-0000-000000000000" Or ls_Parent_report_id = "00000028-0000-0000-0000-000000000000" Or ls_Parent_report_id = "00000092-0000-0000-0000-000000000000" Then
             ls_ReportSQLQuery = ls_ReportSQLQuery.Replace("@FromDate", "'" + gf_GetUniversalSQLDateFormat(ls_formulaValue(3).Replace(ControlChars.Quote, "").Replace("'", "''")) + "'").Replace("@ToDate", "'" + gf_GetUniversalSQLDateFormat(ls_formulaValue(4).Replace(ControlChars.Quote, "").Replace("'", "''")) + "'")
         ElseIf ls_ReportID = "00000119-0000-0000-0000-000000000000" Then
-            ls_ReportSQLQuery = ls_ReportSQLQuery.Replace("@PROJID", "'" + ls_formulaValue(0).ToString.Replace("'", "''") + "'")
+            ls_ReportSQLQuery = ls_ReportSQLQuery.Replace("@PROJID", "'" + ls_formulaValue(0).Replace("'", "''") + "'")
             ls_formulaValue = Nothing
         End If
 
