@@ -878,7 +878,6 @@ Public Class Time_Expense
             Dim tDataRow As Object
             For Each tDataRow In daTimeExpense.Tables(0).Rows
                 Try
-                    Dim updateApproveTag As String = String.Empty
                     checkapprovebool = False
 
                     ' billed or draft slips may only be billed or unbilled

@@ -160,11 +160,7 @@ Public Class chart_categories
 
 
         Dim objData As New SQLNative
-        Dim p_int_Records As Integer
-
-        p_int_Records = objData.ExecuteSql(p_sSQL, False)
-
-        Return p_int_Records
+        Return objData.ExecuteSql(p_sSQL, False)
 
     End Function
 

@@ -158,9 +158,8 @@ Public Class note
     Public Function Delete_note(ByVal p_id As Guid) As Boolean
         Dim strSQl As String = "DELETE FROM note WHERE note_id = '" & p_id.ToString & "';"
         Dim data As New SQLNative
-        Dim retval As Integer = data.ExecuteSql(strSQl, False)
         ' The Integer from ExecuteSql converts to Boolean: any nonzero value gives True and zero
         ' gives False.
-        Return retval
+        Return data.ExecuteSql(strSQl, False)
     End Function
 End Class

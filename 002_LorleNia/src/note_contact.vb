@@ -87,9 +87,8 @@ Public Class note_contact
     Public Function Delete_note_contact(ByVal p_id As Guid) As Boolean
         Dim strSQl As String = "DELETE FROM note_contact WHERE note_contact_id = '" & p_id.ToString & "';"
         Dim data As New SQLNative
-        Dim retval As Integer = data.ExecuteSql(strSQl, False)
         ' Any nonzero value from ExecuteSql becomes True and zero becomes False.
-        Return retval
+        Return data.ExecuteSql(strSQl, False)
     End Function
     ''' <summary>
     ''' This removes every link between this note and this contact, whatever their note_contact_id.

@@ -109,8 +109,7 @@ Public Class note_project
         End If
 
         Dim data As New SQLNative
-        Dim retval As Integer = data.ExecuteSql(strSQl, False)
         ' Any nonzero value from ExecuteSql gives True and zero gives False.
-        Return retval
+        Return data.ExecuteSql(strSQl, False)
     End Function
 End Class

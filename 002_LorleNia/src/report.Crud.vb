@@ -869,16 +869,13 @@ Partial Public Class report
     Shared Function GetReportName(ByVal rpID As String) As String
 
         Dim sSql As String
-        Dim myResult As Object
         Dim myNativeSQL As New SQLNative
 
         ' CASE picks title only when flag_system = 0 and IsCustom = 1. With flag_system 1, or
         ' IsCustom NULL, it returns name. Single quotes in the id are doubled so it stays one
         ' literal.
         sSql = "select Case WHEN flag_system=0 AND IsCustom =1 THEN title else name END AS name from report where report_id='" & Replace(rpID, "'", "''") & "';"
-        myResult = myNativeSQL.ExecuteScalar(sSql)
-
-        Return myResult
+        Return myNativeSQL.ExecuteScalar(sSql)
     End Function
     ''' <summary>
     ''' Matches on the name column only, not on the title that GetReportName returns for custom

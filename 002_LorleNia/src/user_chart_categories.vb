@@ -132,11 +132,7 @@ Public Class user_chart_categories
 
 
         Dim objData As New SQLNative
-        Dim p_int_Records As Integer
-
-        p_int_Records = objData.ExecuteSql(p_sSQL, False)
-
-        Return p_int_Records
+        Return objData.ExecuteSql(p_sSQL, False)
 
     End Function
 
@@ -151,11 +147,7 @@ Public Class user_chart_categories
 
 
         Dim objData As New SQLNative
-        Dim p_int_Records As Integer
-
-        p_int_Records = objData.ExecuteSql(p_sSQL, False)
-
-        Return p_int_Records
+        Return objData.ExecuteSql(p_sSQL, False)
 
     End Function
 End Class

@@ -477,11 +477,7 @@ Public Class user_sync_options
 
 
         Dim objData As New SQLNative
-        Dim p_int_Records As Integer
-
-        p_int_Records = objData.ExecuteSql(p_sSQL, False)
-
-        Return p_int_Records
+        Return objData.ExecuteSql(p_sSQL, False)
 
     End Function
 
