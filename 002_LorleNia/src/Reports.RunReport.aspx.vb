@@ -33,7 +33,7 @@ Partial Class Reports
         Session("CalledFrom") = "Reports"
         Session("ViewOption") = "VIEWER"
 
-        Dim s2B4SaveSort1 As String
+        Dim sFirstSort As String
         Dim sSortSllcted As String = ""
         Dim sAddressToUse As String = ""
 
@@ -106,11 +106,11 @@ Partial Class Reports
 
                 Dim RP As New report
 
-                ' If the sort list is empty, s2B4SaveSort1 stays Nothing when passed to
+                ' If the sort list is empty, sFirstSort stays Nothing when passed to
                 ' Load_report.
                 If firstSortDD.Items.Count > 0 Then
 
-                    s2B4SaveSort1 = firstSortDD.SelectedItem.ToString
+                    sFirstSort = firstSortDD.SelectedItem.ToString
                     sSortSllcted = sSortSllcted & firstSortDD.SelectedItem.ToString & ","
 
                 End If
@@ -152,16 +152,16 @@ Partial Class Reports
 
                 Dim x As Integer
                 Dim sfirst As Integer = 0
-                Dim firstMinus1 As Integer
+                Dim iRowChecked As Integer
 
                 If chkAddressToUse.Checked Then
                     For x = 0 To gridAddressToUse.Rows.Count - 1
                         ' CInt(True) is -1 and CInt(False) is 0. The comparison with True converts
                         ' back, so only checked rows are added. sAddressToUse ends up like
                         ' "Home,Work,".
-                        firstMinus1 = CInt(CType(gridAddressToUse.Rows(x).FindControl("chked"), CheckBox).Checked)
+                        iRowChecked = CInt(CType(gridAddressToUse.Rows(x).FindControl("chked"), CheckBox).Checked)
 
-                        If firstMinus1 = True Then
+                        If iRowChecked = True Then
 
                             sAddressToUse = sAddressToUse + CType(gridAddressToUse.Rows(x).FindControl("lblAddressToUse"), Label).Text + ","
 
@@ -556,7 +556,7 @@ Partial Class Reports
                     'END selectCase
 
                     Dim sReportName As String = ""
-                    sReportName = RP.Load_report(sConstraint, iCount, aReplaceFields, aReplaceParameters, bConstraint, s2B4SaveSort1, False, sCurrentReportCenterSession, "", "", "")
+                    sReportName = RP.Load_report(sConstraint, iCount, aReplaceFields, aReplaceParameters, bConstraint, sFirstSort, False, sCurrentReportCenterSession, "", "", "")
                     ' The document is stored under a key built from the report's display name.
                     ' Running another report with the same name replaces the earlier one, and
                     ' ReportView.aspx finds it through the URL-encoded key.

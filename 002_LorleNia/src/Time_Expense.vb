@@ -868,7 +868,7 @@ Public Class Time_Expense
             Dim oTE As Object = Nothing
             Dim recalcactualhours As New List(Of Guid)
             Dim checkapprovebool As Boolean = False
-            Dim modifyApproveImage As Boolean = False
+            Dim useTasksForTime As Boolean = False
             Dim bFlagUserCanEditTimeRate As Boolean = Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "edit_time_rate")
             Dim bFlagUserCanEditExpRate As Boolean = Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "edit_expense_rate")
             Dim originalPhaseId As Guid
@@ -955,7 +955,7 @@ Public Class Time_Expense
                                 Guid.TryParse(tDataRow("task_id").ToString, tempID)
                                 If Not (tempID = Guid.Empty) Then
                                     newTaskID = checkForTask(sender, tempID, params.NewProjectID, originalPhaseId, taskTypeID)
-                                    modifyApproveImage = True
+                                    useTasksForTime = True
                                 End If
                                 ' add the task type to the phase if it is missing
                                 If Not (originalPhaseId = Guid.Empty OrElse taskTypeID = Guid.Empty) Then
@@ -1278,8 +1278,8 @@ Public Class Time_Expense
             teAdapter.Update(daTimeExpense)
 
             ' tasks were copied to the new project: the project now uses tasks for time
-            If modifyApproveImage Then
-                modifyApproveImage = False
+            If useTasksForTime Then
+                useTasksForTime = False
                 gf_ExecuteQuery(CType(sender.Session("cnGlobal"), System.Data.SqlClient.SqlConnection), _
                                 "update project set flag_use_tasks_for_time=1 where project_id='" & params.NewProjectID.ToString() & "'")
             End If

@@ -45,9 +45,9 @@ Public Class report_file
         End Set
     End Property
     ' Report file code. e.g dr00280.rpt
-    Public Property az As String
+    Public Property report_file As String
         Get
-            ' az reads and writes the report_file column.
+            ' Reads and writes the report_file column.
             Return _report_file
         End Get
         Set(value As String)
