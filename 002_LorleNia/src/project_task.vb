@@ -937,8 +937,8 @@ Public Class project_task
     ''' </summary>
     ''' <param name="parentTaskId"></param>
     ''' <remarks></remarks>
-    Public Function UpdateParentTask(ByVal parentTaskId As Guid) As Double()
-        ' Read-only despite the name: returns {hours, amount} of the direct children. NULL or
+    Public Function GetChildTaskBudgetTotals(ByVal parentTaskId As Guid) As Double()
+        ' Read-only: returns {hours, amount} of the direct children. NULL or
         ' non-numeric budgets are skipped, and with no children the result is {0, 0}.
         Dim taskHours As Double = 0
         Dim taskAmount As Double = 0
