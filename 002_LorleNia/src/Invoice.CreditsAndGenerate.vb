@@ -314,8 +314,8 @@ Partial Public Class Invoice
         End Try
     End Function
 
-    ' Carried over from 001 (its callers pass the permission and custom invoice number), with
-    ' 001's launcher gf_PreviewInvoice below, which opens the Report Center on the invoice.
+    ' Called from 001's pages, which pass the permission and custom invoice number. The
+    ' launcher gf_PreviewInvoice below opens the Report Center on the invoice.
     ''' <summary>
     ''' Builds the Invoice from the project's project_bill row and passes it to gf_CreateInvoice.
     ''' Any exception, including a pProjId that is not a GUID or a missing session user, returns "".
