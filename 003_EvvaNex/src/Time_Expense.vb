@@ -279,7 +279,7 @@ Public Class Time_Expense
         Dim dt As New DataTable
         Dim conn2 As New SqlConnection(_connectionString)
         Dim dtProject As New DataTable
-        Dim phaseActualHoursNotSet As Boolean
+        Dim slipIncomplete As Boolean
 
         Dim fromPhaseId As Guid
         Dim toPhaseId As Guid
@@ -510,13 +510,13 @@ Public Class Time_Expense
 
             ' Phase, job code and task names are copied onto the slip for display. Each stays null
             ' when its ID is empty.
-            Dim varPreviousPhaseResult As Object = DBNull.Value
+            Dim varPhaseResult As Object = DBNull.Value
             If Not Phase_ID = Guid.Empty Then
-                varPreviousPhaseResult = gf_ExecuteQueryScalar("SELECT phase_name FROM project_phase WHERE project_phase_id = '" & Phase_ID.ToString() & "'", conn2)
+                varPhaseResult = gf_ExecuteQueryScalar("SELECT phase_name FROM project_phase WHERE project_phase_id = '" & Phase_ID.ToString() & "'", conn2)
             End If
 
             pCmd.Parameters.Add("@clc_display_phasename", SqlDbType.NVarChar)
-            pCmd.Parameters("@clc_display_phasename").Value = varPreviousPhaseResult
+            pCmd.Parameters("@clc_display_phasename").Value = varPhaseResult
 
             pCmd.Parameters.Add("@job_code_id", SqlDbType.UniqueIdentifier)
             pCmd.Parameters("@job_code_id").Value = If(Not ProjectJobCode_ID = Guid.Empty, ProjectJobCode_ID, DBNull.Value)
@@ -608,7 +608,7 @@ Public Class Time_Expense
             ' write and the method returns 0.
             If Employee_ID = Guid.Empty OrElse Project_ID = Guid.Empty OrElse Phase_ID = Guid.Empty OrElse ProjectJobCode_ID = Guid.Empty Then
 
-                phaseActualHoursNotSet = True
+                slipIncomplete = True
             Else
                 dtProject = gf_GetDataTable("select ISNULL(flag_use_tasks_for_time, 0) AS flag_use_tasks_for_time, isnull(flag_slip_approval,0) as flag_slip_approval, project_Name,Project_Number from project where project_id='" & Project_ID.ToString() & "'", conn2)
                 If dtProject Is Nothing OrElse dtProject.Rows.Count = 0 Then
@@ -619,15 +619,15 @@ Public Class Time_Expense
             ' Zero hours, a zero bill rate, or an expense slip without an account code also make
             ' the slip incomplete.
             If TEHours = 0 Then
-                phaseActualHoursNotSet = True
+                slipIncomplete = True
             End If
 
             If TEBillRate = 0 Then
-                phaseActualHoursNotSet = True
+                slipIncomplete = True
             End If
 
             If _isExpSlip AndAlso account_code_id = Guid.Empty Then
-                phaseActualHoursNotSet = True
+                slipIncomplete = True
             End If
 
             Dim oldCompletionsImage As String = gf_ExecuteQueryScalar("SELECT completion_image FROM time_expense WHERE time_expense_id = '" & TEID.ToString() & "'", conn2)
@@ -646,7 +646,7 @@ Public Class Time_Expense
             ' when TECharge is 0. An updated slip follows its previous image below. Every path
             ' adds @completion_image exactly once, and it is read back after the write to set
             ' slipStatus.
-            If phaseActualHoursNotSet Then
+            If slipIncomplete Then
 
                 pCmd.Parameters.Add("@completion_image", SqlDbType.NVarChar)
                 pCmd.Parameters("@completion_image").Value = "../AO_Images/slip_incomplete.png"
@@ -1010,7 +1010,7 @@ Public Class Time_Expense
         Try
             Dim dtSlip As New DataTable
             Dim RateType As Int16
-            Dim DBTax1, DBTax2, _taxRate As Decimal
+            Dim DBTax1, DBTax2, taxAmount As Decimal
 
             Dim TaxMethod As String = String.Empty
 
@@ -1044,13 +1044,13 @@ Public Class Time_Expense
             ' method but no_tax adds 10, and two_rates adds 16 more, giving 226. With no stored
             ' row both taxes are 0, so total_with_tax equals total.
             If (Not TaxMethod.ToUpper = "NO_TAX") Then
-                _taxRate = DBTax1 * pCmd.Parameters("@total").Value
+                taxAmount = DBTax1 * pCmd.Parameters("@total").Value
             End If
             If TaxMethod.ToUpper = "TWO_RATES" Then
-                _taxRate += (DBTax2 * pCmd.Parameters("@total").Value)
+                taxAmount += (DBTax2 * pCmd.Parameters("@total").Value)
             End If
 
-            pCmd.Parameters("@total_with_tax").Value = pCmd.Parameters("@total").Value + _taxRate
+            pCmd.Parameters("@total_with_tax").Value = pCmd.Parameters("@total").Value + taxAmount
             pCmd.Parameters("@total").Value = Math.Round(pCmd.Parameters("@total").Value, 3)
             pCmd.Parameters("@total_with_tax").Value = Math.Round(pCmd.Parameters("@total_with_tax").Value, 3)
 
