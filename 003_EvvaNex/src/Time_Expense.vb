@@ -795,7 +795,7 @@ Public Class Time_Expense
             Else
 
                 pCmd.Parameters.Add("@time_expense_id", SqlDbType.UniqueIdentifier)
-                pCmd.Parameters("@time_expense_id").Value = Guid.Parse(TEID.ToString())
+                pCmd.Parameters("@time_expense_id").Value = TEID
 
                 Result = gf_ExecuteQueryScalar("SELECT COUNT(time_expense_id) FROM time_expense WHERE time_expense_id='" & TEID.ToString() & "'", conn2)
                 If Result = "0" Then
