@@ -1008,9 +1008,9 @@ namespace AOConvert
                 ManagementObjectSearcher moSearch = null;
                 moSearch = new ManagementObjectSearcher("SELECT RemoteName FROM win32_NetworkConnection WHERE LocalName = '" + sFilePath.Substring(0, 2).Replace("'", @"\'") + "'");
                 string s;
-                foreach (ManagementObject jj in moSearch.Get())
+                foreach (ManagementObject moConnection in moSearch.Get())
                 {
-                    s = jj["RemoteName"] as string;
+                    s = moConnection["RemoteName"] as string;
                     s += sFilePath.Substring(2);
                     return s;//converting local folder path to UNC path here
                 }
@@ -1116,18 +1116,18 @@ namespace AOConvert
         {
             try
             {
-                string whereClause = String.Empty;
-                whereClause = "SELECT Name FROM Win32_share WHERE path ='" + localFolderName.Replace(@"\", @"\\").Replace("'", @"\'") + "'";
+                string shareQuery = String.Empty;
+                shareQuery = "SELECT Name FROM Win32_share WHERE path ='" + localFolderName.Replace(@"\", @"\\").Replace("'", @"\'") + "'";
                 ManagementObjectSearcher moSearch = null;
-                moSearch = new ManagementObjectSearcher(whereClause);
+                moSearch = new ManagementObjectSearcher(shareQuery);
                 ManagementObjectCollection moCollection = moSearch.Get();
                 if (moCollection.Count != 0)
                 {
-                    foreach (System.Management.ManagementObject jj in moCollection)
+                    foreach (System.Management.ManagementObject moShare in moCollection)
                     {
                         string _MachineIP = ReturnMachineIP().ToString();
                         string s;
-                        s = jj["Name"] as string;
+                        s = moShare["Name"] as string;
                         s = @"\\" + _MachineIP + @"\" + s;
                         return s;
                     }
@@ -1146,11 +1146,11 @@ namespace AOConvert
             string strHostName = System.Net.Dns.GetHostName();
             IPHostEntry ipEntry = System.Net.Dns.GetHostEntry(strHostName);
 
-            IPAddress[] strAddr = ipEntry.AddressList;
+            IPAddress[] ipAddresses = ipEntry.AddressList;
             IPAddress addr = null;
 
 
-            foreach (IPAddress ip in strAddr)
+            foreach (IPAddress ip in ipAddresses)
             {
 
                 if (ip.AddressFamily == AddressFamily.InterNetwork)
@@ -1310,7 +1310,7 @@ namespace AOConvert
 
     private bool ff_ApplyUpdates2013()
     {
-        int iDBMajorVer;
+        int iDBMinorVer;
         OleDbCommand cmdLocal = new OleDbCommand();
         objProgress.progRecords.Maximum = 1;
         objProgress.progTables.Value = 140;
@@ -1355,7 +1355,7 @@ namespace AOConvert
 
             // To Check current minor version
             cmdLocal.CommandText = "SELECT minor_version FROM ol_client";
-            iDBMajorVer = int.Parse(cmdLocal.ExecuteScalar().ToString());
+            iDBMinorVer = int.Parse(cmdLocal.ExecuteScalar().ToString());
 
             // check default user license
             string strAdminUser = "";
@@ -1368,7 +1368,7 @@ namespace AOConvert
             fp_ExecuteWithValues(cmdLocal, strAdminUser);
 
             // Update pref_document_template column
-            if (iDBMajorVer < 217)
+            if (iDBMinorVer < 217)
             {
                 cmdLocal.CommandText = "UPDATE pref_document_template SET pref_document_type_id = '00000000-0000-0000-0000-000000000000' WHERE pref_document_type_id IS NULL;";
                 cmdLocal.ExecuteNonQuery();
@@ -1377,7 +1377,7 @@ namespace AOConvert
             }
 
             // Update pp_display_phase_name update
-            if (iDBMajorVer < 218)
+            if (iDBMinorVer < 218)
             {
                 System.Data.DataTable dtDisplaynamePhase = new System.Data.DataTable();
                 OleDbDataAdapter daDisplayName = new OleDbDataAdapter();
@@ -1401,7 +1401,7 @@ namespace AOConvert
             }
 
             // Update exp reimbursable
-            if (iDBMajorVer < 223)
+            if (iDBMinorVer < 223)
             {
                 cmdLocal.CommandText = "UPDATE time_expense SET flag_employee_reimbursable  = 0 WHERE flag_employee_reimbursable IS NULL;";
                 cmdLocal.ExecuteNonQuery();
@@ -1410,7 +1410,7 @@ namespace AOConvert
             }
 
             // Update Show Total to True
-            if (iDBMajorVer < 224)
+            if (iDBMinorVer < 224)
             {
                 cmdLocal.CommandText = "UPDATE invoice_lineitems SET flag_show_on_invoice  = 1;";
                 cmdLocal.ExecuteNonQuery();
@@ -1420,7 +1420,7 @@ namespace AOConvert
            
 
             // Update Time time_expense table
-            if (iDBMajorVer < 226)
+            if (iDBMinorVer < 226)
             {
                 cmdLocal.CommandText = "UPDATE time_expense SET slip_date=DATEADD(D, 0, DATEDifF(D, 0, slip_date));";
                 cmdLocal.ExecuteNonQuery();
@@ -1430,7 +1430,7 @@ namespace AOConvert
         
 
             // Update invoice settings
-            if (iDBMajorVer < 246)
+            if (iDBMinorVer < 246)
             {
                 cmdLocal.CommandText = "UPDATE project_bill SET invoice_summarize_by = 0 WHERE invoice_summarize_by IS NULL";
                 cmdLocal.ExecuteNonQuery();
@@ -1466,7 +1466,7 @@ namespace AOConvert
             }
            
             //Update SP 
-            if (iDBMajorVer < 248)
+            if (iDBMinorVer < 248)
             {
                 if (!System.IO.File.Exists(Application.StartupPath + @"\Script\SP_INVOICE_SORT_ORDER.sql"))
                 {
@@ -1494,7 +1494,7 @@ namespace AOConvert
                 fp_UpdateAppVersion(248);
             }
      
-            if (iDBMajorVer < 256)
+            if (iDBMinorVer < 256)
             {
                 cmdLocal.Connection = cnDestination;
                 cmdLocal.CommandType = CommandType.Text;
@@ -1506,7 +1506,7 @@ namespace AOConvert
             }
 
             // task for update TASKSORT field column
-            if (iDBMajorVer < 274)
+            if (iDBMinorVer < 274)
             {
                 if (!System.IO.File.Exists(Application.StartupPath + @"\Script\SP_SETTASKSORT.sql"))
                 {
@@ -1533,7 +1533,7 @@ namespace AOConvert
 
                 fp_UpdateAppVersion(274);
             }
-            if (iDBMajorVer < 276)
+            if (iDBMinorVer < 276)
             {
                 if (!System.IO.File.Exists(Application.StartupPath + @"\Script\SP_CORRECTTASKSORT.sql"))
                 {
@@ -1564,7 +1564,7 @@ namespace AOConvert
                 fp_UpdateAppVersion(276);
             }
 
-            if (iDBMajorVer < 277)
+            if (iDBMinorVer < 277)
             {
 
                 cmdLocal.Connection = cnDestination;
@@ -1664,7 +1664,7 @@ namespace AOConvert
                 fp_UpdateAppVersion(277);
             }
 
-            if (iDBMajorVer < 288)
+            if (iDBMinorVer < 288)
             {
                 cmdLocal.Connection = cnDestination;
                 cmdLocal.CommandText = "UPDATE invoice SET INVOICE_TITLE = PB.INVOICE_TITLE FROM project_bill PB INNER JOIN invoice I ON PB.project_id = I.project_id";
@@ -2100,7 +2100,7 @@ namespace AOConvert
     private bool fp_AddSecurityIntegrity(string pName, string pCode)
     { 
         string strSql;
-        string privilegeCategoryId = "";
+        string privilegeId = "";
         OleDbCommand objCommand = new OleDbCommand();
         OleDbDataAdapter da = new OleDbDataAdapter("SELECT security_group_id FROM [security_group]", cnDestination);
         System.Data.DataTable dtUserGroup = new System.Data.DataTable();
@@ -2109,19 +2109,19 @@ namespace AOConvert
 
         System.Guid g;
         g = System.Guid.NewGuid();
-        privilegeCategoryId = g.ToString();
+        privilegeId = g.ToString();
 
         //1. Add New Security
         strSql = "INSERT INTO security_privilege VALUES (?, '0000000A-0000-0000-0000-000000000000', ?, ?);";
         objCommand.CommandText = strSql;
-        fp_ExecuteWithValues(objCommand, privilegeCategoryId, pName, pCode);
+        fp_ExecuteWithValues(objCommand, privilegeId, pName, pCode);
 
         //Give it to all security groups
         foreach (System.Data.DataRow dr in dtUserGroup.Rows)
         {
             strSql = "INSERT INTO security_group_privilege VALUES (?, ?, ?, '1', 1);";
             objCommand.CommandText = strSql;
-            fp_ExecuteWithValues(objCommand, System.Guid.NewGuid().ToString(), dr["security_group_id"].ToString(), privilegeCategoryId);
+            fp_ExecuteWithValues(objCommand, System.Guid.NewGuid().ToString(), dr["security_group_id"].ToString(), privilegeId);
         }
 
         //Give it to Users.
@@ -2132,7 +2132,7 @@ namespace AOConvert
         {
             strSql = "INSERT INTO user_security_privilege VALUES (?, ?, 1, ?, 1, null);";
             objCommand.CommandText = strSql;
-            fp_ExecuteWithValues(objCommand, System.Guid.NewGuid().ToString(), privilegeCategoryId, dr["user_id"].ToString());
+            fp_ExecuteWithValues(objCommand, System.Guid.NewGuid().ToString(), privilegeId, dr["user_id"].ToString());
         }
         return true;
     }
@@ -2211,7 +2211,7 @@ namespace AOConvert
     /// </summary>
     private bool ff_ApplyUpdates2014()
     {
-        int iDBMajorVer;
+        int iDBMinorVer;
         OleDbCommand cmdLocal = new OleDbCommand();
         objProgress.progRecords.Maximum = 1;
         objProgress.progTables.Value = 140;
@@ -2272,21 +2272,21 @@ namespace AOConvert
 
             // To Check current minor version
             cmdLocal.CommandText = "SELECT minor_version FROM ol_client";
-            iDBMajorVer = int.Parse(cmdLocal.ExecuteScalar().ToString());
+            iDBMinorVer = int.Parse(cmdLocal.ExecuteScalar().ToString());
 
-            if (iDBMajorVer < 21)
+            if (iDBMinorVer < 21)
             {
                 cmdLocal.CommandText = "UPDATE contact_checkbox SET is_selected = 0 WHERE is_selected IS NULL";
                 cmdLocal.ExecuteNonQuery();
             }
 
-            if (iDBMajorVer < 38)
+            if (iDBMinorVer < 38)
             {
                 cmdLocal.CommandText = "UPDATE time_expense SET task_id = NULL WHERE task_id = '00000000-0000-0000-0000-000000000000'";
                 cmdLocal.ExecuteNonQuery();
             }
 
-            if (iDBMajorVer < 57)
+            if (iDBMinorVer < 57)
             {
                 cmdLocal.CommandText = "UPDATE invoice SET retainer_payment_from = ISNULL(retainer_payment_from,0) * -1 WHERE ISNULL(retainer_payment_from,0) < 0";
                 cmdLocal.ExecuteNonQuery();
@@ -2303,7 +2303,7 @@ namespace AOConvert
                     " End DROP table TEMP";
                 cmdLocal.ExecuteNonQuery();
             }
-            if (iDBMajorVer < 75)
+            if (iDBMinorVer < 75)
             {
                 //Update clc_project_phase with clc_actuals
                 cmdLocal.CommandText = "UPDATE project_phase SET clc_actual_hours = (SELECT SUM(hours) FROM time_expense WHERE slip_type_id = 1 AND project_phase.project_phase_id = time_expense.phase_id);";
@@ -2312,14 +2312,14 @@ namespace AOConvert
                 cmdLocal.CommandText = "UPDATE project_phase SET clc_expenses= (SELECT SUM(bill_rate * hours) FROM time_expense WHERE slip_type_id = 2 AND project_phase.project_phase_id = time_expense.phase_id) ;";
                 cmdLocal.ExecuteNonQuery();
             }
-            if (iDBMajorVer < 85)
+            if (iDBMinorVer < 85)
             {
                 cmdLocal.CommandText = "DELETE FROM report where flag_system=1 AND ISNULL(IsCustom,0) NOT IN (1, 3);";
                 cmdLocal.ExecuteNonQuery();
                 LoadMasterDBSettings("report");
             }
 
-            if (iDBMajorVer < 90)
+            if (iDBMinorVer < 90)
             {
                 try
                 {
@@ -2379,7 +2379,7 @@ namespace AOConvert
     /// </summary>
     private bool ff_ApplyUpdates2015()
     {
-        int iDBMajorVer;
+        int iDBMinorVer;
         OleDbCommand cmdLocal = new OleDbCommand();
         objProgress.progRecords.Maximum = 1;
         objProgress.progTables.Value = 140;
@@ -2440,9 +2440,9 @@ namespace AOConvert
 
             // To Check current minor version
             cmdLocal.CommandText = "SELECT minor_version FROM ol_client";
-            iDBMajorVer = int.Parse(cmdLocal.ExecuteScalar().ToString());
+            iDBMinorVer = int.Parse(cmdLocal.ExecuteScalar().ToString());
 
-            if (iDBMajorVer < 10)
+            if (iDBMinorVer < 10)
             {
                 cmdLocal.CommandText = "UPDATE invoice_options SET flag_Show_Task = (SELECT flag_use_tasks_for_time FROM project WHERE project.project_id=invoice_options.project_id);";
                 cmdLocal.ExecuteNonQuery();
@@ -2452,7 +2452,7 @@ namespace AOConvert
             }
 
             //Updating the Chart for Utilization
-            if (iDBMajorVer < 34)
+            if (iDBMinorVer < 34)
             {
                 cmdLocal.CommandText = "UPDATE chart_series SET series_sql_query  = 'SELECT    Substring (DATENAME (M ,MAX(TE.slip_date)), 0, 4) + ''-'' + Substring ";
                 cmdLocal.CommandText += "(DATENAME (YYYY   ,MAX(TE.slip_date)), 3, 4) AS MyMonthName,MONTH(TE.slip_date)AS MyMonth,  YEAR(TE.slip_date)AS MyYear FROM  ";
@@ -2468,19 +2468,19 @@ namespace AOConvert
                 cmdLocal.ExecuteNonQuery();
             }
 
-            if (iDBMajorVer < 37)
+            if (iDBMinorVer < 37)
             {
                 cmdLocal.CommandText = "UPDATE security_privilege_category SET name = 'Project Tasks' WHERE security_privilege_category_id = '00000007-0000-0000-0000-000000000000';";
                 cmdLocal.ExecuteNonQuery();
             }
 
-            if (iDBMajorVer < 73)
+            if (iDBMinorVer < 73)
             {
                 cmdLocal.CommandText = "UPDATE pref_bill_label SET ParamValue=REPLACE(ParamValue, 'Studio Orange, Inc.', (SELECT Company_name FROM ol_client)) WHERE ParamName='pInvLabSumInvMsg';";
                 cmdLocal.ExecuteNonQuery();
             }
 
-            if (iDBMajorVer < 111)
+            if (iDBMinorVer < 111)
             {
                 try
                 {
@@ -2495,14 +2495,14 @@ namespace AOConvert
                 }
             }
 
-            if (iDBMajorVer < 112)
+            if (iDBMinorVer < 112)
             {
                 cmdLocal.CommandText = "UPDATE chart_series SET series_sql_query = REPLACE(series_sql_query, 'ROUND (SUM(TE.hours)/MAX(TotSum), 3) *100  AS EFFICIENCY',";
                 cmdLocal.CommandText += "'CASE WHEN MAX(TotSum) = 0 THEN ROUND (SUM(TE.hours), 3) *100 ELSE  ROUND (SUM(TE.hours)/MAX(TotSum), 3) *100 END  AS EFFICIENCY');";
                 cmdLocal.ExecuteNonQuery();
             }
 
-            if (iDBMajorVer < 125)
+            if (iDBMinorVer < 125)
             {
                 cmdLocal.CommandText = "DELETE FROM report where flag_system=1 AND ISNULL(IsCustom,0) NOT IN (1, 3);";
                 cmdLocal.ExecuteNonQuery();
@@ -2510,7 +2510,7 @@ namespace AOConvert
                 LoadMasterDBSettings("report");
             }
 
-            if (iDBMajorVer < 127)
+            if (iDBMinorVer < 127)
             {
                 fp_ByPassError(cnDestination, "ALTER  TABLE project_phase ADD start_date DATETIME NULL;");
                 fp_ByPassError(cnDestination, "ALTER  TABLE project_phase ADD end_date DATETIME NULL;");
@@ -3405,11 +3405,11 @@ namespace AOConvert
         /// <returns></returns>
         public string gf_NumbertoGUID(long lNumber)
         {
-            string sFirstString = "-0000-0000-0000-000000000000}";
+            string sGuidSuffix = "-0000-0000-0000-000000000000}";
             string sNumberString = lNumber.ToString("X");
             sNumberString = ("00000000").Remove(0, sNumberString.Length) + sNumberString;
             //Return the guid
-            return "{" + sNumberString + sFirstString;
+            return "{" + sNumberString + sGuidSuffix;
         }
         #endregion
 
