@@ -1177,8 +1177,8 @@ namespace AOConvert
             DirectorySecurity ds = pdInfo.GetAccessControl();
             try
             {
-                ds.AddAccessRule(new FileSystemAccessRule(Environment.MachineName.ToString() + "\\ASPNET", FileSystemRights.FullControl, AccessControlType.Allow));
-                ds.AddAccessRule(new FileSystemAccessRule(Environment.MachineName.ToString() + "\\ASPNET", FileSystemRights.FullControl, InheritanceFlags.ContainerInherit | InheritanceFlags.ObjectInherit, PropagationFlags.InheritOnly, AccessControlType.Allow));
+                ds.AddAccessRule(new FileSystemAccessRule(Environment.MachineName + "\\ASPNET", FileSystemRights.FullControl, AccessControlType.Allow));
+                ds.AddAccessRule(new FileSystemAccessRule(Environment.MachineName + "\\ASPNET", FileSystemRights.FullControl, InheritanceFlags.ContainerInherit | InheritanceFlags.ObjectInherit, PropagationFlags.InheritOnly, AccessControlType.Allow));
                 pdInfo.SetAccessControl(ds);
             }
             catch (Exception)
@@ -1238,7 +1238,7 @@ namespace AOConvert
                 FileSecurity fSecurity = null;
 
                 fSecurity = File.GetAccessControl(pstrFilePathAndName);
-                FileSystemAccessRule fsRule = new FileSystemAccessRule(Environment.MachineName.ToString() + "\\ASPNET", FileSystemRights.FullControl, AccessControlType.Allow);
+                FileSystemAccessRule fsRule = new FileSystemAccessRule(Environment.MachineName + "\\ASPNET", FileSystemRights.FullControl, AccessControlType.Allow);
                 fSecurity.AddAccessRule(fsRule);
                 System.IO.File.SetAccessControl(pstrFilePathAndName, fSecurity);
             }
@@ -1251,7 +1251,7 @@ namespace AOConvert
                 FileSecurity fSecurity = null;
 
                 fSecurity = File.GetAccessControl(pstrFilePathAndName);
-                FileSystemAccessRule fsRule = new FileSystemAccessRule(Environment.MachineName.ToString() + "\\IUSR", FileSystemRights.FullControl, AccessControlType.Allow);
+                FileSystemAccessRule fsRule = new FileSystemAccessRule(Environment.MachineName + "\\IUSR", FileSystemRights.FullControl, AccessControlType.Allow);
                 fSecurity.AddAccessRule(fsRule);
                 System.IO.File.SetAccessControl(pstrFilePathAndName, fSecurity);
             }
@@ -1265,7 +1265,7 @@ namespace AOConvert
 
                 fSecurity = File.GetAccessControl(pstrFilePathAndName);
 
-                FileSystemAccessRule fsRule = new FileSystemAccessRule(Environment.MachineName.ToString() + "\\IIS_IUSRS", FileSystemRights.FullControl, AccessControlType.Allow);
+                FileSystemAccessRule fsRule = new FileSystemAccessRule(Environment.MachineName + "\\IIS_IUSRS", FileSystemRights.FullControl, AccessControlType.Allow);
                 fSecurity.AddAccessRule(fsRule);
                 System.IO.File.SetAccessControl(pstrFilePathAndName, fSecurity);
             }
