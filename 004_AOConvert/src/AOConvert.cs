@@ -443,12 +443,10 @@ namespace AOConvert
             OleDbCommand objCommand = new OleDbCommand();
             try
             {
-                string strReturn = "";
                 objCommand = new OleDbCommand(sSQL);
                 objCommand.Connection = cnDestination;
                 fp_AddParameters(objCommand, pValues);
-                strReturn = objCommand.ExecuteScalar().ToString();
-                return strReturn;
+                return objCommand.ExecuteScalar().ToString();
             }
             catch (Exception)
             {
