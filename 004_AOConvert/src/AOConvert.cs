@@ -3032,10 +3032,10 @@ namespace AOConvert
                 System.Data.DataTable dtSource = null;
 
                 System.Data.DataTable data = new System.Data.DataTable();
-                System.Data.DataTable data1 = new System.Data.DataTable();
+                System.Data.DataTable dtDestination = new System.Data.DataTable();
                 OleDbDataAdapter dataAdapter = null;
                 OleDbCommandBuilder builder = null;
-                OleDbDataAdapter commandBuilder = null; 
+                OleDbDataAdapter destinationAdapter = null; 
                 string strTable;
 
                 short iCurPage;
@@ -3043,15 +3043,15 @@ namespace AOConvert
                 strTable = ls_TableName;
               
 
-                commandBuilder = new OleDbDataAdapter(
+                destinationAdapter = new OleDbDataAdapter(
                  "SELECT * FROM [" + strTable + "];", cnDestination);
 
-                commandBuilder.MissingSchemaAction = MissingSchemaAction.AddWithKey;
+                destinationAdapter.MissingSchemaAction = MissingSchemaAction.AddWithKey;
 
-                commandBuilder.Fill(data1);
-                if (data1.PrimaryKey.Length > 0)
+                destinationAdapter.Fill(dtDestination);
+                if (dtDestination.PrimaryKey.Length > 0)
                 {
-                    _pk = data1.PrimaryKey[0].ColumnName;
+                    _pk = dtDestination.PrimaryKey[0].ColumnName;
                 }
 
                 this.Errfile.WriteLine("Start Converting Table : " + ls_TableName);
@@ -3059,7 +3059,7 @@ namespace AOConvert
                 dataAdapter = new OleDbDataAdapter("SELECT * FROM [" + strTable + "] WHERE 1=2;", cnDestination);
                 dataAdapter.Fill(data);
                 builder = new OleDbCommandBuilder(dataAdapter);
-                new OleDbCommandBuilder(commandBuilder);
+                new OleDbCommandBuilder(destinationAdapter);
 
                 bool hasIdentityCol = false;
                 builder.ConflictOption = ConflictOption.OverwriteChanges;
@@ -3220,9 +3220,9 @@ namespace AOConvert
                     }
 
                     // remove the destination rows that are present in the source
-                    if (data1.Rows.Count > 0)
+                    if (dtDestination.Rows.Count > 0)
                     {
-                        var commonRows = from dr1 in data1.AsEnumerable()
+                        var commonRows = from dr1 in dtDestination.AsEnumerable()
                                          from dr2 in dtSource.AsEnumerable()
                                          select new
                                          {
@@ -3233,8 +3233,8 @@ namespace AOConvert
 
                         commonRows.ToList().ForEach(a => a.Delete());
 
-                        commandBuilder.Update(data1);
-                        data1.AcceptChanges();
+                        destinationAdapter.Update(dtDestination);
+                        dtDestination.AcceptChanges();
                     }
 
                     data = dtSource.Copy();
