@@ -44,17 +44,17 @@ Partial Public Class AOOService
 
                     Dim sEmpId As String = String.Empty
                     Dim sSecurity As String
-                    Dim sIgnoreCompanyRestrictionsSecurity As String
+                    Dim sExpenseSlipsSecurity As String
                     sEmpId = GetEmpID(pUserID, objCon.CompanyName, objCon.AccountID, cnGlobal)
                     resValidateUser.EmployeeID = System.Web.HttpUtility.UrlEncode(sEmpId)
                     Dim isSecurityOn As Boolean = True
                     If isSecurityOn Then
                         sSecurity = EvvaNex.GlobalProc.getTimeSlipsSecurity(sEmpId, cnGlobal)
-                        sIgnoreCompanyRestrictionsSecurity = EvvaNex.GlobalProc.getExpenseSlipsSecurity(sEmpId, cnGlobal)
+                        sExpenseSlipsSecurity = EvvaNex.GlobalProc.getExpenseSlipsSecurity(sEmpId, cnGlobal)
                     Else
                         sSecurity = EvvaNex.GlobalProc.getDefaultSecuritySettings(EvvaNex.GlobalProc.SecurityType.TimeSlips)
                     End If
-                    resValidateUser.TokenString = resValidateUser.TokenString & System.Convert.ToInt32(isSecurityOn) & System.Web.HttpUtility.UrlEncode("|]", System.Text.Encoding.UTF8) & System.Web.HttpUtility.UrlEncode(sSecurity, System.Text.Encoding.UTF8) & System.Web.HttpUtility.UrlEncode("|]", System.Text.Encoding.UTF8) & System.Web.HttpUtility.UrlEncode(sIgnoreCompanyRestrictionsSecurity, System.Text.Encoding.UTF8) & System.Web.HttpUtility.UrlEncode("|]", System.Text.Encoding.UTF8)
+                    resValidateUser.TokenString = resValidateUser.TokenString & System.Convert.ToInt32(isSecurityOn) & System.Web.HttpUtility.UrlEncode("|]", System.Text.Encoding.UTF8) & System.Web.HttpUtility.UrlEncode(sSecurity, System.Text.Encoding.UTF8) & System.Web.HttpUtility.UrlEncode("|]", System.Text.Encoding.UTF8) & System.Web.HttpUtility.UrlEncode(sExpenseSlipsSecurity, System.Text.Encoding.UTF8) & System.Web.HttpUtility.UrlEncode("|]", System.Text.Encoding.UTF8)
                     resValidateUser.StatusMessage = "Successful"
 
                     cnGlobal.Close()
@@ -97,20 +97,20 @@ Partial Public Class AOOService
                         End Try
 
                         Dim sScreenMessage As String = String.Empty
-                        Dim sEmpId As String
-                        Dim sSecurityArray As String
+                        Dim sTimeSlipsSecurity As String
+                        Dim sExpenseSlipsSecurity As String
                         If EvvaNex.GlobalProc.IsWebUser(pUserID, pc, sScreenMessage, cnGlobal) Then
                             If EvvaNex.GlobalProc.IsValidBQPassword(pUserID, pPassword, sScreenMessage, cnGlobal) Then
                                 resValidateUser.EmployeeID = System.Web.HttpUtility.UrlEncode(pUserID)
                                 Dim isSecurityOn As Boolean = True
                                 If isSecurityOn Then
-                                    sEmpId = EvvaNex.GlobalProc.getTimeSlipsSecurity(pUserID, cnGlobal)
-                                    sSecurityArray = EvvaNex.GlobalProc.getExpenseSlipsSecurity(pUserID, cnGlobal)
+                                    sTimeSlipsSecurity = EvvaNex.GlobalProc.getTimeSlipsSecurity(pUserID, cnGlobal)
+                                    sExpenseSlipsSecurity = EvvaNex.GlobalProc.getExpenseSlipsSecurity(pUserID, cnGlobal)
                                 Else
-                                    sEmpId = EvvaNex.GlobalProc.getDefaultSecuritySettings(EvvaNex.GlobalProc.SecurityType.ExpenseReimbusment)
-                                    sSecurityArray = EvvaNex.GlobalProc.getDefaultSecuritySettings(EvvaNex.GlobalProc.SecurityType.ExpenseReimbusment)
+                                    sTimeSlipsSecurity = EvvaNex.GlobalProc.getDefaultSecuritySettings(EvvaNex.GlobalProc.SecurityType.ExpenseReimbusment)
+                                    sExpenseSlipsSecurity = EvvaNex.GlobalProc.getDefaultSecuritySettings(EvvaNex.GlobalProc.SecurityType.ExpenseReimbusment)
                                 End If
-                                resValidateUser.TokenString = resValidateUser.TokenString & System.Convert.ToInt32(isSecurityOn) & System.Web.HttpUtility.UrlEncode("|]", System.Text.Encoding.UTF8) & System.Web.HttpUtility.UrlEncode(sEmpId, System.Text.Encoding.UTF8) & System.Web.HttpUtility.UrlEncode("|]", System.Text.Encoding.UTF8) & System.Web.HttpUtility.UrlEncode(sSecurityArray, System.Text.Encoding.UTF8) & System.Web.HttpUtility.UrlEncode("|]", System.Text.Encoding.UTF8)
+                                resValidateUser.TokenString = resValidateUser.TokenString & System.Convert.ToInt32(isSecurityOn) & System.Web.HttpUtility.UrlEncode("|]", System.Text.Encoding.UTF8) & System.Web.HttpUtility.UrlEncode(sTimeSlipsSecurity, System.Text.Encoding.UTF8) & System.Web.HttpUtility.UrlEncode("|]", System.Text.Encoding.UTF8) & System.Web.HttpUtility.UrlEncode(sExpenseSlipsSecurity, System.Text.Encoding.UTF8) & System.Web.HttpUtility.UrlEncode("|]", System.Text.Encoding.UTF8)
                                 resValidateUser.StatusMessage = "Successful"
                             Else
                                 resValidateUser.StatusMessage = sScreenMessage
@@ -682,26 +682,26 @@ Partial Public Class AOOService
                     sSQLquery &= "WHERE (time_expense_ID = '" & pTimeEntryList(iRecords).TEID.ToString() & "');"
                     Cmd.CommandText = sSQLquery
                     objTimeExpense.TEID = pTimeEntryList(iRecords).TEID
-                    Dim bResult As Guid
-                    Guid.TryParse(pEmployeeID, bResult)
-                    If bResult <> Guid.Empty Then
-                        objTimeExpense.Employee_ID = bResult
+                    Dim parsedId As Guid
+                    Guid.TryParse(pEmployeeID, parsedId)
+                    If parsedId <> Guid.Empty Then
+                        objTimeExpense.Employee_ID = parsedId
                     End If
-                    Guid.TryParse(pTimeEntryList(iRecords).Project_ID, bResult)
-                    If bResult <> Guid.Empty Then
-                        objTimeExpense.Project_ID = bResult
+                    Guid.TryParse(pTimeEntryList(iRecords).Project_ID, parsedId)
+                    If parsedId <> Guid.Empty Then
+                        objTimeExpense.Project_ID = parsedId
                     End If
-                    Guid.TryParse(pTimeEntryList(iRecords).job_code_id, bResult)
-                    If bResult <> Guid.Empty Then
-                        objTimeExpense.ProjectJobCode_ID = bResult
+                    Guid.TryParse(pTimeEntryList(iRecords).job_code_id, parsedId)
+                    If parsedId <> Guid.Empty Then
+                        objTimeExpense.ProjectJobCode_ID = parsedId
                     End If
-                    Guid.TryParse(pTimeEntryList(iRecords).phase_id, bResult)
-                    If bResult <> Guid.Empty Then
-                        objTimeExpense.Phase_ID = bResult
+                    Guid.TryParse(pTimeEntryList(iRecords).phase_id, parsedId)
+                    If parsedId <> Guid.Empty Then
+                        objTimeExpense.Phase_ID = parsedId
                     End If
-                    Guid.TryParse(pTimeEntryList(iRecords).task_id, bResult)
-                    If bResult <> Guid.Empty Then
-                        objTimeExpense.Task_ID = bResult
+                    Guid.TryParse(pTimeEntryList(iRecords).task_id, parsedId)
+                    If parsedId <> Guid.Empty Then
+                        objTimeExpense.Task_ID = parsedId
                     End If
                     objTimeExpense.TEDescription = pTimeEntryList(iRecords).TEDescription
                     objTimeExpense.TEHours = pTimeEntryList(iRecords).TEHours
@@ -816,30 +816,30 @@ Partial Public Class AOOService
                     Cmd.CommandText = sSQLquery
                     If Cmd.ExecuteScalar() = "0" Then
                         objTimeExpense.TEID = pExpenseEntryList(iRecords).ELID
-                        Dim bResult As Guid
-                        Guid.TryParse(pEmployeeID, bResult)
-                        If bResult <> Guid.Empty Then
-                            objTimeExpense.Employee_ID = bResult
+                        Dim parsedId As Guid
+                        Guid.TryParse(pEmployeeID, parsedId)
+                        If parsedId <> Guid.Empty Then
+                            objTimeExpense.Employee_ID = parsedId
                         End If
-                        Guid.TryParse(pExpenseEntryList(iRecords).Project_ID, bResult)
-                        If bResult <> Guid.Empty Then
-                            objTimeExpense.Project_ID = bResult
+                        Guid.TryParse(pExpenseEntryList(iRecords).Project_ID, parsedId)
+                        If parsedId <> Guid.Empty Then
+                            objTimeExpense.Project_ID = parsedId
                         End If
-                        Guid.TryParse(pExpenseEntryList(iRecords).job_code_id, bResult)
-                        If bResult <> Guid.Empty Then
-                            objTimeExpense.ProjectJobCode_ID = bResult
+                        Guid.TryParse(pExpenseEntryList(iRecords).job_code_id, parsedId)
+                        If parsedId <> Guid.Empty Then
+                            objTimeExpense.ProjectJobCode_ID = parsedId
                         End If
-                        Guid.TryParse(pExpenseEntryList(iRecords).phase_id, bResult)
-                        If bResult <> Guid.Empty Then
-                            objTimeExpense.Phase_ID = bResult
+                        Guid.TryParse(pExpenseEntryList(iRecords).phase_id, parsedId)
+                        If parsedId <> Guid.Empty Then
+                            objTimeExpense.Phase_ID = parsedId
                         End If
-                        Guid.TryParse(pExpenseEntryList(iRecords).task_id, bResult)
-                        If bResult <> Guid.Empty Then
-                            objTimeExpense.Task_ID = bResult
+                        Guid.TryParse(pExpenseEntryList(iRecords).task_id, parsedId)
+                        If parsedId <> Guid.Empty Then
+                            objTimeExpense.Task_ID = parsedId
                         End If
-                        Guid.TryParse(pExpenseEntryList(iRecords).Exp_ID, bResult)
-                        If bResult <> Guid.Empty Then
-                            objTimeExpense.account_code_id = bResult
+                        Guid.TryParse(pExpenseEntryList(iRecords).Exp_ID, parsedId)
+                        If parsedId <> Guid.Empty Then
+                            objTimeExpense.account_code_id = parsedId
                         End If
 
                         objTimeExpense.TEDescription = pExpenseEntryList(iRecords).ELDescription & String.Empty
@@ -866,30 +866,30 @@ Partial Public Class AOOService
                     Else
                         objTimeExpense.TEID = pExpenseEntryList(iRecords).ELID
                         Dim updateResult As Boolean = True
-                        Dim bResult As Guid
-                        Guid.TryParse(pEmployeeID, bResult)
-                        If bResult <> Guid.Empty Then
-                            objTimeExpense.Employee_ID = bResult
+                        Dim parsedId As Guid
+                        Guid.TryParse(pEmployeeID, parsedId)
+                        If parsedId <> Guid.Empty Then
+                            objTimeExpense.Employee_ID = parsedId
                         End If
-                        Guid.TryParse(pExpenseEntryList(iRecords).Project_ID, bResult)
-                        If bResult <> Guid.Empty Then
-                            objTimeExpense.Project_ID = bResult
+                        Guid.TryParse(pExpenseEntryList(iRecords).Project_ID, parsedId)
+                        If parsedId <> Guid.Empty Then
+                            objTimeExpense.Project_ID = parsedId
                         End If
-                        Guid.TryParse(pExpenseEntryList(iRecords).job_code_id, bResult)
-                        If bResult <> Guid.Empty Then
-                            objTimeExpense.ProjectJobCode_ID = bResult
+                        Guid.TryParse(pExpenseEntryList(iRecords).job_code_id, parsedId)
+                        If parsedId <> Guid.Empty Then
+                            objTimeExpense.ProjectJobCode_ID = parsedId
                         End If
-                        Guid.TryParse(pExpenseEntryList(iRecords).phase_id, bResult)
-                        If bResult <> Guid.Empty Then
-                            objTimeExpense.Phase_ID = bResult
+                        Guid.TryParse(pExpenseEntryList(iRecords).phase_id, parsedId)
+                        If parsedId <> Guid.Empty Then
+                            objTimeExpense.Phase_ID = parsedId
                         End If
-                        Guid.TryParse(pExpenseEntryList(iRecords).task_id, bResult)
-                        If bResult <> Guid.Empty Then
-                            objTimeExpense.Task_ID = bResult
+                        Guid.TryParse(pExpenseEntryList(iRecords).task_id, parsedId)
+                        If parsedId <> Guid.Empty Then
+                            objTimeExpense.Task_ID = parsedId
                         End If
-                        Guid.TryParse(pExpenseEntryList(iRecords).Exp_ID, bResult)
-                        If bResult <> Guid.Empty Then
-                            objTimeExpense.account_code_id = bResult
+                        Guid.TryParse(pExpenseEntryList(iRecords).Exp_ID, parsedId)
+                        If parsedId <> Guid.Empty Then
+                            objTimeExpense.account_code_id = parsedId
                         End If
                         objTimeExpense.TEDescription = pExpenseEntryList(iRecords).ELDescription
                         objTimeExpense.TEDate = fp_ConvertToSourceDate(pExpenseEntryList(iRecords).ELDate)
@@ -941,14 +941,14 @@ Partial Public Class AOOService
         Dim sFilePath As String
         Dim sFolder As String = ""
         If pBaseUrl = "" Then
-            Dim sCountry = WebOperationContext.Current.IncomingRequest.UriTemplateMatch.BaseUri.Host
-            If sCountry <> "" Then
-                If sCountry.Contains("cloudhost.example") Then
+            Dim sHost = WebOperationContext.Current.IncomingRequest.UriTemplateMatch.BaseUri.Host
+            If sHost <> "" Then
+                If sHost.Contains("cloudhost.example") Then
                     pBaseUrl = ""
                     sFolder = My.MySettings.Default.UploadPath
                     sFolder = Path.Combine(sFolder, cnGlobal.Database)
                 Else
-                    pBaseUrl = sCountry
+                    pBaseUrl = sHost
                 End If
             End If
         End If
@@ -1127,14 +1127,14 @@ Partial Public Class AOOService
             isSecurityOn = True
 
             Dim sSecurity As String
-            Dim sIgnoreCompanyRestrictionsSecurity As String
+            Dim sExpenseSlipsSecurity As String
 
             If isSecurityOn Then
                 sSecurity = EvvaNex.GlobalProc.getTimeSlipsSecurity(sEmpID, cnGlobal)
-                sIgnoreCompanyRestrictionsSecurity = EvvaNex.GlobalProc.getExpenseSlipsSecurity(sEmpID, cnGlobal)
+                sExpenseSlipsSecurity = EvvaNex.GlobalProc.getExpenseSlipsSecurity(sEmpID, cnGlobal)
             Else
                 sSecurity = EvvaNex.GlobalProc.getDefaultSecuritySettings(EvvaNex.GlobalProc.SecurityType.TimeSlips)
-                sIgnoreCompanyRestrictionsSecurity = EvvaNex.GlobalProc.getDefaultSecuritySettings(EvvaNex.GlobalProc.SecurityType.Expense)
+                sExpenseSlipsSecurity = EvvaNex.GlobalProc.getDefaultSecuritySettings(EvvaNex.GlobalProc.SecurityType.Expense)
             End If
             sSecurityArray_Local(0) = sSecurity
 
@@ -1165,15 +1165,15 @@ Partial Public Class AOOService
         Try
             isSecurityOn = True
 
-            Dim sIgnoreCompanyRestrictionsSecurity As String
+            Dim sExpenseSlipsSecurity As String
 
             If isSecurityOn Then
-                sIgnoreCompanyRestrictionsSecurity = EvvaNex.GlobalProc.getExpenseSlipsSecurity(sEmpID, cnGlobal)
+                sExpenseSlipsSecurity = EvvaNex.GlobalProc.getExpenseSlipsSecurity(sEmpID, cnGlobal)
             Else
-                sIgnoreCompanyRestrictionsSecurity = EvvaNex.GlobalProc.getDefaultSecuritySettings(EvvaNex.GlobalProc.SecurityType.Expense)
+                sExpenseSlipsSecurity = EvvaNex.GlobalProc.getDefaultSecuritySettings(EvvaNex.GlobalProc.SecurityType.Expense)
             End If
 
-            Return sIgnoreCompanyRestrictionsSecurity
+            Return sExpenseSlipsSecurity
         Catch ex As Exception
             Return Nothing
         End Try
