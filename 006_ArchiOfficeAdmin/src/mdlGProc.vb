@@ -421,7 +421,7 @@ Public Module mdlGProc
 
     Public Sub gp_cnGlobal(Optional ByVal Flag As Boolean = True)
 
-        Dim ls_ConnString As String = ""
+        Dim ls_ErrMessage As String = ""
         Dim ls_MasterDBServername As String
         Dim ls_ConnStringDisp As String = ""
         '------------------------------------------------------------------------------
@@ -466,7 +466,7 @@ Public Module mdlGProc
         End If
 
         If System.Web.HttpContext.Current.Session("gs_ConnectString") = "" Or System.Web.HttpContext.Current.Session("ProdCode") = "" Then
-            ls_ConnString = System.Web.HttpContext.Current.Session("gs_MyProductName") + " encountered problem when trying to open your database.<BR><BR>"
+            ls_ErrMessage = System.Web.HttpContext.Current.Session("gs_MyProductName") + " encountered problem when trying to open your database.<BR><BR>"
 
             If System.Web.HttpContext.Current.Session("gs_ConnectString") <> "" Then
                 If System.Web.HttpContext.Current.Session("gs_DataProvider").ToString.ToUpper = "JET" Then
@@ -477,10 +477,10 @@ Public Module mdlGProc
                 ls_ConnStringDisp = ""
             End If
 
-            ls_ConnString = ls_ConnString & "Database Connection String : " & ls_ConnStringDisp & "<BR>"
-            ls_ConnString = ls_ConnString + ("Product Code :  " & System.Web.HttpContext.Current.Session("ProdCode") & "<BR>")
+            ls_ErrMessage = ls_ErrMessage & "Database Connection String : " & ls_ConnStringDisp & "<BR>"
+            ls_ErrMessage = ls_ErrMessage + ("Product Code :  " & System.Web.HttpContext.Current.Session("ProdCode") & "<BR>")
             Dim ls_ErrSuggestion As String = "Please contact " + System.Web.HttpContext.Current.Session("gs_MyProductName") + " administrator and refer to installation guide section - Security Permission.<BR>"
-            System.Web.HttpContext.Current.Response.Write(gf_BuildHTMLErrMsg(ls_ConnString, ls_ErrSuggestion))
+            System.Web.HttpContext.Current.Response.Write(gf_BuildHTMLErrMsg(ls_ErrMessage, ls_ErrSuggestion))
             System.Web.HttpContext.Current.Response.End()
         End If
 
@@ -497,7 +497,7 @@ Public Module mdlGProc
                         newcn.Open()
                         System.Web.HttpContext.Current.Session("cnGlobal") = newcn
                     Catch e As Exception
-                        ls_ConnString = System.Web.HttpContext.Current.Session("gs_MyProductName") + " encountered problem when trying to open your database.<BR><BR>"
+                        ls_ErrMessage = System.Web.HttpContext.Current.Session("gs_MyProductName") + " encountered problem when trying to open your database.<BR><BR>"
                         ls_ConnStringDisp = ""
                         If System.Web.HttpContext.Current.Session("gs_ConnectString") <> "" Then
                             If System.Web.HttpContext.Current.Session("gs_DataProvider").ToString.ToUpper = "JET" Then
@@ -509,12 +509,12 @@ Public Module mdlGProc
                             ls_ConnStringDisp = ""
                         End If
 
-                        ls_ConnString = ls_ConnString & "Database Connection String : " & ls_ConnStringDisp & "<BR>"
-                        ls_ConnString = ls_ConnString + "Error Message:-  " + e.Message + "<BR>"
-                        ls_ConnString = ls_ConnString + "Error Stack Trace :-  " + e.StackTrace + "<BR>"
-                        ls_ConnString = ls_ConnString + "Error Source :-  " + e.Source + "<BR><BR><BR>"
+                        ls_ErrMessage = ls_ErrMessage & "Database Connection String : " & ls_ConnStringDisp & "<BR>"
+                        ls_ErrMessage = ls_ErrMessage + "Error Message:-  " + e.Message + "<BR>"
+                        ls_ErrMessage = ls_ErrMessage + "Error Stack Trace :-  " + e.StackTrace + "<BR>"
+                        ls_ErrMessage = ls_ErrMessage + "Error Source :-  " + e.Source + "<BR><BR><BR>"
                         Dim ls_ErrSuggestion As String = "Please contact " + System.Web.HttpContext.Current.Session("gs_MyProductName") + " administrator and refer to installation guide section - Security Permission.<BR>"
-                        System.Web.HttpContext.Current.Response.Write(gf_BuildHTMLErrMsg(ls_ConnString, ls_ErrSuggestion))
+                        System.Web.HttpContext.Current.Response.Write(gf_BuildHTMLErrMsg(ls_ErrMessage, ls_ErrSuggestion))
                         System.Web.HttpContext.Current.Response.End()
                     End Try
 
@@ -525,7 +525,7 @@ Public Module mdlGProc
                     newcn.Open()
                     System.Web.HttpContext.Current.Session("cnGlobal") = newcn
                 Catch e As Exception
-                    ls_ConnString = System.Web.HttpContext.Current.Session("gs_MyProductName") + " encountered problem when trying to open your database.<BR><BR>"
+                    ls_ErrMessage = System.Web.HttpContext.Current.Session("gs_MyProductName") + " encountered problem when trying to open your database.<BR><BR>"
                     ls_ConnStringDisp = ""
 
                     If System.Web.HttpContext.Current.Session("gs_ConnectString") <> "" Then
@@ -537,12 +537,12 @@ Public Module mdlGProc
                         ls_ConnStringDisp = ""
                     End If
 
-                    ls_ConnString = ls_ConnString & "Database Connection String : " & ls_ConnStringDisp & "<BR>"
-                    ls_ConnString = ls_ConnString + "Error Message:-  " + e.Message + "<BR>"
-                    ls_ConnString = ls_ConnString + "Error Stack Trace :-  " + e.StackTrace + "<BR>"
-                    ls_ConnString = ls_ConnString + "Error Source :-  " + e.Source + "<BR><BR><BR>"
+                    ls_ErrMessage = ls_ErrMessage & "Database Connection String : " & ls_ConnStringDisp & "<BR>"
+                    ls_ErrMessage = ls_ErrMessage + "Error Message:-  " + e.Message + "<BR>"
+                    ls_ErrMessage = ls_ErrMessage + "Error Stack Trace :-  " + e.StackTrace + "<BR>"
+                    ls_ErrMessage = ls_ErrMessage + "Error Source :-  " + e.Source + "<BR><BR><BR>"
                     Dim ls_ErrSuggestion As String = "Please contact " + System.Web.HttpContext.Current.Session("gs_MyProductName") + " administrator and refer to installation guide section - Security Permission.<BR>"
-                    System.Web.HttpContext.Current.Response.Write(gf_BuildHTMLErrMsg(ls_ConnString, ls_ErrSuggestion))
+                    System.Web.HttpContext.Current.Response.Write(gf_BuildHTMLErrMsg(ls_ErrMessage, ls_ErrSuggestion))
                     System.Web.HttpContext.Current.Response.End()
                 End Try
 
@@ -666,18 +666,18 @@ Public Module mdlGProc
 
     Public Function gf_GetDataRows(ByVal SQL As String) As DataRowCollection
         'Declare data set levle object to store the recordset
-        Dim mDs As DataTable
+        Dim mDt As DataTable
         'Retrieve current connection object
         Dim pcnGlobal As SqlClient.SqlConnection
         pcnGlobal = System.Web.HttpContext.Current.Session("cnGlobal")
 
         'Create a DataAdapter and execuate the SQL and populate the reocrds in the table using
         'pConnection object
-        mDs = gf_GetDataTable2(pcnGlobal, SQL)
-        If mDs Is Nothing OrElse mDs.Rows.Count <= 0 Then Return Nothing
+        mDt = gf_GetDataTable2(pcnGlobal, SQL)
+        If mDt Is Nothing OrElse mDt.Rows.Count <= 0 Then Return Nothing
 
         'Return number of rows collection
-        Return mDs.Rows
+        Return mDt.Rows
 
     End Function
 
@@ -688,7 +688,7 @@ Public Module mdlGProc
 
         Dim mstrSrcLinesTable As String
         Dim mDs As New DataSet
-        Dim mstrSetupDefltsTable As New DataTable
+        Dim mdtResult As New DataTable
         mstrSrcLinesTable = "AO"
 
 
@@ -697,14 +697,14 @@ Public Module mdlGProc
 
             Data.Fill(mDs, mstrSrcLinesTable)
 
-            mstrSetupDefltsTable = mDs.Tables(mstrSrcLinesTable)
+            mdtResult = mDs.Tables(mstrSrcLinesTable)
 
-            Return mstrSetupDefltsTable
+            Return mdtResult
 
         Catch ex As Exception
             Return Nothing
         Finally
-            mstrSetupDefltsTable.Dispose()
+            mdtResult.Dispose()
             mDs.Dispose()
             Data.Dispose()
         End Try
@@ -740,8 +740,8 @@ Public Module mdlGProc
 
     Public Sub LoadMasterDBSettings(ByRef sTableName As String, Optional ByVal whereClause As String = "")
         Dim filePath As String = HttpContext.Current.Server.MapPath("Database_SQLScripts/MasterDB.cdb")
-        Dim strConstant As String = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & filePath & ""
-        Dim oData As System.Data.OleDb.OleDbConnection = Nothing
+        Dim strConnection As String = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & filePath & ""
+        Dim cnMasterDB As System.Data.OleDb.OleDbConnection = Nothing
         Dim dstData As DataSet = Nothing
         Dim msqlAONEW As System.Data.SqlClient.SqlDataAdapter = Nothing
         Dim mCmdBuilder As SqlClient.SqlCommandBuilder = Nothing
@@ -755,22 +755,22 @@ Public Module mdlGProc
             pComd.Connection = mcnDataConnection
             If Not System.Web.HttpContext.Current.Session("AOCommandTimeOut") Is Nothing Then pComd.CommandTimeout = CInt(System.Web.HttpContext.Current.Session("AOCommandTimeOut"))
 
-            oData = New System.Data.OleDb.OleDbConnection(strConstant)
-            oData.Open()
+            cnMasterDB = New System.Data.OleDb.OleDbConnection(strConnection)
+            cnMasterDB.Open()
             strSQL = ""
             strSQL = "SELECT * FROM " & sTableName & " " & whereClause & ";"
-            Dim oDataSet As DataTable
-            oDataSet = gf_GetDataTableOLEDB(strSQL, oData)
+            Dim oDataTable As DataTable
+            oDataTable = gf_GetDataTableOLEDB(strSQL, cnMasterDB)
 
             strSQL = "SELECT * FROM " & sTableName & " WHERE 1=2;" 'pick nothing as data will never be edited only added
             dstData = New DataSet 'Data set to store data to perform batch update on DB server
             msqlAONEW = New SqlClient.SqlDataAdapter(strSQL, mcnDataConnection)
             mCmdBuilder = New SqlClient.SqlCommandBuilder(msqlAONEW)
             msqlAONEW.Fill(dstData, sTableName)
-            For p As Integer = 0 To oDataSet.Rows.Count - 1
-                Dim contactInfos As Object() = oDataSet.Rows(p).ItemArray
-                dstData.Tables(sTableName).Rows.Add(contactInfos)
-                contactInfos = Nothing
+            For p As Integer = 0 To oDataTable.Rows.Count - 1
+                Dim rowValues As Object() = oDataTable.Rows(p).ItemArray
+                dstData.Tables(sTableName).Rows.Add(rowValues)
+                rowValues = Nothing
             Next p
 
             Try
@@ -784,7 +784,7 @@ Public Module mdlGProc
         Finally
             If Not dstData Is Nothing Then dstData.Dispose()
             If Not pComd Is Nothing Then pComd.Dispose()
-            If Not oData Is Nothing Then oData.Close()
+            If Not cnMasterDB Is Nothing Then cnMasterDB.Close()
             If Not msqlAONEW Is Nothing Then msqlAONEW.Dispose()
             If Not mCmdBuilder Is Nothing Then mCmdBuilder.Dispose()
             If Not mcnDataConnection Is Nothing Then
@@ -830,9 +830,9 @@ Public Module mdlGProc
 
     Public Sub GetColumnDataFromMasterDB(ByRef sTableName As String, ByVal pColumnName As String)
         Dim filePath As String = String.Empty
-        Dim strConstant As String = String.Empty
+        Dim strConnection As String = String.Empty
         Dim strSQL As String = String.Empty
-        Dim oData As OleDb.OleDbConnection = Nothing
+        Dim cnMasterDB As OleDb.OleDbConnection = Nothing
         Dim oDataTableLoc As DataTable = Nothing
         Dim cmdso As SqlClient.SqlCommandBuilder = Nothing
         Dim pComd As SqlClient.SqlCommand = Nothing
@@ -848,10 +848,10 @@ Public Module mdlGProc
             If Not System.Web.HttpContext.Current.Session("AOCommandTimeOut") Is Nothing Then pComd.CommandTimeout = CInt(System.Web.HttpContext.Current.Session("AOCommandTimeOut"))
 
             filePath = System.Web.HttpContext.Current.Server.MapPath("Database_SQLScripts/MasterDB.cdb")
-            strConstant = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & filePath & ""
+            strConnection = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & filePath & ""
 
-            oData = New OleDb.OleDbConnection(strConstant)
-            oData.Open()
+            cnMasterDB = New OleDb.OleDbConnection(strConnection)
+            cnMasterDB.Open()
 
             strSQL = "SELECT COUNT(*) FROM " & sTableName & ";"
             Dim ls_Count As String = gf_ExecuteQueryScalar(strSQL, mcnDataConnection)
@@ -863,7 +863,7 @@ Public Module mdlGProc
 
             'Get Data
             strSQL = "SELECT " & pColumnName & " FROM " & sTableName & ";"
-            oDataTableLoc = gf_GetDataTableOLEDB(strSQL, oData)
+            oDataTableLoc = gf_GetDataTableOLEDB(strSQL, cnMasterDB)
 
             dstData = New DataSet
             strSQL = "SELECT * FROM " & sTableName & ";"
@@ -893,9 +893,9 @@ Public Module mdlGProc
         Catch ex As Exception
             Throw ex
         Finally
-            If Not oData Is Nothing Then
-                oData.Close()
-                oData.Dispose()
+            If Not cnMasterDB Is Nothing Then
+                cnMasterDB.Close()
+                cnMasterDB.Dispose()
             End If
             If Not oDataTableLoc Is Nothing Then oDataTableLoc.Dispose()
             If Not cmdso Is Nothing Then cmdso.Dispose()
