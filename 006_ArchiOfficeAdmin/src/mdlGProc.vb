@@ -600,8 +600,7 @@ Public Module mdlGProc
 
         Try
             Dim fs As FileSecurity = File.GetAccessControl(pstrFilePathAndName)
-            System.Environment.MachineName.ToString()
-            Dim arule As New FileSystemAccessRule(System.Environment.MachineName.ToString() + "\ASPNET", FileSystemRights.FullControl, AccessControlType.Allow)
+            Dim arule As New FileSystemAccessRule(System.Environment.MachineName + "\ASPNET", FileSystemRights.FullControl, AccessControlType.Allow)
             fs.AddAccessRule(arule)
             System.IO.File.SetAccessControl(pstrFilePathAndName, fs)
         Catch ex As Exception
@@ -609,8 +608,7 @@ Public Module mdlGProc
 
         Try
             Dim fs As FileSecurity = File.GetAccessControl(pstrFilePathAndName)
-            System.Environment.MachineName.ToString()
-            Dim arule As New FileSystemAccessRule(System.Environment.MachineName.ToString() + "\IUSR", FileSystemRights.FullControl, AccessControlType.Allow)
+            Dim arule As New FileSystemAccessRule(System.Environment.MachineName + "\IUSR", FileSystemRights.FullControl, AccessControlType.Allow)
             fs.AddAccessRule(arule)
             System.IO.File.SetAccessControl(pstrFilePathAndName, fs)
         Catch ex As Exception
@@ -618,8 +616,7 @@ Public Module mdlGProc
 
         Try
             Dim fs As FileSecurity = File.GetAccessControl(pstrFilePathAndName)
-            System.Environment.MachineName.ToString()
-            Dim arule As New FileSystemAccessRule(System.Environment.MachineName.ToString() + "\IIS_IUSRS", FileSystemRights.FullControl, AccessControlType.Allow)
+            Dim arule As New FileSystemAccessRule(System.Environment.MachineName + "\IIS_IUSRS", FileSystemRights.FullControl, AccessControlType.Allow)
             fs.AddAccessRule(arule)
             System.IO.File.SetAccessControl(pstrFilePathAndName, fs)
         Catch ex As Exception
@@ -635,8 +632,8 @@ Public Module mdlGProc
         dsecurity = pdInfo.GetAccessControl()
 
         Try
-            dsecurity.AddAccessRule(New FileSystemAccessRule(System.Environment.MachineName.ToString() + "\ASPNET", FileSystemRights.FullControl, AccessControlType.Allow))
-            dsecurity.AddAccessRule(New FileSystemAccessRule(System.Environment.MachineName.ToString() + "\ASPNET", FileSystemRights.FullControl, InheritanceFlags.ContainerInherit Or InheritanceFlags.ObjectInherit, PropagationFlags.InheritOnly, AccessControlType.Allow))
+            dsecurity.AddAccessRule(New FileSystemAccessRule(System.Environment.MachineName + "\ASPNET", FileSystemRights.FullControl, AccessControlType.Allow))
+            dsecurity.AddAccessRule(New FileSystemAccessRule(System.Environment.MachineName + "\ASPNET", FileSystemRights.FullControl, InheritanceFlags.ContainerInherit Or InheritanceFlags.ObjectInherit, PropagationFlags.InheritOnly, AccessControlType.Allow))
             pdInfo.SetAccessControl(dsecurity)
         Catch ex As Exception
         End Try
@@ -958,10 +955,10 @@ Public Module mdlGProc
                         End If
                     End Try
                 Catch ioEx As IO.IOException
-                    pReturnMsg = ioEx.Message.ToString
+                    pReturnMsg = ioEx.Message
                     Return True
                 Catch ex As Exception
-                    pReturnMsg = ex.Message.ToString
+                    pReturnMsg = ex.Message
                     Return True
                 Finally
                 End Try
