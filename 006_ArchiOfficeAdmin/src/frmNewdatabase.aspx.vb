@@ -272,10 +272,10 @@ Partial Public Class frmNewdatabase
                     ls_ErrMsg += "Error Stack Trace :-  " + ex.StackTrace + "<BR>"
                     ls_ErrMsg += "Error Source :-  " + ex.Source + "<BR><BR><BR>"
 
-                    Dim ls_URL As String = "Please contact ArchiOffice administrator and refer to installation guide section - Security Permission.<BR>"
-                    ls_URL = ls_URL.Replace("ArchiOffice", gs_ProductMode)
+                    Dim ls_ErrSuggestion As String = "Please contact ArchiOffice administrator and refer to installation guide section - Security Permission.<BR>"
+                    ls_ErrSuggestion = ls_ErrSuggestion.Replace("ArchiOffice", gs_ProductMode)
 
-                    HttpContext.Current.Response.Write(gf_BuildHTMLErrMsg(ls_ErrMsg, ls_URL, ""))
+                    HttpContext.Current.Response.Write(gf_BuildHTMLErrMsg(ls_ErrMsg, ls_ErrSuggestion, ""))
                     HttpContext.Current.Response.End()
                     lb_IsCreated = False
                     Exit Sub
@@ -351,10 +351,10 @@ Partial Public Class frmNewdatabase
                     ls_ErrMsg += "Error Stack Trace :-  " + ex.StackTrace + "<BR>"
                     ls_ErrMsg += "Error Source :-  " + ex.Source + "<BR><BR><BR>"
 
-                    Dim ls_URL As String = "Please contact ArchiOffice administrator and refer to installation guide section - Security Permission.<BR>"
-                    ls_URL = ls_URL.Replace("ArchiOffice", gs_ProductMode)
+                    Dim ls_ErrSuggestion As String = "Please contact ArchiOffice administrator and refer to installation guide section - Security Permission.<BR>"
+                    ls_ErrSuggestion = ls_ErrSuggestion.Replace("ArchiOffice", gs_ProductMode)
 
-                    HttpContext.Current.Response.Write(gf_BuildHTMLErrMsg(ls_ErrMsg, ls_URL, ""))
+                    HttpContext.Current.Response.Write(gf_BuildHTMLErrMsg(ls_ErrMsg, ls_ErrSuggestion, ""))
                     HttpContext.Current.Response.End()
                     lb_IsCreated = False
                     Exit Sub
