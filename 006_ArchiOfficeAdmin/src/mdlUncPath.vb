@@ -33,8 +33,8 @@ Public Module mdlUncPath
                 Return sFilePath
             Else
                 '''lets assume its C:\....
-                Dim win32_Share As New ManagementObjectSearcher("SELECT RemoteName FROM win32_NetworkConnection WHERE LocalName = '" & sFilePath.Substring(0, 2) & "'")
-                For Each share As ManagementObject In win32_Share.Get()
+                Dim connectionSearcher As New ManagementObjectSearcher("SELECT RemoteName FROM win32_NetworkConnection WHERE LocalName = '" & sFilePath.Substring(0, 2) & "'")
+                For Each share As ManagementObject In connectionSearcher.Get()
                     Dim remoteShare As String = TryCast(share("RemoteName"), String)
                     ''this is making big assumption that drive letters between machines when mapping match!
                     remoteShare = remoteShare & sFilePath.Substring(2)
@@ -81,8 +81,8 @@ Public Module mdlUncPath
             ' WQL string literals need backslashes doubled and quotes escaped, e.g. C:\Docs
             ' becomes 'C:\\Docs'. Backslashes are doubled first so the backslash added before a
             ' quote is not doubled again.
-            Dim shareClass As New System.Management.ManagementObjectSearcher("SELECT Name FROM Win32_share WHERE path ='" + Replace(localFolderName.Replace("\", "\\"), "'", "\'") + "'")
-            Dim shares As ManagementObjectCollection = shareClass.[Get]()
+            Dim shareSearcher As New System.Management.ManagementObjectSearcher("SELECT Name FROM Win32_share WHERE path ='" + Replace(localFolderName.Replace("\", "\\"), "'", "\'") + "'")
+            Dim shares As ManagementObjectCollection = shareSearcher.[Get]()
             If shares.Count <> 0 Then
                 ''As we are looping it's always going to be 1 but then who knows
                 For Each share As ManagementObject In shares
