@@ -65,10 +65,7 @@ Public Module mdlUncPath
                 MakeSharedFolder(sharedFolderpath, "AO2015_Docs", "")
             End If
 
-            Dim uncdocfilepath As String
-            uncdocfilepath = ConvertLocalFolderPathToIPBasedUNCPath(sharedFolderpath)
-
-            Return uncdocfilepath
+            Return ConvertLocalFolderPathToIPBasedUNCPath(sharedFolderpath)
 
         Catch ex As Exception
             Return ""
