@@ -108,7 +108,7 @@ Partial Public Class frmStartupOptions
                     End Select
                 End If
                 If Not Request.QueryString("CalledFromGlobalSetting") Is Nothing Then
-                    Dim ls_string As String = Me.Request.QueryString("CalledFromGlobalSetting").ToString
+                    Dim ls_string As String = Me.Request.QueryString("CalledFromGlobalSetting")
                     Select Case ls_string.ToUpper
                         Case "TRUE"
                             If Request.QueryString("DataProviderType") = "JET" Then
