@@ -87,7 +87,6 @@ Public Class AOARService
         Dim _pwd As String = String.Empty
         Dim _usr As String = String.Empty
         Dim _arData As String()
-        Dim _con As String = String.Empty
         Try
             If pDecode = True Then
                 pTokenID = HttpUtility.UrlDecode(pTokenID, System.Text.Encoding.UTF8)
@@ -105,8 +104,7 @@ Public Class AOARService
         _builder("Initial Catalog") = _database
         _builder("User ID") = _usr
         _builder("Password") = _pwd
-        _con = _builder.ConnectionString
-        ValidateToken = _con
+        ValidateToken = _builder.ConnectionString
     End Function
 
 End Class
