@@ -196,9 +196,9 @@ public class AONewDB
                     {
                         // Rows are added by position, so the Access table must have the same
                         // columns in the same order as the SQL Server table of the same name.
-                        object[] dwValues = dt.Rows[j].ItemArray;
-                        ds.Tables[ls_Table].Rows.Add(dwValues);
-                        dwValues = null;
+                        object[] rowValues = dt.Rows[j].ItemArray;
+                        ds.Tables[ls_Table].Rows.Add(rowValues);
+                        rowValues = null;
                     }
 
                     adpt.Update(ds, ls_Table);
@@ -411,7 +411,7 @@ public class AONewDB
         string pConnString = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" + gs_MasterDBPath;
         DataSet olClienDs = new DataSet();
 
-        SqlDataAdapter adapterOle = null;
+        SqlDataAdapter adapterAO = null;
         try
         {
             //AO Connection
@@ -429,9 +429,9 @@ public class AONewDB
 
             // Empty result used only to get the ol_client schema; the builder below generates the
             // INSERT for the added rows.
-            adapterOle = new SqlDataAdapter("SELECT ol_client.* FROM ol_client WHERE 1=2;", objConnectionAO);
-            adapterOle.Fill(olClienDs, "ol_client");
-            SqlCommandBuilder builderOle = new SqlCommandBuilder(adapterOle);
+            adapterAO = new SqlDataAdapter("SELECT ol_client.* FROM ol_client WHERE 1=2;", objConnectionAO);
+            adapterAO.Fill(olClienDs, "ol_client");
+            SqlCommandBuilder builderAO = new SqlCommandBuilder(adapterAO);
 
             while (myReader.Read())
             {
@@ -501,11 +501,11 @@ public class AONewDB
             myReader.Close();
             // All ol_client rows are sent in one Update after the reader is closed; if any insert
             // fails, the catch reports it and the method returns false.
-            adapterOle.Update(olClienDs.Tables["ol_client"]);
+            adapterAO.Update(olClienDs.Tables["ol_client"]);
             myCommand.Dispose();
             pConn.Close();
-            adapterOle.Dispose();
-            builderOle.Dispose();
+            adapterAO.Dispose();
+            builderAO.Dispose();
             return true;
         }
         catch (Exception ex)
