@@ -436,7 +436,7 @@ public class AONewDB
             while (myReader.Read())
             {
 
-                DataRow r = (DataRow)olClienDs.Tables["ol_client"].NewRow();
+                DataRow r = olClienDs.Tables["ol_client"].NewRow();
                 // Prefixing with "" turns a DBNull into an empty string, so these text columns get
                 // "" rather than NULL; columns assigned without it keep NULL.
                 r["phone"] = "" + myReader["phone"];
