@@ -7,7 +7,7 @@ Imports System.Web.Hosting
 ''' Moves project and contact rows between the live database named in ConnectionString and its
 ''' archive, which has the same name with "ARK" appended and is on the same server. Progress and
 ''' results go to AOSTable in the live database. Run state is kept in instance fields. After
-''' construction, lb_ErrorOccured and lb_DeleteContact are only ever cleared and sProjectNo only
+''' construction, lb_NoError and lb_DeleteContact are only ever cleared and sProjectNo only
 ''' appended to, so a failure stays recorded for the life of the instance.
 ''' </summary>
 Public Class ArchiveRestore
@@ -40,7 +40,7 @@ Public Class ArchiveRestore
     ''' True means no failure has been recorded, and the final status is Done. fnArchiveData and
     ''' fnRestoreData set it to False.
     ''' </summary>
-    Dim lb_ErrorOccured As Boolean = True
+    Dim lb_NoError As Boolean = True
     ''' <summary>
     ''' Project numbers of failing tables, each followed by a comma. A project appears once per
     ''' failure, so it can appear several times.
@@ -90,7 +90,7 @@ Public Class ArchiveRestore
         Dim iListIndex As Integer
         Dim bContactAssociatedToArchiveProject As Boolean = False
         Dim sProjectArchived As String = ""
-        Dim sProjectNumber As String
+        Dim sDuplicateCount As String
         Dim sProjectSQL As String
 
         'Setup SQL command to retrieve associated projects
@@ -123,17 +123,17 @@ Public Class ArchiveRestore
             dtProjects = gf_GetDataTable2(cnSource, sProjectSQL)
 
             ' The duplicate check runs against the archive, by project number first and by
-            ' name only when no number matches. sProjectNumber holds a count as text. The
+            ' name only when no number matches. sDuplicateCount holds a count as text. The
             ' comparisons with 0 convert it to a number, and an empty result from a failed
             ' query cannot be converted and throws.
-            sProjectNumber = gf_ExecuteQueryScalar("SELECT Count(project_number) FROM project WHERE project_number = '" & GlobalProc.gf_CleanString(dtProjects.Rows(0)("project_number").ToString) & "'", cnArchive)
-            If sProjectNumber = 0 Then
-                sProjectNumber = gf_ExecuteQueryScalar("SELECT Count(project_name) FROM project WHERE project_name = '" & GlobalProc.gf_CleanString(dtProjects.Rows(0)("project_name").ToString) & "'", cnArchive)
+            sDuplicateCount = gf_ExecuteQueryScalar("SELECT Count(project_number) FROM project WHERE project_number = '" & GlobalProc.gf_CleanString(dtProjects.Rows(0)("project_number").ToString) & "'", cnArchive)
+            If sDuplicateCount = 0 Then
+                sDuplicateCount = gf_ExecuteQueryScalar("SELECT Count(project_name) FROM project WHERE project_name = '" & GlobalProc.gf_CleanString(dtProjects.Rows(0)("project_name").ToString) & "'", cnArchive)
             End If
 
             ' A project already in the archive is neither copied nor removed from the live
             ' database. The flag set here still lets the contacts be archived.
-            If sProjectNumber > 0 Then
+            If sDuplicateCount > 0 Then
                 lb_ArchiveSuccessful = False
                 bContactAssociatedToArchiveProject = True
                 sProjectArchived = sProjectArchived & lProjectIDArray(iListIndex) & ","
@@ -227,9 +227,9 @@ Public Class ArchiveRestore
             fp_DeleteContactAfterArchiveOnError(pLstIDs)
         End If
 
-        ' lb_ErrorOccured is True when no failure was recorded, so True leads to Done. The end
+        ' lb_NoError is True when no failure was recorded, so True leads to Done. The end
         ' time is written only on this path.
-        If lb_ErrorOccured Then
+        If lb_NoError Then
             SetStatus("", "ArchiveRestoreStatus", "Done")
             SetStatus("", "ArchiveRestoreEndDateTime", Date.Now.ToString())
         Else
@@ -238,7 +238,7 @@ Public Class ArchiveRestore
         End If
 
         fnCloseConnections()
-        If lb_ErrorOccured Then
+        If lb_NoError Then
             Return "Archive data successfull"
         Else
             Return "Error occured during archive"
@@ -273,7 +273,7 @@ Public Class ArchiveRestore
         Dim iListIndex As Integer
         Dim sProjectArchived As String = ""
         Dim bArchiveSuccessful As Boolean
-        Dim sProjectNumber As String
+        Dim sDuplicateCount As String
         Dim sProjectSQL As String
 
         Dim iReplacedListcount As Integer
@@ -291,13 +291,13 @@ Public Class ArchiveRestore
             sProjectSQL = "SELECT project_number, project_name FROM project WHERE project_id = '" & IDlst(iReplacedListcount) & "'"
             dtProjects = gf_GetDataTable2(cnSource, sProjectSQL)
 
-            sProjectNumber = gf_ExecuteQueryScalar("SELECT Count(project_number) FROM project WHERE project_number = '" & GlobalProc.gf_CleanString(dtProjects.Rows(0)("project_number").ToString) & "'", cnArchive)
-            If sProjectNumber = 0 Then
-                sProjectNumber = gf_ExecuteQueryScalar("SELECT Count(project_name) FROM project WHERE project_name = '" & GlobalProc.gf_CleanString(dtProjects.Rows(0)("project_name").ToString) & "'", cnArchive)
+            sDuplicateCount = gf_ExecuteQueryScalar("SELECT Count(project_number) FROM project WHERE project_number = '" & GlobalProc.gf_CleanString(dtProjects.Rows(0)("project_number").ToString) & "'", cnArchive)
+            If sDuplicateCount = 0 Then
+                sDuplicateCount = gf_ExecuteQueryScalar("SELECT Count(project_name) FROM project WHERE project_name = '" & GlobalProc.gf_CleanString(dtProjects.Rows(0)("project_name").ToString) & "'", cnArchive)
             End If
 
             ' A project already in the archive is left untouched in the live database.
-            If sProjectNumber > 0 Then
+            If sDuplicateCount > 0 Then
                 lb_ArchiveSuccessful = False
                 sProjectArchived = sProjectArchived & IDlst(iReplacedListcount) & ","
             Else
@@ -366,7 +366,7 @@ Public Class ArchiveRestore
             fn_DeleteRecordAfterRestoreFromDB(IDlst.Where(Function(id) Not sProjectArchived.Contains(id)).ToArray())
         End If
 
-        If lb_ErrorOccured Then
+        If lb_NoError Then
             SetStatus("", "ArchiveRestoreStatus", "Done")
             SetStatus("", "ArchiveRestoreEndDateTime", Date.Now.ToString())
         Else
@@ -375,7 +375,7 @@ Public Class ArchiveRestore
         End If
 
         fnCloseConnections()
-        If lb_ErrorOccured Then
+        If lb_NoError Then
             Return "Archive data successfull"
         Else
             Return "Error occured during archive"
@@ -1063,7 +1063,7 @@ Public Class ArchiveRestore
                 End If
 
                 ' This runs only after a successful retry. It lists the project and sets the
-                ' status to Failed but leaves lb_ErrorOccured unchanged, so the orchestrator
+                ' status to Failed but leaves lb_NoError unchanged, so the orchestrator
                 ' can later overwrite the status with Done.
                 sProjectNo = sProjectNo & gf_ExecuteQueryScalar(strSQL, cnSource) & ","
                 SetStatus("", "ArchiveRestoreStatus", "Failed")
@@ -1164,12 +1164,12 @@ Public Class ArchiveRestore
                     ldt_Source.AcceptChanges()
                     ldt_Source.Clear()
                 Catch ex As Exception
-                    ' A failed page clears lb_ErrorOccured and lb_DeleteContact for the rest
+                    ' A failed page clears lb_NoError and lb_DeleteContact for the rest
                     ' of the run, so contacts are later removed only where no project refers
                     ' to them. The loop continues with the next page.
                     lb_ArchiveSuccessful = False
                     lb_DeleteContact = False
-                    lb_ErrorOccured = False
+                    lb_NoError = False
                     sProjectNo = sProjectNo & gf_ExecuteQueryScalar(strSQL, cnSource) & ","
                     SetStatus("", "ArchiveRestoreStatus", "Failed")
                     ldt_Source.RejectChanges() 'reset the record so that we can save it with any further error
@@ -1195,7 +1195,7 @@ Public Class ArchiveRestore
             sProjectNo = sProjectNo & gf_ExecuteQueryScalar(strSQL, cnSource) & ","
             Me.SetStatus("", "ArchiveRestoreStatus", "Failed")
             lb_DeleteContact = False
-            lb_ErrorOccured = False
+            lb_NoError = False
             Return False
 
 
@@ -1580,7 +1580,7 @@ Public Class ArchiveRestore
         Dim iListIndex As Integer
         Dim bContactAssociatedToArchiveProject As Boolean = False
         Dim sProjectArchived As String = ""
-        Dim sProjectNumber As String
+        Dim sDuplicateCount As String
         Dim sProjectSQL As String
 
         'Setup SQL command to retrieve associated projects
@@ -1608,14 +1608,14 @@ Public Class ArchiveRestore
             ' The duplicate check runs against the live database, by number first and by name
             ' only when no number matches. An empty count from a failed query throws on
             ' conversion.
-            sProjectNumber = gf_ExecuteQueryScalar("SELECT Count(project_number) FROM project WHERE project_number = '" & GlobalProc.gf_CleanString(dtProjects.Rows(0)("project_number").ToString) & "'", cnSource)
-            If sProjectNumber = 0 Then
-                sProjectNumber = gf_ExecuteQueryScalar("SELECT Count(project_name) FROM project WHERE project_name = '" & GlobalProc.gf_CleanString(dtProjects.Rows(0)("project_name").ToString) & "'", cnSource)
+            sDuplicateCount = gf_ExecuteQueryScalar("SELECT Count(project_number) FROM project WHERE project_number = '" & GlobalProc.gf_CleanString(dtProjects.Rows(0)("project_number").ToString) & "'", cnSource)
+            If sDuplicateCount = 0 Then
+                sDuplicateCount = gf_ExecuteQueryScalar("SELECT Count(project_name) FROM project WHERE project_name = '" & GlobalProc.gf_CleanString(dtProjects.Rows(0)("project_name").ToString) & "'", cnSource)
             End If
 
             ' A project already in the live database stays in the archive untouched. The flag
             ' lets the contacts be restored anyway.
-            If sProjectNumber > 0 Then
+            If sDuplicateCount > 0 Then
                 bContactAssociatedToArchiveProject = True
                 lb_RestoreSuccessful = False
                 sProjectArchived = sProjectArchived & lProjectIDArray(iListIndex) & ","
@@ -1707,7 +1707,7 @@ Public Class ArchiveRestore
         End If
 
         ' True means no failure was recorded. The end time is written only on this path.
-        If lb_ErrorOccured Then
+        If lb_NoError Then
             SetStatus("", "ArchiveRestoreStatus", "Done")
             SetStatus("", "ArchiveRestoreEndDateTime", Date.Now.ToString())
         Else
@@ -1716,7 +1716,7 @@ Public Class ArchiveRestore
         End If
 
         fnCloseConnections()
-        If lb_ErrorOccured Then
+        If lb_NoError Then
             Return "Restore data successfull"
         Else
             Return "Error occured during restore"
@@ -1749,7 +1749,7 @@ Public Class ArchiveRestore
         Dim dr As DataRow
         Dim iListIndex As Integer
         Dim sProjectArchived As String = ""
-        Dim sProjectNumber As String
+        Dim sDuplicateCount As String
         Dim sProjectSQL As String
 
         SetStatus("", "ArchiveRestoreStartDateTime", Date.Now.ToString())
@@ -1765,13 +1765,13 @@ Public Class ArchiveRestore
             ' call.
             dtProjects = gf_GetDataTable2(cnArchive, sProjectSQL)
 
-            sProjectNumber = gf_ExecuteQueryScalar("SELECT Count(project_number) FROM project WHERE project_number = '" & GlobalProc.gf_CleanString(dtProjects.Rows(0)("project_number").ToString) & "'", cnSource)
-            If sProjectNumber = 0 Then
-                sProjectNumber = gf_ExecuteQueryScalar("SELECT Count(project_name) FROM project WHERE project_name = '" & GlobalProc.gf_CleanString(dtProjects.Rows(0)("project_name").ToString) & "'", cnSource)
+            sDuplicateCount = gf_ExecuteQueryScalar("SELECT Count(project_number) FROM project WHERE project_number = '" & GlobalProc.gf_CleanString(dtProjects.Rows(0)("project_number").ToString) & "'", cnSource)
+            If sDuplicateCount = 0 Then
+                sDuplicateCount = gf_ExecuteQueryScalar("SELECT Count(project_name) FROM project WHERE project_name = '" & GlobalProc.gf_CleanString(dtProjects.Rows(0)("project_name").ToString) & "'", cnSource)
             End If
 
             ' A project already in the live database is left in the archive.
-            If sProjectNumber > 0 Then
+            If sDuplicateCount > 0 Then
                 lb_RestoreSuccessful = False
                 sProjectArchived = sProjectArchived & pLstIDs(iListIndex) & ","
             Else
@@ -1839,7 +1839,7 @@ Public Class ArchiveRestore
             fn_DeleteRecordAfterArchiveFromDB(pLstIDs.Where(Function(id) Not sProjectArchived.Contains(id)).ToArray())
         End If
 
-        If lb_ErrorOccured Then
+        If lb_NoError Then
             SetStatus("", "ArchiveRestoreStatus", "Done")
             SetStatus("", "ArchiveRestoreEndDateTime", Date.Now.ToString())
         Else
@@ -1849,7 +1849,7 @@ Public Class ArchiveRestore
 
 
         fnCloseConnections()
-        If lb_ErrorOccured Then
+        If lb_NoError Then
             Return "Restore data successfull"
         Else
             Return "Error occured during restore"
@@ -2489,7 +2489,7 @@ Public Class ArchiveRestore
                     Throw
                 End If
 
-                ' This runs only after a successful retry, and leaves lb_ErrorOccured unchanged.
+                ' This runs only after a successful retry, and leaves lb_NoError unchanged.
                 sProjectNo = sProjectNo & gf_ExecuteQueryScalar(strSQL, cnArchive) & ","
                 SetStatus("", "ArchiveRestoreStatus", "Failed")
             End Try
@@ -2568,11 +2568,11 @@ Public Class ArchiveRestore
                     ldt_Archive.AcceptChanges()
                     ldt_Archive.Clear()
                 Catch ex As Exception
-                    ' Clears lb_ErrorOccured and lb_DeleteContact for the rest of the run. The
+                    ' Clears lb_NoError and lb_DeleteContact for the rest of the run. The
                     ' loop continues with the next page.
                     lb_RestoreSuccessful = False
                     lb_DeleteContact = False
-                    lb_ErrorOccured = False
+                    lb_NoError = False
                     sProjectNo = sProjectNo & gf_ExecuteQueryScalar(strSQL, cnArchive) & ","
                     SetStatus("", "ArchiveRestoreStatus", "Failed")
                     ldt_Archive.RejectChanges() 'reset the record so that we can save it with any further error
@@ -2590,7 +2590,7 @@ Public Class ArchiveRestore
             sProjectNo = sProjectNo & gf_ExecuteQueryScalar(strSQL, cnArchive) & ","
             SetStatus("", "ArchiveRestoreStatus", "Failed")
             lb_DeleteContact = False
-            lb_ErrorOccured = False
+            lb_NoError = False
             Return False
         Finally
         End Try
