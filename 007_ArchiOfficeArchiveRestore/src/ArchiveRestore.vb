@@ -72,7 +72,7 @@ Public Class ArchiveRestore
         cnSource = New SqlConnection(ConnectionString)
         ' Example: Initial Catalog=AO becomes Initial Catalog=AOARK. String.Replace changes
         ' every occurrence of the database name in the connection string.
-        strConnArchive = cnSource.ConnectionString.Replace(cnSource.Database.ToString, cnSource.Database.ToString & "ARK")
+        strConnArchive = cnSource.ConnectionString.Replace(cnSource.Database, cnSource.Database & "ARK")
 
         ' An open failure is ignored here. The helpers and SqlDataAdapter.Fill open a closed
         ' connection before using it.
@@ -256,7 +256,7 @@ Public Class ArchiveRestore
 
         fnCloseConnections()
         cnSource = New SqlConnection(ConnectionString)
-        strConnArchive = cnSource.ConnectionString.Replace(cnSource.Database.ToString, cnSource.Database.ToString & "ARK")
+        strConnArchive = cnSource.ConnectionString.Replace(cnSource.Database, cnSource.Database & "ARK")
 
         Try
             cnSource.Open()
@@ -1566,7 +1566,7 @@ Public Class ArchiveRestore
 
         fnCloseConnections()
         cnSource = New SqlConnection(ConnectionString)
-        strConnArchive = cnSource.ConnectionString.Replace(cnSource.Database.ToString, cnSource.Database.ToString & "ARK")
+        strConnArchive = cnSource.ConnectionString.Replace(cnSource.Database, cnSource.Database & "ARK")
 
         Try
             cnSource.Open()
@@ -1733,7 +1733,7 @@ Public Class ArchiveRestore
 
         fnCloseConnections()
         cnSource = New SqlConnection(ConnectionString)
-        strConnArchive = cnSource.ConnectionString.Replace(cnSource.Database.ToString, cnSource.Database.ToString & "ARK")
+        strConnArchive = cnSource.ConnectionString.Replace(cnSource.Database, cnSource.Database & "ARK")
 
         Try
             cnSource.Open()
@@ -3002,7 +3002,7 @@ Public Class ArchiveRestore
 
         fnCloseConnections()
         cnSource = New SqlConnection(ConnectionString)
-        strConnArchive = cnSource.ConnectionString.Replace(cnSource.Database.ToString, cnSource.Database.ToString & "ARK")
+        strConnArchive = cnSource.ConnectionString.Replace(cnSource.Database, cnSource.Database & "ARK")
 
         Try
             cnSource.Open()
