@@ -1143,7 +1143,6 @@ Public Class ArchiveRestore
                     End Try
                 End If
 
-                'US 1785 Changes
                 ldt_Source = l_dtArchivedData.Copy
 
                 '###Set each row as added row So that the record is inserted irrespective of the row exists or not###
@@ -2549,7 +2548,6 @@ Public Class ArchiveRestore
                     End Try
                 End If
 
-                'US 1785 Changes
                 ldt_Archive = l_dtArchivedData.Copy
 
                 '###Set each row as added row So that the record is inserted irrespective of the row exists or not###
