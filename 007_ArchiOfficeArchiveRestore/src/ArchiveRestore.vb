@@ -974,7 +974,7 @@ Public Class ArchiveRestore
             Dim cmd As SqlCommand
             Dim bIsError As Boolean = False
 
-            Dim sKeyFieldValue As String = ""
+            Dim sProjectNumber As String = ""
             Dim l_dtArchivedData As DataTable = Nothing
 
             ' The caller assigns this function's return value to lb_ArchiveSuccessful. The
@@ -984,7 +984,7 @@ Public Class ArchiveRestore
             ' strSQL is the class-level query that the orchestrator set for the current
             ' project. Its first value, the project number, labels the progress text. This
             ' scalar call closes cnSource when it finishes.
-            sKeyFieldValue = gf_ExecuteQueryScalar(strSQL, cnSource)
+            sProjectNumber = gf_ExecuteQueryScalar(strSQL, cnSource)
             Dim sKeyFieldName As String = ""
 
             l_dtArchivedData = Nothing
@@ -1103,7 +1103,7 @@ Public Class ArchiveRestore
                 If ls_TableName = "contact" Or ls_TableName = "address" Or ls_TableName = "communications" Then
                     Me.SetStatus("", "ArchiveRestoreStatusMessage", "Archiving " & ls_TableName & vbCrLf & "Records ( " & recAnalyzed + 1 & " of " & l_iRecordCount & " )")
                 Else
-                    Me.SetStatus("", "ArchiveRestoreStatusMessage", "Archiving project " & sKeyFieldValue & " (" & pCurrentRecord & " of " & pTotalRecCount & ")" & vbCrLf & " Records ( " & recAnalyzed + 1 & " of " & l_iRecordCount & " ) of " & ls_TableName & "")
+                    Me.SetStatus("", "ArchiveRestoreStatusMessage", "Archiving project " & sProjectNumber & " (" & pCurrentRecord & " of " & pTotalRecCount & ")" & vbCrLf & " Records ( " & recAnalyzed + 1 & " of " & l_iRecordCount & " ) of " & ls_TableName & "")
                 End If
 
 
@@ -1146,14 +1146,14 @@ Public Class ArchiveRestore
                 ldt_Source = l_dtArchivedData.Copy
 
                 '###Set each row as added row So that the record is inserted irrespective of the row exists or not###
-                Dim l_drVendors As List(Of DataRow) = (From _dr In ldt_Source Select _dr).ToList()
+                Dim l_drPageRows As List(Of DataRow) = (From _dr In ldt_Source Select _dr).ToList()
 
                 ' ldt_Source is replaced on every pass by a copy of the page. Fill and Copy
                 ' leave the rows Unchanged, which is the only state SetAdded accepts, and
                 ' Added rows make Update send one INSERT each. A page that could not be read
                 ' is Nothing, so the Copy throws and the outer Catch ends the table with
                 ' False.
-                l_drVendors.ForEach(Sub(r) r.SetAdded())
+                l_drPageRows.ForEach(Sub(r) r.SetAdded())
                 '###Set each row as added row So that the record is inserted irrespective of the row exists or not###
 
                 Try
@@ -2418,7 +2418,7 @@ Public Class ArchiveRestore
             Dim cmd As SqlCommand
             Dim bIsError As Boolean = False
 
-            Dim sKeyFieldValue As String = ""
+            Dim sProjectNumber As String = ""
             Dim l_dtArchivedData As DataTable = Nothing
 
             ' As in fnArchiveData, the caller replaces this flag with the return value.
@@ -2426,7 +2426,7 @@ Public Class ArchiveRestore
 
             ' Labels progress with the project number read from the archive, the origin in a
             ' restore. The scalar call closes cnArchive when it finishes.
-            sKeyFieldValue = gf_ExecuteQueryScalar(strSQL, cnArchive)
+            sProjectNumber = gf_ExecuteQueryScalar(strSQL, cnArchive)
             Dim sKeyFieldName As String = ""
 
             l_dtArchivedData = Nothing
@@ -2517,7 +2517,7 @@ Public Class ArchiveRestore
                 If ls_TableName = "contact" Or ls_TableName = "address" Or ls_TableName = "communications" Then
                     Me.SetStatus("", "ArchiveRestoreStatusMessage", "Restoring " & ls_TableName & vbCrLf & "Records ( " & recAnalyzed + 1 & " of " & l_iRecordCount & " )")
                 Else
-                    Me.SetStatus("", "ArchiveRestoreStatusMessage", "Restoring project " & sKeyFieldValue & " (" & pCurrentRecord & " of " & pTotalRecCount & ")" & vbCrLf & " Records ( " & recAnalyzed + 1 & " of " & l_iRecordCount & " ) of " & ls_TableName & "")
+                    Me.SetStatus("", "ArchiveRestoreStatusMessage", "Restoring project " & sProjectNumber & " (" & pCurrentRecord & " of " & pTotalRecCount & ")" & vbCrLf & " Records ( " & recAnalyzed + 1 & " of " & l_iRecordCount & " ) of " & ls_TableName & "")
                 End If
 
                 ' Live rows of the project that share a first-key value with a page row are
@@ -2551,12 +2551,12 @@ Public Class ArchiveRestore
                 ldt_Archive = l_dtArchivedData.Copy
 
                 '###Set each row as added row So that the record is inserted irrespective of the row exists or not###
-                Dim l_drVendors As List(Of DataRow) = (From _dr In ldt_Archive Select _dr).ToList()
+                Dim l_drPageRows As List(Of DataRow) = (From _dr In ldt_Archive Select _dr).ToList()
 
                 ' SetAdded needs Unchanged rows, which Fill and Copy give. A page that could
                 ' not be read is Nothing, so the Copy throws and the outer Catch ends the
                 ' table with False.
-                l_drVendors.ForEach(Sub(r) r.SetAdded())
+                l_drPageRows.ForEach(Sub(r) r.SetAdded())
                 '###Set each row as added row So that the record is inserted irrespective of the row exists or not###
 
                 Try
