@@ -47,7 +47,7 @@ public partial class Engine
             ps[i].Name = string.IsNullOrEmpty(ps[i].Name) ? (i < def.Params.Count ? def.Params[i].Name : "@p" + i) : ps[i].Name;
         }
         procDepth++;
-        try { RunBatch(BindProc(def, ps.Select(p => (p.Name, (object)p.Value)).ToList(), call), call, true, ps); }
+        try { RunBatch(BindProc(def, ps.Select(p => (p.Name, p.Value)).ToList(), call), call, true, ps); }
         finally { procDepth--; }
     }
 
