@@ -235,10 +235,10 @@ Public Class EventDetails
 
         End Try
     End Sub
-    Function TruncateString(ByVal strText As String, ByVal truncteove As Integer) As String
-        If strText.Length > truncteove Then
+    Function TruncateString(ByVal strText As String, ByVal maxLength As Integer) As String
+        If strText.Length > maxLength Then
             'Take the length you want of the string and append the "..."
-            Return strText.Substring(0, truncteove - 3) & " ..."
+            Return strText.Substring(0, maxLength - 3) & " ..."
         Else
             Return strText
         End If

@@ -164,9 +164,9 @@ Public Class ProjectBugdets
         oDr.Close()
     End Sub
 
-    Public Function TruncateString(ByVal strText As String, ByVal truncteove As Integer) As String
-        If strText.Length > truncteove Then
-            Return strText.Substring(0, truncteove - 3) + " ..."
+    Public Function TruncateString(ByVal strText As String, ByVal maxLength As Integer) As String
+        If strText.Length > maxLength Then
+            Return strText.Substring(0, maxLength - 3) + " ..."
         Else
             Return strText
         End If

@@ -101,14 +101,14 @@ Partial Public Class ProjectOptions
         AOCulture.gf_AddDateFormatAndCurrencyInfo(Me)
     End Sub
     ''' <summary>
-    ''' Returns strText unchanged when its length is at most truncteove. Otherwise it keeps the
-    ''' first truncteove - 3 characters and adds " ...", so the result is one character longer than
+    ''' Returns strText unchanged when its length is at most maxLength. Otherwise it keeps the
+    ''' first maxLength - 3 characters and adds " ...", so the result is one character longer than
     ''' the limit. For example, a 12-character text with limit 10 becomes 7 characters plus " ...",
     ''' which is 11. A limit below 3 makes Substring throw, and a Nothing strText throws as well.
     ''' </summary>
-    Public Function TruncateString(ByVal strText As String, ByVal truncteove As Integer) As String
-        If strText.Length > truncteove Then
-            Return strText.Substring(0, (truncteove - 3)) + " ..."
+    Public Function TruncateString(ByVal strText As String, ByVal maxLength As Integer) As String
+        If strText.Length > maxLength Then
+            Return strText.Substring(0, (maxLength - 3)) + " ..."
         Else
             Return strText
         End If

@@ -365,12 +365,12 @@ Partial Public Class ProjectSlips
         ScriptManager.RegisterStartupScript(Me, Me.GetType(), "go", "RefreshbottomGrid()", True)
     End Sub
 
-    Public Function TruncateString(ByVal strText As String, ByVal truncteove As Integer) As String
-        If strText.Length > truncteove Then
-            ' Keeps truncteove - 3 characters and adds the 4-character " ...", so the result is
+    Public Function TruncateString(ByVal strText As String, ByVal maxLength As Integer) As String
+        If strText.Length > maxLength Then
+            ' Keeps maxLength - 3 characters and adds the 4-character " ...", so the result is
             ' one character longer than the limit. For example, ("ABCDEFGHIJ", 8) gives "ABCDE
             ' ...". A limit below 3 makes Substring throw.
-            Return strText.Substring(0, truncteove - 3) + " ..."
+            Return strText.Substring(0, maxLength - 3) + " ..."
         Else
             Return strText
         End If

@@ -106,17 +106,17 @@ Public Class TypeHelper
     End Sub
     ''' <summary>
     ''' With the trail, "Hello World" cut at 8 becomes "Hello ..." (9 characters, so one longer than
-    ''' truncteove). A truncteove below 3 makes Substring throw.
+    ''' maxLength). A maxLength below 3 makes Substring throw.
     ''' </summary>
-    Public Shared Function TruncateString(strText As Object, truncteove As Integer, Optional appendtrail As Boolean = True) As String
+    Public Shared Function TruncateString(strText As Object, maxLength As Integer, Optional appendtrail As Boolean = True) As String
         If IsDBNull(strText) OrElse strText Is Nothing Then
             Return ""
         ElseIf String.IsNullOrEmpty(strText) Then
             Return strText.ToString
-        ElseIf strText.ToString.Length > truncteove AndAlso appendtrail Then
-            Return strText.ToString.Substring(0, truncteove - 3) & " ..."
-        ElseIf strText.ToString.Length > truncteove AndAlso Not appendtrail Then
-            Return strText.ToString.Substring(0, truncteove)
+        ElseIf strText.ToString.Length > maxLength AndAlso appendtrail Then
+            Return strText.ToString.Substring(0, maxLength - 3) & " ..."
+        ElseIf strText.ToString.Length > maxLength AndAlso Not appendtrail Then
+            Return strText.ToString.Substring(0, maxLength)
         Else
             Return strText
         End If
