@@ -3,7 +3,7 @@ Imports System.Data
 Imports System.Data.SqlClient
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
-Imports System.Web.DataVisualization.Charting
+Imports System.Web.UI.DataVisualization.Charting
 Imports System.Linq
 Imports LorleNia.mdlData
 Partial Public Class ContactEdit
