@@ -438,7 +438,7 @@ Public Class ContactList
         End If
     End Sub
     Private Sub gridContacts_PageIndexChanged(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridPageChangedEventArgs) Handles gridContacts.PageIndexChanged
-        gridContacts.DataSource = mdlData.gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ViewState("strSQL"), CShort(e.NewPageIndex), 4, CInt(Session("MaximumRecords")), True)
+        gridContacts.DataSource = mdlData.gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ViewState("strSQL"), CShort(e.NewPageIndex), DataRowType.Anyrows, CInt(Session("MaximumRecords")), True)
         gridContacts.CurrentPageIndex = e.NewPageIndex
         If Not ViewState("SearchedDatatable") Is Nothing Then
             fp_BindContactGrid(, , ViewState("SearchedDatatable"))

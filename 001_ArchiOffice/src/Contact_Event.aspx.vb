@@ -320,7 +320,7 @@ Public Class Contact_Event
             Session("strSQL") = ls_sql
 
             grid_event.DataSource = Nothing
-            grid_event.DataSource = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, grid_event.PageIndex, 4, CInt(Session("MaximumRecords")), True)
+            grid_event.DataSource = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, grid_event.PageIndex, DataRowType.Anyrows, CInt(Session("MaximumRecords")), True)
 
             grid_event.DataBind()
 

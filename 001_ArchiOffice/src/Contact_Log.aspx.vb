@@ -440,7 +440,7 @@ Public Class Contact_Log
                         ls_sql += " ORDER BY  " & Me.ViewState("sortSubmittalsBy") & ""
                     End If
                     grid_Submittals.DataSource = Nothing
-                    grid_Submittals.DataSource = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, CShort(grid_notes.PageIndex), 4, CInt(Session("MaximumRecords")), True)
+                    grid_Submittals.DataSource = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, CShort(grid_notes.PageIndex), DataRowType.Anyrows, CInt(Session("MaximumRecords")), True)
                     grid_Submittals.DataBind()
                 End If
                 ls_temp = "No submittals for this contact!"
@@ -486,7 +486,7 @@ Public Class Contact_Log
                         ls_sql += " ORDER BY  " & Me.ViewState("sortDrawingsBy") & ""
                     End If
                     grid_Drawings.DataSource = Nothing
-                    grid_Drawings.DataSource = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, CShort(grid_notes.PageIndex), 4, CInt(Session("MaximumRecords")), True)
+                    grid_Drawings.DataSource = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, CShort(grid_notes.PageIndex), DataRowType.Anyrows, CInt(Session("MaximumRecords")), True)
                     grid_Drawings.DataBind()
                 End If
                 ls_temp = "No drawings for this contact!"
@@ -527,7 +527,7 @@ Public Class Contact_Log
 
 
                     grid_RFI.DataSource = Nothing
-                    grid_RFI.DataSource = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, CShort(grid_notes.PageIndex), 4, CInt(Session("MaximumRecords")), True)
+                    grid_RFI.DataSource = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, CShort(grid_notes.PageIndex), DataRowType.Anyrows, CInt(Session("MaximumRecords")), True)
                     grid_RFI.DataBind()
                 End If
 

@@ -227,23 +227,23 @@ Partial Public Class ProjectAddress : Inherits System.Web.UI.Page
 
       strSql = ""
       strSql = "SELECT description + ' |. ' +  CAST(vl_id AS VARCHAR(100))  as ID From value_lists_values WHERE vl_id='24';"
-      Session("Project_Department_ajax") = gf_GetDataTable(CType(Session("cnGlobal"), SqlClient.SqlConnection), strSql, 0, 4, CInt(Session("MaximumRecords")), True)
+      Session("Project_Department_ajax") = gf_GetDataTable(CType(Session("cnGlobal"), SqlClient.SqlConnection), strSql, 0, DataRowType.Anyrows, CInt(Session("MaximumRecords")), True)
 
       strSql = ""
       strSql = "SELECT description + ' |. ' +  CAST(vl_id AS VARCHAR(100))  as ID From value_lists_values WHERE vl_id='11';"
-      Session("Project_Country_ajax") = gf_GetDataTable(CType(Session("cnGlobal"), SqlClient.SqlConnection), strSql, 0, 4, CInt(Session("MaximumRecords")), True)
+      Session("Project_Country_ajax") = gf_GetDataTable(CType(Session("cnGlobal"), SqlClient.SqlConnection), strSql, 0, DataRowType.Anyrows, CInt(Session("MaximumRecords")), True)
 
       strSql = ""
       strSql = "SELECT clc_user_name + ' |. ' +  CAST(user_id AS VARCHAR(100))  as ID From user_table WHERE (is_deleted IS NULL OR is_deleted=0) ORDER BY clc_user_name;"
-      Session("Project_Originator_ajax") = gf_GetDataTable(CType(Session("cnGlobal"), SqlClient.SqlConnection), strSql, 0, 4, CInt(Session("MaximumRecords")), True)
+      Session("Project_Originator_ajax") = gf_GetDataTable(CType(Session("cnGlobal"), SqlClient.SqlConnection), strSql, 0, DataRowType.Anyrows, CInt(Session("MaximumRecords")), True)
 
       strSql = ""
       strSql = "SELECT clc_user_name  + ' |. ' +  CAST(user_id AS VARCHAR(100))  as ID From user_table where principal_flag='1' AND is_active='1' AND (is_deleted IS NULL OR is_deleted=0) ORDER BY clc_user_name;"
-      Session("Project_Principal_ajax") = gf_GetDataTable(CType(Session("cnGlobal"), SqlClient.SqlConnection), strSql, 0, 4, CInt(Session("MaximumRecords")), True)
+      Session("Project_Principal_ajax") = gf_GetDataTable(CType(Session("cnGlobal"), SqlClient.SqlConnection), strSql, 0, DataRowType.Anyrows, CInt(Session("MaximumRecords")), True)
 
       strSql = ""
       strSql = "SELECT clc_user_name  + ' |. ' +  CAST(user_id AS VARCHAR(100))  as ID From user_table WHERE is_active='1' AND (is_deleted IS NULL OR is_deleted=0) ORDER BY clc_user_name;"
-      Session("Project_ProjectLeader_ajax") = gf_GetDataTable(CType(Session("cnGlobal"), SqlClient.SqlConnection), strSql, 0, 4, CInt(Session("MaximumRecords")), True)
+      Session("Project_ProjectLeader_ajax") = gf_GetDataTable(CType(Session("cnGlobal"), SqlClient.SqlConnection), strSql, 0, DataRowType.Anyrows, CInt(Session("MaximumRecords")), True)
 
       Session("ProjectTeams_Role") = gf_GetDataTable2(CType(HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection), "Select [description] + ' |. ' + CAST(vl_values_id AS VARCHAR(100)) AS ID FROM [value_lists_values] WHERE vl_id=4;")
 

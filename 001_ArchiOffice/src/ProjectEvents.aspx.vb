@@ -63,7 +63,7 @@ Partial Class ProjectEvents
                 ls = ""
                 ls = "SELECT contact_name + ' |. ' +  CAST(PC.contact_id AS VARCHAR(100))  as ID,C.Contact_Name  " & _
                          "From project_contact PC inner join contact C on PC.contact_id=C.contact_id WHERE PC.project_id='" & ls_pid & "';"
-                Session("ProjectEvent_ContactName_ajax") = gf_GetDataTable(Session("cnGlobal"), ls, 0, 4, Session("MaximumRecords"), True)
+                Session("ProjectEvent_ContactName_ajax") = gf_GetDataTable(Session("cnGlobal"), ls, 0, DataRowType.Anyrows, Session("MaximumRecords"), True)
 
                 'default contact
                 ls_sql = "SELECT TOP(1) contact_name, PC.contact_id" & _

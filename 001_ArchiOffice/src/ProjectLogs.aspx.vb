@@ -121,16 +121,16 @@ Partial Class ProjectLogs
             Dim str_Query As String = ""
 
             str_Query = "SELECT distinct description + ' |. ' +  CAST(vl_values_id AS VARCHAR(100))  as ID From value_lists_values where vl_id='7';"
-            Session("Note_Description_ajax") = gf_GetDataTable(HttpContext.Current.Session("cnGlobal"), str_Query, 0, 4, Session("MaximumRecords"), True)
+            Session("Note_Description_ajax") = gf_GetDataTable(HttpContext.Current.Session("cnGlobal"), str_Query, 0, DataRowType.Anyrows, Session("MaximumRecords"), True)
 
             str_Query = ""
             str_Query = "SELECT distinct description + ' |. ' +  CAST(vl_values_id AS VARCHAR(100))  as ID From value_lists_values where vl_id='14';"
-            Session("DrawingStatus_ajax") = gf_GetDataTable(HttpContext.Current.Session("cnGlobal"), str_Query, 0, 4, Session("MaximumRecords"), True)
+            Session("DrawingStatus_ajax") = gf_GetDataTable(HttpContext.Current.Session("cnGlobal"), str_Query, 0, DataRowType.Anyrows, Session("MaximumRecords"), True)
 
             str_Query = ""
             str_Query = "SELECT C.contact_name + ' |. ' +  CAST(PC.contact_id AS VARCHAR(100))  as ID From project_contact PC  inner join contact C on PC.contact_id=C.contact_id where PC.project_id='" & SESS_PID & "' "
             str_Query &= "AND PC.ol_client_id = 1 AND PC.is_active = 1;"
-            Session("Project_Contact_ajax") = gf_GetDataTable(HttpContext.Current.Session("cnGlobal"), str_Query, 0, 4, Session("MaximumRecords"), True)
+            Session("Project_Contact_ajax") = gf_GetDataTable(HttpContext.Current.Session("cnGlobal"), str_Query, 0, DataRowType.Anyrows, Session("MaximumRecords"), True)
 
         Catch ex As Exception
 

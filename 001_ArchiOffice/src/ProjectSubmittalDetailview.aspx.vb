@@ -532,11 +532,11 @@ Public Class ProjectSubmittalDetailview
             strQuery = ""
 
             strQuery = "SELECT distinct code, code + ' |. ' +  CAST(vl_values_id AS VARCHAR(100))+ ' : ' + description  as ID From value_lists_values where vl_id='" & id & "';"
-            Session("CSI_Code_ajax") = gf_GetDataTable(Session("cnGlobal"), strQuery, 0, 4, Session("MaximumRecords"), True)
+            Session("CSI_Code_ajax") = gf_GetDataTable(Session("cnGlobal"), strQuery, 0, DataRowType.Anyrows, Session("MaximumRecords"), True)
             strQuery = ""
 
             strQuery = "SELECT distinct description + ' |. ' +  CAST(vl_values_id AS VARCHAR(100))+ ' : ' + code  as ID From value_lists_values where vl_id='" & id & "';"
-            Session("CSI_Name_ajax") = gf_GetDataTable(Session("cnGlobal"), strQuery, 0, 4, Session("MaximumRecords"), True)
+            Session("CSI_Name_ajax") = gf_GetDataTable(Session("cnGlobal"), strQuery, 0, DataRowType.Anyrows, Session("MaximumRecords"), True)
         Catch ex As Exception
         End Try
 
