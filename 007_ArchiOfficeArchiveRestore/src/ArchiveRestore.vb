@@ -991,17 +991,17 @@ Public Class ArchiveRestore
             ldt_Source = New DataTable
             ldt_Archive = New DataTable
 
-            lda_Archive = Nothing
-            lcb_Source = Nothing
             lda_Source = Nothing
+            lcb_Source = Nothing
+            lda_Archive = Nothing
             lcb_Archive = Nothing
 
-            ' Despite its name, this adapter reads from the archive. It fills ldt_Archive with
-            ' the rows of this project that are already archived. AddWithKey loads the primary
-            ' key, which the key lookup below and the builder's DELETE both need.
-            lda_Source = New SqlDataAdapter(pSQL, cnArchive)
-            lda_Source.MissingSchemaAction = MissingSchemaAction.AddWithKey
-            lda_Source.Fill(ldt_Archive)
+            ' This adapter fills ldt_Archive with the rows of this project that are already
+            ' archived. AddWithKey loads the primary key, which the key lookup below and the
+            ' builder's DELETE both need.
+            lda_Archive = New SqlDataAdapter(pSQL, cnArchive)
+            lda_Archive.MissingSchemaAction = MissingSchemaAction.AddWithKey
+            lda_Archive.Fill(ldt_Archive)
 
             'Get key column
             If ldt_Archive.PrimaryKey.Length > 0 Then
@@ -1011,17 +1011,16 @@ Public Class ArchiveRestore
             End If
 
             'Setup data adapter
-            lda_Archive = New SqlDataAdapter("SELECT * FROM [" & ls_TableName & "] WHERE 1=2;", cnArchive)
+            lda_Source = New SqlDataAdapter("SELECT * FROM [" & ls_TableName & "] WHERE 1=2;", cnArchive)
             ' WHERE 1=2 returns no rows, only the schema of the archive table. The command
             ' builder on this adapter generates the INSERT that writes each page into the
             ' archive.
-            lda_Archive.Fill(ldt_Source)
+            lda_Source.Fill(ldt_Source)
 
-            ' The builders are crossed against their names. lcb_Source generates commands for
-            ' lda_Archive, the insert target. lcb_Archive generates commands for lda_Source,
-            ' the archived rows of this project. Both write to the archive database.
-            lcb_Source = New SqlCommandBuilder(lda_Archive)
-            lcb_Archive = New SqlCommandBuilder(lda_Source)
+            ' lcb_Source generates commands for lda_Source, the insert target, and lcb_Archive for
+            ' lda_Archive, the archived rows of this project. Both write to the archive database.
+            lcb_Source = New SqlCommandBuilder(lda_Source)
+            lcb_Archive = New SqlCommandBuilder(lda_Archive)
             lb_FirstTime = False
 
             ' Everything before the first "FROM" is replaced by "SELECT Count(*)", so a
@@ -1038,7 +1037,7 @@ Public Class ArchiveRestore
             ' OverwriteChanges makes the generated UPDATE and DELETE find rows by primary key
             ' only, not by the original value of every column.
             lcb_Source.ConflictOption = ConflictOption.OverwriteChanges
-            AddHandler lda_Archive.RowUpdated, AddressOf OnRowUpdated
+            AddHandler lda_Source.RowUpdated, AddressOf OnRowUpdated
             l_iRecordCount = 0
 
             ' gf_ExecuteQueryScalar closes the connection it used, and the call above used
@@ -1136,7 +1135,7 @@ Public Class ArchiveRestore
                         ' For the joined pSQL queries, this Update throws, and the empty Catch
                         ' swallows it together with any other delete error. The insert below
                         ' still runs.
-                        lda_Source.Update(ldt_Archive)
+                        lda_Archive.Update(ldt_Archive)
                         ldt_Archive.AcceptChanges()
                     Catch
 
@@ -1159,7 +1158,7 @@ Public Class ArchiveRestore
                 Try
                     ' No transaction is open. If a row fails, Update stops at that row and the
                     ' rows already sent stay in the archive.
-                    lda_Archive.Update(ldt_Source)
+                    lda_Source.Update(ldt_Source)
                     ldt_Source.AcceptChanges()
                     ldt_Source.Clear()
                 Catch ex As Exception
@@ -2433,17 +2432,16 @@ Public Class ArchiveRestore
             ldt_Archive = New DataTable
             ldt_Source = New DataTable
 
-            lda_Source = Nothing
-            lcb_Archive = Nothing
             lda_Archive = Nothing
+            lcb_Archive = Nothing
+            lda_Source = Nothing
             lcb_Source = Nothing
 
-            ' Despite its name, this adapter reads the rows of this project that are already
-            ' in the live database. AddWithKey loads the key for the lookup and for the
-            ' DELETE.
-            lda_Archive = New SqlDataAdapter(pSQL, cnSource)
-            lda_Archive.MissingSchemaAction = MissingSchemaAction.AddWithKey
-            lda_Archive.Fill(ldt_Source)
+            ' This adapter reads the rows of this project that are already in the live database.
+            ' AddWithKey loads the key for the lookup and for the DELETE.
+            lda_Source = New SqlDataAdapter(pSQL, cnSource)
+            lda_Source.MissingSchemaAction = MissingSchemaAction.AddWithKey
+            lda_Source.Fill(ldt_Source)
 
 
             'Get key column
@@ -2452,13 +2450,13 @@ Public Class ArchiveRestore
             End If
 
             'Setup data adapter
-            lda_Source = New SqlDataAdapter("SELECT * FROM [" & ls_TableName & "] WHERE 1=2;", cnSource)
-            ' WHERE 1=2 loads only the schema of the live table. The builder on lda_Source
+            lda_Archive = New SqlDataAdapter("SELECT * FROM [" & ls_TableName & "] WHERE 1=2;", cnSource)
+            ' WHERE 1=2 loads only the schema of the live table. The builder on lda_Archive
             ' makes the INSERT that writes each page into the live database.
-            lda_Source.Fill(ldt_Archive)
+            lda_Archive.Fill(ldt_Archive)
 
-            lcb_Archive = New SqlCommandBuilder(lda_Source)
-            lcb_Source = New SqlCommandBuilder(lda_Archive)
+            lcb_Archive = New SqlCommandBuilder(lda_Archive)
+            lcb_Source = New SqlCommandBuilder(lda_Source)
             lb_FirstTime = False
 
             ' The same count derivation as in fnArchiveData applies: DISTINCT is dropped, and
@@ -2469,7 +2467,7 @@ Public Class ArchiveRestore
             Dim sqlComm As SqlCommand = New SqlCommand(sQueryToGetRecCount, cnArchive)
             Dim iPageSize As Integer = 500
             lcb_Archive.ConflictOption = ConflictOption.OverwriteChanges
-            AddHandler lda_Source.RowUpdated, AddressOf OnRowUpdated
+            AddHandler lda_Archive.RowUpdated, AddressOf OnRowUpdated
             l_iRecordCount = 0
 
             ' The scalar call above closed cnArchive, so it is reopened before the count.
@@ -2541,7 +2539,7 @@ Public Class ArchiveRestore
                             l_drDetails.ForEach(Sub(dr) dr.Delete())
                         End If
 
-                        lda_Archive.Update(ldt_Source)
+                        lda_Source.Update(ldt_Source)
                         ldt_Source.AcceptChanges()
                     Catch
 
@@ -2562,7 +2560,7 @@ Public Class ArchiveRestore
                 Try
                     ' Inserts into the live table with no transaction. Update stops at the
                     ' first failing row, and the rows sent before it stay.
-                    lda_Source.Update(ldt_Archive)
+                    lda_Archive.Update(ldt_Archive)
                     ldt_Archive.AcceptChanges()
                     ldt_Archive.Clear()
                 Catch ex As Exception
