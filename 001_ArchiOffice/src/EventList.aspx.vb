@@ -53,7 +53,7 @@ Partial Public Class EventList
 
             fp_getGridSortOrder()
 
-            'MOD 2015.63: Used QueryString to differentiate from Calendar Search Screen
+            'Used QueryString to differentiate from Calendar Search Screen
             fp_FillListGrid(Me.Page.Request.QueryString("List") IsNot Nothing, Me.Page.Request.QueryString("requestFromSearch") Is Nothing, False)
 
         Else
@@ -103,7 +103,7 @@ Partial Public Class EventList
             End If
             Try
 
-                'MOD 2015.63: Used QueryString to differentiate from Calendar Search Screen
+                'Used QueryString to differentiate from Calendar Search Screen
                 If Me.Page.Request.QueryString("requestFromSearch") Is Nothing And pFind = False Then
                     Search.gf_BindGrid(Me, gridEventList, "event", True, sFinalSql, 18)
                 ElseIf Not (Session("CalFilterBY") Is Nothing OrElse String.IsNullOrEmpty(Session("CalFilterBY").ToString.Trim)) Then
