@@ -464,7 +464,7 @@ Public Module mdlData
                         ls_ConnectString_To_Find = HttpContext.Current.Session("gs_ConnectString").ToString.Replace(HttpContext.Current.Session("gs_saPWD").ToString, "*****")
                     End If
                     If (HttpContext.Current.Session("Password") <> "") Then
-                        ls_ConnectString_To_Find = HttpContext.Current.Session("gs_ConnectString").ToString.Replace(HttpContext.Current.Session("Password").ToString, "*****")
+                        ls_ConnectString_To_Find = If(ls_ConnectString_To_Find <> "", ls_ConnectString_To_Find, HttpContext.Current.Session("gs_ConnectString").ToString).Replace(HttpContext.Current.Session("Password").ToString, "*****")
                     End If
 
                 Else
@@ -783,7 +783,7 @@ Public Module mdlData
                         ls_ConnectString_To_Find = HttpContext.Current.Session("gs_ConnectStringArk").ToString.Replace(HttpContext.Current.Session("gs_saPWD").ToString, "*****")
                     End If
                     If (HttpContext.Current.Session("Password") <> "") Then
-                        ls_ConnectString_To_Find = HttpContext.Current.Session("gs_ConnectStringArk").ToString.Replace(HttpContext.Current.Session("Password").ToString, "*****")
+                        ls_ConnectString_To_Find = If(ls_ConnectString_To_Find <> "", ls_ConnectString_To_Find, HttpContext.Current.Session("gs_ConnectStringArk").ToString).Replace(HttpContext.Current.Session("Password").ToString, "*****")
                     End If
 
                 Else
