@@ -75,7 +75,10 @@ Partial Public Class AOAjax
                     If context.Request.QueryString("buildQuery") = "true" Then
                         dt = TypeHelper.gf_GetDataTable(lf_buildSQL(context))
                     ElseIf (Not context.Request.QueryString("sqlQuery") Is Nothing AndAlso context.Request.QueryString("sqlQuery").Length > 0) Then
-                        dt = TypeHelper.gf_GetDataTable(context.Request.QueryString("sqlQuery"))
+                        ' Only a list query of the form lf_buildSQL builds is run.
+                        If lf_IsListQuery(context.Request.QueryString("sqlQuery")) Then
+                            dt = TypeHelper.gf_GetDataTable(context.Request.QueryString("sqlQuery"))
+                        End If
                     Else
                         Dim tblName As String = context.Request.QueryString("tableName")
                         Dim queryID As String = context.Request.QueryString("ID")
@@ -386,6 +389,13 @@ Partial Public Class AOAjax
         Dim part As String = "(\[[A-Za-z0-9_ ]+\]|[A-Za-z_][A-Za-z0-9_]*)"
         Dim filter As String = If(allowFilter, "(\s+WHERE\s+" & part & "\s*=\s*-?\d+)?", "")
         Return Regex.IsMatch(name, "^" & part & "(\." & part & ")*" & filter & "\s*\z", RegexOptions.IgnoreCase)
+    End Function
+
+    ''' <summary>True for "SELECT [distinct] [TOP n] field as text, field as value From table", the table with
+    ''' the filter lf_IsSqlName allows.</summary>
+    Private Shared Function lf_IsListQuery(ByVal sql As String) As Boolean
+        Dim m As Match = Regex.Match(sql, "^\s*SELECT\s+(distinct\s+)?(TOP\s+\d+\s+)?(?<text>.+?)\s+as\s+text\s*,\s*(?<value>.+?)\s+as\s+value\s+From\s+(?<table>.+)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+        Return m.Success AndAlso lf_IsSqlName(m.Groups("text").Value) AndAlso lf_IsSqlName(m.Groups("value").Value) AndAlso lf_IsSqlName(m.Groups("table").Value, True)
     End Function
 
     ''' <summary>
