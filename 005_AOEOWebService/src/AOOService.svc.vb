@@ -92,7 +92,8 @@ Partial Public Class AOOService
                         Try
                             cnGlobal.Open()
                         Catch Ex As Exception
-                            resValidateUser.StatusMessage = "The application encountered problem when trying to open your database. " & sConnection
+                            resValidateUser.StatusMessage = "The application encountered problem when trying to open your database. " & sConnection.Replace("Password=" & password & ";", "Password=*****;")
+                            resValidateUser.TokenString = String.Empty
                             Return resValidateUser
                         End Try
 
@@ -130,6 +131,7 @@ Partial Public Class AOOService
             End If
         Catch ex As Exception
             resValidateUser.StatusMessage = resValidateUser.StatusMessage & " Last trap" & ex.Message & vbCrLf & vbCrLf & vbCrLf & ex.StackTrace
+            resValidateUser.TokenString = String.Empty
         End Try
         Return resValidateUser
     End Function
