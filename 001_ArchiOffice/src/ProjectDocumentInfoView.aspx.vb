@@ -38,7 +38,10 @@ Partial Public Class ProjectDocumentInfoView
         'The event source format is:_ctl0:<Button Clientid>
         If Me.Page.IsPostBack AndAlso IsNothing(Request.Form(postEventSourceID)) = False Then
             If (Request.Form(postEventSourceID).Trim = "Link") Or (Request.Form(postEventSourceID).Trim = "Both") Then
-                fp_DeleteDocument(Request.Form(postEventSourceID).Trim)
+                ' The delete right is checked here as well as where hdnDocDel is set.
+                If Session("DOCSec")(0) <> 0 Then
+                    fp_DeleteDocument(Request.Form(postEventSourceID).Trim)
+                End If
             End If
         End If
 
