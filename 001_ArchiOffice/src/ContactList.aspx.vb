@@ -339,7 +339,7 @@ Public Class ContactList
                 ls_NoteDetail = " ../DocumentManagement/EmailInfo.aspx?id=" & LogID & ""
             End If
 
-            ScriptManager.RegisterClientScriptBlock(Me, Me.GetType(), "_go", "_openAssignedWindows('" & ls_NoteDetail.Replace("\", "/") & "',1120,702)", True)
+            ScriptManager.RegisterClientScriptBlock(Me, Me.GetType(), "_go", "_openAssignedWindows('" & HttpUtility.JavaScriptStringEncode(ls_NoteDetail.Replace("\", "/")) & "',1120,702)", True)
         Catch ex As Exception
         End Try
     End Sub
