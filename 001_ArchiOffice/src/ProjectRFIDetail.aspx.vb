@@ -315,7 +315,7 @@ Public Class ProjectRFIDetail
             ViewState("RFI_ID") = rfi_varname.rfi_id
             'Creating and setting Event_id(auto generated) into viewstate 
             ViewState("eventID") = rfi_varname.event_id
-            Dim strLogPage As String = Request.QueryString("LogPage") & ""
+            Dim strLogPage As String = HttpUtility.JavaScriptStringEncode(Request.QueryString("LogPage") & "")
             If strLogPage = "" Then
                 strLogPage = "Project"
             End If
@@ -779,9 +779,9 @@ Public Class ProjectRFIDetail
             Dim sdocId As String = e.Item.Cells(0).Text
             Dim sPath As String = e.Item.Cells(2).Text
             If e.Item.Cells(7).Text.ToUpper = "EMAIL" Then
-                DirectCast(e.Item.FindControl("lnkEditDoc"), Image).Attributes.Add("onclick", "parent.window.location='../DocumentManagement/EmailInfo.aspx?Id=" & sdocId & "&Page=" & Request.QueryString("LogPage") & Session("CancelTo") & "','EmailInfo','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=640,width=920,left=80,top=109.5';")
+                DirectCast(e.Item.FindControl("lnkEditDoc"), Image).Attributes.Add("onclick", "parent.window.location='../DocumentManagement/EmailInfo.aspx?Id=" & sdocId & "&Page=" & HttpUtility.JavaScriptStringEncode(Request.QueryString("LogPage")) & Session("CancelTo") & "','EmailInfo','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=640,width=920,left=80,top=109.5';")
             Else
-                DirectCast(e.Item.FindControl("lnkEditDoc"), Image).Attributes.Add("onclick", "parent.window.location='../Project/ProjectDocumentInfoView.aspx?docId=" & sdocId & "&Page=" & Request.QueryString("LogPage") & Session("CancelTo") & "&docPath=" & HttpUtility.UrlEncode(sPath) & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=600,width=1080,left=80,top=50';")
+                DirectCast(e.Item.FindControl("lnkEditDoc"), Image).Attributes.Add("onclick", "parent.window.location='../Project/ProjectDocumentInfoView.aspx?docId=" & sdocId & "&Page=" & HttpUtility.JavaScriptStringEncode(Request.QueryString("LogPage")) & Session("CancelTo") & "&docPath=" & HttpUtility.UrlEncode(sPath) & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=600,width=1080,left=80,top=50';")
             End If
             If Session("RFISec")(LorleNia.Security.SecObjects.DeleteDocument) = LorleNia.Security.SecPerCode.AllowNoAccess Then
                 DirectCast(e.Item.FindControl("cmd_deleteDoc"), ImageButton).Attributes.Add("onclick", "javascript:ShowSecurityMessage('Delete RFI Documents','RFIs');return false;")
