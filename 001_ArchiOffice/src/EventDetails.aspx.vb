@@ -576,7 +576,7 @@ endof:
 
                 lnkViewSubmittal.ToolTip = "View the RFI for this event"
 
-                lnkViewSubmittal.Attributes("onclick") = "window.open('../Project/ProjectRFIDetailView.aspx?LogPage=Calendar&requestFrom=../cal/CalendarDetailView.aspx&headerPage=SelectedTab=EventDetails&pEventID=" + Request.Params("pEventID") + "&EventID=" + Request.Params("pEventID") + "&RFI_ID=" + ldt_Details.Rows(0)("rfi_id").ToString + "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=705,width=1120,left=80,top=109.5');"
+                lnkViewSubmittal.Attributes("onclick") = "window.open('../Project/ProjectRFIDetailView.aspx?LogPage=Calendar&requestFrom=../cal/CalendarDetailView.aspx&headerPage=SelectedTab=EventDetails&pEventID=" + HttpUtility.JavaScriptStringEncode(Request.Params("pEventID")) + "&EventID=" + HttpUtility.JavaScriptStringEncode(Request.Params("pEventID")) + "&RFI_ID=" + ldt_Details.Rows(0)("rfi_id").ToString + "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=705,width=1120,left=80,top=109.5');"
 
             Else
                 If (ldt_Details.Rows(0)("submittal_id") IsNot System.DBNull.Value AndAlso _
@@ -587,7 +587,7 @@ endof:
                     lnkViewSubmittal.Text = "View Submittal"
                     lnkViewSubmittal.ToolTip = "View the Submittal for this event"
 
-                    lnkViewSubmittal.Attributes("onclick") = "window.open('../Project/ProjectSubmittalDetailview.aspx?LogPage=Calendar&requestFrom=../cal/CalendarDetailView.aspx&headerPage=SelectedTab=EventDetails&pEventID=" + Request.Params("pEventID") + "&EventID=" + Request.Params("pEventID") + "&submittalID=" + ldt_Details.Rows(0)("submittal_id").ToString + "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=705,width=1120,left=80,top=109.5');"
+                    lnkViewSubmittal.Attributes("onclick") = "window.open('../Project/ProjectSubmittalDetailview.aspx?LogPage=Calendar&requestFrom=../cal/CalendarDetailView.aspx&headerPage=SelectedTab=EventDetails&pEventID=" + HttpUtility.JavaScriptStringEncode(Request.Params("pEventID")) + "&EventID=" + HttpUtility.JavaScriptStringEncode(Request.Params("pEventID")) + "&submittalID=" + ldt_Details.Rows(0)("submittal_id").ToString + "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=705,width=1120,left=80,top=109.5');"
                 End If
             End If
 
@@ -1689,7 +1689,7 @@ endof:
 
 
                 If Session("CalenderSec")(0) <> "0" Then
-                    LnkAssignOthersC.Attributes.Add("OnClick", "fpRedirect('../Search/ContactSearch.aspx?Page=Calendar&pEventID=" & Request.Params("pEventID") & "&requestFrom=../cal/CalendarDetailView.aspx&headerPage=SelectedTab=EventDetails&pEventID=" & Request.Params("pEventID") & "~Page=Calendar'); return false;")
+                    LnkAssignOthersC.Attributes.Add("OnClick", "fpRedirect('../Search/ContactSearch.aspx?Page=Calendar&pEventID=" & HttpUtility.JavaScriptStringEncode(Request.Params("pEventID")) & "&requestFrom=../cal/CalendarDetailView.aspx&headerPage=SelectedTab=EventDetails&pEventID=" & HttpUtility.JavaScriptStringEncode(Request.Params("pEventID")) & "~Page=Calendar'); return false;")
                 Else
                     LnkAssignOthersC.Attributes.Add("OnClick", "javascript: ShowSecurityMessage('Assign Users to New Event', 'Calendar');return false;")
                 End If
@@ -1700,7 +1700,7 @@ endof:
              lnkAssignDoc.Attributes("OnClick") Is Nothing Then
 
                 If gs_ProdFlavorFullName.ToUpper <> "BASIC" Then
-                    lnkAssignDoc.Attributes.Add("onclick", "fpRedirect('../Search/DocumentsSearch.aspx?Page=Calendar&LogPage=Events&AssignDocument=y&LogID=" & Request.Params("pEventID") & "&PName=EventDetails.aspx&requestFrom=../cal/CalendarDetailView.aspx&headerPage=SelectedTab=EventDetails&pEventID=" & Request.Params("pEventID") & "~Page=Calendar'); return false;")
+                    lnkAssignDoc.Attributes.Add("onclick", "fpRedirect('../Search/DocumentsSearch.aspx?Page=Calendar&LogPage=Events&AssignDocument=y&LogID=" & HttpUtility.JavaScriptStringEncode(Request.Params("pEventID")) & "&PName=EventDetails.aspx&requestFrom=../cal/CalendarDetailView.aspx&headerPage=SelectedTab=EventDetails&pEventID=" & HttpUtility.JavaScriptStringEncode(Request.Params("pEventID")) & "~Page=Calendar'); return false;")
                 End If
             End If
 
@@ -2009,10 +2009,10 @@ endof:
             Dim p_DocumentID As String = e.Item.Cells(1).Text
             Dim p_docPath As String = e.Item.Cells(2).Text
             If (e.Item.Cells(7).Text & "").ToUpper = "EMAIL" Then
-                CType(e.Item.FindControl("lnkEditDoc"), Image).Attributes("onclick") = "window.open('../DocumentManagement/EmailInfo.aspx?Id=" & p_DocumentID & "&Page=Calendar&requestFrom=../cal/CalendarDetailView.aspx&headerPage=SelectedTab=EventDetails&pEventID=" + Request.Params("pEventID").ToString + "~Page=Calendar&EventID=" & Request.Params("pEventID").ToString & "&cancel=EventDetails','EmailInfo','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=640,width=920,left=80,top=109.5');"
+                CType(e.Item.FindControl("lnkEditDoc"), Image).Attributes("onclick") = "window.open('../DocumentManagement/EmailInfo.aspx?Id=" & p_DocumentID & "&Page=Calendar&requestFrom=../cal/CalendarDetailView.aspx&headerPage=SelectedTab=EventDetails&pEventID=" + HttpUtility.JavaScriptStringEncode(Request.Params("pEventID")) + "~Page=Calendar&EventID=" & HttpUtility.JavaScriptStringEncode(Request.Params("pEventID")) & "&cancel=EventDetails','EmailInfo','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=640,width=920,left=80,top=109.5');"
 
             Else
-                CType(e.Item.FindControl("lnkEditDoc"), ImageButton).Attributes("onclick") = "window.open('../Project/ProjectDocumentInfoView.aspx?docId=" & p_DocumentID & "&docPath=" & p_docPath.Replace("\", "/") & "&requestFrom=../cal/CalendarDetailView.aspx&headerPage=SelectedTab=EventDetails&pEventID=" & Request.Params("pEventID").ToString & "~Page=Calendar&EventID=" & Request.Params("pEventID").ToString & "&cancel=EventDetails','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=600,width=1080,left=80,top=109.5');"
+                CType(e.Item.FindControl("lnkEditDoc"), ImageButton).Attributes("onclick") = "window.open('../Project/ProjectDocumentInfoView.aspx?docId=" & p_DocumentID & "&docPath=" & p_docPath.Replace("\", "/") & "&requestFrom=../cal/CalendarDetailView.aspx&headerPage=SelectedTab=EventDetails&pEventID=" & HttpUtility.JavaScriptStringEncode(Request.Params("pEventID")) & "~Page=Calendar&EventID=" & HttpUtility.JavaScriptStringEncode(Request.Params("pEventID")) & "&cancel=EventDetails','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=600,width=1080,left=80,top=109.5');"
 
             End If
 
