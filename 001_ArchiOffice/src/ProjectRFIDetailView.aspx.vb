@@ -27,12 +27,13 @@ Public Class ProjectRFIDetailView
                     Session("pname") = Nothing
                 End If
                 Session("RFISec") = gf_getSecurity(SecModules.RFIs)
-                If Session("RFISec")(3) = 0 And Session("gs_user_id") = Request.QueryString("createUserID") Then
+                Dim isCreator As Boolean = fp_IsRFICreator(Request.QueryString("RFI_ID"))
+                If Session("RFISec")(3) = 0 And isCreator Then
                     hdnDelRfi.Value = "false"
                 Else
                     hdnDelRfi.Value = "true"
                 End If
-                If Session("RFISec")(4) = 0 And (Not Session("gs_user_id") = Request.QueryString("createUserID")) Then
+                If Session("RFISec")(4) = 0 And Not isCreator Then
                     hdnDelRfiall.Value = "false"
                 Else
                     hdnDelRfiall.Value = "true"
@@ -93,12 +94,23 @@ Public Class ProjectRFIDetailView
 		Dim rfiContact As New rfi_contact
 
 		Dim rfiID As String = hdn_RFIID.Value
+		' Delete rights follow the same rules as the delete flags of the page
+		Dim isCreator As Boolean = fp_IsRFICreator(rfiID)
+		If (isCreator AndAlso Session("RFISec")(3) = 0) OrElse (Not isCreator AndAlso Session("RFISec")(4) = 0) Then Exit Sub
 		eventClass.DeleteEntry(Session.Item("event_ID"))
 		rfi.Delete_rfi(Guid.Parse(rfiID))
 		rfiproj.Delete_rfi_project(Guid.Parse(rfiID))
 		rfiContact.Delete_rfi_contact(Guid.Parse(rfiID))
 		ScriptManager.RegisterStartupScript(Me, Me.GetType, "closeme", "window.close();try{window.opener.window.refreshPage('RFI');}catch(e){}", True)
 	End Sub
+
+	''' <summary>True when the RFI of the id was created by the logged-in user (read from the rfi row).</summary>
+	Private Function fp_IsRFICreator(ByVal rfiID As String) As Boolean
+		Dim id As Guid
+		Dim creatorID As String = ""
+		If Guid.TryParse(rfiID & "", id) Then creatorID = gf_ExecuteQueryScalar("SELECT created_by_id FROM rfi WHERE rfi_id='" & id.ToString & "'", CType(Session("cnGlobal"), SqlConnection)) & ""
+		Return String.Equals(creatorID, CStr(Session("gs_user_id")), StringComparison.OrdinalIgnoreCase)
+	End Function
 
 	Private Sub fp_FillGridRFI()
 		Try

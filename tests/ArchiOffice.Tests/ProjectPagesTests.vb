@@ -377,6 +377,29 @@ Public Class ProjectPagesTests
         Assert.Contains("Which handrail finish?", b.Html)
     End Sub
 
+    ''' <summary>Sets one of the Admin user's rights (a login made after it reads it).</summary>
+    Private Sub SetAdminRight(ByVal category As String, ByVal code As String, ByVal allowed As Integer)
+        _f.Scalar("UPDATE user_security_privilege SET is_allowed = @p3 WHERE user_id = @p0 AND security_privilege_id IN (SELECT sp.security_privilege_id FROM security_privilege sp " &
+                  "INNER JOIN security_privilege_category c ON c.security_privilege_category_id = sp.security_privilege_category_id WHERE c.name = @p1 AND sp.code = @p2)", _f.AdminID, category, code, allowed)
+    End Sub
+
+    <Fact>
+    Public Sub RFIDetailView_DeleteWithoutTheDeleteRight_KeepsTheOwnRFI()
+        Dim project As Guid = NewProject("RF-1002", "Weir House"), rfi As Guid = Guid.NewGuid()
+        _f.Scalar("INSERT INTO rfi (rfi_id, description, created_by_id, ol_client_id) VALUES (@p0, 'Which sill height?', @p1, 1)", rfi, _f.AdminID)
+        _f.Scalar("INSERT INTO rfi_project (rfi_project_id, rfi_id, project_id, ol_client_id) VALUES (NEWID(), @p0, @p1, 1)", rfi, project)
+        SetAdminRight("RFIs", "delete", 0)
+        Try
+            Dim b = New Browser(_f).Login("Admin", "Admin")
+            Dim view As String = "Project/ProjectRFIDetailView.aspx?Page=Project&LogPage=Project&Project_ID=" & project.ToString() & "&RFI_ID=" & rfi.ToString()
+            b.Get(view)
+            b.Post(view, "__EVENTTARGET=LnkDel", "hdn_RFIID=" & rfi.ToString())
+            Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM rfi WHERE rfi_id = @p0", rfi)))
+        Finally
+            SetAdminRight("RFIs", "delete", 1)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub ProjectGeneral_PhotoFolder_PickedInTheTree_ListsAndSendsItsPhotos()
         Dim folder As String = Path.Combine(Path.GetTempPath(), "ao_photos_" & Guid.NewGuid().ToString("N"))
