@@ -401,6 +401,20 @@ Public Class ProjectPagesTests
     End Sub
 
     <Fact>
+    Public Sub NoteDetail_OwnNoteLinkedByItsIdAlone_IsReadOnlyWithoutTheEditRight()
+        Dim note As Guid = Guid.NewGuid()
+        _f.Scalar("INSERT INTO note (note_id, note_comment, created_by_id, create_date, ol_client_id) VALUES (@p0, 'Oak or ash?', @p1, @p2, 1)", note, _f.AdminID, Date.Today)
+        SetAdminRight("Notes", "edit", 0)
+        Try
+            ' As the Contacts and Documents lists open a note: by its id, without its creator.
+            Dim b = New Browser(_f).Login("Admin", "Admin").Get("Project/ProjectNotesDetailview.aspx?noteID=" & note.ToString())
+            Assert.Contains("disabled", Regex.Match(b.Html, "<textarea[^>]*id=""txtComments""[^>]*>|<input[^>]*id=""txtComments""[^>]*>").Value)
+        Finally
+            SetAdminRight("Notes", "edit", 1)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ProjectGeneral_PhotoFolder_PickedInTheTree_ListsAndSendsItsPhotos()
         Dim folder As String = Path.Combine(Path.GetTempPath(), "ao_photos_" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Path.Combine(folder, "Photos"))

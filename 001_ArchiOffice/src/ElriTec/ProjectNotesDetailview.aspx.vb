@@ -47,19 +47,20 @@ Partial Public Class ProjectNotesDetailview_aspx
                 Else
                     hdnAssignNotesDocument.Value = "true"
                 End If
-                If Session("NotesSec")(3) = 0 And Session("gs_user_id") = Request.QueryString("createUserID") Then
+                Dim isCreator As Boolean = fp_IsNoteCreator(Request.QueryString("noteID"))
+                If Session("NotesSec")(3) = 0 And isCreator Then
                     hdnDelNotes.Value = "false"
                 Else
                     hdnDelNotes.Value = "true"
                 End If
-                If Session("NotesSec")(4) = 0 And Not Session("gs_user_id") = Request.QueryString("createUserID") Then
+                If Session("NotesSec")(4) = 0 And Not isCreator Then
                     hdnDelNotesall.Value = "false"
                 Else
                     hdnDelNotesall.Value = "true"
                 End If
 
                 'apply security only for edit
-                If Session("NotesSec")(AppEnum.NotesSecurity.Noteedit) = 0 And Session("gs_user_id") = Request.QueryString("createUserID") Then
+                If Session("NotesSec")(AppEnum.NotesSecurity.Noteedit) = 0 And isCreator Then
                     hdnEditSecurity.Value = "true"
                     txtComments.Enabled = False
                     txtCreatedDate.Enabled = False
@@ -469,6 +470,8 @@ Partial Public Class ProjectNotesDetailview_aspx
             noteProjectsObj.note_id = noteObj.note_id
             If Me.ViewState("Project_ID") & "" <> "" Then noteProjectsObj.project_id = Guid.Parse(Project_ID)
             noteProjectsObj.ol_client_id = Session("gs_ol_client")
+            'An existing note is changed only by the rule that enables its edit controls
+            Dim mayEdit As Boolean = Not (Session("NotesSec")(AppEnum.NotesSecurity.Noteedit) = 0 And fp_IsNoteCreator(noteObj.note_id.ToString))
             'If note ID is null then Insert
 
 
@@ -482,12 +485,12 @@ Partial Public Class ProjectNotesDetailview_aspx
                     noteProjectsObj.Insert_note_project()
                 Else
                     noteObj.note_id = Guid.Parse(Request.QueryString("noteID"))
-                    noteObj.Update_note(noteObj.note_id)
+                    If mayEdit Then noteObj.Update_note(noteObj.note_id)
                 End If
 
             Else
                 noteObj.note_id = Guid.Parse(Me.ViewState("noteID").ToString)
-                noteObj.Update_note(noteObj.note_id)
+                If mayEdit Then noteObj.Update_note(noteObj.note_id)
             End If
 
             fp_FillGridNotes()
@@ -907,6 +910,14 @@ Partial Public Class ProjectNotesDetailview_aspx
         Catch ex As Exception
         End Try
     End Sub
+
+    ''' <summary>True when the note of the id was created by the logged-in user (read from the note row).</summary>
+    Private Function fp_IsNoteCreator(ByVal noteID As String) As Boolean
+        Dim id As Guid
+        Dim creatorID As String = ""
+        If Guid.TryParse(noteID & "", id) Then creatorID = gf_ExecuteQueryScalar("SELECT created_by_id FROM note WHERE note_id='" & id.ToString & "'", CType(Session("cnGlobal"), SqlConnection)) & ""
+        Return String.Equals(creatorID, CStr(Session("gs_user_id")), StringComparison.OrdinalIgnoreCase)
+    End Function
 
     'Doubles single quotes so a value can stand inside a quoted SQL literal
     Private Function fp_SqlText(ByVal value As String) As String
