@@ -89,8 +89,19 @@ Partial Public Class CalendarDetailView
             Return (value & "").Replace("'", "''")
         End Function
 
+        ''' <summary>
+        ''' The rule of the page's delete flags, with the creator read from the event row that the
+        ''' filter picks: own events need the delete right, others' events the delete-all right.
+        ''' </summary>
+        Private Function fp_CanDeleteEvent(ByVal eventFilter As String) As Boolean
+            Dim creatorID As String = mdlData.gf_ExecuteQueryScalar("select created_by_id from event WHERE " & eventFilter & ";", clsEvents.Connection) & ""
+            Dim isCreator As Boolean = String.Equals(creatorID, Session("gs_user_id").ToString, StringComparison.OrdinalIgnoreCase)
+            Return Not ((Session("CalenderSec")(1) = "0" And isCreator) Or (Session("CalenderSec")(2) = "0" And Not isCreator))
+        End Function
+
         Protected Sub cmdPnlDeleteCurrentEvent_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdPnlDeleteCurrentEvent.Click
             Dim result As String
+            If Not fp_CanDeleteEvent("event_id = " & fp_SqlId(hdnEventId.Value)) Then Exit Sub
             gpAddIn_sync_deleted_items(hdnEventId.Value, False, "", False, False)
 
             If Session("EventListIDs").ToString.Contains(hdnEventId.Value & "|.") Then
@@ -166,6 +177,7 @@ Partial Public Class CalendarDetailView
 
         Protected Sub cmdPnlDeletewholeSeries_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdPnlDeletewholeSeries.Click
             Dim result As String
+            If Not fp_CanDeleteEvent("event_recurrence_id = '" & fp_SqlText(hdnRepeating.Value) & "'") Then Exit Sub
             gpAddIn_sync_deleted_items(hdnRepeating.Value, True, "", False, False)
 
             Dim member As String = "DECLARE @AOVar2 VARCHAR(8000) SELECT @AOVar2 = COALESCE(COALESCE(@AOVar2 + '|.', '') + convert(varchar, event_id), @AOVar2) FROM event WHERE event_recurrence_id='" & fp_SqlText(hdnRepeating.Value) & "' SELECT @AOVar2;"

@@ -168,6 +168,24 @@ Public Class ContactsCalendarTests
         Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM event_recurrence WHERE event_recurrence_id = @p0", series)))
     End Sub
 
+    <Fact>
+    Public Sub CalendarDetailView_DeleteWithoutTheDeleteRight_KeepsTheOwnEvent()
+        Dim id = NewEvent(LoggedIn(), "Kept visit", New Date(2030, 7, 2), "10:00 AM", "11:00 AM", "1")
+        ' Admin's own right to delete events taken away; a login made after it reads it.
+        Const rightOf As String = "UPDATE user_security_privilege SET is_allowed = @p1 WHERE user_id = @p0 AND security_privilege_id IN (SELECT sp.security_privilege_id FROM security_privilege sp " &
+            "INNER JOIN security_privilege_category c ON c.security_privilege_category_id = sp.security_privilege_category_id WHERE c.name = 'Calendar' AND sp.code = 'delete')"
+        _f.Scalar(rightOf, _f.AdminID, 0)
+        Try
+            Dim b = New Browser(_f).Login("Admin", "Admin")
+            Dim page As String = "Cal/CalendarDetailView.aspx?SelectedTab=EventDetails&pEventID=" & id & "&Page=Calendar"
+            b.Get(page)
+            b.Post(page, "cmdPnlDeleteCurrentEvent=This event only")
+            Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM event WHERE event_id = @p0", id)))
+        Finally
+            _f.Scalar(rightOf, _f.AdminID, 1)
+        End Try
+    End Sub
+
     ''' <summary>The address id of a contact's tab.</summary>
     Private Function TabAddress(contact As String, tab As Integer) As String
         Return _f.Scalar("SELECT address_id FROM address WHERE contact_id = @p0 AND tab_number = @p1", New Guid(contact), tab).ToString()
