@@ -191,10 +191,11 @@ Partial Public Class EventList
 
     Protected Sub cmdPnlDeleteCurrentEvent_Click(sender As Object, e As System.EventArgs) Handles cmdPnlDeleteCurrentEvent.Click
 
-        gpAddIn_sync_deleted_items(hiddenEventID.Value, False, "", False, False)
-
         Dim lEventId As Long
         Long.TryParse(hiddenEventID.Value, lEventId)
+        If Not fp_CanDeleteEvent("event_id=" & lEventId) Then Exit Sub
+
+        gpAddIn_sync_deleted_items(hiddenEventID.Value, False, "", False, False)
 
         gf_ExecuteQuery(clsEvents.Connection(), "delete from event where event_id=" & lEventId & "")
         gf_ExecuteQuery(clsEvents.Connection(), "delete from event_attendee where event_id=" & lEventId & "")
@@ -209,9 +210,10 @@ Partial Public Class EventList
 
     Protected Sub cmdPnlDeletewholeSeries_Click(sender As Object, e As System.EventArgs) Handles cmdPnlDeletewholeSeries.Click
 
-        gpAddIn_sync_deleted_items(hiddenEventRecurrenceID.Value, True, "", False, False)
-
         Dim sRecurrenceId As String = hiddenEventRecurrenceID.Value.Replace("'", "''")
+        If Not fp_CanDeleteEvent("event_recurrence_id='" & sRecurrenceId & "'") Then Exit Sub
+
+        gpAddIn_sync_deleted_items(hiddenEventRecurrenceID.Value, True, "", False, False)
 
         gf_ExecuteQuery(clsEvents.Connection(), String.Concat(
                         "DELETE FROM user_sync_event where event_id in ",
@@ -239,6 +241,20 @@ Partial Public Class EventList
 
         ViewState("action") = ""
     End Sub
+
+    ''' <summary>
+    ''' The rule of the rows' delete images, with the creator read from the event row that the
+    ''' filter picks; when it fails, the message of the image is shown and nothing is deleted.
+    ''' </summary>
+    Private Function fp_CanDeleteEvent(ByVal eventFilter As String) As Boolean
+        Dim creatorID As String = mdlData.gf_ExecuteQueryScalar("SELECT created_by_id FROM event WHERE " & eventFilter, clsEvents.Connection()) & ""
+        Dim isCreator As Boolean = String.Equals(creatorID, Session("gs_user_id").ToString, StringComparison.OrdinalIgnoreCase)
+        If (Session("CalenderSec")(1) = "0" And isCreator) Or (Session("CalenderSec")(2) = "0" And Not isCreator) Then
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "nodelete", "ShowSecurityMessage('Delete Calendar Event','Calendar');", True)
+            Return False
+        End If
+        Return True
+    End Function
 
     Protected Sub gridEventList_ItemDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs) Handles gridEventList.ItemDataBound
 
