@@ -23,11 +23,13 @@ Partial Public Class DocHelper
         JS.RegisterHiddenField("hdnFlavor", gs_ProdFlavorFullName)
         JS.RegisterHiddenField("hdnMode", gs_ProductMode)
         If Request.Form.Item(postEventSourceID) <> Nothing AndAlso Request.Form.Item(postEventSourceID).Trim = "AppletFail" Then
-            Document.gf_DownloadFile(Me, Server.UrlDecode(Me.hdnFURL.Value), "")
+            If fp_IsInDocumentFolders(Server.UrlDecode(Me.hdnFURL.Value)) Then
+                Document.gf_DownloadFile(Me, Server.UrlDecode(Me.hdnFURL.Value), "")
+            End If
             Response.End()
         End If
 
-        If Request.QueryString("fileurl") IsNot Nothing AndAlso Session("Mode") = "HOST" Then
+        If Request.QueryString("fileurl") IsNot Nothing AndAlso Session("Mode") = "HOST" AndAlso fp_IsInDocumentFolders(Server.UrlDecode(Request.QueryString("fileurl"))) Then
             Document.gf_DownloadFile(Me, Server.UrlDecode(Request.QueryString("fileurl")), "")
         End If
 
@@ -38,5 +40,18 @@ Partial Public Class DocHelper
         End If
 
     End Sub
+
+    ''' <summary>True when the file lies inside the documents folder or the templates folder of the preferences (doc_link_path_win, doc_storage_path_win).</summary>
+    Private Function fp_IsInDocumentFolders(ByVal pFilePath As String) As Boolean
+        Try
+            Dim lsFile As String = Path.GetFullPath(pFilePath)
+            For Each lsColumn As String In {"doc_link_path_win", "doc_storage_path_win"}
+                Dim lsRoot As String = gf_ExecuteQueryScalar("Select " & lsColumn & " from Preferences;", CType(Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection)) & ""
+                If lsRoot <> "" AndAlso lsFile.StartsWith(Path.GetFullPath(lsRoot).TrimEnd("\"c, "/"c) & Path.DirectorySeparatorChar, StringComparison.OrdinalIgnoreCase) Then Return True
+            Next
+        Catch ex As Exception
+        End Try
+        Return False
+    End Function
 
 End Class
