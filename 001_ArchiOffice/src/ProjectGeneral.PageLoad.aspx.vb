@@ -102,7 +102,9 @@ Partial Public Class ProjectGeneral
                     If (Request.Form(postEventSourceID) = "DocDeleted" AndAlso Session("Mode") = "HOST") Then
                         fp_FillProjectPhotoGrid(String.Empty)
                     ElseIf Request.Form(postEventSourceID).Trim = "downloadphoto" Then
-                        Document.gf_DownloadFile(Response, Server.UrlDecode(Request.Form(postEventArgumentID).Trim))
+                        If fp_IsInProjectFolder(Server.UrlDecode(Request.Form(postEventArgumentID).Trim)) Then
+                            Document.gf_DownloadFile(Response, Server.UrlDecode(Request.Form(postEventArgumentID).Trim))
+                        End If
                     ElseIf Request.Form(postEventSourceID).Trim = "Award" Then
                         fp_bindAwards()
                     ElseIf Request.Form(postEventSourceID).Trim = "Publication" Then
@@ -173,7 +175,7 @@ Partial Public Class ProjectGeneral
             cls_document_contact.Delete_document_contact(Guid.Parse(documentId), documentId)
 
             If DocType = "Both" Then
-                If File.Exists(docpath) Then
+                If File.Exists(docpath) AndAlso fp_IsInProjectFolder(docpath) Then
                     File.Delete(docpath)
                 End If
             End If
@@ -186,6 +188,17 @@ Partial Public Class ProjectGeneral
         Catch ex As Exception
         End Try
     End Sub
+
+    ''' <summary>True when the file lies inside the open project's folder (where its photos are uploaded and its photo folder is picked).</summary>
+    Private Function fp_IsInProjectFolder(ByVal pFilePath As String) As Boolean
+        Try
+            Dim strProjectPath As String = Document.get_DocumentPath(Session("pid").ToString, 0)
+            If strProjectPath = "" Then Return False
+            Return Path.GetFullPath(pFilePath).StartsWith(Path.GetFullPath(strProjectPath).TrimEnd("\"c, "/"c) & Path.DirectorySeparatorChar, StringComparison.OrdinalIgnoreCase)
+        Catch ex As Exception
+            Return False
+        End Try
+    End Function
 
     Private Sub fp_BindBasicQVGrid()
 
