@@ -354,6 +354,8 @@ Partial Public Class Project_Documents
             hdnNodePath.Value = hdnNodePath.Value.Replace("*|*", "\")
             hdnNodePath.Value = Server.UrlDecode(hdnNodePath.Value)
             Dim arrAllFileId() As String = taSelecedRowsinfo.Value.ToString.Split("^")
+            ' What is moved, and where to, stays inside the project's folder.
+            Dim strProjectPath As String = Document.DocumentPath(Session("pid"), 0)
             parentid = fp_parentId(hdnNodePath.Value)
             If docType = "MoveDoc" Then
 
@@ -364,6 +366,9 @@ Partial Public Class Project_Documents
                     End If
                     documentId = selectedrow.Split("*")(1)
                     MyFileInfo = New IO.FileInfo(selectedrow.Split("*")(0))
+                    If strProjectPath = "" OrElse Not fp_IsInsideFolder(strProjectPath, MyFileInfo.FullName) OrElse Not fp_IsInsideFolder(strProjectPath, hdnNodePath.Value & "\" & MyFileInfo.Name) Then
+                        Continue For
+                    End If
                     If MyFileInfo.Exists Then
                         MyFileInfo.MoveTo(hdnNodePath.Value & "\" & MyFileInfo.Name)
                         sourcepath = hdnNodePath.Value & "\" & MyFileInfo.Name
@@ -373,6 +378,10 @@ Partial Public Class Project_Documents
                     mdlData.gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection), strSQL)
                 Next
             Else
+                Dim strMoveFolder As String = hdnSelectedMoveFolder.Value.Split("^")(2)
+                If strProjectPath = "" OrElse Not fp_IsInsideFolder(strProjectPath, strMoveFolder) OrElse Not fp_IsInsideFolder(strProjectPath, hdnNodePath.Value & "\" & New IO.DirectoryInfo(strMoveFolder).Name) Then
+                    Exit Sub
+                End If
                 fp_MoveFolderwithFiles(parentid, hdnNodePath.Value)
                 If ViewState("InvalidMove") = True Then
                     ViewState("InvalidMove") = False

@@ -202,6 +202,27 @@ Public Class DocumentsReportsSyncTests
     End Sub
 
     <Fact>
+    Public Sub ProjectDocuments_MoveWithNothingTicked_LeavesTheSelectedFolderInTheProject()
+        Dim project = NewProject("DOC-141", "Mere Barn")
+        Dim name = "Drafts" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim folder = Path.Combine(DocRoot(), "Storage", "Project Docs", "DOC-141", name)
+        Directory.CreateDirectory(folder)
+        Dim b = LoggedIn()
+        b.Get("Project/ProjectDetailView.aspx?pid=" & project.ToString() & "&Page=Project")
+        b.Get("Project/ProjectDocuments.aspx")
+        b.Post("Project/ProjectDocuments.aspx", "__EVENTTARGET=lnkSaveAll", "__EVENTARGUMENT=", "ddrowsel=15", "ddlOperator=AND")
+        PostForm(b, "Project/ProjectDocuments.aspx", "__EVENTTARGET=tvDocuments", "__EVENTARGUMENT=" & NodeArgument(b.Html, "tvDocuments", name), "ddrowsel=15", "ddlOperator=AND")
+        ' Move with no document ticked posts MoveFolder, with no folder picked to move to.
+        PostForm(b, "Project/ProjectDocuments.aspx", "__EVENTTARGET=MoveFolder", "__EVENTARGUMENT=", "ddrowsel=15", "ddlOperator=AND")
+        Dim underRoot = Path.Combine(Path.GetPathRoot(folder), name)
+        Try
+            Assert.True(Directory.Exists(folder))
+        Finally
+            If Directory.Exists(underRoot) Then Directory.Delete(underRoot, True)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ProjectDocuments_DeleteWithFile_RemovesTheRecordAndTheFile()
         Dim project = NewProject("DOC-113", "Weir Lodge")
         Dim folder = Path.Combine(DocRoot(), "Storage", "Project Docs", "DOC-113", "Old")
