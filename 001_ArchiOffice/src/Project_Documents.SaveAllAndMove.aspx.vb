@@ -366,7 +366,7 @@ Partial Public Class Project_Documents
                     End If
                     documentId = selectedrow.Split("*")(1)
                     MyFileInfo = New IO.FileInfo(selectedrow.Split("*")(0))
-                    If strProjectPath = "" OrElse Not fp_IsInsideFolder(strProjectPath, MyFileInfo.FullName) OrElse Not fp_IsInsideFolder(strProjectPath, hdnNodePath.Value & "\" & MyFileInfo.Name) Then
+                    If Not MyFileInfo.Exists OrElse strProjectPath = "" OrElse Not fp_IsInsideFolder(strProjectPath, MyFileInfo.FullName) OrElse Not fp_IsInsideFolder(strProjectPath, hdnNodePath.Value & "\" & MyFileInfo.Name) Then
                         Continue For
                     End If
                     If MyFileInfo.Exists Then

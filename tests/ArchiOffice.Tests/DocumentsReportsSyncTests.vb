@@ -202,6 +202,26 @@ Public Class DocumentsReportsSyncTests
     End Sub
 
     <Fact>
+    Public Sub ProjectDocuments_Move_ADocumentWhoseFileIsGoneKeepsItsOwnPath()
+        Dim project = NewProject("DOC-142", "Tarn Byre")
+        Dim root = Path.Combine(DocRoot(), "Storage", "Project Docs", "DOC-142")
+        Directory.CreateDirectory(Path.Combine(root, "Inbox"))
+        Directory.CreateDirectory(Path.Combine(root, "Filed"))
+        File.WriteAllText(Path.Combine(root, "Inbox", "letter.txt"), "letter")
+        File.WriteAllText(Path.Combine(root, "Inbox", "gone.txt"), "gone")
+        Dim b = LoggedIn()
+        b.Get("Project/ProjectDetailView.aspx?pid=" & project.ToString() & "&Page=Project")
+        b.Get("Project/ProjectDocuments.aspx")
+        b.Post("Project/ProjectDocuments.aspx", "__EVENTTARGET=lnkSaveAll", "__EVENTARGUMENT=", "ddrowsel=15", "ddlOperator=AND")
+        File.Delete(Path.Combine(root, "Inbox", "gone.txt"))   ' removed outside the program: the grid shows it red
+        Dim rows = String.Join("^", {"letter.txt", "gone.txt"}.Select(Function(n) CStr(_f.Scalar("SELECT file_unc_path + '*' + CONVERT(VARCHAR(36), document_id) FROM document WHERE clc_project_id = @p0 AND file_name = @p1", project, n))))
+        Dim filed = CStr(_f.Scalar("SELECT file_unc_path FROM document WHERE clc_project_id = @p0 AND title = 'Filed'", project))
+        b.Post("Project/ProjectDocuments.aspx", "__EVENTTARGET=MoveDoc", "__EVENTARGUMENT=", "ddrowsel=15", "ddlOperator=AND", "taSelecedRowsinfo=" & rows, "hdnNodePath=" & filed.Replace("\", "*|*"))
+        Assert.True(File.Exists(Path.Combine(root, "Filed", "letter.txt")))
+        Assert.EndsWith("\gone.txt", CStr(_f.Scalar("SELECT file_unc_path FROM document WHERE clc_project_id = @p0 AND file_name = 'gone.txt'", project)))
+    End Sub
+
+    <Fact>
     Public Sub ProjectDocuments_MoveWithNothingTicked_LeavesTheSelectedFolderInTheProject()
         Dim project = NewProject("DOC-141", "Mere Barn")
         Dim name = "Drafts" & Guid.NewGuid().ToString("N").Substring(0, 8)
