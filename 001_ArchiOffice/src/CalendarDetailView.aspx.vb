@@ -90,18 +90,24 @@ Partial Public Class CalendarDetailView
         End Function
 
         ''' <summary>
-        ''' The rule of the page's delete flags, with the creator read from the event row that the
-        ''' filter picks: own events need the delete right, others' events the delete-all right.
+        ''' The rule of the page's delete flags, with the creator read from the event row whose
+        ''' column has the value: own events need the delete right, others' events the delete-all right.
         ''' </summary>
-        Private Function fp_CanDeleteEvent(ByVal eventFilter As String) As Boolean
-            Dim creatorID As String = mdlData.gf_ExecuteQueryScalar("select created_by_id from event WHERE " & eventFilter & ";", clsEvents.Connection) & ""
+        Private Function fp_CanDeleteEvent(ByVal column As String, ByVal value As Object) As Boolean
+            Dim creatorID As String
+            Using cmd As New SqlClient.SqlCommand("select created_by_id from event WHERE " & column & " = @p0;", clsEvents.Connection)
+                cmd.Parameters.AddWithValue("@p0", value)
+                creatorID = Convert.ToString(cmd.ExecuteScalar())
+            End Using
             Dim isCreator As Boolean = String.Equals(creatorID, Session("gs_user_id").ToString, StringComparison.OrdinalIgnoreCase)
             Return Not ((Session("CalenderSec")(1) = "0" And isCreator) Or (Session("CalenderSec")(2) = "0" And Not isCreator))
         End Function
 
         Protected Sub cmdPnlDeleteCurrentEvent_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdPnlDeleteCurrentEvent.Click
             Dim result As String
-            If Not fp_CanDeleteEvent("event_id = " & fp_SqlId(hdnEventId.Value)) Then Exit Sub
+            Dim eventId As Long
+            Long.TryParse(hdnEventId.Value, eventId)
+            If Not fp_CanDeleteEvent("event_id", eventId) Then Exit Sub
             gpAddIn_sync_deleted_items(hdnEventId.Value, False, "", False, False)
 
             If Session("EventListIDs").ToString.Contains(hdnEventId.Value & "|.") Then
@@ -177,7 +183,7 @@ Partial Public Class CalendarDetailView
 
         Protected Sub cmdPnlDeletewholeSeries_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdPnlDeletewholeSeries.Click
             Dim result As String
-            If Not fp_CanDeleteEvent("event_recurrence_id = '" & fp_SqlText(hdnRepeating.Value) & "'") Then Exit Sub
+            If Not fp_CanDeleteEvent("event_recurrence_id", hdnRepeating.Value) Then Exit Sub
             gpAddIn_sync_deleted_items(hdnRepeating.Value, True, "", False, False)
 
             Dim member As String = "DECLARE @AOVar2 VARCHAR(8000) SELECT @AOVar2 = COALESCE(COALESCE(@AOVar2 + '|.', '') + convert(varchar, event_id), @AOVar2) FROM event WHERE event_recurrence_id='" & fp_SqlText(hdnRepeating.Value) & "' SELECT @AOVar2;"

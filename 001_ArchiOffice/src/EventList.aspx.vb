@@ -193,7 +193,7 @@ Partial Public Class EventList
 
         Dim lEventId As Long
         Long.TryParse(hiddenEventID.Value, lEventId)
-        If Not fp_CanDeleteEvent("event_id=" & lEventId) Then Exit Sub
+        If Not fp_CanDeleteEvent("event_id", lEventId) Then Exit Sub
 
         gpAddIn_sync_deleted_items(hiddenEventID.Value, False, "", False, False)
 
@@ -211,7 +211,7 @@ Partial Public Class EventList
     Protected Sub cmdPnlDeletewholeSeries_Click(sender As Object, e As System.EventArgs) Handles cmdPnlDeletewholeSeries.Click
 
         Dim sRecurrenceId As String = hiddenEventRecurrenceID.Value.Replace("'", "''")
-        If Not fp_CanDeleteEvent("event_recurrence_id='" & sRecurrenceId & "'") Then Exit Sub
+        If Not fp_CanDeleteEvent("event_recurrence_id", hiddenEventRecurrenceID.Value) Then Exit Sub
 
         gpAddIn_sync_deleted_items(hiddenEventRecurrenceID.Value, True, "", False, False)
 
@@ -243,11 +243,15 @@ Partial Public Class EventList
     End Sub
 
     ''' <summary>
-    ''' The rule of the rows' delete images, with the creator read from the event row that the
-    ''' filter picks; when it fails, the message of the image is shown and nothing is deleted.
+    ''' The rule of the rows' delete images, with the creator read from the event row whose
+    ''' column has the value; when it fails, the message of the image is shown and nothing is deleted.
     ''' </summary>
-    Private Function fp_CanDeleteEvent(ByVal eventFilter As String) As Boolean
-        Dim creatorID As String = mdlData.gf_ExecuteQueryScalar("SELECT created_by_id FROM event WHERE " & eventFilter, clsEvents.Connection()) & ""
+    Private Function fp_CanDeleteEvent(ByVal column As String, ByVal value As Object) As Boolean
+        Dim creatorID As String
+        Using cmd As New SqlClient.SqlCommand("SELECT created_by_id FROM event WHERE " & column & " = @p0", clsEvents.Connection())
+            cmd.Parameters.AddWithValue("@p0", value)
+            creatorID = Convert.ToString(cmd.ExecuteScalar())
+        End Using
         Dim isCreator As Boolean = String.Equals(creatorID, Session("gs_user_id").ToString, StringComparison.OrdinalIgnoreCase)
         If (Session("CalenderSec")(1) = "0" And isCreator) Or (Session("CalenderSec")(2) = "0" And Not isCreator) Then
             ScriptManager.RegisterStartupScript(Me, Me.GetType(), "nodelete", "ShowSecurityMessage('Delete Calendar Event','Calendar');", True)

@@ -108,7 +108,12 @@ Public Class ProjectRFIDetailView
 	Private Function fp_IsRFICreator(ByVal rfiID As String) As Boolean
 		Dim id As Guid
 		Dim creatorID As String = ""
-		If Guid.TryParse(rfiID & "", id) Then creatorID = gf_ExecuteQueryScalar("SELECT created_by_id FROM rfi WHERE rfi_id='" & id.ToString & "'", CType(Session("cnGlobal"), SqlConnection)) & ""
+		If Guid.TryParse(rfiID & "", id) Then
+			Using cmd As New SqlCommand("SELECT created_by_id FROM rfi WHERE rfi_id = @p0", CType(Session("cnGlobal"), SqlConnection))
+				cmd.Parameters.AddWithValue("@p0", id)
+				creatorID = Convert.ToString(cmd.ExecuteScalar())
+			End Using
+		End If
 		Return String.Equals(creatorID, CStr(Session("gs_user_id")), StringComparison.OrdinalIgnoreCase)
 	End Function
 

@@ -915,7 +915,12 @@ Partial Public Class ProjectNotesDetailview_aspx
     Private Function fp_IsNoteCreator(ByVal noteID As String) As Boolean
         Dim id As Guid
         Dim creatorID As String = ""
-        If Guid.TryParse(noteID & "", id) Then creatorID = gf_ExecuteQueryScalar("SELECT created_by_id FROM note WHERE note_id='" & id.ToString & "'", CType(Session("cnGlobal"), SqlConnection)) & ""
+        If Guid.TryParse(noteID & "", id) Then
+            Using cmd As New SqlCommand("SELECT created_by_id FROM note WHERE note_id = @p0", CType(Session("cnGlobal"), SqlConnection))
+                cmd.Parameters.AddWithValue("@p0", id)
+                creatorID = Convert.ToString(cmd.ExecuteScalar())
+            End Using
+        End If
         Return String.Equals(creatorID, CStr(Session("gs_user_id")), StringComparison.OrdinalIgnoreCase)
     End Function
 
