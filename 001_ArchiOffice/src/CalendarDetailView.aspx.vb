@@ -94,12 +94,7 @@ Partial Public Class CalendarDetailView
         ''' column has the value: own events need the delete right, others' events the delete-all right.
         ''' </summary>
         Private Function fp_CanDeleteEvent(ByVal column As String, ByVal value As Object) As Boolean
-            Dim creatorID As String
-            Using cmd As New SqlClient.SqlCommand("select created_by_id from event WHERE " & column & " = @p0;", clsEvents.Connection)
-                cmd.Parameters.AddWithValue("@p0", value)
-                creatorID = Convert.ToString(cmd.ExecuteScalar())
-            End Using
-            Dim isCreator As Boolean = String.Equals(creatorID, Session("gs_user_id").ToString, StringComparison.OrdinalIgnoreCase)
+            Dim isCreator As Boolean = LorleNia.Security.gf_IsCreator("event", column, value)
             Return Not ((Session("CalenderSec")(1) = "0" And isCreator) Or (Session("CalenderSec")(2) = "0" And Not isCreator))
         End Function
 

@@ -247,12 +247,7 @@ Partial Public Class EventList
     ''' column has the value; when it fails, the message of the image is shown and nothing is deleted.
     ''' </summary>
     Private Function fp_CanDeleteEvent(ByVal column As String, ByVal value As Object) As Boolean
-        Dim creatorID As String
-        Using cmd As New SqlClient.SqlCommand("SELECT created_by_id FROM event WHERE " & column & " = @p0", clsEvents.Connection())
-            cmd.Parameters.AddWithValue("@p0", value)
-            creatorID = Convert.ToString(cmd.ExecuteScalar())
-        End Using
-        Dim isCreator As Boolean = String.Equals(creatorID, Session("gs_user_id").ToString, StringComparison.OrdinalIgnoreCase)
+        Dim isCreator As Boolean = LorleNia.Security.gf_IsCreator("event", column, value)
         If (Session("CalenderSec")(1) = "0" And isCreator) Or (Session("CalenderSec")(2) = "0" And Not isCreator) Then
             ScriptManager.RegisterStartupScript(Me, Me.GetType(), "nodelete", "ShowSecurityMessage('Delete Calendar Event','Calendar');", True)
             Return False

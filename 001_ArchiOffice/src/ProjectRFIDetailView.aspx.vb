@@ -107,14 +107,7 @@ Public Class ProjectRFIDetailView
 	''' <summary>True when the RFI of the id was created by the logged-in user (read from the rfi row).</summary>
 	Private Function fp_IsRFICreator(ByVal rfiID As String) As Boolean
 		Dim id As Guid
-		Dim creatorID As String = ""
-		If Guid.TryParse(rfiID & "", id) Then
-			Using cmd As New SqlCommand("SELECT created_by_id FROM rfi WHERE rfi_id = @p0", CType(Session("cnGlobal"), SqlConnection))
-				cmd.Parameters.AddWithValue("@p0", id)
-				creatorID = Convert.ToString(cmd.ExecuteScalar())
-			End Using
-		End If
-		Return String.Equals(creatorID, CStr(Session("gs_user_id")), StringComparison.OrdinalIgnoreCase)
+		Return Guid.TryParse(rfiID & "", id) AndAlso LorleNia.Security.gf_IsCreator("rfi", "rfi_id", id)
 	End Function
 
 	Private Sub fp_FillGridRFI()

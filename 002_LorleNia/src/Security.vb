@@ -281,6 +281,17 @@ Public Class Security
     ''' missing row gives False. sCode goes into the Select filter as is, so a code containing a
     ''' single quote breaks the filter expression.
     ''' </summary>
+    ''' <summary>
+    ''' True when the row of sTable whose sKeyColumn holds oKey was created by the logged-in user
+    ''' (its created_by_id, read on the session's connection with the key as a parameter).
+    ''' </summary>
+    Public Shared Function gf_IsCreator(ByVal sTable As String, ByVal sKeyColumn As String, ByVal oKey As Object) As Boolean
+        Using cmd As New SqlClient.SqlCommand("SELECT created_by_id FROM " & sTable & " WHERE " & sKeyColumn & " = @p0", HttpContext.Current.Session("cnGlobal"))
+            cmd.Parameters.AddWithValue("@p0", oKey)
+            Return String.Equals(Convert.ToString(cmd.ExecuteScalar()), CStr(HttpContext.Current.Session("gs_user_id")), StringComparison.OrdinalIgnoreCase)
+        End Using
+    End Function
+
     Public Shared Function gf_GetOneSecurity(ByVal sModule As SecModules, ByVal sCode As String) As Boolean
         Dim bValue As Boolean = False
         Dim sModule2 As String = sModule.ToString

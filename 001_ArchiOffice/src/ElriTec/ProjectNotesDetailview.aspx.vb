@@ -914,14 +914,7 @@ Partial Public Class ProjectNotesDetailview_aspx
     ''' <summary>True when the note of the id was created by the logged-in user (read from the note row).</summary>
     Private Function fp_IsNoteCreator(ByVal noteID As String) As Boolean
         Dim id As Guid
-        Dim creatorID As String = ""
-        If Guid.TryParse(noteID & "", id) Then
-            Using cmd As New SqlCommand("SELECT created_by_id FROM note WHERE note_id = @p0", CType(Session("cnGlobal"), SqlConnection))
-                cmd.Parameters.AddWithValue("@p0", id)
-                creatorID = Convert.ToString(cmd.ExecuteScalar())
-            End Using
-        End If
-        Return String.Equals(creatorID, CStr(Session("gs_user_id")), StringComparison.OrdinalIgnoreCase)
+        Return Guid.TryParse(noteID & "", id) AndAlso LorleNia.Security.gf_IsCreator("note", "note_id", id)
     End Function
 
     'Doubles single quotes so a value can stand inside a quoted SQL literal
