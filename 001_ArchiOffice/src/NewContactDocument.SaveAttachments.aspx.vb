@@ -127,7 +127,8 @@ Partial Public Class NewContactDocument
 #Region "Save document File/Folder"
     Private Sub Save_AttachmentDocument(ByVal docType As String)
         Try
-            If tvProjectStructure.SelectedNode IsNot Nothing AndAlso tvProjectStructure.Nodes(0).Selected Then
+            ' The project's root (it has no folder path; none is sent either when no folder is picked) is no folder to save in: the folder tree is shown again.
+            If (tvProjectStructure.SelectedNode IsNot Nothing AndAlso tvProjectStructure.Nodes(0).Selected) OrElse (ViewState("TVProjectNodePath") IsNot Nothing AndAlso ViewState("TVProjectNodePath").ToString = "") Then
                 ScriptManager.RegisterStartupScript(Me, Me.GetType(), "opendialog", "reOpenDocStructureDialog();", True)
                 Exit Sub
             End If
