@@ -365,6 +365,24 @@ Public Class DocumentsReportsSyncTests
     End Sub
 
     <Fact>
+    Public Sub DocumentInfo_RemoveLinkAndFileButton_DeletesTheDocumentAndItsFile()
+        Dim file = Path.Combine(DocRoot(), "Storage", "old-survey.txt")
+        Directory.CreateDirectory(Path.GetDirectoryName(file))
+        IO.File.WriteAllText(file, "old survey")
+        Dim doc As Guid = Guid.NewGuid()
+        _f.Scalar("INSERT INTO document (document_id, title, file_name, file_unc_path, clc_file_type, document_status, created_by_id, document_date, ol_client_id) VALUES (@p0, 'Old survey', 'old-survey.txt', @p1, 'Text', 'Active', @p2, GETDATE(), 1)", doc, file.Replace("/", "\"), _f.AdminID)
+        Dim b = LoggedIn()
+        Dim url = "Project/ProjectDocumentInfoView.aspx?docId=" & doc.ToString()
+        b.Get(url)
+        ' What the button's click posts.
+        Dim click = Regex.Match(Regex.Match(b.Html, "<input[^>]*name=""btnBothDoc""[^>]*>").Value, "__doPostBack\((?:&#39;|')([^&']*)")
+        Assert.True(click.Success, b.Html)
+        PostForm(b, url, "__EVENTTARGET=" & click.Groups(1).Value, "__EVENTARGUMENT=")
+        Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM document WHERE document_id = @p0", doc)))
+        Assert.False(IO.File.Exists(file))
+    End Sub
+
+    <Fact>
     Public Sub DocumentInfo_Download_SendsTheDocument()
         Dim file = Path.Combine(DocRoot(), "Storage", "minutes.txt")
         Directory.CreateDirectory(Path.GetDirectoryName(file))

@@ -59,8 +59,8 @@
   <asp:Button ID="btnAddContact" runat="server" Text="btnAddContact" />
   <asp:Image ID="Image1" runat="server" />
   <asp:Button ID="btnCancelDoc" runat="server" Text="btnCancelDoc" />
-  <asp:Button ID="btnLinkDoc" runat="server" Text="btnLinkDoc" />
-  <asp:Button ID="btnBothDoc" runat="server" Text="btnBothDoc" />
+  <asp:Button ID="btnLinkDoc" runat="server" Text="Remove link" OnClientClick="__doPostBack('Link','');return false;" />
+  <asp:Button ID="btnBothDoc" runat="server" Text="Remove link and file" OnClientClick="__doPostBack('Both','');return false;" />
   <asp:HiddenField ID="Hidden_Project_Name" runat="server" />
   <asp:HiddenField ID="hdn_contact" runat="server" />
   <asp:HiddenField ID="hdnCallFrom" runat="server" />
