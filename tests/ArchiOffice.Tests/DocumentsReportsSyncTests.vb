@@ -365,7 +365,7 @@ Public Class DocumentsReportsSyncTests
     End Sub
 
     <Fact>
-    Public Sub DocumentInfo_RemoveLinkAndFileButton_DeletesTheDocumentAndItsFile()
+    Public Sub DocumentInfo_RemoveLinkAndFileButton_DeletesTheDocumentAndItsFileOnlyWithTheDeleteRight()
         Dim file = Path.Combine(DocRoot(), "Storage", "old-survey.txt")
         Directory.CreateDirectory(Path.GetDirectoryName(file))
         IO.File.WriteAllText(file, "old survey")
@@ -377,6 +377,19 @@ Public Class DocumentsReportsSyncTests
         ' What the button's click posts.
         Dim click = Regex.Match(Regex.Match(b.Html, "<input[^>]*name=""btnBothDoc""[^>]*>").Value, "__doPostBack\((?:&#39;|')([^&']*)")
         Assert.True(click.Success, b.Html)
+        ' Without the document delete right (read at a login made after it is taken away) the same click removes nothing.
+        Const rightOf As String = "UPDATE user_security_privilege SET is_allowed = @p1 WHERE user_id = @p0 AND security_privilege_id IN (SELECT sp.security_privilege_id FROM security_privilege sp " &
+            "INNER JOIN security_privilege_category c ON c.security_privilege_category_id = sp.security_privilege_category_id WHERE c.name = 'Documents' AND sp.code = 'delete')"
+        _f.Scalar(rightOf, _f.AdminID, 0)
+        Try
+            Dim denied = LoggedIn(True)
+            denied.Get(url)
+            PostForm(denied, url, "__EVENTTARGET=" & click.Groups(1).Value, "__EVENTARGUMENT=")
+        Finally
+            _f.Scalar(rightOf, _f.AdminID, 1)
+        End Try
+        Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM document WHERE document_id = @p0", doc)))
+        Assert.True(IO.File.Exists(file))
         PostForm(b, url, "__EVENTTARGET=" & click.Groups(1).Value, "__EVENTARGUMENT=")
         Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM document WHERE document_id = @p0", doc)))
         Assert.False(IO.File.Exists(file))
