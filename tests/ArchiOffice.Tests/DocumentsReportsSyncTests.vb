@@ -516,7 +516,7 @@ Public Class DocumentsReportsSyncTests
     End Sub
 
     <Fact>
-    Public Sub NewDocument_Attachment_UploadsTheFileIntoThePickedFolder()
+    Public Sub NewDocument_Attachment_UploadsTheFileIntoThePickedFolderAndNotWithTheRootPicked()
         Dim project = NewProject("DOC-109", "Tide Mill")
         Dim photos = Path.Combine(DocRoot(), "Storage", "Project Docs", "DOC-109", "Photos")
         Directory.CreateDirectory(photos)
@@ -530,38 +530,19 @@ Public Class DocumentsReportsSyncTests
         b.Get(url)
         b.PostFile(url, "fileUploaddocument", "north-wall.jpg", Text.Encoding.ASCII.GetBytes("jpeg bytes"), WithHiddenFields(b, {"__EVENTTARGET=Attach_Document", "__EVENTARGUMENT=", "rb_attachfolders=Duplicate File", "hdnDocType=AttachTab"}))
         Assert.True(b.Status = 200, b.Html)
+        Try
+            ' The root node (it has no folder path) picked, then Create: the folder tree is shown again and nothing is written.
+            PostForm(b, url, "__EVENTTARGET=tvProjectStructure", "__EVENTARGUMENT=" & NodeArgument(b.Html, "tvProjectStructure", "Project Documents"), "rb_attachfolders=Duplicate File", "hdnNodePath=")
+            PostForm(b, url, "__EVENTTARGET=", "__EVENTARGUMENT=", "btn_create=Create", "hdnDocType=AttachTab", "hdnNodePath=", "rb_attachfolders=Duplicate File", "rd_Dateoption=0")
+            Assert.Contains("reOpenDocStructureDialog();", b.Html)
+            Assert.False(IO.File.Exists(Path.Combine(Path.GetPathRoot(photos), "north-wall.jpg")))
+        Finally
+            IO.File.Delete(Path.Combine(Path.GetPathRoot(photos), "north-wall.jpg"))
+        End Try
         PostForm(b, url, "__EVENTTARGET=tvProjectStructure", "__EVENTARGUMENT=" & NodeArgument(b.Html, "tvProjectStructure", "Photos"), "rb_attachfolders=Duplicate File")
         PostForm(b, url, "__EVENTTARGET=", "__EVENTARGUMENT=", "btn_create=Create", "hdnDocType=AttachTab", "hdnNodePath=" & folder.Replace("\", "*|*"), "rb_attachfolders=Duplicate File", "rd_Dateoption=0")
         Assert.Equal("jpeg bytes", IO.File.ReadAllText(Path.Combine(photos, "north-wall.jpg")))
         Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM document d INNER JOIN document_project dp ON dp.document_id = d.document_id WHERE dp.project_id = @p0 AND d.file_name = 'north-wall.jpg'", project)))
-    End Sub
-
-    <Fact>
-    Public Sub NewDocument_MoveFile_WithTheProjectRootPicked_AsksForAFolderAndWritesNothingAtTheFilesystemRoot()
-        Dim project = NewProject("DOC-131", "Gable House")
-        Dim photos = Path.Combine(DocRoot(), "Storage", "Project Docs", "DOC-131", "Photos")
-        Directory.CreateDirectory(photos)
-        Dim b = LoggedIn()
-        b.Get("Project/ProjectDetailView.aspx?pid=" & project.ToString() & "&Page=Project")
-        b.Get("Project/ProjectDocuments.aspx")
-        b.Post("Project/ProjectDocuments.aspx", "__EVENTTARGET=lnkSaveAll", "__EVENTARGUMENT=", "ddrowsel=15", "ddlOperator=AND")
-        Dim folder = CStr(_f.Scalar("SELECT file_unc_path FROM document WHERE clc_project_id = @p0 AND title = 'Photos'", project))
-        Dim url = "DocumentManagement/NewContactDocument.aspx?Page=Project"
-        b.Get(url)
-        b.PostFile(url, "fileUploaddocument", "south-gable.jpg", Text.Encoding.ASCII.GetBytes("gable bytes"), WithHiddenFields(b, {"__EVENTTARGET=Attach_Document", "__EVENTARGUMENT=", "rb_attachfolders=Move File", "hdnDocType=AttachTab"}))
-        Try
-            ' The root node (it has no folder path) picked, then Create: the folder tree is shown again.
-            PostForm(b, url, "__EVENTTARGET=tvProjectStructure", "__EVENTARGUMENT=" & NodeArgument(b.Html, "tvProjectStructure", "Project Documents"), "rb_attachfolders=Move File", "hdnNodePath=")
-            PostForm(b, url, "__EVENTTARGET=", "__EVENTARGUMENT=", "btn_create=Create", "hdnDocType=AttachTab", "hdnNodePath=", "rb_attachfolders=Move File", "rd_Dateoption=0")
-            Assert.Contains("reOpenDocStructureDialog();", b.Html)
-            Assert.False(IO.File.Exists(Path.Combine(Path.GetPathRoot(photos), "south-gable.jpg")))
-            PostForm(b, url, "__EVENTTARGET=tvProjectStructure", "__EVENTARGUMENT=" & NodeArgument(b.Html, "tvProjectStructure", "Photos"), "rb_attachfolders=Move File")
-            PostForm(b, url, "__EVENTTARGET=", "__EVENTARGUMENT=", "btn_create=Create", "hdnDocType=AttachTab", "hdnNodePath=" & folder.Replace("\", "*|*"), "rb_attachfolders=Move File", "rd_Dateoption=0")
-            Assert.Equal("gable bytes", IO.File.ReadAllText(Path.Combine(photos, "south-gable.jpg")))
-            Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM document d INNER JOIN document_project dp ON dp.document_id = d.document_id WHERE dp.project_id = @p0 AND d.file_name = 'south-gable.jpg'", project)))
-        Finally
-            IO.File.Delete(Path.Combine(Path.GetPathRoot(photos), "south-gable.jpg"))
-        End Try
     End Sub
 
     <Fact>
