@@ -364,13 +364,19 @@ Public Class DocumentsReportsSyncTests
         Assert.DoesNotContain("Rhea Roofer", b.Html)
     End Sub
 
+    ''' <summary>The file written with the content, and a document row for it, its path in the backslash form the program stores.</summary>
+    Private Function StoredDocument(ByVal file As String, ByVal title As String, ByVal fileType As String, ByVal content As Byte()) As Guid
+        Directory.CreateDirectory(Path.GetDirectoryName(file))
+        IO.File.WriteAllBytes(file, content)
+        Dim doc As Guid = Guid.NewGuid()
+        _f.Scalar("INSERT INTO document (document_id, title, file_name, file_unc_path, clc_file_type, document_status, created_by_id, document_date, ol_client_id) VALUES (@p0, @p1, @p2, @p3, @p4, 'Active', @p5, GETDATE(), 1)", doc, title, Path.GetFileName(file), file.Replace("/", "\"), fileType, _f.AdminID)
+        Return doc
+    End Function
+
     <Fact>
     Public Sub DocumentInfo_RemoveLinkAndFileButton_DeletesTheDocumentAndItsFileOnlyWithTheDeleteRight()
         Dim file = Path.Combine(DocRoot(), "Storage", "old-survey.txt")
-        Directory.CreateDirectory(Path.GetDirectoryName(file))
-        IO.File.WriteAllText(file, "old survey")
-        Dim doc As Guid = Guid.NewGuid()
-        _f.Scalar("INSERT INTO document (document_id, title, file_name, file_unc_path, clc_file_type, document_status, created_by_id, document_date, ol_client_id) VALUES (@p0, 'Old survey', 'old-survey.txt', @p1, 'Text', 'Active', @p2, GETDATE(), 1)", doc, file.Replace("/", "\"), _f.AdminID)
+        Dim doc As Guid = StoredDocument(file, "Old survey", "Text", Text.Encoding.ASCII.GetBytes("old survey"))
         Dim b = LoggedIn()
         Dim url = "Project/ProjectDocumentInfoView.aspx?docId=" & doc.ToString()
         b.Get(url)
@@ -398,10 +404,7 @@ Public Class DocumentsReportsSyncTests
     <Fact>
     Public Sub DocumentInfo_Download_SendsTheDocument()
         Dim file = Path.Combine(DocRoot(), "Storage", "minutes.txt")
-        Directory.CreateDirectory(Path.GetDirectoryName(file))
-        IO.File.WriteAllText(file, "minutes of the meeting")
-        Dim doc As Guid = Guid.NewGuid()
-        _f.Scalar("INSERT INTO document (document_id, title, file_name, file_unc_path, clc_file_type, document_status, created_by_id, document_date, ol_client_id) VALUES (@p0, 'Minutes', 'minutes.txt', @p1, 'Text', 'Active', @p2, GETDATE(), 1)", doc, file.Replace("/", "\"), _f.AdminID)
+        Dim doc As Guid = StoredDocument(file, "Minutes", "Text", Text.Encoding.ASCII.GetBytes("minutes of the meeting"))
         Dim b = LoggedIn()
         Dim url = "Project/ProjectDocumentInfoView.aspx?docId=" & doc.ToString()
         b.Get(url)
@@ -412,10 +415,7 @@ Public Class DocumentsReportsSyncTests
     <Fact>
     Public Sub DocumentInfo_RotateRight_ShowsTheImageTurned()
         Dim file = Path.Combine(DocRoot(), "Storage", "wide.png")
-        Directory.CreateDirectory(Path.GetDirectoryName(file))
-        IO.File.WriteAllBytes(file, Convert.FromBase64String("iVBORw0KGgoAAAANSUhEUgAAAAIAAAABCAIAAAB7QOjdAAAADUlEQVR4nGP4zwAE/wEHAAH/4iOeWQAAAABJRU5ErkJggg=="))   ' 2 x 1 pixels
-        Dim doc As Guid = Guid.NewGuid()   ' its path in the backslash form the program stores
-        _f.Scalar("INSERT INTO document (document_id, title, file_name, file_unc_path, clc_file_type, document_status, created_by_id, document_date, ol_client_id) VALUES (@p0, 'Wide view', 'wide.png', @p1, 'Image', 'Active', @p2, GETDATE(), 1)", doc, file.Replace("/", "\"), _f.AdminID)
+        Dim doc As Guid = StoredDocument(file, "Wide view", "Image", Convert.FromBase64String("iVBORw0KGgoAAAANSUhEUgAAAAIAAAABCAIAAAB7QOjdAAAADUlEQVR4nGP4zwAE/wEHAAH/4iOeWQAAAABJRU5ErkJggg=="))   ' 2 x 1 pixels
         Dim b = LoggedIn()
         Dim url = "Project/ProjectDocumentInfoView.aspx?docId=" & doc.ToString()
         b.Get(url)
