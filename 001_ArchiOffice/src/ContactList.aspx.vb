@@ -192,8 +192,8 @@ Public Class ContactList
     End Sub
     Private Sub gridContacts_DeleteCommand(source As Object, e As System.Web.UI.WebControls.DataGridCommandEventArgs) Handles gridContacts.DeleteCommand
         Dim contactId As String = e.Item.Cells(3).Text
-        Dim createdById As String = fp_ExecuteScalar("SELECT created_by_id FROM contact WHERE contact_id = @p0", contactId)
-        If Not ((Session("SecContact")(2).ToString = "1" And Session("gs_user_id") = createdById) Or (Session("SecContact")(3).ToString = "1" And Not (Session("gs_user_id") = createdById))) Then Exit Sub
+        Dim isCreator As Boolean = LorleNia.Security.gf_IsCreator("contact", "contact_id", Guid.Parse(contactId))
+        If Not ((Session("SecContact")(2).ToString = "1" And isCreator) Or (Session("SecContact")(3).ToString = "1" And Not isCreator)) Then Exit Sub
         Dim msgError As String = Contact.Delete(Guid.Parse(contactId))
         If msgError = "" Then
             'delete address and communication relating to contact
@@ -368,7 +368,7 @@ Public Class ContactList
 
     Private Function fp_ExecuteScalar(ByVal sql As String, ByVal ParamArray values() As Object) As String
         Using cmd As SqlCommand = fp_CreateCommand(sql, values)
-            Return Convert.ToString(cmd.ExecuteScalar())
+            Return cmd.ExecuteScalar() & ""
         End Using
     End Function
 

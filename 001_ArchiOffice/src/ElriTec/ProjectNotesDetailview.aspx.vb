@@ -471,7 +471,7 @@ Partial Public Class ProjectNotesDetailview_aspx
             If Me.ViewState("Project_ID") & "" <> "" Then noteProjectsObj.project_id = Guid.Parse(Project_ID)
             noteProjectsObj.ol_client_id = Session("gs_ol_client")
             'An existing note is changed only by the rule that enables its edit controls
-            Dim mayEdit As Boolean = Not (Session("NotesSec")(AppEnum.NotesSecurity.Noteedit) = 0 And fp_IsNoteCreator(noteObj.note_id.ToString))
+            Dim mayEdit As Boolean = Not (Session("NotesSec")(AppEnum.NotesSecurity.Noteedit) = 0 And LorleNia.Security.gf_IsCreator("note", "note_id", noteObj.note_id))
             'If note ID is null then Insert
 
 
@@ -780,8 +780,7 @@ Partial Public Class ProjectNotesDetailview_aspx
             myNoteID = Guid.Parse(ViewState("noteID").ToString)
 
             ' Delete rights follow the same rules as the delete links
-            Dim creatorID As String = gf_ExecuteQueryScalar("SELECT created_by_id FROM note WHERE note_id='" & myNoteID.ToString & "'", CType(Session("cnGlobal"), SqlConnection)) & ""
-            Dim isCreator As Boolean = String.Equals(creatorID, CStr(Session("gs_user_id")), StringComparison.OrdinalIgnoreCase)
+            Dim isCreator As Boolean = LorleNia.Security.gf_IsCreator("note", "note_id", myNoteID)
             If (isCreator AndAlso Session("NotesSec")(3) = 0) OrElse (Not isCreator AndAlso Session("NotesSec")(4) = 0) Then Exit Sub
 
             ' Delete note, note_project, note_contact
