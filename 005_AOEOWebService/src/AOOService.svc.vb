@@ -25,7 +25,8 @@ Partial Public Class AOOService
                 ws.Credentials = System.Net.CredentialCache.DefaultCredentials
                 Dim objCon As AOEOOHostWebServices.AOEOConnection = Nothing
                 If pDataFileID <> String.Empty Then
-                    objCon = ws.GetConnection(pDataFileID)
+                    objCon = ws.DBConnect(pUserID, pPassword, False)
+                    If objCon.HasMultipleDB AndAlso objCon.Message.Contains(">" & pDataFileID & "<") Then objCon = ws.GetConnection(pDataFileID)
                 Else
                     objCon = ws.DBConnect(pUserID, pPassword, False)
                 End If
@@ -38,7 +39,8 @@ Partial Public Class AOOService
                     Try
                         cnGlobal.Open()
                     Catch Ex As Exception
-                        resValidateUser.StatusMessage = "The application encountered problem when trying to open your database. ConnectionString is:  " & vbNewLine & sConnect
+                        resValidateUser.StatusMessage = "The application encountered problem when trying to open your database. ConnectionString is:  " & vbNewLine & sConnect.Remove(sConnect.IndexOf(";Password=") + 10) & "*****;"
+                        resValidateUser.TokenString = String.Empty
                         Return resValidateUser
                     End Try
 
