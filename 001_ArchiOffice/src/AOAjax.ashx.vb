@@ -955,7 +955,7 @@ Partial Public Class AOAjax
                             Dim _A_File_Name As String = Left(_MERItem(7), 500)
                             Dim _A_File_Des As String = Left(_MERItem(6), 500)
                             Dim _A_Folder As String = Left(_MERItem(5), 500)
-                            If _A_File_Name.Trim <> "" Then
+                            If _A_File_Name.Trim <> "" AndAlso (bool_ProjOK OrElse (_Email.EmailContacts IsNot Nothing AndAlso _Email.EmailContacts.Rows.Count > 0)) Then
                                 Dim _A_File_List() As String = _A_File_Name.Split(","c)
                                 Dim _A_Des_List() As String = _A_File_Des.Split(","c)
                                 Dim _C_File_Path As String
@@ -965,9 +965,6 @@ Partial Public Class AOAjax
                                     _StoragePath = _StoragePath & "\EmailAttachments\EmailID_" & _Email_ID
                                     _C_File_Path = "\EmailAttachments\EmailID_" & _Email_ID
                                 Else
-                                    If _Email.EmailContacts Is Nothing OrElse _Email.EmailContacts.Rows.Count = 0 Then
-                                        Continue For
-                                    End If
                                     _StoragePath = mdlData.gf_ExecuteQueryScalar("SELECT doc_link_path_win FROM Preferences", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
                                     _StoragePath = _StoragePath & "\Storage\Contact Docs\C" & _Email.EmailContacts.Rows(0)(0).ToString & "\EmailAttachments\EmailID_" & _Email_ID
                                     _C_File_Path = "\EmailAttachments\EmailID_" & _Email_ID

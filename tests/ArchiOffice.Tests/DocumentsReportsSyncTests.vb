@@ -1004,6 +1004,18 @@ Public Class DocumentsReportsSyncTests
     End Sub
 
     <Fact>
+    Public Sub SyncFinalize_StoresTheMacsEmailWithAnAttachment_WhoseAddressesNoContactHas()
+        Dim fields(24) As String
+        For n As Integer = 0 To 24 : fields(n) = "" : Next
+        fields(0) = "0" : fields(1) = "mail-7c" : fields(2) = DateTime.Today.ToString("MM/dd/yyyy", Globalization.CultureInfo.InvariantCulture) & " 9:15:00 AM"
+        fields(4) = "Inbox" : fields(6) = "memo.pdf" : fields(7) = "enc-memo-1"
+        fields(11) = "Memo attached." : fields(14) = "quinn@example.com" : fields(16) = "Weekly memo" : fields(17) = "rae@example.com"
+        Dim b = LoggedIn()
+        b.Post("AOAjax.ashx?CustomCall=FinalizeSync&Type=Emails&SyncApp=AppleMail&MoreEmailInfo=&FinalMERFile=" & Uri.EscapeDataString("header|^|" & String.Join("|<|", fields)))
+        Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM email e INNER JOIN user_sync_email s ON s.email_id = e.email_id WHERE e.email_subject = 'Weekly memo' AND s.sync_id_apple = 'mail-7c'")))
+    End Sub
+
+    <Fact>
     Public Sub SyncFinalize_AddsTheEventMadeOnTheMacToItsProject()
         Dim project = NewProject("DOC-125", "Pond Barn")
         Dim fields(24) As String
