@@ -175,11 +175,10 @@ Public Class EmailInfo
     ''' <remarks></remarks>
     Protected Sub grd_Contacts_RowDeleting(sender As Object, e As GridViewDeleteEventArgs) Handles grd_Contacts.RowDeleting
         Try
-            Dim sended As ImageButton = CType(sender, ImageButton)
-            Dim uiguid As Guid = Guid.Parse(sended.CommandArgument)
-            If Not String.IsNullOrEmpty(sended.CommandArgument) Then
+            Dim ls_Key As String = grd_Contacts.DataKeys(e.RowIndex).Value.ToString()
+            If Not String.IsNullOrEmpty(ls_Key) Then
                 Dim obj_Document_contact As New document_contact()
-                obj_Document_contact.Delete_document_contact(Guid.Parse(sended.CommandArgument), "")
+                obj_Document_contact.Delete_document_contact(Guid.Parse(ls_Key), "")
                 fp_Fillcontacts()
 
             End If

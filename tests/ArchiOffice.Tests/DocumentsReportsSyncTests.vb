@@ -801,18 +801,23 @@ Public Class DocumentsReportsSyncTests
 
     <Fact>
     Public Sub EmailInfo_RemoveContact_TakesTheContactOffTheEmail()
-        Dim doc As Guid = Guid.NewGuid(), contact As Guid = Guid.NewGuid()
+        Dim doc As Guid = Guid.NewGuid(), contact As Guid = Guid.NewGuid(), hal As Guid = Guid.NewGuid()
         _f.Scalar("INSERT INTO document (document_id, title, clc_file_type, document_status, created_by_id, ol_client_id) VALUES (@p0, 'Re: gate', 'Email', 'Active', @p1, 1)", doc, _f.AdminID)
         _f.Scalar("INSERT INTO email (email_id, document_id, email_from, email_to, email_subject, email_text_body, email_sent_on, ol_client_id) VALUES (NEWID(), @p0, 'gil@example.com', 'ann@example.com', 'Re: gate', 'Gate fixed.', GETDATE(), 1)", doc)
         _f.Scalar("INSERT INTO contact (contact_id, contact_name, company_name) VALUES (@p0, 'Gil Gatesmith', 'Gate Co')", contact)
         _f.Scalar("INSERT INTO document_contact (document_contact_id, document_id, contact_id, is_default_contact, ol_client_id) VALUES (NEWID(), @p0, @p1, 1, 1)", doc, contact)
+        _f.Scalar("INSERT INTO contact (contact_id, contact_name, company_name) VALUES (@p0, 'Hal Hinge', 'Gate Co')", hal)
+        _f.Scalar("INSERT INTO document_contact (document_contact_id, document_id, contact_id, is_default_contact, ol_client_id) VALUES (NEWID(), @p0, @p1, 0, 1)", doc, hal)
         Dim b = LoggedIn()
         Dim url = "DocumentManagement/EmailInfo.aspx?Id=" & doc.ToString() & "&Page=Project"
         b.Get(url)
         Assert.Contains("Gil Gatesmith", b.Html)
         PostForm(b, url, "__EVENTTARGET=grd_Contacts", "__EVENTARGUMENT=Select$0")
-        Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM document_contact WHERE document_id = @p0", doc)))
+        Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM document_contact WHERE document_id = @p0", doc)))
         Assert.DoesNotContain("Gil Gatesmith", b.Html)
+        ' A Delete command of the grid's row removes that row's link too.
+        PostForm(b, url, "__EVENTTARGET=grd_Contacts", "__EVENTARGUMENT=Delete$0")
+        Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM document_contact WHERE document_id = @p0", doc)))
     End Sub
 
     <Fact>
