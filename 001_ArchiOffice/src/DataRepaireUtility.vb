@@ -66,7 +66,7 @@ Public Class DataRepaireUtility
                                         " contact_checkbox:DELETE FROM [contact_checkbox] WHERE  ( contact_id IS NULL  OR contact_id NOT IN(" +
                                             " SELECT contact_id FROM [contact]) )|" +
                                         " document:DELETE FROM [document] WHERE  ( parent_id IS NOT NULL  AND " +
-                                            "document_id NOT IN( SELECT document_id FROM [document]) )|" +
+                                            "parent_id NOT IN( SELECT document_id FROM [document]) )|" +
                                         " document_contact:DELETE FROM [document_contact] WHERE  ( document_id IS NULL  OR document_id NOT IN(" +
                                             " SELECT document_id FROM [document]) ) AND ( contact_id IS NULL  OR contact_id NOT IN(" +
                                             " SELECT contact_id FROM [contact]) )|" +
