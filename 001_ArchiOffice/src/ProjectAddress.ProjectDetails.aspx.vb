@@ -170,10 +170,14 @@ Partial Public Class ProjectAddress
     Private Sub UpdateFileUncPath(ByVal OldpNum As String, ByVal NewpNum As String)
         Dim l_strSql As String
         Try
-            ' Quotes are doubled for the SQL literals. There is no project filter, so every
-            ' document row whose path contains the old folder text is rewritten.
-            l_strSql = "UPDATE document SET file_unc_path=REPLACE(file_unc_path,'" & Replace(OldpNum, "'", "''") & "','" & Replace(NewpNum, "'", "''") & "')"
-            gf_ExecuteQuery(Current.Session("cnGlobal"), l_strSql)
+            ' Quotes are doubled for the SQL literals. Only this project's documents (its own or
+            ' linked to it) are rewritten: another project's folder may contain the old folder text.
+            l_strSql = "UPDATE document SET file_unc_path=REPLACE(file_unc_path,'" & Replace(OldpNum, "'", "''") & "','" & Replace(NewpNum, "'", "''") & "')" & _
+                       " WHERE clc_project_id=@pid OR document_id IN (SELECT document_id FROM document_project WHERE project_id=@pid)"
+            Using l_cmd As New SqlCommand(l_strSql, Current.Session("cnGlobal"))
+                l_cmd.Parameters.AddWithValue("@pid", Guid.Parse(Session("pid")))
+                l_cmd.ExecuteNonQuery()
+            End Using
         Catch ex As Exception
             Throw
         End Try

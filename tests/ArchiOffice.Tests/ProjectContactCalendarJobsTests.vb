@@ -5,9 +5,9 @@ Imports System.Web.SessionState
 
 ''' <summary>
 ''' Project, contact and calendar jobs over HTTP: the General tab's photo folder and years, the
-''' Details tab's template phases, the Slips tab's list, the Documents tab's paths, a contact's
-''' events and communication lines, a calendar event's assign documents; and the path rule of
-''' Document.get_DocumentPath.
+''' Details tab's template phases and new project folder, the Slips tab's list, the Documents
+''' tab's paths, a contact's events and communication lines, a calendar event's assign documents;
+''' and the path rule of Document.get_DocumentPath.
 ''' </summary>
 <Collection("WebApp")>
 Public Class ProjectContactCalendarJobsTests
@@ -115,6 +115,21 @@ Public Class ProjectContactCalendarJobsTests
         Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM document WHERE file_unc_path = @p0", windows & "\Permits")))
         Dim drawings As Object = _f.Scalar("SELECT document_id FROM document WHERE file_unc_path = @p0", windows & "\Drawings")
         Assert.Equal(drawings, _f.Scalar("SELECT parent_id FROM document WHERE file_unc_path = @p0", windows & "\Drawings\plan.pdf"))
+    End Sub
+
+    <Fact>
+    Public Sub DetailsTab_NewNumberAndFolder_RewritesOnlyThisProjectsDocumentPaths()
+        Dim folder As String = Nothing
+        Dim opened = OpenNewProject("RN-5", folder)
+        Dim other As Guid = Guid.NewGuid(), mine As Guid = Guid.NewGuid(), theirs As Guid = Guid.NewGuid()
+        _f.Scalar("INSERT INTO project (project_id, project_number, project_name, status, folder, ol_client_id) VALUES (@p0, 'RN-50', 'Sawmill', 'Inactive', 'RN-50', 1)", other)
+        _f.Scalar("INSERT INTO document (document_id, title, file_unc_path, clc_project_id, ol_client_id) VALUES (@p0, 'Brief', @p1, @p2, 1), (@p3, 'Plan', '\Storage\Project Docs\RN-50\plan.pdf', @p4, 1)",
+                  mine, folder.Replace("/", "\") & "\brief.txt", opened.Item2, theirs, other)
+        Dim b = opened.Item1
+        b.Get("Project/ProjectDetails.aspx")
+        b.Submit("Project/ProjectDetails.aspx", "txtPrjNo=RN-6", "__EVENTTARGET=ChangeDocFolder")
+        Assert.Equal(folder.Replace("RN-5", "RN-6").Replace("/", "\") & "\brief.txt", _f.Scalar("SELECT file_unc_path FROM document WHERE document_id = @p0", mine))
+        Assert.Equal("\Storage\Project Docs\RN-50\plan.pdf", _f.Scalar("SELECT file_unc_path FROM document WHERE document_id = @p0", theirs))
     End Sub
 
     ''' <summary>Runs get_DocumentPath as a page of the program does: the session's connection to the test database.</summary>
