@@ -450,13 +450,13 @@ Public Class OptionsFrm
                         ' A slip whose job code matches no row is skipped.
                         If dtProjectJobCode.Select("project_job_code_id = '" & tmr.Item("job_code_id").ToString & "'").Length = 0 Then Continue For
                         Dim JobcodeRow As DataRow = dtProjectJobCode.Select("project_job_code_id = '" & tmr.Item("job_code_id").ToString & "'")(0)
-                        If IsNumeric(JobcodeRow.Item("tax_slipspecific_rate") & "") Then
-                            ' A slip_type_id of 1 takes tax_rate_time; any other slip type takes
-                            ' the expense rate branch.
+                        If Not (IsNumeric(JobcodeRow.Item("tax_slipspecific_rate") & "") AndAlso JobcodeRow.Item("tax_slipspecific_rate") > 0) Then
+                            ' Without a positive job-code rate, a slip_type_id of 1 takes
+                            ' tax_rate_time and any other slip type tax_rate_exp.
                             If (tmr.Item("slip_type_id") & "" = 1) Then
                                 oTEItem.tax1 = IIf(IsNumeric(TaxVal(3)), TaxVal(3), 0)
                             Else
-                                oTEItem.tax1 = IIf(IsNumeric(TaxVal(3)), TaxVal(4), 0)
+                                oTEItem.tax1 = IIf(IsNumeric(TaxVal(4)), TaxVal(4), 0)
                             End If
                         Else
                             oTEItem.tax1 = IIf(IsNumeric(JobcodeRow.Item("tax_slipspecific_rate")), JobcodeRow.Item("tax_slipspecific_rate"), 0)

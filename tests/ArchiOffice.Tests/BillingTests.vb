@@ -748,6 +748,16 @@ Public Class BillingTests
         Assert.Equal(0.05, CDbl(_f.Scalar("SELECT tax1 FROM time_expense WHERE project_id = @p0", project)), 6)
     End Sub
 
+    <Fact>
+    Public Sub OptionsForm_TaxDone_TaxesSlipSpecificAtTheJobCodesRate()
+        Dim project = NewProject("B-3075", True, 200D)
+        _f.Scalar("UPDATE project_bill SET tax_method = 'slip_specific', tax_rate_time = 0.05, tax_rate_exp = 0.05 WHERE project_id = @p0", project)
+        _f.Scalar("UPDATE project_job_code SET tax_slipspecific_rate = 0.08 WHERE project_id = @p0", project)
+        _f.Scalar("UPDATE time_expense SET tax1 = 0, flag_tax1 = 0 WHERE project_id = @p0", project)
+        OptionsForm(Start(), project).Post("Billing/OptionsFrm.aspx", "btntaxdone=btntaxdone")
+        Assert.Equal(0.08, CDbl(_f.Scalar("SELECT tax1 FROM time_expense WHERE project_id = @p0", project)), 6)
+    End Sub
+
     ''' <summary>The project's Invoices tab (ProjectBilling's frame), with a draft of the project.</summary>
     Private Function InvoicesTab(ByVal number As String, ByVal amount As Decimal) As Tuple(Of Browser, Guid)
         Dim project = NewProject(number, True, amount)
