@@ -20,7 +20,7 @@ Partial Public Class Invoice
         If pInvNo.Length > 0 Then
             ' The user ID has its quotes doubled because it is built into the LIKE pattern. The
             ' newest entry by ParamValue, compared as text, comes first.
-            Dim lKey As String = "SELECT TOP 1 ParamName FROM AOSTable WHERE ParamName LIKE 'INV_LIST_" & Replace(CStr(HttpContext.Current.Session("gs_UserID")), "'", "''") & "_%' ORDER BY CAST(ParamValue AS NVARCHAR(MAX)) DESC"
+            Dim lKey As String = "SELECT TOP 1 ParamName FROM AOSTable WHERE ParamName LIKE 'INV_NUMS_" & Replace(CStr(HttpContext.Current.Session("gs_UserID")), "'", "''") & "_%' ORDER BY CAST(ParamValue AS NVARCHAR(MAX)) DESC"
             lKey = mdlData.gf_ExecuteQueryScalar(lKey, HttpContext.Current.Session("cnGlobal"))
             If lKey = String.Empty Then
                 lKey = 1
