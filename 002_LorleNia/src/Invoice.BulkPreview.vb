@@ -184,7 +184,7 @@ Partial Public Class Invoice
     Private Shared Function fp_LaunchBulkPreview(ByVal pInvNo As String()) As Boolean
         Dim lpage As System.Web.UI.Page = System.Web.HttpContext.Current.Handler
         If pInvNo.Length > 0 Then
-            Dim lKey As String = "SELECT TOP 1 ParamName FROM AOSTable WHERE ParamName LIKE 'INV_LIST_" & Replace(CStr(HttpContext.Current.Session("gs_UserID")), "'", "''") & "_%' ORDER BY CAST(ParamValue AS NVARCHAR(MAX)) DESC"
+            Dim lKey As String = "SELECT TOP 1 ParamName FROM AOSTable WHERE ParamName LIKE 'INV_NUMS_" & Replace(CStr(HttpContext.Current.Session("gs_UserID")), "'", "''") & "_%' ORDER BY CAST(ParamValue AS NVARCHAR(MAX)) DESC"
             lKey = mdlData.gf_ExecuteQueryScalar(lKey, HttpContext.Current.Session("cnGlobal"))
             If lKey = String.Empty Then
                 lKey = 1
