@@ -286,7 +286,7 @@ Public Class DocumentList
             End If
             
             If Not e.Row.FindControl("lbl_file_type") Is Nothing AndAlso CType(e.Row.FindControl("lbl_file_type"), Label).Text.ToUpper = "EMAIL" Then
-                CType(e.Row.FindControl("lnkEditDoc"), Image).Attributes.Add("onclick", "window.open('../DocumentManagement/EmailInfo.aspx?Id=" & DocId & "&Page=" & Request.QueryString("Page") & "&requestFrom=../ListForms/DocumentList.aspx','EmailInfo','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=640,width=920,left=80,top=50');")
+                CType(e.Row.FindControl("lnkEditDoc"), Image).Attributes.Add("onclick", "window.open('../DocumentManagement/EmailInfo.aspx?Id=" & DocId & "&Page=" & Web.HttpUtility.JavaScriptStringEncode(Request.QueryString("Page")) & "&requestFrom=../ListForms/DocumentList.aspx','EmailInfo','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=640,width=920,left=80,top=50');")
                 hdnDocumentId.Value = CType(e.Row.FindControl("lblDocId"), Label).Text & "^" & CType(e.Row.FindControl("lblFileUncPath"), Label).Text
 
                 If Session("DocSec")(0) = "0" Then
@@ -296,7 +296,7 @@ Public Class DocumentList
                 End If
 
             Else
-                CType(e.Row.FindControl("lnkEditDoc"), Image).Attributes.Add("onclick", "window.open('../Project/ProjectDocumentInfoView.aspx?docId=" & DocId & "&Page=" & Request.QueryString("Page") & "&requestFrom=../ListForms/DocumentList.aspx&docPath=" & fileUncPath.Replace("\", "/") & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=600,width=1080,left=80,top=50');")
+                CType(e.Row.FindControl("lnkEditDoc"), Image).Attributes.Add("onclick", "window.open('../Project/ProjectDocumentInfoView.aspx?docId=" & DocId & "&Page=" & Web.HttpUtility.JavaScriptStringEncode(Request.QueryString("Page")) & "&requestFrom=../ListForms/DocumentList.aspx&docPath=" & fileUncPath.Replace("\", "/") & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=600,width=1080,left=80,top=50');")
                 hdnDocumentId.Value = CType(e.Row.FindControl("lblDocId"), Label).Text & "^" & CType(e.Row.FindControl("lblFileUncPath"), Label).Text
 
                 If Session("DocSec")(0) = "0" Then
