@@ -335,6 +335,24 @@ Public Class ContactsCalendarTests
     End Sub
 
     <Fact>
+    Public Sub EventList_DuplicateOfAnothersEventWithoutViewAll_CopiesNothing()
+        _f.Scalar("INSERT INTO event (name, created_by_id, event_date, start_datetime, end_datetime, ol_client_id) VALUES ('Board review', @p0, @p1, @p1, @p1, 1)", Guid.NewGuid(), New Date(2030, 9, 11))
+        Dim id = CInt(_f.Scalar("SELECT event_id FROM event WHERE name = 'Board review'"))
+        ' Admin's right to view the details of other users' events taken away; a login made after it reads it.
+        Const rightOf As String = "UPDATE user_security_privilege SET is_allowed = @p1 WHERE user_id = @p0 AND security_privilege_id IN (SELECT sp.security_privilege_id FROM security_privilege sp " &
+            "INNER JOIN security_privilege_category c ON c.security_privilege_category_id = sp.security_privilege_category_id WHERE c.name = 'Calendar' AND sp.code = 'view_all')"
+        _f.Scalar(rightOf, _f.AdminID, 0)
+        Try
+            Dim b = New Browser(_f).Login("Admin", "Admin")
+            b.Get("Cal/EventList.aspx?Page=Calendar")
+            b.Post("Cal/EventList.aspx?Page=Calendar", "__EVENTTARGET=fpDuplicateRecord", "__EVENTARGUMENT=" & id)
+            Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM event WHERE name = 'Board review'")))
+        Finally
+            _f.Scalar(rightOf, _f.AdminID, 1)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub CalendarFilter_ByEventName_ShowsOnlyTheMatchingEvents()
         Dim b = LoggedIn()
         NewEvent(b, "Zoning hearing", New Date(2030, 9, 17), "03:00 PM", "04:00 PM", "1")
