@@ -1243,6 +1243,10 @@ Public Class ProjectSubmittalDetailview
 
         strid = Guid.Parse(Me.ViewState("SubmittalID").ToString())
 
+        ' The rule of the page's delete flags: the delete right for the user's own submittal, delete all for another's
+        Dim isCreator As Boolean = LorleNia.Security.gf_IsCreator("submittal", "submittal_id", strid)
+        If (isCreator And Session("Submittal")(4) = "0") Or (Not isCreator And Session("Submittal")(5) = "0") Then Exit Sub
+
         osub.Delete_submittal(strid)
 
         oSub_Contact.Delete_submittal_contact_By_SubmittalID(strid)

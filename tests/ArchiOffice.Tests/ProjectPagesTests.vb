@@ -401,6 +401,23 @@ Public Class ProjectPagesTests
     End Sub
 
     <Fact>
+    Public Sub SubmittalDetailView_DeleteWithoutTheDeleteRight_KeepsTheOwnSubmittal()
+        Dim project As Guid = NewProject("SB-1003", "Sluice Gate"), submittal As Guid = Guid.NewGuid()
+        _f.Scalar("INSERT INTO submittal (submittal_id, clc_event_description, created_by_id, ol_client_id) VALUES (@p0, 'Stair nosing samples', @p1, 1)", submittal, _f.AdminID)
+        _f.Scalar("INSERT INTO submittal_project (submittal_project_id, submittal_id, project_id, ol_client_id) VALUES (NEWID(), @p0, @p1, 1)", submittal, project)
+        SetAdminRight("Submittals", "delete", 0)
+        Try
+            Dim b = New Browser(_f).Login("Admin", "Admin")
+            Dim page As String = "Project/ProjectSubmittalDetailview.aspx?Page=Project&LogPage=Project&submittalID=" & submittal.ToString()
+            b.Get(page)
+            b.Post(page, "__EVENTTARGET=LnkDel")
+            Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM submittal WHERE submittal_id = @p0", submittal)))
+        Finally
+            SetAdminRight("Submittals", "delete", 1)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub NoteDetail_OwnNoteLinkedByItsIdAlone_IsReadOnlyWithoutTheEditRight()
         Dim note As Guid = Guid.NewGuid()
         _f.Scalar("INSERT INTO note (note_id, note_comment, created_by_id, create_date, ol_client_id) VALUES (@p0, 'Oak or ash?', @p1, @p2, 1)", note, _f.AdminID, Date.Today)
