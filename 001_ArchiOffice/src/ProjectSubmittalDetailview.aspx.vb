@@ -1228,7 +1228,7 @@ Public Class ProjectSubmittalDetailview
 
             Dim javaStr As String
             javaStr = "window.close(); window.opener.parent.location = '../Project/ProjectDetailView.aspx?"
-            javaStr = javaStr & "pid=" + Me.ViewState("Project_ID").ToString() & "&Page=Project';"
+            javaStr = javaStr & "pid=" + System.Web.HttpUtility.JavaScriptStringEncode(Me.ViewState("Project_ID").ToString()) & "&Page=Project';"
             ScriptManager.RegisterStartupScript(Me, Me.GetType(), "cls", javaStr, True)
         End If
     End Sub
@@ -1481,10 +1481,10 @@ Public Class ProjectSubmittalDetailview
 
             If e.Item.Cells(7).Text.ToUpper = "EMAIL" Then
                 CType(e.Item.FindControl("lnkEditDoc"), Image).Attributes.Add("onclick", _
-                    "window.location='../DocumentManagement/EmailInfo.aspx?Id=" & strId & "&Page=" & Request.QueryString("LogPage") & "&cancel=" & Request.QueryString("cancel") & "','EmailInfo','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=550,width=820,left=80,top=109.5';")
+                    "window.location='../DocumentManagement/EmailInfo.aspx?Id=" & strId & "&Page=" & System.Web.HttpUtility.JavaScriptStringEncode(Request.QueryString("LogPage")) & "&cancel=" & System.Web.HttpUtility.JavaScriptStringEncode(Request.QueryString("cancel")) & "','EmailInfo','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=550,width=820,left=80,top=109.5';")
             Else
                 CType(e.Item.FindControl("lnkEditDoc"), Image).Attributes.Add("onclick", _
-                "window.location='../Project/ProjectDocumentInfoView.aspx?docId=" & strId & "&Page=" & Request.QueryString("LogPage") & "&cancel=" & Request.QueryString("cancel") & "&docPath=" & System.Web.HttpUtility.UrlEncode(wstrDocPath) & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=600,width=1080,left=80,top=50';")
+                "window.location='../Project/ProjectDocumentInfoView.aspx?docId=" & strId & "&Page=" & System.Web.HttpUtility.JavaScriptStringEncode(Request.QueryString("LogPage")) & "&cancel=" & System.Web.HttpUtility.JavaScriptStringEncode(Request.QueryString("cancel")) & "&docPath=" & System.Web.HttpUtility.UrlEncode(wstrDocPath) & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=600,width=1080,left=80,top=50';")
             End If
 
 
