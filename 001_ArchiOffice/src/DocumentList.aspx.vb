@@ -292,7 +292,7 @@ Public Class DocumentList
                 If Session("DocSec")(0) = "0" Then
                     CType(e.Row.FindControl("cmd_delete"), ImageButton).Attributes.Add("onclick", "javascript: ShowSecurityMessage('Delete', 'Documents');return false;")
                 Else
-                    CType(e.Row.FindControl("cmd_delete"), Image).Attributes.Add("onclick", "javascript:BtnCallType('" & hdnDocumentId.Value & "');return false;")
+                    CType(e.Row.FindControl("cmd_delete"), Image).Attributes.Add("onclick", "javascript:BtnCallType('" & Web.HttpUtility.JavaScriptStringEncode(hdnDocumentId.Value) & "');return false;")
                 End If
 
             Else
@@ -302,7 +302,7 @@ Public Class DocumentList
                 If Session("DocSec")(0) = "0" Then
                     CType(e.Row.FindControl("cmd_delete"), ImageButton).Attributes.Add("onclick", "javascript: ShowSecurityMessage('Delete', 'Documents');return false;")
                 Else
-                   CType(e.Row.FindControl("cmd_delete"), Image).Attributes.Add("onclick", "javascript:BtnCallType('" & hdnDocumentId.Value & "');return false;")
+                   CType(e.Row.FindControl("cmd_delete"), Image).Attributes.Add("onclick", "javascript:BtnCallType('" & Web.HttpUtility.JavaScriptStringEncode(hdnDocumentId.Value) & "');return false;")
 
                 End If
 

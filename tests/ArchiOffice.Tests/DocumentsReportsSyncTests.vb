@@ -623,6 +623,16 @@ Public Class DocumentsReportsSyncTests
     End Sub
 
     <Fact>
+    Public Sub DocumentList_DeleteImage_KeepsAFileNameWithAnApostropheInItsScriptString()
+        Dim doc As Guid = Guid.NewGuid()
+        Dim project = NewProject("DOC-143", "Owl Barn")
+        _f.Scalar("INSERT INTO document (document_id, title, file_unc_path, clc_file_type, document_status, clc_project_id, created_by_id, document_date, ol_client_id) VALUES (@p0, 'Owner plan', '/tmp/owner''s plan.txt', 'Text', 'Active', @p1, @p2, GETDATE(), 1)", doc, project, _f.AdminID)
+        Dim b = LoggedIn(fresh:=True)
+        b.Get("ListForms/DocumentList.aspx?Page=Document&Project_Id=" & project.ToString())
+        Assert.Contains("BtnCallType('" & doc.ToString() & "^/tmp/owner\u0027s plan.txt')", Web.HttpUtility.HtmlDecode(b.Html))
+    End Sub
+
+    <Fact>
     Public Sub DocumentList_UpdateThumbnails_MarksTheListedImages()
         Dim project = NewProject("DOC-124", "Gate Lodge")
         Dim photo As Guid = Guid.NewGuid(), memo As Guid = Guid.NewGuid()
