@@ -44,10 +44,9 @@ Partial Public Class DocHelper
     ''' <summary>True when the file lies inside the documents folder or the templates folder of the preferences (doc_link_path_win, doc_storage_path_win).</summary>
     Private Function fp_IsInDocumentFolders(ByVal pFilePath As String) As Boolean
         Try
-            Dim lsFile As String = Path.GetFullPath(pFilePath)
             For Each lsColumn As String In {"doc_link_path_win", "doc_storage_path_win"}
                 Dim lsRoot As String = gf_ExecuteQueryScalar("Select " & lsColumn & " from Preferences;", CType(Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection)) & ""
-                If lsRoot <> "" AndAlso lsFile.StartsWith(Path.GetFullPath(lsRoot).TrimEnd("\"c, "/"c) & Path.DirectorySeparatorChar, StringComparison.OrdinalIgnoreCase) Then Return True
+                If lsRoot <> "" AndAlso Project_Documents.fp_IsInsideFolder(lsRoot, pFilePath) Then Return True
             Next
         Catch ex As Exception
         End Try

@@ -193,8 +193,7 @@ Partial Public Class ProjectGeneral
     Private Function fp_IsInProjectFolder(ByVal pFilePath As String) As Boolean
         Try
             Dim strProjectPath As String = Document.get_DocumentPath(Session("pid").ToString, 0)
-            If strProjectPath = "" Then Return False
-            Return Path.GetFullPath(pFilePath).StartsWith(Path.GetFullPath(strProjectPath).TrimEnd("\"c, "/"c) & Path.DirectorySeparatorChar, StringComparison.OrdinalIgnoreCase)
+            Return strProjectPath <> "" AndAlso Project_Documents.fp_IsInsideFolder(strProjectPath, pFilePath)
         Catch ex As Exception
             Return False
         End Try

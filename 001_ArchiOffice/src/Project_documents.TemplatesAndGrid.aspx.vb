@@ -152,7 +152,7 @@ Partial Public Class Project_Documents
             Throw
         End Try
     End Sub
-    Private Function fp_IsInsideFolder(ByVal baseFolder As String, ByVal targetPath As String) As Boolean
+    Friend Shared Function fp_IsInsideFolder(ByVal baseFolder As String, ByVal targetPath As String) As Boolean
         If String.IsNullOrEmpty(targetPath) Then Return False
         If String.IsNullOrEmpty(baseFolder) Then baseFolder = "."
         ' An empty base folder is resolved against the process's current directory.
