@@ -172,9 +172,7 @@ Public Class ContactsCalendarTests
     Public Sub CalendarDetailView_DeleteWithoutTheDeleteRight_KeepsTheOwnEvent()
         Dim id = NewEvent(LoggedIn(), "Kept visit", New Date(2030, 7, 2), "10:00 AM", "11:00 AM", "1")
         ' Admin's own right to delete events taken away; a login made after it reads it.
-        Const rightOf As String = "UPDATE user_security_privilege SET is_allowed = @p1 WHERE user_id = @p0 AND security_privilege_id IN (SELECT sp.security_privilege_id FROM security_privilege sp " &
-            "INNER JOIN security_privilege_category c ON c.security_privilege_category_id = sp.security_privilege_category_id WHERE c.name = 'Calendar' AND sp.code = 'delete')"
-        _f.Scalar(rightOf, _f.AdminID, 0)
+        _f.SetAdminRight("Calendar", "delete", 0)
         Try
             Dim b = New Browser(_f).Login("Admin", "Admin")
             Dim page As String = "Cal/CalendarDetailView.aspx?SelectedTab=EventDetails&pEventID=" & id & "&Page=Calendar"
@@ -182,7 +180,7 @@ Public Class ContactsCalendarTests
             b.Post(page, "cmdPnlDeleteCurrentEvent=This event only")
             Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM event WHERE event_id = @p0", id)))
         Finally
-            _f.Scalar(rightOf, _f.AdminID, 1)
+            _f.SetAdminRight("Calendar", "delete", 1)
         End Try
     End Sub
 
@@ -339,16 +337,14 @@ Public Class ContactsCalendarTests
         _f.Scalar("INSERT INTO event (name, created_by_id, event_date, start_datetime, end_datetime, ol_client_id) VALUES ('Board review', @p0, @p1, @p1, @p1, 1)", Guid.NewGuid(), New Date(2030, 9, 11))
         Dim id = CInt(_f.Scalar("SELECT event_id FROM event WHERE name = 'Board review'"))
         ' Admin's right to view the details of other users' events taken away; a login made after it reads it.
-        Const rightOf As String = "UPDATE user_security_privilege SET is_allowed = @p1 WHERE user_id = @p0 AND security_privilege_id IN (SELECT sp.security_privilege_id FROM security_privilege sp " &
-            "INNER JOIN security_privilege_category c ON c.security_privilege_category_id = sp.security_privilege_category_id WHERE c.name = 'Calendar' AND sp.code = 'view_all')"
-        _f.Scalar(rightOf, _f.AdminID, 0)
+        _f.SetAdminRight("Calendar", "view_all", 0)
         Try
             Dim b = New Browser(_f).Login("Admin", "Admin")
             b.Get("Cal/EventList.aspx?Page=Calendar")
             b.Post("Cal/EventList.aspx?Page=Calendar", "__EVENTTARGET=fpDuplicateRecord", "__EVENTARGUMENT=" & id)
             Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM event WHERE name = 'Board review'")))
         Finally
-            _f.Scalar(rightOf, _f.AdminID, 1)
+            _f.SetAdminRight("Calendar", "view_all", 1)
         End Try
     End Sub
 

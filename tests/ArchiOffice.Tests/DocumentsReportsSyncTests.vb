@@ -384,15 +384,13 @@ Public Class DocumentsReportsSyncTests
         Dim click = Regex.Match(Regex.Match(b.Html, "<input[^>]*name=""btnBothDoc""[^>]*>").Value, "__doPostBack\((?:&#39;|')([^&']*)")
         Assert.True(click.Success, b.Html)
         ' Without the document delete right (read at a login made after it is taken away) the same click removes nothing.
-        Const rightOf As String = "UPDATE user_security_privilege SET is_allowed = @p1 WHERE user_id = @p0 AND security_privilege_id IN (SELECT sp.security_privilege_id FROM security_privilege sp " &
-            "INNER JOIN security_privilege_category c ON c.security_privilege_category_id = sp.security_privilege_category_id WHERE c.name = 'Documents' AND sp.code = 'delete')"
-        _f.Scalar(rightOf, _f.AdminID, 0)
+        _f.SetAdminRight("Documents", "delete", 0)
         Try
             Dim denied = LoggedIn(True)
             denied.Get(url)
             PostForm(denied, url, "__EVENTTARGET=" & click.Groups(1).Value, "__EVENTARGUMENT=")
         Finally
-            _f.Scalar(rightOf, _f.AdminID, 1)
+            _f.SetAdminRight("Documents", "delete", 1)
         End Try
         Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM document WHERE document_id = @p0", doc)))
         Assert.True(IO.File.Exists(file))

@@ -377,18 +377,12 @@ Public Class ProjectPagesTests
         Assert.Contains("Which handrail finish?", b.Html)
     End Sub
 
-    ''' <summary>Sets one of the Admin user's rights (a login made after it reads it).</summary>
-    Private Sub SetAdminRight(ByVal category As String, ByVal code As String, ByVal allowed As Integer)
-        _f.Scalar("UPDATE user_security_privilege SET is_allowed = @p3 WHERE user_id = @p0 AND security_privilege_id IN (SELECT sp.security_privilege_id FROM security_privilege sp " &
-                  "INNER JOIN security_privilege_category c ON c.security_privilege_category_id = sp.security_privilege_category_id WHERE c.name = @p1 AND sp.code = @p2)", _f.AdminID, category, code, allowed)
-    End Sub
-
     <Fact>
     Public Sub RFIDetailView_DeleteWithoutTheDeleteRight_KeepsTheOwnRFI()
         Dim project As Guid = NewProject("RF-1002", "Weir House"), rfi As Guid = Guid.NewGuid()
         _f.Scalar("INSERT INTO rfi (rfi_id, description, created_by_id, ol_client_id) VALUES (@p0, 'Which sill height?', @p1, 1)", rfi, _f.AdminID)
         _f.Scalar("INSERT INTO rfi_project (rfi_project_id, rfi_id, project_id, ol_client_id) VALUES (NEWID(), @p0, @p1, 1)", rfi, project)
-        SetAdminRight("RFIs", "delete", 0)
+        _f.SetAdminRight("RFIs", "delete", 0)
         Try
             Dim b = New Browser(_f).Login("Admin", "Admin")
             Dim view As String = "Project/ProjectRFIDetailView.aspx?Page=Project&LogPage=Project&Project_ID=" & project.ToString() & "&RFI_ID=" & rfi.ToString()
@@ -396,7 +390,7 @@ Public Class ProjectPagesTests
             b.Post(view, "__EVENTTARGET=LnkDel", "hdn_RFIID=" & rfi.ToString())
             Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM rfi WHERE rfi_id = @p0", rfi)))
         Finally
-            SetAdminRight("RFIs", "delete", 1)
+            _f.SetAdminRight("RFIs", "delete", 1)
         End Try
     End Sub
 
@@ -405,7 +399,7 @@ Public Class ProjectPagesTests
         Dim project As Guid = NewProject("SB-1003", "Sluice Gate"), submittal As Guid = Guid.NewGuid()
         _f.Scalar("INSERT INTO submittal (submittal_id, clc_event_description, created_by_id, ol_client_id) VALUES (@p0, 'Stair nosing samples', @p1, 1)", submittal, _f.AdminID)
         _f.Scalar("INSERT INTO submittal_project (submittal_project_id, submittal_id, project_id, ol_client_id) VALUES (NEWID(), @p0, @p1, 1)", submittal, project)
-        SetAdminRight("Submittals", "delete", 0)
+        _f.SetAdminRight("Submittals", "delete", 0)
         Try
             Dim b = New Browser(_f).Login("Admin", "Admin")
             Dim page As String = "Project/ProjectSubmittalDetailview.aspx?Page=Project&LogPage=Project&submittalID=" & submittal.ToString()
@@ -413,7 +407,7 @@ Public Class ProjectPagesTests
             b.Post(page, "__EVENTTARGET=LnkDel")
             Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM submittal WHERE submittal_id = @p0", submittal)))
         Finally
-            SetAdminRight("Submittals", "delete", 1)
+            _f.SetAdminRight("Submittals", "delete", 1)
         End Try
     End Sub
 
@@ -421,13 +415,13 @@ Public Class ProjectPagesTests
     Public Sub NoteDetail_OwnNoteLinkedByItsIdAlone_IsReadOnlyWithoutTheEditRight()
         Dim note As Guid = Guid.NewGuid()
         _f.Scalar("INSERT INTO note (note_id, note_comment, created_by_id, create_date, ol_client_id) VALUES (@p0, 'Oak or ash?', @p1, @p2, 1)", note, _f.AdminID, Date.Today)
-        SetAdminRight("Notes", "edit", 0)
+        _f.SetAdminRight("Notes", "edit", 0)
         Try
             ' As the Contacts and Documents lists open a note: by its id, without its creator.
             Dim b = New Browser(_f).Login("Admin", "Admin").Get("Project/ProjectNotesDetailview.aspx?noteID=" & note.ToString())
             Assert.Contains("disabled", Regex.Match(b.Html, "<textarea[^>]*id=""txtComments""[^>]*>|<input[^>]*id=""txtComments""[^>]*>").Value)
         Finally
-            SetAdminRight("Notes", "edit", 1)
+            _f.SetAdminRight("Notes", "edit", 1)
         End Try
     End Sub
 

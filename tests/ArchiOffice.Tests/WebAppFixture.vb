@@ -74,6 +74,12 @@ Public Class WebAppFixture
         End Using
     End Function
 
+    ''' <summary>Sets one of the Admin user's rights (a login made after it reads it).</summary>
+    Public Sub SetAdminRight(ByVal category As String, ByVal code As String, ByVal allowed As Integer)
+        Scalar("UPDATE user_security_privilege SET is_allowed = @p3 WHERE user_id = @p0 AND security_privilege_id IN (SELECT sp.security_privilege_id FROM security_privilege sp " &
+                  "INNER JOIN security_privilege_category c ON c.security_privilege_category_id = sp.security_privilege_category_id WHERE c.name = @p1 AND sp.code = @p2)", AdminID, category, code, allowed)
+    End Sub
+
     ''' <summary>The company row (as the Admin app's open makes it) and the Admin user's day: the
     ''' database starts as the README's first run leaves it.</summary>
     Private Sub Seed(ByVal connectionString As String)
