@@ -661,7 +661,7 @@ Public Class Security
         sSQL = "SELECT  R.report_id, R.code, USR.is_allowed " & _
           " FROM user_security_report USR" & _
           " INNER JOIN report R ON USR.report_id = R.report_id" & _
-          " INNER JOIN  U ON USR.user_id = U.user_id" & _
+          " INNER JOIN [user_table] U ON USR.user_id = U.user_id" & _
           " WHERE USR.user_id = '" & Replace(userId, "'", "''") & "' AND USR.ol_client_id = 1" & _
           " ORDER BY USR.report_id ASC"
 

@@ -225,4 +225,21 @@ Public Class ReportCenterTests
         Assert.False(IO.File.Exists(file))
         Assert.DoesNotContain("value=""" & Path.GetFileNameWithoutExtension(fileName) & """", b.Body)
     End Sub
+
+    <Fact>
+    Public Sub GetReportsSecurity_GivesTheUsersReportRights()
+        Using cn As New SqlConnection(_f.ConnectionString)
+            cn.Open()
+            Web.HttpContext.Current = New Web.HttpContext(New Web.HttpRequest("", "http://localhost/", ""), New Web.HttpResponse(New StringWriter()))
+            Web.SessionState.SessionStateUtility.AddHttpSessionStateToContext(Web.HttpContext.Current, New Web.SessionState.HttpSessionStateContainer("s", New Web.SessionState.SessionStateItemCollection(), New Web.HttpStaticObjectsCollection(), 20, True, Web.HttpCookieMode.UseCookies, Web.SessionState.SessionStateMode.InProc, False))
+            Web.HttpContext.Current.Session("cnGlobal") = cn
+            Try
+                Dim rights = LorleNia.Security.gf_GetReportsSecurity(_f.UserID.ToString())
+                Assert.Equal(CInt(Scalar("SELECT COUNT(*) FROM user_security_report WHERE user_id = @p0", _f.UserID)), rights.Length)
+                Assert.All(rights, Sub(r) Assert.Equal("1", r))
+            Finally
+                Web.HttpContext.Current = Nothing
+            End Try
+        End Using
+    End Sub
 End Class
