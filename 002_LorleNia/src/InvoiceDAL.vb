@@ -21,9 +21,10 @@ Public Class InvoiceDAL
 
     ''' <summary>
     ''' Every method assigns a new command from its own connection here before use, and the last
-    ''' command built stays in this field between calls.
+    ''' command built stays in this field between calls. The field is per thread, so two requests
+    ''' running at the same time each keep their own command.
     ''' </summary>
-    Private Shared _cmd As SqlClient.SqlCommand
+    <ThreadStatic()> Private Shared _cmd As SqlClient.SqlCommand
 
 #Region "Constructors"
 
