@@ -43,15 +43,17 @@ Partial Public Class Invoice
                 Else
                     'amount existing in this invoice
                     objinv.retainerFromForInvoice += dtTransTi.Rows(i)("amount") * -1 ' 03/19/14
-
-                    If objinv.showRetainer = "hide" Then
-                        objinv.payments = objinv.payments + dtTransTi.Rows(i)("amount") * -1 ' 03/19/14
-
-                    Else
-                        objinv.payments = objinv.payments + objinv.retainerFrom ' 03/11/14: Add retainer amount with payments
-                    End If
                 End If
             Next
+            ' Added to payments once, and only when a row is for this invoice.
+            If objinv.retainerFromForInvoice <> 0 Then
+                If objinv.showRetainer = "hide" Then
+                    objinv.payments = objinv.payments + objinv.retainerFromForInvoice ' 03/19/14
+
+                Else
+                    objinv.payments = objinv.payments + objinv.retainerFrom ' 03/11/14: Add retainer amount with payments
+                End If
+            End If
         Else
             objinv.retainerFrom = 0.0
             objinv.retainerFromForInvoice = 0.0
