@@ -81,6 +81,18 @@ Partial Public Class ReportCenterTests
     End Sub
 
     <Fact>
+    Public Sub DateTimeRangeSelector_CustomRangeOfTheLastRun_IsShownAgain()
+        AllowAllReports()
+        Dim b = OpenReport("Employee Performance")
+        b.PostBack(button:="btnRunReport", values:=Values("OutputFormat", "rdbPDF", "chkUseCurrentFoundSet", Nothing, "drsstart_date_ft$ddlrange", "Custom",
+                                                          "drsstart_date_ft$txtfromdate", "01/01/2026", "drsstart_date_ft$txttodate", "03/31/2026"))
+        Dim fields = OpenReport("Employee Performance").FormFields()
+        Assert.Equal("Custom", fields("drsstart_date_ft$ddlrange"))
+        Assert.Equal(New Date(2026, 1, 1), Date.Parse(fields("drsstart_date_ft$txtfromdate")))
+        Assert.Equal(New Date(2026, 3, 31), Date.Parse(fields("drsstart_date_ft$txttodate")))
+    End Sub
+
+    <Fact>
     Public Sub FrmEmail_SendAgainAfterAFailedSend_MailsWithTheTypedCc()
         Scalar("INSERT INTO AOSTable (ParamName, ParamValue) VALUES ('SMTP_EMAIL_CC', 'office@harbor.test')")
         Try
