@@ -218,8 +218,9 @@ Partial Public Class Invoice
     End Function
 
     ''' <summary>
-    ''' Reimbursable slips are set to an invoiced_amount of 0. The flat markup in applyExpMarkup
-    ''' skips zero-amount slips, so this only affects them if it runs first.
+    ''' Client non-reimbursable slips (flag_reimbursable = 1, the slip's "Client NR" box) are set
+    ''' to an invoiced_amount of 0. The flat markup in applyExpMarkup skips zero-amount slips, so
+    ''' this only affects them if it runs first.
     ''' </summary>
     Private Shared Function setNonReimbExpenses(ByVal objInv As Invoice)
         Dim query As String
