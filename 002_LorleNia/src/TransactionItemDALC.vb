@@ -4,11 +4,12 @@ Imports System.Reflection
 Imports System.Text
 ''' <summary>
 ''' Data access for transaction_items rows. It has only shared members and runs every command on the
-''' caller's connection and transaction.
+''' caller's connection and transaction. Its command field is per thread, so two requests running
+''' at the same time each keep their own command.
 ''' </summary>
 Public Class TransactionItemDALC
 
-    Private Shared _cmd As SqlCommand
+    <ThreadStatic()> Private Shared _cmd As SqlCommand
     ''' <summary>
     ''' Private so the class cannot be instantiated.
     ''' </summary>
