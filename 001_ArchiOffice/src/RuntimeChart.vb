@@ -60,6 +60,7 @@ Public Class RuntimeChart
             chartSeries1.YValueMembers = dta.Columns(0).ToString
             chartSeries1.XValueMember = dta.Columns(1).ToString
 
+            m_chart.Series.Add(chartSeries1)
             m_chart.DataSource = dta
             m_chart.DataBind()
 
@@ -72,7 +73,6 @@ Public Class RuntimeChart
 
             m_chart.ChartAreas.Add(chartArea1)
             m_chart.Legends.Add(chartLegend)
-            m_chart.Series.Add(chartSeries1)
 
         Catch ex As Exception
             Alert.Show(ex.Message)
