@@ -147,7 +147,7 @@ Public Class Payments
             End If
 
         Catch ex As Exception
-
+            System.Diagnostics.Trace.TraceError(ex.ToString())
         Finally
 
             f_dt = Nothing

@@ -184,6 +184,7 @@ Public Class Realisation
 
 
         Catch ex As Exception
+            System.Diagnostics.Trace.TraceError(ex.ToString())
         Finally
 
             f_dt = Nothing
