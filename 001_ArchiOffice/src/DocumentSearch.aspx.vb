@@ -134,8 +134,7 @@ Partial Public Class DocumentsSearch
             End If
             Dim strJoinClaus As String = ""
 
-            ' The contact join is added only when a contact filter is filled in, and only a new
-            ' search uses it.
+            ' The contact join is added only when a contact filter is filled in.
             If txtcontact_name_ft.Text <> "" Then
                 strJoinClaus = " LEFT JOIN document_contact dc  ON dc.document_id=Document.document_id " & _
                                     "LEFT JOIN contact  ON dc.contact_id=contact.contact_id "
@@ -177,7 +176,7 @@ Partial Public Class DocumentsSearch
                 End If
 
 
-                dtSearchedTable = Search.SearchResultSet(Me, DocumentList.gs_SQL, "Document", DocumentList.gs_JoinClaus, DocumentList.gs_WhereClaus, strSearchValues, "EXTEND", "")
+                dtSearchedTable = Search.SearchResultSet(Me, DocumentList.gs_SQL, "Document", DocumentList.gs_JoinClaus + strJoinClaus, DocumentList.gs_WhereClaus, strSearchValues, "EXTEND", "")
                 If (Not dtSearchedTable Is Nothing) Then
                     Session("PreviousSearchQueryDoc") = strSearchValues
                     dtSearchedTable.Merge(dtPreviousTable)
@@ -199,7 +198,7 @@ Partial Public Class DocumentsSearch
                 Else
                     dtPreviousTable = CType(Session("dtPreviousSearchTableDoc"), DataTable)
                 End If
-                dtSearchedTable = Search.SearchResultSet(Me, DocumentList.gs_SQL, "Document", DocumentList.gs_JoinClaus, String.Empty, strSearchValues, "", "")
+                dtSearchedTable = Search.SearchResultSet(Me, DocumentList.gs_SQL, "Document", DocumentList.gs_JoinClaus + strJoinClaus, String.Empty, strSearchValues, "", "")
                 If (Not dtSearchedTable Is Nothing) Then
                     Session("PreviousSearchQueryDoc") = strSearchValues
                     Dim dtReducedTable As DataTable = Nothing
@@ -258,8 +257,8 @@ Partial Public Class DocumentsSearch
         Catch ex As Threading.ThreadAbortException
             ' Server.Transfer ends the request this way; it is raised again after this Catch.
         Catch ex As Exception
-            ' An alert, not an error page: a search on the created-by or modified-by name, or an
-            ' extend or reduce on the contact name, fails in the query, and the user keeps the form.
+            ' An alert, not an error page: a search on the created-by or modified-by name fails in
+            ' the query, and the user keeps the form.
             Alert.Show("The search could not be run. Check the search fields and try again.")
         End Try
     End Sub
