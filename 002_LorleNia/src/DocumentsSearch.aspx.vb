@@ -103,7 +103,7 @@ Public Class DocumentsSearch
             End If
 
             Dim contactJoin As String = ""
-            ' The contact join is added only to a new search; extend and reduce do not use it.
+            ' The contact join is added only when a contact filter is filled in.
             If txtcontact_name_ft.Text <> "" Then
                 contactJoin = " LEFT JOIN document_contact dc  ON dc.document_id=Document.document_id LEFT JOIN contact  ON dc.contact_id=contact.contact_id "
             End If
@@ -145,7 +145,7 @@ Public Class DocumentsSearch
                 End If
 
 
-                oSearchedDataTable = oSearch.SearchResultSet(Me, GlobalSQL.GetMainSQL(GlobalSQL.enModule.Document, False, False), "Document", GlobalSQL.GetMainSQL(GlobalSQL.enModule.Document, True, False), GlobalSQL.GetMainSQL(GlobalSQL.enModule.Document, False, True), szPreviousSearchResult, "EXTEND", "")
+                oSearchedDataTable = oSearch.SearchResultSet(Me, GlobalSQL.GetMainSQL(GlobalSQL.enModule.Document, False, False), "Document", GlobalSQL.GetMainSQL(GlobalSQL.enModule.Document, True, False) & contactJoin, GlobalSQL.GetMainSQL(GlobalSQL.enModule.Document, False, True), szPreviousSearchResult, "EXTEND", "")
 
                 If (Not oSearchedDataTable Is Nothing) Then
                     Session("PreviousSearchQueryDoc") = szPreviousSearchResult
@@ -168,7 +168,7 @@ Public Class DocumentsSearch
                     dtLastTable = CType(Session("dtPreviousSearchTableDoc"), DataTable)
                 End If
 
-                oSearchedDataTable = oSearch.SearchResultSet(Me, GlobalSQL.GetMainSQL(GlobalSQL.enModule.Document, False, False), "Document", GlobalSQL.GetMainSQL(GlobalSQL.enModule.Document, True, False), String.Empty, szPreviousSearchResult, "", "")
+                oSearchedDataTable = oSearch.SearchResultSet(Me, GlobalSQL.GetMainSQL(GlobalSQL.enModule.Document, False, False), "Document", GlobalSQL.GetMainSQL(GlobalSQL.enModule.Document, True, False) & contactJoin, String.Empty, szPreviousSearchResult, "", "")
                 If (Not oSearchedDataTable Is Nothing) Then
                     Session("PreviousSearchQueryDoc") = szPreviousSearchResult
                     Dim result As DataTable = Nothing
@@ -227,8 +227,8 @@ Public Class DocumentsSearch
         Catch ex As Threading.ThreadAbortException
             ' Server.Transfer ends the request this way; it is raised again after this Catch.
         Catch ex As Exception
-            ' An alert, not an error page: a search on the created-by or modified-by name, or an
-            ' extend or reduce on the contact name, fails in the query, and the user keeps the form.
+            ' An alert, not an error page: a search on the created-by or modified-by name fails in
+            ' the query, and the user keeps the form.
             Alert.Show("The search could not be run. Check the search fields and try again.")
         End Try
     End Sub

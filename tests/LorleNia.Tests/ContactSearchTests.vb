@@ -1,6 +1,6 @@
 Imports System.Text.RegularExpressions
 
-''' <summary>The Report Center's contact search, as its page's script posts it.</summary>
+''' <summary>The Report Center's contact and document searches, as their pages' scripts post them.</summary>
 Partial Public Class ReportCenterTests
 
     <Fact>
@@ -23,6 +23,29 @@ Partial Public Class ReportCenterTests
         ' The type picked: its name in the box, its id in hndcomtype (the type-ahead's pick).
         search.PostBack(button:="btnsearch", values:=New Dictionary(Of String, String) From {{"txtcommunication_type_id_ft", "Email"}, {"hndcomtype", email.ToString()}})
         Assert.Contains("fp_SetRecordCount(" & expected & ");", search.Body)
+    End Sub
+
+    <Fact>
+    Public Sub DocumentSearch_ExtendOnTheContactName_AddsTheContactsDocuments()
+        Dim contact As Guid = Guid.NewGuid(), doc As Guid = Guid.NewGuid()
+        Scalar("INSERT INTO contact (contact_id, contact_name, ol_client_id) VALUES (@p0, 'Orla Vane', 1)", contact)
+        Scalar("INSERT INTO document (document_id, title, file_unc_path, clc_file_type, document_status, document_date, ol_client_id) VALUES (@p0, 'Vane survey', '/tmp/v.pdf', 'PDF', 'Active', GETDATE(), 1), (NEWID(), 'Vane permit', '/tmp/v.pdf', 'PDF', 'Active', GETDATE(), 1)", doc)
+        Scalar("INSERT INTO document_contact (document_contact_id, document_id, contact_id, ol_client_id) VALUES (NEWID(), @p0, @p1, 1)", doc, contact)
+        Scalar("INSERT INTO user_security_report (users_security_report_id, report_id, user_id, is_allowed, ol_client_id) SELECT NEWID(), report_id, @p0, 1, 1 FROM report R WHERE name = 'Document List' " &
+               "AND NOT EXISTS (SELECT 1 FROM user_security_report S WHERE S.report_id = R.report_id AND S.user_id = @p0)", _f.UserID)
+        Dim b = _f.Launch("ReportCenter")
+        Dim node = Regex.Match(b.Body, "__doPostBack\(&#39;tvStandardReports&#39;,&#39;(sel\|[0-9_]+)&#39;\)"">Document List</a>")
+        Assert.True(node.Success, b.Body)
+        b.PostBack("tvStandardReports", values:=New Dictionary(Of String, String) From {{"__EVENTARGUMENT", node.Groups(1).Value}})
+        b.PostBack(button:="btnSearch")
+        Dim search = b.OpenWindow()
+        search.PostBack(button:="btnsearch", values:=New Dictionary(Of String, String) From {{"txttitle", "Vane permit"}})
+        ' The search window is opened again from the Report Center to extend the last search.
+        b.PostBack(button:="btnSearch")
+        search = b.OpenWindow()
+        search.PostBack(button:="btnextend", values:=New Dictionary(Of String, String) From {{"txttitle", ""}, {"txtcontact_name_ft", "Orla Vane"}})
+        Assert.Contains("fp_SetRecordCount(1);", search.Body)
+        Assert.DoesNotContain("could not be run", search.Body)
     End Sub
 
 End Class
