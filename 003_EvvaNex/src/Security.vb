@@ -2,6 +2,7 @@ Public Class Security
     Private sMainSQL As String = "SELECT  SP.code,SPC.name, ISNULL(is_allowed, 0) as is_allowed  FROM user_security_privilege USP INNER JOIN security_privilege SP ON  USP.security_privilege_id = SP.security_privilege_id" & _
                                    " INNER JOIN  security_privilege_category SPC ON SP.security_privilege_category_id = SPC.security_privilege_category_id WHERE user_id = '##userId##' ORDER BY SPC.name, SP.code ASC"
     Private _connectionString As String
+    Private _userId As Guid
     Public Enum SecModules
         System
         Contacts
@@ -20,8 +21,9 @@ Public Class Security
         Preferances
     End Enum
 
-    Sub New(connectionString As String)
+    Sub New(connectionString As String, userId As Guid)
         _connectionString = connectionString
+        _userId = userId
     End Sub
 
     Function gf_GetOneSecurity(ByVal sModule As SecModules, ByVal sCode As String) As Boolean
@@ -44,7 +46,7 @@ Public Class Security
                 sModuleName = "Project Tasks"
             End If
 
-            dtSecurity = gf_GetDataTable(sMainSQL, cn)
+            dtSecurity = gf_GetDataTable(sMainSQL.Replace("##userId##", _userId.ToString), cn)
             drSecurity = dtSecurity.Select("name = '" & sModuleName & "' AND code = '" & Replace(sCode, "'", "''") & "'")
             If drSecurity.Length > 0 Then
                 gf_GetOneSecurity = drSecurity(0).Item("is_allowed") * -1

@@ -274,7 +274,7 @@ Public Class Time_Expense
         ' Writes one time or expense slip and returns 1 on success and 0 on any failure.
         ' slipStatus receives INCOMPLETE, HOLD, NOCHARGE, COMPLETE and similar words taken from
         ' the stored completion image.
-        Dim objSecurity As New Security(_connectionString)
+        Dim objSecurity As New Security(_connectionString, Employee_ID)
         Dim pCmd As New SqlCommand
         Dim dt As New DataTable
         Dim conn2 As New SqlConnection(_connectionString)

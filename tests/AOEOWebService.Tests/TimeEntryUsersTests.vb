@@ -32,6 +32,12 @@ Public Class TimeEntryUsersTests
     End Sub
 
     <Fact>
+    Public Sub SecurityCheck_ForTheAdminUser_ReadsTheAdminsRight()
+        Dim admin As New Guid("00000001-0000-0000-0000-000000000000")
+        Assert.True(New EvvaNex.Security(_f.ConnectionString, admin).gf_GetOneSecurity(EvvaNex.Security.SecModules.TimeExpense, "delete"))
+    End Sub
+
+    <Fact>
     Public Sub SaveTimeEntryData_ForAUserMadeByCreateNewAccount_IsInserted()
         Dim account As New Dictionary(Of String, Object) From {{"UserID", "fielder"}, {"Password", "pw9"}, {"FirstName", "Flo"}, {"LastName", "Fielder"}}
         Assert.Equal("Account Created Successfully", _f.PostJson("CreateNewAccount", account)("Message"))
