@@ -54,6 +54,8 @@ Public Class Security
 
         Catch ex As Exception
             Throw
+        Finally
+            cn.Dispose()
         End Try
 
     End Function
