@@ -38,13 +38,13 @@ Public Class ol_client
     Private _ol_client_id As Nullable(Of Integer)
     Private _fax As String
     Private _url As String
-    Private _home_logo As Image
+    Private _home_logo As Byte()
     Private _country As String
     Private _license_count As Nullable(Of Integer)
-    Private _report_header As Image
-    Private _report_footer As Image
-    Private _invoice_header As Image
-    Private _invoice_footer As Image
+    Private _report_header As Byte()
+    Private _report_footer As Byte()
+    Private _invoice_header As Byte()
+    Private _invoice_footer As Byte()
     Private _calcs_run_after_data_load As Nullable(Of Integer)
     Private _eff_control_hrs As Nullable(Of Integer)
     Private _eff_threshold As Nullable(Of Double)
@@ -247,11 +247,11 @@ Public Class ol_client
             _url = Value
         End Set
     End Property
-    Public Property home_logo() As Image
+    Public Property home_logo() As Byte()
         Get
             Return _home_logo
         End Get
-        Set(ByVal Value As Image)
+        Set(ByVal Value As Byte())
             _home_logo = Value
         End Set
     End Property
@@ -271,35 +271,35 @@ Public Class ol_client
             _license_count = Value
         End Set
     End Property
-    Public Property report_header() As Image
+    Public Property report_header() As Byte()
         Get
             Return _report_header
         End Get
-        Set(ByVal Value As Image)
+        Set(ByVal Value As Byte())
             _report_header = Value
         End Set
     End Property
-    Public Property report_footer() As Image
+    Public Property report_footer() As Byte()
         Get
             Return _report_footer
         End Get
-        Set(ByVal Value As Image)
+        Set(ByVal Value As Byte())
             _report_footer = Value
         End Set
     End Property
-    Public Property invoice_header() As Image
+    Public Property invoice_header() As Byte()
         Get
             Return _invoice_header
         End Get
-        Set(ByVal Value As Image)
+        Set(ByVal Value As Byte())
             _invoice_header = Value
         End Set
     End Property
-    Public Property invoice_footer() As Image
+    Public Property invoice_footer() As Byte()
         Get
             Return _invoice_footer
         End Get
-        Set(ByVal Value As Image)
+        Set(ByVal Value As Byte())
             _invoice_footer = Value
         End Set
     End Property
