@@ -79,7 +79,7 @@ Public Class users
    ''' </summary>
    Public Property is_active() As Integer
       Get
-         Return _is_active
+         Return _is_active.GetValueOrDefault()
       End Get
       Set(ByVal Value As Integer)
          _is_active = Value
@@ -106,7 +106,7 @@ Public Class users
 
    Public Property calendar_set_assigned() As Integer
       Get
-         Return _calendar_set_assigned
+         Return _calendar_set_assigned.GetValueOrDefault()
       End Get
       Set(ByVal Value As Integer)
          _calendar_set_assigned = Value
@@ -115,7 +115,7 @@ Public Class users
 
    Public Property create_date() As Date
       Get
-         Return _create_date
+         Return _create_date.GetValueOrDefault()
       End Get
       Set(ByVal Value As Date)
          _create_date = Value
@@ -124,7 +124,7 @@ Public Class users
 
    Public Property modify_date() As Date
       Get
-         Return _modify_date
+         Return _modify_date.GetValueOrDefault()
       End Get
       Set(ByVal Value As Date)
          _modify_date = Value
@@ -142,7 +142,7 @@ Public Class users
 
    Public Property custom_security_options() As Integer
       Get
-         Return _custom_security_options
+         Return _custom_security_options.GetValueOrDefault()
       End Get
       Set(ByVal Value As Integer)
          _custom_security_options = Value
@@ -169,7 +169,7 @@ Public Class users
 
    Public Property principal_flag() As Integer
       Get
-         Return _principal_flag
+         Return _principal_flag.GetValueOrDefault()
       End Get
       Set(ByVal Value As Integer)
          _principal_flag = Value
@@ -196,7 +196,7 @@ Public Class users
 
    Public Property simple_help_flag() As Integer
       Get
-         Return _simple_help_flag
+         Return _simple_help_flag.GetValueOrDefault()
       End Get
       Set(ByVal Value As Integer)
          _simple_help_flag = Value
@@ -205,7 +205,7 @@ Public Class users
 
    Public Property skype_default_option() As Integer
       Get
-         Return _skype_default_option
+         Return _skype_default_option.GetValueOrDefault()
       End Get
       Set(ByVal Value As Integer)
          _skype_default_option = Value
@@ -254,7 +254,7 @@ Public Class users
    ''' </summary>
    Public Property web_map_url_id() As Guid
       Get
-         Return _web_map_url_id
+         Return _web_map_url_id.GetValueOrDefault()
       End Get
       Set(ByVal Value As Guid)
          _web_map_url_id = Value
@@ -281,7 +281,7 @@ Public Class users
 
    Public Property ol_client_id() As Integer
       Get
-         Return _ol_client_id
+         Return _ol_client_id.GetValueOrDefault()
       End Get
       Set(ByVal Value As Integer)
          _ol_client_id = Value
@@ -317,7 +317,7 @@ Public Class users
 
    Public Property is_deleted() As Integer
       Get
-         Return _is_deleted
+         Return _is_deleted.GetValueOrDefault()
       End Get
       Set(ByVal Value As Integer)
          _is_deleted = Value
@@ -353,7 +353,7 @@ Public Class users
 
    Public Property clc_lastwk_billable_hrs() As Double
       Get
-         Return _clc_lastwk_billable_hrs
+         Return _clc_lastwk_billable_hrs.GetValueOrDefault()
       End Get
       Set(ByVal Value As Double)
          _clc_lastwk_billable_hrs = Value
@@ -362,7 +362,7 @@ Public Class users
 
    Public Property clc_lastwk_efficiency() As Double
       Get
-         Return _clc_lastwk_efficiency
+         Return _clc_lastwk_efficiency.GetValueOrDefault()
       End Get
       Set(ByVal Value As Double)
          _clc_lastwk_efficiency = Value
@@ -371,7 +371,7 @@ Public Class users
 
    Public Property clc_lastyr_billable_hrs() As Double
       Get
-         Return _clc_lastyr_billable_hrs
+         Return _clc_lastyr_billable_hrs.GetValueOrDefault()
       End Get
       Set(ByVal Value As Double)
          _clc_lastyr_billable_hrs = Value
@@ -380,7 +380,7 @@ Public Class users
 
    Public Property clc_lastyr_efficiency() As Double
       Get
-         Return _clc_lastyr_efficiency
+         Return _clc_lastyr_efficiency.GetValueOrDefault()
       End Get
       Set(ByVal Value As Double)
          _clc_lastyr_efficiency = Value
@@ -389,7 +389,7 @@ Public Class users
 
    Public Property chart_filter_restriction() As Integer
       Get
-         Return _chart_filter_restriction
+         Return _chart_filter_restriction.GetValueOrDefault()
       End Get
       Set(ByVal Value As Integer)
          _chart_filter_restriction = Value
@@ -398,7 +398,7 @@ Public Class users
 
    Public Property window_height() As Integer
       Get
-         Return _window_height
+         Return _window_height.GetValueOrDefault()
       End Get
       Set(ByVal Value As Integer)
          _window_height = Value
@@ -407,7 +407,7 @@ Public Class users
 
    Public Property window_width() As Integer
       Get
-         Return _window_width
+         Return _window_width.GetValueOrDefault()
       End Get
       Set(ByVal Value As Integer)
          _window_width = Value
@@ -416,7 +416,7 @@ Public Class users
 
    Public Property window_x() As Integer
       Get
-         Return _window_x
+         Return _window_x.GetValueOrDefault()
       End Get
       Set(ByVal Value As Integer)
          _window_x = Value
@@ -425,7 +425,7 @@ Public Class users
 
    Public Property window_y() As Integer
       Get
-         Return _window_y
+         Return _window_y.GetValueOrDefault()
       End Get
       Set(ByVal Value As Integer)
          _window_y = Value
@@ -434,7 +434,7 @@ Public Class users
 
    Public Property tab_number() As Integer
       Get
-         Return _tab_number
+         Return _tab_number.GetValueOrDefault()
       End Get
       Set(ByVal Value As Integer)
          _tab_number = Value
@@ -443,7 +443,7 @@ Public Class users
 
    Public Property flag_show_on_eff_report() As Integer
       Get
-         Return _flag_show_on_eff_report
+         Return _flag_show_on_eff_report.GetValueOrDefault()
       End Get
       Set(ByVal Value As Integer)
          _flag_show_on_eff_report = Value
@@ -452,7 +452,7 @@ Public Class users
 
    Public Property clc_below_eff_target() As Integer
       Get
-         Return _clc_below_eff_target
+         Return _clc_below_eff_target.GetValueOrDefault()
       End Get
       Set(ByVal Value As Integer)
          _clc_below_eff_target = Value
@@ -479,7 +479,7 @@ Public Class users
 
    Public Property is_licensed() As Integer
       Get
-         Return _is_licensed
+         Return _is_licensed.GetValueOrDefault()
       End Get
       Set(ByVal Value As Integer)
          _is_licensed = Value
@@ -488,7 +488,7 @@ Public Class users
 
    Public Property time_project_vl_format() As Integer
       Get
-         Return _time_project_vl_format
+         Return _time_project_vl_format.GetValueOrDefault()
       End Get
       Set(ByVal Value As Integer)
          _time_project_vl_format = Value
@@ -497,7 +497,7 @@ Public Class users
 
    Public Property flag_update_check() As Integer
       Get
-         Return _flag_update_check
+         Return _flag_update_check.GetValueOrDefault()
       End Get
       Set(ByVal Value As Integer)
          _flag_update_check = Value
@@ -506,7 +506,7 @@ Public Class users
 
    Public Property todo_look_ahead() As Integer
       Get
-         Return _todo_look_ahead
+         Return _todo_look_ahead.GetValueOrDefault()
       End Get
       Set(ByVal Value As Integer)
          _todo_look_ahead = Value
