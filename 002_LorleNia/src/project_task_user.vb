@@ -48,6 +48,10 @@ Public Class project_task_user
         End Set
     End Property
 
+    ''' <summary>
+    ''' True when the task has no link to the user yet, False when it has one: the check-list task
+    ''' page's save links a ticked user on True and unlinks an unticked user on False.
+    ''' </summary>
     Public Function CheckRecExistance(ByVal t_id As Guid, u_id As Guid) As Boolean
         ' Both ids are Guids, so ToString yields hyphenated text with no quote characters to
         ' escape.
