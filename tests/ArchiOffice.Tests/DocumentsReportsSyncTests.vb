@@ -714,10 +714,10 @@ Public Class DocumentsReportsSyncTests
 
     <Fact>
     Public Sub DocumentSearch_ExtendOnTheContactName_AddsTheContactsDocuments()
-        Dim contact As Guid = Guid.NewGuid(), doc As Guid = Guid.NewGuid()
+        Dim contact As Guid = Guid.NewGuid(), doc As Guid = Guid.NewGuid(), plan As Guid = Guid.NewGuid()
         _f.Scalar("INSERT INTO contact (contact_id, contact_name) VALUES (@p0, 'Orla Quill')", contact)
-        _f.Scalar("INSERT INTO document (document_id, title, file_unc_path, clc_file_type, document_status, created_by_id, document_date, ol_client_id) VALUES (@p0, 'Kiln survey', '/tmp/k.pdf', 'PDF', 'Active', @p1, GETDATE(), 1), (NEWID(), 'Kiln permit', '/tmp/k.pdf', 'PDF', 'Active', @p1, GETDATE(), 1)", doc, _f.AdminID)
-        _f.Scalar("INSERT INTO document_contact (document_contact_id, document_id, contact_id, ol_client_id) VALUES (NEWID(), @p0, @p1, 1)", doc, contact)
+        _f.Scalar("INSERT INTO document (document_id, title, file_unc_path, clc_file_type, document_status, created_by_id, document_date, ol_client_id) VALUES (@p0, 'Kiln survey', '/tmp/k.pdf', 'PDF', 'Active', @p1, GETDATE(), 1), (@p2, 'Kiln plan', '/tmp/k.pdf', 'PDF', 'Active', @p1, GETDATE(), 1), (NEWID(), 'Kiln permit', '/tmp/k.pdf', 'PDF', 'Active', @p1, GETDATE(), 1)", doc, _f.AdminID, plan)
+        _f.Scalar("INSERT INTO document_contact (document_contact_id, document_id, contact_id, ol_client_id) VALUES (NEWID(), @p0, @p1, 1), (NEWID(), @p2, @p1, 1)", doc, contact, plan)
         Dim b = LoggedIn()
         b.Get("Search/DocumentsSearch.aspx")
         b.Post("Search/DocumentsSearch.aspx", "txttitle=Kiln permit", "btnsearch=Search")
@@ -725,6 +725,7 @@ Public Class DocumentsReportsSyncTests
         b.Post("Search/DocumentsSearch.aspx", "txtcontact_name_ft=Orla Quill", "btnextend=Extend")
         Assert.Contains("Kiln permit", b.Html)
         Assert.Contains("Kiln survey", b.Html)
+        Assert.Contains("Kiln plan", b.Html)
     End Sub
 
     <Fact>
