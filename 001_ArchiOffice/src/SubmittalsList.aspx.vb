@@ -89,7 +89,7 @@ Partial Class SubmittalsList
                     QuickSearchFieldList(1) = "submittal.submittal_nr"
                     QuickSearchFieldList(2) = "value_lists_values.description"
                     QuickSearchFieldList(3) = "project.project_number"
-                    QuickSearchFieldList(4) = "project.project.project_name"
+                    QuickSearchFieldList(4) = "project.project_name"
                     QuickSearchFieldList(5) = "submittal.clc_event_description"
 
                     ' The quick search runs on the unfiltered base query, so pid and Contact_Id

@@ -412,6 +412,18 @@ Public Class ProjectPagesTests
     End Sub
 
     <Fact>
+    Public Sub SubmittalsList_QuickFind_FindsTheSubmittalByItsProjectName()
+        Dim project As Guid = NewProject("SB-1008", "Weir Lodge"), submittal As Guid = Guid.NewGuid()
+        _f.Scalar("INSERT INTO submittal (submittal_id, submittal_nr, clc_event_description, created_by_id, ol_client_id) VALUES (@p0, 'S-77', 'Sill flashing', @p1, 1)", submittal, _f.AdminID)
+        _f.Scalar("INSERT INTO submittal_project (submittal_project_id, submittal_id, project_id, ol_client_id) VALUES (NEWID(), @p0, @p1, 1)", submittal, project)
+        Dim b = Open(project)
+        b.Get("ListForms/SubmittalsList.aspx")
+        b.Post("ListForms/SubmittalsList.aspx", "txtFind=Weir Lodge", "cmdFind.x=3", "cmdFind.y=3")
+        Assert.Equal(200, b.Status)
+        Assert.Contains("Sill flashing", b.Html)
+    End Sub
+
+    <Fact>
     Public Sub NoteDetail_OwnNoteLinkedByItsIdAlone_IsReadOnlyWithoutTheEditRight()
         Dim note As Guid = Guid.NewGuid()
         _f.Scalar("INSERT INTO note (note_id, note_comment, created_by_id, create_date, ol_client_id) VALUES (@p0, 'Oak or ash?', @p1, @p2, 1)", note, _f.AdminID, Date.Today)
