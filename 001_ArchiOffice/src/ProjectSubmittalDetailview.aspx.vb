@@ -727,7 +727,7 @@ Public Class ProjectSubmittalDetailview
                     If myTable.Rows.Count > 0 Then
                         .clc_project_name = myTable.Rows(0)("project_name").ToString
                         .clc_project_number = myTable.Rows(0)("project_number").ToString
-                        .clc_project_name_full = .clc_project_number & " " & .clc_project_name
+                        .clc_project_name_full = .clc_project_number & ":" & .clc_project_name
                         'if we have SubmittalDetail page    
                         txtclcprojectnamefull.Text = .clc_project_name_full
                     End If
@@ -838,9 +838,12 @@ Public Class ProjectSubmittalDetailview
 
 
                             DelimiterCharacters(0) = Microsoft.VisualBasic.ChrW(58)
+                            ' A name stored with number and name joined by a space (as the insert
+                            ' once wrote it) has no colon: it is split at its first space.
+                            If Not txtclcprojectnamefull.Text.Contains(DelimiterCharacters(0)) Then DelimiterCharacters(0) = " "c
 
                             Dim ArrItems As String()
-                            ArrItems = txtclcprojectnamefull.Text.Split(DelimiterCharacters)
+                            ArrItems = txtclcprojectnamefull.Text.Split(DelimiterCharacters, 2)
 
                             .ProjectNumber = ArrItems(0)
                             .ProjectName = ArrItems(1)

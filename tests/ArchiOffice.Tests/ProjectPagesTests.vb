@@ -266,6 +266,7 @@ Public Class ProjectPagesTests
         Assert.Contains("id=""hdnProjectIDForSBMTL"" name=""hdnProjectIDForSBMTL"" value=""" & project.ToString(), b.Html, StringComparison.OrdinalIgnoreCase)
         Dim page As String = "Project/ProjectSubmittalDetailview.aspx?Page=Project&LogPage=Project&Project_ID=" & project.ToString()
         b.Get(page)
+        Assert.Equal("SU-1001:Marina Office", _f.Scalar("SELECT s.clc_project_name_full FROM submittal s INNER JOIN submittal_project sp ON s.submittal_id = sp.submittal_id WHERE sp.project_id = @p0", project))
         b.Post(page, "txtdescription=Storefront shop drawings", "txtSbmittalno=S-01", "donBtn=Done")
         Assert.Equal("S-01", _f.Scalar("SELECT s.submittal_nr FROM submittal s INNER JOIN submittal_project sp ON s.submittal_id = sp.submittal_id WHERE sp.project_id = @p0 AND s.clc_event_description = 'Storefront shop drawings'", project))
         b.Get("Project/ProjectLogs.aspx")
@@ -409,6 +410,16 @@ Public Class ProjectPagesTests
         Finally
             _f.SetAdminRight("Submittals", "delete", 1)
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub SubmittalDetailView_Done_SavesWhenTheProjectNameHasNoColon()
+        Dim project As Guid = NewProject("SB-1005", "Sluice Gate")
+        Dim b = New Browser(_f).Login("Admin", "Admin")
+        Dim page As String = "Project/ProjectSubmittalDetailview.aspx?Page=Project&LogPage=Project&Project_ID=" & project.ToString()
+        b.Get(page)
+        b.Post(page, "txtclcprojectnamefull=SB-1005 Sluice Gate", "txtdescription=Gate seals", "donBtn=Done")
+        Assert.Equal("Sluice Gate", _f.Scalar("SELECT s.clc_project_name FROM submittal s INNER JOIN submittal_project sp ON s.submittal_id = sp.submittal_id WHERE sp.project_id = @p0 AND s.clc_event_description = 'Gate seals'", project))
     End Sub
 
     <Fact>
