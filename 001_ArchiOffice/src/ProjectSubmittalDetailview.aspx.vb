@@ -824,7 +824,10 @@ Public Class ProjectSubmittalDetailview
                     .EventAllDay = True
                     .ol_client_id = 1
 
-                    If (Session("pnum") <> Nothing AndAlso Session("pname") <> Nothing) Then
+                    ' The session's project number and name are taken only when it is the submittal's
+                    ' own project: a submittal opened from the list keeps the project that is open in
+                    ' the main window in the session.
+                    If (Session("pnum") <> Nothing AndAlso Session("pname") <> Nothing AndAlso String.Equals((Session("pid") & "").Trim, (Me.ViewState("Project_ID") & "").Trim, StringComparison.OrdinalIgnoreCase)) Then
                         .ProjectNumber = Session("pnum")
                         .ProjectName = Session("pname")
 

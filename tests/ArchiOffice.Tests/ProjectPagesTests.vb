@@ -423,6 +423,19 @@ Public Class ProjectPagesTests
     End Sub
 
     <Fact>
+    Public Sub SubmittalDetailView_OpenedFromTheListWhileAnotherProjectIsOpen_KeepsItsProjectNumber()
+        Dim own As Guid = NewProject("SB-1006", "Tide Mill"), other As Guid = NewProject("SB-1007", "Salt Marsh")
+        Dim b = Open(own)
+        b.Get("Project/ProjectSubmittalDetailview.aspx?Page=Project&LogPage=Project&Project_ID=" & own.ToString())
+        Dim submittal As String = _f.Scalar("SELECT submittal_id FROM submittal_project WHERE project_id = @p0", own).ToString()
+        b.Get("Project/ProjectDetailView.aspx?pid=" & other.ToString() & "&Page=Project")
+        Dim page As String = "Project/ProjectSubmittalDetailview.aspx?LogPage=Project&FromList=true&submittalID=" & submittal
+        b.Get(page)
+        b.Post(page, "txtdescription=Mill race gates", "donBtn=Done")
+        Assert.Equal("SB-1006", _f.Scalar("SELECT clc_project_number FROM submittal WHERE submittal_id = @p0 AND clc_event_description = 'Mill race gates'", Guid.Parse(submittal)))
+    End Sub
+
+    <Fact>
     Public Sub SubmittalsList_QuickFind_FindsTheSubmittalByItsProjectName()
         Dim project As Guid = NewProject("SB-1008", "Weir Lodge"), submittal As Guid = Guid.NewGuid()
         _f.Scalar("INSERT INTO submittal (submittal_id, submittal_nr, clc_event_description, created_by_id, ol_client_id) VALUES (@p0, 'S-77', 'Sill flashing', @p1, 1)", submittal, _f.AdminID)
