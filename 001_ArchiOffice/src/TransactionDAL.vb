@@ -101,9 +101,11 @@ Public Class TransactionDAL
                 .Transaction = _trn
                 .Parameters.Clear()
                 .Parameters.Add(New SqlParameter("@trans_id", SqlDbType.UniqueIdentifier)).Value = trans_id
+                ' The new row takes the next transaction number, as the Transaction object's saves do.
+                .Parameters.Add(New SqlParameter("@trans_no", SqlDbType.Int)).Value = gf_GetNewTransactionNumber(_con, _trn)
                 .Parameters.Add(New SqlParameter("@project_id", SqlDbType.UniqueIdentifier)).Value = project_id
                 .Parameters.Add(New SqlParameter("@contact_id", SqlDbType.UniqueIdentifier)).Value = contact_id
-                .Parameters.Add(New SqlParameter("@ol_client_id", SqlDbType.UniqueIdentifier)).Value = ol_client_id
+                .Parameters.Add(New SqlParameter("@ol_client_id", SqlDbType.Int)).Value = ol_client_id
                 .Parameters.Add(New SqlParameter("@create_date", SqlDbType.DateTime)).Value = create_date
                 ' A new row gets the same value for modify_date and create_date.
                 .Parameters.Add(New SqlParameter("@modify_date", SqlDbType.DateTime)).Value = create_date
@@ -144,7 +146,9 @@ Public Class TransactionDAL
                 .Parameters.Add(New SqlParameter("@clc_credit", SqlDbType.Decimal)).Value = If(clc_credit.HasValue, clc_credit, DBNull.Value)
                 .Parameters.Add(New SqlParameter("@credit_amount", SqlDbType.Decimal)).Value = If(credit_amount.HasValue, credit_amount, DBNull.Value)
                 .Parameters.Add(New SqlParameter("@retainer_amount", SqlDbType.Decimal)).Value = If(retainer_amount.HasValue, retainer_amount, DBNull.Value)
-                .ExecuteNonQuery()
+                ' A new transaction here is no transfer and has no reference number.
+                .Parameters.Add(New SqlParameter("@transfer_trans_id", SqlDbType.UniqueIdentifier)).Value = DBNull.Value
+                .Parameters.Add(New SqlParameter("@reference_no", SqlDbType.NVarChar)).Value = DBNull.Value
 
             End With
 

@@ -1019,4 +1019,17 @@ Public Class BillingTests
         b.Get(go.Groups(1).Value)
         Assert.Matches("Client of B-3072</td><td>[^<]*</td><td>Payment</td><td>240</td>", b.Html)
     End Sub
+
+    <Fact>
+    Public Sub TransactionDAL_AddTransactionFromItsFields_WritesOneNumberedRow()
+        Dim id As Guid = Guid.NewGuid()
+        Using cn As New SqlClient.SqlConnection(_f.ConnectionString)
+            cn.Open()
+            Dim trn = cn.BeginTransaction()
+            Assert.Equal(1, TransactionDAL.gf_AddTransaction(id, Guid.NewGuid(), Guid.NewGuid(), "1", Date.Today, "", "", 240D, False, False, "B-3073", "Check 12", True, False, False, False, Date.Today, False, 0,
+                                                             Nothing, Nothing, Nothing, Nothing, _f.AdminID, "Client of B-3073", "B-3073", "Project B-3073", Nothing, Nothing, "", "Payment", False, Nothing, Nothing, Nothing, "", cn, trn))
+            trn.Commit()
+        End Using
+        Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM transaction_table WHERE trans_id = @p0 AND trans_no IS NOT NULL AND amount = 240", id)))
+    End Sub
 End Class
