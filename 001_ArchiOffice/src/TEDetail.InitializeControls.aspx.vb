@@ -373,9 +373,9 @@ Partial Public Class TEDetail
                         lc_arylst.Add("completion_image")
                     End If
                     lblApprovedBy.Text = ""
-                    ' On unapproval the approver and date are still set to the current user and
-                    ' the current time.
-                    _timeexpenseObj.approved_by_id = New Guid(Session("gs_user_id").ToString())
+                    ' On unapproval the slip keeps no approver (Guid.Empty, as a slip without one
+                    ' is read); the date records when the approval was taken back.
+                    _timeexpenseObj.approved_by_id = Guid.Empty
                     _timeexpenseObj.approved_date = Date.Now
                     lc_arylst.Add("time_expense_id")
                     lc_arylst.Add("approved_by_id")

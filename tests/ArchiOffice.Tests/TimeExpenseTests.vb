@@ -106,6 +106,19 @@ Public Class TimeExpenseTests
         Assert.Contains("slip_approved", CStr(_f.Scalar("SELECT completion_image FROM time_expense WHERE time_expense_id = @p0", id)))
     End Sub
 
+    <Fact>
+    Public Sub SlipDetail_UnapprovedSlip_KeepsNoApprover()
+        Dim b = Start()
+        b.Get("TimeExpense/TimeAndExpense.aspx?Page=Time&destinationpage=TEDetail")
+        Dim id As Guid = SaveSlip(b, "Pavilion stair check", "2", "100")
+        b.Get("TimeExpense/TEDetail.aspx?SlipID=" & id.ToString())
+        b.Post("TimeExpense/TEDetail.aspx?SlipID=" & id.ToString(), FormFields(b, "__EVENTTARGET=chkrequireApproval", "chkrequireApproval=on"))
+        Assert.Equal(1, CInt(_f.Scalar("SELECT flag_approved FROM time_expense WHERE time_expense_id = @p0", id)))
+        b.Post("TimeExpense/TEDetail.aspx?SlipID=" & id.ToString(), FormFields(b, "__EVENTTARGET=chkrequireApproval").Where(Function(x) Not x.StartsWith("chkrequireApproval=")).ToArray())
+        Assert.Equal(0, CInt(_f.Scalar("SELECT flag_approved FROM time_expense WHERE time_expense_id = @p0", id)))
+        Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM time_expense WHERE time_expense_id = @p0 AND approved_by_id = @p1", id, _f.AdminID)))
+    End Sub
+
     ''' <summary>The slip's status image (complete, approved, billed...).</summary>
     Private Function Image(ByVal id As Guid) As String
         Return CStr(_f.Scalar("SELECT completion_image FROM time_expense WHERE time_expense_id = @p0", id))
