@@ -131,7 +131,7 @@ Partial Public Class ContactEdit
                     ' The tab index is the last character of hdnSelectedTab, with "0" treated as
                     ' tab 1. hdnTabName holds "#"-separated names, so "#t3" picks
                     ' PrimaryAddress(2). A non-numeric last character makes CInt throw, which the
-                    ' outer Catch absorbs.
+                    ' outer Catch shows.
                     If CInt(Microsoft.VisualBasic.Right(hdnSelectedTab.Value, 1)) = 0 Then
                         iTabid = 1
                     Else
@@ -220,7 +220,7 @@ Partial Public Class ContactEdit
             ' Captured from the hidden field on every request, postback or not.
             ViewState("address_id") = hdnCurrentAddressID.Value
         Catch ex As Exception
-
+            Alert.Show(ex.Message)
         End Try
     End Sub
 
@@ -339,6 +339,8 @@ Partial Public Class ContactEdit
     'if contact has existing noninvoiced project then  do not allow user to deactvate it.
     Private Sub fp_HasInvoicesTransactions()
         Dim strHasProject As String = ""
+        ' A new contact, not saved yet, has no id and no projects, invoices or transactions.
+        If Me.ViewState("ContactId") Is Nothing Then Exit Sub
 
         ' Quotes in the id are doubled so it stays inside the SQL string literal.
         Dim strSQL As String = "SELECT COUNT(contact_id) FROM project WHERE contact_id='" & Me.ViewState("ContactId").ToString.Replace("'", "''") & "'"

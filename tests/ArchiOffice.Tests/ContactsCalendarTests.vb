@@ -50,6 +50,15 @@ Public Class ContactsCalendarTests
     End Sub
 
     <Fact>
+    Public Sub ContactEdit_NewContactFromTheList_KeepsTheListsContactsForNextAndPrevious()
+        Dim b = LoggedIn()
+        b.Get("Contact/ContactList.aspx")
+        b.Get("Contact/ContactEdit.aspx?Page=Contact")
+        Assert.Matches("id=""hdnIDcollection"" name=""hdnIDcollection"" value=""[^""]+""", b.Html)
+        Assert.DoesNotContain("alert('", b.Html)
+    End Sub
+
+    <Fact>
     Public Sub ContactList_QuickFind_ListsTheContactsThatMatch()
         Dim b = LoggedIn()
         NewContact(b, "Quinn", "Finder", "Quarry Works", "Bangor")
