@@ -316,7 +316,7 @@ Partial Public Class ContactEdit
                 Alert.Show(result)
             End If
         Catch ex As Exception
-
+            Alert.Show(ex.Message)
         End Try
 
     End Sub
