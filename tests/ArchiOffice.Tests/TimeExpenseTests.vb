@@ -107,6 +107,26 @@ Public Class TimeExpenseTests
     End Sub
 
     <Fact>
+    Public Sub SlipDetail_WithoutEditAll_ApprovesAnotherUsersSlip()
+        Dim other As Guid = Guid.NewGuid(), id As Guid = Guid.NewGuid(), project As Guid = Guid.NewGuid()
+        _f.Scalar("INSERT INTO user_table (user_id, user_logon, clc_user_name, is_active, status, ol_client_id) VALUES (@p0, @p1, 'Ada Other', 1, 'Active', 1)", other, "ada" & other.ToString("N").Substring(0, 6))
+        _f.Scalar("INSERT INTO project (project_id, project_number, project_name, status, flag_slip_approval, ol_client_id) VALUES (@p0, 'TE-2002', 'Boat House', 'Active', 1, 1)", project)
+        _f.Scalar("INSERT INTO project_member (project_member_id, project_id, user_id, flag_active, flag_approve_slips, ol_client_id) VALUES (NEWID(), @p0, @p1, 1, 1, 1)", project, _f.AdminID)
+        _f.Scalar("INSERT INTO time_expense (time_expense_id, project_id, user_id, slip_date, slip_type_id, hours, bill_rate, total, charge_status_id, completion_image, ol_client_id) " &
+                  "VALUES (@p0, @p1, @p2, @p3, 1, 2, 100, 200, 1, '../AO_Images/slip_complete.png', 1)", id, project, other, Date.Today)
+        _f.SetAdminRight("Time & Expense", "edit_all", 0)
+        Try
+            Dim b = New Browser(_f).Login("Admin", "Admin").Get("Main/Dashboard.aspx")
+            b.Get("TimeExpense/TEDetail.aspx?SlipID=" & id.ToString())
+            b.Post("TimeExpense/TEDetail.aspx?SlipID=" & id.ToString(), FormFields(b, "__EVENTTARGET=chkrequireApproval", "chkrequireApproval=on"))
+            Assert.Equal(1, CInt(_f.Scalar("SELECT flag_approved FROM time_expense WHERE time_expense_id = @p0", id)))
+            Assert.Equal(_f.AdminID, _f.Scalar("SELECT approved_by_id FROM time_expense WHERE time_expense_id = @p0", id))
+        Finally
+            _f.SetAdminRight("Time & Expense", "edit_all", 1)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SlipDetail_UnapprovedSlip_KeepsNoApprover()
         Dim b = Start()
         b.Get("TimeExpense/TimeAndExpense.aspx?Page=Time&destinationpage=TEDetail")
