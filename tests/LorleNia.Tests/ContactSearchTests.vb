@@ -29,7 +29,7 @@ Partial Public Class ReportCenterTests
     Public Sub DocumentSearch_ExtendOnTheContactName_AddsTheContactsDocuments()
         Dim contact As Guid = Guid.NewGuid(), doc As Guid = Guid.NewGuid()
         Scalar("INSERT INTO contact (contact_id, contact_name, ol_client_id) VALUES (@p0, 'Orla Vane', 1)", contact)
-        Scalar("INSERT INTO document (document_id, title, file_unc_path, clc_file_type, document_status, document_date, ol_client_id) VALUES (@p0, 'Vane survey', '/tmp/v.pdf', 'PDF', 'Active', GETDATE(), 1), (NEWID(), 'Vane permit', '/tmp/v.pdf', 'PDF', 'Active', GETDATE(), 1)", doc)
+        Scalar("INSERT INTO document (document_id, title, file_unc_path, clc_file_type, document_status, created_by_id, document_date, ol_client_id) VALUES (@p0, 'Vane survey', '/tmp/v.pdf', 'PDF', 'Active', @p1, GETDATE(), 1), (NEWID(), 'Vane permit', '/tmp/v.pdf', 'PDF', 'Active', @p1, GETDATE(), 1)", doc, _f.UserID)
         Scalar("INSERT INTO document_contact (document_contact_id, document_id, contact_id, ol_client_id) VALUES (NEWID(), @p0, @p1, 1)", doc, contact)
         Scalar("INSERT INTO user_security_report (users_security_report_id, report_id, user_id, is_allowed, ol_client_id) SELECT NEWID(), report_id, @p0, 1, 1 FROM report R WHERE name = 'Document List' " &
                "AND NOT EXISTS (SELECT 1 FROM user_security_report S WHERE S.report_id = R.report_id AND S.user_id = @p0)", _f.UserID)
@@ -44,7 +44,8 @@ Partial Public Class ReportCenterTests
         b.PostBack(button:="btnSearch")
         search = b.OpenWindow()
         search.PostBack(button:="btnextend", values:=New Dictionary(Of String, String) From {{"txttitle", ""}, {"txtcontact_name_ft", "Orla Vane"}})
-        Assert.Contains("fp_SetRecordCount(1);", search.Body)
+        ' The extended search finds the earlier title's document and the contact's.
+        Assert.Contains("fp_SetRecordCount(2);", search.Body)
         Assert.DoesNotContain("could not be run", search.Body)
     End Sub
 
