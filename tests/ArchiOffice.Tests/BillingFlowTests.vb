@@ -137,6 +137,8 @@ Public Class BillingFlowTests
         Dim id As Integer = CInt(_f.Scalar("SELECT MAX(event_id) FROM event WHERE name = 'Pour concrete'"))
         _f.Scalar("INSERT INTO event_attendee (event_attendee_id, event_id, user_id) VALUES (NEWID(), @p0, @p1)", id, _f.AdminID)
         Dim b = New Browser(_f).Login("Admin", "Admin", NameOf(BillingFlowTests)).Get("Main/Dashboard.aspx").Get("Cal/EventList.aspx")
+        ' Found by its name: the list's first page holds the first 18 events the tests made.
+        b.Post("Cal/EventList.aspx", "txtFind=Pour concrete", "cmdFind.x=2", "cmdFind.y=2")
         ' The script reads the hidden fields beside the row's delete image by this id test.
         Dim test As Match = Regex.Match(b.Html, "querySelector\(""input\[id(\W?)='"" \+ name \+ ""'\]""\)")
         Assert.True(test.Success, b.Html)

@@ -1,7 +1,4 @@
-Imports System.Data.SqlClient
 Imports System.Text.RegularExpressions
-Imports System.Web
-Imports System.Web.SessionState
 
 ''' <summary>
 ''' The user option, defaults, dashboard and quick view pages, and the system print, backup, import
@@ -419,17 +416,7 @@ Partial Public Class PreferencesTests
     <Fact>
     Public Sub CompanyRow_ALogoSetOnTheClass_IsSavedAsItsBytes()
         Dim logo As Byte() = {&H89, &H50, &H4E, &H47, 0, 7}
-        Using cn As New SqlConnection(_f.ConnectionString)
-            cn.Open()
-            HttpContext.Current = New HttpContext(New HttpRequest("", "http://localhost/", ""), New HttpResponse(New StringWriter()))
-            SessionStateUtility.AddHttpSessionStateToContext(HttpContext.Current, New HttpSessionStateContainer("s", New SessionStateItemCollection(), New HttpStaticObjectsCollection(), 20, True, HttpCookieMode.UseCookies, SessionStateMode.InProc, False))
-            HttpContext.Current.Session("cnGlobal") = cn
-            Try
-                Assert.True(New LorleNia.ol_client With {.home_logo = logo}.Update_ol_Client(Guid.Parse(_f.Scalar("SELECT id FROM ol_client").ToString())))
-            Finally
-                HttpContext.Current = Nothing
-            End Try
-        End Using
+        Assert.True(_f.InSession(Function() New LorleNia.ol_client With {.home_logo = logo}.Update_ol_Client(Guid.Parse(_f.Scalar("SELECT id FROM ol_client").ToString()))))
         Try
             Assert.Equal(logo, CType(_f.Scalar("SELECT home_logo FROM ol_client"), Byte()))
         Finally

@@ -1,7 +1,5 @@
-Imports System.Data.SqlClient
 Imports System.Text.RegularExpressions
 Imports System.Web
-Imports System.Web.SessionState
 
 ''' <summary>
 ''' Project, contact and calendar jobs over HTTP: the General tab's photo folder and years, the
@@ -134,17 +132,7 @@ Public Class ProjectContactCalendarJobsTests
 
     ''' <summary>Runs get_DocumentPath as a page of the program does: the session's connection to the test database.</summary>
     Private Function DocumentPath(ByVal project As String, ByVal type As Integer) As String
-        Using cn As New SqlConnection(_f.ConnectionString)
-            cn.Open()
-            HttpContext.Current = New HttpContext(New HttpRequest("", "http://localhost/", ""), New HttpResponse(New StringWriter()))
-            SessionStateUtility.AddHttpSessionStateToContext(HttpContext.Current, New HttpSessionStateContainer("s", New SessionStateItemCollection(), New HttpStaticObjectsCollection(), 20, True, HttpCookieMode.UseCookies, SessionStateMode.InProc, False))
-            HttpContext.Current.Session("cnGlobal") = cn
-            Try
-                Return LorleNia.Document.get_DocumentPath(project, type)
-            Finally
-                HttpContext.Current = Nothing
-            End Try
-        End Using
+        Return _f.InSession(Function() LorleNia.Document.get_DocumentPath(project, type))
     End Function
 
     <Fact>

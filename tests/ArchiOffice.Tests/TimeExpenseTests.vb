@@ -109,7 +109,7 @@ Public Class TimeExpenseTests
     <Fact>
     Public Sub SlipDetail_WithoutEditAll_ApprovesAnotherUsersSlip()
         Dim other As Guid = Guid.NewGuid(), id As Guid = Guid.NewGuid(), project As Guid = Guid.NewGuid()
-        _f.Scalar("INSERT INTO user_table (user_id, user_logon, clc_user_name, is_active, status, ol_client_id) VALUES (@p0, @p1, 'Ada Other', 1, 'Active', 1)", other, "ada" & other.ToString("N").Substring(0, 6))
+        _f.Scalar("INSERT INTO user_table (user_id, user_logon, clc_user_name, is_active, status, ol_client_id) VALUES (@p0, @p1, 'Oda Other', 1, 'Active', 1)", other, "oda" & other.ToString("N").Substring(0, 6))
         _f.Scalar("INSERT INTO project (project_id, project_number, project_name, status, flag_slip_approval, ol_client_id) VALUES (@p0, 'TE-2002', 'Boat House', 'Active', 1, 1)", project)
         _f.Scalar("INSERT INTO project_member (project_member_id, project_id, user_id, flag_active, flag_approve_slips, ol_client_id) VALUES (NEWID(), @p0, @p1, 1, 1, 1)", project, _f.AdminID)
         _f.Scalar("INSERT INTO time_expense (time_expense_id, project_id, user_id, slip_date, slip_type_id, hours, bill_rate, total, charge_status_id, completion_image, ol_client_id) " &

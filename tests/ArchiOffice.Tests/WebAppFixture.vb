@@ -74,6 +74,21 @@ Public Class WebAppFixture
         End Using
     End Function
 
+    ''' <summary>Runs work as a page of the program does: the session's connection (cnGlobal) is one to the test database.</summary>
+    Public Function InSession(Of T)(ByVal work As Func(Of T)) As T
+        Using cn As New SqlConnection(ConnectionString)
+            cn.Open()
+            Web.HttpContext.Current = New Web.HttpContext(New Web.HttpRequest("", "http://localhost/", ""), New Web.HttpResponse(New IO.StringWriter()))
+            Web.SessionState.SessionStateUtility.AddHttpSessionStateToContext(Web.HttpContext.Current, New Web.SessionState.HttpSessionStateContainer("s", New Web.SessionState.SessionStateItemCollection(), New Web.HttpStaticObjectsCollection(), 20, True, Web.HttpCookieMode.UseCookies, Web.SessionState.SessionStateMode.InProc, False))
+            Web.HttpContext.Current.Session("cnGlobal") = cn
+            Try
+                Return work()
+            Finally
+                Web.HttpContext.Current = Nothing
+            End Try
+        End Using
+    End Function
+
     ''' <summary>Sets one of the Admin user's rights (a login made after it reads it).</summary>
     Public Sub SetAdminRight(ByVal category As String, ByVal code As String, ByVal allowed As Integer)
         Scalar("UPDATE user_security_privilege SET is_allowed = @p3 WHERE user_id = @p0 AND security_privilege_id IN (SELECT sp.security_privilege_id FROM security_privilege sp " &
