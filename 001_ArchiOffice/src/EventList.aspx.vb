@@ -301,7 +301,7 @@ Partial Public Class EventList
     Sub fpDuplicateRecord(ByVal pEID As String)
 
         ' The rule of the rows' open images for another user's event: its copy shows its details
-        If Session("CalenderSec")(9) = "0" And Not LorleNia.Security.gf_IsCreator("event", "event_id", pEID) Then
+        If Session("CalenderSec")(9) = "0" AndAlso Not LorleNia.Security.gf_IsCreator("event", "event_id", pEID) Then
             ScriptManager.RegisterStartupScript(Me, Me.GetType(), "noview", "ShowSecurityMessage('View Event Details (others)','Calendar');", True)
             Exit Sub
         End If
