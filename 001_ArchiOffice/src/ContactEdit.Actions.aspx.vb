@@ -360,6 +360,7 @@ Partial Public Class ContactEdit
                     If (Int32.Parse(nums) > 1) Then
                         cmdString = "update address set sync_flag=0 where contact_id='" & currentId & "'"
                         gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), cmdString)
+                        bSetFirstTab = True
                     ElseIf (Int32.Parse(nums) = 1) Then
                         Exit Sub
                     End If

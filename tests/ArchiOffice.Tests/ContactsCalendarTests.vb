@@ -815,6 +815,18 @@ Public Class ContactsCalendarTests
     End Sub
 
     <Fact>
+    Public Sub ContactEdit_OutlookSyncOnWhileTwoTabsAreSynced_KeepsTheFirstTabSynced()
+        Dim b = LoggedIn()
+        Dim id = NewContact(b, "Sid", "Synced", "Sync Co", "Bath")
+        _f.Scalar("UPDATE address SET sync_flag = 1 WHERE contact_id = @p0 AND tab_number IN (1, 2)", New Guid(id))
+        b.Get("Contact/ContactEdit.aspx?Page=Contact&ContactId=" & id)
+        b.Post("Contact/ContactEdit.aspx?Page=Contact&ContactId=" & id, "__EVENTTARGET=chkOutlook", "chkOutlook=on", "hdnSelectedTab=#t1")
+        Assert.True(b.Status = 200, b.Html)
+        Assert.Equal(1, CInt(_f.Scalar("SELECT tab_number FROM address WHERE contact_id = @p0 AND sync_flag = 1", New Guid(id))))
+        Assert.Equal(1, CInt(_f.Scalar("SELECT COUNT(*) FROM address WHERE contact_id = @p0 AND sync_flag = 1", New Guid(id))))
+    End Sub
+
+    <Fact>
     Public Sub ContactInvoice_PrintClientStatement_HandsTheClientsFilterToTheReportCenter()
         Dim b = LoggedIn()
         Dim id = NewContact(b, "Stu", "Statement", "Statement Bay", "Machias")
