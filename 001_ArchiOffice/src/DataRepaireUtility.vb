@@ -107,11 +107,11 @@ Public Class DataRepaireUtility
                                         " note_project:DELETE FROM [note_project] WHERE  ( note_id IS NULL  OR note_id NOT IN(" +
                                             " SELECT note_id FROM [note]) ) AND (project_id IS NULL  OR project_id NOT IN(" +
                                             " SELECT project_id FROM [project]) )|" +
-                                        " pref_document_template:DELETE FROM [pref_document_template] WHERE  (parent_id IS NOT  NULL  AND pref_document_template_id NOT IN(" +
+                                        " pref_document_template:DELETE FROM [pref_document_template] WHERE  (parent_id IS NOT  NULL  AND parent_id <> '00000000-0000-0000-0000-000000000000' AND parent_id NOT IN(" +
                                             " SELECT pref_document_template_id FROM [pref_document_template]) )|" +
-                                        " pref_job_code:DELETE FROM [pref_job_codes] WHERE  ( parent_id IS NOT  NULL  AND pref_job_code_id NOT IN(" +
+                                        " pref_job_code:DELETE FROM [pref_job_codes] WHERE  ( parent_id IS NOT  NULL  AND parent_id <> '00000000-0000-0000-0000-000000000000' AND parent_id NOT IN(" +
                                             " SELECT pref_job_code_id FROM [pref_job_codes]) )|" +
-                                        " pref_phase:DELETE FROM [pref_phases] WHERE  ( parent_id IS NOT  NULL  AND pref_phase_id NOT IN(" +
+                                        " pref_phase:DELETE FROM [pref_phases] WHERE  ( parent_id IS NOT  NULL  AND parent_id <> '00000000-0000-0000-0000-000000000000' AND parent_id NOT IN(" +
                                             " SELECT pref_phase_id FROM [pref_phases]) )|" +
                                         " pref_phases_job_codes:DELETE FROM [pref_phases_job_codes] WHERE  ( pref_phase_id IS NULL  OR pref_phase_id NOT IN(" +
                                             " SELECT pref_phase_id FROM [pref_phases]) ) AND (pref_job_code_id IS NULL  OR pref_job_code_id NOT IN(" +
@@ -119,7 +119,7 @@ Public Class DataRepaireUtility
                                         " pref_project_team_member:DELETE FROM [pref_project_team_member] WHERE  ( pref_project_team_id  IS NULL  OR pref_project_team_id NOT IN(" +
                                             " SELECT pref_project_team_id FROM [pref_project_team]) ) AND (user_id IS NULL  OR user_id NOT IN(" +
                                             " SELECT user_id FROM [user_table]) )|" +
-                                        " pref_task:DELETE FROM [pref_task] WHERE  ( parent_id IS NOT  NULL  AND pref_task_id NOT IN(" +
+                                        " pref_task:DELETE FROM [pref_task] WHERE  ( parent_id IS NOT  NULL  AND parent_id <> '00000000-0000-0000-0000-000000000000' AND parent_id NOT IN(" +
                                             " SELECT pref_task_id FROM [pref_task]) )|" +
                                         " pref_task_type:DELETE FROM [pref_task_type] WHERE  ( pref_phase_id IS NULL  OR pref_phase_id NOT IN(" +
                                             " SELECT pref_phase_id FROM [pref_phases]) )|" +
@@ -142,7 +142,7 @@ Public Class DataRepaireUtility
                                             " SELECT project_id FROM [project]) ) AND (Project_function_code_id IS NULL  OR Project_function_code_id NOT IN(" +
                                             " SELECT Project_function_code_id FROM [project_function_codes]) )|" +
                                         " project_job_code:DELETE FROM [project_job_code] WHERE  ( project_id IS NULL  OR project_id NOT IN(" +
-                                            " SELECT project_id FROM [project]) ) AND (parent_id IS NOT NULL  AND project_job_code_id NOT IN(" +
+                                            " SELECT project_id FROM [project]) ) AND (parent_id IS NOT NULL  AND parent_id <> '00000000-0000-0000-0000-000000000000' AND parent_id NOT IN(" +
                                             " SELECT project_job_code_id FROM [project_job_code]) )|" +
                                         " project_member:DELETE FROM [project_member] WHERE  ( user_id IS NULL  OR user_id NOT IN(" +
                                             " SELECT user_id FROM [user_table]) ) AND ( project_id IS NULL  OR project_id NOT IN(" +
@@ -150,7 +150,7 @@ Public Class DataRepaireUtility
                                         " project_misc:DELETE FROM [project_misc] WHERE  ( project_id IS NULL  OR project_id NOT IN(" +
                                             " SELECT project_id FROM [project]) )|" +
                                         " project_phase:DELETE FROM [project_phase] WHERE  ( project_id IS NULL  OR project_id NOT IN(" +
-                                            " SELECT project_id FROM [project]) ) AND ( parent_id IS NOT NULL  AND project_phase_id NOT IN(" +
+                                            " SELECT project_id FROM [project]) ) AND ( parent_id IS NOT NULL  AND parent_id <> '00000000-0000-0000-0000-000000000000' AND parent_id NOT IN(" +
                                             " SELECT project_phase_id FROM [project_phase]) )|" +
                                         " project_phase_job_code:DELETE FROM [project_phase_job_code] WHERE  ( project_phase_id IS NULL  OR project_phase_id NOT IN(" +
                                             " SELECT project_phase_id FROM [project_phase]) ) AND ( project_job_code_id  IS NULL  OR project_job_code_id NOT IN(" +
@@ -162,7 +162,7 @@ Public Class DataRepaireUtility
                                             " SELECT project_id FROM [project]) )|" +
                                         " project_task:DELETE FROM [project_task] WHERE  ( phase_id  IS NULL  OR phase_id NOT IN(" +
                                             " SELECT phase_id FROM [project_phase]) ) AND (project_id  IS NULL  OR project_id NOT IN(" +
-                                            " SELECT project_id FROM [project]) ) AND ( parent_id IS NOT NULL  AND project_task_id NOT IN(" +
+                                            " SELECT project_id FROM [project]) ) AND ( parent_id IS NOT NULL  AND parent_id <> '00000000-0000-0000-0000-000000000000' AND parent_id NOT IN(" +
                                             " SELECT project_task_id FROM [project_task]) )|" +
                                         " project_task_contact:DELETE FROM [project_task_contact] WHERE  ( task_id  IS NULL  OR task_id NOT IN(" +
                                             " SELECT task_id FROM [project_task]) ) AND ( contact_id  IS NULL  OR contact_id NOT IN(" +

@@ -356,17 +356,22 @@ Partial Public Class PreferencesTests
     End Sub
 
     <Fact>
-    Public Sub Maintenance_Optimize_RemovesAnOrphanedAddressAndChildDocument()
+    Public Sub Maintenance_Optimize_RemovesAnOrphanedAddressChildDocumentAndSubphase()
         Dim orphan As Guid = Guid.NewGuid(), folder As Guid = Guid.NewGuid(), kept As Guid = Guid.NewGuid(), loose As Guid = Guid.NewGuid()
         _f.Scalar("INSERT INTO address (address_id, contact_id, tab_number, ol_client_id) VALUES (@p0, @p1, 1, 1)", orphan, Guid.NewGuid())
         ' A folder with one file, and a file whose folder row was deleted.
         _f.Scalar("INSERT INTO document (document_id, title, is_folder, parent_id, ol_client_id) VALUES (@p0, 'Permits', 1, NULL, 1), (@p1, 'Permit', 0, @p0, 1), (@p2, 'Loose sheet', 0, @p3, 1)", folder, kept, loose, Guid.NewGuid())
+        ' A phase template: a top phase (its parent the empty id), its subphase, and a subphase whose parent was deleted.
+        Dim phase As Guid = Guid.NewGuid(), subphase As Guid = Guid.NewGuid(), lostPhase As Guid = Guid.NewGuid()
+        _f.Scalar("INSERT INTO pref_phases (pref_phase_id, description, parent_id, ol_client_id) VALUES (@p0, 'Design', @p3, 1), (@p1, 'Sketches', @p0, 1), (@p2, 'Lost', @p4, 1)", phase, subphase, lostPhase, Guid.Empty, Guid.NewGuid())
         Dim b = OpenAs("Admin", "Admin", "Preference/Maintenance.aspx")
         Ok(b.Submit("Preference/Maintenance.aspx", "btnOptimize=Optimize"))
         Assert.Contains("alert('Database optimized successfully')", b.Html)
         Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM address WHERE address_id = @p0", orphan)))
         Assert.Equal(2, CInt(_f.Scalar("SELECT COUNT(*) FROM document WHERE document_id IN (@p0, @p1, @p2)", folder, kept, loose)))
         Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM document WHERE document_id = @p0", loose)))
+        Assert.Equal(2, CInt(_f.Scalar("SELECT COUNT(*) FROM pref_phases WHERE pref_phase_id IN (@p0, @p1, @p2)", phase, subphase, lostPhase)))
+        Assert.Equal(0, CInt(_f.Scalar("SELECT COUNT(*) FROM pref_phases WHERE pref_phase_id = @p0", lostPhase)))
     End Sub
 
     <Fact>
