@@ -293,6 +293,10 @@ Partial Public Class frmEmail
                     l_ReportObj.Export(l_options)
 
                 Catch
+                    Page.ClientScript.RegisterClientScriptBlock(GetType(frmEmail), "Info!", "<script language=Javascript> alert('Unable to export the report to attach, so no email was sent.'); </script>")
+                    ' Not sent: the report added for this Send is taken out again, so another Send attaches it once.
+                    If Session("gbAttachInvtoSingleEmail") = False Then g_ReportObject.Remove(f_ReportObj)
+                    Exit Sub
                 End Try
 
                 l_attachment = New System.Net.Mail.Attachment(exportFilePathName)
