@@ -163,7 +163,7 @@ Partial Public Class AOAjax
                 If dr IsNot Nothing Then
                     ' The record's filepath is a subfolder below the storage folder and always
                     ' ends with a backslash before use.
-                    filePath = dr("filepath")
+                    filePath = dr("filepath") & ""
                     If Not String.IsNullOrEmpty(filePath) Then
                         filePath = filePath.Replace("/", "\")
                         If Not filePath.Trim().EndsWith("\") Then

@@ -1079,6 +1079,21 @@ Public Class DocumentsReportsSyncTests
     End Sub
 
     <Fact>
+    Public Sub SyncUpload_AContactsEmailAttachmentWithNoPathOfItsOwn_LandsInTheContactsFolder()
+        Dim root = DocRoot()
+        Dim doc As Guid = Guid.NewGuid(), contact As Guid = Guid.NewGuid(), email As Guid = Guid.NewGuid()
+        _f.Scalar("INSERT INTO document (document_id, title, clc_file_type, document_status, created_by_id, ol_client_id) VALUES (@p0, 'Quote', 'Email', 'Active', @p1, 1)", doc, _f.AdminID)
+        _f.Scalar("INSERT INTO contact (contact_id, contact_name, company_name) VALUES (@p0, 'Quinn Quote', 'Quote Co')", contact)
+        _f.Scalar("INSERT INTO document_contact (document_contact_id, document_id, contact_id, is_default_contact, ol_client_id) VALUES (NEWID(), @p0, @p1, 1, 1)", doc, contact)
+        _f.Scalar("INSERT INTO email (email_id, document_id, email_from, email_subject, ol_client_id) VALUES (@p0, @p1, 'quinn@example.com', 'Quote', 1)", email, doc)
+        _f.Scalar("INSERT INTO email_attachment (email_attachment_id, email_id, document_id, filepath, filename_original, ol_client_id) VALUES (NEWID(), @p0, @p1, NULL, 'quote.pdf', 1)", email, doc)
+        Dim b = LoggedIn()
+        b.PostJson("AOAjax.ashx?CustomCall=SaveUploadedEmailAttachment&FileNamePath=" & Uri.EscapeDataString("EmailID_" & email.ToString() & "^quote.pdf"), "quote bytes")
+        Assert.Equal("True", b.Html)
+        Assert.Equal("quote bytes", IO.File.ReadAllText(Path.Combine(root, "Storage", "Contact Docs", "C" & contact.ToString(), "quote.pdf")))
+    End Sub
+
+    <Fact>
     Public Sub SyncRequirements_RefuseAUserWhoseSyncIsOff()
         _f.Scalar("DELETE FROM user_sync_options WHERE user_id = @p0", _f.AdminID)
         _f.Scalar("INSERT INTO user_sync_options (user_sync_options_id, user_id, use_sync_flag, mac_contacts_client, mac_events_client, mac_email_client, ol_client_id) VALUES (NEWID(), @p0, 0, 'AddrBook', 'iCal', 'AppleMail', 1)", _f.AdminID)
