@@ -176,6 +176,7 @@ Partial Public Class TEDetail
                 End If
             End If
         Catch ex1 As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Error Message", "<script language=Javascript> alert('Slip could not be saved.'); </script>")
         Finally
             ' Runs even when the save fails, so the buffer flag is always reset.
             hdnBufferState.Value = "0"
